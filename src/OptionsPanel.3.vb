@@ -1,0 +1,562 @@
+Imports System.Text.RegularExpressions
+
+Partial Public NotInheritable Class OptionsPanel
+    Inherits System.Windows.Forms.UserControl
+
+    Friend WithEvents SetSecondTextBox2 As System.Windows.Forms.TextBox
+    Friend WithEvents ButtonSlot5 As System.Windows.Forms.Button
+    Friend WithEvents GetPictureBox1 As System.Windows.Forms.PictureBox
+    Friend WithEvents GetToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents GetSeventhTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents SecondKeywordCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents KeywordLayoutPanel As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents KeywordTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents SecondKeywordTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents ThirdHintTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents ModeDropDownButton As System.Windows.Forms.ToolStripDropDownButton
+    Friend WithEvents FirstModeMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SecondModeMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents GetDropDownButtonOne As System.Windows.Forms.ToolStripDropDownButton
+    Friend WithEvents GetMenuItemThree As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents GetMenuItemTwo As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents KeyListBox As System.Windows.Forms.ListBox
+    Friend WithEvents LinkListBox As System.Windows.Forms.ListBox
+    Friend WithEvents SearchTypeComboBox As System.Windows.Forms.ComboBox
+    Friend WithEvents LevelOneComboBox As System.Windows.Forms.ComboBox
+    Friend WithEvents LevelTwoComboBox As System.Windows.Forms.ComboBox
+    Friend WithEvents LevelThreeComboBox As System.Windows.Forms.ComboBox
+    Friend WithEvents LevelFourComboBox As System.Windows.Forms.ComboBox
+    Friend WithEvents SetTextBox2 As System.Windows.Forms.TextBox
+    Friend WithEvents SetWebBrowser1 As System.Windows.Forms.WebBrowser
+    Friend WithEvents TimerCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents MenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FolderDialog As System.Windows.Forms.FolderBrowserDialog
+    Friend WithEvents MaxLimitUpDown As System.Windows.Forms.NumericUpDown
+    Friend WithEvents GetFirstPanel2 As System.Windows.Forms.Panel
+    Friend WithEvents GetSeventeenthCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents GetFirstNumericUpDown As System.Windows.Forms.NumericUpDown
+    Friend WithEvents GetFirstRadioButton2 As System.Windows.Forms.RadioButton
+    Friend WithEvents ImagePickerComboBox As System.Windows.Forms.ComboBox
+    Friend WithEvents GetThirdGroupBox As System.Windows.Forms.GroupBox
+    Friend WithEvents GetFirstPictureBox As System.Windows.Forms.PictureBox
+    Friend WithEvents SecondPreviewPictureBox As System.Windows.Forms.PictureBox
+    Friend WithEvents GetSixthCheckBox2 As System.Windows.Forms.CheckBox
+    Friend WithEvents GetFifthCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents GetFirstRadioButton As System.Windows.Forms.RadioButton
+    Friend WithEvents DependentCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents GetFirstTreeView As System.Windows.Forms.TreeView
+    Friend WithEvents FreeSelectCheckBox As System.Windows.Forms.CheckBox
+
+#Region "设置窗体处理"
+    ''' <summary> 获取选定指定一级控件 </summary>
+    Public Sub LoadSplitEntry(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        ' ControlGroups maps a sender control to an index into _entries, and clicks from controls
+        ' not in the map are ignored. Each entry must contain the separator, because IndexOf
+        ' returning -1 would make the first Substring call fail.
+        If Me.ControlGroups.ContainsKey(sender) Then
+            Dim 数据 As String = Me._entries(Me.ControlGroups(sender))
+            Dim 分隔符号 As Integer = 数据.IndexOf(StringTable.GetText(305075597))   '查找字符的位置
+            ' The entry is split at the first separator only. The text after it may contain
+            ' further separators, and the +1 assumes the separator is one character long.
+            Me.SetSecondTextBox2.Text = 数据.Substring(0, 分隔符号)
+            Me.TextBoxSecond.Text = 数据.Substring(分隔符号 + 1)
+        End If
+    End Sub
+
+    Private Sub ToggleOptionsPanel(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        ' ButtonSlot5's visibility is the only record of this state. The hover and leave handlers
+        ' read it to pick the matching image.
+        Dim 改变值 As Boolean = Me.ButtonSlot5.Visible
+        If 改变值 Then
+            Me.ButtonSlot5.Visible = False
+            Me.GetPictureBox1.Image = ResourceStrings.半透明标签情况蓝
+            ' RemoveAll clears every tooltip held by GetToolTip1, not only the one on
+            ' GetPictureBox1.
+            Me.GetToolTip1.RemoveAll()
+            Me.GetToolTip1.SetToolTip(Me.GetPictureBox1, "禁用标签控制，禁用后将标签将恢复默认颜色。")
+            Me.MainGroup.Refresh()
+        Else
+            Me.ButtonSlot5.Visible = True
+            Me.GetPictureBox1.Image = ResourceStrings.半透明标签情况红
+            Me.GetToolTip1.RemoveAll()
+            Me.GetToolTip1.SetToolTip(Me.GetPictureBox1, "启用标签控制将使用隐藏标签的处理方式。")
+            Me.MainGroup.Refresh()
+        End If
+    End Sub
+
+    ''' <summary> 鼠标移入移出控制 </summary>
+    Private Sub UpdateToggleIcon(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim 改变值 As Boolean = Me.ButtonSlot5.Visible
+        If 改变值 Then
+            Me.GetPictureBox1.Image = ResourceStrings.半透明标签红上
+        Else
+            Me.GetPictureBox1.Image = ResourceStrings.半透明标签蓝上
+        End If
+    End Sub
+
+    ''' <summary> 鼠标离开 </summary>
+    Private Sub UpdateToggleIconReversed(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        ' The resting images match those set in ToggleOptionsPanel, so leaving shows the state
+        ' from the last toggle.
+        Dim 改变值 As Boolean = Me.ButtonSlot5.Visible
+        If 改变值 Then
+            Me.GetPictureBox1.Image = ResourceStrings.半透明标签情况红
+        Else
+            Me.GetPictureBox1.Image = ResourceStrings.半透明标签情况蓝
+        End If
+    End Sub
+#End Region
+
+#Region "相关处理事件"
+    ''' <summary> 保存修改后的分词词典 </summary>
+    Private Sub SaveTextToFile(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim 分词语 As String = Me.GetSeventhTextBox.Text
+        淘客采集大师.Runing._unsafeChars.Clear()
+        淘客采集大师.Runing._unsafeChars.AddRange(分词语.ToCharArray)
+        System.IO.File.WriteAllText(Application.StartupPath & "\config\辅助词库.ini", 分词语)
+        MessageBox.Show("辅助分词字库已更新，已经处理的数据需要重处理才能正确进行分词。")
+    End Sub
+#End Region
+
+    Private Sub ToggleWatermarkRow(ByVal sender As Object, ByVal e As EventArgs)
+        If SecondKeywordCheckBox.Checked Then
+            ' A span of 1 frees the second column for SecondKeywordTextBox, and a span of 2 fills
+            ' the row when that box is hidden.
+            KeywordLayoutPanel.SetColumnSpan(KeywordTextBox, 1)
+            ' Only an empty box or the other mode's placeholder is replaced, so text the user
+            ' typed survives a mode switch.
+            If KeywordTextBox.Text.Trim.Length = 0 OrElse KeywordTextBox.Text = StringTable.GetText(305082224) Then
+                KeywordTextBox.Text = StringTable.GetText(305082280)
+                KeywordTextBox.ForeColor = Color.DarkGray
+            End If
+            SecondKeywordTextBox.Visible = True
+        Else
+            KeywordLayoutPanel.SetColumnSpan(KeywordTextBox, 2)
+            If KeywordTextBox.Text.Trim.Length = 0 OrElse KeywordTextBox.Text = StringTable.GetText(305082280) Then
+                KeywordTextBox.Text = StringTable.GetText(305082224)
+                KeywordTextBox.ForeColor = Color.DarkGray
+            End If
+            SecondKeywordTextBox.Visible = False
+        End If
+    End Sub
+
+    Private Sub ClearPlaceholderOnEnter(ByVal sender As Object, ByVal e As EventArgs)
+        ' Either placeholder clears the box, so text the user typed that equals a placeholder is
+        ' also treated as empty.
+        If KeywordTextBox.Text.Trim = StringTable.GetText(305082280) OrElse KeywordTextBox.Text.Trim = StringTable.GetText(305082224) Then
+            KeywordTextBox.Text = String.Empty
+            KeywordTextBox.ForeColor = SystemColors.WindowText
+        End If
+    End Sub
+
+    Private Sub RestorePlaceholderOnLeave(ByVal sender As Object, ByVal e As EventArgs)
+        If KeywordTextBox.Text.Trim.Length = 0 Then
+            ' This picks the same placeholder that ToggleWatermarkRow uses for the current mode.
+            KeywordTextBox.Text = CStr(IIf(SecondKeywordCheckBox.Checked, StringTable.GetText(305082280), StringTable.GetText(305082224)))
+            KeywordTextBox.ForeColor = Color.DarkGray
+        End If
+    End Sub
+
+    Private Sub ClearSecondaryHintOnEnter(ByVal sender As Object, ByVal e As EventArgs)
+        If SecondKeywordTextBox.Text.Trim = StringTable.GetText(305098973) Then
+            SecondKeywordTextBox.Text = String.Empty
+            SecondKeywordTextBox.ForeColor = SystemColors.WindowText
+        End If
+    End Sub
+
+    Private Sub RestoreSecondaryHintOnLeave(ByVal sender As Object, ByVal e As EventArgs)
+        If SecondKeywordTextBox.Text.Trim.Length = 0 Then
+            SecondKeywordTextBox.Text = StringTable.GetText(305098973)
+            SecondKeywordTextBox.ForeColor = Color.DarkGray
+        End If
+    End Sub
+
+    Private Sub ClearThirdHintOnEnter(ByVal sender As Object, ByVal e As EventArgs)
+        If ThirdHintTextBox.Text.Trim = StringTable.GetText(305082150) Then
+            ThirdHintTextBox.Text = String.Empty
+            ThirdHintTextBox.ForeColor = SystemColors.WindowText
+        End If
+    End Sub
+
+    Private Sub RestoreThirdHintOnLeave(ByVal sender As Object, ByVal e As EventArgs)
+        If ThirdHintTextBox.Text.Trim.Length = 0 Then
+            ThirdHintTextBox.Text = StringTable.GetText(305082150)
+            ThirdHintTextBox.ForeColor = Color.DarkGray
+        End If
+    End Sub
+
+    Private Sub SelectFirstMode(ByVal sender As Object, ByVal e As EventArgs)
+        ModeDropDownButton.Text = StringTable.GetText(305103779)
+        FirstModeMenuItem.Checked = True
+        SecondModeMenuItem.Checked = False
+    End Sub
+
+    Private Sub SelectSecondMode(ByVal sender As Object, ByVal e As EventArgs)
+        ModeDropDownButton.Text = StringTable.GetText(305118091)
+        FirstModeMenuItem.Checked = False
+        SecondModeMenuItem.Checked = True
+    End Sub
+
+    Private Sub SelectFirstSource(ByVal sender As Object, ByVal e As EventArgs)
+        GetDropDownButtonOne.Text = StringTable.GetText(305106146)
+        GetMenuItemThree.Checked = True
+        GetMenuItemTwo.Checked = False
+    End Sub
+
+    Private Sub SelectSecondSource(ByVal sender As Object, ByVal e As EventArgs)
+        GetDropDownButtonOne.Text = StringTable.GetText(305118102)
+        GetMenuItemThree.Checked = False
+        GetMenuItemTwo.Checked = True
+    End Sub
+
+    Private Sub SyncListSelectionLeft(ByVal sender As Object, ByVal e As EventArgs)
+        ' Tag works as a one-shot flag. Setting the other list's SelectedIndex raises that list's
+        ' handler, which finds its own Tag set and clears it instead of syncing back, and this
+        ' prevents ping-pong. A SelectedIndex of -1 passes the count check and clears the other
+        ' selection.
+        If KeyListBox.Tag IsNot Nothing Then
+            KeyListBox.Tag = Nothing
+        ElseIf LinkListBox.Items.Count - 1 >= KeyListBox.SelectedIndex Then
+            LinkListBox.Tag = 0
+            LinkListBox.SelectedIndex = KeyListBox.SelectedIndex
+        End If
+    End Sub
+
+    Private Sub SyncListSelectionRight(ByVal sender As Object, ByVal e As EventArgs)
+        If LinkListBox.Tag IsNot Nothing Then
+            LinkListBox.Tag = Nothing
+        ElseIf KeyListBox.Items.Count - 1 >= LinkListBox.SelectedIndex Then
+            KeyListBox.Tag = 0
+            KeyListBox.SelectedIndex = LinkListBox.SelectedIndex
+        End If
+    End Sub
+
+    Private Sub CopySelectedItem(ByVal sender As Object, ByVal e As EventArgs)
+        If LinkListBox.SelectedItem IsNot Nothing Then
+            My.Computer.Clipboard.SetText(LinkListBox.SelectedItem.ToString)
+        End If
+    End Sub
+
+    Private Sub CopyAllItems(ByVal sender As Object, ByVal e As EventArgs)
+        If LinkListBox.Items.Count > 0 Then
+            ' The upper bound is Count - 1, so the array holds exactly Count items.
+            Dim items(LinkListBox.Items.Count - 1) As String
+            LinkListBox.Items.CopyTo(items, 0)
+            My.Computer.Clipboard.SetText(Join(items, StringTable.GetText(305088171)))
+        End If
+    End Sub
+
+    Private Sub OpenSelectedItem(ByVal sender As Object, ByVal e As EventArgs)
+        If LinkListBox.SelectedItem IsNot Nothing Then
+            Try
+                ' The item text is handed to the shell. Any failure shows a warning instead of
+                ' being raised.
+                Process.Start(LinkListBox.SelectedItem.ToString)
+            Catch ex As Exception
+                MessageBox.Show(StringTable.GetText(305118051), StringTable.GetText(305118024), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            End Try
+        Else
+            MessageBox.Show(StringTable.GetText(305118041), StringTable.GetText(305118024), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+        End If
+    End Sub
+
+    Private Sub BuildOutputText(ByVal sender As Object, ByVal e As EventArgs)
+        If SearchTypeComboBox.Text = StringTable.GetText(305102183) AndAlso FilterTextBox.Text.Trim.Length > 0 Then
+            ' A link is built only when all four category levels are chosen, the search type
+            ' matches, and the filter is not blank. Otherwise NoteTextBox keeps its previous text.
+            If LevelOneComboBox.SelectedItem IsNot Nothing AndAlso LevelTwoComboBox.SelectedItem IsNot Nothing AndAlso LevelThreeComboBox.SelectedItem IsNot Nothing AndAlso LevelFourComboBox.SelectedItem IsNot Nothing Then
+                Dim prefix As String = StringTable.GetText(305124462)
+                Dim link As String = 淘客采集大师.Runing.CachedCatalog(LevelOneComboBox.SelectedItem.ToString)(LevelTwoComboBox.SelectedItem.ToString)(LevelThreeComboBox.SelectedItem.ToString)(LevelFourComboBox.SelectedItem.ToString)
+                link = Regex.Replace(link, StringTable.GetText(305124407), String.Empty)
+                ' If the marker is not found, IndexOf returns -1 and the +1 makes it 0, so the
+                ' whole stripped link is kept. The result is prefix + tail + middle text + trimmed
+                ' filter + suffix.
+                link = prefix & link.Substring(link.IndexOf(StringTable.GetText(305096330)) + 1) & StringTable.GetText(305097777) & FilterTextBox.Text.Trim & StringTable.GetText(305124355)
+                link = 淘客采集大师.Runing.UrlEncodeText(link, 25)
+                NoteTextBox.Text = link
+            End If
+        End If
+    End Sub
+
+    Private Sub RefreshPreviewHtml(ByVal sender As Object, ByVal e As EventArgs)
+        ' The Static value survives across calls and always holds the last template that contained
+        ' both markers. A template missing either marker is replaced by this value.
+        Static _cachedSource As String = StringTable.GetText(305117988)
+        If SetTextBox2.Text.IndexOf(StringTable.GetText(305074925)) < 0 OrElse SetTextBox2.Text.IndexOf(StringTable.GetText(305074942)) < 0 Then
+            SetTextBox2.Text = _cachedSource
+        Else
+            _cachedSource = SetTextBox2.Text
+            ' The first marker is replaced with a path that depends on whether the template
+            ' matches the local-path pattern. The second marker is replaced with fixed text.
+            Dim usesLocalPath As Boolean = Regex.IsMatch(_cachedSource, StringTable.GetText(305070742), RegexOptions.IgnoreCase)
+            SetWebBrowser1.DocumentText = SetTextBox2.Text.Replace(StringTable.GetText(305074925), CStr(IIf(usesLocalPath, Application.StartupPath & StringTable.GetText(305117979), StringTable.GetText(305112299) & Application.StartupPath & StringTable.GetText(305112314)))).Replace(StringTable.GetText(305074942), StringTable.GetText(305112262))
+        End If
+    End Sub
+
+    Private Sub EnableWithCheckbox(ByVal sender As Object, ByVal e As EventArgs)
+        TimerCheckBox.Enabled = EnableCheckBox.Checked
+    End Sub
+
+    Private Sub UpdatePickerEnabled(ByVal sender As Object, ByVal e As EventArgs)
+        ' StartDatePicker and CountUpDown are always in opposite enabled states.
+        StartDatePicker.Enabled = TimerCheckBox.Checked OrElse EnableCheckBox.Checked
+        CountUpDown.Enabled = Not (TimerCheckBox.Checked OrElse EnableCheckBox.Checked)
+    End Sub
+
+    Private Sub UpdateRangeLimits(ByVal sender As Object, ByVal e As EventArgs)
+        If ModeFourthRadio.Checked Then
+            ' Maximum is set before Minimum. Lowering Maximum clamps Value, so switching from
+            ' 1..1440 to 1..24 turns 300 into 24. When neither radio is checked, the range is
+            ' unchanged.
+            CountUpDown.Maximum = 1440
+            CountUpDown.Minimum = 1
+        ElseIf ModeThirdRadio.Checked Then
+            CountUpDown.Maximum = 24
+            CountUpDown.Minimum = 1
+        End If
+    End Sub
+
+    Private Sub EnableOnRightClick(ByVal sender As Object, ByVal e As MouseEventArgs)
+        If e.Button = MouseButtons.Right Then
+            MenuItem.Enabled = ItemsListBox.SelectedIndex >= 0
+        End If
+    End Sub
+
+    Private Sub RemoveSelectedItems(ByVal sender As Object, ByVal e As EventArgs)
+        If ItemsListBox.SelectedItems.Count > 0 Then
+            ' Each pass removes the current first selected item, and the loop repeats until no
+            ' selection remains.
+            Do While ItemsListBox.SelectedItems.Count <> 0
+                ItemsListBox.Items.Remove(ItemsListBox.SelectedItem)
+            Loop
+        End If
+    End Sub
+
+    Private Sub PickFolderForText(ByVal sender As Object, ByVal e As EventArgs)
+        If FolderDialog.ShowDialog = DialogResult.OK Then
+            TagTextBox.Text = FolderDialog.SelectedPath
+        End If
+    End Sub
+
+    Private Sub PickFolderForSecond(ByVal sender As Object, ByVal e As EventArgs)
+        If FolderDialog.ShowDialog = DialogResult.OK Then
+            TitleTextBox.Text = FolderDialog.SelectedPath
+        End If
+    End Sub
+
+    Public Sub RaiseUpperToLower(ByVal sender As Object, ByVal e As EventArgs)
+        ' PriorityUpDown must not exceed RetryUpDown. For example, raising Priority to 5 while
+        ' Retry is 3 lifts Retry to 5. The second ValueChanged finds no violation, so the pair
+        ' does not loop.
+        If PriorityUpDown.Value > RetryUpDown.Value Then
+            RetryUpDown.Value = PriorityUpDown.Value
+        End If
+    End Sub
+
+    Public Sub LowerLowerToUpper(ByVal sender As Object, ByVal e As EventArgs)
+        ' Lowering Retry below Priority pulls Priority down to match. For example, with Retry at 2
+        ' and Priority at 4, Priority becomes 2.
+        If RetryUpDown.Value < PriorityUpDown.Value Then
+            PriorityUpDown.Value = RetryUpDown.Value
+        End If
+    End Sub
+
+    Private Sub ToggleRangeControls(ByVal sender As Object, ByVal e As EventArgs)
+        PriorityUpDown.Enabled = CompressCheckBox.Checked
+        RetryUpDown.Enabled = CompressCheckBox.Checked
+    End Sub
+
+    Private Sub RaiseLowerToUpper(ByVal sender As Object, ByVal e As EventArgs)
+        ' LimitUpDown must not exceed MaxLimitUpDown. For example, Limit at 10 and Max at 6 lifts
+        ' Max to 10.
+        If MaxLimitUpDown.Value < LimitUpDown.Value Then
+            MaxLimitUpDown.Value = LimitUpDown.Value
+        End If
+    End Sub
+
+    Private Sub LowerUpperToLower(ByVal sender As Object, ByVal e As EventArgs)
+        ' Here the lower bound follows the upper instead. For example, Max at 6 and Limit at 10
+        ' brings Limit down to 6.
+        If MaxLimitUpDown.Value < LimitUpDown.Value Then
+            LimitUpDown.Value = MaxLimitUpDown.Value
+        End If
+    End Sub
+
+    Private Sub ToggleRangeInputs(ByVal sender As Object, ByVal e As EventArgs)
+        MaxLimitUpDown.Enabled = ViewListRadio.Checked
+        LimitUpDown.Enabled = ViewListRadio.Checked
+    End Sub
+
+    Private Sub EnableTextWithCheckbox(ByVal sender As Object, ByVal e As EventArgs)
+        FilterTextBox.Enabled = ElevatedCheckBox.Checked
+    End Sub
+
+    Private Sub ToggleSecondRange(ByVal sender As Object, ByVal e As EventArgs)
+        TagTextBox.Enabled = ShowHiddenCheckBox.Checked
+        TitleTextBox.Enabled = ShowHiddenCheckBox.Checked
+    End Sub
+
+    Private Sub EnableFirstOption(ByVal sender As Object, ByVal e As EventArgs)
+        GetFirstPanel2.Enabled = GetSeventeenthCheckBox.Checked
+    End Sub
+
+    Private Sub EnableSecondOption(ByVal sender As Object, ByVal e As EventArgs)
+        GetFirstNumericUpDown.Enabled = GetFirstRadioButton2.Checked
+    End Sub
+
+    Private Sub DrawComboImage(ByVal sender As Object, ByVal e As DrawItemEventArgs)
+        ' Every item must be an Image. The image is drawn at the item's top-left corner with no
+        ' background or focus drawing.
+        e.Graphics.DrawImage(CType(CType(sender, ComboBox).Items(e.Index), Image), e.Bounds.Location)
+    End Sub
+
+    Private Sub HideDropdownOnSelect(ByVal sender As Object, ByVal e As EventArgs)
+        CType(sender, ComboBox).Hide()
+    End Sub
+
+    Private Sub HideDropdownOnDismiss(ByVal sender As Object, ByVal e As EventArgs)
+        CType(sender, ComboBox).Hide()
+    End Sub
+
+    Private Sub SwapPictureSlots(ByVal sender As Object, ByVal e As EventArgs)
+        ' The picker's Tag holds the PictureBox that was clicked. Each PictureBox Tag holds an
+        ' integer index into the picker's images, so every CInt on a Tag depends on that Tag being
+        ' set beforehand.
+        Dim target As PictureBox = CType(ImagePickerComboBox.Tag, PictureBox)
+        target.Tag = ImagePickerComboBox.SelectedIndex
+        ' The box that was not just edited is moved to match the edited one, so PictureBoxFirst's
+        ' index never stays below PictureBoxSecond's. For example, with Second = 4 and First = 2,
+        ' picking 7 for Second sets First to 7, while picking 1 for First sets Second to 1.
+        If GroupBoxThird.Visible Then
+            Dim upperIndex As Integer = CInt(PictureBoxSecond.Tag)
+            Dim lowerIndex As Integer = CInt(PictureBoxFirst.Tag)
+            If target Is PictureBoxSecond Then
+                If lowerIndex < upperIndex Then
+                    PictureBoxFirst.Tag = PictureBoxSecond.Tag
+                End If
+            Else
+                If lowerIndex < upperIndex Then
+                    PictureBoxSecond.Tag = PictureBoxFirst.Tag
+                End If
+            End If
+            PictureBoxSecond.Image = CType(ImagePickerComboBox.Items(CInt(PictureBoxSecond.Tag)), Image)
+            PictureBoxFirst.Image = CType(ImagePickerComboBox.Items(CInt(PictureBoxFirst.Tag)), Image)
+        ElseIf GetThirdGroupBox.Visible Then
+            Dim firstIndex As Integer = CInt(GetFirstPictureBox.Tag)
+            Dim secondIndex As Integer = CInt(SecondPreviewPictureBox.Tag)
+            If target Is GetFirstPictureBox Then
+                If secondIndex < firstIndex Then
+                    SecondPreviewPictureBox.Tag = GetFirstPictureBox.Tag
+                End If
+            Else
+                If secondIndex < firstIndex Then
+                    GetFirstPictureBox.Tag = SecondPreviewPictureBox.Tag
+                End If
+            End If
+            GetFirstPictureBox.Image = CType(ImagePickerComboBox.Items(CInt(GetFirstPictureBox.Tag)), Image)
+            SecondPreviewPictureBox.Image = CType(ImagePickerComboBox.Items(CInt(SecondPreviewPictureBox.Tag)), Image)
+        End If
+        ImagePickerComboBox.Hide()
+    End Sub
+
+    Private Sub ShowImagePicker(ByVal sender As Object, ByVal e As EventArgs)
+        If (GroupBoxThird.Visible AndAlso GetSixthCheckBox2.Checked) OrElse (GetThirdGroupBox.Visible AndAlso GetFifthCheckBox.Checked) Then
+            If ImagePickerComboBox.Items.Count = 0 Then
+                ' The list is filled only once, on first use. Choose is 1-based, which is why it
+                ' receives index + 1, and this gives picker indexes 0 to 19.
+                For index As Integer = 0 To 19
+                    ImagePickerComboBox.Items.Add(Choose(index + 1, ResourceStrings.Swatch01, ResourceStrings.Swatch02, ResourceStrings.Swatch03, ResourceStrings.Swatch04, ResourceStrings.Swatch05, ResourceStrings.Swatch06, ResourceStrings.Swatch07, ResourceStrings.Swatch08, ResourceStrings.Swatch09, ResourceStrings.Swatch10, ResourceStrings.Swatch11, ResourceStrings.Swatch12, ResourceStrings.Swatch13, ResourceStrings.Swatch14, ResourceStrings.Swatch15, ResourceStrings.Swatch16, ResourceStrings.Swatch17, ResourceStrings.Swatch18, ResourceStrings.Swatch19, ResourceStrings.Swatch20))
+                Next
+            End If
+            ' The picker is reparented to the clicked box's grandparent. Its position is the box
+            ' offset plus the TableLayoutFirst offset, moved 3 pixels up and left so that it
+            ' covers the box.
+            ImagePickerComboBox.Parent = CType(sender, Control).Parent.Parent
+            ImagePickerComboBox.BringToFront()
+            ' Tag is set before SelectedIndex, so any selection handler already sees the clicked
+            ' box as the target.
+            ImagePickerComboBox.Tag = sender
+            Dim pickerLocation As New Point(CType(sender, PictureBox).Left + TableLayoutFirst.Left, CType(sender, PictureBox).Top + TableLayoutFirst.Top)
+            pickerLocation.Offset(-3, -3)
+            ImagePickerComboBox.Location = pickerLocation
+            ImagePickerComboBox.SelectedIndex = CInt(CType(sender, PictureBox).Tag)
+            ImagePickerComboBox.Show()
+        End If
+    End Sub
+
+    Private Sub ApplyRadioSelection(ByVal sender As Object, ByVal e As EventArgs)
+        ' CheckedChanged fires on both the radio being unchecked and the one being checked, so
+        ' only the checked one continues.
+        If Not CType(sender, RadioButton).Checked Then Exit Sub
+        GroupBoxThird.Visible = RadioButtonFirst.Checked
+        GroupBoxFourth.Visible = RadioButtonSecond.Checked
+        GetThirdGroupBox.Visible = GetFirstRadioButton.Checked
+        GetSeventeenthCheckBox.Enabled = Not GetFirstRadioButton.Checked
+        ' When GetFirstRadioButton is checked, both dependent checkboxes are forced off and
+        ' disabled.
+        If GetFirstRadioButton.Checked Then
+            GetSeventeenthCheckBox.Checked = False
+            DependentCheckBox.Checked = False
+            DependentCheckBox.Enabled = False
+        Else
+            DependentCheckBox.Enabled = True
+        End If
+        ' This is called with Nothing for both arguments.
+        UpdateDependentControlsEnabled(Nothing, Nothing)
+    End Sub
+
+    Private Sub CheckTreeNodeRecursively(ByVal sender As Object, ByVal e As TreeViewEventArgs)
+        ' Setting Checked in code raises AfterCheck again. While this flag is set, those nested
+        ' calls return at once, so each user click is handled once.
+        Static _suppressTreeEvents As Boolean
+        If _suppressTreeEvents Then Exit Sub
+        ' CInt requires AppUtilities.UserName to hold numeric text.
+        If CInt(AppUtilities.UserName) = 0 OrElse FreeSelectCheckBox.Checked Then
+            _suppressTreeEvents = True
+            Me.SetCheckedRecursive(GetFirstTreeView.Nodes, False, e.Node)
+            _suppressTreeEvents = False
+        ElseIf e.Node.Name = StringTable.GetText(305102144) AndAlso e.Node.Checked Then
+            _suppressTreeEvents = True
+            Me.SetCheckedRecursive(GetFirstTreeView.Nodes, False, e.Node)
+            _suppressTreeEvents = False
+        ElseIf e.Node.Name <> StringTable.GetText(305102144) AndAlso e.Node.Checked Then
+            ' Checking any other node unchecks the special top-level node. The string key is
+            ' looked up among root nodes only, and a missing node returns Nothing.
+            If GetFirstTreeView.Nodes(StringTable.GetText(305102144)) IsNot Nothing Then
+                _suppressTreeEvents = True
+                GetFirstTreeView.Nodes(StringTable.GetText(305102144)).Checked = False
+                _suppressTreeEvents = False
+            End If
+            If e.Node.Nodes.Count > 0 Then
+                _suppressTreeEvents = True
+                Me.SetCheckedRecursive(e.Node.Nodes, True, e.Node)
+                _suppressTreeEvents = False
+            End If
+            ' A parent becomes checked only when all of its children are checked. Exit Sub is used
+            ' because this is the last step. The parent is checked under suppression, so its own
+            ' parent is not re-evaluated and propagation climbs one level only.
+            If e.Node.Parent IsNot Nothing Then
+                For index As Integer = 0 To e.Node.Parent.Nodes.Count - 1
+                    If Not e.Node.Parent.Nodes(index).Checked Then Exit Sub
+                Next
+                _suppressTreeEvents = True
+                e.Node.Parent.Checked = True
+                _suppressTreeEvents = False
+            End If
+        ElseIf e.Node.Name <> StringTable.GetText(305102144) AndAlso Not e.Node.Checked Then
+            ' Unchecking a node unchecks its immediate parent and passes its children to
+            ' SetCheckedRecursive. Unchecking the node with the special name matches no branch and
+            ' changes nothing else.
+            If e.Node.Parent IsNot Nothing Then
+                _suppressTreeEvents = True
+                e.Node.Parent.Checked = False
+                _suppressTreeEvents = False
+            End If
+            If e.Node.Nodes.Count > 0 Then
+                _suppressTreeEvents = True
+                Me.SetCheckedRecursive(e.Node.Nodes, False, e.Node)
+                _suppressTreeEvents = False
+            End If
+        End If
+    End Sub
+End Class

@@ -1,0 +1,466 @@
+Partial Public NotInheritable Class OptionsPanel
+    Inherits UserControl
+
+    ''' <summary>
+    ''' Set around every programmatic Checked change in HandleTreeAfterCheck so the AfterCheck event
+    ''' it raises is ignored. Without it, each cascaded change would re-enter the handler and spread
+    ''' further up and down the tree.
+    ''' </summary>
+    Private _suppressCheckEvents As Boolean
+
+    ''' <summary>
+    ''' Walks the whole subtree depth first. The excluded node keeps its mark, but its descendants
+    ''' are still set. This method does not set _suppressCheckEvents.
+    ''' </summary>
+    Public Sub SetCheckedRecursive(ByVal nodes As System.Windows.Forms.TreeNodeCollection, ByVal isChecked As Boolean, ByVal excludedNode As System.Windows.Forms.TreeNode)
+        Dim index As Integer = 0
+        While index <= nodes.Count - 1
+            If nodes(index) IsNot excludedNode Then
+                nodes(index).Checked = isChecked
+            End If
+            If nodes(index).Nodes.Count > 0 Then
+                Me.SetCheckedRecursive(nodes(index).Nodes, isChecked, excludedNode)
+            End If
+            index += 1
+        End While
+    End Sub
+
+    Private Sub HandleTreeAfterCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+        If _suppressCheckEvents Then
+            Exit Sub
+        End If
+        ' The node with this name acts as an exclusive choice. Checking it clears every other
+        ' top-level node. Because events are suppressed, their children keep their marks.
+        If e.Node.Name = StringTable.ady(305094166) AndAlso e.Node.Checked = True Then '更新选中项
+            For Each node As TreeNode In Me.TreeViewSecond.Nodes
+                If node.Name <> StringTable.ady(305094166) Then
+                    _suppressCheckEvents = True
+                    node.Checked = False
+                    _suppressCheckEvents = False
+                End If
+            Next
+        ElseIf e.Node.Name <> StringTable.ady(305094166) AndAlso e.Node.Checked = True Then
+            _suppressCheckEvents = True
+            ' Checking any other node clears the exclusive node. The key indexer returns Nothing
+            ' when no top-level node has that name, so that node must exist.
+            Me.TreeViewSecond.Nodes(StringTable.ady(305094166)).Checked = False
+            _suppressCheckEvents = False
+
+            ' Only direct children are checked. Events are suppressed, so grandchildren are left
+            ' as they were.
+            If e.Node.Nodes.Count > 0 Then
+                For Each node As TreeNode In e.Node.Nodes
+                    _suppressCheckEvents = True
+                    node.Checked = True
+                    _suppressCheckEvents = False
+                Next
+            End If
+            ' The parent is checked only once every sibling is checked, and the first unchecked
+            ' sibling ends the handler. The change is suppressed, so it stops at the parent and
+            ' does not reach the grandparent.
+            If Not e.Node.Parent Is Nothing Then
+                For index As Integer = 0 To e.Node.Parent.Nodes.Count - 1
+                    If Not e.Node.Parent.Nodes(index).Checked Then
+                        Exit Sub
+                    End If
+                Next
+                _suppressCheckEvents = True
+                e.Node.Parent.Checked = True
+                _suppressCheckEvents = False
+            End If
+
+        ElseIf e.Node.Name <> StringTable.ady(305094166) AndAlso Not e.Node.Checked Then
+            ' Unchecking a node clears its parent and its direct children, one level each way.
+            If Not e.Node.Parent Is Nothing Then
+                _suppressCheckEvents = True
+                e.Node.Parent.Checked = False
+                _suppressCheckEvents = False
+            End If
+            If e.Node.Nodes.Count > 0 Then
+                For Each node As TreeNode In e.Node.Nodes
+                    _suppressCheckEvents = True
+                    node.Checked = False
+                    _suppressCheckEvents = False
+                Next
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Each Lower/Upper pair keeps the first spinner at or above the second while its box is
+    ''' ticked. Lower raises the first; Upper lowers the second. With Third=5 and Fourth=8, Lower
+    ''' sets Third to 8 and Upper sets Fourth to 5. After either assignment the condition is false,
+    ''' so the ValueChanged it raises stops there. The copied value must lie within the target's
+    ''' Minimum..Maximum, or the Value setter throws ArgumentOutOfRangeException.
+    ''' </summary>
+    Private Sub ClampSpinPair1Lower(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Me.GetFourthCheckBox2.Checked AndAlso Me.NumericUpDownThird.Value < Me.NumericUpDownFourth.Value Then
+            Me.NumericUpDownThird.Value = Me.NumericUpDownFourth.Value
+        End If
+    End Sub
+
+    Private Sub ClampSpinPair1Upper(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Me.GetFourthCheckBox2.Checked AndAlso Me.NumericUpDownThird.Value < Me.NumericUpDownFourth.Value Then
+            Me.NumericUpDownFourth.Value = Me.NumericUpDownThird.Value
+        End If
+    End Sub
+
+    Private Sub ClampSpinPair2Lower(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Me.GetSecondCheckBox2.Checked AndAlso Me.NumericUpDownSecond.Value < Me.PairTwoLimitSpin.Value Then
+            Me.NumericUpDownSecond.Value = Me.PairTwoLimitSpin.Value
+        End If
+    End Sub
+
+    Private Sub ClampSpinPair2Upper(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Me.GetSecondCheckBox2.Checked AndAlso Me.NumericUpDownSecond.Value < Me.PairTwoLimitSpin.Value Then
+            Me.PairTwoLimitSpin.Value = Me.NumericUpDownSecond.Value
+        End If
+    End Sub
+
+    Private Sub ClampSpinPair3Lower(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Me.GetFirstCheckBox.Checked AndAlso Me.NumericUpDownFirst.Value < Me.NumericUpDownFifth.Value Then
+            Me.NumericUpDownFirst.Value = Me.NumericUpDownFifth.Value
+        End If
+    End Sub
+
+    Private Sub ClampSpinPair3Upper(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Me.GetFirstCheckBox.Checked AndAlso Me.NumericUpDownFirst.Value < Me.NumericUpDownFifth.Value Then
+            Me.NumericUpDownFifth.Value = Me.NumericUpDownFirst.Value
+        End If
+    End Sub
+
+    Private Sub ClampSpinPair4Lower(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Me.CheckBoxFirst.Checked AndAlso Me.NumericUpDownEighth.Value < Me.NumericUpDownNinth.Value Then
+            Me.NumericUpDownEighth.Value = Me.NumericUpDownNinth.Value
+        End If
+    End Sub
+
+    Private Sub ClampSpinPair4Upper(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Me.CheckBoxFirst.Checked AndAlso Me.NumericUpDownEighth.Value < Me.NumericUpDownNinth.Value Then
+            Me.NumericUpDownNinth.Value = Me.NumericUpDownEighth.Value
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Tags 0 and 19 are indices into ArrowImageComboBox.Items, so a non-empty list needs at least
+    ''' 20 items. When the list is empty, the tags are still reset but the images stay unchanged.
+    ''' </summary>
+    Private Sub ApplyDefaultPictureImages(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Not Me.GetSixthCheckBox2.Checked Then
+            Me.PictureBoxSecond.Tag = 0
+            Me.PictureBoxFirst.Tag = 19
+            If Me.ArrowImageComboBox.Items.Count > 0 Then
+                Me.PictureBoxSecond.Image = CType(Me.ArrowImageComboBox.Items(CType(Me.PictureBoxSecond.Tag, Integer)), Image)
+                Me.PictureBoxFirst.Image = CType(Me.ArrowImageComboBox.Items(CType(Me.PictureBoxFirst.Tag, Integer)), Image)
+            End If
+        End If
+    End Sub
+
+    Private Sub SyncSpinEnabledA(ByVal sender As Object, ByVal e As System.EventArgs)
+        Me.NumericUpDownSeventh.Enabled = Me.GetFifthCheckBox2.Checked
+    End Sub
+
+    Private Sub SyncSpinPair1Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+        Me.NumericUpDownFourth.Enabled = Me.GetFourthCheckBox2.Checked
+        Me.NumericUpDownThird.Enabled = Me.GetFourthCheckBox2.Checked
+    End Sub
+
+    Private Sub SyncSpinPair2Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+        Me.PairTwoLimitSpin.Enabled = Me.GetSecondCheckBox2.Checked
+        Me.NumericUpDownSecond.Enabled = Me.GetSecondCheckBox2.Checked
+    End Sub
+
+    Private Sub SyncSpinPair3Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+        Me.NumericUpDownFifth.Enabled = Me.GetFirstCheckBox.Checked
+        Me.NumericUpDownFirst.Enabled = Me.GetFirstCheckBox.Checked
+    End Sub
+
+    Private Sub SyncSpinPair4Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+        Me.NumericUpDownNinth.Enabled = Me.CheckBoxFirst.Checked
+        Me.NumericUpDownEighth.Enabled = Me.CheckBoxFirst.Checked
+    End Sub
+
+    ''' <summary>
+    ''' Returns checked names and, through checkedTexts, their texts in the same order. A checked
+    ''' node contributes itself without descending. An unchecked node contributes whatever is
+    ''' checked below it. An empty collection yields an empty string.
+    ''' </summary>
+    Public Function CollectCheckedNames(ByVal nodes As System.Windows.Forms.TreeNodeCollection, ByRef checkedTexts As String) As String
+        Dim names As List(Of String) = New List(Of String)
+        Dim texts As List(Of String) = New List(Of String)
+        Dim index As Integer = 0
+        While index <= nodes.Count - 1
+            ' Nodes with these two names are skipped together with their whole subtrees.
+            If nodes(index).Name = StringTable.ady(305102144) OrElse nodes(index).Name = StringTable.ady(305078761) Then
+            ElseIf nodes(index).Checked Then
+                names.Add(nodes(index).Name)
+                texts.Add(nodes(index).Text)
+            ElseIf nodes(index).Nodes.Count > 0 Then
+                Dim childNames As List(Of String) = New List(Of String)
+                Dim childTexts As List(Of String) = New List(Of String)
+
+                Dim childTextList As String = String.Empty
+                Dim childNameList As String = Me.CollectCheckedNames(nodes(index).Nodes, childTextList)
+                If Not childNameList Is Nothing Then
+                    childNames.AddRange(childNameList.Split(","c))
+                    childTexts.AddRange(childTextList.Split(","c))
+                End If
+                If Not childNames Is Nothing AndAlso childNames.Count > 0 Then
+                    names.AddRange(childNames.ToArray())
+                    texts.AddRange(childTexts.ToArray())
+                End If
+            End If
+            index += 1
+        End While
+        checkedTexts = Join(texts.ToArray(), StringTable.ady(305089496))
+        Return Join(names.ToArray(), StringTable.ady(305089496))
+    End Function
+
+    Public Function GetCheckedNodeValues(ByVal nodes As System.Windows.Forms.TreeNodeCollection, ByVal useNames As Boolean) As String
+        Dim values As List(Of String) = New List(Of String)
+        Dim index As Integer = 0
+        While index <= nodes.Count - 1
+            ' Skips the exclusive node and its subtree.
+            If nodes(index).Name = StringTable.ady(305094166) Then
+            ElseIf nodes(index).Checked Then
+                values.Add(IIf(useNames, nodes(index).Name, nodes(index).Text))
+            ElseIf nodes(index).Nodes.Count > 0 Then
+                Dim childValues As List(Of String) = New List(Of String)
+                ' Nested levels are always gathered with useNames False, so below the top level
+                ' this contributes Text even when names were requested.
+                Dim childValueList As String = Me.GetCheckedNodeValues(nodes(index).Nodes, False)
+                If Not childValueList Is Nothing Then
+                    childValues.AddRange(childValueList.Split(","c))
+                End If
+                If childValues.Count > 0 Then
+                    values.AddRange(childValues.ToArray())
+                End If
+            End If
+            index += 1
+        End While
+        Return Join(values.ToArray(), StringTable.ady(305089496))
+    End Function
+
+    ''' <summary>
+    ''' Only CheckBoxes placed directly in Panel2 are cleared, and clearing them fires their
+    ''' CheckedChanged handlers. The images come from resources, so this works even while the arrow
+    ''' list is empty. The tags match the indices the images are taken from elsewhere.
+    ''' </summary>
+    Public Sub ResetOptionPanel()
+        For Each item As Control In Me.SplitContainerFirst.Panel2.Controls
+            If TypeOf item Is CheckBox Then
+                CType(item, CheckBox).Checked = False
+            End If
+        Next
+        Me.PictureBoxSecond.Tag = 0
+        Me.PictureBoxFirst.Tag = 19
+
+        Me.PictureBoxSecond.Image = CType(ResourceStrings.dx(), Image)
+        Me.PictureBoxFirst.Image = CType(ResourceStrings.dw(), Image)
+    End Sub
+
+    Private Sub ShowFirstPanelWhenChecked(ByVal sender As Object, ByVal e As System.EventArgs)
+        ' Exactly one of the two panels is visible at any time.
+        If Me.ToggleViewCheckBox.Checked Then
+            Me.CheckedViewPanel.Visible = True
+            Me.UncheckedViewPanel.Visible = False
+        Else
+            Me.CheckedViewPanel.Visible = False
+            Me.UncheckedViewPanel.Visible = True
+        End If
+    End Sub
+
+    Private Sub EnableOptionsWhenChecked(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Me.UsePointCheckBox.Checked Then
+            Me.PointXUpDown.Enabled = True
+            Me.PointYUpDown.Enabled = True
+            Me.PointPickControl.Enabled = True
+            Me.PointListComboBox.Enabled = True
+        Else
+            Me.PointXUpDown.Enabled = False
+            Me.PointYUpDown.Enabled = False
+            Me.PointPickControl.Enabled = False
+            Me.PointListComboBox.Enabled = False
+            ' Clearing Tag together with the items makes LoadPointIntoFields do nothing until a
+            ' new point list is loaded.
+            Me.PointListComboBox.Items.Clear()
+            Me.PointListComboBox.Tag = Nothing
+        End If
+    End Sub
+
+    Private Sub LoadPointIntoFields(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Not Me.PointListComboBox.Tag Is Nothing Then
+            ' Tag holds a List(Of Point) that runs parallel to the combo items. SelectedIndex must
+            ' be a valid index into it, and each coordinate must fit the spinner's range.
+            Dim points As List(Of Point) = CType(Me.PointListComboBox.Tag, List(Of Point))
+            Dim selectedPoint As Point = points(Me.PointListComboBox.SelectedIndex)
+            Me.PointXUpDown.Value = selectedPoint.X
+            Me.PointYUpDown.Value = selectedPoint.Y
+        End If
+    End Sub
+
+    Private Sub ClampSpinPair5Lower(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Me.GetThirdCheckBox.Checked AndAlso Me.GetSecondSpinner.Value < Me.PairFiveLimitSpin.Value Then
+            Me.GetSecondSpinner.Value = Me.PairFiveLimitSpin.Value
+        End If
+    End Sub
+
+    Private Sub ClampSpinPair5Upper(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Me.GetThirdCheckBox.Checked AndAlso Me.GetSecondSpinner.Value < Me.PairFiveLimitSpin.Value Then
+            Me.PairFiveLimitSpin.Value = Me.GetSecondSpinner.Value
+        End If
+    End Sub
+
+    Private Sub ClampSpinPair6Lower(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Me.GetSecondCheckBox.Checked AndAlso Me.GetFourthNumericUpDown.Value < Me.GetFifthSpinner.Value Then
+            Me.GetFourthNumericUpDown.Value = Me.GetFifthSpinner.Value
+        End If
+    End Sub
+
+    Private Sub ClampSpinPair6Upper(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Me.GetSecondCheckBox.Checked AndAlso Me.GetFourthNumericUpDown.Value < Me.GetFifthSpinner.Value Then
+            Me.GetFifthSpinner.Value = Me.GetFourthNumericUpDown.Value
+        End If
+    End Sub
+
+    Private Sub ClampSpinPair7Lower(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Me.PairSevenCheckBox.Checked AndAlso Me.GetThirdNumericUpDown.Value < Me.PairSevenLimitSpin.Value Then
+            Me.GetThirdNumericUpDown.Value = Me.PairSevenLimitSpin.Value
+        End If
+    End Sub
+
+    Private Sub ClampSpinPair7Upper(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Me.PairSevenCheckBox.Checked AndAlso Me.GetThirdNumericUpDown.Value < Me.PairSevenLimitSpin.Value Then
+            Me.PairSevenLimitSpin.Value = Me.GetThirdNumericUpDown.Value
+        End If
+    End Sub
+
+    Private Sub ApplySecondDefaultPictureImages(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Not Me.GetFifthCheckBox.Checked Then
+            Me.GetFirstPictureBox.Tag = 0
+            Me.SecondArrowPictureBox.Tag = 19
+            If Me.ArrowImageComboBox.Items.Count > 0 Then
+                Me.GetFirstPictureBox.Image = CType(Me.ArrowImageComboBox.Items(CType(Me.GetFirstPictureBox.Tag, Integer)), Image)
+                Me.SecondArrowPictureBox.Image = CType(Me.ArrowImageComboBox.Items(CType(Me.SecondArrowPictureBox.Tag, Integer)), Image)
+            End If
+        End If
+    End Sub
+
+    Private Sub SyncSpinEnabledB(ByVal sender As Object, ByVal e As System.EventArgs)
+        Me.GetSixthSpinner.Enabled = Me.GetFourthCheckBox.Checked
+    End Sub
+
+    Private Sub SyncSpinPair5Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+        Me.PairFiveLimitSpin.Enabled = Me.GetThirdCheckBox.Checked
+        Me.GetSecondSpinner.Enabled = Me.GetThirdCheckBox.Checked
+    End Sub
+
+    Private Sub SyncSpinPair6Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+        Me.GetFifthSpinner.Enabled = Me.GetSecondCheckBox.Checked
+        Me.GetFourthNumericUpDown.Enabled = Me.GetSecondCheckBox.Checked
+    End Sub
+
+    Private Sub SyncSpinPair7Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+        Me.PairSevenLimitSpin.Enabled = Me.PairSevenCheckBox.Checked
+        Me.GetThirdNumericUpDown.Enabled = Me.PairSevenCheckBox.Checked
+    End Sub
+
+    Public Sub ResetSecondOptionPanel()
+        For Each item As Control In Me.GetFourthSplitContainer.Panel2.Controls
+            If TypeOf item Is CheckBox Then
+                CType(item, CheckBox).Checked = False
+            End If
+        Next
+        Me.GetFirstPictureBox.Tag = 0
+        Me.SecondArrowPictureBox.Tag = 19
+
+        Me.GetFirstPictureBox.Image = CType(ResourceStrings.dx(), Image)
+        Me.SecondArrowPictureBox.Image = CType(ResourceStrings.dw(), Image)
+    End Sub
+
+    Private Sub SyncSpinPair8Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+        Me.LimitUpDown.Enabled = Me.CheckSlot6.Checked
+        Me.NumericSlot3.Enabled = Me.CheckSlot6.Checked
+    End Sub
+
+    Private Sub SyncSpinPair9Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+        Me.RetryUpDown.Enabled = Me.CheckSlot7.Checked
+        Me.NumericSlot4.Enabled = Me.CheckSlot7.Checked
+    End Sub
+
+    Private Sub SyncSpinPair10Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+        Me.PriorityUpDown.Enabled = Me.CheckSlot5.Checked
+        Me.SetNumericUpDown12.Enabled = Me.CheckSlot5.Checked
+    End Sub
+
+    Private Sub SyncSpinPair11Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+        Me.NumericSlot1.Enabled = Me.CheckSlot4.Checked
+        Me.NumericSlot2.Enabled = Me.CheckSlot4.Checked
+    End Sub
+
+    Private Sub SyncSpinPair12Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+        Me.DelayUpDown.Enabled = Me.CheckSlot3.Checked
+        Me.NumericSlot1.Enabled = Me.CheckSlot3.Checked
+    End Sub
+
+    Private Sub SyncEnabledWithText(ByVal sender As Object, ByVal e As System.EventArgs)
+        ' Any text at all enables the button, whitespace included. Unlike the trimmed checks
+        ' below, nothing is trimmed here.
+        Me.ButtonSlot9.Enabled = Me.SetTextBox12.Text.Length > 0
+    End Sub
+
+    ''' <summary>
+    ''' The sender decides which side moves. With NumericSlot3=10, raising NumericSlot4 to 12 pushes
+    ''' NumericSlot3 to 12. Lowering NumericSlot3 to 8 with NumericSlot4=10 pulls NumericSlot4 to 8.
+    ''' </summary>
+    Private Sub ClampSpinPairMutualFirst(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Object.Equals(sender, Me.NumericSlot4) AndAlso Me.NumericSlot4.Value > Me.NumericSlot3.Value Then
+            Me.NumericSlot3.Value = Me.NumericSlot4.Value
+        ElseIf Object.Equals(sender, Me.NumericSlot3) AndAlso Me.NumericSlot3.Value < Me.NumericSlot4.Value Then
+            Me.NumericSlot4.Value = Me.NumericSlot3.Value
+        End If
+    End Sub
+
+    Private Sub ClampSpinPairMutualSecond(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Object.Equals(sender, Me.DelayUpDown) AndAlso Me.DelayUpDown.Value > Me.NumericSlot1.Value Then
+            Me.NumericSlot1.Value = Me.DelayUpDown.Value
+        ElseIf Object.Equals(sender, Me.NumericSlot1) AndAlso Me.NumericSlot1.Value < Me.DelayUpDown.Value Then
+            Me.DelayUpDown.Value = Me.NumericSlot1.Value
+        End If
+    End Sub
+
+    Private Sub UpdateButtonEnabledFromTextBoxes(ByVal sender As Object, ByVal e As System.EventArgs)
+        ' The button stays disabled unless all three fields are non-blank after trimming. This
+        ' means ReplaceTextInTarget never receives an empty search string, which String.Replace
+        ' rejects.
+        Me.FifthButton.Enabled = Me.SixthTextBox.Text.Trim.Length > 0 AndAlso Me.ReplacementTextBox.Text.Trim().Length > 0 AndAlso Me.SetTextBox4.Text.Trim().Length > 0
+    End Sub
+
+    Private Sub ReplaceTextInTarget(ByVal sender As Object, ByVal e As System.EventArgs)
+        Me.SetTextBox4.Text = Me.SetTextBox4.Text.Replace(Me.SixthTextBox.Text.Trim(), Me.ReplacementTextBox.Text.Trim())
+    End Sub
+
+    Private Sub ResetSpinOnRightClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            ' The sender must be a NumericUpDown, and 0 must lie within its Minimum..Maximum.
+            CType(sender, NumericUpDown).Value = 0
+        End If
+    End Sub
+
+    Private Sub ShowPreviewLabel(ByVal sender As Object, ByVal e As System.EventArgs)
+        ' Requiring more than six trimmed characters guarantees the untrimmed text is long enough
+        ' for Substring(0, 6). At six or fewer, the label keeps its previous text.
+        If Me.TextSlot3.Text.Trim().Length > 6 Then
+            Dim suffixTag As String = String.Empty
+            If Not Me.SuffixTextBox.Tag Is Nothing Then
+                suffixTag = Me.SuffixTextBox.Tag.ToString()
+            End If
+            ' The prefix is added only when the first six characters are not already that prefix.
+            ' A non-blank suffix gets the separator only if it does not already start with it. A
+            ' blank suffix is replaced by the SuffixTextBox Tag text, or by nothing when Tag is
+            ' Nothing.
+            Me.TwelfthLabel.Text = StringTable.ady(305107178) & IIf(Me.TextSlot3.Text.Substring(0, 6) <> StringTable.ady(305075334), StringTable.ady(305075334), String.Empty) & Me.TextSlot3.Text & StringTable.ady(305075353) & Me.NumericSlot2.Value & IIf(Me.SuffixTextBox.Text.Trim.Length > 0, IIf(Me.SuffixTextBox.Text.Length > 0 AndAlso Me.SuffixTextBox.Text.Substring(0, 1) = StringTable.ady(305088049), String.Empty, StringTable.ady(305088049)) & Me.SuffixTextBox.Text, suffixTag)
+        End If
+    End Sub
+
+End Class

@@ -1,0 +1,55 @@
+Partial Class OptionsPanel
+    Inherits System.Windows.Forms.UserControl
+
+    Friend WithEvents shopCommissionUpperNumericUpDown As System.Windows.Forms.NumericUpDown
+    Friend WithEvents shopCumulativePromotionLowerNumericUpDown As System.Windows.Forms.NumericUpDown
+    Friend WithEvents shopCommissionLowerNumericUpDown As System.Windows.Forms.NumericUpDown
+    Friend WithEvents captionLabel58 As System.Windows.Forms.Label
+    Friend WithEvents shopProductCountLowerNumericUpDown As System.Windows.Forms.NumericUpDown
+    Friend WithEvents shopPageCountNumericUpDown As System.Windows.Forms.NumericUpDown
+    Friend WithEvents captionLabel63 As System.Windows.Forms.Label
+    Friend WithEvents captionLabel66 As System.Windows.Forms.Label
+    Friend WithEvents captionLabel67 As System.Windows.Forms.Label
+    Friend WithEvents tableLayoutPanel5 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents taobaoShopCreditLowerPictureBox As System.Windows.Forms.PictureBox
+    Friend WithEvents captionLabel68 As System.Windows.Forms.Label
+    Friend WithEvents taobaoShopCreditUpperPictureBox As System.Windows.Forms.PictureBox
+    Friend WithEvents shopCollectionAppKeyTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents shopCollectionAppSecretTextBox As System.Windows.Forms.TextBox
+    Public WithEvents captionLabel69 As System.Windows.Forms.Label
+    Public WithEvents captionLabel70 As System.Windows.Forms.Label
+    Friend WithEvents shopCumulativePromotionCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents shopProductCountCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents shopCommissionRateCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents shopPageCountCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents shopCreditRangeCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents tmallShopCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents taobaoShopRadioButton As System.Windows.Forms.RadioButton
+    Friend WithEvents shopSortAscendingRadioButton As System.Windows.Forms.RadioButton
+    Friend WithEvents shopSortDescendingRadioButton As System.Windows.Forms.RadioButton
+    Friend WithEvents groupBox12 As System.Windows.Forms.GroupBox
+    Friend WithEvents channelModelComboBox As System.Windows.Forms.ComboBox
+    Friend WithEvents groupBox14 As System.Windows.Forms.GroupBox
+    Friend WithEvents galleryChannelModelComboBox As System.Windows.Forms.ComboBox
+    Friend WithEvents groupBox15 As System.Windows.Forms.GroupBox
+    Friend WithEvents articleChannelModelComboBox As System.Windows.Forms.ComboBox
+    Friend WithEvents onSiteCollectShopCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents taobaoShopGetCategoryButton As System.Windows.Forms.Button
+    Friend WithEvents tabPage8 As System.Windows.Forms.TabPage
+    Friend WithEvents specialCharacterFilterTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents panel3 As System.Windows.Forms.Panel
+    Friend WithEvents saveSpecialFilterButton As System.Windows.Forms.Button
+    Friend WithEvents groupBox16 As System.Windows.Forms.GroupBox
+    Friend WithEvents advancedUploadRuleDescriptionTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents advancedUploadSourceTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents sqlStatementTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents splitter2 As System.Windows.Forms.Splitter
+    Friend WithEvents splitter3 As System.Windows.Forms.Splitter
+    Friend WithEvents loopStorageTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents advancedUploadStartDebugButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents button1 As System.Windows.Forms.Button
+    Friend WithEvents advancedUploadEditContextMenuStrip As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents addCustomDataMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents removeCustomDataMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents toolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
+End Class

@@ -1,0 +1,57 @@
+Partial Class OptionsPanel
+    Inherits System.Windows.Forms.UserControl
+
+    Friend WithEvents RemoveStorageSettingsMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents GetTableMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents GetFieldMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CollectionLevel4CategoryListBox As System.Windows.Forms.ListBox
+    Friend WithEvents UploadPidConversionPanel As System.Windows.Forms.Panel
+    Friend WithEvents PidTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents CaptionLabel71 As System.Windows.Forms.Label
+    Friend WithEvents UploadApiConversionPanel As System.Windows.Forms.Panel
+    Friend WithEvents GroupBox8 As System.Windows.Forms.GroupBox
+    Friend WithEvents UploadPidConversionRadioButton As System.Windows.Forms.RadioButton
+    Friend WithEvents UploadApiConversionRadioButton As System.Windows.Forms.RadioButton
+    Friend WithEvents LinkLabel1 As System.Windows.Forms.LinkLabel
+    Friend WithEvents TaobaoSiteApiCollectionPanel As System.Windows.Forms.Panel
+    Friend WithEvents TaobaoSiteApiCollectionRadioButton As System.Windows.Forms.RadioButton
+    Friend WithEvents TaobaoSitePidCollectionRadioButton As System.Windows.Forms.RadioButton
+    Friend WithEvents GroupBox9 As System.Windows.Forms.GroupBox
+    Friend WithEvents TaobaoSitePidCollectionPanel As System.Windows.Forms.Panel
+    Friend WithEvents TaobaoSiteMarketAnalysisComboBox As System.Windows.Forms.ComboBox
+    Friend WithEvents TaobaoSiteMarketAnalysisButton As System.Windows.Forms.Button
+    Friend WithEvents TaobaoSitePidPriceUpperNumericUpDown As System.Windows.Forms.NumericUpDown
+    Friend WithEvents TaobaoSitePidPriceLowerNumericUpDown As System.Windows.Forms.NumericUpDown
+    Friend WithEvents TaobaoSitePidPriceRangeCheckBox As System.Windows.Forms.CheckBox
+    Friend WithEvents CaptionLabel72 As System.Windows.Forms.Label
+    Friend WithEvents TaobaoSitePidPageNumericUpDown As System.Windows.Forms.NumericUpDown
+    Friend WithEvents TaobaoSitePidKeywordTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents CaptionLabel60 As System.Windows.Forms.Label
+    Friend WithEvents GroupBox10 As System.Windows.Forms.GroupBox
+    Friend WithEvents TaobaoSitePidOtherConditionsCheckedListBox As System.Windows.Forms.CheckedListBox
+    Friend WithEvents TaobaoSitePidGetOtherConditionsButton As System.Windows.Forms.Button
+    Friend WithEvents RelatedHotWordsComboBox As System.Windows.Forms.ComboBox
+    Friend WithEvents RelatedHotWordsButton As System.Windows.Forms.Button
+    Friend WithEvents TaobaoSitePidSortComboBox As System.Windows.Forms.ComboBox
+    Friend WithEvents CaptionLabel73 As System.Windows.Forms.Label
+    Friend WithEvents CaptionLabel74 As System.Windows.Forms.Label
+    Friend WithEvents TabPage9 As System.Windows.Forms.TabPage
+    Friend WithEvents Panel4 As System.Windows.Forms.Panel
+    Friend WithEvents TableLayoutPanel6 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents ConversionToolAppKeyTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents ConversionToolAppSecretTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents Panel5 As System.Windows.Forms.Panel
+    Friend WithEvents ConversionToolPidRadioButton As System.Windows.Forms.RadioButton
+    Friend WithEvents ConversionToolApiRadioButton As System.Windows.Forms.RadioButton
+    Friend WithEvents ConversionToolInputTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents TableLayoutPanel7 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents ConversionToolSourceListBox As System.Windows.Forms.ListBox
+    Friend WithEvents ConversionToolResultListBox As System.Windows.Forms.ListBox
+    Friend WithEvents ToolStrip3 As System.Windows.Forms.ToolStrip
+    Friend WithEvents StartConversionButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ConversionOptionsDropDownButton As System.Windows.Forms.ToolStripDropDownButton
+    Friend WithEvents SuccessfulConversionMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FailedConversionMenuItem As System.Windows.Forms.ToolStripMenuItem
+End Class

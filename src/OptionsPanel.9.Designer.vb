@@ -1,0 +1,92 @@
+Partial NotInheritable Class OptionsPanel
+    Inherits UserControl
+
+    Friend WithEvents displayDropDownButton As ToolStripDropDownButton
+    Friend WithEvents showItemIdMenuItem As ToolStripMenuItem
+    Friend WithEvents showRawDataMenuItem As ToolStripMenuItem
+    Friend WithEvents copyDropDownButton As ToolStripDropDownButton
+    Friend WithEvents redoMenuItem As ToolStripMenuItem
+    Friend WithEvents toolStripSeparator5 As ToolStripSeparator
+    Friend WithEvents copyAllMenuItem As ToolStripMenuItem
+    Friend WithEvents copySelectedMenuItem As ToolStripMenuItem
+    Friend WithEvents toolStripSeparator6 As ToolStripSeparator
+    Friend WithEvents goToSelectedMenuItem As ToolStripMenuItem
+    Friend WithEvents insertSqlLabel As Label
+    Friend WithEvents splitter4 As Splitter
+    Friend WithEvents insertSqlPanel As Panel
+    Friend WithEvents insertToolStripButton As ToolStripButton
+    Friend WithEvents updateToolStripButton As ToolStripButton
+    Friend WithEvents deleteToolStripButton As ToolStripButton
+    Friend WithEvents loopAcquisitionDataMenuItem As ToolStripMenuItem
+    Friend WithEvents loopRatesMenuItem As ToolStripMenuItem
+    Friend WithEvents tableLayoutPanel8 As TableLayoutPanel
+    Friend WithEvents captionLabel79 As Label
+    Friend WithEvents captionLabel80 As Label
+    Friend WithEvents advancedUploadDataTextBox As TextBox
+    Friend WithEvents advancedUploadFieldTextBox As TextBox
+    Friend WithEvents panel6 As Panel
+    Friend WithEvents captionLabel78 As Label
+    Friend WithEvents captionLabel75 As Label
+    Friend WithEvents advancedUploadInsertSqlAddButton As Button
+    Friend WithEvents textBox3 As TextBox
+    Friend WithEvents customStatementToolStripButton As ToolStripButton
+    Friend WithEvents toolStripSeparator7 As ToolStripSeparator
+    Friend WithEvents toolStripButton3 As ToolStripButton
+    Friend WithEvents toolStripSeparator8 As ToolStripSeparator
+    Friend WithEvents advancedUploadTableTextBox As TextBox
+    Friend WithEvents advancedUploadInsertSqlListView As ListView
+    Friend WithEvents columnHeader3 As ColumnHeader
+    Friend WithEvents columnHeader4 As ColumnHeader
+    Public WithEvents articlesOnlyCheckBox As CheckBox
+    Friend WithEvents panel2 As Panel
+    Public WithEvents panel1 As Panel
+    Friend WithEvents taoDianJinUserPidCheckBox As CheckBox
+    Friend WithEvents column1 As DataGridViewTextBoxColumn
+    Friend WithEvents column2 As DataGridViewTextBoxColumn
+    Friend WithEvents column3 As DataGridViewTextBoxColumn
+    Friend WithEvents column4 As DataGridViewTextBoxColumn
+    Friend WithEvents column5 As DataGridViewTextBoxColumn
+    Friend WithEvents column6 As DataGridViewTextBoxColumn
+    Friend WithEvents databasePortNumericUpDown As NumericUpDown
+    Public WithEvents captionLabel76 As Label
+
+    Public Sub InitializeItemList()
+        InitializeComponents()
+        HookMouseEnter(Me)
+        SharedStrings = New List(Of String)
+        For index As Integer = 0 To 19
+            SharedStrings.Add(CStr(Choose(index + 1, _
+                StringTable.ady(305117945), _
+                StringTable.ady(305117900), _
+                StringTable.ady(305117919), _
+                StringTable.ady(305117906), _
+                StringTable.ady(305117861), _
+                StringTable.ady(305117880), _
+                StringTable.ady(305117833), _
+                StringTable.ady(305117850), _
+                StringTable.ady(305117803), _
+                StringTable.ady(305117820), _
+                StringTable.ady(305117773), _
+                StringTable.ady(305117760), _
+                StringTable.ady(305117779), _
+                StringTable.ady(305117734), _
+                StringTable.ady(305117753), _
+                StringTable.ady(305117708), _
+                StringTable.ady(305117721), _
+                StringTable.ady(305118182), _
+                StringTable.ady(305118195), _
+                StringTable.ady(305118144))))
+        Next
+    End Sub
+
+    Private Sub HookMouseEnter(ByVal parent As Control)
+        If parent.Controls.Count > 0 Then
+            For Each child As Control In parent.Controls
+                AddHandler child.MouseEnter, AddressOf LoadSplitEntry
+                HookMouseEnter(child)
+            Next
+        Else
+            AddHandler parent.MouseEnter, AddressOf LoadSplitEntry
+        End If
+    End Sub
+End Class

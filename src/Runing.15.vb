@@ -1,0 +1,311 @@
+Imports System.IO
+
+Partial Module Runing
+
+    '向数据库中提交分析结果数据
+    Public Sub UploadAcquiredRecords(ByVal e As AcquisitionResult)
+        Dim cbse As Integer = 0
+
+        Try
+            Dim mbsb As String = String.Empty
+            Dim kds As DataTable
+            Dim sqlstr As String
+            Dim dbInfo As ApplicationData.DataBaseInfo
+            Dim rulePrefix As String
+            Dim tablePrefix As String
+
+            If e.Task.DemoDtb IsNot Nothing Then
+                dbInfo = e.Task.DemoDtb
+            Else
+                dbInfo = AppData.GetDataBaseInfos()(e.UploadRule.awz())
+            End If
+
+            sqlstr = String.Concat(StringTable.ady(305075982), dbInfo.TablePrefix, StringTable.ady(305074413))
+            kds = AppUtilities.QueryTable(dbInfo.ConnStr, sqlstr, mbsb)
+
+            If kds Is Nothing OrElse kds.Rows.Count = 0 Then
+                MessageBox.Show(StringTable.ady(305074430), StringTable.ady(305074391), MessageBoxButtons.OK, MessageBoxIcon.Hand)
+                Return
+            End If
+
+            Dim index As Integer
+
+            If IsDBNull(kds.Rows(0)(StringTable.ady(305074348))) Then
+                index = 0
+            Else
+                index = CInt(kds.Rows(0)(StringTable.ady(305074348)))
+            End If
+
+            kds.Dispose()
+
+            tablePrefix = dbInfo.TablePrefix
+            rulePrefix = e.UploadRule.axu()
+
+            cbse = 1
+
+            Dim kz, rkz, zrkz, z As String
+            rkz = CStr(0)
+            zrkz = CStr(0)
+            kz = CStr(0)
+            z = CStr(0)
+
+            Dim zr As String = String.Empty
+            Dim dni%
+
+            Dim hn As Boolean = e.UploadRule.axf().Length > 0
+
+            cbse = 2
+
+            Randomize()
+            Dim rd As New Random()
+
+            Dim xs As Boolean
+
+            Dim kvz As New List(Of TextPair)
+
+            Dim ResultRecord As AcquisitionResult.Record
+
+            Dim photo As Bitmap
+
+            '向数据库中添加数据
+            For Each ResultRecord In e.Records
+
+                If e.ErrRecords.Contains(ResultRecord) Then '如果本次采集已经出现错误，则新的记录不再登记
+                    Continue For
+                End If
+
+                '获得下一个ID
+                index = index + 1
+
+                cbse = 3
+
+                Dim ciarr As New List(Of String)
+                Dim liarr As New List(Of String)
+                cbse = 4
+                ciarr.Add(StringTable.ady(305074339) & dbInfo.TablePrefix & StringTable.ady(305074413) & StringTable.ady(305074352) & index & StringTable.ady(305074649) & e.UploadRule.axp() & StringTable.ady(305074649) & kz & StringTable.ady(305074649) & StringTable.ady(305074607) & z & StringTable.ady(305074649) & e.UploadRule.axt() & StringTable.ady(305074649) & e.UploadRule.axm() & StringTable.ady(305074649) & StringTable.ady(305077669) & ResultRecord.GetShopTitle() & StringTable.ady(305074649) & StringTable.ady(305074649) & IIf(e.UploadRule.axl().Trim().Length = 0, StringTable.ady(305074614), e.UploadRule.axl().Trim()) & StringTable.ady(305074649) & IIf(e.UploadRule.axd().Length > 0, ResultRecord.GetPicFtpUrl().Substring(0, ResultRecord.GetPicFtpUrl().LastIndexOf(StringTable.ady(305088049)) + 1) & IO.Path.GetFileName(ResultRecord.GetLitPicAddress()), IIf(ResultRecord.GetPicAddress().Length > 0, ResultRecord.GetPicFtpUrl(), ResultRecord.GetPicUrl())) & StringTable.ady(305074649) & rkz & StringTable.ady(305074649) & zrkz & StringTable.ady(305074571) & StringTable.ady(305074649) & ResultRecord.GetTag() & StringTable.ady(305077686))
+                cbse = 5
+                liarr.Add(StringTable.ady(305074551) & dbInfo.TablePrefix & StringTable.ady(305074500) & index & StringTable.ady(305089244))
+                ciarr.Add(StringTable.ady(305074339) & rulePrefix & StringTable.ady(305077654) & index & StringTable.ady(305074649) & e.UploadRule.axp() & StringTable.ady(305074649) & ResultRecord.GetShopLink() & StringTable.ady(305074649) & ResultRecord.GetShopDesc() & StringTable.ady(305074528))
+                liarr.Add(StringTable.ady(305074551) & rulePrefix & StringTable.ady(305074895) & index & StringTable.ady(305089244))
+
+                cbse = 6
+
+                If ResultRecord.GetPicAddress().Length > 0 Then '如果有图片信息
+
+                    photo = Image.FromStream(New FileStream(ResultRecord.GetPicAddress(), FileMode.Open, FileAccess.Read, FileShare.ReadWrite), False, False)
+
+                    ciarr.Add(StringTable.ady(305074339) & tablePrefix & StringTable.ady(305074908) & index & StringTable.ady(305074649) & ResultRecord.GetTitle().Replace(StringTable.ady(305093644), StringTable.ady(305088009)).Replace(StringTable.ady(305089244), StringTable.ady(305089236)).Replace(StringTable.ady(305088034), StringTable.ady(305088043)).Replace(StringTable.ady(305089195), StringTable.ady(305089187)).Replace(StringTable.ady(305088092), StringTable.ady(305089210)).Replace(StringTable.ady(305088111), StringTable.ady(305089200)).Replace(StringTable.ady(305088152), StringTable.ady(305089158)).Replace(StringTable.ady(305088126), StringTable.ady(305089180)).Replace(StringTable.ady(305089170), StringTable.ady(305089129)) & StringTable.ady(305074649) & IIf(e.Task.GetPicLocation().Length > 0, ResultRecord.GetPicFtpUrl(), ResultRecord.GetPicUrl()) & StringTable.ady(305074784) & photo.Width & StringTable.ady(305074649) & photo.Height & StringTable.ady(305074596) & (New FileInfo(ResultRecord.GetPicAddress())).Length & StringTable.ady(305074649) & rkz & StringTable.ady(305074802))
+                    liarr.Add(StringTable.ady(305074551) & tablePrefix & StringTable.ady(305074757) & index & StringTable.ady(305089244))
+
+                End If
+
+                cbse = 7
+                ciarr.Add(StringTable.ady(305074339) & tablePrefix & StringTable.ady(305074729) & index & StringTable.ady(305074649) & e.UploadRule.axp() & StringTable.ady(305074649) & e.UploadRule.axm() & StringTable.ady(305074649) & e.UploadRule.axt() & StringTable.ady(305074649) & rkz & StringTable.ady(305074649) & kz & StringTable.ady(305074802))
+                liarr.Add(StringTable.ady(305074551) & tablePrefix & StringTable.ady(305075168) & index & StringTable.ady(305089244))
+
+                cbse = 8
+                kvz.Add(New TextPair(Join(ciarr.ToArray(), StringTable.ady(305089400)), Join(liarr.ToArray(), StringTable.ady(305089400))))
+
+                ResultRecord.SetTotalId(index)
+
+                If hn Then
+
+                    e.Tags.aua(ResultRecord.GetTag(), index)
+
+                End If
+
+            Next
+
+            xs = ExecuteSqlBatch(dbInfo.ConnStr, kvz, e.Records, mbsb)
+
+            If xs Then
+
+                If hn Then
+
+                    sqlstr = String.Concat(StringTable.ady(305074982), tablePrefix, StringTable.ady(305074950))
+                    kds = AppUtilities.QueryTable(dbInfo.ConnStr, sqlstr, mbsb)
+                    If mbsb.Length = 0 Then
+
+                        If IsDBNull(kds.Rows(0)(StringTable.ady(305076178))) Then
+
+                            dni = 0
+                        Else
+
+                            dni = CInt(kds.Rows(0)(StringTable.ady(305076178)))
+                        End If
+
+                        kds.Dispose()
+
+                        cbse = 9
+                        sqlstr = String.Concat(StringTable.ady(305074967), tablePrefix, StringTable.ady(305077501), e.Tags.TagText, StringTable.ady(305089244))
+                        kds = AppUtilities.QueryTable(dbInfo.ConnStr, sqlstr, mbsb)
+
+                        If mbsb.Length = 0 Then
+                            Dim dmlarr As New List(Of String)
+                            Dim tousername As String = e.Tags.TagText
+                            '遍歷所有的標籤名稱
+                            For Each Tag As KeyValuePair(Of String, AcquisitionResult.AcquisitionTag) In e.Tags.TagMap
+
+                                Dim res() As DataRow = kds.Select(String.Concat(StringTable.ady(305077471), Tag.Value.Label, StringTable.ady(305089244)))
+
+                                cbse = 10
+                                If res.Length > 0 Then
+
+                                    dmlarr.Add(StringTable.ady(305077459) & tablePrefix & StringTable.ady(305077413) & Tag.Value.Count & StringTable.ady(305077381) & Tag.Value.Label & StringTable.ady(305089244))
+
+                                    Tag.Value.Total = CInt(res(0)(StringTable.ady(305077394)))
+
+                                Else
+
+                                    Dim today As String = ToUnixTime(Now)
+                                    cbse = 11
+                                    dmlarr.Add(StringTable.ady(305074339) & tablePrefix & StringTable.ady(305077353) & dni & StringTable.ady(305074649) & Tag.Value.Label & StringTable.ady(305074649) & tousername & StringTable.ady(305074649) & Tag.Value.Count & StringTable.ady(305074649) & today & StringTable.ady(305074649) & today & StringTable.ady(305074649) & today & StringTable.ady(305074528))
+
+                                    Tag.Value.Total = dni
+
+                                    dni += 1
+
+                                End If
+
+                                cbse = 12
+                                For i As Integer = 0 To Tag.Value.aug().Count - 1
+
+                                    dmlarr.Add(StringTable.ady(305074339) & tablePrefix & StringTable.ady(305077284) & Tag.Value.Total & StringTable.ady(305074649) & Tag.Value.aug()(i) & StringTable.ady(305074649) & tousername & StringTable.ady(305074649) & Tag.Value.Label & StringTable.ady(305074528))
+
+                                Next
+
+                            Next
+
+                            kds.Dispose()
+
+                            AppUtilities.ExecuteScript(dbInfo.ConnStr, Join(dmlarr.ToArray(), StringTable.ady(305089400)), mbsb)
+
+                        Else
+                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & StringTable.ady(305089584) & e.Task.Line & StringTable.ady(305077272))
+
+                        End If
+                    Else
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & StringTable.ady(305089584) & e.Task.Line & StringTable.ady(305077272))
+                    End If
+
+                End If
+
+                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & StringTable.ady(305089584) & e.Task.Line & StringTable.ady(305077753) & e.ErrRecords.Count & StringTable.ady(305075649))
+            Else
+                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & StringTable.ady(305089584) & e.Task.Line & StringTable.ady(305077726))
+            End If
+
+        Catch ex As Exception
+
+            SendToForm(StringTable.ady(305101337) & ex.Message & StringTable.ady(305077617) & cbse)
+
+        End Try
+    End Sub
+
+    Public Function ExecuteSqlBatch(connString As String, sqlPairs As List(Of TextPair), records As List(Of AcquisitionResult.Record), ByRef errMsg As String) As Boolean
+
+        errMsg = String.Empty
+
+        Dim cm As MySql.Data.MySqlClient.MySqlCommand
+        Dim ep() As String
+        Dim ci As Integer
+        Dim conn As MySql.Data.MySqlClient.MySqlConnection
+        Dim rs As MySql.Data.MySqlClient.MySqlDataReader
+        Dim sToConnString As String = connString
+
+        conn = New MySql.Data.MySqlClient.MySqlConnection(sToConnString)
+        rs = Nothing
+        cm = Nothing
+
+        Try
+
+            conn.Open()
+
+            cm = New MySql.Data.MySqlClient.MySqlCommand(StringTable.ady(305077594), conn)
+            rs = cm.ExecuteReader
+            rs.Close()
+            cm.Dispose()
+
+        Catch ex As Exception
+
+            conn.Dispose()
+
+            ExecuteSqlBatch = False
+            Exit Function
+
+        End Try
+
+        For kj As Integer = 0 To sqlPairs.Count - 1
+
+            ep = Split(sqlPairs(kj).Text, StringTable.ady(305089400))
+
+            Try
+
+                For ci = 0 To ep.Length - 1
+
+                    If ep(ci) = String.Empty Then
+                        Continue For
+
+                    End If
+
+                    cm = New MySql.Data.MySqlClient.MySqlCommand(ep(ci), conn)
+                    rs = cm.ExecuteReader
+                    rs.Close()
+                    cm.Dispose()
+
+                    records(kj).SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.TransRecord)
+
+                Next
+
+            Catch ex As Exception
+
+                records(kj).SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.TransFailed)
+
+                If records(kj).GetResult() IsNot Nothing Then
+
+                    records(kj).GetResult().ErrRecords.Add(records(kj))
+
+                    If records(kj).GetResult().Tags IsNot Nothing Then
+
+                        records(kj).GetResult().Tags.atz(records(kj).GetTag(), 1)
+
+                        records(kj).GetResult().Tags.aub(records(kj).GetTag(), records(kj).GetTotalId())
+
+                    End If
+
+                End If
+
+                ep = Split(sqlPairs(kj).Tag, StringTable.ady(305089400))
+
+                For ci = 0 To ep.Length - 1
+
+                    If ep(ci) = String.Empty Then
+                        Continue For
+
+                    End If
+
+                    Try
+                        cm = New MySql.Data.MySqlClient.MySqlCommand(ep(ci), conn)
+                        rs = cm.ExecuteReader
+                        rs.Close()
+                        cm.Dispose()
+
+                    Catch
+
+                    End Try
+
+                Next
+
+            End Try
+
+        Next
+
+        conn.Close()
+
+        conn.Dispose()
+
+        ExecuteSqlBatch = True
+
+    End Function
+
+End Module

@@ -1,0 +1,301 @@
+Imports System.IO
+
+Partial Module Runing
+
+    '  编辑关联词
+    Private Sub ShowSearchTab(ByVal sender As Object, ByVal e As System.EventArgs)
+
+        GetTaskManageGroup().TabControl2.SelectedTab = GetTaskManageGroup().TabPage10
+        GetTaskManageGroup().TabControl4.SelectedTab = GetTaskManageGroup().TabPage31
+        GetTaskManageGroup().TextBox26.Focus()
+
+    End Sub
+
+    '  导出关联词
+    Private Sub ExportWordGroups(ByVal sender As Object, ByVal e As System.EventArgs)
+
+        Try
+            Dim list As New List(Of String)
+            For Each item1 As KeyValuePair(Of String, ApplicationData.KeywordGroup) In AppData.GetReportItems()
+                Dim qList As List(Of String) = item1.Value.Variants
+                ' Sorting makes the joined text the same for every key of one group. For example,
+                ' keys A and B that both hold A and B give one identical line, and Contains below
+                ' keeps it once.
+                qList.Sort()
+                Dim itemS As String = Join(qList.ToArray, StringLookup.ady(305089496))
+                If Not list.Contains(itemS) Then list.Add(itemS)
+            Next
+            ' Lines are written in sorted order, and each export replaces the whole file.
+            list.Sort()
+            File.WriteAllText(StringLookup.ady(305076325), Join(list.ToArray, StringLookup.ady(305088171)))
+
+            System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076303))
+        Catch ex As Exception
+            System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076316), StringLookup.ady(305076263), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End Try
+    End Sub
+
+    Private Sub AddWordPair(ByVal sender As Object, ByVal e As System.EventArgs)
+        Try
+            Dim Smain As String = GetTaskManageGroup().TextBox26.Text.Trim()
+            Dim Sother As String = GetTaskManageGroup().TextBox27.Text.Trim()
+            ' Both words must be non-empty after trimming. Otherwise nothing changes and a warning
+            ' is shown.
+            If Smain.Length > 0 AndAlso Sother.Length > 0 Then
+                ' Every failure in the branches below, including an Add the collection refuses,
+                ' ends in the generic warning in the Catch.
+                If AppData.GetReportItems().ContainsKey(Smain) Then
+                    If Not AppData.GetReportItems()(Smain).Variants.Contains(Sother) Then
+                        ' The second word joins the first word's group. Then it gets its own entry
+                        ' built from that same variant list, so either word looks up the group.
+                        AppData.GetReportItems()(Smain).Variants.Add(Sother)
+                        Dim listTemp As List(Of String) = AppData.GetReportItems()(Smain).Variants
+                        Dim pateTmp As ApplicationData.KeywordGroup = New ApplicationData.KeywordGroup(Sother, listTemp)
+                        AppData.GetReportItems().Add(Sother, pateTmp)
+                    Else
+                        System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076280), StringLookup.ady(305076249), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    End If
+                Else
+                    ' Here only the second word is already known, so the first word joins its
+                    ' group the same way.
+                    If AppData.GetReportItems().ContainsKey(Sother) Then
+                        AppData.GetReportItems()(Sother).Variants.Add(Smain)
+                        Dim listTemp As List(Of String) = AppData.GetReportItems()(Sother).Variants
+                        Dim pateTmp As ApplicationData.KeywordGroup = New ApplicationData.KeywordGroup(Smain, listTemp)
+                        AppData.GetReportItems().Add(Smain, pateTmp)
+                    Else
+                        ' Neither word is known, so a new two-word group is registered under both
+                        ' keys.
+                        Dim listTemp As New List(Of String)
+                        listTemp.Add(Smain)
+                        listTemp.Add(Sother)
+                        Dim pateTmp As ApplicationData.KeywordGroup = New ApplicationData.KeywordGroup(Smain, listTemp)
+                        AppData.GetReportItems().Add(Smain, pateTmp)
+                        pateTmp = New ApplicationData.KeywordGroup(Sother, listTemp)
+                        AppData.GetReportItems().Add(Sother, pateTmp)
+                    End If
+                End If
+                GetTaskManageGroup().TextBox27.Text = String.Empty
+                GetTaskManageGroup().ListBox4.Items.Clear()
+                ' Smain always has an entry by this point in each branch, so the list shows its
+                ' whole group.
+                GetTaskManageGroup().ListBox4.Items.AddRange(AppData.GetReportItems()(Smain).Variants.ToArray)
+            Else
+                System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076714), StringLookup.ady(305076249), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            End If
+        Catch ex As Exception
+
+            System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076667), StringLookup.ady(305076249), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End Try
+    End Sub
+
+    Private Sub FilterWordList(ByVal sender As Object, ByVal e As System.EventArgs)
+        Dim key As String = CType(sender, TextBox).Text.Trim
+        GetTaskManageGroup().ListBox4.Items.Clear()
+        ' An empty or unknown key leaves the list cleared rather than showing a stale group.
+        If AppData.GetReportItems() IsNot Nothing AndAlso AppData.GetReportItems().ContainsKey(key) Then
+            GetTaskManageGroup().ListBox4.Items.AddRange(AppData.GetReportItems()(key).Variants.ToArray)
+        End If
+    End Sub
+
+    '  打开关联词文件
+    Private Sub OpenExportFile(ByVal sender As Object, ByVal e As System.EventArgs)
+        If (File.Exists(StringLookup.ady(305076325))) Then
+            System.Diagnostics.Process.Start(StringLookup.ady(305076325))
+        Else
+            System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076620), StringLookup.ady(305076629), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End If
+    End Sub
+
+    Private Sub ValidateDataFile(ByVal sender As Object, ByVal e As System.EventArgs)
+        ' LoadKeywords reports success as a Boolean, and that result alone picks which message is
+        ' shown.
+        If AppData.LoadKeywords(System.Windows.Forms.Application.StartupPath & StringLookup.ady(305089970)) Then
+            System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076584))
+        Else
+            System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076593), StringLookup.ady(305076629), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End If
+    End Sub
+
+    '  添加
+    Private Sub ShowEditorTab(ByVal sender As Object, ByVal e As System.EventArgs)
+        GetTaskManageGroup().TabControl2.SelectedTab = GetTaskManageGroup().TabPage10
+        GetTaskManageGroup().TabControl4.SelectedTab = GetTaskManageGroup().TabPage32
+        GetTaskManageGroup().TextBox29.Focus()
+    End Sub
+
+    '  导入采集文件
+
+    Private Sub OpenTextFile(ByVal sender As Object, ByVal e As System.EventArgs)
+        GetTaskManageGroup().OpenFileDialog1.Filter = StringLookup.ady(305076568)
+        ' The file name is cleared so the dialog does not offer the last chosen file.
+        GetTaskManageGroup().OpenFileDialog1.FileName = String.Empty
+        If GetTaskManageGroup().OpenFileDialog1.ShowDialog = DialogResult.OK Then
+            Dim Sline As String = File.ReadAllText(GetTaskManageGroup().OpenFileDialog1.FileName)
+            GetTaskManageGroup().TextBox29.Text = Sline
+            GetTaskManageGroup().TextBox47.Text = Path.GetFileNameWithoutExtension(GetTaskManageGroup().OpenFileDialog1.FileName)
+        End If
+    End Sub
+
+    '  添加采集完成
+    Private Sub SaveTextFile(ByVal sender As Object, ByVal e As System.EventArgs)
+
+        If GetTaskManageGroup().TextBox29.Text.Length > 0 Then
+            If GetTaskManageGroup().TextBox47.Text.Trim.Length > 0 Then
+                ' Text over 100000 characters needs confirmation. Answering No leaves without
+                ' writing anything.
+                If GetTaskManageGroup().TextBox29.Text.Length > 100000 Then
+                    If System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076541), StringLookup.ady(305076912), MessageBoxButtons.YesNo) = DialogResult.No Then
+                        Exit Sub
+                    End If
+                End If
+                Dim Spath As String = System.Windows.Forms.Application.StartupPath
+                ' The separator is added only when the startup path does not already end with one,
+                ' so it is never doubled.
+                If Not Spath.Substring(Spath.Length - 1, 1) = Path.DirectorySeparatorChar Then
+                    Spath = Spath & Path.DirectorySeparatorChar
+                End If
+                Spath = Spath & StringLookup.ady(305088997)
+                ' The target folder is created on first save. An existing file with the same name
+                ' is overwritten.
+                If Not Directory.Exists(Spath) Then
+                    Directory.CreateDirectory(Spath)
+                End If
+                Dim Strin As String = GetTaskManageGroup().TextBox29.Text
+                ' The file name is the trimmed name box text plus a fixed suffix.
+                File.WriteAllText(Spath & GetTaskManageGroup().TextBox47.Text.Trim & StringLookup.ady(305093687), Strin)
+                ' Each name is listed in the combo box only once, so repeated saves don't add
+                ' duplicates.
+                If Not GetTaskManageGroup().cb_ImportExistingP.Items.Contains(GetTaskManageGroup().TextBox47.Text) Then
+                    GetTaskManageGroup().cb_ImportExistingP.Items.Add(GetTaskManageGroup().TextBox47.Text)
+                End If
+                System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076895))
+            Else
+                System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076846))
+                GetTaskManageGroup().TextBox47.Focus()
+            End If
+        Else
+            System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076857))
+            GetTaskManageGroup().TextBox29.Focus()
+        End If
+    End Sub
+
+    '  删除采集链接
+    Private Sub DeleteSelectedItemsOnKey(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+        If e.KeyCode = Keys.Delete Then
+            Dim lv As ListView = CType(sender, ListView)
+            ' Removing from SelectedItems inside a For Each would change the collection being
+            ' walked. Each removal also drops the item from SelectedItems, so taking index 0 until
+            ' the count reaches zero deletes every selected row.
+            Do Until lv.SelectedItems.Count = 0
+                lv.Items.Remove(lv.SelectedItems(0))
+            Loop
+        End If
+    End Sub
+
+    '  添加采集列表数据
+    Private Sub ShowListTab(ByVal sender As Object, ByVal e As System.EventArgs)
+
+        GetTaskManageGroup().TabControl2.SelectedTab = GetTaskManageGroup().TabPage10
+        GetTaskManageGroup().TextBox16.Focus()
+    End Sub
+
+    '  导入采集列表
+    Private Sub LoadListFromFile(ByVal sender As Object, ByVal e As System.EventArgs)
+        GetTaskManageGroup().OpenFileDialog1.Filter = StringLookup.ady(305076568)
+        If GetTaskManageGroup().OpenFileDialog1.ShowDialog = DialogResult.OK Then
+            Dim Sline As String = File.ReadAllText(GetTaskManageGroup().OpenFileDialog1.FileName)
+            ' With a String argument this Split uses only the first character of vbCrLf, the
+            ' carriage return. So each piece after the first still starts with a line feed, which
+            ' TrimStart below removes.
+            Dim arr() As String = Sline.Split(vbCrLf)
+            Dim arr1() As String
+            Dim lstitem As ListViewItem
+            GetTaskManageGroup().ListView1.Items.Clear()
+
+            For i As Integer = 0 To UBound(arr)
+                ' A line needs at least one "|" to become a row: the text before it is the name
+                ' and the next field the link. Any later fields and lines without "|" are dropped.
+                arr1 = arr(i).TrimStart(ControlChars.Lf).Split("|"c)
+                If arr1.Length > 1 Then
+                    lstitem = New ListViewItem(arr1(0))
+                    lstitem.SubItems.Add(arr1(1))
+                    GetTaskManageGroup().ListView1.Items.Add(lstitem)
+                End If
+            Next
+            ' The name box takes the imported file's name, so saving again writes back under that
+            ' name.
+            GetTaskManageGroup().TextBox25.Text = Path.GetFileNameWithoutExtension(GetTaskManageGroup().OpenFileDialog1.FileName)
+        End If
+    End Sub
+
+    Private Sub BrowseFile(ByVal sender As Object, ByVal e As System.EventArgs)
+        GetTaskManageGroup().OpenFileDialog1.Filter = StringLookup.ady(305076568)
+        If GetTaskManageGroup().OpenFileDialog1.ShowDialog = DialogResult.OK Then
+
+        End If
+    End Sub
+    '  创建采集列表数据
+    Private Sub ExportListToFile(ByVal sender As Object, ByVal e As System.EventArgs)
+
+        If GetTaskManageGroup().ListView1.Items.Count > 0 Then
+            If GetTaskManageGroup().TextBox25.Text.Trim.Length > 0 Then
+                Dim Spath As String = System.Windows.Forms.Application.StartupPath
+                If Not Spath.Substring(Spath.Length - 1, 1) = Path.DirectorySeparatorChar Then
+                    Spath = Spath & Path.DirectorySeparatorChar
+                End If
+                Spath = Spath & StringLookup.ady(305088535)
+                If Not Directory.Exists(Spath) Then
+                    Directory.CreateDirectory(Spath)
+                End If
+                Dim Strin As String = String.Empty
+                For i As Integer = 0 To GetTaskManageGroup().ListView1.Items.Count - 1
+                    ' The separator goes before every item except the first, so the text never
+                    ' starts with it. Each item is its name, a fixed separator and the second
+                    ' column.
+                    Strin = Strin & IIf(i > 0, StringLookup.ady(305088171), String.Empty) & GetTaskManageGroup().ListView1.Items(i).Text & StringLookup.ady(305088618) & GetTaskManageGroup().ListView1.Items(i).SubItems(1).Text
+                Next
+                File.WriteAllText(Spath & GetTaskManageGroup().TextBox25.Text.Trim & StringLookup.ady(305093687), Strin)
+                If Not GetTaskManageGroup().cb_ImportExistingCL.Items.Contains(GetTaskManageGroup().TextBox25.Text) Then
+                    GetTaskManageGroup().cb_ImportExistingCL.Items.Add(GetTaskManageGroup().TextBox25.Text)
+                End If
+                System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076895))
+            Else
+                System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076846))
+                GetTaskManageGroup().TextBox25.Focus()
+            End If
+        Else
+            System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076857))
+        End If
+
+    End Sub
+
+    '  添加采集列表数据
+    Private Sub AddListItem(ByVal sender As Object, ByVal e As System.EventArgs)
+        If GetTaskManageGroup().TextBox16.Text.Trim.Length > 0 Then
+            If GetTaskManageGroup().TextBox13.Text.Trim.Length > 0 Then
+                Dim itemL As ListViewItem
+                itemL = New ListViewItem(GetTaskManageGroup().TextBox16.Text.Trim)
+                Dim Strin As String = GetTaskManageGroup().TextBox13.Text.Trim
+                If Not (Strin.Contains(StringLookup.ady(305076804)) AndAlso Strin.Contains(StringLookup.ady(305076822))) Then
+                    Strin = StringLookup.ady(305076804) & Strin
+                End If
+                Strin = GetTaskManageGroup().TextBox13.Text.Trim
+                itemL.SubItems.Add(Strin)
+                GetTaskManageGroup().ListView1.Items.Add(itemL)
+                GetTaskManageGroup().TextBox16.Text = String.Empty
+                GetTaskManageGroup().TextBox13.Text = String.Empty
+                GetTaskManageGroup().TextBox16.Focus()
+            Else
+                System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076775))
+            End If
+        Else
+            System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076790))
+        End If
+    End Sub
+    Private Sub AddListItemOnEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+        ' AddListItem does not use its arguments, so Nothing is passed for both.
+        If e.KeyCode = Keys.Enter Then : AddListItem(Nothing, Nothing) : End If
+    End Sub
+
+End Module

@@ -1,0 +1,822 @@
+Partial Module Runing
+
+    ''' <summary>
+    ''' Loads the task in the selected grid row into the options panel so it can be edited. Any
+    ''' exception is caught and reported along with the last step reached.
+    ''' </summary>
+    Private Sub ShowSelectedTask(ByVal sender As Object, ByVal e As System.EventArgs)
+
+        ' FormStep records the last step reached and is appended to the error message in the
+        ' Catch. Keep it increasing in the order the steps run so the log points at the failing
+        ' block.
+        Dim FormStep As Integer = 0
+        Try
+
+            ' With no row selected the user is prompted and nothing is loaded.
+            If GetTaskManageGroup().DataGridView1.CurrentRow Is Nothing Then
+                MessageBox.Show("请先选择一条要编辑的任务!", "提示")
+                Return
+            End If
+            FormStep = 1
+            ' CurrentTask is replaced before the null test, so a row whose Tag holds no task
+            ' leaves CurrentTask as Nothing. A Tag of any other type throws on the cast.
+            CurrentTask = CType(GetTaskManageGroup().DataGridView1.CurrentRow.Tag, AcquisitionTask)
+            If CurrentTask Is Nothing Then Return
+            FormStep = 2
+            With GetTaskManageGroup()
+                ' With none of the three acquisition dictionaries set, the task is a custom-site
+                ' task. Otherwise ApiAcquisition is tested first, then PidAcquisition, then
+                ' ApiShopAcquisition, so only one of them is ever restored.
+                If CurrentTask.ApiAcquisition Is Nothing AndAlso CurrentTask.ApiShopAcquisition Is Nothing AndAlso CurrentTask.PidAcquisition Is Nothing Then
+                    '自定义采集
+                    .RadioButtonSecond.Checked = True
+                    .SiteComboBox.SelectedItem = CurrentTask.GetWebsite()
+                    Select Case CurrentTask.GetWebsite()
+                        Case "一淘"
+                            ' Without the cached catalog nothing further can be restored, so the
+                            ' method returns whether or not the user opens the load page.
+                            If CachedCatalog Is Nothing Then
+                                If MessageBox.Show("必要条件缺失(一淘信息未采集),无法完成后续操作,是否跳转到一淘信息采集页面?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.Yes Then
+                                    StartSelectedLoad(Nothing, Nothing)
+                                    MessageBox.Show("操作完成后,请关闭右上角的窗口,打开此页面继续后续工作.")
+                                End If
+                                Return
+                            End If
+                        Case "一号店"
+                            If LoadedCatalog Is Nothing Then
+                                If MessageBox.Show("必要条件缺失(一号店信息未采集),无法完成后续操作,是否跳转到一号店信息采集页面?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.Yes Then
+                                    MessageBox.Show("操作完成后,请关闭右上角的窗口,打开此页面继续后续工作.")
+                                    StartSelectedLoad(Nothing, Nothing)
+                                End If
+                                Return
+                            End If
+                    End Select
+
+                    ' Each segment of the dash-separated case name is set in its own Try, so a
+                    ' name with fewer than four segments still fills the earlier lists. For
+                    ' example, "A-B" sets the first two lists, and the missing third and fourth
+                    ' segments throw and are ignored.
+                    Try
+                        .TypeListBox1.SelectedItem = CurrentTask.GetCaseName().Split("-"c)(0)
+                    Catch ex As Exception
+                    End Try
+                    Try
+                        .TypeListBox2.SelectedItem = CurrentTask.GetCaseName().Split("-"c)(1)
+                    Catch ex As Exception
+
+                    End Try
+
+                    Try
+                        .TypeListBox3.SelectedItem = CurrentTask.GetCaseName().Split("-"c)(2)
+                    Catch ex As Exception
+
+                    End Try
+
+                    Try
+                        .TypeListBox4.SelectedItem = CurrentTask.GetCaseName().Split("-"c)(3)
+                    Catch ex As Exception
+
+                    End Try
+                    FormStep = 3
+                    .NoteTextBox.Text = CurrentTask.GetUrl()
+
+                    ' Point.Empty is (0, 0) and means no page range; any other point supplies the
+                    ' two spinner values from X and Y.
+                    If CurrentTask.GetPage() = Point.Empty Then
+                        .ViewGridRadio.Checked = True
+                        .PriorityUpDown.Value = 0
+                        .RetryUpDown.Value = 0
+                    Else
+                        .ViewListRadio.Checked = True
+                        .PriorityUpDown.Value = CurrentTask.GetPage().X
+                        .RetryUpDown.Value = CurrentTask.GetPage().Y
+                    End If
+
+                    FormStep = 4
+                    .ReadOnlyCheckBox.Checked = CurrentTask.GetOnlyShopping()
+                    .CheckBoxOne.Checked = CurrentTask.GetOnlyInfomation()
+
+                    ' An empty keyword turns the keyword filter off. GetKeyword must not return
+                    ' Nothing, or Length throws.
+                    .ElevatedCheckBox.Checked = CurrentTask.GetKeyword().Length > 0
+                    .FilterTextBox.Text = CurrentTask.GetKeyword()
+
+                    ' PriceRange of PointF.Empty is (0, 0) and leaves the filter unchecked, but
+                    ' both spinners are still set from X and Y.
+                    .CompressCheckBox.Checked = CurrentTask.GetPriceRange() <> PointF.Empty
+                    .LimitUpDown.Value = CurrentTask.GetPriceRange().X
+                    .RangeEndUpDown.Value = CurrentTask.GetPriceRange().Y
+
+                    .AcqShopCheckBox.Checked = CurrentTask.GetAcqShop()
+
+                Else
+                    If Not CurrentTask.ApiAcquisition Is Nothing Then
+
+                        .RadioButtonFirst.Checked = True
+                        .ApiStyleRadio.Checked = True
+                        ' The panel is reset before the loop so any setting missing from the
+                        ' dictionary keeps its default instead of the previous task's value.
+                        .ResetOptionPanel()
+                        For Each d As KeyValuePair(Of String, String) In CurrentTask.ApiAcquisition
+                            Select Case d.Key
+                                Case "信息模板名称"
+                                    .ApiModelNameComboBox.Text = d.Value
+                                Case "Api接口.主分类"
+                                    .FirstTreeView.Nodes.Clear()
+                                    ' Names come from the case name and ids from the value, both
+                                    ' comma-separated and paired by position. A value with fewer
+                                    ' entries than the name throws and aborts the rest of the
+                                    ' load.
+                                    Dim name() As String = CurrentTask.GetCaseName().Split(","c)
+                                    Dim v() As String = d.Value.Split(","c)
+                                    For i As Integer = 0 To name.Length - 1
+                                        Dim t As New TreeNode(name(i))
+                                        t.Name = v(i)
+                                        t.Checked = True
+                                        .FirstTreeView.Nodes.Add(t)
+                                    Next
+                                Case "Api接口.排序方式"
+                                    ' Unchecking first and rechecking after the value is set
+                                    ' guarantees that CheckedChanged is raised with the new value
+                                    ' in place, even when the box was already checked. Assigning
+                                    ' the same Checked value does not raise the event.
+                                    .FirstCheckBox.Checked = False
+                                    ' NumericUpDown.Value throws when the number is outside the
+                                    ' control's Minimum and Maximum, which aborts the load at step
+                                    ' 2.
+                                    .NumericUpDownFifth.Value = CDbl(d.Value)
+                                    .FirstCheckBox.Checked = True
+
+                                Case "Api接口.降序"
+                                    .FirstCheckBox.Checked = False
+                                    .NumericUpDownFirst.Value = CDbl(d.Value)
+                                    .FirstCheckBox.Checked = True
+                                Case "Api接口.类型"
+                                    .SeventhCheckBox2.Checked = True
+                                Case StringTable.GetString(305095216)
+                                    .TreeViewSecond.Nodes.Clear()
+                                    Dim name() As String = d.Value.Split(","c)
+                                    For i As Integer = 0 To name.Length - 1
+                                        Dim t As New TreeNode(name(i))
+                                        t.Checked = True
+                                        .TreeViewSecond.Nodes.Add(t)
+                                    Next
+                                Case "Api接口.获取邮费"
+                                    .SixthCheckBox2.Checked = True
+                                    ' IndexOf returns -1 for an unknown value, so Tag becomes -1
+                                    ' and Choose(0) returns Nothing, which clears the image. A
+                                    ' value at index 3 gives Choose(4), which is _3. Only indexes
+                                    ' 0 to 19 map to an image.
+                                    .PictureBoxSecond.Tag = .SharedStrings.IndexOf(d.Value)
+                                    .PictureBoxSecond.Image = Choose(CInt(.PictureBoxSecond.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
+                                    ' Both pictures are redrawn because either key may arrive
+                                    ' first. CInt of a Tag that is still Nothing is 0, so the
+                                    ' other picture shows _0 until its own key is read.
+                                    .PictureBoxFirst.Image = Choose(CInt(.PictureBoxFirst.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
+                                Case StringTable.GetString(305095186)
+                                    .SixthCheckBox2.Checked = True
+                                    .PictureBoxFirst.Tag = .SharedStrings.IndexOf(d.Value)
+                                    .PictureBoxSecond.Image = Choose(CInt(.PictureBoxSecond.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
+                                    .PictureBoxFirst.Image = Choose(CInt(.PictureBoxFirst.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
+
+                                Case "Api接口.是否白名单"
+                                    Select Case d.Value
+                                        ' The stored text must match exactly; each label maps to a
+                                        ' fixed position in ComboBoxFourth's item list, and
+                                        ' anything unrecognised selects index 0.
+                                        Case "1(彩色钻石店)"
+                                            .ComboBoxFourth.SelectedIndex = 1
+                                        Case "2(黄金店铺)"
+                                            .ComboBoxFourth.SelectedIndex = 2
+                                        Case "3(旺铺专业版)"
+                                            .ComboBoxFourth.SelectedIndex = 3
+                                        Case "78(C店)"
+                                            .ComboBoxFourth.SelectedIndex = 4
+                                        Case "7(三皇冠账户)"
+                                            .ComboBoxFourth.SelectedIndex = 5
+                                        Case "9(四皇冠账户)"
+                                            .ComboBoxFourth.SelectedIndex = 6
+                                        Case "11(五皇冠账户)"
+                                            .ComboBoxFourth.SelectedIndex = 7
+                                        Case "14(一钻账户)"
+                                            .ComboBoxFourth.SelectedIndex = 8
+                                        Case "16(二钻账户)"
+                                            .ComboBoxFourth.SelectedIndex = 9
+                                        Case "18(三钻账户)"
+                                            .ComboBoxFourth.SelectedIndex = 10
+                                        Case "20五钻账户以及以上所有月币月捷豹客户"
+                                            .ComboBoxFourth.SelectedIndex = 11
+                                        Case Else
+                                            .ComboBoxFourth.SelectedIndex = 0
+                                    End Select
+                                Case "Api接口.是否添加人气"
+                                    .FourteenthCheckBox.Checked = True
+
+                                Case "Api接口.添加人气基数最小"
+                                    .FourthCheckBox2.Checked = False
+                                    ' Stored amounts are in hundredths, so "250" is shown as 2.5.
+                                    .NumericUpDownFourth.Value = CType(d.Value, Integer) / 100
+                                    .FourthCheckBox2.Checked = True
+                                Case "Api接口.添加人气基数最大"
+                                    .FourthCheckBox2.Checked = False
+                                    .NumericUpDownThird.Value = CType(d.Value, Integer) / 100
+                                    .FourthCheckBox2.Checked = True
+                                Case StringTable.GetString(305095602)
+                                    .SecondCheckBox2.Checked = False
+                                    .AddPriceUpDown.Value = CType(d.Value, Integer)
+                                    .SecondCheckBox2.Checked = True
+                                Case StringTable.GetString(305095576)
+                                    .SecondCheckBox2.Checked = False
+                                    .NumericUpDownSecond.Value = CType(d.Value, Integer)
+                                    .SecondCheckBox2.Checked = True
+                                Case StringTable.GetString(305095520)
+                                    .CheckBoxFirst.Checked = False
+                                    .NumericUpDownNinth.Value = CType(d.Value, Integer)
+                                    .CheckBoxFirst.Checked = True
+                                Case StringTable.GetString(305095499)
+                                    .CheckBoxFirst.Checked = False
+                                    .NumericUpDownEighth.Value = CType(d.Value, Integer)
+                                    .CheckBoxFirst.Checked = True
+                                Case StringTable.GetString(305095512)
+                                    .ThirteenthCheckBox.Checked = True
+                                Case StringTable.GetString(305095462)
+                                    .EleventhCheckBox.Checked = True
+                                Case StringTable.GetString(305095479)
+                                    .NinthCheckBox.Checked = True
+                                Case StringTable.GetString(305095427)
+                                    .EighthCheckBox.Checked = True
+                                Case StringTable.GetString(305097964)
+                                    .TenthCheckBox.Checked = True
+                                Case StringTable.GetString(305097976)
+                                    .TwelfthCheckBox.Checked = True
+                                Case StringTable.GetString(305097922)
+                                    .SixteenthCheckBox.Checked = True
+                                Case StringTable.GetString(305097900)
+                                    .NineteenthCheckBox.Checked = True
+                                Case StringTable.GetString(305097916)
+                                    ' A page Y of 10 marks this option as off; any other Y enables
+                                    ' it and restores X as the count.
+                                    If CurrentTask.GetPage().Y = 10 Then
+                                        .FifthCheckBox2.Checked = False
+                                    Else
+                                        .FifthCheckBox2.Checked = True
+                                        .NumericUpDownSeventh.Value = CurrentTask.GetPage().X
+                                    End If
+
+                            End Select
+
+                        Next
+                        ' These run once after the loop, whatever keys the dictionary held.
+                        .SeventhCheckBox.Checked = CurrentTask.GetAcqShop()
+                        .TemplateRadio.Checked = True
+                    ElseIf Not CurrentTask.PidAcquisition Is Nothing Then
+                        .RadioButtonFirst.Checked = True
+                        .PidStyleRadio.Checked = True
+                        .FirstTreeView.Nodes.Clear()
+                        .TreeViewSecond.Nodes.Clear()
+                        .BrandsCheckedListBox.Items.Clear()
+                        .PriceRangeCheckBox.Checked = False
+                        Dim logBrands As List(Of String) = Nothing
+
+                        For Each d As KeyValuePair(Of String, String) In CurrentTask.PidAcquisition
+                            Select Case d.Key
+                                Case "采集模式"
+                                    .PagesUpDown.Value = CInt(d.Value)
+                                Case "模版名称"
+                                    .PidModelNameTextBox.Text = d.Value
+                                Case StringTable.GetString(305097735)
+                                    ' The presence of the key enables the price range, but the
+                                    ' bounds come from the task's price range, not from d.Value.
+                                    .PriceRangeCheckBox.Checked = True
+                                    .PriceMinUpDown.Value = CurrentTask.GetPriceRange().X
+                                    .PriceMaxUpDown.Value = CurrentTask.GetPriceRange().Y
+                                Case "Api接口.是否白名单"
+                                    Select Case d.Value
+                                        Case StringTable.GetString(305071167)
+                                            .PidWhiteListComboBox.SelectedIndex = 0
+                                        Case StringTable.GetString(305071153)
+                                            .PidWhiteListComboBox.SelectedIndex = 1
+                                        Case StringTable.GetString(305071104)
+                                            .PidWhiteListComboBox.SelectedIndex = 2
+                                        Case StringTable.GetString(305071120)
+                                            .PidWhiteListComboBox.SelectedIndex = 3
+                                        Case StringTable.GetString(305071614)
+                                            .PidWhiteListComboBox.SelectedIndex = 4
+                                        Case StringTable.GetString(305071565)
+                                            .PidWhiteListComboBox.SelectedIndex = 5
+                                        Case StringTable.GetString(305071580)
+                                            .PidWhiteListComboBox.SelectedIndex = 6
+                                    End Select
+                                Case "淘客类型"
+                                    ' The value is "id-label": the label becomes the node text and
+                                    ' the id becomes its Name. A value without "-" throws.
+                                    Dim vall() As String = d.Value.Split("-"c)
+                                    Dim t As New TreeNode(vall(1))
+                                    t.Name = vall(0)
+                                    t.Checked = True
+                                    .FirstTreeView.Nodes.Add(t)
+                                Case "类目"
+                                    Dim vall() As String = d.Value.Split(","c)
+                                    For i As Integer = 0 To vall.Length - 1
+                                        Dim t As New TreeNode(vall(i))
+                                        t.Checked = True
+                                        .TreeViewSecond.Nodes.Add(t)
+                                    Next
+                                Case Else
+                                    ' Any key not matched above is treated as a brand entry of the
+                                    ' form "x|label". Only the text after the first "|" is shown,
+                                    ' while the raw value is kept in a list on Tag at the same
+                                    ' position as the item. A value with no "|" throws and aborts
+                                    ' at the current step.
+                                    If logBrands Is Nothing Then logBrands = New List(Of String)
+                                    logBrands.Add(d.Value)
+                                    .BrandsCheckedListBox.Items.Add(d.Value.Split("|"c)(1))
+                                    .BrandsCheckedListBox.SetItemChecked(.BrandsCheckedListBox.Items.Count - 1, True)
+                                    .BrandsCheckedListBox.Tag = logBrands
+                            End Select
+                        Next
+                        .CategoryRadio.Checked = True
+                        .CategoryTextBox.Text = CurrentTask.GetUploadRules().Category
+                        .SubclassCheckBox.Checked = CurrentTask.GetUploadRules().IncludeSubclass
+                    ElseIf Not CurrentTask.ApiShopAcquisition Is Nothing Then
+                        .FirstRadioButton.Checked = True
+                        .ResetSecondOptionPanel()
+
+                        For Each d As KeyValuePair(Of String, String) In CurrentTask.ApiShopAcquisition
+                            Select Case d.Key
+                                Case "信息模板名称"
+                                    .SecondTextBox.Text = d.Value
+                                Case "Api接口.主分类"
+                                    ' The shop category tree is loaded only when it is still
+                                    ' empty, using the upload rules' Principal and Quantity. Keys
+                                    ' are looked up by node Name; a key with no node returns
+                                    ' Nothing and the Checked assignment throws.
+                                    If .SecondTreeView.Nodes.Count = 0 Then LoadShopCats(CurrentTask.GetUploadRules().Principal, CurrentTask.GetUploadRules().Quantity)
+                                    Dim keys() As String = d.Value.Split(","c)
+                                    For i As Integer = 0 To keys.Length - 1
+                                        ' Keys are node Names in the shop category tree.
+                                        .SecondTreeView.Nodes(keys(i)).Checked = True
+                                    Next
+
+                                Case "Api接口.获取邮费"
+                                    .FifthCheckBox.Checked = True
+                                    .FirstPictureBox.Tag = .SharedStrings.IndexOf(d.Value)
+                                    .FirstPictureBox.Image = Choose(CInt(.FirstPictureBox.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
+
+                                Case StringTable.GetString(305095186)
+                                    .FifthCheckBox.Checked = True
+                                    .ThirdPictureBox.Tag = .SharedStrings.IndexOf(d.Value)
+                                    .ThirdPictureBox.Image = Choose(CInt(.ThirdPictureBox.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
+
+                                Case StringTable.GetString(305071532)
+                                    ' Three recognised values select indexes 1 to 3; anything else
+                                    ' selects 0.
+                                    Select Case d.Value
+                                        Case StringTable.GetString(305071547)
+                                            .ThirdComboBox2.SelectedIndex = 1
+                                        Case StringTable.GetString(305071493)
+                                            .ThirdComboBox2.SelectedIndex = 2
+                                        Case StringTable.GetString(305071505)
+                                            .ThirdComboBox2.SelectedIndex = 3
+                                        Case Else
+                                            .ThirdComboBox2.SelectedIndex = 0
+                                    End Select
+
+                                Case StringTable.GetString(305071485)
+                                    ' Only this one value selects ThirdRadioButton2; every other
+                                    ' value selects SecondRadioButton2.
+                                    If d.Value = StringTable.GetString(305071437) Then
+                                        .ThirdRadioButton2.Checked = True
+                                    Else
+                                        .SecondRadioButton2.Checked = True
+                                    End If
+
+                                Case StringTable.GetString(305071426)
+                                    .ThirdCheckBox.Checked = False
+                                    ' As in the API branch, the two shop price bounds are stored
+                                    ' in hundredths.
+                                    .ShopPriceMinUpDown.Value = CType(d.Value, Integer) / 100
+                                    .ThirdCheckBox.Checked = True
+                                Case StringTable.GetString(305071399)
+                                    .ThirdCheckBox.Checked = False
+                                    .SecondSpinner.Value = CType(d.Value, Integer) / 100
+                                    .ThirdCheckBox.Checked = True
+                                Case StringTable.GetString(305096890)
+                                    .ShopAddCheckBox.Checked = False
+                                    .ShopAddUpDown.Value = CType(d.Value, Integer)
+                                    .ShopAddCheckBox.Checked = True
+                                Case StringTable.GetString(305096834)
+                                    .ShopAddCheckBox.Checked = False
+                                    .NumericUpDownSecond.Value = CType(d.Value, Integer)
+                                    .ShopAddCheckBox.Checked = True
+                                Case StringTable.GetString(305096906)
+                                    .SecondCheckBox.Checked = False
+                                    .FifthSpinner.Value = CType(d.Value, Integer)
+                                    .SecondCheckBox.Checked = True
+                                Case StringTable.GetString(305096913)
+                                    .SecondCheckBox.Checked = False
+                                    .FourthNumericUpDown.Value = CType(d.Value, Integer)
+                                    .SecondCheckBox.Checked = True
+                                Case StringTable.GetString(305096812)
+                                    .SixthCheckBox.Checked = True
+                                Case StringTable.GetString(305097916)
+                                    ' In the shop branch the off marker is a page Y of 99, not 10.
+                                    If CurrentTask.GetPage().Y = 99 Then
+                                        .FourthCheckBox.Checked = False
+                                    Else
+                                        .FourthCheckBox.Checked = True
+                                        .SixthSpinner.Value = CurrentTask.GetPage().X
+                                    End If
+
+                            End Select
+
+                        Next
+                    End If
+
+                End If
+
+                FormStep = 5
+                .SeventeenthCheckBox.Checked = CurrentTask.GetRatePage() > 0
+                If CurrentTask.GetRatePage() > 0 Then
+                    ' A rate page of 999 selects the second radio button and resets the spinner to
+                    ' 1; any other positive value is restored as the count. Zero or less leaves
+                    ' both radios as they were.
+                    If CurrentTask.GetRatePage() = 999 Then
+                        .SecondRadioButton.Checked = True
+                        .FirstNumericUpDown.Value = 1
+                    Else
+                        .FirstRadioButton2.Checked = True
+                        .FirstNumericUpDown.Value = CurrentTask.GetRatePage()
+                    End If
+                End If
+                .EighteenthCheckBox.Checked = CurrentTask.GetRateRandom()
+                .ShowHiddenCheckBox.Checked = CurrentTask.GetPicLocation().Length > 0
+
+                .TagTextBox.Text = CurrentTask.GetPicLocation()
+                .TitleTextBox.Text = CurrentTask.GetDataLocation()
+                ' Scheduling is enabled whenever at least one acquisition time is stored.
+                .EnableCheckBox.Checked = CurrentTask.GetAcqTimes().Count > 0
+                .EveryDayCheckBox.Checked = CurrentTask.GetEveryDay()
+
+
+                FormStep = 6
+                .ItemsListBox.Items.Clear()
+                If CurrentTask.GetAcqTimes().Count > 0 Then
+                    For i As Integer = 0 To CurrentTask.GetAcqTimes().Count - 1
+                        ' Only the time of day is listed, so the date part of each stored time is
+                        ' dropped.
+                        .ItemsListBox.Items.Add(CurrentTask.GetAcqTimes()(i).TimeOfDay)
+                    Next
+                End If
+
+
+                FormStep = 7
+                ' Without HUpRules the task uploads to a database chosen by PrefixName; with it, a
+                ' project file is loaded at step 17 instead.
+                If CurrentTask.GetHUpRules() Is Nothing Then
+                    If AppData.GetDataBaseInfos().ContainsKey(CurrentTask.GetUploadRules().PrefixName) Then
+                        For i As Integer = 0 To .ComboSlot7.Items.Count - 1
+                            If CurrentTask.GetUploadRules().PrefixName = CType(.ComboSlot7.Items(i), KeyValuePair(Of String, ApplicationData.DataBaseInfo)).Key Then
+                                ' The handler is detached while the index is set in code, so
+                                ' StartBackgroundLoad does not run for this selection. It is
+                                ' attached again immediately afterwards.
+                                RemoveHandler .ComboSlot7.SelectedIndexChanged, AddressOf StartBackgroundLoad
+                                .ComboSlot7.SelectedIndex = i
+                                AddHandler .ComboSlot7.SelectedIndexChanged, AddressOf StartBackgroundLoad
+                                Exit For
+                            End If
+                        Next
+                    End If
+                End If
+
+                FormStep = 8
+                .TextSlot6.Text = CurrentTask.GetUploadRules().TableName
+                .ComboSlot6.SelectedIndex = CInt(CurrentTask.GetUploadRules().TableModel)
+                ' Storage is stored as "a-b", so "3-10" puts 3 in NumericSlot4 and 10 in
+                ' NumericSlot3. Fewer than two parts throws.
+                .NumericSlot4.Value = CInt(CurrentTask.GetUploadRules().Storage.Split("-"c)(0))
+                .NumericSlot3.Value = CInt(CurrentTask.GetUploadRules().Storage.Split("-"c)(1))
+                ' A Category of Nothing means template mode driven by Principal and Quantity;
+                ' otherwise category mode is used. This runs for every acquisition type, so it
+                ' decides the final radio state.
+                If CurrentTask.GetUploadRules().Category Is Nothing Then
+                    .TemplateRadio.Checked = True
+                    .TextSlot5.Text = CurrentTask.GetUploadRules().Principal
+                    .TextSlot4.Text = CurrentTask.GetUploadRules().Quantity
+                Else
+                    .CategoryRadio.Checked = True
+                    .CategoryTextBox.Text = CurrentTask.GetUploadRules().Category
+                    .SubclassCheckBox.Checked = CurrentTask.GetUploadRules().IncludeSubclass
+                End If
+
+                FormStep = 9
+                ' Timing uses the same "a-b" form as Storage.
+                .DelayUpDown.Value = CInt(CurrentTask.GetUploadRules().Timing.Split("-"c)(0))
+                .NumericSlot1.Value = CInt(CurrentTask.GetUploadRules().Timing.Split("-"c)(1))
+                ' Each of these rule strings turns its checkbox on when non-empty, so they must
+                ' not be Nothing.
+                .CheckSlot6.Checked = CurrentTask.GetUploadRules().LimitMemberCollection.Length > 0
+                .CheckSlot2.Checked = CurrentTask.GetUploadRules().AddPicture
+                .CheckSlot1.Checked = CurrentTask.GetUploadRules().AutomaticDemand
+                If CurrentTask.GetHUpRules() Is Nothing Then
+                    If CurrentTask.GetUploadRules().DescriptionCount > 0 Then
+                        .SecondNumericUpDown.Value = CurrentTask.GetUploadRules().DescriptionCount
+                        ' Tag is True only while Checked is being assigned here and is Nothing
+                        ' afterwards. Anything that reads Tag during CheckedChanged can therefore
+                        ' tell this assignment apart from a user click.
+                        .DescriptionCheckBox.Tag = True
+                        .DescriptionCheckBox.Checked = True
+                        .DescriptionCheckBox.Tag = Nothing
+                    Else
+                        .DescriptionCheckBox.Checked = False
+                    End If
+                End If
+
+                FormStep = 10
+                If CurrentTask.GetUploadRules().LimitMemberCollection.Length > 0 Then
+                    ' The stored value is selected only if the combo already lists it; otherwise
+                    ' the current selection stays.
+                    If .ComboSlot2.Items.Contains(CurrentTask.GetUploadRules().LimitMemberCollection) Then
+                        .ComboSlot2.SelectedItem = CurrentTask.GetUploadRules().LimitMemberCollection
+                    End If
+                End If
+
+                FormStep = 11
+                .CheckSlot7.Checked = CurrentTask.GetUploadRules().SellerNickCollection.Length > 0
+                If CurrentTask.GetUploadRules().SellerNickCollection.Length > 0 Then
+                    If .ComboSlot1.Items.Contains(CurrentTask.GetUploadRules().SellerNickCollection) Then
+                        .ComboSlot1.SelectedItem = CurrentTask.GetUploadRules().SellerNickCollection
+                    End If
+                End If
+
+                FormStep = 12
+                .CheckSlot5.Checked = CurrentTask.GetUploadRules().SellTypeCollection.Length > 0
+                If CurrentTask.GetUploadRules().SellTypeCollection.Length > 0 Then
+                    If AppData.GetCategories().ContainsKey(CurrentTask.GetUploadRules().SellTypeCollection) Then
+                        ' Items are key/value pairs, so the match is made on the key and the index
+                        ' is selected directly.
+                        For i As Integer = 0 To .ComboSlot3.Items.Count - 1
+                            Dim t As KeyValuePair(Of String, ApplicationData.Category) = CType(.ComboSlot3.Items(i), KeyValuePair(Of String, ApplicationData.Category))
+                            If CurrentTask.GetUploadRules().SellTypeCollection = t.Key Then
+                                .ComboSlot3.SelectedIndex = i
+                                Exit For
+                            End If
+                        Next
+                        .ComboSlot3.SelectedItem = AppData.GetCategories()(CurrentTask.GetUploadRules().SellTypeCollection)
+                    End If
+                End If
+
+                FormStep = 13
+                .CheckSlot4.Checked = CurrentTask.GetUploadRules().ItemGuarantee.Length > 0
+                If CurrentTask.GetUploadRules().ItemGuarantee.Length > 0 Then
+                    If AppData.GetSites().ContainsKey(CurrentTask.GetUploadRules().ItemGuarantee) Then
+                        For i As Integer = 0 To .ComboSlot5.Items.Count - 1
+                            Dim t As KeyValuePair(Of String, ApplicationData.CollectSite) = CType(.ComboSlot5.Items(i), KeyValuePair(Of String, ApplicationData.CollectSite))
+                            If CurrentTask.GetUploadRules().ItemGuarantee = t.Key Then
+                                .ComboSlot5.SelectedIndex = i
+                                Exit For
+                            End If
+                        Next
+                    End If
+                End If
+
+                FormStep = 14
+                .CheckSlot3.Checked = CurrentTask.GetUploadRules().BizCodeCollection.Length > 0
+                If CurrentTask.GetUploadRules().BizCodeCollection.Length > 0 Then
+                    If AppData.GetShopCategories().ContainsKey(CurrentTask.GetUploadRules().BizCodeCollection) Then
+                        For i As Integer = 0 To .ComboSlot4.Items.Count - 1
+                            Dim t As KeyValuePair(Of String, ApplicationData.Category) = CType(.ComboSlot4.Items(i), KeyValuePair(Of String, ApplicationData.Category))
+                            If CurrentTask.GetUploadRules().BizCodeCollection = t.Key Then
+                                .ComboSlot4.SelectedIndex = i
+                                Exit For
+                            End If
+                        Next
+                    End If
+                End If
+
+
+                FormStep = 15
+                ' Unlike the rules above, SpecialType has no checkbox; it is selected only when it
+                ' is a key in GetFilters.
+                If AppData.GetFilters().ContainsKey(CurrentTask.GetUploadRules().SpecialType) Then
+                    For i As Integer = 0 To .ComboSlot8.Items.Count - 1
+                        Dim t As KeyValuePair(Of String, ApplicationData.ConnectionEntry) = CType(.ComboSlot8.Items(i), KeyValuePair(Of String, ApplicationData.ConnectionEntry))
+                        If t.Key = CurrentTask.GetUploadRules().SpecialType Then
+                            .ComboSlot8.SelectedIndex = i
+                            Exit For
+                        End If
+                    Next
+                End If
+
+
+                FormStep = 16
+                .CheckSlot8.Checked = CurrentTask.GetUploadRules().Description
+                ' These fields are restored only when Description is on; otherwise the text boxes
+                ' keep whatever they already hold.
+                If CurrentTask.GetUploadRules().Description Then
+                    .TextSlot3.Text = CurrentTask.GetUploadRules().Root
+                    .NumericSlot2.Value = CInt(CurrentTask.GetUploadRules().Sleep)
+                    .SubheadTextBox.Text = CurrentTask.GetUploadRules().Subhead
+                    .TextSlot2.Text = CurrentTask.GetUploadRules().ItemName
+                    .TextSlot1.Text = CurrentTask.GetUploadRules().ItemNick
+                End If
+
+
+                FormStep = 17
+                .TextBox3.Text = CurrentTask.GetCaption()
+                If CurrentTask.GetHUpRules() Is Nothing Then
+                    Dim topcategory As New List(Of String)
+                    Dim CategoryDtb As New List(Of DataTable)
+                    Dim t1 As String = CurrentTask.GetUploadRules().TopClassId
+                    Dim DbInfo As ApplicationData.DataBaseInfo
+                    ' A task's own DemoDtb takes precedence. Otherwise PrefixName must be a key in
+                    ' GetDataBaseInfos or the lookup throws.
+                    If Not CurrentTask.DemoDtb Is Nothing Then
+                        DbInfo = CurrentTask.DemoDtb
+                    Else
+                        DbInfo = AppData.GetDataBaseInfos()(CurrentTask.GetUploadRules().PrefixName)
+                    End If
+                    Dim er As String = String.Empty
+
+                    FormStep = 18
+                    '先转到最小的记录
+                    If CurrentTask.GetUploadRules().DescriptionCount > 0 Then
+                        ' A positive DescriptionCount uses the second tab and fills the
+                        ' description panels; otherwise the first tab is used.
+                        .TabControlMain.SelectTab(1)
+                        Do
+
+                            ' This walks a chain of ids starting at TopClassId: each query that
+                            ' returns rows records the current id and its table, then the second
+                            ' column of the first row becomes the next id. The walk stops at the
+                            ' first error or empty result, so an id with no rows yields an empty
+                            ' chain.
+                            Dim Readsql As String = StringTable.GetString(305071374) & DbInfo.TablePrefix & StringTable.GetString(305071817) & DbInfo.TablePrefix & StringTable.GetString(305071805) & t1 & StringTable.GetString(305071748)
+
+                            Dim sDtb As DataTable = AppUtilities.QueryTable(DbInfo.ConnStr, Readsql, er)
+                            FormStep = 19
+
+                            ' er is tested before Rows is touched, so a query that reported an
+                            ' error never has its table read.
+                            If er.Length = 0 AndAlso sDtb.Rows.Count > 0 Then
+                                FormStep = 20
+                                topcategory.Add(t1)
+                                CategoryDtb.Add(sDtb)
+                                t1 = CType(sDtb.Rows(0).Item(1), String)
+                            Else
+                                Exit Do
+                            End If
+                        Loop
+                        FormStep = 21
+                        If topcategory.Count > 0 Then
+                            ' The ids were collected from TopClassId outward, so both lists are
+                            ' reversed together to keep each id paired with its own table. For
+                            ' example, a walk of 12, then 5, then an empty result gives [12, 5],
+                            ' which is passed on as [5, 12].
+                            topcategory.Reverse()
+                            CategoryDtb.Reverse()
+                            BuildRadioRows(topcategory, CategoryDtb, .DescriptionPanel, .FourthRadioButton, .DescriptionComboBox)
+                        Else
+                            MessageBox.Show("区域范围内没有类目记录!!!")
+                            ' Returning here leaves the sample list and the sub-class chain
+                            ' unloaded.
+                            Return
+                        End If
+
+                        Dim DtbSamp As DataTable = AppUtilities.QueryTable(DbInfo.ConnStr, StringTable.GetString(305071704) & DbInfo.TablePrefix & StringTable.GetString(305071664), er)
+                        If er.Length > 0 Then
+                            MessageBox.Show("采集描述遇到未知错误!!")
+                            Return
+                        End If
+
+                        ' The list is bound to the table, so the stored ItemSamp is matched
+                        ' against the id column and selected through the binding's Position rather
+                        ' than by display text.
+                        .SecondComboBox.DataSource = DtbSamp
+                        .SecondComboBox.DisplayMember = "TitleName"
+                        For i As Integer = 0 To DtbSamp.Rows.Count - 1
+                            If DtbSamp.Rows(i)("id") = CurrentTask.GetUploadRules().ItemSamp Then
+                                .SecondComboBox.BindingContext(DtbSamp).Position = i
+                                Exit For
+                            End If
+                        Next
+
+                        ' A negative SubClassId skips the second chain. A non-numeric value throws
+                        ' on CInt.
+                        If CInt(CurrentTask.GetUploadRules().SubClassId) >= 0 Then
+                            t1 = CurrentTask.GetUploadRules().SubClassId
+                            ' The lists are cleared so the second chain does not carry entries
+                            ' from the first.
+                            topcategory.Clear()
+                            CategoryDtb.Clear()
+                            Do
+
+                                Dim Readsql As String = StringTable.GetString(305071374) & DbInfo.TablePrefix & StringTable.GetString(305071817) & DbInfo.TablePrefix & StringTable.GetString(305071805) & t1 & StringTable.GetString(305071748)
+
+                                Dim sDtb As DataTable = AppUtilities.QueryTable(DbInfo.ConnStr, Readsql, er)
+                                FormStep = 19
+
+                                If er.Length = 0 AndAlso sDtb.Rows.Count > 0 Then
+                                    FormStep = 20
+                                    topcategory.Add(t1)
+                                    CategoryDtb.Add(sDtb)
+                                    t1 = CType(sDtb.Rows(0).Item(1), String)
+                                Else
+                                    Exit Do
+                                End If
+                            Loop
+                            FormStep = 21
+                            If topcategory.Count > 0 Then
+                                topcategory.Reverse()
+                                CategoryDtb.Reverse()
+                                BuildRadioRows(topcategory, CategoryDtb, .SecondPanel, .ThirdRadioButton, .FirstComboBox)
+                            Else
+                                MessageBox.Show("区域范围内没有类目记录!!!")
+                            End If
+
+                            DtbSamp = AppUtilities.QueryTable(DbInfo.ConnStr, StringTable.GetString(305071704) & DbInfo.TablePrefix & StringTable.GetString(305071664), er)
+                            If er.Length > 0 Then
+                                MessageBox.Show(StringTable.GetString(305072086))
+                                Return
+                            End If
+
+                            .ThirdComboBox.DataSource = DtbSamp
+                            .ThirdComboBox.DisplayMember = "TitleName"
+                            For i As Integer = 0 To DtbSamp.Rows.Count - 1
+                                ' This list is matched on ItemMemberPrice, not ItemSamp.
+                                If DtbSamp.Rows(i)("id") = CurrentTask.GetUploadRules().ItemMemberPrice Then
+                                    .ThirdComboBox.BindingContext(DtbSamp).Position = i
+                                    Exit For
+                                End If
+                            Next
+                        End If
+
+                    Else
+                        ' Without a description count there is only one chain, starting at
+                        ' TopClassId, and its result goes to the first panel.
+                        .TabControlMain.SelectTab(0)
+
+                        Do
+
+                            Dim Readsql As String = StringTable.GetString(305071374) & DbInfo.TablePrefix & StringTable.GetString(305071817) & DbInfo.TablePrefix & StringTable.GetString(305071805) & t1 & StringTable.GetString(305071748)
+
+                            Dim sDtb As DataTable = AppUtilities.QueryTable(DbInfo.ConnStr, Readsql, er)
+                            FormStep = 19
+
+                            If er.Length = 0 AndAlso sDtb.Rows.Count > 0 Then
+                                topcategory.Add(t1)
+                                CategoryDtb.Add(sDtb)
+                                t1 = CType(sDtb.Rows(0).Item(1), String)
+                            Else
+                                Exit Do
+                            End If
+                        Loop
+                        If topcategory.Count > 0 Then
+                            topcategory.Reverse()
+                            CategoryDtb.Reverse()
+                            BuildRadioRows(topcategory, CategoryDtb, .FirstPanel, .RadioButton1, .ComboBox1)
+                        Else
+                            MessageBox.Show("区域范围内没有类目记录!!!")
+                        End If
+                        Dim DtbSamp As DataTable = AppUtilities.QueryTable(DbInfo.ConnStr, StringTable.GetString(305071704) & DbInfo.TablePrefix & StringTable.GetString(305071664), er)
+
+                        If er.Length > 0 Then
+                            MessageBox.Show("采集描述遇到未知错误!!")
+                            Return
+                        End If
+
+                        .SampleComboBox.DataSource = DtbSamp
+                        .SampleComboBox.DisplayMember = "TitleName"
+                        For i As Integer = 0 To DtbSamp.Rows.Count - 1
+                            If DtbSamp.Rows(i)("id") = CurrentTask.GetUploadRules().ItemSamp Then
+                                .SampleComboBox.BindingContext(DtbSamp).Position = i
+                                Exit For
+                            End If
+                        Next
+
+                    End If
+
+                Else
+                    ' The project path is built from the startup folder and HUpRules. If the file
+                    ' is missing, the user is warned and the project is not loaded.
+                    Dim ProjectPath As String = Application.StartupPath & StringTable.GetString(305089906) & CurrentTask.GetHUpRules() & StringTable.GetString(305089860)
+                    If System.IO.File.Exists(ProjectPath) Then
+                        LoadProject(ProjectPath)
+                        .ProjectRadio.Checked = True
+                    Else
+                        MessageBox.Show(StringTable.GetString(305071944), "提示", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    End If
+                End If
+
+            End With
+            ' Step 22 is reached only when every step above completed without an exception or
+            ' early return.
+            FormStep = 22
+        Catch ex As Exception
+            ' The message carries the exception text and the last FormStep value reached.
+            SendToForm(StringTable.GetString(305101337) & ex.Message & "步骤10" & CStr(FormStep))
+        End Try
+
+    End Sub
+
+End Module

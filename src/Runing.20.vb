@@ -1,0 +1,475 @@
+Imports System.Runtime.InteropServices
+Imports System.Drawing.Imaging
+Imports System.Security.Cryptography
+Imports Top.Api
+Imports Top.Api.Domain
+Imports Top.Api.Request
+Imports Top.Api.Response
+Imports System.Text
+
+Partial Public Module Runing
+
+#Region "事件 - 窗体 - 主窗体"
+    Private Sub ShowSettingsTab(ByVal sender As Object, ByVal e As EventArgs)
+        GetTaskManageGroup().TabControl1.SelectedTab = GetTaskManageGroup().TabPage3
+        GetTaskManageGroup().TabControl2.SelectedTab = GetTaskManageGroup().TabPage8
+        GetTaskManageGroup().txtCollectRuleCaption.Focus()
+    End Sub
+
+    ''' <summary>
+    ''' Nothing is removed unless an entry is selected and the user answers Yes. The change is
+    ''' saved before the lists are rebuilt.
+    ''' </summary>
+    Private Sub DeleteSelectedEntry(ByVal sender As Object, ByVal e As EventArgs)
+        If GetTaskManageGroup().cmbCollectRules.SelectedItem Is Nothing Then
+            Exit Sub
+        End If
+        Dim r = MessageBox.Show(StringTable.GetString(305071040) & GetTaskManageGroup().cmbCollectRules.Text & StringTable.GetString(305071023), StringTable.GetString(305071014), MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+        If r = Windows.Forms.DialogResult.Yes Then
+            If GetTaskManageGroup().rdoCheckFunc.Checked = True Then
+                ' The radio button picks which dictionary the key is removed from. The combo
+                ' must have been filled from that same dictionary, which RefreshEntryLists
+                ' does for whichever radio button is checked.
+                Dim item = CType(GetTaskManageGroup().cmbCollectRules.SelectedItem, KeyValuePair(Of String, ApplicationData.Category))
+                AppData.GetCategories().Remove(item.Key)
+            Else
+                Dim item = CType(GetTaskManageGroup().cmbCollectRules.SelectedItem, KeyValuePair(Of String, ApplicationData.Category))
+                AppData.GetShopCategories().Remove(item.Key)
+            End If
+            AppData.SaveApplicationData()
+            RefreshEntryLists(Nothing, Nothing)
+        End If
+
+    End Sub
+
+    Private Sub SaveEntry(ByVal sender As Object, ByVal e As EventArgs)
+        ' Only an empty caption is refused. A caption made of spaces passes because Text is
+        ' not trimmed here.
+        If GetTaskManageGroup().txtCollectRuleCaption.Text.Length = 0 Then
+            MessageBox.Show(StringTable.GetString(305070731), StringTable.GetString(305100479), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            GetTaskManageGroup().txtCollectRuleCaption.Focus()
+        Else
+            Dim ruleCapation As String = GetTaskManageGroup().txtCollectRuleCaption.Text '标题文本
+            Dim ruleType As Boolean = GetTaskManageGroup().rdoCheckFunc.Checked '类型标识:True为入库，False为采集
+            Dim ruleWidth = New Point(CInt(GetTaskManageGroup().nudWSwap.Value), 0)
+            Dim ruleHeight = New Point(0, CInt(GetTaskManageGroup().nudHSwap.Value))
+            ' The rule type is kept in which coordinate is set. A check rule stores the width
+            ' in X with Y = 0, and a collect rule stores the height in Y with X = 0. A width
+            ' of 30 gives Point(30, 0); a height of 40 gives Point(0, 40).
+            Dim ruleSize = CType(IIf(ruleType, ruleWidth, ruleHeight), Point)
+            Dim rule = New ApplicationData.Category(ruleCapation, ruleSize)
+            If GetTaskManageGroup().rdoCheckFunc.Checked = True Then '如果是入库规则
+                ' Saving under an existing caption replaces that rule instead of adding a
+                ' second one with the same key.
+                If AppData.GetCategories().ContainsKey(rule.Caption) = True Then  '添加/更新入库规则
+                    AppData.GetCategories()(rule.Caption) = rule
+                Else
+                    AppData.GetCategories().Add(rule.Caption, rule)
+                End If
+
+            ElseIf GetTaskManageGroup().rdoCollectFunc.Checked = True Then  '如果是采集规则
+
+                If AppData.GetShopCategories().ContainsKey(rule.Caption) = True Then   '添加/更新采集规则
+                    AppData.GetShopCategories()(rule.Caption) = rule
+                Else
+                    AppData.GetShopCategories().Add(rule.Caption, rule)
+                End If
+            End If
+            RefreshEntryLists(Nothing, Nothing)
+            AppData.SaveApplicationData()
+        End If
+
+    End Sub
+
+    Private Sub ShowAddEntryTab(ByVal sender As Object, ByVal e As EventArgs)
+        GetTaskManageGroup().TabControl1.SelectedTab = GetTaskManageGroup().TabPage3
+        GetTaskManageGroup().TabControl2.SelectedTab = GetTaskManageGroup().TabPage7
+        GetTaskManageGroup().rdoCheckFunc.Checked = True
+        GetTaskManageGroup().rdoCheckFunc.Focus()
+    End Sub
+
+    Private Sub ShowNewPageTab(ByVal sender As Object, ByVal e As EventArgs)
+        GetTaskManageGroup().TabControl1.SelectedTab = GetTaskManageGroup().TabPage3
+        GetTaskManageGroup().TabControl2.SelectedTab = GetTaskManageGroup().TabPage7
+        GetTaskManageGroup().rdoCollectFunc.Checked = True
+        GetTaskManageGroup().rdoCheckFunc.Focus()
+    End Sub
+
+    Private Sub LoadEntryIntoForm(ByVal sender As Object, ByVal e As EventArgs)
+        If GetTaskManageGroup().cmbCollectRules.SelectedItem IsNot Nothing Then
+            Dim item = CType(GetTaskManageGroup().cmbCollectRules.SelectedItem, KeyValuePair(Of String, ApplicationData.Category))
+            Dim c = item.Value
+            Dim t = c.Size
+            ' Only a positive X marks a check rule. X = 0 loads as a collect rule with the
+            ' height read from Y, and that includes a check rule saved with width 0.
+            If t.X > 0 Then
+                GetTaskManageGroup().rdoCheckFunc.Checked = True '规则类型
+                GetTaskManageGroup().nudWSwap.Value = CType(t.X, Decimal)
+            Else
+                GetTaskManageGroup().rdoCollectFunc.Checked = True
+                GetTaskManageGroup().nudHSwap.Value = CType(t.Y, Decimal)
+            End If
+            GetTaskManageGroup().txtCollectRuleCaption.Text = c.Caption  '规则名称
+        End If
+    End Sub
+
+    Private Sub RefreshEntryLists(ByVal sender As Object, ByVal e As EventArgs)
+        ' The shared combo is always cleared, but only the delete list of the checked group is
+        ' rebuilt; the other group's list keeps its last contents. If neither radio button is
+        ' checked, the combo stays empty.
+        GetTaskManageGroup().cmbCollectRules.Items.Clear()
+        If GetTaskManageGroup().rdoCheckFunc.Checked = True Then  '如果是入库规则
+            GetTaskManageGroup().条件_植入规则_删除器.Items.Clear()
+            For Each item In AppData.GetCategories()  '加入规则项到ComboBox
+
+                GetTaskManageGroup().cmbCollectRules.Items.Add(item)
+                GetTaskManageGroup().条件_植入规则_删除器.Items.Add(item)
+            Next
+            GetTaskManageGroup().条件_植入规则_删除器.DisplayMember = StringTable.GetString(305102166)
+
+            If GetTaskManageGroup().条件_植入规则_删除器.Items.Count > 0 Then
+                GetTaskManageGroup().条件_植入规则_删除器.SelectedIndex = 0
+            End If
+        ElseIf GetTaskManageGroup().rdoCollectFunc.Checked = True Then  '如果是采集规则
+            GetTaskManageGroup().规则_采集过滤_删除器.Items.Clear()
+            For Each item In AppData.GetShopCategories()
+                GetTaskManageGroup().cmbCollectRules.Items.Add(item)
+                GetTaskManageGroup().规则_采集过滤_删除器.Items.Add(item)
+            Next
+
+            GetTaskManageGroup().规则_采集过滤_删除器.DisplayMember = StringTable.GetString(305102166)
+
+            If GetTaskManageGroup().规则_采集过滤_删除器.Items.Count > 0 Then
+                GetTaskManageGroup().规则_采集过滤_删除器.SelectedIndex = 0
+            End If
+
+        End If
+        If GetTaskManageGroup().cmbCollectRules.Items.Count > 0 Then
+            GetTaskManageGroup().cmbCollectRules.DisplayMember = StringTable.GetString(305102166)
+            GetTaskManageGroup().cmbCollectRules.SelectedIndex = 0
+        End If
+        配置_数据库窗体_RenewUI(GetTaskManageGroup().TabPage4, Nothing)
+    End Sub
+
+    Private Sub RefreshPreview(ByVal sender As Object, ByVal e As EventArgs)
+
+        配置_数据库窗体_RenewUI(GetTaskManageGroup().TabPage4, Nothing)
+    End Sub
+
+    Private Sub ConfirmRemoveDatabase(ByVal sender As Object, ByVal e As EventArgs)
+        If GetTaskManageGroup().配置_数据库窗体_删除器.SelectedItem Is Nothing Then
+            Exit Sub
+        End If
+        If MessageBox.Show(StringTable.GetString(305071027) & GetTaskManageGroup().配置_数据库窗体_删除器.Text & StringTable.GetString(305070978), StringTable.GetString(305070951), MessageBoxButtons.OKCancel, MessageBoxIcon.Exclamation) <> DialogResult.OK Then
+            Exit Sub
+        End If
+        ' The profile is found by the list's displayed Text, so a removal only happens when
+        ' that text equals a key of GetDataBaseInfos.
+        RemoveDatabaseByName(GetTaskManageGroup().配置_数据库窗体_删除器.Text)
+    End Sub
+
+    Private Sub SubmitConfiguration(ByVal sender As Object, ByVal e As EventArgs)
+        ' All six flags start False and are passed to TryLoadSettings. Any flag it leaves
+        ' unset counts as not ready.
+        Dim flag1, flag2, flag3, flag4, flag5, flag6 As Boolean
+        ' Fields are checked in the order server, connection address, password, type, name,
+        ' each one trimmed. The first empty field gets the message and the focus.
+        If GetTaskManageGroup().配置_数据库窗体_服务器地址.Text.Trim.Length > 0 Then
+            If GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim.Length > 0 Then
+                If GetTaskManageGroup().配置_数据库窗体_查询密码.Text.Trim.Length > 0 Then
+                    ' The outer test already requires an empty type, so the inner Length <> 0
+                    ' is always False here. An empty type stops the submit unless the user
+                    ' answers Yes, and in that case the empty type is carried on.
+                    If GetTaskManageGroup().配置_数据库窗体_类型选择.Text.Trim.Length <= 0 AndAlso (GetTaskManageGroup().配置_数据库窗体_类型选择.Text.Trim.Length <> 0 OrElse
+                                                                   MessageBox.Show(StringTable.GetString(305070962), StringTable.GetString(305070901), MessageBoxButtons.YesNo,
+                                                                                   MessageBoxIcon.Exclamation) <> DialogResult.Yes) Then
+                        GetTaskManageGroup().配置_数据库窗体_类型选择.Focus()
+                        Exit Sub
+                    End If
+                    If GetTaskManageGroup().配置_数据库窗体_名称.Text.Trim.Length > 0 Then
+                        ' CInt throws when UserName does not convert to an integer. When it
+                        ' converts to 0 and the server address is not this one table string,
+                        ' nothing is tested; the user is only offered to start the process
+                        ' named by another table string.
+                        If CInt(AppUtilities.UserName) <> 0 OrElse GetTaskManageGroup().配置_数据库窗体_服务器地址.Text.Trim = StringTable.GetString(305102231) Then
+                            ' Convert.ToInt32 rounds a fractional Value to the nearest even
+                            ' whole number, so 2.5 gives 2 and 3.5 gives 4.
+                            Dim issueBox = StringTable.GetString(305088626) & GetTaskManageGroup().配置_数据库窗体_服务器地址.Text.Trim & StringTable.GetString(305088595) &
+                                           CStr(Convert.ToInt32(GetTaskManageGroup().配置_数据库窗体_间隔器.Value)) & StringTable.GetString(305088580)
+                            issueBox = issueBox & GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim & StringTable.GetString(305088550)
+                            issueBox = issueBox & GetTaskManageGroup().配置_数据库窗体_查询密码.Text.Trim & StringTable.GetString(305088570) & GetTaskManageGroup().配置_数据库窗体_类型选择.Text &
+                                       StringTable.GetString(305088526)
+                            Dim sqlString = String.Empty
+                            ' Only the type that matches this table string runs
+                            ' TryLoadSettings with its six flags. Any other type uses
+                            ' TryConnect, which gives no flags, so its known key is saved
+                            ' without a readiness check.
+                            If GetTaskManageGroup().配置_数据库窗体_类型选择.SelectedItem = StringTable.GetString(305073327) Then
+                                If TryLoadSettings(GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim, issueBox, sqlString, flag1, flag2, flag3, flag4, flag5, flag6) Then
+                                    Dim fullSqlString = GetTaskManageGroup().配置_数据库窗体_服务器地址.Text.Trim & StringTable.GetString(305088618) &
+                                                        GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim
+                                    Dim bases = New List(Of String)
+                                    ' Known keys are read from ApplicationTitle as a
+                                    ' comma-separated list. A key that is not in it yet is
+                                    ' only sent through SendToForm here and the profile is not
+                                    ' saved. A known key is saved at once when all flags are
+                                    ' true.
+                                    bases.AddRange(AppUtilities.ApplicationTitle.Split(","c))
+                                    If Not bases.Contains(fullSqlString) Then
+                                        ' An empty ApplicationTitle splits into one empty
+                                        ' string, so a list holding just "" counts as empty
+                                        ' and is never refused. Otherwise a new key is refused
+                                        ' once the list holds RetryCount entries. With
+                                        ' RetryCount 3, "a,b,c" is refused and "a,b" is not.
+                                        If (bases.Count <> 1 OrElse bases(0) <> String.Empty) _
+                                                AndAlso bases.Count >= AppUtilities.RetryCount Then
+                                            MessageBox.Show(StringTable.GetString(305073297), StringTable.GetString(305070901), MessageBoxButtons.OK,
+                                                            MessageBoxIcon.Information)
+                                        Else
+                                            ' Element 0 is true only when all six flags are
+                                            ' true, and elements 1 to 6 are the flags in order.
+                                            ' ApplyPendingChanges reads element 0 as the ready
+                                            ' state, so this layout must stay in step with it.
+                                            Dim bi As Boolean() = New Boolean() _
+                                                                  {
+                                                                      flag1 AndAlso flag2 AndAlso flag3 AndAlso flag4 AndAlso flag5 AndAlso flag6,
+                                                                      flag1, flag2, flag3, flag4, flag5, flag6
+                                                                  }
+                                            ' These Tags hand the test result and the SQL string
+                                            ' to ApplyPendingChanges, which casts the 选项框 Tag to
+                                            ' Boolean() without checking it.
+                                            GetTaskManageGroup().配置_数据库窗体_选项框.Tag = bi
+                                            GetTaskManageGroup().配置_数据库窗体_类型选择.Tag = sqlString
+
+                                            If SendToForm(StringTable.GetString(305073313) & fullSqlString) = False Then
+                                                MessageBox.Show(StringTable.GetString(305073332), StringTable.GetString(305070901), MessageBoxButtons.OK,
+                                                                MessageBoxIcon.Information)
+                                            End If
+                                        End If
+                                    Else
+                                        If flag1 AndAlso
+                                           flag2 AndAlso
+                                           flag3 AndAlso
+                                           flag4 AndAlso
+                                           flag5 AndAlso
+                                           flag6 Then
+                                            MessageBox.Show(StringTable.GetString(305073180), StringTable.GetString(305070901), MessageBoxButtons.OK,
+                                                            MessageBoxIcon.Information)
+                                            SaveDatabaseInfo(sqlString)
+                                        Else
+                                            GetTaskManageGroup().配置_数据库窗体_类型选择.Enabled = True
+                                            ' sqlString appears twice in this message, placed
+                                            ' between the three table strings.
+                                            Dim bi = {
+                                                        StringTable.GetString(305073643), sqlString, StringTable.GetString(305073606), sqlString, StringTable.GetString(305073599)
+                                                    }
+                                            If MessageBox.Show(String.Concat(bi), StringTable.GetString(305070901), MessageBoxButtons.YesNo,
+                                                               MessageBoxIcon.Exclamation) = DialogResult.Yes Then
+                                                Dim bj As Boolean() = New Boolean() _
+                                                                      {
+                                                                          flag1 AndAlso flag2 AndAlso flag3 AndAlso flag4 AndAlso flag5 AndAlso flag6,
+                                                                          flag1, flag2, flag3, flag4, flag5, flag6
+                                                                      }
+                                                GetTaskManageGroup().配置_数据库窗体_选项框.Tag = bj
+
+                                                GetTaskManageGroup().配置_数据库窗体_类型选择.Tag = sqlString
+                                                OnSaveSettingsClick(Nothing, Nothing)
+                                            Else
+                                                Dim bj As Boolean() = New Boolean() _
+                                                                      {
+                                                                          flag1 AndAlso flag2 AndAlso flag3 AndAlso flag4 AndAlso flag5 AndAlso flag6,
+                                                                          flag1, flag2, flag3, flag4, flag5, flag6
+                                                                      }
+                                                GetTaskManageGroup().配置_数据库窗体_选项框.Tag = bj
+
+                                                GetTaskManageGroup().配置_数据库窗体_类型选择.Tag = sqlString
+                                                MessageBox.Show(StringTable.GetString(305073528), StringTable.GetString(305070901), MessageBoxButtons.OK,
+                                                                MessageBoxIcon.Information)
+                                            End If
+                                        End If
+                                    End If
+                                Else
+                                    MessageBox.Show(StringTable.GetString(305073419) & sqlString & StringTable.GetString(305073430), StringTable.GetString(305070901), MessageBoxButtons.OK,
+                                                    MessageBoxIcon.Exclamation)
+                                End If
+                            Else
+                                Dim fullSqlString = String.Empty
+                                If TryConnect(GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim, issueBox, fullSqlString) = True Then
+                                    Dim bi = GetTaskManageGroup().配置_数据库窗体_服务器地址.Text.Trim & StringTable.GetString(305088618) & GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim
+                                    Dim bases = New List(Of String)
+                                    bases.AddRange(AppUtilities.ApplicationTitle.Split(","c))
+
+                                    If bases.Contains(bi) = False Then
+                                        If (bases.Count <> 1 OrElse bases(0) <> String.Empty) _
+                                                AndAlso bases.Count >= AppUtilities.RetryCount Then
+                                            MessageBox.Show(StringTable.GetString(305073297), StringTable.GetString(305070901), MessageBoxButtons.OK,
+                                                            MessageBoxIcon.Information)
+                                        Else
+                                            If SendToForm(StringTable.GetString(305073313) & bi) = False Then
+                                                MessageBox.Show(StringTable.GetString(305073332), StringTable.GetString(305070901), MessageBoxButtons.OK,
+                                                                MessageBoxIcon.Information)
+                                            End If
+                                        End If
+                                    Else
+                                        MessageBox.Show(StringTable.GetString(305073180), StringTable.GetString(305070901), MessageBoxButtons.OK,
+                                                        MessageBoxIcon.Information)
+                                        ' sqlString is still String.Empty on this path because
+                                        ' TryConnect writes into fullSqlString. The profile is
+                                        ' therefore stored with an empty SQL string, the same
+                                        ' as ApplyPendingChanges does for this type.
+                                        SaveDatabaseInfo(sqlString)
+                                    End If
+                                Else
+                                    ' fullSqlString holds what TryConnect wrote, so the
+                                    ' failure message shows that text.
+                                    MessageBox.Show(StringTable.GetString(305073419) & fullSqlString & StringTable.GetString(305073430), StringTable.GetString(305070901), MessageBoxButtons.OK,
+                                                    MessageBoxIcon.Exclamation)
+                                End If
+                            End If
+                        Else
+                            If MessageBox.Show(StringTable.GetString(305070854), StringTable.GetString(305087969), MessageBoxButtons.YesNo,
+                                               MessageBoxIcon.Exclamation) = DialogResult.Yes Then
+                                Process.Start(StringTable.GetString(305092902))
+                            End If
+                        End If
+                    Else
+                        MessageBox.Show(StringTable.GetString(305073909), StringTable.GetString(305070901), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                        GetTaskManageGroup().配置_数据库窗体_名称.Focus()
+                    End If
+                Else
+                    MessageBox.Show(StringTable.GetString(305073886), StringTable.GetString(305070901), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    GetTaskManageGroup().配置_数据库窗体_查询密码.Focus()
+                End If
+            Else
+                MessageBox.Show(StringTable.GetString(305073829), StringTable.GetString(305070901), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                GetTaskManageGroup().配置_数据库窗体_连接地址.Focus()
+            End If
+        Else
+            MessageBox.Show(StringTable.GetString(305073806), StringTable.GetString(305070901), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            GetTaskManageGroup().配置_数据库窗体_服务器地址.Focus()
+        End If
+
+    End Sub
+
+    Private Sub OnOptionChecked(ByVal sender As Object, ByVal e As EventArgs)
+        ' A Tag that is not Nothing blocks the load, so it runs only while the option is
+        ' checked and the Tag is still unset.
+        If GetTaskManageGroup().配置_数据库窗体_自动加载.Checked AndAlso GetTaskManageGroup().配置_数据库窗体_自动加载.Tag Is Nothing Then
+            StartBackgroundLoad(GetTaskManageGroup().配置_数据库表视图_选择器, Nothing)
+        End If
+    End Sub
+
+#End Region
+#Region "函数"
+
+    ''' <summary>
+    ''' Finishes a save from the Tags left by SubmitConfiguration. For other types it saves with
+    ''' an empty SQL string and runs no test.
+    ''' </summary>
+    Private Sub ApplyPendingChanges()
+        Dim isReady As Boolean
+        Dim sqlString As String
+        If GetTaskManageGroup().配置_数据库窗体_类型选择.SelectedItem = StringTable.GetString(305073327) Then
+            sqlString = CStr(GetTaskManageGroup().配置_数据库窗体_类型选择.Tag)
+            ' The 选项框 Tag must already hold the Boolean array set in SubmitConfiguration. When
+            ' it is Nothing, indexing element 0 throws before sqlString is checked.
+            isReady = DirectCast(GetTaskManageGroup().配置_数据库窗体_选项框.Tag, Boolean())(0)
+            If sqlString IsNot Nothing Then
+                If isReady Then
+                    MessageBox.Show(StringTable.GetString(305073180), StringTable.GetString(305070901), MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    SaveDatabaseInfo(sqlString)
+                Else
+                    GetTaskManageGroup().配置_数据库窗体_类型选择.Enabled = True
+                    If MessageBox.Show(StringTable.GetString(305073643) & sqlString & StringTable.GetString(305073606) & sqlString & StringTable.GetString(305073599), StringTable.GetString(305070901), MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = DialogResult.Yes Then
+                        GetTaskManageGroup().配置_数据库窗体_类型选择.Tag = sqlString
+                        OnSaveSettingsClick(Nothing, Nothing)
+                    Else
+                        GetTaskManageGroup().配置_数据库窗体_类型选择.Tag = sqlString
+                        MessageBox.Show(StringTable.GetString(305073528), StringTable.GetString(305070901), MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    End If
+                End If
+            Else
+                MessageBox.Show(StringTable.GetString(305073815), StringTable.GetString(305070901), MessageBoxButtons.OK, MessageBoxIcon.Information)
+            End If
+        Else
+            MessageBox.Show(StringTable.GetString(305073180), StringTable.GetString(305070901), MessageBoxButtons.OK, MessageBoxIcon.Information)
+            SaveDatabaseInfo(String.Empty)
+        End If
+    End Sub
+
+    Private Sub ShowInfoMessage(ByVal message As String)
+        MessageBox.Show(StringTable.GetString(305073732) & message, StringTable.GetString(305070901), MessageBoxButtons.OK, MessageBoxIcon.Information)
+    End Sub
+
+    Private Sub SaveDatabaseInfo(ByVal sqlString As String)
+        Dim caption As String = GetTaskManageGroup().配置_数据库窗体_名称.Text.Trim
+        Dim info As New ApplicationData.DataBaseInfo(GetTaskManageGroup().配置_数据库窗体_名称.Text.Trim, GetTaskManageGroup().配置_数据库窗体_服务器地址.Text.Trim, CStr(Convert.ToInt32(GetTaskManageGroup().配置_数据库窗体_间隔器.Value)), GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim, GetTaskManageGroup().配置_数据库窗体_查询密码.Text.Trim, GetTaskManageGroup().配置_数据库窗体_类型选择.Text, sqlString, ApplicationData.DataType.MySql)
+        Dim key As String
+        Dim bases As List(Of String)
+        ' An existing caption is overwritten instead of being added twice. The lookup uses the
+        ' trimmed name.
+        If AppData.GetDataBaseInfos().ContainsKey(caption) Then
+            AppData.GetDataBaseInfos()(caption) = info
+        Else
+            AppData.GetDataBaseInfos().Add(info.Caption, info)
+        End If
+        AppData.SaveApplicationData()
+        bases = New List(Of String)
+        ' Keys are added here without the RetryCount limit, which SubmitConfiguration applies
+        ' before sending. When ApplicationTitle is empty, the list starts with one empty
+        ' element, and that element stays in front of the new key in the joined text.
+        bases.AddRange(AppUtilities.ApplicationTitle.Split(","c))
+        key = info.Address & StringTable.GetString(305088618) & info.DataBase
+        If Not bases.Contains(key) Then
+            bases.Add(key)
+            ' The list is split on a comma but written back joined with a table string. The
+            ' two must agree, or the next split will not find the stored keys.
+            AppUtilities.ApplicationTitle = Join(bases.ToArray(), StringTable.GetString(305089496))
+        End If
+        RefreshDatabaseLists()
+    End Sub
+
+    Private Sub RemoveDatabaseByName(ByVal caption As String)
+        ' An unknown caption changes nothing: there is no save and no list refresh.
+        If AppData.GetDataBaseInfos().ContainsKey(caption) Then
+            AppData.GetDataBaseInfos().Remove(caption)
+            AppData.SaveApplicationData()
+            RefreshDatabaseLists()
+        End If
+    End Sub
+
+    Private Sub RefreshDatabaseLists()
+        ' Only an index above 0 is kept, so having no selection (-1) and having the first item
+        ' selected both restore to 0. The index is taken from the delete list alone and
+        ' applied to all three lists.
+        Dim index As Integer = 0
+        If GetTaskManageGroup().配置_数据库窗体_删除器.SelectedIndex > 0 Then
+            index = GetTaskManageGroup().配置_数据库窗体_删除器.SelectedIndex
+        End If
+        GetTaskManageGroup().配置_数据库窗体_删除器.Items.Clear()
+        GetTaskManageGroup().配置_数据库表视图_选择器.Items.Clear()
+        GetTaskManageGroup().配置_数据库字段视图_选择器.Items.Clear()
+        For Each item In AppData.GetDataBaseInfos()
+            GetTaskManageGroup().配置_数据库窗体_删除器.Items.Add(item)
+            GetTaskManageGroup().配置_数据库表视图_选择器.Items.Add(item)
+            GetTaskManageGroup().配置_数据库字段视图_选择器.Items.Add(item)
+        Next
+        If GetTaskManageGroup().配置_数据库窗体_删除器.Items.Count > 0 Then
+            ' An index past the new end falls back to 0. With 3 profiles and the third
+            ' selected, removing one leaves 2 items, so index 2 becomes 0.
+            GetTaskManageGroup().配置_数据库窗体_删除器.SelectedIndex = CInt(IIf(GetTaskManageGroup().配置_数据库窗体_删除器.Items.Count - 1 >= index, index, 0))
+        End If
+        If GetTaskManageGroup().配置_数据库表视图_选择器.Items.Count > 0 Then
+            GetTaskManageGroup().配置_数据库表视图_选择器.SelectedIndex = CInt(IIf(GetTaskManageGroup().配置_数据库表视图_选择器.Items.Count - 1 >= index, index, 0))
+        End If
+        If GetTaskManageGroup().配置_数据库字段视图_选择器.Items.Count > 0 Then
+            GetTaskManageGroup().配置_数据库字段视图_选择器.SelectedIndex = CInt(IIf(GetTaskManageGroup().配置_数据库字段视图_选择器.Items.Count - 1 >= index, index, 0))
+        End If
+        GetTaskManageGroup().配置_数据库窗体_删除器.DisplayMember = StringTable.GetString(305102166)
+        GetTaskManageGroup().配置_数据库表视图_选择器.DisplayMember = StringTable.GetString(305102166)
+        GetTaskManageGroup().配置_数据库字段视图_选择器.DisplayMember = StringTable.GetString(305102166)
+    End Sub
+
+#End Region
+
+End Module

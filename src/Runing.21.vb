@@ -1,0 +1,1005 @@
+Option Strict Off
+Option Explicit On
+
+Imports Top.Api
+Imports Top.Api.Response
+Imports Top.Api.Request
+Imports System
+Imports System.IO
+
+Imports System.Threading
+Imports System.Text
+Imports MySql.Data.MySqlClient
+Imports System.Management
+Partial Public Module Runing
+
+    Private Sub OnRunClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+
+        ' When AppUtilities.UserName converts to 0 and three or more tasks exist, no new task is
+        ' accepted. Yes opens the target named in the string table through the shell.
+        If CInt(AppUtilities.UserName) = 0 AndAlso Tasks IsNot Nothing AndAlso Tasks.Count >= 3 Then
+            If MessageBox.Show(StringTable.GetString(305073705), StringTable.GetString(305087969), MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.Yes Then
+                System.Diagnostics.Process.Start(StringTable.GetString(305092902))
+            End If
+
+            Exit Sub
+        End If
+
+        ' DsSkip records how far the handler got. The catch at 864 puts it in the error text, so
+        ' an exception can be traced to a stage. Raise it as steps are added, and keep its values
+        ' in step order.
+        Dim DsSkip As Integer = 0
+        Try
+            If GetTaskManageGroup().atsNdlTaobaoCategory.Checked Then
+                If (GetTaskManageGroup().atsNdTage.Text.Trim.Length = 0) Then
+                    MessageBox.Show(StringTable.GetString(305074164), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    Exit Sub
+                End If
+                Dim TopUrl As String = GetTaskManageGroup().atsNdTage.Text
+                Dim tUri As Uri
+                Try
+                    ' The Uri constructor throws on text that is not an absolute URI, and 62
+                    ' reports that. Authority includes a non-default port, so a URL with an
+                    ' explicit port fails the host comparison.
+                    tUri = New Uri(TopUrl)
+                    Select Case GetTaskManageGroup().atsCombShopType.SelectedItem
+                        Case Is = StringTable.GetString(305102183)
+                            If (tUri.Authority <> StringTable.GetString(305074094)) Then
+                                MessageBox.Show(StringTable.GetString(305074103), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                Exit Sub
+                            End If
+                        Case Is = StringTable.GetString(305102204)
+                            If (tUri.Authority <> StringTable.GetString(305073996)) Then
+                                MessageBox.Show(StringTable.GetString(305074004), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                Exit Sub
+                            End If
+                        Case Is = StringTable.GetString(305102718)
+                            If (tUri.Authority <> StringTable.GetString(305072357)) Then
+                                MessageBox.Show(StringTable.GetString(305072335), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                Exit Sub
+                            End If
+                        ' A shop type not listed here rejects the task, so each new type needs its
+                        ' own Case.
+                        Case Else
+                            MessageBox.Show(StringTable.GetString(305072260), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            Exit Sub
+                    End Select
+                Catch ex As Exception
+                    MessageBox.Show(StringTable.GetString(305072207), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    Exit Sub
+                End Try
+            End If
+
+            If GetTaskManageGroup().atsNyp.Checked AndAlso GetTaskManageGroup().atsNyplj.Text.Trim.Length = 0 Then
+                MessageBox.Show(StringTable.GetString(305072170), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Exit Sub
+            End If
+
+            If GetTaskManageGroup().atsNyhm.Checked AndAlso GetTaskManageGroup().atsNyhl.Items.Count = 0 Then
+                MessageBox.Show(StringTable.GetString(305072141), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                GetTaskManageGroup().atsNyplj.Focus()
+                Exit Sub
+            End If
+
+            If GetTaskManageGroup().atsDataLocation.Text.Trim.Length = 0 Then
+                MessageBox.Show(StringTable.GetString(305072588), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                GetTaskManageGroup().atsDataLocation.Focus()
+                Exit Sub
+            End If
+
+            If GetTaskManageGroup().atsDataBase.SelectedItem Is Nothing Then
+                MessageBox.Show(StringTable.GetString(305072559), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Exit Sub
+            End If
+            ' The combo items are key/value pairs of name and DataBaseInfo. The Value may be
+            ' Nothing; that is checked at 93 only when it is used without secondary storage.
+            Dim oldDateInfo As Runing.ApplicationData.DataBaseInfo = CType(GetTaskManageGroup().atsDataBase.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)).Value
+
+            '判断公共类表中是否已存在同样的库
+            If Not GetTaskManageGroup().atsStorageSecondaryData.Checked Then
+                If oldDateInfo Is Nothing Then
+                    MessageBox.Show(StringTable.GetString(305072562), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    Exit Sub
+                End If
+
+                ' The allowed databases are the comma-separated entries of ApplicationTitle.
+                ' List.Contains needs an exact, case-sensitive match of address, separator and
+                ' database name.
+                Dim DbFolder As New List(Of String)
+                DbFolder.AddRange(AppUtilities.ApplicationTitle.Split(","c))
+                Dim CurrentDb As String = oldDateInfo.Address & StringTable.GetString(305088618) & oldDateInfo.DataBase
+                If Not DbFolder.Contains(CurrentDb) Then
+                    MessageBox.Show(StringTable.GetString(305072483), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    Exit Sub
+                End If
+
+            End If
+
+            '二次库
+            If GetTaskManageGroup().atsSecondaryData.Checked Then
+                ' Secondary data needs both the app key and the secret; the main table path needs
+                ' a table name instead.
+                If GetTaskManageGroup().atsAppKey.Text.Trim.Length = 0 Then
+                    MessageBox.Show(StringTable.GetString(305072466), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    Exit Sub
+                End If
+                If GetTaskManageGroup().atsAppSecret.Text.Trim.Length = 0 Then
+                    MessageBox.Show(StringTable.GetString(305072433), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    Exit Sub
+                End If
+            Else
+                If GetTaskManageGroup().atsATable.Text.Trim.Length = 0 Then
+                    MessageBox.Show(StringTable.GetString(305072874), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    Exit Sub
+                End If
+                ' Table names that contain this string, or that end with this two-character
+                ' suffix, are refused.
+                If GetTaskManageGroup().atsATable.Text.Trim.Contains(StringTable.GetString(305072847)) OrElse GetTaskManageGroup().atsATable.Text.Trim.Substring(GetTaskManageGroup().atsATable.Text.Trim.Length - 2, 2) = StringTable.GetString(305072837) Then
+                    MessageBox.Show(StringTable.GetString(305072860), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    Exit Sub
+                End If
+            End If
+
+            If GetTaskManageGroup().atsCheckClickPrefix.Checked AndAlso GetTaskManageGroup().atsNudClickPrefix.SelectedItem Is Nothing Then
+                MessageBox.Show(StringTable.GetString(305072825), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Exit Sub
+            End If
+
+            If GetTaskManageGroup().atsCheckClickValue.Checked AndAlso GetTaskManageGroup().atsNdCrickUirValue.SelectedItem Is Nothing Then
+                MessageBox.Show(StringTable.GetString(305072760), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Exit Sub
+            End If
+
+            If GetTaskManageGroup().atsCheckB2C.Checked AndAlso GetTaskManageGroup().atsB2CSel.SelectedItem Is Nothing Then
+                MessageBox.Show(StringTable.GetString(305072695), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Exit Sub
+            End If
+
+            ' B2C, sort type and credit filters all require atsNyp. For sort type and credit, this
+            ' dependency is checked before their selection.
+            If GetTaskManageGroup().atsCheckB2C.Checked AndAlso Not GetTaskManageGroup().atsNyp.Checked Then
+                MessageBox.Show(StringTable.GetString(305073138), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Exit Sub
+            End If
+
+            If GetTaskManageGroup().atsCheckSortType.Checked AndAlso Not GetTaskManageGroup().atsNyp.Checked Then
+                MessageBox.Show(StringTable.GetString(305073035), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Exit Sub
+            End If
+
+            If GetTaskManageGroup().atsCheckCredit.Checked AndAlso Not GetTaskManageGroup().atsNyp.Checked Then
+                MessageBox.Show(StringTable.GetString(305072966), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Exit Sub
+            End If
+
+            If GetTaskManageGroup().atsCheckCredit.Checked AndAlso GetTaskManageGroup().atsCreditSel.SelectedItem Is Nothing Then
+                MessageBox.Show(StringTable.GetString(305072927), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Exit Sub
+            End If
+
+            If GetTaskManageGroup().atsCheckSortType.Checked AndAlso GetTaskManageGroup().atsNudSortType.SelectedItem Is Nothing Then
+                MessageBox.Show(StringTable.GetString(305083610), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Exit Sub
+            End If
+
+            If GetTaskManageGroup().atsCheckOem.Checked Then
+                If GetTaskManageGroup().atsOemHost.Text.Trim.Length = 0 OrElse GetTaskManageGroup().atsOemUser.Text.Trim.Length = 0 Then
+                    MessageBox.Show(StringTable.GetString(305083539), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    Exit Sub
+                End If
+            End If
+
+            If GetTaskManageGroup().atsCombinationName.Text.Trim.Length = 0 Then
+                MessageBox.Show(StringTable.GetString(305083424), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                GetTaskManageGroup().atsCombinationName.Focus()
+                Exit Sub
+            End If
+
+            DsSkip = 1
+            Dim ErrStr As String = String.Empty
+            Dim StrSql As String
+            Dim DataTab As DataTable
+
+            ' Database writes start here, before later checks such as 276, 315, 481 and 590. If
+            ' one of those checks exits, the key, secret or table name stays stored in the site
+            ' database.
+            If Not GetTaskManageGroup().atsStorageSecondaryData.Checked AndAlso GetTaskManageGroup().atsSecondaryData.Checked Then
+                StrSql = StringTable.GetString(305083403) & oldDateInfo.TablePrefix & StringTable.GetString(305083878)
+                DataTab = AppUtilities.QueryTable(oldDateInfo.ConnStr, StrSql, ErrStr)
+                DsSkip = 2
+                If ErrStr.Length > 0 Then
+                    MessageBox.Show(StringTable.GetString(305083808), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    Exit Sub
+                End If
+                If DataTab.Rows.Count = 0 Then
+                    StrSql = StringTable.GetString(305083795) & oldDateInfo.TablePrefix & StringTable.GetString(305083762)
+                    DataTab = AppUtilities.QueryTable(oldDateInfo.ConnStr, StrSql, ErrStr)
+                    If ErrStr.Length > 0 Then
+                        MessageBox.Show(StringTable.GetString(305083808), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                        Exit Sub
+                    End If
+                    DsSkip = 3
+                    ' With no row, NewId is 1; otherwise it is the first column of the first row
+                    ' plus 1. If that column is 41, the key row gets 42 and the secret row 43.
+                    ' Both ids come from one read, so the two inserts must stay in the same
+                    ' script.
+                    Dim NewId As Integer = If(DataTab.Rows.Count = 0, 1, CInt(DataTab.Rows(0)(0)) + 1)
+                    ' The key and secret pass through MySqlHelper.EscapeString before they are
+                    ' joined into the SQL text. Any new user value in this statement needs the
+                    ' same treatment.
+                    StrSql = StringTable.GetString(305074339) & oldDateInfo.TablePrefix & StringTable.GetString(305083714) & CStr(NewId) & StringTable.GetString(305083651) & MySqlHelper.EscapeString(GetTaskManageGroup().atsAppKey.Text.Trim) & StringTable.GetString(305084068) & oldDateInfo.TablePrefix & StringTable.GetString(305083714) & CStr(NewId + 1) & StringTable.GetString(305084044) & MySqlHelper.EscapeString(GetTaskManageGroup().atsAppSecret.Text.Trim) & StringTable.GetString(305074528)
+                    DsSkip = 4
+                    If Not AppUtilities.ExecuteScript(oldDateInfo.ConnStr, StrSql, ErrStr) Then
+                        MessageBox.Show(StringTable.GetString(305083808), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                        Exit Sub
+                    End If
+                Else
+                    DsSkip = 5
+                    ' Only the stored key is compared with the typed key. The update runs only
+                    ' when they differ, and it writes the secret together with the new key. With
+                    ' no matching row, nothing is written and the task goes ahead.
+                    Dim KeyRows() As DataRow = DataTab.Select(StringTable.GetString(305083937))
+                    If KeyRows.Length > 0 Then
+                        If KeyRows(0)(StringTable.GetString(305083910)) <> GetTaskManageGroup().atsAppKey.Text.Trim Then
+                            ' Answering No stops the task and leaves the stored key as it is.
+                            If MessageBox.Show(StringTable.GetString(305083930), StringTable.GetString(305074141), MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.Yes Then
+                                StrSql = StringTable.GetString(305077459) & oldDateInfo.TablePrefix & StringTable.GetString(305084349) & MySqlHelper.EscapeString(GetTaskManageGroup().atsAppKey.Text.Trim) & StringTable.GetString(305084289) & oldDateInfo.TablePrefix & StringTable.GetString(305084349) & MySqlHelper.EscapeString(GetTaskManageGroup().atsAppSecret.Text.Trim) & StringTable.GetString(305084276)
+                                If Not AppUtilities.ExecuteScript(oldDateInfo.ConnStr, StrSql, ErrStr) Then
+                                    MessageBox.Show(StringTable.GetString(305083808), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                                    Exit Sub
+                                End If
+                            Else
+                                MessageBox.Show(StringTable.GetString(305084206), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                                Exit Sub
+                            End If
+                        End If
+                    End If
+                End If
+            Else
+                If Not GetTaskManageGroup().atsStorageSecondaryData.Checked AndAlso GetTaskManageGroup().atsSdMainTable.Checked Then
+                    StrSql = StringTable.GetString(305083403) & oldDateInfo.TablePrefix & StringTable.GetString(305084189)
+                    DataTab = AppUtilities.QueryTable(oldDateInfo.ConnStr, StrSql, ErrStr)
+                    DsSkip = 2
+                    If ErrStr.Length > 0 Then
+                        MessageBox.Show(StringTable.GetString(305083808), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                        Exit Sub
+                    End If
+                    If DataTab.Rows.Count = 0 Then
+                        StrSql = StringTable.GetString(305083795) & oldDateInfo.TablePrefix & StringTable.GetString(305083762)
+                        DataTab = AppUtilities.QueryTable(oldDateInfo.ConnStr, StrSql, ErrStr)
+                        If ErrStr.Length > 0 Then
+                            MessageBox.Show(StringTable.GetString(305083808), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                            Exit Sub
+                        End If
+                        DsSkip = 3
+                        Dim NewId2 As Integer = If(DataTab.Rows.Count = 0, 1, CInt(DataTab.Rows(0)(0)) + 1)
+                        ' The table name goes in under a new id, computed as at 203. If the query
+                        ' returns 7, the row gets 8.
+                        StrSql = StringTable.GetString(305074339) & oldDateInfo.TablePrefix & StringTable.GetString(305083714) & CStr(NewId2) & StringTable.GetString(305082613) & MySqlHelper.EscapeString(GetTaskManageGroup().atsATable.Text.Trim) & StringTable.GetString(305074528)
+                        DsSkip = 4
+                        If Not AppUtilities.ExecuteScript(oldDateInfo.ConnStr, StrSql, ErrStr) Then
+                            MessageBox.Show(StringTable.GetString(305083808), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                            Exit Sub
+                        End If
+                    Else
+                        DsSkip = 5
+                        Dim TableRows() As DataRow = DataTab.Select(StringTable.GetString(305082500))
+                        If TableRows.Length > 0 Then
+                            ' Same rule as 214, for the main table name: a different stored name
+                            ' needs the user's consent to overwrite, and a refusal stops the task.
+                            If TableRows(0)(StringTable.GetString(305083910)) <> GetTaskManageGroup().atsATable.Text.Trim Then
+                                If MessageBox.Show(StringTable.GetString(305082476), StringTable.GetString(305074141), MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.Yes Then
+                                    StrSql = StringTable.GetString(305077459) & oldDateInfo.TablePrefix & StringTable.GetString(305084349) & MySqlHelper.EscapeString(GetTaskManageGroup().atsATable.Text.Trim) & StringTable.GetString(305082425)
+                                    If Not AppUtilities.ExecuteScript(oldDateInfo.ConnStr, StrSql, ErrStr) Then
+                                        MessageBox.Show(StringTable.GetString(305083808), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                                        Exit Sub
+                                    End If
+                                Else
+                                    MessageBox.Show(StringTable.GetString(305082393), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                                    Exit Sub
+                                End If
+                            End If
+                        End If
+                    End If
+                End If
+            End If
+
+            Dim ItemTable As String = Nothing  '将此数据保存到主数据表(自定义数据表)
+            ' An API task with atsSdSelect must also use the main table.
+            If GetTaskManageGroup().atsNdlIsApi.Checked AndAlso GetTaskManageGroup().atsSdSelect.Checked Then
+                If Not GetTaskManageGroup().atsSdMainTable.Checked Then
+                    MessageBox.Show(StringTable.GetString(305082876), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    Exit Sub
+                End If
+            End If
+
+            If GetTaskManageGroup().atsSdMainTable.Checked Then
+                If GetTaskManageGroup().atsATable.Text.Trim.Length = 0 Then
+                    MessageBox.Show(StringTable.GetString(305082785), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    Exit Sub
+                End If
+                ItemTable = GetTaskManageGroup().atsATable.Text.Trim
+                ' The prefix string is prepended unless the first three characters already match
+                ' it. Names of three characters or fewer are kept exactly as typed.
+                If ItemTable.Length > 3 AndAlso ItemTable.Substring(0, 3) <> StringTable.GetString(305082758) Then
+                    ItemTable = StringTable.GetString(305082758) & ItemTable
+                End If
+            End If
+
+            ' The module fields get the key and secret before the later checks. They keep these
+            ' values even when the handler exits afterwards.
+            _versionUrl = GetTaskManageGroup().atsAppKey.Text.Trim
+            _configUrl = GetTaskManageGroup().atsAppSecret.Text.Trim
+
+            DsSkip = 6
+
+            Dim SortField As String = StringTable.GetString(305082780)  '排序字段
+            Dim SortType As String = String.Empty  '排序顺序
+
+            ' The secondary sort starts at the same string. It is never checked later, so it is
+            ' passed on unchanged when no secondary radio button is chosen.
+            Dim SonSortField As String = StringTable.GetString(305082780) '副排序字段
+            Dim SonSortType As String = String.Empty '副排序顺序
+
+            If Not GetTaskManageGroup().atsStorageSecondaryData.Checked Then
+                If GetTaskManageGroup().atsNudCategorySelect.Checked Then
+
+                    For Each co As Control In GetTaskManageGroup().atsNdSortSelectApi_1.Controls
+                        If TypeOf co Is RadioButton AndAlso DirectCast(co, RadioButton).Checked Then
+                            For Each co2 As Control In GetTaskManageGroup().atsNdSortSelectApi_1.Controls
+                                ' Either an empty combo box or a combo box with nothing selected
+                                ' stops the task. The checked radio button must lead to a real
+                                ' choice.
+                                If TypeOf co2 Is ComboBox AndAlso co2.Tag = co.Tag Then
+                                    If DirectCast(co2, ComboBox).Items.Count > 0 Then
+                                        If Not DirectCast(co2, ComboBox).SelectedItem Is Nothing Then
+                                            SortField = CStr(CType(DirectCast(co2, ComboBox).SelectedItem, DataRowView)(StringTable.GetString(305077394)))
+                                            SortType = CStr(CType(DirectCast(co2, ComboBox).SelectedItem, DataRowView)(StringTable.GetString(305102130)))
+                                        Else
+                                            MessageBox.Show(StringTable.GetString(305082771), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                                            Exit Sub
+                                        End If
+
+                                    Else
+                                        MessageBox.Show(StringTable.GetString(305082712), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                                        Exit Sub
+                                    End If
+
+                                End If
+                            Next
+
+                        End If
+                    Next
+
+                    If Not GetTaskManageGroup().atsChickCod.Checked Then
+                        For Each co As Control In GetTaskManageGroup().atsNdSortSelectApi_2.Controls
+                            If TypeOf co Is RadioButton AndAlso DirectCast(co, RadioButton).Checked Then
+                                For Each co2 As Control In GetTaskManageGroup().atsNdSortSelectApi_2.Controls
+                                    If TypeOf co2 Is ComboBox AndAlso co2.Tag = co.Tag Then
+                                        If DirectCast(co2, ComboBox).Items.Count > 0 Then
+                                            If Not DirectCast(co2, ComboBox).SelectedItem Is Nothing Then
+                                                SonSortField = CStr(CType(DirectCast(co2, ComboBox).SelectedItem, DataRowView)(StringTable.GetString(305077394)))
+                                                SonSortType = CStr(CType(DirectCast(co2, ComboBox).SelectedItem, DataRowView)(StringTable.GetString(305102130)))
+                                            Else
+                                                MessageBox.Show(StringTable.GetString(305082771), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                                                Exit Sub
+                                            End If
+
+                                        Else
+                                            MessageBox.Show(StringTable.GetString(305082712), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                                            Exit Sub
+                                        End If
+
+                                    End If
+                                Next
+
+                            End If
+                        Next
+                    End If
+
+                Else
+
+                    For Each co As Control In GetTaskManageGroup().atsSortSelectChannel.Controls
+                        If TypeOf co Is RadioButton AndAlso DirectCast(co, RadioButton).Checked Then
+                            For Each co2 As Control In GetTaskManageGroup().atsSortSelectChannel.Controls
+                                If TypeOf co2 Is ComboBox AndAlso co2.Tag = co.Tag Then
+                                    If DirectCast(co2, ComboBox).Items.Count > 0 Then
+                                        If Not DirectCast(co2, ComboBox).SelectedItem Is Nothing Then
+                                            SortField = CStr(CType(DirectCast(co2, ComboBox).SelectedItem, DataRowView)(StringTable.GetString(305077394)))
+                                            SortType = CStr(CType(DirectCast(co2, ComboBox).SelectedItem, DataRowView)(StringTable.GetString(305102130)))
+                                        Else
+                                            MessageBox.Show(StringTable.GetString(305082771), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                                            Exit Sub
+                                        End If
+
+                                    Else
+                                        MessageBox.Show(StringTable.GetString(305082712), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                                        Exit Sub
+                                    End If
+
+                                End If
+                            Next
+
+                        End If
+                    Next
+
+                End If
+            End If
+
+            DsSkip = 7
+            Dim ruleGroup As Runing.UpRules = New Runing.UpRules(CType(GetTaskManageGroup().atsDataBase.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)).Key)
+            ' This reduces to: the target is secondary storage, or a primary sort field was
+            ' chosen. Otherwise the task is rejected at 481.
+            If GetTaskManageGroup().atsStorageSecondaryData.Checked OrElse (Not GetTaskManageGroup().atsStorageSecondaryData.Checked AndAlso SortField <> StringTable.GetString(305082780)) Then
+                DsSkip = 9
+                With ruleGroup
+                    .SetDataBaseKey(CType(GetTaskManageGroup().atsDataBase.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)).Key)
+                    ' IIf evaluates both arguments, so the casts at 391, 392 and 413 run even when
+                    ' their checkbox is unchecked. Only the result for an unchecked box is
+                    ' discarded.
+                    .SetBusiness(CStr(IIf(GetTaskManageGroup().atsCheckB2C.Checked, CType(GetTaskManageGroup().atsB2CSel.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.Category)).Key, String.Empty)))
+                    .SetCredit(CStr(IIf(GetTaskManageGroup().atsCheckCredit.Checked, CType(GetTaskManageGroup().atsCreditSel.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.CollectSite)).Key, String.Empty)))
+
+                    DsSkip = 10
+                    .SetIsCoupon(GetTaskManageGroup().checkBoxCoupon.Checked)
+                    .SetIsCod(GetTaskManageGroup().checkBoxCod.Checked)
+                    If GetTaskManageGroup().atsCheckClickPrefix.Checked Then
+                        .SetClickUri(CStr(GetTaskManageGroup().atsNudClickPrefix.SelectedItem))
+                    Else
+                        .SetClickUri(String.Empty)
+                    End If
+                    If GetTaskManageGroup().atsCheckClickValue.Checked Then
+                        .SetClickUriValue(CStr(GetTaskManageGroup().atsNdCrickUirValue.SelectedItem))
+                    Else
+                        .SetClickUriValue(String.Empty)
+                    End If
+                    .SetBusinessSel(CType(GetTaskManageGroup().atsBusiness.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.ConnectionEntry)).Key)
+                    ' Two numeric values are joined by the separator string that is also used at
+                    ' 410, 663, 685 and 764. Readers of this value split on that same string.
+                    .SetClickIntervalTime(CStr(GetTaskManageGroup().atsNumSlateDr.Value) & StringTable.GetString(305089746) & CStr(GetTaskManageGroup().atsNumSdHt.Value))
+                    .SetOemSearchUri(GetTaskManageGroup().atsOemSearch.Text)
+                    .SetOemReplaceValue(CStr(GetTaskManageGroup().atsNudTagName.Value) & StringTable.GetString(305089746) & CStr(GetTaskManageGroup().atsNusHeadReplace.Value))
+
+                    DsSkip = 11
+                    .SetSortType(CStr(IIf(GetTaskManageGroup().atsCheckSortType.Checked, CType(GetTaskManageGroup().atsNudSortType.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.Category)).Key, String.Empty)))
+                    ' The sort parity is the negated combo index. Index 0 gives "0", index 2 gives
+                    ' "-2", and no selection (-1) gives "1".
+                    .SetSortOdd(CStr(-GetTaskManageGroup().atsCombOddEven.SelectedIndex))
+                    .SetSortField(SortField)
+                    .SetSortOrder(SortType)
+                    .SetSonSortField(SonSortField)
+                    .SetSonSortOrder(SonSortType)
+                    ' With secondary data, the app key and secret go into the rules and the item
+                    ' table is cleared. Otherwise the keys are blanked and ItemTable is used,
+                    ' which is Nothing when atsSdMainTable is unchecked. Only this second branch
+                    ' sets the validity flag.
+                    If GetTaskManageGroup().atsSecondaryData.Checked Then
+                        .SetAppKey(GetTaskManageGroup().atsAppKey.Text.Trim)
+                        .SetAppSecret(GetTaskManageGroup().atsAppSecret.Text.Trim)
+                        .SetItemTable(Nothing)
+                    Else
+                        .SetAppKey(String.Empty)
+                        .SetAppSecret(String.Empty)
+                        .SetItemTable(ItemTable)
+                        .SetIsValid(GetTaskManageGroup().checkBoxValid.Checked)
+                    End If
+                    .SetUseOem(GetTaskManageGroup().atsCheckOem.Checked)
+
+                    If Not GetTaskManageGroup().atsStorageSecondaryData.Checked Then
+                        If GetTaskManageGroup().atsNudCategorySelect.Checked Then
+                            .SetCategoryId(CInt(GetTaskManageGroup().atsNdApiCateId.Value))
+                            .SetCateSortField(CStr(CType(GetTaskManageGroup().atsNudApiSortSelect.SelectedItem, DataRowView)(StringTable.GetString(305077394))))
+                            .SetCateSortOrder(CStr(CType(GetTaskManageGroup().atsNudApiSortSelect.SelectedItem, DataRowView)(StringTable.GetString(305082625))))
+                            If Not GetTaskManageGroup().atsChickCod.Checked Then
+                                .SetCateSonSortField(CStr(CType(GetTaskManageGroup().atsNdApiCodSelect.SelectedItem, DataRowView)(StringTable.GetString(305077394))))
+                                .SetCateSonSortOrder(CStr(CType(GetTaskManageGroup().atsNdApiCodSelect.SelectedItem, DataRowView)(StringTable.GetString(305082625))))
+                            End If
+                        Else
+                            .SetCateSortField(CStr(CType(GetTaskManageGroup().atsNudNewCategory.SelectedItem, DataRowView)(StringTable.GetString(305077394))))
+                            .SetCateSortOrder(CStr(CType(GetTaskManageGroup().atsNudNewCategory.SelectedItem, DataRowView)(StringTable.GetString(305082625))))
+                        End If
+                    End If
+
+                    DsSkip = 12
+                    If GetTaskManageGroup().atsCheckOem.Checked Then
+                        ' The prefix string is prepended unless the first six characters of the
+                        ' host already equal it.
+                        .SetOemHost(CStr(IIf(GetTaskManageGroup().atsOemHost.Text.Substring(0, 6) <> StringTable.GetString(305075334), StringTable.GetString(305075334), String.Empty) & GetTaskManageGroup().atsOemHost.Text))
+                        .SetOemUser(GetTaskManageGroup().atsOemUser.Text)
+                        .SetOemPassword(GetTaskManageGroup().atsOemPassword.Text)
+                        .SetOemPort(CStr(GetTaskManageGroup().atsOemPort.Value))
+                        .SetOemPath(GetTaskManageGroup().atsOemPath.Text)
+                        ' The path is normalised to start with the separator string and to lose
+                        ' one trailing separator. Only a single trailing separator is removed.
+                        If .GetOemPath().Substring(0, 1) <> StringTable.GetString(305088049) Then
+                            .SetOemPath(StringTable.GetString(305088049) & .GetOemPath())
+                        End If
+                        If .GetOemPath().Substring(.GetOemPath().Length - 1, 1) = StringTable.GetString(305088049) Then
+                            .SetOemPath(.GetOemPath().Substring(0, .GetOemPath().Length - 1))
+                        End If
+                    End If
+                End With
+
+                DsSkip = 13
+                If Not GetTaskManageGroup().atsStorageSecondaryData.Checked Then
+                    StrSql = StringTable.GetString(305082642) & oldDateInfo.TablePrefix & StringTable.GetString(305083121)
+                    DataTab = AppUtilities.QueryTable(oldDateInfo.ConnStr, StrSql, ErrStr)
+                    If ErrStr.Length = 0 Then
+                        With ruleGroup
+                            ' Each DataTab.Select filter must match at least one row; otherwise
+                            ' indexing (0) throws and the catch reports DsSkip 13. A fixed suffix
+                            ' is appended to the site root.
+                            .SetSiteRoot(CStr(DataTab.Select(StringTable.GetString(305083010))(0)(StringTable.GetString(305083910)) & StringTable.GetString(305082979)))
+                            .SetSiteName(CStr(DataTab.Select(StringTable.GetString(305082997))(0)(StringTable.GetString(305083910))))
+                        End With
+                        DataTab.Dispose()
+                    Else
+                        MessageBox.Show(StringTable.GetString(305082962), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        Exit Sub
+                    End If
+                Else
+                    ' Secondary storage reads no site settings. The root stays empty and the name
+                    ' is a fixed string.
+                    ruleGroup.SetSiteRoot(String.Empty)
+                    ruleGroup.SetSiteName(StringTable.GetString(305082889))
+                End If
+            Else
+                MessageBox.Show(StringTable.GetString(305082911), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Exit Sub
+            End If
+
+            DsSkip = 14
+            '将进入数组
+            If (Tasks Is Nothing) Then
+                Tasks = New Dictionary(Of String, AcquisitionTask)
+            End If
+            Dim classTask As AcquisitionTask = New AcquisitionTask
+            With (classTask)
+                DsSkip = 15
+                .SetCaption(GetTaskManageGroup().atsCombinationName.Text.Trim)
+                If (GetTaskManageGroup().atsNdlIsApi.Checked) Then
+                    .SetWebsite(StringTable.GetString(305102705))
+
+                    If (GetTaskManageGroup().atsNedlOtherData.Checked) Then
+                        ' ------Api采集参数
+                        .ApiAcquisition = New Dictionary(Of String, String)
+                        '追加参数第一个参数是价格前缀
+                        If GetTaskManageGroup().atsOtherData.Checked Then
+                            ' PriceCode is indexed by the integer in each select control's Tag.
+                            ' That Tag must hold a number that CInt can convert.
+                            .ApiAcquisition.Add(StringTable.GetString(305095173), GetTaskManageGroup().PriceCode(CInt(GetTaskManageGroup().atsPriceStartSelect.Tag)))
+                            .ApiAcquisition.Add(StringTable.GetString(305095186), GetTaskManageGroup().PriceCode(CInt(GetTaskManageGroup().atsPriceEndSelect.Tag)))
+                        End If
+
+                        If CInt(AppUtilities.UserName) = 0 Then
+                            .ApiAcquisition.Add(StringTable.GetString(305097916), CStr(1)) '第二个参数是第几页开始,第一页
+                            .SetPage(New Point(1, 1))
+                        Else
+                            If GetTaskManageGroup().atsAutoAcquisitionPages.Checked Then
+                                .ApiAcquisition.Add(StringTable.GetString(305097916), GetTaskManageGroup().atsNSPage.Value.ToString)
+                                .SetPage(New Point(CInt(GetTaskManageGroup().atsNSPage.Value), 1))
+                            Else
+                                .ApiAcquisition.Add(StringTable.GetString(305097916), StringTable.GetString(305083368))
+                                .SetPage(New Point(10, 10))
+                            End If
+
+                        End If
+
+                        If GetTaskManageGroup().atsNPriceIntervalCheck.Checked Then
+                            ' Prices are sent as whole hundredths. For example, 12.34 becomes
+                            ' 1234. CInt rounds halves to even, so 12.345 becomes 1234. A product
+                            ' above Int32.MaxValue throws OverflowException and ends in the catch
+                            ' with DsSkip 15.
+                            .ApiAcquisition.Add(StringTable.GetString(305095622), CStr(CInt(GetTaskManageGroup().atsNStartPrice.Value * 100D)))
+                            .ApiAcquisition.Add(StringTable.GetString(305095595), CStr(CInt(GetTaskManageGroup().atsNEndPrice.Value * 100D)))
+                        End If
+
+                        If GetTaskManageGroup().atsNPriceCheck.Checked Then
+                            ' Unlike 521, these values are sent unscaled, as Decimal.ToString
+                            ' text. That text uses the current culture's decimal separator.
+                            .ApiAcquisition.Add(StringTable.GetString(305095602), GetTaskManageGroup().atsNMinPrice.Value.ToString)
+                            .ApiAcquisition.Add(StringTable.GetString(305095576), GetTaskManageGroup().atsNMaxPrice.Value.ToString)
+                        End If
+
+                        If GetTaskManageGroup().atsNLocationCheck.Checked Then
+                            .ApiAcquisition.Add(StringTable.GetString(305095234), GetTaskManageGroup().atsNx1.Value.ToString)
+                            .ApiAcquisition.Add(StringTable.GetString(305095248), GetTaskManageGroup().atsNy1.Value.ToString)
+                            ' The two location values are also kept as the task's PriceRange.
+                            ' PointF.Empty means unset, and the grid shows fixed text for it.
+                            .SetPriceRange(New System.Drawing.PointF(CSng(GetTaskManageGroup().atsNx1.Value), CSng(GetTaskManageGroup().atsNy1.Value)))
+                        Else
+                            .SetPriceRange(PointF.Empty)
+                        End If
+
+                        If GetTaskManageGroup().atsNCreditCheck.Checked Then
+                            .ApiAcquisition.Add(StringTable.GetString(305095520), GetTaskManageGroup().atsNcredit1.Value.ToString)
+                            .ApiAcquisition.Add(StringTable.GetString(305095499), GetTaskManageGroup().atsNcredit2.Value.ToString)
+                        End If
+
+                        ' Each checked box adds its own key with the same flag value.
+                        ' Dictionary.Add throws on a repeated key, so every key may be added at
+                        ' most once per task.
+                        If GetTaskManageGroup().atsNCredtTypeCheck1.Checked Then
+                            .ApiAcquisition.Add(StringTable.GetString(305095200), StringTable.GetString(305088186))
+                        End If
+                        If GetTaskManageGroup().atsNCredtTypeCheck2.Checked Then
+                            .ApiAcquisition.Add(StringTable.GetString(305095670), StringTable.GetString(305088186))
+                        End If
+                        If GetTaskManageGroup().atsNCredtTypeCheck3.Checked Then
+                            .ApiAcquisition.Add(StringTable.GetString(305097964), StringTable.GetString(305088186))
+                        End If
+                        If GetTaskManageGroup().atsNCredtTypeCheck4.Checked Then
+                            .ApiAcquisition.Add(StringTable.GetString(305097900), StringTable.GetString(305088186))
+                        End If
+                        If GetTaskManageGroup().atsNCredtTypeCheck5.Checked Then
+                            .ApiAcquisition.Add(StringTable.GetString(305097976), StringTable.GetString(305088186))
+                        End If
+                        If GetTaskManageGroup().atsNCredtTypeCheck6.Checked Then
+                            .ApiAcquisition.Add(StringTable.GetString(305095479), StringTable.GetString(305088186))
+                        End If
+                        If GetTaskManageGroup().atsNCredtTypeCheck7.Checked Then
+                            .ApiAcquisition.Add(StringTable.GetString(305097922), StringTable.GetString(305088186))
+                        End If
+                        If GetTaskManageGroup().atsNCredtTypeCheck8.Checked Then
+                            .ApiAcquisition.Add(StringTable.GetString(305095427), StringTable.GetString(305088186))
+                        End If
+                        If GetTaskManageGroup().atsNCredtTypeCheck9.Checked Then
+                            .ApiAcquisition.Add(StringTable.GetString(305095462), StringTable.GetString(305088186))
+                        End If
+                        If GetTaskManageGroup().atsNCredtTypeCheck10.Checked Then
+                            .ApiAcquisition.Add(StringTable.GetString(305095512), StringTable.GetString(305088186))
+                        End If
+                        ' Index 0 means no sort. Choose is 1-based, so index 1 picks the first
+                        ' string. An index above 11 makes Choose return Nothing, and the value
+                        ' becomes an empty string.
+                        If GetTaskManageGroup().atsNsortTypeCombox.SelectedIndex > 0 Then
+                            .ApiAcquisition.Add(StringTable.GetString(305095649), CStr(Choose(GetTaskManageGroup().atsNsortTypeCombox.SelectedIndex, StringTable.GetString(305077048), StringTable.GetString(305076999), StringTable.GetString(305077015), StringTable.GetString(305071333), StringTable.GetString(305071307), StringTable.GetString(305071314), StringTable.GetString(305071289), StringTable.GetString(305071233), StringTable.GetString(305071205), StringTable.GetString(305071178), StringTable.GetString(305071188))))
+                        End If
+
+                        If GetTaskManageGroup().atsNdlZhiDingHost.Text.Trim.Length > 0 Then
+                            .ApiAcquisition.Add(StringTable.GetString(305095280), GetTaskManageGroup().atsNdlZhiDingHost.Text.Trim)
+                            .SetKeyword(GetTaskManageGroup().atsNdlZhiDingHost.Text.Trim)
+                        End If
+
+                        ' Stores whether whole shops are collected, taken from the atsNyiqizhi
+                        ' box.
+                        .SetAcqShop(GetTaskManageGroup().atsNyiqizhi.Checked)
+
+                        '一级分类配置
+                        Dim selectCat As String = String.Empty
+                        ' Returns the selected ids. selectCat is read afterwards as the matching
+                        ' names, in the same comma-separated order.
+                        Dim selectCid As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().TmallCategoryTree.Nodes, selectCat)
+                        ' With no category selected, a UserName of 0 stops here. Other users may
+                        ' confirm and continue; the API then supplies all top-level categories at
+                        ' 608.
+                        If selectCid Is Nothing OrElse selectCid.Length = 0 Then
+                            If CInt(AppUtilities.UserName) = 0 Then
+                                MessageBox.Show(StringTable.GetString(305083391), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                                Exit Sub
+                            End If
+                            If MessageBox.Show(StringTable.GetString(305083344), StringTable.GetString(305074141), MessageBoxButtons.YesNo, MessageBoxIcon.Warning) <> DialogResult.Yes Then
+                                Exit Sub
+                            End If
+                        End If
+                        ' This string counts as no selection, just like an empty result.
+                        If selectCid IsNot Nothing AndAlso selectCid.Length > 0 AndAlso selectCid <> StringTable.GetString(305102144) Then
+                            If CInt(AppUtilities.UserName) = 0 Then
+                                ' Only the first id and name are kept. For example, "12,34" sends
+                                ' "12".
+                                .ApiAcquisition.Add(StringTable.GetString(305095297), selectCid.Split(","c)(0))
+                                .SetCaseName(selectCat.Split(","c)(0))
+                            Else
+                                .ApiAcquisition.Add(StringTable.GetString(305095297), selectCid)
+                                .SetCaseName(selectCat)
+                            End If
+                        Else
+                            '获取后台类目
+                            Dim sRet2 As Top.Api.Response.ItemcatsGetResponse
+                            Try
+                                ' Parent id 0L asks for the top-level categories. Both an API
+                                ' error response and a thrown exception stop the task.
+                                sRet2 = GetItemCategories(GetTaskManageGroup().atsAppKey.Text.Trim, GetTaskManageGroup().atsAppSecret.Text.Trim, 0L)
+
+                                If sRet2.IsError Then
+                                    MessageBox.Show(StringTable.GetString(305083287), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                    Exit Sub
+                                End If
+                            Catch ex As Exception
+                                MessageBox.Show(StringTable.GetString(305083180), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                Exit Sub
+                            End Try
+                            Dim CatList As List(Of String) = New List(Of String)
+                            If CInt(AppUtilities.UserName) = 0 Then
+                                .ApiAcquisition.Add(StringTable.GetString(305095297), CStr(sRet2.ItemCats(0).Cid))
+                                .SetCaseName(sRet2.ItemCats(0).Name)
+                            Else
+                                For cv As Integer = 0 To sRet2.ItemCats.Count - 1
+                                    CatList.Add(CStr(sRet2.ItemCats(cv).Cid))
+                                Next
+                                ' Every top-level cid is joined with this separator into a single
+                                ' parameter value.
+                                .ApiAcquisition.Add(StringTable.GetString(305095297), Join(CatList.ToArray, StringTable.GetString(305089496)))
+                                .SetCaseName(StringTable.GetString(305102159))
+                            End If
+                        End If
+
+                        ' The other nodes are collected only when the node under this key exists
+                        ' and is unchecked. An empty result asks the user whether to continue
+                        ' without it.
+                        If GetTaskManageGroup().ztidTree.Nodes(StringTable.GetString(305094166)) IsNot Nothing AndAlso Not GetTaskManageGroup().ztidTree.Nodes(StringTable.GetString(305094166)).Checked Then
+                            Dim gxstidStr As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().ztidTree.Nodes, False)
+                            If gxstidStr IsNot Nothing AndAlso gxstidStr.Length > 0 Then
+
+                                .ApiAcquisition.Add(StringTable.GetString(305095216), gxstidStr)
+
+                            Else
+                                If MessageBox.Show(StringTable.GetString(305083167), StringTable.GetString(305074141), MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.No Then
+                                    Exit Sub
+                                End If
+
+                            End If
+                        End If
+                    Else
+                        ' -----PID采集参数
+
+                        If GetTaskManageGroup().atsNdyineqishAName.Text.Trim.Length = 0 Then
+                            MessageBox.Show(StringTable.GetString(305085662), StringTable.GetString(305088641), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                            Exit Sub
+                        End If
+                        .SetCaseName(GetTaskManageGroup().atsNdyineqishAName.Text.Trim)
+                        .PidAcquisition = New Dictionary(Of String, String)
+                        .PidAcquisition.Add(StringTable.GetString(305097785), GetTaskManageGroup().atsNdyineqishAName.Text.Trim)
+                        If CInt(AppUtilities.UserName) = 0 Then
+                            .SetPage(New Point(1, 1))
+                            .PidAcquisition.Add(StringTable.GetString(305097761), CStr(1)) '第二个参数是第几页开始,第一页
+                        Else
+                            .PidAcquisition.Add(StringTable.GetString(305097761), CStr(GetTaskManageGroup().atsNSPageA.Value))
+                            ' In the PID path, Page.X is 1 and Page.Y carries the page count. The
+                            ' API path stores the start page in X instead.
+                            .SetPage(New Point(1, CInt(GetTaskManageGroup().atsNSPageA.Value)))
+                        End If
+
+                        If GetTaskManageGroup().atsNLocationCheckA.Checked Then
+                            .PidAcquisition.Add(StringTable.GetString(305097735), CStr(GetTaskManageGroup().atsNx1A.Value) & StringTable.GetString(305089746) & CStr(GetTaskManageGroup().atsNy1A.Value))
+                            .SetPriceRange(New System.Drawing.PointF(CSng(GetTaskManageGroup().atsNx1A.Value), CSng(GetTaskManageGroup().atsNy1A.Value)))
+                        Else
+                            .SetPriceRange(PointF.Empty)
+                        End If
+                        If GetTaskManageGroup().atsNsortTypeCombA.SelectedIndex >= 0 Then
+                            ' Here the index is shifted by one and 0 counts. Index 0 picks the
+                            ' first of the seven strings, and -1 adds nothing.
+                            .PidAcquisition.Add(StringTable.GetString(305095649), CStr(Choose(GetTaskManageGroup().atsNsortTypeCombA.SelectedIndex + 1, StringTable.GetString(305071167), StringTable.GetString(305071153), StringTable.GetString(305071104), StringTable.GetString(305071120), StringTable.GetString(305071614), StringTable.GetString(305071565), StringTable.GetString(305071580))))
+                        End If
+
+                        ' The list Tag runs parallel to the items. CheckedIndices maps each
+                        ' checked item to its value, and keys are numbered 0, 1, 2 in checked
+                        ' order. With no Tag, checked items are ignored.
+                        If GetTaskManageGroup().atsNCredtTypeCheck2A.CheckedItems.Count > 0 Then
+                            Dim Lss As List(Of String)
+                            If Not GetTaskManageGroup().atsNCredtTypeCheck2A.Tag Is Nothing Then
+                                Lss = CType(GetTaskManageGroup().atsNCredtTypeCheck2A.Tag, List(Of String))
+                                For csindex As Integer = 0 To GetTaskManageGroup().atsNCredtTypeCheck2A.CheckedItems.Count - 1
+                                    .PidAcquisition.Add(StringTable.GetString(305085625) & csindex, Lss(GetTaskManageGroup().atsNCredtTypeCheck2A.CheckedIndices(csindex)))
+                                Next
+                            End If
+                        End If
+
+                        Dim catName As String = String.Empty
+                        Dim gxstidStr0504 As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().TmallCategoryTree.Nodes, catName)
+                        If gxstidStr0504 IsNot Nothing AndAlso gxstidStr0504.Length > 0 Then
+                            ' Ids and names are sent as one value, joined by the separator string.
+                            .PidAcquisition.Add(StringTable.GetString(305098200), gxstidStr0504 & StringTable.GetString(305089746) & catName)
+                        End If
+
+                        Dim gxstidStr0506 As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().ztidTree.Nodes, False)
+                        If gxstidStr0506 IsNot Nothing AndAlso gxstidStr0506.Length > 0 Then
+                            .PidAcquisition.Add(StringTable.GetString(305098146), gxstidStr0506)
+                        End If
+                    End If
+                Else
+                    If (GetTaskManageGroup().ckbShopCollection.Checked) Then
+
+                        '商品组采集
+                        .SetWebsite(StringTable.GetString(305102658)) '标记为商品组采集
+                        .ApiShopAcquisition = New Dictionary(Of String, String)
+
+                        ' The same tree is read twice. The True result is the parameter value, and
+                        ' the False result at 704 is the case name.
+                        Dim ctree As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().tvShopTypeSelect.Nodes, True)
+
+                        If ctree IsNot Nothing AndAlso ctree.Length > 0 Then
+                            .ApiShopAcquisition.Add(StringTable.GetString(305095297), ctree)
+                            .SetCaseName(GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().tvShopTypeSelect.Nodes, False))
+                        Else
+                            MessageBox.Show(StringTable.GetString(305085578), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                            Exit Sub
+
+                        End If
+                        '追加参数第一个参数是价格前缀
+                        If GetTaskManageGroup().checkBoxPriceInterval.Checked Then
+                            .ApiShopAcquisition.Add(StringTable.GetString(305095173), GetTaskManageGroup().PriceCode(CInt(GetTaskManageGroup().shopPriceStartSelect.Tag)))
+                            .ApiShopAcquisition.Add(StringTable.GetString(305095186), GetTaskManageGroup().PriceCode(CInt(GetTaskManageGroup().shopPriceEndSelect.Tag)))
+                        End If
+
+                        If CInt(AppUtilities.UserName) = 0 Then
+                            .ApiShopAcquisition.Add(StringTable.GetString(305097916), CStr(1)) '第二个参数是第几页开始,第一页
+                            .SetPage(New Point(1, 1))
+                        Else
+                            If GetTaskManageGroup().checkBoxPageCollection.Checked Then
+                                .ApiShopAcquisition.Add(StringTable.GetString(305097916), GetTaskManageGroup().numericUpDownSPage.Value.ToString)
+                                .SetPage(New Point(CInt(GetTaskManageGroup().numericUpDownSPage.Value), 1))
+                            Else
+                                .ApiShopAcquisition.Add(StringTable.GetString(305097916), StringTable.GetString(305085563))
+                                ' Shop tasks leave ApiAcquisition as Nothing. The grid therefore
+                                ' shows X and Y here (99 and 99) and ignores the Y = 10 marker.
+                                .SetPage(New Point(99, 99))
+                            End If
+                        End If
+
+                        If GetTaskManageGroup().checkBoxCommission.Checked Then
+                            ' Commission limits are scaled to hundredths, as at 521.
+                            .ApiShopAcquisition.Add(StringTable.GetString(305071426), CStr(CInt(GetTaskManageGroup().numericUpDownMinCommission.Value * 100D)))
+                            .ApiShopAcquisition.Add(StringTable.GetString(305071399), CStr(CInt(GetTaskManageGroup().numericUpDownMaxCommission.Value * 100D)))
+                        End If
+                        If GetTaskManageGroup().checkBoxCredit.Checked Then
+                            .ApiShopAcquisition.Add(StringTable.GetString(305096906), CStr(CInt(GetTaskManageGroup().numericUpDownMinCredit.Value)))
+                            .ApiShopAcquisition.Add(StringTable.GetString(305096913), CStr(CInt(GetTaskManageGroup().numericUpDownMaxCredit.Value)))
+                        End If
+
+                        If GetTaskManageGroup().checkBoxSaleNum.Checked Then
+                            .ApiShopAcquisition.Add(StringTable.GetString(305096890), CStr(CInt(GetTaskManageGroup().numericUpDownMinSaleNum.Value)))
+                            .ApiShopAcquisition.Add(StringTable.GetString(305096834), CStr(CInt(GetTaskManageGroup().numericUpDownMaxSaleNum.Value)))
+                        End If
+
+                        If GetTaskManageGroup().textBoxKeyword.Text.Trim.Length > 0 Then
+                            .ApiShopAcquisition.Add(StringTable.GetString(305095280), GetTaskManageGroup().textBoxKeyword.Text.Trim)
+                            .SetKeyword(GetTaskManageGroup().textBoxKeyword.Text.Trim)
+                        End If
+
+                        '排序
+                        If GetTaskManageGroup().comboBoxSortSelect.SelectedIndex > 0 Then
+                            .ApiShopAcquisition.Add(StringTable.GetString(305071532), CStr(Choose(GetTaskManageGroup().comboBoxSortSelect.SelectedIndex, StringTable.GetString(305071547), StringTable.GetString(305071493), StringTable.GetString(305071505))))
+                            .ApiShopAcquisition.Add(StringTable.GetString(305071485), CStr(IIf(GetTaskManageGroup().checkBoxPriceSort.Checked, StringTable.GetString(305071437), StringTable.GetString(305085554))))
+                        End If
+
+                        If GetTaskManageGroup().checkBoxMall.Checked Then
+                            .ApiShopAcquisition.Add(StringTable.GetString(305096812), StringTable.GetString(305088186))
+                        End If
+
+                    Else
+                        If GetTaskManageGroup().atsNdlTaobaoCategory.Checked Then
+                            DsSkip = 16
+                            '淘宝一级类目
+                            Select Case GetTaskManageGroup().atsCombShopType.SelectedItem
+                                Case Is = StringTable.GetString(305102183)
+                                    ' All four shop combo boxes need a selection. An empty one
+                                    ' throws in ToString and ends in the catch with DsSkip 16.
+                                    .SetCaseName(GetTaskManageGroup().atsCombShop1.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().atsCombShop2.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().atsCombShop3.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().atsCombShop4.SelectedItem.ToString)
+
+                                Case Is = StringTable.GetString(305102204)
+                                    .SetCaseName(GetTaskManageGroup().atsCombShop1.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().atsCombShop2.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().atsCombShop3.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().atsCombShop4.SelectedItem.ToString)
+
+                                Case Is = StringTable.GetString(305102718)
+                                    .SetCaseName(GetTaskManageGroup().atsCombShop1.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().atsCombShop2.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().atsCombShop3.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().atsCombShop4.SelectedItem.ToString)
+
+                            End Select
+                            .SetUrl(GetTaskManageGroup().atsNdTage.Text)
+                            .SetKeyword(CStr(IIf(GetTaskManageGroup().atsNycSdTagCheck.Checked, GetTaskManageGroup().atsNycCzdbSdTagName.Text, String.Empty)))
+                            .SetOnlyShopping(GetTaskManageGroup().atsChickCod.Checked)
+                            .SetOnlyInfomation(GetTaskManageGroup().atsNyds.Checked)
+                            If CInt(AppUtilities.UserName) = 0 Then
+                                .SetPage(New Point(1, 1))
+                            Else
+                                ' Point.Empty means no page range, and the grid shows fixed text
+                                ' for it. IIf builds the Point even when the box is unchecked.
+                                .SetPage(CType(IIf(GetTaskManageGroup().atsCheckLocation.Checked, New Point(CInt(GetTaskManageGroup().atsLocationX.Value), CInt(GetTaskManageGroup().atsLocationY.Value)), Point.Empty), Point))
+                            End If
+
+                            .SetPriceRange(CType(IIf(GetTaskManageGroup().atsCheckLocation.Checked, New PointF(CSng(GetTaskManageGroup().atsSdOddX.Value), CSng(GetTaskManageGroup().atsSdOddY.Value)), PointF.Empty), PointF))
+                            .SetWebsite(CStr(GetTaskManageGroup().atsCombShopType.SelectedItem))
+                            .SetAcqShop(GetTaskManageGroup().atsNIsCm.Checked)
+
+                        End If
+                    End If
+                End If
+                DsSkip = 17
+
+                If GetTaskManageGroup().atsUpdate.Checked Then
+                    ' 999 replaces the numeric value when chickNdUpdate is checked. IIf returns
+                    ' Object, so CInt converts either result.
+                    .SetRatePage(CInt(IIf(GetTaskManageGroup().chickNdUpdate.Checked, 999, GetTaskManageGroup().atsNudUpdateSp.Value)))
+                    .SetRateRandom(GetTaskManageGroup().checkBoxAutoOdd.Checked)
+                End If
+
+                ' Secondary storage must pass the same allow-list check as the main database at
+                ' 98.
+                If GetTaskManageGroup().atsStorageSecondaryData.Checked Then
+                    If GetTaskManageGroup().atsSecondaryDataBase.SelectedItem Is Nothing Then
+                        MessageBox.Show(StringTable.GetString(305072559), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                        Exit Sub
+                    End If
+                    Dim dbi As KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo) = CType(GetTaskManageGroup().atsSecondaryDataBase.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo))
+
+                    Dim DbFolder2 As New List(Of String)
+                    DbFolder2.AddRange(AppUtilities.ApplicationTitle.Split(","c))
+                    Dim CurrentDb2 As String = dbi.Value.Address & StringTable.GetString(305088618) & dbi.Value.DataBase
+                    If Not DbFolder2.Contains(CurrentDb2) Then
+                        MessageBox.Show(StringTable.GetString(305072483), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                        Exit Sub
+                    End If
+
+                    ' This replaces the key set at 386 and 390, so the rules point at the
+                    ' secondary database.
+                    ruleGroup.SetDataBaseKey(dbi.Key)
+                    ' atsOtherAPI.Tag must hold a SourceCatalog. Any other type makes the cast
+                    ' throw.
+                    Dim Wdbinfo As Runing.SourceCatalog = CType(GetTaskManageGroup().atsOtherAPI.Tag, Runing.SourceCatalog)
+                    .SetHUpRules(Wdbinfo.TemplateName)
+                End If
+
+                ' The picture location is set only when atsNyp is checked, and is an empty string
+                ' otherwise.
+                .SetDataLocation(GetTaskManageGroup().atsDataLocation.Text)
+                .SetExecute(True)
+                .SetPicLocation(CStr(IIf(GetTaskManageGroup().atsNyp.Checked, GetTaskManageGroup().atsNyplj.Text, String.Empty)))
+                .SetUploadRules(ruleGroup)
+            End With
+            DsSkip = 18
+            If GetTaskManageGroup().atsNyhm.Checked Then
+                For idx As Integer = 0 To GetTaskManageGroup().atsNyhl.Items.Count - 1
+                    ' Each list entry must parse as a date in the current culture. A
+                    ' FormatException ends in the catch with DsSkip 18.
+                    classTask.GetAcqTimes().Add(DateTime.Parse(GetTaskManageGroup().atsNyhl.Items.Item(idx).ToString()))
+                Next
+            End If
+            DsSkip = 19
+            ' The caption is the task's identity. An existing caption replaces that task and
+            ' redraws the grid; it does not add a second entry.
+            If (Tasks.ContainsKey(classTask.GetCaption())) Then
+                '编辑旧任务
+                classTask.SetAcqTimes(Tasks.Item(classTask.GetCaption()).GetCompleteResultIds())
+                Tasks(classTask.GetCaption()) = classTask
+                RefreshTaskGrid2()
+                ' The argument is True only when Ctrl is held and the file at this path exists.
+                classTask.SaveTaskConfig(My.Computer.Keyboard.CtrlKeyDown AndAlso File.Exists(StringTable.GetString(305085512)))
+                MessageBox.Show(StringTable.GetString(305085529))
+            Else
+                DsSkip = 20
+                Tasks.Add(classTask.GetCaption(), classTask)
+                ' The row index is kept as text and converted back with CInt for each lookup.
+                Dim rowIndex As String = CStr(GetTaskListGrid().Rows.Add())
+                With GetTaskListGrid().Rows.Item(CInt(rowIndex))
+                    .Cells.Item(StringTable.GetString(305102063)).Value = classTask.GetExecute()
+                    .Cells.Item(StringTable.GetString(305102052)).Value = classTask.GetCaption()
+                    .Cells.Item(StringTable.GetString(305102069)).Value = classTask.GetWebsite()
+                    .Cells.Item(StringTable.GetString(305102022)).Value = classTask.GetCaseName()
+                    .Cells.Item(StringTable.GetString(305102039)).Value = classTask.GetUploadRules().GetDataBaseKey()
+                    .Cells.Item(StringTable.GetString(305101996)).Value = classTask.GetUploadRules().GetSortOrder()
+                    .Cells.Item(StringTable.GetString(305102013)).Value = classTask.GetKeyword()
+                    .Cells.Item(StringTable.GetString(305102000)).Value = IIf(classTask.GetPriceRange() = PointF.Empty, StringTable.GetString(305102583), classTask.GetPriceRange().X & StringTable.GetString(305102536) & classTask.GetPriceRange().Y)
+                    ' API tasks show fixed text when Page.Y is 10 and otherwise the start page.
+                    ' Other tasks show fixed text for Point.Empty and otherwise "X sep Y".
+                    .Cells.Item(StringTable.GetString(305101953)).Value = IIf(classTask.ApiAcquisition IsNot Nothing, IIf(classTask.GetPage().Y = 10, StringTable.GetString(305102558), classTask.GetPage().X), IIf(classTask.GetPage() = Point.Empty, StringTable.GetString(305102558), classTask.GetPage().X & StringTable.GetString(305102536) & classTask.GetPage().Y))
+                    .Cells.Item(StringTable.GetString(305101970)).Value = classTask.GetState().ToString
+                End With
+                ' The row Tag points to the same task object held in Tasks. Later edits to that
+                ' object show through both grids.
+                GetTaskListGrid().Rows.Item(CInt(rowIndex)).Tag = classTask
+
+                DsSkip = 21
+                '显示到定时器里面
+                rowIndex = CStr(GetTaskManageGroup().atsCombinationList.Rows.Add(classTask.GetCaption(), classTask.GetCaseName(), classTask.GetKeyword(), IIf(classTask.GetPriceRange() = PointF.Empty, StringTable.GetString(305102583), classTask.GetPriceRange().X & StringTable.GetString(305102536) & classTask.GetPriceRange().Y), classTask.GetUrl(), IIf(classTask.ApiAcquisition IsNot Nothing, IIf(classTask.GetPage().Y = 10, StringTable.GetString(305102558), classTask.GetPage().X), IIf(classTask.GetPage() = Point.Empty, StringTable.GetString(305102558), classTask.GetPage().X & StringTable.GetString(305102536) & classTask.GetPage().Y))))
+                GetTaskManageGroup().atsCombinationList.Rows.Item(CInt(rowIndex)).Tag = classTask
+                classTask.SaveTaskConfig(My.Computer.Keyboard.CtrlKeyDown AndAlso File.Exists(StringTable.GetString(305085512)))
+                MessageBox.Show(StringTable.GetString(305085480))
+            End If
+            DsSkip = 22
+            SendToForm(StringTable.GetString(305085495) & classTask.GetCaseName())
+        Catch ex0 As Exception
+            SendToForm(StringTable.GetString(305101337) & ex0.Message & StringTable.GetString(305085450) & DsSkip.ToString)
+        End Try
+    End Sub
+
+
+End Module

@@ -1,0 +1,422 @@
+Partial Public Module Runing
+
+
+#Region "标签绑定"
+    ''' <summary>
+    ''' 加载匹配表
+    ''' </summary>
+    ''' <remarks></remarks>
+    Public Sub RefreshNodeTexts()
+        Dim stmm As SourceCatalog = DirectCast(GetTaskManageGroup().GetTreeView1().Tag, SourceCatalog)
+        Dim ab As TreeNode = GetTaskManageGroup().GetTreeView1().Nodes("系统标签")
+        ' The label tree has not been built yet, so there is nothing to refresh.
+        If ab Is Nothing Then
+            MessageBox.Show("1")
+            Exit Sub
+        End If
+        For Each n As TreeNode In ab.Nodes
+            ' Node names were set to the catalog keys when the tree was built, so every name here
+            ' must be a key of PrimaryFields.
+            n.Text = stmm.PrimaryFields(n.Name).GetValue()
+        Next
+        ' A system label's Tag holds the matched nodes from other trees. They copy the label's
+        ' text, so this loop must run after the texts are refreshed above.
+        For index1 = 0 To ab.Nodes.Count - 1
+            If Not ab.Nodes(index1).Tag Is Nothing Then
+                Dim tbl As List(Of TreeNode) = DirectCast(ab.Nodes(index1).Tag, List(Of TreeNode))
+                For index = 0 To tbl.Count - 1
+                    tbl(index).Text = ab.Nodes(index1).Text
+                Next
+            End If
+        Next
+
+        ab = GetTaskManageGroup().GetTreeView1().Nodes("运营商标签")
+
+        For Each n As TreeNode In ab.Nodes
+            n.Text = stmm.ExtraFields(n.Name).GetExtraValue()
+        Next
+        FillTree(stmm.Nodes, GetTaskManageGroup().TreeViewFirst().Nodes, False)
+
+    End Sub
+
+    ''' <summary>
+    ''' 获取所有标签和内容
+    ''' </summary>
+    ''' <param name="tvlab">树</param>
+    ''' <returns>内容表</returns>
+    ''' <remarks></remarks>
+    Public Function BuildTableSummaries(ByVal tvlab As TreeView) As Dictionary(Of String, String)
+        ' Each top-level node becomes one entry. For a node "goods" whose children "title" (first
+        ' grandchild named "c1") and "price" (no children) are listed, the value is <table
+        ' width="goods">{title{</table>[c1]. Several labels are joined with {换行}. Children without
+        ' their own children are skipped, and a table left with no labels gets no entry. Two
+        ' top-level nodes with the same text make Dictionary.Add throw.
+        Dim ct As New Dictionary(Of String, String)
+        For index1 = 0 To tvlab.Nodes.Count - 1
+            Dim lbls = New List(Of String)
+            Dim lblnames = New List(Of String)
+            Dim ter() As String
+            If tvlab.Nodes(index1).Nodes.Count > 0 Then
+                For index = 0 To tvlab.Nodes(index1).Nodes.Count - 1
+                    If tvlab.Nodes(index1).Nodes(index).Nodes.Count > 0 Then
+                        lbls.Add("{" & tvlab.Nodes(index1).Nodes(index).Text & "{")
+                        lblnames.Add("[" & tvlab.Nodes(index1).Nodes(index).Nodes(0).Name & "]")
+                    End If
+                Next
+                If lbls.Count > 0 Then
+                    ter = {"<table width=""", tvlab.Nodes(index1).Text, """>", Join(lbls.ToArray, "{换行}"), "</table>", Join(lblnames.ToArray, "{换行}"), ""}
+                    ct.Add(tvlab.Nodes(index1).Text, String.Concat(ter))
+                End If
+            End If
+        Next
+
+        BuildTableSummaries = ct
+    End Function
+
+    Private Sub PopulateTree(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        ' The text box always follows the check box. When unchecked, the tree is left as it is.
+        GetTaskManageGroup().GetLabelTextBox().Enabled = DirectCast(sender, CheckBox).Checked
+        If Not DirectCast(sender, CheckBox).Checked Then
+            Exit Sub
+        End If
+        ' The catalog already in the Tag is reused, so its settings survive a rebuild. A new one
+        ' is used only when the tree has none, and it is written back to the Tag at the end.
+        Dim aa As New SourceCatalog("临时标签对象")
+        If GetTaskManageGroup().GetTreeView1().Tag Is Nothing Then
+            aa = New SourceCatalog("临时标签对象")
+        Else
+            aa = DirectCast(GetTaskManageGroup().GetTreeView1().Tag, SourceCatalog)
+        End If
+        GetTaskManageGroup().GetTreeView1().Nodes.Clear()
+        Dim ab As New TreeNode("系统标签")
+        ab.Name = "系统标签"
+        ab.ToolTipText = "系统预定义的标签，用户不能删除或修改。"
+        ab.ImageIndex = 0
+        For Each tabwait In aa.PrimaryFields
+            Dim tbn As New TreeNode(tabwait.Key)
+            tbn.ToolTipText = tabwait.Value.Caption2
+            ' Name equals the catalog key, so later lookups with Nodes(name) and the catalog's
+            ' ContainsKey find this node.
+            tbn.Name = tabwait.Key
+            ab.Nodes.Add(tbn)
+        Next
+        ' These nodes go under the "列表及颜色" node, which exists only if PrimaryFields supplied it in
+        ' the loop above. That loop must run first.
+        For Each tabwait In aa.SecondaryFields
+            Dim tbn As New TreeNode(tabwait.Key)
+            tbn.ToolTipText = tabwait.Value.Caption2
+            tbn.Name = tabwait.Key
+            ab.Nodes("列表及颜色").Nodes.Add(tbn)
+        Next
+        GetTaskManageGroup().GetTreeView1().Nodes.Add(ab)
+        ab = New TreeNode("运营商标签")
+        ab.Name = "运营商标签"
+        ab.ToolTipText = "根据原数据中某字段所取值与原数据中另一字段所取的运营商名称匹配所创建的标签。"
+        ab.ImageIndex = 0
+        For Each tabwait In aa.ExtraFields
+            Dim tbn As New TreeNode(tabwait.Key)
+            tbn.ToolTipText = tabwait.Value.Caption2
+            tbn.Name = tabwait.Key
+            ab.Nodes.Add(tbn)
+        Next
+        GetTaskManageGroup().GetTreeView1().Nodes.Add(ab)
+
+        GetTaskManageGroup().GetTreeView1().ExpandAll()
+        GetTaskManageGroup().GetTreeView1().Tag = aa
+    End Sub
+
+    ''' <summary>
+    ''' 显示所选标签的信息
+    ''' </summary>
+    ''' <param name="sender">控件标识</param>
+    ''' <param name="e">事件参数</param>
+    ''' <remarks></remarks>
+    Private Sub OnTreeNodeSelected2(ByVal sender As Object, ByVal e As TreeViewEventArgs)
+        If e Is Nothing Then Exit Sub
+        With GetTaskManageGroup()
+            '当选择子节点时
+            If Not e.Node.Parent Is Nothing Then
+                ' Children of "列表及颜色" come from SecondaryFields and are read-only, like system
+                ' labels.
+                If e.Node.Parent.Text = "系统标签" OrElse e.Node.Parent.Text = "列表及颜色" Then
+                    .GetRadioButton4().Enabled = False
+                    .GetPanel1().Visible = False
+                    .GetTextBox3().ReadOnly = True
+                    .GetTextBox2().ReadOnly = True
+                    .GetButton3().Text = "向右转移"
+                    .GetButton3().Enabled = False
+                ElseIf e.Node.Parent.Text = "运营商标签" Then
+                    .GetRadioButton4().Enabled = True
+                    .GetPanel1().Visible = True
+                    .GetTextBox3().ReadOnly = False
+                    .GetTextBox2().ReadOnly = False
+                    .GetButton3().Enabled = True
+                    .GetButton3().Text = "删除"
+                End If
+            Else
+                If e.Node.Text = "系统标签" Then
+                    .GetRadioButton4().Enabled = False
+                    .GetPanel1().Visible = False
+                    .GetTextBox3().ReadOnly = True
+                    .GetTextBox2().ReadOnly = True
+                    .GetButton3().Enabled = False
+                ElseIf e.Node.Text = "运营商标签" Then
+                    .GetRadioButton4().Enabled = True
+                    .GetPanel1().Visible = True
+                    .GetTextBox3().ReadOnly = False
+                    .GetTextBox2().ReadOnly = False
+                    .GetButton3().Enabled = True
+                End If
+                .GetButton3().Text = "向右转移"
+            End If
+            ' The Tag must already hold a SourceCatalog, which is put there by PopulateTree.
+            Dim stmm As SourceCatalog = DirectCast(.GetTreeView1().Tag, SourceCatalog)
+            If stmm.PrimaryFields.ContainsKey(e.Node.Name) Then
+                Dim tab As SourceCatalog.CatalogEntry = stmm.PrimaryFields(e.Node.Name)
+                .GetTextBox3().Text = tab.Name
+                If tab.Kind = SourceCatalog.ValueKind.数值 Then
+                    .GetRadioButton4().Checked = True
+                Else
+                    .GetRadioButton3().Checked = True
+                End If
+                .GetTextBox2().Text = tab.Caption2
+            ElseIf stmm.SecondaryFields.ContainsKey(e.Node.Name) Then
+                Dim tab As SourceCatalog.CatalogEntry = stmm.SecondaryFields(e.Node.Name)
+                .GetTextBox3().Text = tab.Name
+                If tab.Kind = SourceCatalog.ValueKind.数值 Then
+                    .GetRadioButton4().Checked = True
+                Else
+                    .GetRadioButton3().Checked = True
+                End If
+                .GetTextBox2().Text = tab.Caption2
+            ElseIf stmm.ExtraFields.ContainsKey(e.Node.Name) Then
+                Dim tab As SourceCatalog.CatalogEntry = stmm.ExtraFields(e.Node.Name)
+                .GetTextBox3().Text = tab.Name
+                If tab.Kind = SourceCatalog.ValueKind.数值 Then
+                    .GetRadioButton4().Checked = True
+                Else
+                    .GetRadioButton3().Checked = True
+                End If
+
+                .GetTextBox2().Text = tab.Caption2
+                If tab.IsNullable Then
+                    .GetRadioButton1().Checked = True
+                    .GetFifthTextBox().Text = tab.Hint
+                Else
+                    .GetRadioButton2().Checked = True
+                    .GetFifthTextBox().Text = tab.DefaultValue
+                End If
+                .GetCheckBox3().Checked = tab.IsHidden
+                .GetCheckBox4().Checked = tab.IsReadOnly
+
+                ' Value must lie within the control's Minimum and Maximum, or the assignment
+                ' throws.
+                .GetNumericUpDown3().Value = tab.MinLength
+
+                ' When both flags are set, MaxLength goes only to the hidden-length control.
+                If tab.IsHidden Then
+                    .GetNumericUpDown2().Value = tab.MaxLength
+                ElseIf tab.IsReadOnly Then
+                    .GetNumericUpDown4().Value = tab.MaxLength
+                End If
+            Else
+                .GetTextBox3().Text = String.Empty
+                .GetTextBox2().Text = String.Empty
+            End If
+        End With
+
+        ' Every column node under every table is reset to blue first, so only the matches of the
+        ' node just selected end up red.
+        For Each tn As TreeNode In GetTaskManageGroup().GetTableTreeView().Nodes
+            If tn.Nodes.Count > 0 Then
+                For Each tn1 As TreeNode In tn.Nodes
+                    If tn1.Nodes.Count > 0 Then
+                        For Each tn2 As TreeNode In tn1.Nodes
+                            tn2.ForeColor = Color.Blue
+                        Next
+                    End If
+                Next
+            End If
+        Next
+        If e.Node.Tag Is Nothing = False Then
+            '找到当前标签表中的所有与原数据中对应的项，并将其字体颜色改为红色
+            Dim tt1 As List(Of TreeNode)
+            tt1 = DirectCast(e.Node.Tag, List(Of TreeNode))
+            For index = 0 To tt1.Count - 1
+                tt1(index).ForeColor = Color.Red
+            Next
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' 加载数据库中的表
+    ''' </summary>
+    ''' <param name="sender">控件标识</param>
+    ''' <param name="e">事件参数</param>
+    ''' <remarks></remarks>
+    Private Sub OnLoadTablesClick(ByVal sender As Object, ByVal e As EventArgs)
+        Dim clearAll As Boolean
+        If GetTaskManageGroup().ComboBoxSecond().SelectedItem Is Nothing Then
+            MessageBox.Show("没有选择链接！", Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Exit Sub
+        End If
+        '获取数据库表的列表
+        If GetTaskManageGroup().GetTableTreeView().Nodes.Count > 0 Then
+            Dim res As DialogResult
+            res = MessageBox.Show("你是否要放弃已经保存的标签和匹配关系，来加载已选择的数据表中的匹配关系？", Application.ProductName, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Exclamation)
+            If res = Windows.Forms.DialogResult.Yes Then
+                '继续执行
+            ElseIf res = Windows.Forms.DialogResult.No Then
+                clearAll = True
+                ResetTree()
+            Else
+                Exit Sub
+            End If
+        End If
+        Dim dns = CType(GetTaskManageGroup().ComboBoxSecond().SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo))
+        Dim dti As ApplicationData.DataBaseInfo = dns.Value
+        Dim dt As System.Data.DataTable = Nothing
+        Dim cms As String
+        Dim err As String = String.Empty
+        cms = 定义常量.mysqlColumn
+        dt = AppUtilities.QueryTable(dti.ConnStr, cms, err)
+        ' A non-empty error text means the query failed, and the returned table is not used.
+        If err.Length > 0 Then
+            MessageBox.Show(err, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Exit Sub
+        End If
+        If dt.Rows.Count > 0 Then
+            With GetTaskManageGroup()
+                If clearAll Then
+                    .GetTableTreeView().Nodes.Clear()
+                End If
+                '为匹配表中的每一项建立TreeNode
+                For index1 = 0 To dt.Rows.Count - 1
+                    ' When existing nodes are kept, tables already in the tree are skipped so they
+                    ' are not added twice.
+                    If Not clearAll AndAlso .GetTableTreeView().Nodes(dt.Rows(index1).Item(0)) Is Nothing = False Then
+                        Continue For
+                    End If
+                    Dim ter As New TreeNode(dt.Rows(index1).Item(0))
+                    ter.Name = dt.Rows(index1).Item(0)
+                    ter.ToolTipText = "列表" & ChrW(&H201C) & ter.Text
+                    .GetTableTreeView().Nodes.Add(ter)
+                Next
+            End With
+
+            dt.Dispose()
+        Else
+            MessageBox.Show("该列表里面没有数据！", Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' 清空标签和匹配表
+    ''' </summary>
+    ''' <remarks></remarks>
+    Private Sub ResetTree()
+        Dim stmm As SourceCatalog = DirectCast(GetTaskManageGroup().GetTreeView1().Tag, SourceCatalog)
+        '创建匹配表和标签表
+        stmm.ResetToDefault()
+        ' The catalog is reset before the label tree is rebuilt from it. If the label check box is
+        ' unchecked, PopulateTree exits and the tree is not rebuilt.
+        PopulateTree(GetTaskManageGroup().GetLabelCheckBox(), Nothing)
+        GetTaskManageGroup().GetTreeView2().Nodes.Clear()
+    End Sub
+
+    ''' <summary>
+    ''' 加载所选表的列
+    ''' </summary>
+    ''' <param name="sender">控件标识</param>
+    ''' <param name="e">事件参数</param>
+    ''' <remarks></remarks>
+    Private Sub OnLoadColumnsClick(ByVal sender As Object, ByVal e As EventArgs)
+        With GetTaskManageGroup()
+            '缺省状态
+            If .GetTableTreeView().SelectedNode Is Nothing Then
+                MessageBox.Show("没有选择节点！", "标签", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                Exit Sub
+            End If
+            ' Columns can be loaded only for top-level table nodes.
+            If .GetTableTreeView().SelectedNode.Parent Is Nothing = False Then
+                MessageBox.Show("系统预定义的标签，用户不能删除或修改。", "标签", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                Exit Sub
+            End If
+            Dim err As String = String.Empty
+            Dim dns = CType(GetTaskManageGroup().ButtonSlot4().SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo))
+            Dim dti As ApplicationData.DataBaseInfo = dns.Value
+            ' The selected table's text is sent as the query text.
+            Dim cms As String = "" & .GetTableTreeView().SelectedNode.Text & ""
+            Dim dt As System.Data.DataTable = AppUtilities.QueryTable(dti.ConnStr, cms, err)
+            If err.Length > 0 Then
+                MessageBox.Show(err, "标签", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                Exit Sub
+            End If
+            If dt.Columns.Count > 0 Then
+                Dim tn As TreeNode = .GetTableTreeView().SelectedNode
+                For index = 0 To dt.Columns.Count - 1
+                    ' Columns already under the table are skipped, so loading again adds only new
+                    ' ones.
+                    If tn.Nodes(dt.Columns(index).Caption) Is Nothing = False Then
+                        Continue For
+                    End If
+                    Dim col As New TreeNode(dt.Columns(index).Caption)
+                    col.Name = dt.Columns(index).Caption
+                    col.ToolTipText = "" & col.Text
+                    col.ImageIndex = 4
+                    tn.Nodes.Add(col)
+                Next
+                tn.Expand()
+                ' This scrolls the tree so the expanded table is at the top.
+                .GetTableTreeView().TopNode = tn
+            Else
+                MessageBox.Show("", "标签", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                Exit Sub
+            End If
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' 打开SQL测试窗口
+    ''' </summary>
+    ''' <param name="sender">控件标识</param>
+    ''' <param name="e">事件参数</param>
+    ''' <remarks></remarks>
+    Private Sub OnTestSqlClick(ByVal sender As Object, ByVal e As EventArgs)
+        If GetTaskManageGroup().ButtonSlot4().SelectedItem Is Nothing Then
+            MessageBox.Show("没有选择链接！", Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Exit Sub
+        End If
+        Dim dns = CType(GetTaskManageGroup().ButtonSlot4().SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo))
+        Dim dti As ApplicationData.DataBaseInfo = dns.Value
+        Dim frm As New TestSQL()
+        ' A tree is handed to the test window only when it has nodes. Otherwise that property is
+        ' not set.
+        If GetTaskManageGroup().GetTreeView1().Nodes.Count > 0 Then
+            frm.TreeNodes = GetTaskManageGroup().GetTreeView1()
+        End If
+        If GetTaskManageGroup().GetTableTreeView().Nodes.Count > 0 Then
+            frm.DataBase = GetTaskManageGroup().GetTableTreeView()
+        End If
+        frm.Dti = dti
+        ' The window is shown modeless, so this method returns at once.
+        frm.Show()
+    End Sub
+
+    ''' <summary>
+    ''' 选中运营商标签节点
+    ''' </summary>
+    ''' <param name="sender">控件标识</param>
+    ''' <param name="e">事件参数</param>
+    ''' <remarks></remarks>
+    Private Sub OnSelectDataNodeClick(ByVal sender As Object, ByVal e As EventArgs)
+        If GetTaskManageGroup().GetTreeView1().Nodes.Count > 0 Then
+            ' If no "运营商标签" node exists, the lookup yields Nothing and the selection is cleared.
+            GetTaskManageGroup().GetTreeView1().SelectedNode = GetTaskManageGroup().GetTreeView1().Nodes("运营商标签")
+        End If
+    End Sub
+
+#End Region
+
+
+End Module

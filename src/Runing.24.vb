@@ -1,0 +1,356 @@
+Imports System.Text.RegularExpressions
+Imports System.Web
+Partial Public Module Runing
+
+#Region "用字符匹配标签分隔符"
+    ''' <summary>
+    ''' Saves the tag form into the template's ExtraFields. A name already present is edited in
+    ''' place; a new entry is registered and given a tree node only at the end, after every check
+    ''' has passed.
+    ''' </summary>
+    Private Sub SaveRuleClick(ByVal sender As Object, ByVal e As EventArgs)
+        Dim current As OptionsPanel = GetTaskManageGroup()
+        If current.GetTextBox3().TextLength = 0 Then
+            MessageBox.Show("标签名不能为空...", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            current.GetTextBox3().Focus()
+            Return
+        End If
+        Dim tag As SourceCatalog = GetTaskManageGroup().GetTreeView1().Tag
+        Dim fenge As SourceCatalog.CatalogEntry
+        If tag.ExtraFields.ContainsKey(current.GetTextBox3().Text.Trim()) Then
+            fenge = tag.ExtraFields(current.GetTextBox3().Text.Trim())
+        Else
+            fenge = New SourceCatalog.CatalogEntry(current.GetTextBox3().Text.Trim(), IIf(current.GetRadioButton4().Checked, SourceCatalog.ValueKind.数值, SourceCatalog.ValueKind.字符), tag, True)
+        End If
+        ' For an existing entry these assignments take effect at once; the early Returns below do
+        ' not undo them.
+        fenge.Caption2 = current.GetTextBox2().Text.Trim()
+        fenge.IsNullable = current.GetRadioButton1().Checked
+        fenge.IsHidden = current.GetCheckBox3().Checked
+        fenge.IsReadOnly = current.GetCheckBox4().Checked
+
+        If fenge.IsHidden Then
+            fenge.MaxLength = Convert.ToInt32(current.GetNumericUpDown2().Value)
+            fenge.DefaultValue = current.GetNumericUpDown3().Value
+        ElseIf fenge.IsReadOnly Then
+            fenge.MaxLength = Convert.ToInt32(current.GetNumericUpDown4().Value)
+            fenge.DefaultValue = current.GetNumericUpDown3().Value
+        End If
+        ' RadioButton1 selects match mode, where Hint holds the match text and may not be empty.
+        ' Otherwise the entry is a delimiter rule.
+        If fenge.IsNullable Then
+            fenge.Hint = current.GetFifthTextBox().Text.Trim()
+            If fenge.Hint.Length = 0 Then
+                MessageBox.Show("没有填写用于匹配的文本...", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                current.GetFifthTextBox().Focus()
+                Return
+            End If
+            ' Each reference is routed by the text before its first "." to PrimaryFields,
+            ' SecondaryFields or ExtraFields, keyed by the text after its first ":". For "过滤.x:y"
+            ' that is SecondaryFields("y"). A match with no ":", or with ":" at position 0, is
+            ' skipped.
+            Dim matchIndetify As MatchCollection = System.Text.RegularExpressions.Regex.Matches(fenge.Hint, StringLookup.ady(305084910))
+            For Each item As Match In matchIndetify
+                If item.Length > 0 Then
+                    Dim s1 As String = item.Value.Split(New Char() {"."c})(0)
+                    Dim n1 As Integer = item.Value.IndexOf(":")
+                    If n1 > 0 Then
+                        Dim n2 As String = item.Value.Substring(n1 + 1)
+                        Select Case s1
+                            Case "配置"
+                                fenge.AddLink(item.Value, tag.PrimaryFields(n2))
+                            Case "过滤"
+                                fenge.AddLink(item.Value, tag.SecondaryFields(n2))
+                            Case "标签"
+                                fenge.AddLink(item.Value, tag.ExtraFields(n2))
+                        End Select
+                    End If
+                End If
+            Next
+        Else
+            ' Numeric tags take NumericUpDown3 as MinLength and ignore the text box.
+            If fenge.Kind = SourceCatalog.ValueKind.数值 Then
+                fenge.MinLength = Convert.ToInt32(current.GetNumericUpDown3().Value)
+            Else
+                fenge.DefaultValue = current.GetFifthTextBox().Text.Trim()
+                If fenge.DefaultValue.Length = 0 Then
+                    ' An empty delimiter is kept once the user answers Yes.
+                    If MessageBox.Show("分隔符没有填写，是否继续？", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Error) = DialogResult.No Then
+                        current.GetFifthTextBox().Focus()
+                        Return
+                    End If
+                Else
+                    Dim matchIndetify As MatchCollection = System.Text.RegularExpressions.Regex.Matches(fenge.DefaultValue, StringLookup.ady(305084910))
+                    For Each item As Match In matchIndetify
+                        If item.Length > 0 Then
+                            Dim s1 As String = item.Value.Split(New Char() {"."c})(0)
+                            Dim n1 As Integer = item.Value.IndexOf(":")
+                            If n1 > 0 Then
+                                Dim n2 As String = item.Value.Substring(n1 + 1)
+                                Select Case s1
+                                    Case "配置"
+                                        fenge.AddLink(item.Value, tag.PrimaryFields(n2))
+                                    Case "过滤"
+                                        fenge.AddLink(item.Value, tag.SecondaryFields(n2))
+                                    Case "标签"
+                                        fenge.AddLink(item.Value, tag.ExtraFields(n2))
+                                End Select
+                            End If
+                        End If
+                    Next
+                End If
+            End If
+        End If
+        ' Only a new name gets a node under "标签"; an existing entry keeps its node and its old
+        ' tooltip.
+        If Not tag.ExtraFields.ContainsKey(fenge.Name) Then
+            tag.ExtraFields.Add(fenge.Name, fenge)
+            '更新目录树
+            Dim treenode As New System.Windows.Forms.TreeNode(fenge.Name)
+            treenode.Name = fenge.Name
+            treenode.ToolTipText = fenge.Caption2
+            current.GetTreeView1().Nodes("标签").Nodes.Add(treenode)
+            current.GetTreeView1().ExpandAll()
+        End If
+        current = Nothing
+
+        FillTree(tag.Nodes, GetTaskManageGroup().GetTreeView2().Nodes, False)
+        GetTaskManageGroup().TreeViewFirst().Nodes.Clear()
+        ' TreeViewFirst is cleared first, so it is rebuilt entirely from tag.Nodes.
+        FillTree(tag.Nodes, GetTaskManageGroup().TreeViewFirst().Nodes, True)
+        GetTaskManageGroup().TreeViewFirst().ExpandAll()
+    End Sub
+    ''' <summary>
+    ''' Shows only match-mode tags (IsNullable). A node already present under the key is relabelled;
+    ''' a missing one is added. TreeViewFirst must hold a "可用标签" root, and catalog.Nodes must hold
+    ''' an entry under the tag's Name, or the lookups fail.
+    ''' </summary>
+    Private Sub RebuildTrees(ByVal catalog As SourceCatalog)
+        If catalog Is Nothing Then
+            Exit Sub
+        End If
+        If catalog.ExtraFields.Count > 0 Then
+            For Each s As KeyValuePair(Of String, SourceCatalog.CatalogEntry) In catalog.ExtraFields
+                If s.Value.IsNullable Then
+                    If Not GetTaskManageGroup().GetTreeView2().Nodes(s.Key) Is Nothing Then
+                        Dim treenode As System.Windows.Forms.TreeNode = GetTaskManageGroup().GetTreeView2().Nodes(s.Key)
+                        treenode.Text = "标签：" & s.Key & "[" & s.Value.Hint
+                        treenode.ToolTipText = "标签：" & s.Key & "[" & s.Value.Hint
+                    Else
+                        Dim treenode As New System.Windows.Forms.TreeNode("标签：" & s.Key & "[" & s.Value.Hint)
+                        treenode.Name = s.Key
+                        treenode.Tag = catalog.Nodes(s.Value.Name)
+                        treenode.ToolTipText = "标签：" & s.Key & "[" & s.Value.Hint
+                        GetTaskManageGroup().GetTreeView2().Nodes.Add(treenode)
+                    End If
+
+                    If Not GetTaskManageGroup().TreeViewFirst().Nodes("可用标签").Nodes(s.Key) Is Nothing Then
+                        Dim treenode As System.Windows.Forms.TreeNode = GetTaskManageGroup().TreeViewFirst().Nodes("可用标签").Nodes(s.Key)
+                        treenode.Text = s.Value.Hint
+                        treenode.ToolTipText = s.Value.Hint
+                    Else
+                        Dim treenode As New System.Windows.Forms.TreeNode(s.Value.Hint)
+                        treenode.Name = s.Key
+                        treenode.ToolTipText = s.Value.Hint
+                        GetTaskManageGroup().TreeViewFirst().Nodes("可用标签").Nodes.Add(treenode)
+                        GetTaskManageGroup().TreeViewFirst().ExpandAll()
+                    End If
+
+                End If
+            Next
+        End If
+    End Sub
+#End Region
+
+#Region "添加匹配配置"
+    Private Sub AddCategoryClick(ByVal sender As Object, ByVal e As EventArgs)
+        Dim tag As SourceCatalog = GetTaskManageGroup().GetTreeView1().Tag
+        ' New record names are "记录：" plus the next number not already taken.
+        Dim jilu As String = "记录：" & NextFreeIndex("记录：", tag.Nodes, 1)
+        Dim jilutag As New SourceCatalog.CatalogEntry2(tag, jilu)
+        jilutag.Kind = SourceCatalog.CatalogEntry2.EntryKind.提取行
+        ' Every new record starts with one child "名称" of kind 标签.
+        Dim jilutag1 As New SourceCatalog.CatalogEntry2(tag, "名称")
+        jilutag1.Kind = SourceCatalog.CatalogEntry2.EntryKind.标签
+        jilutag.Children.Add("名称", jilutag1)
+        tag.Nodes.Add(jilu, jilutag)
+
+        FillTree(tag.Nodes, GetTaskManageGroup().GetTreeView2().Nodes, False)
+        GetTaskManageGroup().TreeViewFirst().Nodes.Clear()
+        FillTree(tag.Nodes, GetTaskManageGroup().TreeViewFirst().Nodes, True)
+        GetTaskManageGroup().TreeViewFirst().ExpandAll()
+    End Sub
+#End Region
+
+#Region "添加提取配置"
+    Private Sub AddRuleClick(ByVal sender As Object, ByVal e As EventArgs)
+        Dim tag As SourceCatalog = GetTaskManageGroup().GetTreeView1().Tag
+        ' Same steps as AddCategoryClick, but for a column rule (提取列) named "抓取：N".
+        Dim jilu As String = "抓取：" & NextFreeIndex("抓取：", tag.Nodes, 1)
+        Dim jilutag As New SourceCatalog.CatalogEntry2(tag, jilu)
+        jilutag.Kind = SourceCatalog.CatalogEntry2.EntryKind.提取列
+        Dim jilutag1 As New SourceCatalog.CatalogEntry2(tag, "名称")
+        jilutag1.Kind = SourceCatalog.CatalogEntry2.EntryKind.标签
+        jilutag.Children.Add("名称", jilutag1)
+        tag.Nodes.Add(jilu, jilutag)
+
+        FillTree(tag.Nodes, GetTaskManageGroup().GetTreeView2().Nodes, False)
+        GetTaskManageGroup().TreeViewFirst().Nodes.Clear()
+        FillTree(tag.Nodes, GetTaskManageGroup().TreeViewFirst().Nodes, True)
+        GetTaskManageGroup().TreeViewFirst().ExpandAll()
+    End Sub
+#End Region
+
+#Region "统计某项开头的树节点"
+    ''' <summary>
+    ''' Visits nested Children first, carrying index through them, then raises it until prefix &amp;
+    ''' index is free at this level. With "记录：1" and "记录：2" at the top level and no children, a
+    ''' start of 1 returns 3. index never decreases.
+    ''' </summary>
+    Private Function NextFreeIndex(ByVal prefix As String, ByVal entries As Dictionary(Of String, SourceCatalog.CatalogEntry2), ByVal index As Integer) As Integer
+        Dim s0 As String = prefix
+        Dim z As KeyValuePair(Of String, SourceCatalog.CatalogEntry2)
+        For Each z In entries
+            If z.Value.Children.Count > 0 Then
+                index = NextFreeIndex(prefix, z.Value.Children, index)
+            End If
+        Next
+        While entries.ContainsKey(s0 & index)
+            index = index + 1
+        End While
+        Return index
+    End Function
+#End Region
+
+#Region "保存任务"
+    Private Sub SaveProjectClick(ByVal sender As Object, ByVal e As EventArgs)
+        ' The checks stop at the first failure, so nothing is written unless all three pass.
+        If GetTaskManageGroup().GetTextBox1().Text.Trim().Length = 0 Then
+            MessageBox.Show("任务名不能为空...", "错误", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            GetTaskManageGroup().GetTextBox1().Focus()
+            Exit Sub
+        End If
+        If GetTaskManageGroup().ComboBoxSecond().SelectedItem Is Nothing Then
+            MessageBox.Show("所属域名没有选择...", "错误", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Exit Sub
+        End If
+        Dim tag As SourceCatalog = GetTaskManageGroup().GetTreeView1().Tag
+
+        If IsNothing(tag) Then
+            MessageBox.Show("你没有创建或选择模板，不能保存任务...", "错误", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Exit Sub
+        End If
+        ' Name, description and category are copied from the form just before Save.
+        tag.TemplateName = GetTaskManageGroup().GetTextBox1().Text.Trim()
+        tag.Description = GetTaskManageGroup().GetFourthTextBox().Text
+        tag.Category = GetTaskManageGroup().ComboBoxSecond().Text
+        tag.Save()
+        MessageBox.Show("任务保存成功...", "错误", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+    End Sub
+#End Region
+
+#Region "导入任务"
+    Private Sub OpenProjectClick(ByVal sender As Object, ByVal e As EventArgs)
+        ' The dialog is shared. Its filter is switched to project files for this pick and set back
+        ' to task files afterwards, even when the user cancels.
+        GetTaskManageGroup().GetOpenFileDialog().Filter = "采集项目|*.xm"
+        If GetTaskManageGroup().GetOpenFileDialog().ShowDialog() = DialogResult.OK Then
+            LoadProject(GetTaskManageGroup().GetOpenFileDialog().FileName)
+        End If
+        GetTaskManageGroup().GetOpenFileDialog().Filter = "任务文件|*.rw"
+    End Sub
+    ''' <summary>
+    ''' If LoadFromFile returns False, the current template and trees are left as they are.
+    ''' </summary>
+    Private Sub LoadProject(ByVal fileName As String)
+        Dim tag As New SourceCatalog
+        If tag.LoadFromFile(fileName) Then
+            Dim yuming As String = tag.Category
+            ' A category not found in the database list leaves the combo box selection unchanged.
+            If AppData.GetDataBaseInfos().ContainsKey(yuming) Then
+                GetTaskManageGroup().ComboBoxSecond().SelectedItem = AppData.GetDataBaseInfos()(yuming)
+            End If
+            GetTaskManageGroup().GetTextBox1().Text = tag.TemplateName
+            GetTaskManageGroup().GetTreeView1().Tag = tag
+            PopulateTree(GetTaskManageGroup().GetLoadButton(), Nothing)
+            RebuildSourceTrees(tag)
+            FillTree(tag.Nodes, GetTaskManageGroup().GetTreeView2().Nodes, False)
+            GetTaskManageGroup().TreeViewFirst().Nodes.Clear()
+            FillTree(tag.Nodes, GetTaskManageGroup().TreeViewFirst().Nodes, True)
+            GetTaskManageGroup().GetTreeView2().ExpandAll()
+            GetTaskManageGroup().TreeViewFirst().ExpandAll()
+        Else
+            MessageBox.Show("导项目文件失败....", "提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+        End If
+    End Sub
+
+#End Region
+
+#Region "删除标签和配置标签"
+    Private Sub DeleteNodeClick(ByVal sender As Object, ByVal e As EventArgs)
+        Dim tag As SourceCatalog = GetTaskManageGroup().GetTreeView1().Tag
+        ' The context menu item's Tag carries the node that was right-clicked.
+        Dim seltnode As TreeNode = GetTaskManageGroup().GetSecondMenuItem().Tag
+        If seltnode.TreeView Is GetTaskManageGroup().GetTreeView1() Then
+            ' Choosing the "标签" root deletes every tag beneath it.
+            If seltnode.Name = "标签" Then
+                If MessageBox.Show("确定要删除全部配置标签吗？", "提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Exclamation) = DialogResult.OK Then
+                    ' Always take item 0, because each Remove shifts the rest down. The loop ends
+                    ' when the root is empty.
+                    While seltnode.Nodes.Count <> 0
+                        Dim s0 As TreeNode = seltnode.Nodes.Item(0)
+                        tag.RemoveTag(s0.Name)
+                        ' When set, a node's Tag is the list of nodes linked to it in other trees;
+                        ' they are removed along with it.
+                        If Not s0.Tag Is Nothing Then
+                            Dim nodes As List(Of TreeNode) = s0.Tag
+                            For n As Integer = 0 To nodes.Count - 1
+                                nodes.Item(n).Remove()
+                            Next n
+                        End If
+                        s0.Remove()
+                    End While
+                    GetTaskManageGroup().GetTreeView2().Nodes.Clear()
+                    FillTree(tag.Nodes, GetTaskManageGroup().GetTreeView2().Nodes, False)
+                    GetTaskManageGroup().GetTreeView2().ExpandAll()
+                    GetTaskManageGroup().TreeViewFirst().Nodes.Clear()
+                    FillTree(tag.Nodes, GetTaskManageGroup().TreeViewFirst().Nodes, True)
+                    GetTaskManageGroup().TreeViewFirst().ExpandAll()
+                End If
+            Else
+                If MessageBox.Show("确定要删除标签：" & seltnode.Name & " 吗？", "提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Exclamation) = DialogResult.OK Then
+                    tag.RemoveTag(seltnode.Name)
+                    If Not seltnode.Tag Is Nothing Then
+                        Dim nodes As List(Of TreeNode) = seltnode.Tag
+                        For n As Integer = 0 To nodes.Count - 1
+                            nodes.Item(n).Remove()
+                        Next n
+                    End If
+                    seltnode.Remove()
+                    ' After the removal, both dependent trees are cleared and rebuilt from
+                    ' tag.Nodes.
+                    GetTaskManageGroup().GetTreeView2().Nodes.Clear()
+                    FillTree(tag.Nodes, GetTaskManageGroup().GetTreeView2().Nodes, False)
+                    GetTaskManageGroup().GetTreeView2().ExpandAll()
+                    GetTaskManageGroup().TreeViewFirst().Nodes.Clear()
+                    FillTree(tag.Nodes, GetTaskManageGroup().TreeViewFirst().Nodes, True)
+                    GetTaskManageGroup().TreeViewFirst().ExpandAll()
+                End If
+            End If
+        ElseIf seltnode.TreeView Is GetTaskManageGroup().GetTreeView3() Then
+
+        End If
+    End Sub
+#End Region
+
+#Region "域名改变"
+    Private Sub SelectedItemChanged(ByVal sender As Object, ByVal e As EventArgs)
+        ' With no template loaded there is nothing to update. Otherwise the category follows the
+        ' combo box at once, in memory only, until the next save.
+        Dim tag As SourceCatalog = GetTaskManageGroup().GetTreeView1().Tag
+        If Not tag Is Nothing Then
+            tag.Category = GetTaskManageGroup().ComboBoxSecond().Text
+        End If
+    End Sub
+#End Region
+End Module

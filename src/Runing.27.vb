@@ -1,0 +1,422 @@
+Imports System.Text
+Imports System.Text.RegularExpressions
+Imports Top.Api
+Imports Top.Api.Request
+Imports Top.Api.Response
+Imports Top.Api.Domain
+Imports System.Threading
+Imports MySql.Data.MySqlClient
+Imports Ahx
+Imports System.Web
+Imports System.Security.Cryptography
+
+Partial Public Module Runing
+
+    ''' <summary>
+    ''' 获取选中货源的第N页的搭配购列表
+    ''' </summary>
+    Private Sub OnFetchPointsClick(ByVal sender As Object, ByVal e As System.EventArgs)
+
+        With GetTaskManageGroup()
+            If .toalkeCombo.Text.Trim.Length = 0 Then
+                MessageBox.Show("没有与该货源匹配的记录", "提示", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                .toalkeCombo.Focus()
+            Else
+                Dim sellerNick As String = .toalkeCombo.Text.Trim
+                Dim DPgouItemUrl As String = "http://gw.alimama.com/tkapi/queryTaoCanPage.htm?type=taocanpage&sellerNickName=" & sellerNick
+
+                Try
+                    ' Invoke is synchronous and runs UpdateProgress on the main form's thread, so
+                    ' the status bar shows the busy text before the request starts.
+                    GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, "获取搭配信息中", False, -1, -1) '调用修改状态栏的执行状况的代理
+                    Dim content As String = GetHtml(DPgouItemUrl, CreateCookies(), Nothing, Nothing, True)
+                    ' Takes only the first match of either marker, up to the next '>'. Singleline
+                    ' lets '.' cross line breaks. An empty result means neither marker was found.
+                    Dim Combo_Single As String = Regex.Match(content, "total_results.+?>|FEED_DATAS.+?>", RegexOptions.Singleline).Value
+                    If Combo_Single.Length > 0 Then
+                        Dim talkeIDList As New List(Of Integer)
+                        Dim def As New List(Of Point)
+                        Dim comboitem_list As MatchCollection = Regex.Matches(Combo_Single, """详细\\u641c\\u7d22\\u4e86\\u7528\\u6237.+?itemnum.+item_id.+?(\d+).+?nid.+?(\d+).+?\}", RegexOptions.Singleline)
+
+                        Dim temptalke As Integer
+                        For Each itemcombo As Match In comboitem_list
+                            ' The string is converted to Integer here. An empty capture or a value
+                            ' beyond Integer range throws, and the Catch below shows only the
+                            ' generic network message.
+                            Dim tempkan As Integer = Regex.Match(itemcombo.Value, """pid.+?(\d+)").Groups(1).Value
+                            Dim tempitem As Integer = Regex.Match(itemcombo.Value, """item_id.+?(\d+)").Groups(1).Value 'itemId
+                            Dim templian As Integer = Regex.Match(itemcombo.Value, """nid.+?(\d+)").Groups(1).Value 'sellerId
+                            ' talkeIDList and def are filled in step, so index i in one list
+                            ' always belongs to index i in the other.
+                            talkeIDList.Add(tempkan)
+                            def.Add(New Point(tempitem, templian))
+                        Next
+                        ' This is one pass of adjacent swaps, moving pid and Point together. For
+                        ' example, pids 1,2,3 become 2,3,1, and 3,1,2 become 3,2,1.
+                        For i = 1 To talkeIDList.Count - 1
+                            If talkeIDList(i - 1) < talkeIDList(i) Then
+                                temptalke = talkeIDList(i - 1)
+                                talkeIDList(i - 1) = talkeIDList(i)
+                                talkeIDList(i) = temptalke
+                                Dim tempItem As Point = def(i - 1)
+                                def(i - 1) = def(i)
+                                def(i) = tempItem
+                            End If
+                        Next
+                        .combos.Items.Clear()
+                        For LL = 0 To talkeIDList.Count - 1
+                            ' X is item_id and Y is nid. A zero X shows pid-nid marked 未授权, a zero
+                            ' Y shows pid-itemId marked 未添加, and otherwise the item reads
+                            ' pid-itemId-nid.
+                            If def(LL).X = 0 Then
+                                .combos.Items.Add(talkeIDList(LL) & "-" & def(LL).Y & "(未授权)")
+                            Else
+                                If def(LL).Y = 0 Then
+                                    .combos.Items.Add(talkeIDList(LL) & "-" & def(LL).X & "(未添加)")
+                                Else
+                                    .combos.Items.Add(talkeIDList(LL) & "-" & def(LL).X & "-" & def(LL).Y)
+                                End If
+                            End If
+                        Next
+                        ' If nothing matched, the combo is now empty and index 0 throws. Control
+                        ' then jumps to the Catch, so Tag below keeps its earlier list.
+                        .combos.SelectedIndex = 0
+                        ' Tag holds def in the same order as the combo items, so SelectedIndex can
+                        ' be used directly as an index into it.
+                        .combos.Tag = def
+                    Else
+                        MessageBox.Show(StringTable.GetString(305078502), "提示", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    End If
+
+                Catch ex As Exception
+                    MessageBox.Show("网络异常,请。。无宝贝", "提示", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                End Try
+
+                ' This runs after the Try in both the success and failure paths, so the busy state
+                ' is always cleared.
+                GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), False, "搭配信息获取完毕", False, -1, -1)
+            End If
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' 获取所有地区信息
+    ''' </summary>
+    Private Sub OnLoadAreasClick(ByVal sender As Object, ByVal e As System.EventArgs)
+        If GetTaskManageGroup.Keyuser.Text.Trim.Length = 0 OrElse GetTaskManageGroup.TextBoxThird.Text.Trim.Length = 0 Then
+            MessageBox.Show("请将KEY和PASS填写完整", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return
+        End If
+
+
+        Dim res As AreasGetResponse = GetAreas(GetTaskManageGroup.Keyuser.Text.Trim, GetTaskManageGroup.TextBoxThird.Text.Trim)
+        If res.IsError Then
+            MessageBox.Show("获取子类目信息时发生错误", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return
+        Else
+            '删除所有节点
+            GetTaskManageGroup.TreeViewSecond.Nodes.Clear()
+            '添加顶级节点
+            Dim nodetop As New TreeNode("【无】")
+            ' Name is the key TreeNodeCollection lookups use; the placeholder gets "0".
+            nodetop.Name = 0
+            GetTaskManageGroup.TreeViewSecond.Nodes.Add(nodetop)
+            '确定省、市节点信息
+            For i As Integer = 0 To res.Areas.Count - 1
+                ' Type "10" nodes go in the first pass so every parent already exists when the
+                ' "20" pass looks it up, whatever order the response has.
+                If res.Areas(i).Type = "10" Then
+                    Dim nodeItemCat As New TreeNode(res.Areas(i).Name)
+                    nodeItemCat.Name = res.Areas(i).Id
+                    GetTaskManageGroup.TreeViewSecond.Nodes.Add(nodeItemCat)
+                End If
+            Next
+            '确定区节点信息
+
+            For i As Integer = 0 To res.Areas.Count - 1
+                If res.Areas(i).Type = "20" Then
+                    ' This looks up parents by Name among top-level nodes only. A region whose
+                    ' ParentId is not a top-level node is dropped.
+                    Dim fatherNode As TreeNode = GetTaskManageGroup.TreeViewSecond.Nodes(res.Areas(i).ParentId.ToString())
+                    If Not fatherNode Is Nothing Then
+                        Dim nodeItemCat As New TreeNode(res.Areas(i).Name)
+                        nodeItemCat.Name = res.Areas(i).Id
+                        fatherNode.Nodes.Add(nodeItemCat)
+                    End If
+                End If
+            Next
+
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' 获取所有子类目
+    ''' </summary>
+    Private Sub OnLoadItemCatsClick(ByVal sender As Object, ByVal e As System.EventArgs)
+        If GetTaskManageGroup.Keyuser.Text.Trim.Length = 0 OrElse GetTaskManageGroup.TextBoxThird.Text.Trim.Length = 0 Then
+            MessageBox.Show("请将KEY和PASS填写完整", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return
+        End If
+
+        GetTaskManageGroup.GetFirstTreeView.Nodes.Clear()
+        ' CInt throws if UserName is not numeric. The 【无】 node is added only when it is above
+        ' zero.
+        If CInt(AppUtilities.UserName) > 0 Then
+            Dim mmnode As New TreeNode("【无】")
+            mmnode.Name = "0"
+            GetTaskManageGroup.GetFirstTreeView.Nodes.Add(mmnode)
+        End If
+        ' A parent cid of 0 asks for the root categories.
+        Dim nodes() As TreeNode = BuildItemCatNodes(GetTaskManageGroup.Keyuser.Text.Trim, GetTaskManageGroup.TextBoxThird.Text.Trim, 0)
+        If Not nodes Is Nothing Then
+            GetTaskManageGroup.GetFirstTreeView.Nodes.AddRange(nodes)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' 获取商品的子类目
+    ''' </summary>
+    Private Sub OnTreeNodeExpanded(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+        If GetTaskManageGroup.Keyuser.Text.Trim.Length = 0 OrElse GetTaskManageGroup.TextBoxThird.Text.Trim.Length = 0 Then
+            MessageBox.Show("请将KEY和PASS填写完整", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return
+        End If
+
+        '获取当前展开的节点
+        Dim currentNode As TreeNode = e.Node
+        ' With all categories selected, expanding a node below the top level loads nothing.
+        If GetTaskManageGroup.allCatCheckbox.Checked = True AndAlso e.Node.Parent IsNot Nothing Then
+            '获取所有子节点时，非一级节点直接退出
+            Return
+        End If
+
+        ' The "Add" child marks a node whose children are not loaded yet. Removing it before
+        ' loading means a later expand finds no marker and does not fetch again.
+        If currentNode.Nodes("Add") Is Nothing = False Then
+            currentNode.Nodes("Add").Remove()
+            '获取子类目
+            Dim nodes() As TreeNode = BuildItemCatNodes(GetTaskManageGroup.Keyuser.Text.Trim, GetTaskManageGroup.TextBoxThird.Text.Trim, CLng(currentNode.Name))
+            If Not nodes Is Nothing Then
+                currentNode.Nodes.AddRange(nodes)
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' 获取商品的子类目
+    ''' </summary>
+    Public Function BuildItemCatNodes(ByVal appKey As String, ByVal appSecret As String, ByVal parentCid As Long) As TreeNode()
+        '获取商品子类目
+        Dim res As ItemcatsGetResponse = GetItemCategories(appKey, appSecret, parentCid)
+        If res.IsError = True Then
+            MessageBox.Show("获取子类目信息时发生错误", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            ' Callers check for Nothing before adding nodes.
+            Return Nothing
+        Else
+            Dim nodes As New List(Of TreeNode)
+            For i As Integer = 0 To res.ItemCats.Count - 1
+                Dim nodeItemCat As New TreeNode(res.ItemCats(i).Name)
+                nodeItemCat.Name = res.ItemCats(i).Cid
+                nodeItemCat.Tag = res.ItemCats(i)
+                ' The empty child exists only so the tree draws an expand glyph.
+                ' OnTreeNodeExpanded replaces it on the first expand.
+                If GetTaskManageGroup.allCatCheckbox.Checked = False AndAlso res.ItemCats(i).IsParent Then
+                    '只需要下一级时，判断当前节点是否有子节点
+                    '添加一个空节点，只用于展开
+                    Dim nodeFake As New TreeNode(String.Empty)
+                    nodeFake.Name = "Add"
+                    nodeItemCat.Nodes.Add(nodeFake)
+                End If
+                nodes.Add(nodeItemCat)
+            Next
+
+            Return nodes.ToArray()
+        End If
+    End Function
+
+    ''' <summary>
+    ''' 获取所有卖家类目
+    ''' </summary>
+    Private Sub OnLoadShopCatsClick(ByVal sender As Object, ByVal e As System.EventArgs)
+        ' Shop categories load only into an empty tree, so later clicks do nothing. LoadShopCats
+        ' appends without clearing.
+        If GetTaskManageGroup.GetSecondTreeView.Nodes.Count = 0 Then
+            If GetTaskManageGroup.GetFirstTextBox.Text.Trim.Length = 0 OrElse GetTaskManageGroup.GetSecondTextBox2.Text.Trim.Length = 0 Then
+                MessageBox.Show("请将KEY和PASS填写完整", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Return
+            End If
+            LoadShopCats(GetTaskManageGroup.GetFirstTextBox.Text.Trim, GetTaskManageGroup.GetSecondTextBox2.Text.Trim)
+        End If
+
+    End Sub
+
+    ''' <summary>
+    ''' 获取所有卖家类目
+    ''' </summary>
+    Public Sub LoadShopCats(ByVal appKey As String, ByVal appSecret As String)
+        Dim res As ShopcatsListGetResponse = GetShopCategories(appKey, appSecret)
+        If res.IsError = False Then
+            Dim nodes As TreeNodeCollection = GetTaskManageGroup.GetSecondTreeView.Nodes
+            For Each shopCat As Top.Api.Domain.ShopCat In res.ShopCats
+                Dim nodeItemCat As New TreeNode(shopCat.Name)
+                nodeItemCat.Name = shopCat.Cid
+                nodeItemCat.Tag = shopCat
+                nodes.Add(nodeItemCat)
+            Next
+        Else
+            MessageBox.Show("获取卖家自定义类目时发生错误", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' 获取可用的样例数据
+    ''' </summary>
+    Public Function QueryTable(ByVal field As String, ByVal sessionKey As String, ByVal appKey As String, ByVal index As String) As DataTable
+        Try
+            Dim msg As String = String.Empty
+            ' When an index is given, the function returns inside this block either way, and the
+            ' template lookup below is skipped.
+            If index IsNot Nothing Then
+
+                Dim fniii As String = StringTable.GetString(305071374) & index & StringTable.GetString(305078650) & appKey & StringTable.GetString(305078598)
+                Dim tempTable As DataTable = AppUtilities.QueryTable(sessionKey, fniii, msg)
+                If Not tempTable Is Nothing Then
+                    tempTable.TableName = index
+                    Return tempTable
+                Else
+                    MessageBox.Show("未能获取业务参数数据,请检查应用授权情况!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    Return Nothing
+                End If
+
+            End If
+
+            Dim fn3 As String = StringTable.GetString(305079022)
+            Dim template3 As DataTable = AppUtilities.QueryTable(sessionKey, fn3, msg)
+            ' Success is judged by msg staying empty, not by the table being non-null.
+            If msg.Length = 0 Then
+                Dim bussinessParmRows As DataRow() = template3.Select("tb_id='" & field & "'")
+                ' If no row has this tb_id, indexing throws. The outer Catch then reports it
+                ' through SendToForm and returns Nothing.
+                Dim index3 As String = bussinessParmRows(0)(0)
+                ' This is set before the second query, so it changes even when that query fails.
+                LastResolvedName = index3.Replace("get_template_", String.Empty)
+
+                Dim fn4 As String = StringTable.GetString(305078995) & index3 & StringTable.GetString(305078931)
+                Dim template4 As DataTable = AppUtilities.QueryTable(sessionKey, fn4, msg)
+                If Not template4 Is Nothing Then
+                    template4.TableName = index3
+                    Return template4
+                Else
+                    MessageBox.Show("未能获取业务参数数据,请检查应用授权情况!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    Return Nothing
+                End If
+            Else
+                MessageBox.Show("未能获取业务参数数据,请检查应用授权情况!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Return Nothing
+            End If
+
+        Catch ex As Exception
+            SendToForm("获取可用的样例数据异常：" & ex.Message & StringTable.GetString(305078861))
+            Return Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' 获取模板所需参数，已采集的数据
+    ''' </summary>
+    Public Function TryLoadSettings(ByVal appKey As String, ByVal appSecret As String, ByRef errmsg As String, _
+                                 ByRef bBaoyou As Boolean, ByRef bYouhei As Boolean, ByRef bHuodao As Boolean, ByRef bXiaoliang As Boolean, ByRef bMaizhang As Boolean, ByRef bPaimai As Boolean) As Boolean
+        Try
+            Dim msg As String = String.Empty
+            Dim fn3 As String = StringTable.GetString(305079022)
+            ' appSecret goes in the position where QueryTable above passes sessionKey, and appKey
+            ' is used only as the tb_id prefix.
+            Dim template3 As DataTable = AppUtilities.QueryTable(appSecret, fn3, msg)
+            If msg.Length = 0 Then
+                Dim firstRows As DataRow() = template3.Select("tb_id='" & appKey & StringTable.GetString(305078874))
+                Dim secondRows As DataRow() = template3.Select("tb_id='" & appKey & StringTable.GetString(305078845))
+                Dim index3 As String
+                Try
+                    ' The first three flags use the template from firstRows and the last three use
+                    ' the one from secondRows.
+                    index3 = firstRows(0)(0)
+                Catch ex As Exception
+                    errmsg = StringTable.GetString(305078788)
+                    Return False
+                End Try
+                ' On success errmsg holds the template name, not an error text.
+                errmsg = index3.Replace("get_template_", String.Empty)
+
+                fn3 = StringTable.GetString(305079240) & index3 & StringTable.GetString(305084526)
+                template3 = AppUtilities.QueryTable(appSecret, fn3, msg)
+                If msg.Length = 0 Then
+                    ' Flags are only ever set to True here, so the caller must pass them in as
+                    ' False. A False return at 332 can still leave the first three set.
+                    bBaoyou = True
+                End If
+
+                fn3 = StringTable.GetString(305079210) & index3 & StringTable.GetString(305084526)
+                template3 = AppUtilities.QueryTable(appSecret, fn3, msg)
+                If msg.Length = 0 Then
+                    bYouhei = True
+                End If
+
+                fn3 = StringTable.GetString(305079182) & index3 & StringTable.GetString(305084526)
+                template3 = AppUtilities.QueryTable(appSecret, fn3, msg)
+                If msg.Length = 0 Then
+                    bHuodao = True
+                End If
+
+                Try
+                    index3 = secondRows(0)(0)
+                Catch ex As Exception
+                    errmsg = StringTable.GetString(305078788)
+                    Return False
+                End Try
+
+                fn3 = StringTable.GetString(305079187) & index3 & StringTable.GetString(305084526)
+                template3 = AppUtilities.QueryTable(appSecret, fn3, msg)
+                If msg.Length = 0 Then
+                    bXiaoliang = True
+                End If
+
+                fn3 = StringTable.GetString(305079160) & index3 & StringTable.GetString(305084526)
+                template3 = AppUtilities.QueryTable(appSecret, fn3, msg)
+                If msg.Length = 0 Then
+                    bMaizhang = True
+                End If
+
+                fn3 = StringTable.GetString(305079134) & index3 & StringTable.GetString(305084526)
+                template3 = AppUtilities.QueryTable(appSecret, fn3, msg)
+                If msg.Length = 0 Then
+                    bPaimai = True
+                End If
+
+                Return True
+            Else
+                errmsg = msg
+                Return False
+            End If
+
+        Catch ex As Exception
+            errmsg = ex.Message
+            Return False
+        End Try
+    End Function
+
+    '采集数据，发布淘宝,多线程
+    Private Sub OnSaveSettingsClick(ByVal sender As Object, ByVal e As System.EventArgs)
+        ' widget.Tag must be a Boolean array with at least 7 elements, or the cast or the indexing
+        ' below throws. Element 0 is not used.
+        Dim fhs As Boolean() = CType(GetTaskManageGroup.widget.Tag, Boolean())
+        ' In VB, CInt(True) is -1, so each flag is sent as "-1" or "0". The flags fill positions 5
+        ' to 10, and desshow.Text is the only text value not trimmed.
+        Dim infos() As String = {GetTaskManageGroup.ComboSlot2.Text.Trim, GetTaskManageGroup.ComboSlot1.Text.Trim, GetTaskManageGroup.widget.Text.Trim, GetTaskManageGroup.desshow.Text, CStr(GetTaskManageGroup.desshow.Tag), CStr(CInt(fhs(1))), CStr(CInt(fhs(2))), CStr(CInt(fhs(3))), CStr(CInt(fhs(4))), CStr(CInt(fhs(5))), CStr(CInt(fhs(6)))}
+
+        ' This is a foreground thread by default, so the process stays alive until RunExportJob
+        ' returns.
+        Dim th As New Threading.Thread(New Threading.ParameterizedThreadStart(AddressOf RunExportJob))
+
+        th.Start(infos)
+    End Sub
+End Module

@@ -1,0 +1,499 @@
+Imports System.Text.RegularExpressions
+Imports System.Threading
+Imports Top.Api
+Imports Top.Api.Request
+Imports Top.Api.Response
+
+Partial Public Module Runing
+
+#Region "用于线程的公用函数等"
+
+    ''' <summary>
+    ''' e must be a String array of at least 11 entries. Param(0) to Param(3) build the connection
+    ''' string, Param(4) is spliced into every statement, and Param(5) to Param(10) are boolean
+    ''' flags.
+    ''' </summary>
+    Private Sub RunExportJob(ByVal e As Object)
+        ' pn records the last step reached and is reported in the error message: 1 for the query,
+        ' 2 when rows are found, 3 for the delete script and 4 for the table script.
+        Dim pn As Integer = 0
+        Try
+            Dim Param() As String = e
+            Dim dt As DataTable
+            Dim strsql As String
+            Dim Opstr As String
+            Dim IList() As String
+            Dim value As String
+            Dim oList As New List(Of String)
+            GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.ady(305079075), False, -1, -1)
+            Opstr = StringTable.ady(305088626) & Param(0) & StringTable.ady(305088580) & Param(1) & StringTable.ady(305088550) & Param(2) & StringTable.ady(305088570) & Param(3) & StringTable.ady(305088526)
+            value = String.Empty
+            strsql = StringTable.ady(305079044) & Param(4) & StringTable.ady(305081576)
+            pn = 1
+            dt = AppUtilities.QueryTable(Opstr, strsql, value)
+
+            ' An empty value means the query succeeded. At least one row is also required,
+            ' otherwise the error box is shown.
+            If value.Length = 0 AndAlso dt.Rows.Count > 0 Then
+                pn = 2
+                ' The delete step runs only when flags 5, 6 and 7 are all false.
+                If Not CBool(Param(5)) AndAlso Not CBool(Param(6)) AndAlso Not CBool(Param(7)) Then
+                    Dim MemberId As String = CStr(dt.Rows(0)(0))
+                    Dim DelList As String = MemberId & StringTable.ady(305081538)
+                    strsql = StringTable.ady(305077459) & Param(4) & StringTable.ady(305081743) & DelList.Replace(StringTable.ady(305088034), StringTable.ady(305088043)) & StringTable.ady(305081710)
+                    pn = 3
+                    If False = AppUtilities.ExecuteScript(Opstr, strsql, value) Then
+                        GetMainForm().BeginInvoke(New BusyStateCallback(AddressOf SetBusyState), True)
+                        MessageBox.Show(StringTable.ady(305081714), StringTable.ady(305081639), MessageBoxButtons.OK, MessageBoxIcon.[Error])
+                        Return
+                    End If
+                End If
+                IList = New String() {
+                    StringTable.ady(305081654) & Param(4) & StringTable.ady(305081603), StringTable.ady(305081654) & Param(4) & StringTable.ady(305082060), StringTable.ady(305081654) & Param(4) & StringTable.ady(305082044), StringTable.ady(305081654) & Param(4) & StringTable.ady(305081964), StringTable.ady(305081654) & Param(4) & StringTable.ady(305081921),
+                    StringTable.ady(305081654) & Param(4) & StringTable.ady(305081911)
+                }
+                ' Each true flag in Param(5) to Param(10) leaves out the matching statement of
+                ' IList.
+                If Not CBool(Param(5)) Then
+                    oList.Add(IList(0))
+                End If
+                If Not CBool(Param(6)) Then
+                    oList.Add(IList(1))
+                End If
+                If Not CBool(Param(7)) Then
+                    oList.Add(IList(2))
+                End If
+                If Not CBool(Param(8)) Then
+                    oList.Add(IList(3))
+                End If
+                If Not CBool(Param(9)) Then
+                    oList.Add(IList(4))
+                End If
+                If Not CBool(Param(10)) Then
+                    oList.Add(IList(5))
+                End If
+
+                ' The chosen statements run as one script, so a single failure reports the whole
+                ' step as failed.
+                strsql = Join(oList.ToArray(), StringTable.ady(305089400))
+                pn = 4
+                If AppUtilities.ExecuteScript(Opstr, strsql, value) Then
+                    ' False disables Execute and saves the database info named by the button's
+                    ' Tag. The failure paths pass True to enable it again.
+                    GetMainForm().BeginInvoke(New BusyStateCallback(AddressOf SetBusyState), False)
+                    MessageBox.Show(StringTable.ady(305082348), StringTable.ady(305081639), MessageBoxButtons.OK, MessageBoxIcon.Information)
+                Else
+                    GetMainForm().BeginInvoke(New BusyStateCallback(AddressOf SetBusyState), True)
+                    MessageBox.Show(StringTable.ady(305081714), StringTable.ady(305081639), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                End If
+            Else
+                GetMainForm().BeginInvoke(New BusyStateCallback(AddressOf SetBusyState), True)
+                MessageBox.Show(StringTable.ady(305081714), StringTable.ady(305081639), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            End If
+            GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), False, StringTable.ady(305092415), False, -1, -1)
+        Catch ex As Exception
+            Call SendToForm(StringTable.ady(305101337) & ex.Message & StringTable.ady(305082315) & CStr(pn))
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Runs through BeginInvoke on the UI thread. Disabling also saves the database settings.
+    ''' </summary>
+    Private Sub SetBusyState(ByVal enabled As Boolean)
+        GetTaskManageGroup().ButtonExecute.Enabled = enabled
+        If Not enabled Then
+            Call SaveDatabaseInfo(CStr(GetTaskManageGroup().ButtonExecute.Tag))
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Runs a fixed query only to test the connection string and discards the table. errorText is
+    ''' written only on failure.
+    ''' </summary>
+    Public Function TryConnect(ByVal title As String, ByVal connectString As String, ByRef errorText As String) As Boolean
+        Dim dt As DataTable
+        Dim value As String
+        Dim strsql As String
+        Try
+            value = String.Empty
+            strsql = StringTable.ady(305079022)
+            dt = AppUtilities.QueryTable(connectString, strsql, value)
+            ' Success depends only on value being empty, not on any rows returned.
+            If value.Length = 0 Then
+                Return True
+            End If
+            errorText = value
+            Return False
+        Catch ex As Exception
+            errorText = ex.Message
+            Return False
+        End Try
+    End Function
+
+    Private Sub OnStartClicked(ByVal sender As Object, ByVal e As EventArgs)
+        Dim lines() As String
+        Dim detailThread As Thread
+        Dim encodeThread As Thread
+        If GetTaskManageGroup().CheckBoxUseApi.Checked Then
+            ' Text equal to the prompt string counts as no key.
+            If GetTaskManageGroup().TextBoxKey.Text.Trim().Length = 0 OrElse GetTaskManageGroup().TextBoxKey.Text.Trim() = StringTable.ady(305082280) Then
+                MessageBox.Show(StringTable.ady(305082299), StringTable.ady(305082240), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Sub
+            End If
+            If GetTaskManageGroup().TextBoxSecret.Text.Trim().Length = 0 OrElse GetTaskManageGroup().TextBoxSecret.Text.Trim() = StringTable.ady(305098973) Then
+                MessageBox.Show(StringTable.ady(305082257), StringTable.ady(305082240), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Sub
+            End If
+        Else
+            If GetTaskManageGroup().TextBoxKey.Text.Trim().Length = 0 OrElse GetTaskManageGroup().TextBoxKey.Text.Trim() = StringTable.ady(305082224) Then
+                MessageBox.Show(StringTable.ady(305082207), StringTable.ady(305082240), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Sub
+            End If
+        End If
+        ' Text equal to the grey prompt that ResetView puts in the box counts as empty input.
+        If GetTaskManageGroup().TextBoxUrls.Text.Trim().Length = 0 OrElse GetTaskManageGroup().TextBoxUrls.Text.Trim() = StringTable.ady(305082150) Then
+            MessageBox.Show(StringTable.ady(305080571), StringTable.ady(305082240), MessageBoxButtons.OK, MessageBoxIcon.Error)
+        Else
+            GetTaskManageGroup().ListBoxSource.Items.Clear()
+            GetTaskManageGroup().ListBoxResult.Items.Clear()
+            lines = GetTaskManageGroup().TextBoxUrls.Lines
+            If GetTaskManageGroup().CheckBoxUseApi.Checked Then
+                ' The upper bound becomes Length + 1, which adds two slots. With 3 URL lines the
+                ' array holds 5 entries: the key at index 3 and the secret at 4.
+                ' FetchAndMatchItems reads them back from the end in that order.
+                ReDim Preserve lines(lines.Length + 1)
+                lines(UBound(lines) - 1) = GetTaskManageGroup().TextBoxKey.Text.Trim()
+                lines(UBound(lines)) = GetTaskManageGroup().TextBoxSecret.Text.Trim()
+                detailThread = New Thread(AddressOf RunGetItemDetails)
+                detailThread.Start(lines)
+            Else
+                ' This adds one slot for the promoter id, which ResolveItemIds takes from the last
+                ' entry.
+                ReDim Preserve lines(lines.Length)
+                lines(UBound(lines)) = GetTaskManageGroup().TextBoxKey.Text.Trim()
+                encodeThread = New Thread(AddressOf RunEncodeUrls)
+                encodeThread.Start(lines)
+            End If
+            ' Start stays disabled until ResetView or EnableStartButton turns it back on.
+            GetTaskManageGroup().ButtonStart.Enabled = False
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Expects the item lines followed by the key and secret as the last two entries. Every line
+    ''' ends up in either the matched or the unmatched lists.
+    ''' </summary>
+    Private Sub FetchAndMatchItems(ByVal e() As String)
+        Dim key As String = e(UBound(e) - 1)
+        Dim secret As String = e(UBound(e))
+        ' Dropping the key and secret leaves e aligned with ids by index, which the matching loop
+        ' relies on when it adds e(idx).
+        ReDim Preserve e(UBound(e) - 2)
+        Dim unmatchedIds As List(Of String)
+        Dim unmatchedUrls As List(Of String)
+        Dim ids As New List(Of String)
+        Dim clickUrls As List(Of String)
+        Dim matchedIds As List(Of String)
+        Dim matchedUrls As New List(Of String)
+        matchedIds = New List(Of String)
+        clickUrls = New List(Of String)
+        unmatchedUrls = New List(Of String)
+        unmatchedIds = New List(Of String)
+        Dim responses() As TaobaokeItemsDetailGetResponse
+        Dim itemId As String
+        Dim url As String
+        Dim i As Integer
+        Dim n As Integer
+        Dim m As Integer
+        Dim idx As Integer
+        Dim r As Integer
+
+        For i = 0 To UBound(e)
+            url = e(i)
+            itemId = String.Empty
+            Do
+                If url.Contains(StringTable.ady(305100909)) OrElse url.Contains(StringTable.ady(305080542)) Then
+                    itemId = Regex.Match(url, StringTable.ady(305080487)).Groups(1).Value
+                    Exit Do
+                ElseIf url.Contains(StringTable.ady(305101016)) Then
+                    ' There is no Exit Do here, so the rewritten url goes round the loop again and
+                    ' is classified by the other branches.
+                    url = bdg(url)
+                    itemId = Regex.Match(url, StringTable.ady(305080487)).Groups(1).Value
+                Else
+                    If IsNumeric(url) Then
+                        itemId = url
+                    End If
+                    Exit Do
+                End If
+            Loop
+            ' Every line adds an entry, an empty one when no id is found, so ids(i) always pairs
+            ' with e(i).
+            ids.Add(itemId)
+        Next
+
+        Try
+            responses = FetchItemDetailsBatches(ids.ToArray(), key, secret)
+            For r = 0 To UBound(responses)
+                ' Error responses are skipped, so their ids end up unmatched and the run
+                ' continues.
+                If Not responses(r).IsError Then
+                    For n = 0 To responses(r).TaobaokeItemDetails.Count - 1
+                        For idx = 0 To ids.Count - 1
+                            If ids(idx) = responses(r).TaobaokeItemDetails(n).Item.NumIid.ToString() Then
+                                clickUrls.Add(responses(r).TaobaokeItemDetails(n).ClickUrl)
+                                matchedIds.Add(ids(idx))
+                                matchedUrls.Add(e(idx))
+                                ' Only the first position holding a returned id is recorded, yet
+                                ' the Contains check below keeps every copy of that id out of the
+                                ' unmatched lists.
+                                Exit For
+                            End If
+                        Next
+                    Next
+                End If
+            Next
+            For m = 0 To ids.Count - 1
+                If Not matchedIds.Contains(ids(m)) Then
+                    unmatchedIds.Add(ids(m))
+                    unmatchedUrls.Add(e(m))
+                End If
+            Next
+            ' The fields are filled by position: _failedUrls holds the click urls, and _doneUrls
+            ' and _ignoredUrls hold the unmatched urls and ids. ShowResults lists _logLines beside
+            ' _failedUrls, so both must keep the same order.
+            _logLines = matchedUrls
+            _matchedIds = matchedIds
+            _failedUrls = clickUrls
+            _doneUrls = unmatchedUrls
+            _ignoredUrls = unmatchedIds
+            GetMainForm().Invoke(New RefreshHandler(AddressOf ShowResults))
+        Catch ex As Exception
+            MessageBox.Show(StringTable.ady(305080497), StringTable.ady(305082240), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), False, StringTable.ady(305092415), False, -1, -1)
+            GetMainForm().Invoke(New RefreshHandler(AddressOf EnableStartButton))
+        End Try
+    End Sub
+
+    Public Sub EnableStartButton()
+        GetTaskManageGroup().ButtonStart.Enabled = True
+    End Sub
+
+    Public Function FetchItemDetailsBatches(ByVal ids() As String, ByVal key As String, ByVal secret As String) As TaobaokeItemsDetailGetResponse()
+        Dim pending As List(Of String)
+        Dim responses As New List(Of TaobaokeItemsDetailGetResponse)
+        Dim joined As String
+        Dim part() As String
+        pending = New List(Of String)
+        pending.AddRange(ids)
+        Do While pending.Count <> 0
+            ' Ids go out ten per request, so 23 ids give calls of 10, 10 and 3. A list of exactly
+            ' 10 takes the Else branch.
+            If pending.Count > 10 Then
+                part = New String(9) {}
+                Array.Copy(pending.ToArray(), part, 10)
+                joined = Join(part, StringTable.ady(305089496))
+                pending.RemoveRange(0, 10)
+            Else
+                joined = Join(pending.ToArray(), StringTable.ady(305089496))
+                pending.Clear()
+            End If
+            ' A failed batch is dropped without notice, so its ids later count as unmatched. An
+            ' empty input returns an empty array.
+            Try
+                responses.Add(FetchItemDetails(joined, key, secret))
+            Catch ex As Exception
+            End Try
+        Loop
+        Return responses.ToArray()
+    End Function
+
+    Public Function FetchItemDetails(ByVal numIids As String, ByVal key As String, ByVal secret As String) As TaobaokeItemsDetailGetResponse
+        Dim client As ITopClient
+        Dim fields As String = StringTable.ady(305080448)
+        ' DefaultTopClient takes the server address first, then the app key and secret, so AppKey
+        ' supplies the address and key is the app key.
+        client = New DefaultTopClient(AppKey, key, secret)
+        Dim req As New TaobaokeItemsDetailGetRequest()
+        req.Fields = fields
+        req.NumIids = numIids
+        Dim rsp As TaobaokeItemsDetailGetResponse = client.Execute(req)
+        Return rsp
+    End Function
+
+    ''' <summary>
+    ''' Expects the item lines followed by the promoter id as the last entry.
+    ''' </summary>
+    Private Sub ResolveItemIds(ByVal e() As String)
+        Dim unmatchedIds As List(Of String)
+        Dim unmatchedUrls As List(Of String)
+        Dim converted As List(Of String)
+        Dim matchedIds As List(Of String)
+        Dim matchedUrls As List(Of String)
+        Dim pid As String
+        Dim n As Integer
+        Dim itemId As String
+        Dim url As String
+        Dim token As String
+        Dim html As String
+        GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.ady(305080415) & CStr(e.Length) & StringTable.ady(305080356), True, 0, e.Length)
+        pid = e(UBound(e))
+        ReDim Preserve e(UBound(e) - 1)
+        matchedUrls = New List(Of String)
+        matchedIds = New List(Of String)
+        converted = New List(Of String)
+        unmatchedUrls = New List(Of String)
+        unmatchedIds = New List(Of String)
+
+        For n = 0 To UBound(e)
+            token = String.Empty
+            url = e(n)
+            itemId = String.Empty
+            Do
+                If url.Contains(StringTable.ady(305100909)) Then
+                    html = GetHtml(url, Nothing, Nothing, Nothing, True)
+                    token = Regex.Match(html, StringTable.ady(305080371)).Groups(1).Value
+                    itemId = Regex.Match(url, StringTable.ady(305080487)).Groups(1).Value
+                    Exit Do
+                ElseIf url.Contains(StringTable.ady(305080542)) Then
+                    html = GetHtml(url, Nothing, Nothing, Nothing, True)
+                    token = Regex.Match(html, StringTable.ady(305080343)).Groups(1).Value
+                    itemId = Regex.Match(url, StringTable.ady(305080487)).Groups(1).Value
+                    Exit Do
+                ElseIf url.Contains(StringTable.ady(305101016)) Then
+                    ' There is no Exit Do here, so the rewritten url is classified again by the
+                    ' branches above.
+                    url = bdg(url)
+                    itemId = Regex.Match(url, StringTable.ady(305080487)).Groups(1).Value
+                Else
+                    ' A bare number becomes a page url. The second token pattern is tried when the
+                    ' first finds nothing.
+                    If IsNumeric(url) Then
+                        itemId = url
+                        url = StringTable.ady(305095080) & url
+                        html = GetHtml(url, Nothing, Nothing, Nothing, True)
+                        token = Regex.Match(html, StringTable.ady(305080371)).Groups(1).Value
+                        If token.Length = 0 Then
+                            token = Regex.Match(html, StringTable.ady(305080343)).Groups(1).Value
+                        End If
+                    End If
+                    Exit Do
+                End If
+            Loop
+
+            ' An item is matched only when a page token and an id were both found and
+            ' FetchFirstMatch returned a url. Otherwise it lands in the unmatched lists.
+            If token.Length > 0 AndAlso itemId.Length > 0 Then
+                url = FetchFirstMatch(StringTable.ady(305098116) & pid & StringTable.ady(305097777) & token, itemId)
+                If url.Length > 0 Then
+                    ' The three matched lists grow together, so one index stays paired across
+                    ' them.
+                    matchedUrls.Add(e(n))
+                    matchedIds.Add(itemId)
+                    converted.Add(url)
+                Else
+                    unmatchedUrls.Add(e(n))
+                    unmatchedIds.Add(itemId)
+                End If
+            Else
+                unmatchedUrls.Add(e(n))
+                unmatchedIds.Add(itemId)
+            End If
+            GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.ady(305080795) & CStr(e.Length) & StringTable.ady(305080356), True, n, -1)
+        Next
+
+        _logLines = matchedUrls
+        _matchedIds = matchedIds
+        _failedUrls = converted
+        _doneUrls = unmatchedUrls
+        _ignoredUrls = unmatchedIds
+        GetMainForm().Invoke(New RefreshHandler(AddressOf ShowResults))
+    End Sub
+
+    ''' <summary>
+    ''' Reached through Invoke, so it runs on the UI thread. It expects all five fields set by a
+    ''' finished run.
+    ''' </summary>
+    Private Sub ShowResults()
+        GetTaskManageGroup().TextBoxUrls.Visible = False
+        GetTaskManageGroup().PanelResult.Visible = True
+        GetTaskManageGroup().ListBoxSource.Items.AddRange(_logLines.ToArray())
+        GetTaskManageGroup().ListBoxResult.Items.AddRange(_failedUrls.ToArray())
+        GetTaskManageGroup().ButtonShowMatched.Visible = True
+        GetTaskManageGroup().ButtonShowUnmatched.Visible = True
+        GetTaskManageGroup().ButtonShowUrls.Visible = True
+        GetTaskManageGroup().ButtonShowIds.Visible = True
+        GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), False, StringTable.ady(305092415), False, -1, -1)
+    End Sub
+
+    ''' <summary>
+    ''' This clears the result lists to Nothing, so the Show handlers below fail until ShowResults
+    ''' runs again.
+    ''' </summary>
+    Private Sub ResetView(ByVal sender As Object, ByVal e As EventArgs)
+        _logLines = Nothing
+        _matchedIds = Nothing
+        _failedUrls = Nothing
+        _doneUrls = Nothing
+        _ignoredUrls = Nothing
+        GetTaskManageGroup().TextBoxUrls.Text = StringTable.ady(305082150)
+        GetTaskManageGroup().TextBoxUrls.ForeColor = Color.DarkGray
+        GetTaskManageGroup().TextBoxUrls.Visible = True
+        GetTaskManageGroup().PanelResult.Visible = False
+        GetTaskManageGroup().ListBoxSource.Items.Clear()
+        GetTaskManageGroup().ListBoxResult.Items.Clear()
+        GetTaskManageGroup().ButtonShowMatched.Visible = False
+        GetTaskManageGroup().ButtonShowUnmatched.Visible = False
+        GetTaskManageGroup().ButtonShowUrls.Visible = False
+        GetTaskManageGroup().ButtonShowIds.Visible = False
+        GetTaskManageGroup().ButtonStart.Enabled = True
+    End Sub
+
+    Private Sub ShowMatchedList(ByVal sender As Object, ByVal e As EventArgs)
+        GetTaskManageGroup().ListBoxSource.Items.Clear()
+        GetTaskManageGroup().ListBoxResult.Items.Clear()
+        ' IIf evaluates both arguments, so both lists must be set. After ResetView sets them to
+        ' Nothing, this throws until a new run finishes.
+        GetTaskManageGroup().ListBoxSource.Items.AddRange(IIf(GetTaskManageGroup().RadioButtonShowUrls.Checked, _logLines.ToArray(), _matchedIds.ToArray()))
+        GetTaskManageGroup().ListBoxResult.Items.AddRange(_failedUrls.ToArray())
+    End Sub
+
+    Private Sub ShowUnmatchedList(ByVal sender As Object, ByVal e As EventArgs)
+        GetTaskManageGroup().ListBoxSource.Items.Clear()
+        GetTaskManageGroup().ListBoxResult.Items.Clear()
+        ' Both lists are evaluated by IIf, so this needs a completed run.
+        GetTaskManageGroup().ListBoxSource.Items.AddRange(IIf(GetTaskManageGroup().RadioButtonShowUrls.Checked, _doneUrls.ToArray(), _ignoredUrls.ToArray()))
+    End Sub
+
+    Private Sub ShowItemsList(ByVal sender As Object, ByVal e As EventArgs)
+        GetTaskManageGroup().ListBoxSource.Items.Clear()
+        ' Both lists are evaluated by IIf, so this needs a completed run.
+        GetTaskManageGroup().ListBoxSource.Items.AddRange(IIf(GetTaskManageGroup().RadioButtonShowMatched.Checked, _logLines.ToArray(), _doneUrls.ToArray()))
+    End Sub
+
+    Private Sub ShowIdsList(ByVal sender As Object, ByVal e As EventArgs)
+        GetTaskManageGroup().ListBoxSource.Items.Clear()
+        ' Both lists are evaluated by IIf, so this needs a completed run.
+        GetTaskManageGroup().ListBoxSource.Items.AddRange(IIf(GetTaskManageGroup().RadioButtonShowMatched.Checked, _matchedIds.ToArray(), _ignoredUrls.ToArray()))
+    End Sub
+
+    Private Sub HandleCommand(ByVal e As String)
+
+        ' The second command reads D(1), so its message must contain the separator. Unknown
+        ' commands are ignored.
+        Dim D() As String = Split(e, StringTable.ady(305094351))
+        Select Case D(0)
+            Case StringTable.ady(305080753)
+                Call ApplyPendingChanges()
+            Case StringTable.ady(305080711)
+                Call ShowInfoMessage(D(1))
+        End Select
+    End Sub
+
+    Private Function SendToForm(ByVal MsgTxt As String) As Boolean
+        SendToForm = GetMainForm().SendMessage(MsgTxt)
+    End Function
+
+#End Region
+
+End Module

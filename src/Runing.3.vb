@@ -1,0 +1,421 @@
+Imports System.IO
+Partial Public Module Runing
+
+    ''' <summary>
+    ''' 初始化UI
+    ''' </summary>
+    ''' <remarks></remarks>
+    Public Sub InitializeMainWindow()
+
+        ' A new panel is built on every call. OnToolClick only calls this while the group is
+        ' Nothing, so each handler below is attached once.
+        SetTaskManageGroup(New OptionsPanel())
+
+        With GetTaskManageGroup()
+            .Dock = DockStyle.Fill
+            GetMainForm().Controls.Add(CType(GetTaskManageGroup(), Control))
+            .BringToFront()
+
+            ' Makes sure the "默认" filter exists before ComboSlot8 is filled, so that list always
+            ' has an entry to select.
+            If Not AppData.GetFilters.ContainsKey("默认") Then AppData.GetFilters().Add("默认", New ApplicationData.ConnectionEntry("默认", "何*"))
+            ' The handlers are attached before the SelectedIndex assignments further down. Those
+            ' assignments therefore already run the handlers during startup, for example
+            ' StartBackgroundLoad when ComboSlot7 gets index 0. Moving this block below them would
+            ' stop that.
+            AddHandler .SourceComboBox.SelectedIndexChanged, AddressOf OnSourceIndexChanged
+            AddHandler .LoadButton.Click, AddressOf StartSelectedLoad
+            AddHandler .CheckSlot5.CheckedChanged, AddressOf RefreshEntryLists
+            AddHandler .CheckSlot4.CheckedChanged, AddressOf RefreshEntryLists
+            AddHandler .SetComboBox2.SelectedIndexChanged, AddressOf LoadEntryIntoForm
+            AddHandler .SetButton4.Click, AddressOf SaveEntry
+            AddHandler .ButtonSlot2.Click, AddressOf ShowNewPageTab
+            AddHandler .EleventhButton.Click, AddressOf DeleteSelectedEntry
+            AddHandler .SaveRuleButton.Click, AddressOf SaveRule
+            AddHandler .DeleteRuleButton.Click, AddressOf DeleteRule
+            AddHandler .ButtonSlot3.Click, AddressOf ShowSettingsTab
+            AddHandler .ButtonSlot9.Click, AddressOf SaveConnection
+            AddHandler .SubmitButton.Click, AddressOf SubmitConfiguration
+            AddHandler .SaveButton.Click, AddressOf OnSaveSettingsClick
+            AddHandler .RemoveDatabaseButton.Click, AddressOf ConfirmRemoveDatabase
+            AddHandler .FirstComboBox.SelectedIndexChanged, AddressOf FillConnectionFields
+            AddHandler .BrowseButton.Click, AddressOf GenerateTimeSlots
+            AddHandler .ComboSlot8.SelectedIndexChanged, AddressOf ShowSelectedConnection
+            AddHandler .ButtonSlot7.Click, AddressOf UploadBackupFile
+            AddHandler .ButtonSlot8.Click, AddressOf RemoveSelectedConnection
+            AddHandler .SetComboBox1.SelectedIndexChanged, AddressOf OnDataSourceChanged
+            AddHandler .RuleComboBox.SelectedIndexChanged, AddressOf OnDataSourceChanged
+            AddHandler .SetFirstComboBox2.SelectedIndexChanged, AddressOf OnDataSourceChanged
+            AddHandler .ComboSlot7.SelectedIndexChanged, AddressOf StartBackgroundLoad
+            AddHandler .FirstButton.Click, AddressOf AddListItem
+            AddHandler .ThirdTextBox.KeyDown, AddressOf AddListItemOnEnter
+            AddHandler .SecondTextBox.KeyDown, AddressOf AddListItemOnEnter
+            AddHandler .SetButton7.Click, AddressOf ExportListToFile
+            AddHandler .SecondButton.Click, AddressOf LoadListFromFile
+            AddHandler .SetDataGridView1.KeyDown, AddressOf DeleteSelectedItemsOnKey
+            AddHandler .ButtonSlot4.Click, AddressOf ShowListTab
+            AddHandler .SetButton3.Click, AddressOf SaveTextFile
+            AddHandler .SetButton22.Click, AddressOf OpenTextFile
+            AddHandler .ButtonSlot5.Click, AddressOf ShowEditorTab
+            AddHandler .SetButton1.Click, AddressOf OnRunClick
+            AddHandler .FourthButton.Click, AddressOf OnDeleteClick
+            AddHandler .SetButton52.Click, AddressOf BrowseForFile
+            AddHandler .CheckSlot7.CheckedChanged, AddressOf RefreshPreview
+            AddHandler .CheckSlot6.CheckedChanged, AddressOf RefreshPreview
+            AddHandler .SetNumericUpDown12.ValueChanged, AddressOf RefreshPreview
+            AddHandler .ButtonSlot6.Click, AddressOf ShowAddEntryTab
+            AddHandler .SetTextBox7.TextChanged, AddressOf OnPreviewClick
+            AddHandler .SetComboBox3.SelectedIndexChanged, AddressOf LoadRule
+            AddHandler .SetNumericUpDown32.ValueChanged, AddressOf OnPreviewClick
+            AddHandler .SetNumericUpDown2.ValueChanged, AddressOf OnPreviewClick
+            AddHandler .RuleCheckBox.CheckedChanged, AddressOf OnPreviewClick
+            ' CheckSlot8 also gets OnDatabaseSelected further down. Both handlers run on each
+            ' change, in the order they were attached.
+            AddHandler .CheckSlot8.CheckedChanged, AddressOf OnPreviewClick
+            AddHandler .SetCheckBox3.CheckedChanged, AddressOf OnPreviewClick
+            AddHandler .SetFourthCheckBox.CheckedChanged, AddressOf OnPreviewClick
+            AddHandler .SetCheckBox1.CheckedChanged, AddressOf OnPreviewClick
+            AddHandler .SetFirstCheckBox.CheckedChanged, AddressOf OnPreviewClick
+            AddHandler .SetFifthCheckBox.CheckedChanged, AddressOf OnPreviewClick
+            AddHandler .SetCheckBox2.CheckedChanged, AddressOf OnPreviewClick
+            AddHandler .SetSecondCheckBox2.CheckedChanged, AddressOf OnPreviewClick
+            AddHandler .SeventhButton.Click, AddressOf ValidateDataFile
+            AddHandler .EighthButton.Click, AddressOf OpenExportFile
+            AddHandler .EighthTextBox.TextChanged, AddressOf FilterWordList
+            AddHandler .TenthButton.Click, AddressOf AddWordPair
+            AddHandler .NinthButton.Click, AddressOf ExportWordGroups
+            AddHandler .ButtonSlot1.Click, AddressOf ShowSearchTab
+            AddHandler .CheckSlot8.CheckedChanged, AddressOf OnDatabaseSelected
+            AddHandler .LoadTablesButton.Click, AddressOf OnLoadTablesClick
+            AddHandler .LoadTablesMenuItem.Click, AddressOf OnLoadTablesClick
+            AddHandler .LoadColumnsButton.Click, AddressOf OnLoadColumnsClick
+            AddHandler .LoadColumnsMenuItem.Click, AddressOf OnLoadColumnsClick
+            AddHandler .ShowTreeCheckBox.CheckedChanged, AddressOf PopulateTree
+            AddHandler .GetTreeView1.AfterSelect, AddressOf OnTreeNodeSelected2
+            AddHandler .GetButton2.Click, AddressOf OnTestSqlClick
+            AddHandler .GetButton4.Click, AddressOf OnSelectDataNodeClick
+            AddHandler .SelectDataNodeMenuItem.Click, AddressOf OnSelectDataNodeClick
+            AddHandler .GetButton3.Click, AddressOf SaveRuleClick
+            AddHandler .GetTreeView1.ItemDrag, AddressOf StartNodeDrag
+            AddHandler .TargetTreeView.DragDrop, AddressOf HandleTreeDrop2
+            AddHandler .TargetTreeView.DragEnter, AddressOf AllowTreeDragOver
+            AddHandler .GetToolStripMenuItem1.Click, AddressOf OnOpenFileClick
+            AddHandler .ComboBoxFirst.SelectedIndexChanged, AddressOf OnRecordSelected
+            AddHandler .GetFifthTextBox.DragDrop, AddressOf HandleTextDrop
+            AddHandler .TargetTreeView.ItemDrag, AddressOf BeginNodeDrag
+            AddHandler .GetFifthTextBox.DragEnter, AddressOf AllowTextDragOver
+            AddHandler .GetButton1.Click, AddressOf SaveProjectClick
+            AddHandler .ButtonFirst.Click, AddressOf OnLoadItemCatsClick
+            AddHandler .GetFirstTreeView.AfterExpand, AddressOf OnTreeNodeExpanded
+            AddHandler .ButtonSecond.Click, AddressOf OnLoadAreasClick
+            AddHandler .GetFirstButton.Click, AddressOf OnLoadShopCatsClick
+            AddHandler .OptionCheckBox.CheckedChanged, AddressOf OnOptionChecked
+            AddHandler .SourceTreeView.DragDrop, AddressOf HandleTreeDrop
+            AddHandler .GetMenuItemEight.Click, AddressOf AddCategoryClick
+            AddHandler .GetMenuItemNine.Click, AddressOf AddRuleClick
+            AddHandler .GetButton5.Click, AddressOf OpenProjectClick
+            AddHandler .StatusSplitButton.ButtonClick, AddressOf UpdateStatusText
+            AddHandler .GetFirstToolStripButton.Click, AddressOf BindSelectedDatabase
+            AddHandler .TreeViewFirst.KeyDown, AddressOf OnF8KeyDown
+            AddHandler .GetSecondMenuItem.Click, AddressOf DeleteNodeClick
+            AddHandler .DeleteSelectionMenuItem.Click, AddressOf DeleteTreeSelection
+            AddHandler .ComboBoxSecond.SelectedIndexChanged, AddressOf SelectedItemChanged
+            AddHandler .FetchPointsButton.Click, AddressOf OnFetchPointsClick
+            AddHandler .DetailSearchButton.Click, AddressOf RunDetailSearch
+            AddHandler .SearchButton.Click, AddressOf RunSearch
+            AddHandler .SearchResultListBox.SelectedIndexChanged, AddressOf SyncSearchSelection
+            AddHandler .StartButton.Click, AddressOf OnStartClicked
+            AddHandler .ResetViewButton.Click, AddressOf ResetView
+            AddHandler .MatchedListButton.Click, AddressOf ShowMatchedList
+            AddHandler .UnmatchedListButton.Click, AddressOf ShowUnmatchedList
+            AddHandler .GetMenuItemThree.Click, AddressOf ShowItemsList
+            AddHandler .GetMenuItemTwo.Click, AddressOf ShowIdsList
+            AddHandler .GetButtonOne.Click, AddressOf OnSaveRuleClick
+            AddHandler .SourceTreeView.AfterSelect, AddressOf OnTreeNodeSelected
+            AddHandler .TargetTreeView.AfterSelect, AddressOf SyncNodeSelection
+            ' AppUtilities.UserName must convert to an integer, or CInt throws here. Zero selects
+            ' the restricted setup, and any other value selects the full one.
+            If CInt(AppUtilities.UserName) = 0 Then
+                .SourceComboBox.Enabled = False
+                .TenthLabel.Visible = True
+                .ComboSlot4.Enabled = False
+                .CompressCheckBox.Checked = True
+                .PriorityUpDown.Value = 1
+                .RetryUpDown.Value = 1
+                ' RemoveHandler must name the same methods the form attached. Otherwise nothing is
+                ' detached, and the form's handlers run alongside OnLimitChanged.
+                RemoveHandler .PriorityUpDown.ValueChanged, AddressOf .RaiseUpperToLower
+                RemoveHandler .RetryUpDown.ValueChanged, AddressOf .LowerLowerToUpper
+                AddHandler .PriorityUpDown.ValueChanged, AddressOf OnLimitChanged
+                AddHandler .RetryUpDown.ValueChanged, AddressOf OnLimitChanged
+                .ComboSlot2.Enabled = False
+                ' In this mode the address is fixed, and the combo box is disabled so it cannot be
+                ' changed.
+                .ComboSlot2.Text = "www.baidu.com"
+                .SourceComboBox.Items.Add("通用")
+                .GetFifthCheckBox2.Enabled = False
+                .GetFourthCheckBox.Enabled = False
+            Else
+                ' The full setup offers two sources and adds a checked "淘宝客" root node to the
+                ' category tree.
+                .SourceComboBox.Items.AddRange(New Object() {"通用", "公用"})
+                Dim aa As New TreeNode("淘宝客")
+                aa.Name = "淘宝客"
+                aa.Checked = True
+                .GetFirstTreeView.Nodes.Add(aa)
+            End If
+            ' Index 0 exists in both setups, because each branch above adds at least "通用".
+            .SourceComboBox.SelectedIndex = 0
+            .ModeComboBox.SelectedIndex = 0
+            .TypeComboBox.SelectedIndex = 0
+            ' The combo boxes hold the whole key/value pairs, not only the keys.
+            For Each aa As KeyValuePair(Of String, ApplicationData.ConnectionEntry) In AppData.GetFilters()
+                .ComboSlot8.Items.Add(aa)
+            Next
+            .ComboSlot8.DisplayMember = "Label"
+            If AppData.GetFilters.Count > 0 Then
+                .ComboSlot8.SelectedIndex = 0
+            End If
+            For Each kvp As KeyValuePair(Of String, ApplicationData.Category) In AppData.GetCategories
+                .ComboSlot3.Items.Add(kvp)
+                .SetComboBox2.Items.Add(kvp)
+            Next
+            .ComboSlot3.DisplayMember = "Label"
+            .SetComboBox2.DisplayMember = "Label"
+            If AppData.GetCategories.Count > 0 Then
+                .ComboSlot3.SelectedIndex = 0
+            End If
+            If AppData.GetCategories.Count > 0 Then
+                .SetComboBox2.SelectedIndex = 0
+            End If
+            For Each kvp As KeyValuePair(Of String, ApplicationData.Category) In AppData.GetShopCategories()
+                .ComboSlot4.Items.Add(kvp)
+            Next
+            .ComboSlot4.DisplayMember = "Label"
+            If AppData.GetShopCategories.Count > 0 Then
+                .ComboSlot4.SelectedIndex = 0
+            End If
+            For Each kvp As KeyValuePair(Of String, ApplicationData.CollectSite) In AppData.GetSites
+                .SetComboBox3.Items.Add(kvp)
+                .ComboSlot5.Items.Add(kvp)
+            Next
+            .SetComboBox3.DisplayMember = "Label"
+            .ComboSlot5.DisplayMember = "Label"
+            If AppData.GetSites.Count > 0 Then
+                .SetComboBox3.SelectedIndex = 0
+            End If
+            If AppData.GetSites.Count > 0 Then
+                .ComboSlot5.SelectedIndex = 0
+            End If
+            For Each kvp As KeyValuePair(Of String, ApplicationData.DataBaseInfo) In AppData.GetDataBaseInfos
+                .FirstComboBox.Items.Add(kvp)
+                .ComboSlot7.Items.Add(kvp)
+                .ComboBoxSecond.Items.Add(kvp)
+            Next
+            .FirstComboBox.DisplayMember = "Label"
+            .ComboSlot7.DisplayMember = "Label"
+            .ComboBoxSecond.DisplayMember = "Label"
+            If AppData.GetDataBaseInfos.Count > 0 Then
+                .FirstComboBox.SelectedIndex = 0
+            End If
+            If AppData.GetDataBaseInfos.Count > 0 Then
+                .ComboSlot7.SelectedIndex = 0
+            End If
+            If AppData.GetDataBaseInfos.Count > 0 Then
+                .ComboBoxSecond.SelectedIndex = 0
+            End If
+            .ComboSlot6.Items.AddRange(New String() {"标题敏感词", "内容敏感词"})
+
+            .ComboSlot6.SelectedIndex = 0
+            .SetComboBox1.DisplayMember = "Label"
+            .OptionComboBox.DisplayMember = "Label"
+            .RuleComboBox.DisplayMember = "Label"
+            .SetFirstComboBox2.DisplayMember = "Label"
+            .GetSecondComboBox.DisplayMember = "Label"
+            .GetThirdComboBox.DisplayMember = "Label"
+            ' These three bindings form a loop. Text typed into any of SetComboBox3,
+            ' GetFirstTextBox or MirrorTextBox is carried to the other two. The same holds for the
+            ' SetComboBox2 group below.
+            .GetFirstTextBox.DataBindings.Add("Text", .SetComboBox3, "Text")
+            .MirrorTextBox.DataBindings.Add("Text", .GetFirstTextBox, "Text")
+            .SetComboBox3.DataBindings.Add("Text", .MirrorTextBox, "Text")
+            .GetSecondTextBox2.DataBindings.Add("Text", .SetComboBox2, "Text")
+            .TextBoxThird.DataBindings.Add("Text", .GetSecondTextBox2, "Text")
+            .SetComboBox2.DataBindings.Add("Text", .TextBoxThird, "Text")
+
+            ' Only file names without their extension are listed. Files that differ only by
+            ' extension appear as repeated entries. If the folder is missing, the list stays
+            ' empty.
+            If System.IO.Directory.Exists(Application.StartupPath & "\config\") Then
+                Dim ConfigFile() As String = System.IO.Directory.GetFiles(Application.StartupPath & "\config\", "*.*")
+                ' For an empty folder UBound returns -1, so the loop body never runs.
+                For i As Integer = 0 To UBound(ConfigFile)
+                    .ComboSlot2.Items.Add(Path.GetFileNameWithoutExtension(ConfigFile(i)))
+                Next
+                If ConfigFile.Length > 0 Then
+                    .ComboSlot2.SelectedIndex = 0
+                End If
+            End If
+            If System.IO.Directory.Exists(Application.StartupPath & "\Dic\") Then
+                Dim ConfigFile() As String = System.IO.Directory.GetFiles(Application.StartupPath & "\Dic\", "*.*")
+                For i As Integer = 0 To UBound(ConfigFile)
+                    .ComboSlot1.Items.Add(Path.GetFileNameWithoutExtension(ConfigFile(i)))
+                Next
+                If ConfigFile.Length > 0 Then
+                    .ComboSlot1.SelectedIndex = 0
+                End If
+            End If
+            If System.IO.File.Exists(Application.StartupPath & "\config.txt") Then
+                Dim configstr As String = System.IO.File.ReadAllText(Application.StartupPath & "\config.txt")
+                .GetSeventhTextBox.Text = configstr
+            End If
+
+            ' Tasks can be Nothing here. In that case the grid starts empty.
+            If Not Tasks Is Nothing Then
+                Dim ra As Integer
+                For Each kvp As KeyValuePair(Of String, AcquisitionTask) In Tasks
+                    Dim m As AcquisitionTask = kvp.Value
+                    ' IIf evaluates every argument whatever the condition, so all of these
+                    ' expressions run for each task. The price column shows "未定位" when the range
+                    ' equals Nothing, otherwise "X,Y"; a range of 10 and 50 shows "10,50". For API
+                    ' tasks the page column shows "翻页" when Y is 10, otherwise X. For other tasks
+                    ' it shows "翻页" when the page equals Nothing, otherwise "X,Y"; a page of 1 and
+                    ' 5 shows "1,5".
+                    ra = .SetDataGridView1.Rows.Add(m.GetCaption, m.GetCaseName, m.GetKeyword, IIf(m.GetPriceRange = Nothing, "未定位", m.GetPriceRange.X & "," & m.GetPriceRange.Y), m.GetUrl, IIf(Not m.ApiAcquisition Is Nothing, IIf(m.GetPage.Y = 10, "翻页", m.GetPage.X), IIf(m.GetPage = Nothing, "翻页", m.GetPage.X & "," & m.GetPage.Y)))
+                    ' The row keeps the task object itself, so it can be reached again from the
+                    ' row.
+                    .SetDataGridView1.Rows(ra).Tag = m
+                Next
+            End If
+
+            ' The grid otherwise starts with its first row selected.
+            .SetDataGridView1.ClearSelection()
+            AddHandler .ShowTaskButton.Click, AddressOf ShowSelectedTask
+            .InitializeItemList()
+            .ComboBoxFourth.SelectedIndex = 0
+            .GetThirdComboBox2.SelectedIndex = 0
+            .TemporaryControl.Dispose()
+        End With
+    End Sub
+
+#Region "右上工具栏"
+    '//////////////////////////////////////////////////////////////////////////////////
+    '上面工具栏切换按钮
+
+    Private Sub OnNewsButtonClick(ByVal e As Object, ByVal s As EventArgs)
+
+        ShowOnlyPanel(CType(GetCollectTaskGroup(), Control))
+        GetCollectTaskButton().Image = CType(GetMainForm().bg_cj, Image)
+
+
+    End Sub
+    Private Sub OnAccountClick(ByVal e As Object, ByVal s As EventArgs)
+        ' A value above zero unlocks the browser panels. They are built on first use only.
+        If CInt(AppUtilities.UserName) > 0 Then
+            If GetViewCollectGroup() Is Nothing Then
+                BuildBrowserPanels()
+            End If
+            ShowOnlyPanel(CType(GetViewCollectGroup(), Control))
+
+            GetViewCollectButton().Image = CType(GetMainForm().bg_ck, Image)
+
+        Else
+            If MessageBox.Show("你的授权不支持本服务，是否立即开通授权？", "温馨提示", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = Windows.Forms.DialogResult.Yes Then
+                Process.Start("http://www.vendor.example")
+            End If
+        End If
+
+
+    End Sub
+    Private Sub OnLinkClick(ByVal e As Object, ByVal s As EventArgs)
+        ' Here e carries the sender, so the button is identified by reference.
+        If e Is GetOfficialSiteButton() Then
+            Process.Start("http://www.software-site.example/software")
+        ElseIf (e Is GetVideoTutorialButton()) Then
+            Process.Start("http://blog.tutorial.example")
+        End If
+    End Sub
+
+    Private Sub OnAboutClick(ByVal e As Object, ByVal s As EventArgs)
+
+        GetMainForm().ShowAbout()
+
+    End Sub
+    Private Sub OnHelpFileClick(ByVal e As Object, ByVal s As EventArgs)
+
+        ' A separator is added only when StartupPath does not already end with one. "C:\App"
+        ' becomes "C:\App\taobao.chm", and "C:\App\" gives the same result.
+        Dim helpFile As String = Application.StartupPath & IIf(Application.StartupPath.Substring(Application.StartupPath.Length - 1, 1) <> Path.DirectorySeparatorChar, Path.DirectorySeparatorChar, String.Empty) & "taobao.chm"
+        If System.IO.File.Exists(helpFile) Then
+            Process.Start(helpFile)
+        Else
+            MessageBox.Show("教学文件不存在，正在转到官网教学...")
+            Process.Start("http://www.vendor.example/dist/")
+        End If
+
+
+    End Sub
+    Private Sub OnToolClick(ByVal e As Object, ByVal s As EventArgs)
+
+        ' This guard keeps a second panel from being added, and every handler from being attached
+        ' twice.
+        If GetTaskManageGroup() Is Nothing Then
+            InitializeMainWindow()
+        End If
+
+        ShowOnlyPanel(CType(GetTaskManageGroup(), Control))
+        GetTaskManageButton().Image = CType(GetMainForm().bg_rw, Image)
+
+
+    End Sub
+
+    ''' <summary>
+    ''' All three groups are hidden and their buttons reset to the default images before e is shown.
+    ''' Callers therefore set the active button image after this call; setting it before would be
+    ''' overwritten.
+    ''' </summary>
+    Public Sub ShowOnlyPanel(ByVal e As Control)
+        If Not GetCollectTaskGroup() Is Nothing Then
+            GetCollectTaskGroup().Hide()
+            GetCollectTaskButton().Image = CType(GetMainForm().News, Image)
+        End If
+        If Not GetViewCollectGroup() Is Nothing Then
+            GetViewCollectGroup().Hide()
+            GetViewCollectButton().Image = CType(GetMainForm().library, Image)
+        End If
+        If Not GetTaskManageGroup() Is Nothing Then
+            GetTaskManageGroup().Hide()
+            GetTaskManageButton().Image = CType(GetMainForm().Cog, Image)
+        End If
+        e.Show()
+    End Sub
+
+#Region "右下角"
+    Private Sub OnChangePasswordClick(ByVal e As Object, ByVal s As EventArgs)
+        Try
+            Dim jm = New 修改密码
+
+
+            ' The password is the text after the first "文件授权码" in ServerName. If that marker is
+            ' absent, index 1 does not exist. The exception lands in the Catch, and the dialog is
+            ' not shown.
+            jm.Pwd = Split(AppUtilities.ServerName, "文件授权码")(1)
+            jm.Client = GetMainForm().Client
+            ' Each opening subscribes this dialog's handlers to the form's result events.
+            AddHandler GetMainForm().ResetPasswordOk, AddressOf jm.ResetOk
+            AddHandler GetMainForm().ResetPasswordErr, AddressOf jm.ResetErr
+            jm.Show()
+        Catch ex As Exception
+
+
+        End Try
+    End Sub
+    Private Sub OnWebsiteClick(ByVal e As Object, ByVal s As EventArgs)
+
+        Process.Start("http://www.vendor.example")
+
+    End Sub
+#End Region
+#End Region
+
+End Module

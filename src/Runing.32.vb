@@ -1,0 +1,593 @@
+Partial Public Module Runing
+
+    ''' <summary>
+    ''' 填充采集条件
+    ''' </summary>
+    Private Sub OnDatabaseSelected(ByVal sender As Object, ByVal e As EventArgs)
+
+        ' The rules group follows the check box even when the method stops early below.
+        GetTaskManageGroup().RulesGroupBox.Enabled = GetTaskManageGroup().UseRules.Checked
+
+        If Not GetTaskManageGroup().UseRules.Checked Then
+            Exit Sub
+        End If
+
+        ' An existing filter value is kept; the query runs only when the box is empty.
+        If GetTaskManageGroup().filterValue.Text.Length > 0 Then
+            Exit Sub
+        End If
+
+        ' A negative index means no database entry is selected. Stopping here avoids casting a
+        ' missing SelectedItem.
+        If GetTaskManageGroup().FiltercomboBox.SelectedIndex < 0 Then
+            MessageBox.Show("未选择栏目分类 及 选择分类字段。", "Error", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Exit Sub
+        End If
+
+        ' Filter items are KeyValuePair(Of String, DataBaseInfo); any other item type fails this
+        ' cast.
+        Dim kv = CType(GetTaskManageGroup().FiltercomboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo))
+        Dim Database = kv.Value
+        ' The table name is the prefix plus "category" in brackets. A prefix of "shop_" gives
+        ' [shop_category].
+        Dim Sql As String = "SELECT Distinct category FROM [" & Database.TablePrefix & "category]"
+        Dim ErrMessage As String = String.Empty
+        ' An empty ErrMessage is taken as a successful query.
+        Dim dt = AppUtilities.QueryTable(Database.ConnStr, Sql, ErrMessage)
+        If ErrMessage.Length = 0 Then
+
+            _lastQueryResult = dt.Select("category=' '")(0)("categoryid").ToString
+
+            GetTaskManageGroup().filterValue.Tag = _lastQueryResult
+
+            GetTaskManageGroup().filterValue.Text = _lastQueryResult
+
+        Else
+
+            MessageBox.Show("读取栏目分类发生错误", "Error", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+
+        End If
+
+    End Sub
+
+
+    ''' <summary>
+    ''' Loads a saved result file and renders successful records, then error records, as HTML.
+    ''' Nothing changes when the dialog is cancelled or LoadFromXml returns False.
+    ''' </summary>
+    Private Sub OnOpenResultFile(ByVal sender As Object, ByVal e As System.EventArgs)
+
+        If GetOpenFileDialog().ShowDialog = DialogResult.OK Then
+
+            Dim tmp As New AcquisitionResult(Nothing)
+            If tmp.LoadFromXml(GetOpenFileDialog().FileName) Then
+
+                Dim HtmlWrap As String = ""
+                Dim HtmlLi As String = ""
+                Dim HtmlRateTip As String = ""
+                Dim RateTip As String = "data-kf=""{%Rate%}"" data-kourl=""{%DefaultUrl%}"" data-ConfigDom=""{%ConfigDom%}""  ><br/>推广网站<br/>"
+                Dim HtmlThree As String = ""
+                Dim HtmlLiEnd As String = ""
+                Dim ObjectString As String = "onclick=""javascript:void(0)"" data-kg=""""" & _
+                                             " data-kd=""{%TimeStamp%}"" data-index=""{%Index%}" & _
+                                             """ data-dsrid=""""" & _
+                                             " data-type=""{%DataType%}"" data-key=""{%NID%}""" & _
+                                             " data-catid=""{%CatID%}"" data-state=""{%Mark%}"""
+                Dim sTipHtml() As String = New String() {"", ""}
+                Dim ContentString = String.Empty
+
+                ' k runs on across both loops, so error records continue the numbering after the
+                ' successful ones. With 5 records and 2 error records the indexes are 0 to 6,
+                ' which matches the item order in FillRecordList.
+                Dim k As Integer = 0 '循环圈数
+
+                For index As Integer = 0 To tmp.Records.Count - 1
+
+                    ' The first Replace uses up every {%Index%} in the template, so the later
+                    ' Replace with k only reaches placeholders that sTipHtml(0) itself contains.
+                    ' The picture address is preferred over the picture URL, and the shop link is
+                    ' used when the item link is empty.
+                    ContentString &= HtmlLi.Replace("{%Index%}", sTipHtml(0)) _
+                        .Replace("{%DefaultUrl%}", EncodeHtml(IIf(tmp.Records(index).GetPicAddress().Length > 0, tmp.Records(index).GetPicAddress(), tmp.Records(index).GetPicUrl()))) _
+                        .Replace("{%Iids%}", EncodeHtml(tmp.Records(index).GetTitle())) _
+                        .Replace("{%TimeStamp%}", EncodeHtml(tmp.Records(index).GetTag())) _
+                        .Replace("{%NID%}", EncodeHtml(tmp.Records(index).GetPrice())) _
+                        .Replace("{%DataType%}", EncodeHtml(tmp.Records(index).GetSynopsis())) _
+                        .Replace("{%CatID%}", EncodeHtml(IIf(tmp.Records(index).GetLink().Length = 0, tmp.Records(index).GetShopLink(), tmp.Records(index).GetLink()))) _
+                        .Replace("{%Mark%}", tmp.Records(index).GetAcquisitionInfo().ToString) _
+                        .Replace("{%Index%}", k)
+
+                    ' Records without Rates get no rate block and no HtmlThree closing part.
+                    If tmp.Records(index).Rates IsNot Nothing Then
+
+                        ' {%length%} receives the full Rates count, not the number of rates
+                        ' actually written.
+                        ContentString &= HtmlRateTip.Replace("{%Index%}", k).Replace("{%length%}", tmp.Records(index).Rates.Count)
+
+                        For rateIndex As Integer = 0 To tmp.Records(index).Rates.Count - 1
+
+                            ContentString &= RateTip.Replace("{%Rate%}", EncodeHtml(tmp.Records(index).Rates(rateIndex).Score)) _
+                                .Replace("{%ConfigDom%}", EncodeHtml(tmp.Records(index).Rates(rateIndex).Nick)) _
+                                .Replace("{%DefaultUrl%}", EncodeHtml(tmp.Records(index).Rates(rateIndex).Content)) _
+                                .Replace("{%PromoTag%}", EncodeHtml(tmp.Records(index).Rates(rateIndex).Date)) _
+                                .Replace("{%ReplaceTag%}", EncodeHtml(tmp.Records(index).Rates(rateIndex).Reply)) _
+                                .Replace("{%RegexSign%}", EncodeHtml(tmp.Records(index).Rates(rateIndex).ReplyDate))
+
+                            ' Stops once index 9 has been appended, so at most ten rates are
+                            ' written. A record with 25 rates writes 10.
+                            If rateIndex = 9 Then Exit For
+                        Next
+                        ContentString &= HtmlThree
+
+                    End If
+
+                    ContentString &= HtmlLiEnd
+                    k += 1
+                Next
+
+                ' Error records use sTipHtml(1) and have no shop link fallback.
+                For index As Integer = 0 To tmp.ErrRecords.Count - 1
+
+                    ContentString &= HtmlLi.Replace("{%Index%}", sTipHtml(1)) _
+                        .Replace("{%DefaultUrl%}", EncodeHtml(IIf(tmp.ErrRecords(index).GetPicAddress().Length > 0, tmp.ErrRecords(index).GetPicAddress(), tmp.ErrRecords(index).GetPicUrl()))) _
+                        .Replace("{%Iids%}", EncodeHtml(tmp.ErrRecords(index).GetTitle())) _
+                        .Replace("{%TimeStamp%}", EncodeHtml(tmp.ErrRecords(index).GetTag())) _
+                        .Replace("{%NID%}", EncodeHtml(tmp.ErrRecords(index).GetPrice())) _
+                        .Replace("{%DataType%}", EncodeHtml(tmp.ErrRecords(index).GetSynopsis())) _
+                        .Replace("{%CatID%}", EncodeHtml(tmp.ErrRecords(index).GetLink())) _
+                        .Replace("{%Mark%}", tmp.ErrRecords(index).GetAcquisitionInfo().ToString) _
+                        .Replace("{%Index%}", k)
+
+                    If tmp.ErrRecords(index).Rates IsNot Nothing Then
+                        ContentString &= HtmlRateTip.Replace("{%Index%}", k).Replace("{%length%}", tmp.ErrRecords(index).Rates.Count)
+                        For rateIndex As Integer = 0 To tmp.ErrRecords(index).Rates.Count - 1
+                            ContentString &= RateTip.Replace("{%Rate%}", EncodeHtml(tmp.ErrRecords(index).Rates(rateIndex).Score)) _
+                                .Replace("{%ConfigDom%}", EncodeHtml(tmp.ErrRecords(index).Rates(rateIndex).Nick)) _
+                                .Replace("{%DefaultUrl%}", EncodeHtml(tmp.ErrRecords(index).Rates(rateIndex).Content)) _
+                                .Replace("{%PromoTag%}", EncodeHtml(tmp.ErrRecords(index).Rates(rateIndex).Date)) _
+                                .Replace("{%ReplaceTag%}", EncodeHtml(tmp.ErrRecords(index).Rates(rateIndex).Reply)) _
+                                .Replace("{%RegexSign%}", EncodeHtml(tmp.ErrRecords(index).Rates(rateIndex).ReplyDate))
+                            If rateIndex > 9 Then Exit For
+                        Next
+                        ContentString &= HtmlThree
+
+                    End If
+
+                    ContentString &= HtmlLiEnd
+                    k += 1
+
+                Next
+
+                ' HtmlWrap is placed both before and after the content.
+                Dim strtmp As String = HtmlWrap & ContentString & HtmlWrap
+                GetViewCollectBrowser().DocumentText = strtmp
+                GetCloseButton().Enabled = True
+
+                ' Repair is offered only when error records exist.
+                GetRepairButton().Enabled = tmp.ErrRecords.Count > 0
+
+                ShowResultSummary(tmp)
+
+            End If
+
+        End If
+
+    End Sub
+
+    ''' <summary>
+    ''' Convert.ToString turns Nothing into an empty string, so missing fields encode to "".
+    ''' Encoding lets values sit inside quoted attributes; a"b becomes a&amp;quot;b.
+    ''' </summary>
+    Private Function EncodeHtml(ByVal value As Object) As String
+
+        Return System.Net.WebUtility.HtmlEncode(Convert.ToString(value))
+
+    End Function
+
+    ''' <summary>
+    ''' Disposes the summary controls, blanks the browser and drops the panel's reference to the
+    ''' loaded result.
+    ''' </summary>
+    Private Sub OnClearResultClick(ByVal sender As Object, ByVal e As System.EventArgs)
+
+        GetCloseButton().Enabled = False
+
+        ClearControls(GetViewCollectInfoPanel())
+
+        GetViewCollectBrowser().DocumentText = Nothing
+
+        GetViewCollectInfoPanel().Tag = Nothing
+
+    End Sub
+
+    ''' <summary>
+    ''' Stores the result in the panel's Tag, then rebuilds five 20-pixel summary rows plus the
+    ''' record list and filter combo.
+    ''' </summary>
+    Private Sub ShowResultSummary(ByVal e As AcquisitionResult)
+
+        GetViewCollectInfoPanel().Tag = e
+
+        ' Old controls are disposed before the new ones are added.
+        ClearControls(GetViewCollectInfoPanel())
+
+        Dim lblws As New Label With {.AutoSize = False, _
+                                     .Size = New Size(GetViewCollectInfoPanel().Width, 20), _
+                                     .Text = "    采集网址：" & e.Website, _
+                                     .Margin = New Padding(0), _
+                                     .TextAlign = ContentAlignment.MiddleLeft}
+
+        GetViewCollectInfoPanel().Controls.Add(lblws)
+
+        lblws = New Label With {.AutoSize = False, _
+                                     .Size = New Size(GetViewCollectInfoPanel().Width, 20), _
+                                     .Text = "    采集名称：" & e.CaseName, _
+                                     .Margin = New Padding(0), _
+                                     .TextAlign = ContentAlignment.MiddleLeft}
+
+        GetViewCollectInfoPanel().Controls.Add(lblws)
+
+        lblws = New Label With {.AutoSize = False, _
+                                     .Size = New Size(GetViewCollectInfoPanel().Width, 20), _
+                                     .Text = "    采集时间：" & Format(e.AcqTime, "yyyy-MM-dd HH时mm分ss秒"), _
+                                     .Margin = New Padding(0), _
+                                     .TextAlign = ContentAlignment.MiddleLeft}
+
+        GetViewCollectInfoPanel().Controls.Add(lblws)
+
+        lblws = New Label With {.AutoSize = False, _
+                                     .Size = New Size(GetViewCollectInfoPanel().Width, 20), _
+                                     .Text = "    成功记录：" & e.Records.Count & "条", _
+                                     .Margin = New Padding(0), _
+                                     .TextAlign = ContentAlignment.MiddleLeft}
+
+        GetViewCollectInfoPanel().Controls.Add(lblws)
+
+        lblws = New Label With {.AutoSize = False, _
+                                     .Size = New Size(GetViewCollectInfoPanel().Width, 20), _
+                                     .Text = "    异常提示：" & e.ErrRecords.Count & "条", _
+                                     .Margin = New Padding(0), _
+                                     .TextAlign = ContentAlignment.MiddleLeft}
+
+        GetViewCollectInfoPanel().Controls.Add(lblws)
+
+        Dim lblzj As New GroupBox With {.Size = New Size(GetViewCollectInfoPanel().Width - 3, 352), _
+                                        .Margin = New Padding(0)}
+        GetViewCollectInfoPanel().Controls.Add(lblzj)
+
+        Dim chklist As New CheckedListBox With {.Dock = DockStyle.Fill}
+
+        lblzj.Controls.Add(chklist)
+
+        FillRecordList(e, chklist)
+
+        AddHandler chklist.SelectedIndexChanged, AddressOf OnRecordListSelectionChanged
+
+        ' This panel is added after the filled list, and docking handles the higher index first.
+        ' That lets the panel claim the top 22 pixels before the list fills the rest.
+        Dim lblss As New Panel With {.Dock = DockStyle.Top, _
+                                     .Height = 22}
+
+        lblzj.Controls.Add(lblss)
+
+        Dim lblcomboBox As New ComboBox With {.Width = 74, _
+                                              .DropDownStyle = ComboBoxStyle.DropDownList}
+        ' "全部" is always the first entry. Each status option is added at most once, and only when
+        ' at least one record has that status.
+        lblcomboBox.Items.Add("全部")
+
+        For i As Integer = 0 To e.Records.Count - 1
+
+            If e.Records(i).GetAcquisitionInfo() = AcquisitionResult.AcquisitionErrInfo.已上传 Then
+
+                lblcomboBox.Items.Add("已上传")
+
+                Exit For
+
+            End If
+        Next
+
+        For i As Integer = 0 To e.Records.Count - 1
+
+            If e.Records(i).GetAcquisitionInfo() = AcquisitionResult.AcquisitionErrInfo.采集完成 Then
+
+                lblcomboBox.Items.Add("未上传")
+
+                Exit For
+
+            End If
+        Next
+
+        ' The error option appears only when error records exist.
+        If e.ErrRecords.Count > 0 Then
+            lblcomboBox.Items.Add("错误信息")
+        End If
+
+        lblss.Controls.Add(lblcomboBox)
+
+        ' The combo's Tag carries the list it filters.
+        lblcomboBox.Tag = chklist
+
+        ' The selection is set before the handler is attached, so the initial "全部" choice does not
+        ' fire FilterComboSelected.
+        lblcomboBox.SelectedIndex = 0
+
+        AddHandler lblcomboBox.SelectedIndexChanged, AddressOf FilterComboSelected
+
+    End Sub
+
+    ''' <summary>
+    ''' Dispose also removes the control from its parent, so index 0 moves on to the next child and
+    ''' the loop ends once the collection is empty. Children are cleared depth first, before their
+    ''' parent is disposed.
+    ''' </summary>
+    Private Sub ClearControls(ByVal e As Control)
+
+        Do While e.Controls.Count <> 0
+            If e.Controls(0).Controls.Count > 0 Then
+                ClearControls(e.Controls(0))
+            End If
+            e.Controls(0).Dispose()
+        Loop
+
+    End Sub
+
+    ''' <summary>
+    ''' Records are added before error records so that a list index equals the k index written into
+    ''' the HTML.
+    ''' </summary>
+    Private Sub FillRecordList(ByVal e As AcquisitionResult, ByVal chklist As CheckedListBox)
+
+        chklist.Items.Clear()
+
+        For i As Integer = 0 To e.Records.Count - 1
+
+            chklist.Items.Add(e.Records(i).GetTitle())
+
+        Next
+
+        For i As Integer = 0 To e.ErrRecords.Count - 1
+
+            chklist.Items.Add(e.ErrRecords(i).GetTitle())
+
+        Next
+
+    End Sub
+
+    ''' <summary>
+    ''' DataType holds semicolon-separated key=value pairs, and the first four are read in order:
+    ''' type, separator, suffix, password. Each value is the text after the first "=" up to any
+    ''' further "=". For "a=1;b=2;c=3;d=4" the boxes get 1, 2, 3 and 4.
+    ''' </summary>
+    Private Sub BuildUpRuleEditors(ByVal e As Control, ByVal upin As UpRules)
+
+        Dim DataTypeLabel As New Label
+        With DataTypeLabel
+            .AutoSize = True
+            .Text = "数据类型："
+            .Location = New Point(6, 3)
+        End With
+        e.Controls.Add(DataTypeLabel)
+
+        Dim str As String = upin.DataType  '获取数据类型
+
+        Dim DataTypeText As New TextBox
+        With DataTypeText
+            .Width = 75
+            .Location = New Point(53, 0)
+            .Text = str.Split(";"c)(0).Split("="c)(1)
+        End With
+        e.Controls.Add(DataTypeText)
+
+        DataTypeLabel = New Label
+        With DataTypeLabel
+            .AutoSize = True
+            .Text = "分隔符："
+            .Location = New Point(6, DataTypeLabel.Bottom + 11)
+        End With
+        e.Controls.Add(DataTypeLabel)
+
+        DataTypeText = New TextBox
+        With DataTypeText
+            .Width = 75
+            .Location = New Point(53, DataTypeText.Bottom + 2)
+            .Text = str.Split(";"c)(1).Split("="c)(1)
+        End With
+        e.Controls.Add(DataTypeText)
+
+        DataTypeLabel = New Label
+        With DataTypeLabel
+            .AutoSize = True
+            .Text = "后缀："
+            .Location = New Point(6, DataTypeLabel.Bottom + 11)
+        End With
+        e.Controls.Add(DataTypeLabel)
+
+        DataTypeText = New TextBox
+        With DataTypeText
+            .Width = 75
+            .Location = New Point(53, DataTypeText.Bottom + 2)
+            .Text = str.Split(";"c)(2).Split("="c)(1)
+        End With
+        e.Controls.Add(DataTypeText)
+
+        DataTypeLabel = New Label
+        With DataTypeLabel
+            .AutoSize = True
+            .Text = "密码："
+            .Location = New Point(6, DataTypeLabel.Bottom + 11)
+        End With
+        e.Controls.Add(DataTypeLabel)
+
+        DataTypeText = New TextBox
+        With DataTypeText
+            .Width = 75
+            .Location = New Point(53, DataTypeText.Bottom + 2)
+            .Text = str.Split(";"c)(3).Split("="c)(1)
+            .PasswordChar = "-"c
+        End With
+        e.Controls.Add(DataTypeText)
+
+        DataTypeLabel = New Label
+        With DataTypeLabel
+            .AutoSize = True
+            .Text = "图片路径："
+            .Location = New Point(6, DataTypeLabel.Bottom + 11)
+        End With
+        e.Controls.Add(DataTypeLabel)
+
+        DataTypeText = New TextBox
+        With DataTypeText
+            .Width = 75
+            .Location = New Point(53, DataTypeText.Bottom + 2)
+            .Text = upin.UploadUrl.Split("="c)(1)
+        End With
+        e.Controls.Add(DataTypeText)
+
+        DataTypeLabel = New Label
+        With DataTypeLabel
+            .AutoSize = True
+            .Text = "文件名："
+            .Location = New Point(6, DataTypeLabel.Bottom + 11)
+        End With
+        e.Controls.Add(DataTypeLabel)
+
+        DataTypeText = New TextBox
+        With DataTypeText
+            .Width = 75
+            .Location = New Point(53, DataTypeText.Bottom + 2)
+            .Text = upin.SaveName.Split("="c)(1)
+        End With
+        e.Controls.Add(DataTypeText)
+
+        DataTypeLabel = New Label
+        With DataTypeLabel
+            .AutoSize = True
+            .Text = "文件类型："
+            .Location = New Point(6, DataTypeLabel.Bottom + 11)
+        End With
+        e.Controls.Add(DataTypeLabel)
+
+        Dim combobox As New ComboBox
+        With combobox
+            .DropDownStyle = ComboBoxStyle.DropDownList
+            .Location = New Point(53, DataTypeText.Bottom + 2)
+            .Width = 75
+        End With
+
+        combobox.Items.AddRange(New String() {"JPEG", "BMP"})
+        ' The text after "=" is used as an index into the list just added. 0 selects JPEG and 1
+        ' selects BMP, so "x=1" selects BMP.
+        combobox.SelectedIndex = upin.ImageType.Split("="c)(1)
+
+        e.Controls.Add(combobox)
+
+        ' The watermark fields below start enabled only when WaterMarket is set.
+        Dim cbx As New CheckBox() With {.AutoSize = True, .Text = "水印", .Location = New Point(6, DataTypeLabel.Bottom + 11), .Checked = upin.WaterMarket}
+
+        e.Controls.Add(cbx)
+
+        ' Collects the four watermark text boxes. The check box's Tag carries them for
+        ' ToggleControlsEnabled.
+        Dim pnitems As New List(Of Control)
+
+        DataTypeLabel = New Label
+        With DataTypeLabel
+            .AutoSize = True
+            .Text = "文本："
+            .Location = New Point(6, cbx.Bottom + 9)
+        End With
+        e.Controls.Add(DataTypeLabel)
+
+        DataTypeText = New TextBox
+        With DataTypeText
+            .Width = 75
+            .Location = New Point(53, cbx.Bottom + 4)
+            .Text = upin.WaterText
+            .Enabled = cbx.Checked
+        End With
+
+        e.Controls.Add(DataTypeText)
+
+        pnitems.Add(DataTypeText)
+
+        DataTypeLabel = New Label
+        With DataTypeLabel
+            .AutoSize = True
+            .Text = "后缀："
+            .Location = New Point(6, DataTypeLabel.Bottom + 11)
+        End With
+        e.Controls.Add(DataTypeLabel)
+
+        DataTypeText = New TextBox
+        With DataTypeText
+            .Width = 75
+            .Location = New Point(53, DataTypeText.Bottom + 2)
+            .Text = upin.WaterFileName
+            .Enabled = cbx.Checked
+        End With
+        e.Controls.Add(DataTypeText)
+
+        pnitems.Add(DataTypeText)
+
+        DataTypeLabel = New Label
+        With DataTypeLabel
+            .AutoSize = True
+            .Text = "密码："
+            .Location = New Point(6, DataTypeLabel.Bottom + 11)
+        End With
+        e.Controls.Add(DataTypeLabel)
+
+        DataTypeText = New TextBox
+        With DataTypeText
+            .Width = 75
+            .Location = New Point(53, DataTypeText.Bottom + 2)
+            .Text = upin.WaterPass
+            .PasswordChar = "-"c
+            .Enabled = cbx.Checked
+        End With
+
+        e.Controls.Add(DataTypeText)
+
+        pnitems.Add(DataTypeText)
+
+        DataTypeLabel = New Label
+        With DataTypeLabel
+            .AutoSize = True
+            .Text = "透明度："
+            .Location = New Point(6, DataTypeLabel.Bottom + 11)
+        End With
+        e.Controls.Add(DataTypeLabel)
+
+        DataTypeText = New TextBox
+        With DataTypeText
+            .Width = 75
+            .Location = New Point(53, DataTypeText.Bottom + 2)
+            .Text = upin.WaterPath
+            .Enabled = cbx.Checked
+        End With
+
+        e.Controls.Add(DataTypeText)
+
+        pnitems.Add(DataTypeText)
+
+        cbx.Tag = pnitems
+
+        ' Attached after Checked and Enabled are set, so building the editors does not trigger a
+        ' toggle.
+        AddHandler cbx.CheckedChanged, AddressOf ToggleControlsEnabled
+
+    End Sub
+
+    ''' <summary>
+    ''' Scrolls the browser to the element whose id is the selected list index. This relies on the
+    ''' list order (records, then error records) matching the k numbering used in the HTML.
+    ''' </summary>
+    Private Sub OnRecordListSelectionChanged(ByVal sender As Object, ByVal e As EventArgs)
+
+        Dim cbx As CheckedListBox = CType(sender, CheckedListBox)
+        GetViewCollectBrowser().Document.Window.ScrollTo(0, GetViewCollectBrowser().Document.GetElementById(cbx.SelectedIndex).OffsetRectangle.Top)
+
+    End Sub
+
+End Module

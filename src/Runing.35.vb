@@ -1,0 +1,770 @@
+Imports System.Threading
+Imports System.IO
+Imports System.Xml
+Partial Public Module Runing
+    Partial Public NotInheritable Class AcquisitionResult
+        ''' <summary>
+        ''' Writes this result as one encrypted XML file and then tells the task. Any exception is
+        ''' caught here, so a failed export returns normally. In that case no file is written and
+        ''' WriteResultFile is not called.
+        ''' </summary>
+        Public Sub ExportRecordsToFile(ByVal e As AcquisitionTask)
+            Try
+                Dim xmldoc As XmlDocument = BuildResultDocument(Me)
+                For Each str As Record In Me.Records
+                    ' A record that also appears in ErrRecords is left out of Records and written
+                    ' only under ErrRecords. Record does not override Equals, so Contains matches
+                    ' the same instance, not equal field values.
+                    If Me.ErrRecords.Contains(str) Then
+                    Else
+                        Dim c As XmlNode = BuildRecordNode(xmldoc, str)
+                        xmldoc("document")("Records").AppendChild(c)
+                    End If
+                Next
+                ' Every error record is written, including ones that never appeared in Records.
+                For Each str As Record In Me.ErrRecords
+                    Dim c As XmlNode = BuildRecordNode(xmldoc, str)
+                    xmldoc("document")("ErrRecords").AppendChild(c)
+                Next
+                ' Tags are optional. With no TagSet or no TagMap, the Keyword element stays empty.
+                If Not Me.Tags Is Nothing AndAlso Not Me.Tags.TagMap Is Nothing Then
+                    Dim taglem As XmlElement = xmldoc.CreateElement("Keyword")
+                    taglem.InnerText = Me.Tags.TagText
+                    ' This is the Keyword node that BuildResultDocument created. The tag text goes
+                    ' in a nested Keyword element, followed by one Tag per map entry in the
+                    ' dictionary's enumeration order.
+                    Dim t As XmlNode = xmldoc("document")("Keyword")
+                    t.AppendChild(taglem)
+                    For Each str As KeyValuePair(Of String, AcquisitionTag) In Me.Tags.TagMap
+                        Dim l As XmlElement = xmldoc.CreateElement("Tag")
+
+                        taglem = xmldoc.CreateElement("word")
+                        taglem.InnerText = str.Value.Label
+                        l.AppendChild(taglem)
+
+                        taglem = xmldoc.CreateElement("value")
+                        taglem.InnerText = str.Value.Count
+                        l.AppendChild(taglem)
+                        t.AppendChild(l)
+                    Next
+                End If
+
+                ' The path is built only once per result. Later exports of the same result
+                ' overwrite that file rather than creating a new one.
+                If FileAdd.Length = 0 Then
+                    Dim fold As String = e.GetDataLocation()
+                    Dim filename As String = e.GetCaseName()
+                    ' GetInvalidPathChars does not include '/', so slashes survive this loop and
+                    ' are handled on the next step.
+                    Dim c() As Char = Path.GetInvalidPathChars
+                    For i As Integer = 0 To c.Length - 1
+                        filename = filename.Replace(c(i), "")
+                    Next
+                    ' Turning '/' into '-' keeps a case name such as "a/b" from being read as a
+                    ' subfolder.
+                    filename = filename.Replace("/"c, "-"c)
+
+                    ' The data location must be non-empty, because Substring(fold.Length - 1, 1)
+                    ' needs at least one character. A separator is added only if the folder lacks
+                    ' one. The date and the case name are joined with nothing between them. For
+                    ' example, "D:\data" and case "a/b" give "D:\data\" + yyyy-MM-dd + "a-b.xml".
+                    FileAdd = fold & IIf(fold.Substring(fold.Length - 1, 1) <> System.IO.Path.DirectorySeparatorChar, System.IO.Path.DirectorySeparatorChar, String.Empty) & Format(Date.Now, "yyyy-MM-dd") & filename & ".xml"
+                End If
+                ' The file holds the encrypted text, not readable XML, so readers must decrypt
+                ' with the same ConfigKey.
+                AppUtilities.EncryptToFile(xmldoc.OuterXml, FileAdd, AppUtilities.ConfigKey)
+                ' This runs only after the encrypted write has succeeded.
+                e.WriteResultFile()
+            Catch ex As Exception
+            End Try
+        End Sub
+        ''' <summary>
+        ''' Builds one Record element. Empty string fields produce empty elements rather than
+        ''' missing ones. The child order here is the order in the file.
+        ''' </summary>
+        Public Function BuildRecordNode(ByVal doc As XmlDocument, ByVal e As Record) As XmlNode
+            Dim Record1 As XmlNode = doc.CreateNode(XmlNodeType.Element, "Record", String.Empty)
+            '会员名
+            Dim ltemp As XmlElement = doc.CreateElement("Nick")
+            ltemp.InnerText = e.GetNick()
+            Record1.AppendChild(ltemp)
+
+            '发布时间
+            ltemp = doc.CreateElement("Sendate")
+            ltemp.InnerText = e.GetSendDate()
+            Record1.AppendChild(ltemp)
+
+            '标题
+            ltemp = doc.CreateElement("Title")
+            ltemp.InnerText = e.GetTitle()
+            Record1.AppendChild(ltemp)
+
+            '图片地址URL
+            ltemp = doc.CreateElement("PicUrl")
+            ltemp.InnerText = e.GetPicUrl()
+            Record1.AppendChild(ltemp)
+
+            '图片在本地的完整路径
+            ltemp = doc.CreateElement("PicAddress")
+            ltemp.InnerText = e.GetPicAddress()
+            Record1.AppendChild(ltemp)
+
+            '图片的略缩图在本地的完整路径
+            ltemp = doc.CreateElement("LitPicAddress")
+            ltemp.InnerText = e.GetLitPicAddress()
+            Record1.AppendChild(ltemp)
+
+            '图片在FTP中的地址
+            ltemp = doc.CreateElement("PicFtpUrl")
+            ltemp.InnerText = e.GetPicFtpUrl()
+            Record1.AppendChild(ltemp)
+
+            '采集来源的完整链接
+            ltemp = doc.CreateElement("Link")
+            ltemp.InnerText = e.GetLink()
+            Record1.AppendChild(ltemp)
+
+            '商品价格
+            ltemp = doc.CreateElement("Price")
+            ' The Single price becomes text through VB's implicit conversion, which uses the
+            ' current culture. The decimal separator can therefore differ between machines.
+            ltemp.InnerText = e.GetPrice()
+            Record1.AppendChild(ltemp)
+
+            '物品编号
+            ltemp = doc.CreateElement("Id")
+            ltemp.InnerText = e.GetId()
+            Record1.AppendChild(ltemp)
+
+            '店主名
+            ltemp = doc.CreateElement("ShopNick")
+            ltemp.InnerText = e.GetShopNick()
+            Record1.AppendChild(ltemp)
+
+            '店铺地址
+            ltemp = doc.CreateElement("ShopLink")
+            ltemp.InnerText = e.GetShopLink()
+            Record1.AppendChild(ltemp)
+
+            '店铺标题
+            ltemp = doc.CreateElement("ShopTitle")
+            ltemp.InnerText = e.GetShopTitle()
+            Record1.AppendChild(ltemp)
+
+            '店铺简介
+            ltemp = doc.CreateElement("ShopDesc")
+            ltemp.InnerText = e.GetShopDesc()
+            Record1.AppendChild(ltemp)
+
+            '店铺图片
+            ltemp = doc.CreateElement("ShopPicPath")
+            ltemp.InnerText = e.GetShopPicPath()
+            Record1.AppendChild(ltemp)
+
+            ltemp = doc.CreateElement("OnSale")
+            ' CInt on a Boolean in VB gives -1 for True and 0 for False, so an on-sale item is
+            ' written as "-1".
+            ltemp.InnerText = CInt(e.IsOnSale())
+            Record1.AppendChild(ltemp)
+
+            '采集来源的内容摘要
+            ltemp = doc.CreateElement("Synopsis")
+            ltemp.InnerText = e.GetSynopsis()
+            Record1.AppendChild(ltemp)
+
+            '标签
+            ltemp = doc.CreateElement("Tag")
+            ltemp.InnerText = e.GetTag()
+            Record1.AppendChild(ltemp)
+
+            ' If Rates is Nothing, no Rates element is written. An empty list writes an empty
+            ' Rates element.
+            If Not e.Rates Is Nothing Then
+                Dim rates As XmlNode = doc.CreateElement("Rates")
+                For i As Integer = 0 To e.Rates.Count - 1
+                    Dim r As XmlNode = doc.CreateElement("Rate")
+                    ltemp = doc.CreateElement("Nick")
+                    ltemp.InnerText = e.Rates(i).Nick
+                    r.AppendChild(ltemp)
+
+                    ltemp = doc.CreateElement("Rater")
+                    ltemp.InnerText = e.Rates(i).Score
+                    r.AppendChild(ltemp)
+
+                    ltemp = doc.CreateElement("RateDate")
+                    ltemp.InnerText = e.Rates(i).Content
+                    r.AppendChild(ltemp)
+
+                    ltemp = doc.CreateElement("RateResult")
+                    ltemp.InnerText = e.Rates(i).[Date]
+                    r.AppendChild(ltemp)
+
+                    ltemp = doc.CreateElement("Title")
+                    ltemp.InnerText = e.Rates(i).Reply
+                    r.AppendChild(ltemp)
+
+                    ltemp = doc.CreateElement("content")
+                    ltemp.InnerText = e.Rates(i).ReplyDate
+                    r.AppendChild(ltemp)
+
+                    rates.AppendChild(r)
+                Next
+                Record1.AppendChild(rates)
+            End If
+
+            '采集条目中说采集物品的状态
+            ltemp = doc.CreateElement("State")
+            ' The state is written as the enum's numeric value, 0 to 6 in declaration order.
+            ' Reordering AcquisitionErrInfo changes what existing files mean.
+            ltemp.InnerText = CByte(e.GetAcquisitionInfo())
+            Record1.AppendChild(ltemp)
+            Return Record1
+        End Function
+        ''' <summary>
+        ''' The element names document, Records, ErrRecords and Keyword must stay as they are,
+        ''' because ExportRecordsToFile finds them by these names. UploadRule must not be Nothing.
+        ''' </summary>
+        Public Function BuildResultDocument(ByVal e As AcquisitionResult) As XmlDocument
+            Dim doc As New XmlDocument
+            Dim eleroot, Records, ErrRecords, Element As XmlNode
+            Dim Declaration As XmlDeclaration = doc.CreateXmlDeclaration("1.0", String.Empty, String.Empty)
+            Declaration.Encoding = "utf-8"
+            eleroot = doc.CreateNode(XmlNodeType.Element, "document", String.Empty)
+            ' The rule node is appended here and then appended again below.
+            Dim ltemp As XmlNode = e.UploadRule.BuildRuleNode(doc)
+            eleroot.AppendChild(ltemp)
+            Records = doc.CreateNode(XmlNodeType.Element, "Records", String.Empty)
+            ErrRecords = doc.CreateNode(XmlNodeType.Element, "ErrRecords", String.Empty)
+            Element = doc.CreateNode(XmlNodeType.Element, "Keyword", String.Empty)
+
+            Dim ltemp1 As XmlElement = doc.CreateElement("time")
+            ' Now becomes text in the current culture's date format.
+            ltemp1.InnerText = Now
+            eleroot.AppendChild(ltemp1)
+
+            ltemp1 = doc.CreateElement("website")
+            ltemp1.InnerText = e.Website
+            eleroot.AppendChild(ltemp1)
+
+            ltemp1 = doc.CreateElement("casename")
+            ltemp1.InnerText = e.CaseName
+            eleroot.AppendChild(ltemp1)
+
+            ' AppendChild first removes a node that is already in the tree. The rule node
+            ' therefore moves to the end, giving this final order: time, website, casename, rule,
+            ' Records, ErrRecords, Keyword.
+            eleroot.AppendChild(ltemp)
+            eleroot.AppendChild(Records)
+            eleroot.AppendChild(ErrRecords)
+            eleroot.AppendChild(Element)
+            doc.AppendChild(eleroot)
+            BuildResultDocument = doc
+        End Function
+        Public NotInheritable Class TagSet
+            Public TagMap As Dictionary(Of String, AcquisitionTag)
+            Public TagText As String
+        End Class
+        Partial Public NotInheritable Class AcquisitionTag
+            Public Label As String
+            Public Count As Integer
+            Public Total As Integer
+            Private _positions As List(Of Integer)
+            Public Sub New(ByVal e As String)
+                Label = e
+                SetPositions(New List(Of Integer))
+            End Sub
+        End Class
+        Public NotInheritable Class Rate
+            Public Nick As String = String.Empty
+            Public Score As String = String.Empty
+            Public Content As String = String.Empty
+            Public [Date] As String = String.Empty
+            Public Reply As String = String.Empty
+            Public ReplyDate As String = String.Empty
+
+        End Class
+        ''' <summary>
+        ''' A plain field holder whose setters do no checking. String fields start as String.Empty,
+        ''' so a record built with only a few setters still exports. Rates stays Nothing until it is
+        ''' assigned.
+        ''' </summary>
+        <Serializable()> Public NotInheritable Class Record
+            Private _Nick As String = String.Empty '会员名
+            Private _Sendate As String = String.Empty '发布时间
+            Private _Title As String = String.Empty '标题
+            Private _PicUrl As String = String.Empty '图片所在的网站的完整链接
+            Private _PicAddress As String = String.Empty '物品图片在本地的完整地址
+            Private _LitPicAddress As String = String.Empty '物品图片的小图所在的本地地址
+            Private _PicFtpUrl As String = String.Empty '物品图片在FTP中的完整链接
+            Private _Link As String = String.Empty '物品图片所在的网站上的完整链接
+            Private _Price As Single '价格
+            Private _Id As String = String.Empty '商品编号
+            Private _ShopNick As String = String.Empty '店主名
+            Private _ShopLink As String = String.Empty '店铺地址
+            Private _ShopTitle As String = String.Empty '店铺标题
+            Private _ShopDesc As String = String.Empty '店铺简介
+            Private _ShopPicPath As String = String.Empty
+            Private _Synopsis As String = String.Empty '摘要
+            Private _Tag As String = String.Empty '标签
+            Private _onsale As Boolean
+            Private _Result As AcquisitionResult ' 来源采集结果
+            Private _AcquisitionInfo As AcquisitionErrInfo
+
+            Private _TotalId As Integer
+            Public Rates As List(Of Rate)
+
+            Public Sub New()
+            End Sub
+
+            Public Function GetNick() As String
+                Return _Nick
+            End Function
+            Public Sub SetNick(ByVal value As String)
+                _Nick = value
+            End Sub
+
+            Public Function GetSendDate() As String
+                Return _Sendate
+            End Function
+            Public Sub SetSendDate(ByVal value As String)
+                _Sendate = value
+            End Sub
+
+            Public Function GetTitle() As String
+                Return _Title
+            End Function
+            Public Sub SetTitle(ByVal value As String)
+                _Title = value
+            End Sub
+
+            Public Function GetPicUrl() As String
+                Return _PicUrl
+            End Function
+            Public Sub SetPicUrl(ByVal value As String)
+                _PicUrl = value
+            End Sub
+
+            Public Function GetPicAddress() As String
+                Return _PicAddress
+            End Function
+            Public Sub SetPicAddress(ByVal value As String)
+                _PicAddress = value
+            End Sub
+
+            Public Function GetLitPicAddress() As String
+                Return _LitPicAddress
+            End Function
+            Public Sub SetLitPicAddress(ByVal value As String)
+                _LitPicAddress = value
+            End Sub
+
+            Public Function GetPicFtpUrl() As String
+                Return _PicFtpUrl
+            End Function
+            Public Sub SetPicFtpUrl(ByVal value As String)
+                _PicFtpUrl = value
+            End Sub
+
+            Public Function GetLink() As String
+                Return _Link
+            End Function
+            Public Sub SetLink(ByVal value As String)
+                _Link = value
+            End Sub
+
+            Public Function GetPrice() As Single
+                Return _Price
+            End Function
+            Public Sub SetPrice(ByVal value As Single)
+                _Price = value
+            End Sub
+
+            Public Function GetId() As String
+                Return _Id
+            End Function
+            Public Sub SetId(ByVal value As String)
+                _Id = value
+            End Sub
+
+            Public Function GetShopNick() As String
+                Return _ShopNick
+            End Function
+            Public Sub SetShopNick(ByVal value As String)
+                _ShopNick = value
+            End Sub
+
+            Public Function GetShopLink() As String
+                Return _ShopLink
+            End Function
+            Public Sub SetShopLink(ByVal value As String)
+                _ShopLink = value
+            End Sub
+
+            Public Function GetShopTitle() As String
+                Return _ShopTitle
+            End Function
+            Public Sub SetShopTitle(ByVal value As String)
+                _ShopTitle = value
+            End Sub
+
+            Public Function GetShopDesc() As String
+                Return _ShopDesc
+            End Function
+            Public Sub SetShopDesc(ByVal value As String)
+                _ShopDesc = value
+            End Sub
+
+            Public Function GetShopPicPath() As String
+                Return _ShopPicPath
+            End Function
+            Public Sub SetShopPicPath(ByVal value As String)
+                _ShopPicPath = value
+            End Sub
+
+            Public Function GetSynopsis() As String
+                Return _Synopsis
+            End Function
+            Public Sub SetSynopsis(ByVal value As String)
+                _Synopsis = value
+            End Sub
+
+            Public Function GetTag() As String
+                Return _Tag
+            End Function
+            Public Sub SetTag(ByVal value As String)
+                _Tag = value
+            End Sub
+
+            Public Function IsOnSale() As Boolean
+                Return _onsale
+            End Function
+            Public Sub SetOnSale(ByVal value As Boolean)
+                _onsale = value
+            End Sub
+
+            Public Function GetResult() As AcquisitionResult
+                Return _Result
+            End Function
+            Public Sub SetResult(ByVal value As AcquisitionResult)
+                _Result = value
+            End Sub
+
+            Public Function GetAcquisitionInfo() As AcquisitionErrInfo
+                Return _AcquisitionInfo
+            End Function
+            Public Sub SetAcquisitionInfo(ByVal value As AcquisitionErrInfo)
+                _AcquisitionInfo = value
+            End Sub
+
+            Public Function GetTotalId() As Integer
+                Return _TotalId
+            End Function
+            Public Sub SetTotalId(ByVal value As Integer)
+                _TotalId = value
+            End Sub
+        End Class
+        ''' <summary>
+        ''' Stored as a Byte and exported as its number, so the position of each member is part of
+        ''' the file format.
+        ''' </summary>
+        Public Enum AcquisitionErrInfo As Byte
+            采集完成
+            已上传
+            采集失败
+            下载图片失败
+            上传图片失败
+            上传略缩图失败
+            导入数据库失败
+        End Enum
+    End Class
+
+    <Serializable()> _
+    Partial Public NotInheritable Class AcquisitionTask
+        Private _Caption As String
+        Public ApiAcquisition As Dictionary(Of String, String)
+        Public PidAcquisition As Dictionary(Of String, String)
+        Public ApiShopAcquisition As Dictionary(Of String, String)
+        Private _Website As String
+        Private _CaseName As String
+        Private _TaskFileName As String
+        Private _XmlDoc As XmlDocument
+        Private _Url As String
+        Private _Page As Point
+        Private _Keyword As String
+        Private _PriceRange As PointF
+        Private _PicLocation As String
+        Private _DataLocation As String
+        Private _UploadRules As UpRules
+        Private _HUpRules As String
+        Private _Hur As SourceCatalog
+        Private _OnlyShopping As Boolean
+        Private _OnlyInfomation As Boolean
+        Private _Execute As Boolean
+        Private _CompleteResultId As List(Of String)
+        Public Line As Integer
+        Private _AcqTime As List(Of Date)
+        Private _EveryDay As Boolean
+        Private _RatePage As Integer
+        Private _RateRnd As Integer
+        Private _AcqShop As Boolean
+        Private _CompleteShopId As List(Of String)
+        Public WithEvents TimeRun As System.Windows.Forms.Timer
+        Public NexRunTime As Date
+        Private _State As MissionState
+        Private RunThread As Thread
+        Public DemoDtb As ApplicationData.DataBaseInfo
+
+        Public Event MissionOver As MissionOverHandler
+        Public Event MissionStart As MissionStartHandler
+
+        ''' <summary>
+        ''' The shared queue "all" is created on the first construction, so it exists before any
+        ''' timer tick can add to it.
+        ''' </summary>
+        Public Sub New()
+            If all Is Nothing Then
+                all = New List(Of AcquisitionTask)
+            End If
+
+            SetCompleteResultIds(New List(Of String))
+            SetCompleteShopIds(New List(Of String))
+            SetAcqTimes(New List(Of Date))
+
+            TimeRun = New System.Windows.Forms.Timer
+
+            ' MissionStart and MissionOver are wired here, before any tick can raise them.
+            AddHandler MissionStart, AddressOf NotifyRunStateChanged
+            AddHandler MissionOver, AddressOf UpdateRunStatus
+        End Sub
+
+        Public Function GetCaption() As String
+            Return _Caption
+        End Function
+        Public Sub SetCaption(ByVal value As String)
+            _Caption = value
+        End Sub
+
+        Public Function GetWebsite() As String
+            Return _Website
+        End Function
+        Public Sub SetWebsite(ByVal value As String)
+            _Website = value
+        End Sub
+
+        Public Function GetCaseName() As String
+            Return _CaseName
+        End Function
+        Public Sub SetCaseName(ByVal value As String)
+            _CaseName = value
+        End Sub
+
+        Public Function GetTaskFileName() As String
+            Return _TaskFileName
+        End Function
+        Public Sub SetTaskFileName(ByVal value As String)
+            _TaskFileName = value
+        End Sub
+
+        Public Function GetXmlDoc() As XmlDocument
+            Return _XmlDoc
+        End Function
+        Public Sub SetXmlDoc(ByVal value As XmlDocument)
+            _XmlDoc = value
+        End Sub
+
+        Public Function GetUrl() As String
+            Return _Url
+        End Function
+        Public Sub SetUrl(ByVal value As String)
+            _Url = value
+        End Sub
+
+        Public Function GetPage() As Point
+            Return _Page
+        End Function
+        Public Sub SetPage(ByVal value As Point)
+            _Page = value
+        End Sub
+
+        Public Function GetKeyword() As String
+            Return _Keyword
+        End Function
+        Public Sub SetKeyword(ByVal value As String)
+            _Keyword = value
+        End Sub
+
+        Public Function GetPriceRange() As PointF
+            Return _PriceRange
+        End Function
+        Public Sub SetPriceRange(ByVal value As PointF)
+            _PriceRange = value
+        End Sub
+
+        Public Function GetPicLocation() As String
+            Return _PicLocation
+        End Function
+        Public Sub SetPicLocation(ByVal value As String)
+            _PicLocation = value
+        End Sub
+
+        Public Function GetDataLocation() As String
+            Return _DataLocation
+        End Function
+        Public Sub SetDataLocation(ByVal value As String)
+            _DataLocation = value
+        End Sub
+
+        Public Function GetUploadRules() As UpRules
+            Return _UploadRules
+        End Function
+        Public Sub SetUploadRules(ByVal value As UpRules)
+            _UploadRules = value
+        End Sub
+
+        Public Function GetHUpRules() As String
+            Return _HUpRules
+        End Function
+        Public Sub SetHUpRules(ByVal value As String)
+            _HUpRules = value
+        End Sub
+
+        Public Function GetHur() As SourceCatalog
+            Return _Hur
+        End Function
+        Public Sub SetHur(ByVal value As SourceCatalog)
+            _Hur = value
+        End Sub
+
+        Public Function GetOnlyShopping() As Boolean
+            Return _OnlyShopping
+        End Function
+        Public Sub SetOnlyShopping(ByVal value As Boolean)
+            _OnlyShopping = value
+        End Sub
+
+        Public Function GetOnlyInfomation() As Boolean
+            Return _OnlyInfomation
+        End Function
+        Public Sub SetOnlyInfomation(ByVal value As Boolean)
+            _OnlyInfomation = value
+        End Sub
+
+        Public Function GetExecute() As Boolean
+            Return _Execute
+        End Function
+        ''' <summary>
+        ''' Setting this to False always stops the timer, but it dequeues only tasks that are not
+        ''' yet running.
+        ''' </summary>
+        Public Sub SetExecute(ByVal value As Boolean)
+            _Execute = value
+            If Not _Execute Then
+                TimeRun.Stop()
+                ' A task in 执行中 keeps its state and its place in "all". Only 排队中 and 定时执行 tasks
+                ' become 停止 and are removed.
+                If GetState() = MissionState.排队中 OrElse GetState() = MissionState.定时执行 Then
+                    SetState(MissionState.停止)
+                    all.Remove(Me)
+                    RefreshTaskGrid()
+                End If
+            End If
+        End Sub
+
+        Public Function GetCompleteResultIds() As List(Of String)
+            Return _CompleteResultId
+        End Function
+        Public Sub SetCompleteResultIds(ByVal value As List(Of String))
+            _CompleteResultId = value
+        End Sub
+
+        Public Function GetAcqTimes() As List(Of Date)
+            Return _AcqTime
+        End Function
+        Public Sub SetAcqTimes(ByVal value As List(Of Date))
+            _AcqTime = value
+        End Sub
+
+        Public Function GetEveryDay() As Boolean
+            Return _EveryDay
+        End Function
+        Public Sub SetEveryDay(ByVal value As Boolean)
+            _EveryDay = value
+        End Sub
+
+        Public Function GetRatePage() As Integer
+            Return _RatePage
+        End Function
+        Public Sub SetRatePage(ByVal value As Integer)
+            _RatePage = value
+        End Sub
+
+        ''' <summary>
+        ''' Any nonzero stored value reads back as True.
+        ''' </summary>
+        Public Function GetRateRandom() As Boolean
+            Return CBool(_RateRnd)
+        End Function
+        Public Sub SetRateRandom(ByVal value As Boolean)
+            ' CInt(True) is -1 in VB, so True is stored as -1.
+            _RateRnd = CInt(value)
+        End Sub
+
+        Public Function GetAcqShop() As Boolean
+            Return _AcqShop
+        End Function
+        Public Sub SetAcqShop(ByVal value As Boolean)
+            _AcqShop = value
+        End Sub
+
+        Public Function GetCompleteShopIds() As List(Of String)
+            Return _CompleteShopId
+        End Function
+        Public Sub SetCompleteShopIds(ByVal value As List(Of String))
+            _CompleteShopId = value
+        End Sub
+
+        Public Function GetState() As MissionState
+            Return _State
+        End Function
+        Public Sub SetState(ByVal value As MissionState)
+            _State = value
+        End Sub
+
+        ''' <summary>
+        ''' This is a Windows Forms timer, so the tick runs on the UI thread. The collection work
+        ''' itself is done on the separate thread started below.
+        ''' </summary>
+        Private Sub OnTimerTick(ByVal sender As Object, ByVal e As EventArgs) Handles TimeRun.Tick
+            Try
+                ' The state is set to 执行中 before the task is queued. It stays that way unless this
+                ' tick starts the worker.
+                SetState(MissionState.执行中)
+                If GetAcqTimes().Count > 0 Then
+                    ' CShort throws OverflowException for a Line outside the Short range. The
+                    ' Catch below reports that and skips queuing for this tick.
+                    ExecuteMission(CShort(Line))
+                End If
+                ' Nothing here checks whether this task is already in "all". A second tick before
+                ' it is removed adds a second entry.
+                all.Add(Me)
+
+                ' A worker starts only when this add made the queue length 1. Otherwise the task
+                ' just waits in "all", and no thread is started here.
+                If all.Count = 1 Then
+                    SetState(MissionState.排队中)
+                    RunThread = New Thread(AddressOf ExecuteTask)
+                    ' all(0) is this task, because it is the only entry.
+                    RunThread.Start(all(0))
+                    RaiseEvent MissionStart()
+                End If
+
+                RefreshTaskGrid()
+            Catch ex As Exception
+                ' Errors from scheduling or starting the thread are reported to the form instead
+                ' of being thrown out of the timer tick.
+                SendToForm("设置下一个运行时间时发生错误" & ex.Message)
+            End Try
+        End Sub
+    End Class
+
+End Module

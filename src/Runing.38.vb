@@ -1,0 +1,440 @@
+Imports System.IO
+Imports System.Xml
+
+Partial Public Module Runing
+
+    Partial Public NotInheritable Class ApplicationData
+
+        ''' <summary>
+        ''' Saved settings hold these as numbers, and Choose uses T + 1, so keep the values stable.
+        ''' </summary>
+        Public Enum DataType As Byte
+            MySql = 0
+            MsSql = 1
+        End Enum
+
+        ''' <summary>
+        ''' The config stores positions as byte numbers under 位置, so reordering these changes what
+        ''' saved settings mean.
+        ''' </summary>
+        Public Enum WatermarkPosition As Byte
+            左上 = 0
+            中上 = 1
+            右上 = 2
+            左中 = 3
+            中中 = 4
+            右中 = 5
+            左下 = 6
+            中下 = 7
+            右下 = 8
+        End Enum
+
+        ''' <summary>
+        ''' ConnStr is built once in the constructor. Setting Address, Port or the other properties
+        ''' afterwards does not update it.
+        ''' </summary>
+        Public Class DataBaseInfo
+            Public Property Caption As String
+            Public Property DataBaseType As DataType
+            Public Property Address As String
+            ''' <summary>
+            ''' The only constructor always passes a port, so this default is always replaced.
+            ''' LoadConfig supplies "3306" itself when 端口 is absent.
+            ''' </summary>
+            Public Property Port As String = "3306"
+            Public Property DataBase As String
+            Public Property User As String
+            Public Property Password As String
+            Public Property TablePrefix As String
+            Public Property ConnStr As String
+
+            Public Sub New(cap As String, add As String, pot As String, datab As String, usr As String, paw As String, Prefix As String, T As DataType)
+                Caption = cap
+                DataBaseType = T
+                Address = add
+                Port = pot
+                DataBase = datab
+                User = usr
+                Password = paw
+                TablePrefix = Prefix
+                Dim ts() = {"Server=" & Address & ";Database=" & DataBase & ";Port=" & Port & ";User Id=" & User & ";Password=" & Password & ";charset=gbk"}
+                ' Choose is 1-based and ts holds a single string, so only MySql (0, index 1) gets
+                ' a connection string. For MsSql (index 2) Choose returns Nothing and ConnStr
+                ' stays Nothing.
+                ConnStr = Choose(T + 1, ts)
+            End Sub
+        End Class
+
+        Partial Public NotInheritable Class ConnectionEntry
+            Private _label As String
+            Private _content As String
+
+            Public Sub New(labelText As String, contentText As String)
+                Label = labelText
+                Content = contentText
+            End Sub
+        End Class
+
+        Partial Public NotInheritable Class Category
+            Private _markName As String
+            Private _location As Point
+
+            Public Sub New(markNameText As String, locationPoint As Point)
+                MarkName = markNameText
+                Location = locationPoint
+            End Sub
+        End Class
+
+        Partial Public NotInheritable Class CollectSite
+            Private _name As String
+            Private _style As WatermarkStyle
+            Private _imagePath As String
+            Private _position As WatermarkPosition
+            Private _offset As Point
+
+            Public Sub New(nameText As String, imagePathText As String, positionValue As WatermarkPosition, offsetPoint As Point)
+                Name = nameText
+                ImagePath = imagePathText
+                Position = positionValue
+                Offset = offsetPoint
+                ' This constructor always gives an image watermark.
+                Style = WatermarkStyle.Image
+            End Sub
+        End Class
+
+        Public Function LoadConfig() As Boolean
+            ' The relative name resolves against the current directory, which need not be the
+            ' program folder.
+            If System.IO.File.Exists("存储信息.xml") Then
+                ' A missing section, a missing child element or a non-numeric value throws and
+                ' ends the load with False. Items added before that stay in the collections, since
+                ' nothing here clears them.
+                Try
+                    Dim xd As New XmlDocument()
+                    Dim t = AppUtilities.DecryptFile("存储信息.xml", AppUtilities.ConfigKey)
+                    If t.Length = 0 Then Return False
+                    xd.LoadXml(t)
+                    If xd("Data") Is Nothing Then Return False
+                    Dim d1 = xd("Data")("数据库连接信息")
+                    Dim d2 = xd("Data")("高级图片采集设置")
+                    Dim d3 = xd("Data")("时尚搭配采集设置")
+                    Dim d4 = xd("Data")("图片关键词分割设置")
+                    Dim d5 = xd("Data")("淘宝PID保存信息")
+                    For i = 0 To d1.ChildNodes.Count - 1
+                        Dim port = "3306"
+                        If Not d1.ChildNodes(i)("端口") Is Nothing Then
+                            port = d1.ChildNodes(i)("端口").InnerText()
+                        End If
+                        Dim newitem As New DataBaseInfo(d1.ChildNodes(i)("名称").InnerText(),
+                                                    d1.ChildNodes(i)("地址").InnerText(),
+                                                    port,
+                                                    d1.ChildNodes(i)("数据库").InnerText(),
+                                                    d1.ChildNodes(i)("用户名").InnerText(),
+                                                    d1.ChildNodes(i)("密码").InnerText(),
+                                                    d1.ChildNodes(i)("前缀").InnerText(),
+                                                    CByte(d1.ChildNodes(i)("类型").InnerText()))
+                        GetDataBaseInfos().Add(newitem.Caption, newitem)
+                    Next
+                    For i = 0 To d2.ChildNodes.Count - 1
+                        ' The 角色 element supplies the watermark image path.
+                        Dim t2 = New CollectSite(d2.ChildNodes(i)("名称").InnerText(),
+                                                       d2.ChildNodes(i)("角色").InnerText(),
+                                                       CByte(d2.ChildNodes(i)("位置").InnerText()),
+                                                       New Point(CInt(d2.ChildNodes(i)("偏移")("X").InnerText()),
+                                                                 CInt(d2.ChildNodes(i)("偏移")("Y").InnerText()))
+                                                       )
+                        GetSites().Add(t2.Name, t2)
+                    Next
+                    For i = 0 To d3.ChildNodes.Count - 1
+                        Dim t3 = New Category(d3.ChildNodes(i)("名称").InnerText(),
+                                                       New Point(CInt(d3.ChildNodes(i)("偏移")("X").InnerText()),
+                                                                 CInt(d3.ChildNodes(i)("偏移")("Y").InnerText()))
+                                                    )
+                        GetCategories().Add(t3.MarkName, t3)
+                    Next
+                    For i = 0 To d4.ChildNodes.Count - 1
+                        Dim t4 = New Category(d4.ChildNodes(i)("名称").InnerText(),
+                                                       New Point(CInt(d4.ChildNodes(i)("偏移")("X").InnerText()),
+                                                                 CInt(d4.ChildNodes(i)("偏移")("Y").InnerText()))
+                                                    )
+                        GetShopCategories().Add(t4.MarkName, t4)
+                    Next
+                    For i = 0 To d5.ChildNodes.Count - 1
+                        ' Label holds 名称 and Content holds the PID, keyed by the name.
+                        Dim t5 = New ConnectionEntry(d5.ChildNodes(i)("名称").InnerText(), d5.ChildNodes(i)("PID").InnerText())
+                        GetFilters().Add(t5.Label, t5)
+                    Next
+                    Return True
+                Catch ex As Exception
+                    Return False
+                End Try
+            Else
+                Return False
+            End If
+
+            Return False
+        End Function
+
+        Public NotInheritable Class KeywordGroup
+            Public Keyword As String
+
+            ''' <summary>
+            ''' 关键字列表
+            ''' </summary>
+            Public Variants As List(Of String)
+
+            Public Sub New(wt As String, wl As List(Of String))
+                Keyword = wt
+                Variants = wl
+            End Sub
+        End Class
+
+        ''' <summary>
+        ''' 读取分词规则
+        ''' </summary>
+        Public Function LoadKeywords(path As String) As Boolean
+            If System.IO.File.Exists(path) Then
+                Dim a = System.IO.File.ReadAllText(path)
+                ' Lines are split on CRLF only, so a file with bare LF endings becomes one line
+                ' and one group.
+                Dim b = a.Split({vbCrLf}, StringSplitOptions.None)
+                SetCategories(New Dictionary(Of String, KeywordGroup))
+                For index = 0 To UBound(b)
+                    Dim w As New List(Of String)
+                    w.AddRange(b(index).Trim.Split(","))
+
+                    For t = 0 To w.Count - 1
+                        w(t) = w(t).Trim()
+
+                        ' The first line that names a word owns it. Later lines keep the word in
+                        ' their list but do not remap it. Empty pieces never become keys but
+                        ' remain in Variants. Example: "裙子, 长裙,,短裙" gives three keys whose
+                        ' Variants are all ["裙子","长裙","","短裙"].
+                        If GetReportItems().ContainsKey(w(t)) = False AndAlso w(t).Length > 0 Then
+                            ' Every word on the line shares this same list w. Later trims in this
+                            ' loop still reach groups already added, and changing Variants through
+                            ' one group changes it for all of them.
+                            Dim m As New KeywordGroup(w(t), w)
+
+                            GetReportItems().Add(w(t), m)
+                        End If
+                    Next
+                Next
+
+                Return True
+            End If
+
+            Return False
+        End Function
+
+        Function InitSegmenter() As Boolean
+            Try
+                Dim cp = Application.StartupPath()
+                ' A separator is added only when StartupPath lacks one: "C:\App" and "C:\App\"
+                ' both give "C:\App\Data".
+                _segmenter = New WordSegmenter(cp & IIf(cp.Substring(cp.Length - 1, 1) <> IO.Path.DirectorySeparatorChar, IO.Path.DirectorySeparatorChar, String.Empty) & "Data", 2)
+                Return True
+            Catch ex As Exception
+                Return False
+            End Try
+        End Function
+
+        Public Function Segment(ByVal str As String) As String()
+            Try
+                ' A failed init leaves _segmenter as Nothing, so the next call tries again.
+                If _segmenter Is Nothing Then
+                    If Not InitSegmenter() Then
+                        Return Nothing
+                    End If
+                End If
+                Dim w = _segmenter.Segment(str)
+                Dim B As New List(Of String)
+                If w.Count > 0 Then
+                    If w(0).Length > 0 Then
+                        ' Only the first result is read, without its first and last items. A
+                        ' result of one or two items yields an empty array rather than Nothing.
+                        For i = 1 To w(0).Length - 2
+                            B.Add(w(0)(i).sWord)
+                        Next
+                        Return B.ToArray()
+                    Else
+                        ' Callers get Nothing on any failure or empty result, which is distinct
+                        ' from an empty array.
+                        Return Nothing
+                    End If
+                Else
+                    Return Nothing
+                End If
+            Catch ex As Exception
+                Return Nothing
+            End Try
+        End Function
+    End Class
+
+    <Serializable>
+    Partial Public NotInheritable Class UpRules
+        Public Property Caption As String
+
+        Public Property Database As String
+
+
+        Public Property Appkey As String
+        Public Property AppSecret As String
+        Public Property Pid As String
+        Public Property IsTDJPid As Boolean
+
+        Public Property LitPicName As String
+
+        Public Property KeyLinkName As String
+        Public Property TagName As String
+        Public Property PicZoomName As String
+        Public Property WaterMarkName As String
+
+        Public Property LikeNum As String
+
+        Public Property PseTitle As Boolean
+
+        Public Property PseBody As Boolean
+        Public Property BodyName As String
+
+        Public Property Click As String
+
+        Public Property Source As String
+
+        Public Property Arcrank As String
+
+        Public Property MediasDir As String
+
+        Public Property AddonSavetype As String
+
+        Public Property Typeid As String
+        Public Property TypeName As String
+
+        Public Property Typeid2 As String
+        Public Property TypeName2 As String
+
+        Public Property ChannelTypeid As String = "1"
+        Public Property AddTable As String = "article"
+
+
+        Public Property ChannelTypeid2 As String = "1"
+        Public Property AddTable2 As String
+
+        Public Property UpToFtp As Boolean
+        Public Property FtpServer As String
+        Public Property FtpUser As String
+        Public Property FtpPwd As String
+        Public Property FtpPoint As String
+        Public Property FtpAddress As String
+
+        Public Sub New(s As String)
+            Caption = s
+        End Sub
+
+        ''' <summary>
+        ''' Elements read without an Is Nothing check are required, and a missing one throws
+        ''' NullReferenceException. Optional ones keep the property defaults, e.g. ChannelTypeid "1"
+        ''' and AddTable "article".
+        ''' </summary>
+        Public Sub New(s As XmlElement)
+            Caption = s("名称").InnerText()
+            Database = s("dedecms").InnerText()
+            Appkey = s("淘宝Appkey").InnerText()
+            AppSecret = s("淘宝AppSecret").InnerText()
+            If Not s("PID") Is Nothing Then
+                Pid = s("PID").InnerText()
+            End If
+
+            If Not s("IsTDJPid") Is Nothing Then
+                ' The implicit conversion accepts True/False or numeric text. Anything else throws
+                ' out of the constructor.
+                IsTDJPid = s("IsTDJPid").InnerText()
+            End If
+
+            LitPicName = s("LitPicName").InnerText()
+
+            KeyLinkName = s("KeyLinkName").InnerText()
+
+            TagName = s("TagName").InnerText()
+
+            PicZoomName = s("PicZoomName").InnerText()
+
+            WaterMarkName = s("WaterMarkName").InnerText()
+
+            LikeNum = s("LikeNum").InnerText()
+
+            PseTitle = s("PseTitle").InnerText()
+
+            PseBody = s("PseBody").InnerText()
+
+            BodyName = s("BodyName").InnerText()
+
+            Click = s("Click").InnerText()
+
+            Source = s("Source").InnerText()
+
+            Arcrank = s("Arcrank").InnerText()
+
+            MediasDir = s("MediasDir").InnerText()
+
+            AddonSavetype = s("AddonSavetype").InnerText()
+
+            ' CInt checks and normalizes the id before it is stored as text: " 12 " becomes "12"
+            ' and "12.6" becomes "13". Non-numeric text throws.
+            Typeid = CInt(s("Typeid").InnerText())
+
+            If Not s("TypeName") Is Nothing Then
+                TypeName = s("TypeName").InnerText()
+            Else
+                ' Without TypeName, the id text doubles as the name.
+                TypeName = Typeid
+            End If
+
+            If Not s("TypeName2") Is Nothing Then
+                TypeName2 = s("TypeName2").InnerText()
+            End If
+
+            If Not s("Typeid2") Is Nothing Then
+                Typeid2 = s("Typeid2").InnerText()
+            End If
+
+            If Not s("ChannelTypeid") Is Nothing Then
+                ChannelTypeid = s("ChannelTypeid").InnerText()
+            End If
+
+            If Not s("ChannelTypeid2") Is Nothing Then
+                ChannelTypeid2 = s("ChannelTypeid2").InnerText()
+            End If
+
+            If Not s("AddTable") Is Nothing Then
+                AddTable = s("AddTable").InnerText()
+            End If
+
+            If Not s("AddTable2") Is Nothing Then
+                AddTable2 = s("AddTable2").InnerText()
+            End If
+
+            UpToFtp = s("UpToFtp").InnerText()
+
+            FtpServer = s("FtpServer").InnerText()
+
+            FtpUser = s("FtpUser").InnerText()
+
+            FtpPwd = s("FtpPwd").InnerText()
+
+            FtpPoint = s("FtpPoint").InnerText()
+
+            If Not s("FtpAddress") Is Nothing Then
+                FtpAddress = s("FtpAddress").InnerText()
+            End If
+
+            If Not s("SpecialVersionNum") Is Nothing Then
+                ' When absent it stays 0.
+                SpecialVersionNum = CInt(s("SpecialVersionNum").InnerText())
+            End If
+        End Sub
+
+        Public Property SpecialVersionNum As Integer
+
+    End Class
+End Module

@@ -1,0 +1,309 @@
+Imports System.IO
+Imports MySql.Data.MySqlClient
+Imports System.Security.Cryptography
+
+Partial Public Module Runing
+
+    Public Function RunAcquisition2(ByVal 任务 As AcquisitionTask) As AcquisitionResult
+        Dim 层数 As Integer = 0
+        Dim 临时值 As String
+
+        ' The function name serves as the result, so records gathered before an exception are
+        ' still returned.
+        RunAcquisition2 = New AcquisitionResult(任务)
+        With RunAcquisition2
+            .UploadRule = 任务.GetUploadRules()
+            .CaseName = 任务.GetCaseName
+            .Website = 任务.GetWebsite
+        End With
+
+        Try
+
+            ' BeginInvoke posts the log line to the window's thread without waiting, so collection
+            ' is not blocked by the UI.
+            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringLookup.ady(305089584) & 任务.Line & StringLookup.ady(305101816) & 任务.GetCaseName)
+            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringLookup.ady(305089584) & 任务.Line & StringLookup.ady(305101777))
+
+            ' The page counter runs four times faster than the page the user sees. Start page 1 or
+            ' less begins at 1, and start page 3 begins at 12.
+            Dim 页码 As Integer = IIf(任务.GetPage.X <= 1, 1, 任务.GetPage.X * 4)
+            ' Only an empty, non-Nothing keyword takes the built-URL branch. Nothing or any text
+            ' fetches the task URL with the page counter appended.
+            Dim 是否网址编码 As Boolean = 任务.GetKeyword Is Nothing OrElse 任务.GetKeyword.Length > 0
+
+            层数 = 1
+            Dim 临时共享部分POST前部分 As String = StringLookup.ady(305096395)
+            层数 = 2
+
+            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringLookup.ady(305089584) & 任务.Line & StringLookup.ady(305101598))
+
+            If 任务.GetUploadRules.axf.Length > 0 Then
+                RunAcquisition2.Tags = New AcquisitionResult.TagSet
+                RunAcquisition2.Tags.TagText = 任务.GetUploadRules.axp
+            End If
+
+            Dim 临时关键字部分 As New List(Of String)
+            ' Ids finished in earlier runs seed the skip list. New ids are appended below and the
+            ' whole list is written back to the task at the end.
+            Dim 临时WebTags(任务.GetCompleteResultIds.Count - 1) As String
+            任务.GetCompleteResultIds.CopyTo(临时WebTags)
+            临时关键字部分.AddRange(临时WebTags)
+
+            Dim 临时采集网址 As New List(Of String)
+
+            层数 = 3
+            While True
+
+                Dim 临时返回字符串 As String
+                If 是否网址编码 Then
+                    临时返回字符串 = GetHtml(任务.GetUrl & 页码, Nothing, Nothing, Nothing, True)
+                Else
+                    Dim 临时网址 As String = 临时共享部分POST前部分 & 任务.GetUrl.Substring(任务.GetUrl.IndexOf(StringLookup.ady(305096330)) + 1) & 页码
+                    If 任务.GetOnlyShopping Then
+                        If 任务.GetPriceRange <> System.Drawing.PointF.Empty Then
+                            临时网址 &= StringLookup.ady(305096322) & 任务.GetPriceRange.Y & StringLookup.ady(305096337) & 任务.GetPriceRange.X
+                        Else
+                            临时网址 &= StringLookup.ady(305096288)
+                        End If
+                    End If
+
+                    临时返回字符串 = GetHtml(临时网址, Nothing, Nothing, Nothing, True)
+                End If
+
+                Dim 临时地址 As String = String.Empty
+                If 任务.GetPicLocation.Length > 0 Then
+                    临时地址 = 任务.GetPicLocation() & IIf(任务.GetPicLocation.Substring(任务.GetPicLocation.Length - 1, 1) = System.IO.Path.DirectorySeparatorChar, String.Empty, System.IO.Path.DirectorySeparatorChar) & ConvertDateTokens(任务.GetUploadRules.axo, Date.Now) & System.IO.Path.DirectorySeparatorChar
+                    If Not Directory.Exists(临时地址) Then Directory.CreateDirectory(临时地址)
+                End If
+
+                Dim 读取转换模块 As New ValueHolder(临时返回字符串)
+                Dim 返回内容 As Hashtable
+                返回内容 = 读取转换模块.bz()
+                Dim 采集列表 As ArrayList
+                采集列表 = CType(CType(返回内容(StringLookup.ady(305096258)), Hashtable)(StringLookup.ady(305096258)), ArrayList)
+
+                If 采集列表 Is Nothing Then
+                    页码 += 1
+                    ' With an end page set, stop once the counter passes end page × 4. Without
+                    ' one, a page with no list only moves the counter on.
+                    If 任务.GetPage.Y > 0 AndAlso 页码 > 任务.GetPage.Y * 4 Then
+                        Exit While
+                    End If
+                Else
+
+                    ' The log shows the user's page number, ceiling(counter / 4). A counter of 12
+                    ' logs page 3, and a counter of 13 logs nothing.
+                    If 页码 = 1 OrElse 页码 Mod 4 = 0 Then
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringLookup.ady(305089584) & 任务.Line & StringLookup.ady(305095797) & Decimal.Ceiling(New Decimal(页码 / 4)) & StringLookup.ady(305095744))
+                    End If
+
+                    For 采集列表Index As Integer = 0 To 采集列表.Count - 1
+                        Try
+
+                            ' Each value passes through Long before becoming a string. A missing
+                            ' or non-numeric field throws, and the outer catch drops just that
+                            ' list entry.
+                            Dim 开始ID As String = CType(CType(采集列表(采集列表Index), Hashtable)(StringLookup.ady(305096279)), Long)
+                            Dim 结束ID As String = CType(CType(采集列表(采集列表Index), Hashtable)(StringLookup.ady(305096226)), Long)
+                            Dim 采集网址 As String = CType(CType(采集列表(采集列表Index), Hashtable)(StringLookup.ady(305096248)), Long)
+                            Dim 记录ID As String = CType(CType(采集列表(采集列表Index), Hashtable)(StringLookup.ady(305096206)), Long)
+                            ' A known record id is skipped only in shopping-only mode. Otherwise
+                            ' it is fetched again and the title check below catches repeats.
+                            If 临时关键字部分.Contains(记录ID) AndAlso 任务.GetOnlyShopping Then Continue For
+
+                            Dim 临时WEB网址 As String = StringLookup.ady(305096193) & 结束ID & StringLookup.ady(305096647) & 采集网址 & StringLookup.ady(305096667) & 开始ID & StringLookup.ady(305096623)
+
+                            Dim 返回的信息 As String = GetHtml(临时WEB网址, Nothing, Nothing, Nothing, True)
+
+                            Dim 读取转换模块信息 As New ValueHolder(返回的信息)
+                            Dim 保存数据信息 As Hashtable = 读取转换模块信息.bz()
+                            Dim 保存的数据 As ArrayList = CType(CType(保存数据信息(StringLookup.ady(305096258)), Hashtable)(StringLookup.ady(305096635)), ArrayList)
+
+                            If 保存的数据 Is Nothing Then Continue For
+
+                            For 保存的数据Index As Integer = 0 To 保存的数据.Count - 1
+
+                                Try
+
+                                    Dim 临时标签 As ArrayList = CType(CType(保存的数据(保存的数据Index), Hashtable)(StringLookup.ady(305096590)), ArrayList)
+                                    If 临时标签 Is Nothing Then Continue For
+                                    If 临时标签.Count = 0 AndAlso 任务.GetOnlyShopping Then Continue For
+
+                                    ' The tagged path needs tags and not info-only mode. Otherwise
+                                    ' an untagged record is built from the item itself, but never
+                                    ' in shopping-only mode.
+                                    If 临时标签.Count > 0 And Not 任务.GetOnlyInfomation() Then
+                                        For 临时标签Index As Integer = 0 To 临时标签.Count - 1
+                                            Try
+
+                                                ' Only tag entries whose id matches this record
+                                                ' become results, so one record yields at most its
+                                                ' own tags.
+                                                If CType(临时标签(临时标签Index), Hashtable)(StringLookup.ady(305096206)).ToString = 记录ID Then
+
+                                                    临时值 = CType(临时标签(临时标签Index), Hashtable)(StringLookup.ady(305096607))
+                                                    ' A non-numeric price becomes 0. In shopping-only
+                                                    ' mode the tag is skipped, and the flag keeps the
+                                                    ' log line to one per run of bad prices until a good
+                                                    ' price or the next item clears it.
+                                                    If Not IsNumeric(临时值) Then
+                                                        临时值 = 0
+                                                        If RunAcquisition2.Task.GetOnlyShopping Then
+                                                            If Not _isCollectRunning Then
+                                                                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringLookup.ady(305089584) & 任务.Line & StringLookup.ady(305096005))
+                                                            End If
+                                                            _isCollectRunning = True
+                                                            Continue For
+                                                        End If
+                                                    End If
+
+                                                    层数 = 10
+                                                    ' Clearing here lets the next bad price log again.
+                                                    _isCollectRunning = False
+
+                                                    If 任务.GetPriceRange <> System.Drawing.PointF.Empty Then
+                                                        ' X is the lower bound and Y the upper, both
+                                                        ' inclusive. The filter string built for the request
+                                                        ' puts Y before X.
+                                                        If CType(临时值, Double) < 任务.GetPriceRange.X OrElse CType(临时值, Double) > 任务.GetPriceRange.Y Then
+                                                            Continue For
+                                                        End If
+                                                    End If
+
+                                                    Dim 临时结果 As New AcquisitionResult.Record
+                                                    With 临时结果
+                                                        .SetNick(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringLookup.ady(305096595)), String))
+                                                        .SetSendDate(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringLookup.ady(305096552)), String))
+                                                        ' The send date arrives as Unix time text. When it
+                                                        ' is missing or empty, today's short date is used
+                                                        ' instead.
+                                                        If .GetSendDate IsNot Nothing AndAlso .GetSendDate.Length > 0 Then
+                                                            .SetSendDate(FromUnixTime(.GetSendDate).ToString)
+                                                        Else
+                                                            .SetSendDate(Now.ToShortDateString)
+                                                        End If
+                                                        .SetLink(CType(CType(临时标签(临时标签Index), Hashtable)(StringLookup.ady(305096567)), String))
+                                                        .SetLink(UnescapeText(临时结果.GetLink()))
+                                                        .SetPicAddress(临时地址)
+                                                        .SetPicFtpUrl(任务.GetUploadRules.axn)
+                                                        .SetPicUrl(CType(CType(临时标签(临时标签Index), Hashtable)(StringLookup.ady(305096525)), String))
+                                                        .SetSynopsis(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringLookup.ady(305096512)), String))
+                                                        .SetTitle(CType(CType(临时标签(临时标签Index), Hashtable)(StringLookup.ady(305096494)), String))
+                                                        .SetResult(RunAcquisition2)
+                                                        .SetPrice(CType(临时值, Single))
+                                                        Dim 图片 As ArrayList = CType(CType(保存的数据(保存的数据Index), Hashtable)(StringLookup.ady(305096482)), ArrayList)
+                                                        .SetTag(Join(图片.ToArray, StringLookup.ady(305089496)))
+                                                    End With
+
+                                                    ' Duplicates are judged by title, not by id, so two
+                                                    ' ids with the same title keep only the first.
+                                                    If Not 临时采集网址.Contains(临时结果.GetTitle) Then
+                                                        RunAcquisition2.Records.Add(临时结果)
+                                                        临时关键字部分.Add(记录ID)
+                                                        临时采集网址.Add(临时结果.GetTitle)
+                                                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringLookup.ady(305089584) & 任务.Line & StringLookup.ady(305095984) & 临时结果.GetTitle)
+                                                    End If
+                                                End If
+                                            Catch ex As Exception
+
+                                            End Try
+                                        Next
+                                    Else
+                                        If Not 任务.GetOnlyShopping Then
+                                            Dim 临时结果 As New AcquisitionResult.Record
+                                            With 临时结果
+                                                .SetNick(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringLookup.ady(305096595)), String))
+                                                .SetSendDate(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringLookup.ady(305096552)), String))
+                                                If .GetSendDate IsNot Nothing AndAlso .GetSendDate.Length > 0 Then
+                                                    .SetSendDate(FromUnixTime(.GetSendDate).ToString)
+                                                Else
+                                                    .SetSendDate(Now.ToShortDateString)
+                                                End If
+                                                .SetPicAddress(临时地址)
+                                                .SetPicFtpUrl(任务.GetUploadRules.axn)
+                                                .SetPicUrl(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringLookup.ady(305096500)), String))
+                                                .SetSynopsis(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringLookup.ady(305096512)), String))
+                                                .SetTitle(.GetSynopsis())
+                                                .SetResult(RunAcquisition2)
+                                                Dim 图片 As ArrayList = CType(CType(保存的数据(保存的数据Index), Hashtable)(StringLookup.ady(305096482)), ArrayList)
+                                                .SetTag(Join(图片.ToArray, StringLookup.ady(305089496)))
+                                            End With
+
+                                            ' An untagged record takes its title from the
+                                            ' synopsis, so an empty synopsis drops the record.
+                                            If 临时结果.GetTitle.Length > 0 AndAlso Not 临时采集网址.Contains(临时结果.GetTitle) Then
+                                                RunAcquisition2.Records.Add(临时结果)
+                                                临时关键字部分.Add(记录ID)
+                                                临时采集网址.Add(临时结果.GetTitle)
+                                                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringLookup.ady(305089584) & 任务.Line & StringLookup.ady(305095984) & 临时结果.GetTitle)
+                                            End If
+                                        End If
+                                    End If
+                                Catch ex As Exception
+
+                                End Try
+                                ' Reset after every item so the bad-price notice can appear again
+                                ' for the next one.
+                                _isCollectRunning = False
+                            Next
+                        Catch ex As Exception
+
+                        End Try
+                    Next
+
+                    页码 += 1
+                    ' AndAlso binds tighter than OrElse. With end page 2 this stops when the
+                    ' counter reaches 8, and with no end page it stops after counter 400, which is
+                    ' 100 shown pages.
+                    If 任务.GetPage.Y > 0 AndAlso 页码 >= 任务.GetPage.Y * 4 OrElse 任务.GetPage.Y = 0 AndAlso 页码 > 400 Then Exit While
+                End If
+
+                Continue While
+            End While
+
+
+            RunAcquisition2.Task.SetAcqTimes(临时关键字部分)
+
+            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringLookup.ady(305089584) & 任务.Line & StringLookup.ady(305095961) & RunAcquisition2.Records.Count & StringLookup.ady(305096442))
+            层数 = 14
+        Catch ex As Exception
+            ' The stage counter in the message shows how far the run got (1, 2, 3, 10 or 14)
+            ' before the failure. The partly filled result is still returned.
+            SendToForm(StringLookup.ady(305101337) & ex.Message & StringLookup.ady(305096453) & 层数)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Splits the text on ';' and rebuilds it. A piece holding the entity marker keeps the text
+    ''' before its '&amp;', and the number after the marker becomes a character through ChrW.
+    ''' </summary>
+    Public Function DecodeEntityList(ByVal 文本 As String) As String
+        Dim 临时数组 As String()
+
+        临时数组 = 文本.Split(";"c)
+        DecodeEntityList = String.Empty
+
+        Try
+
+            For 临时数组Index As Integer = 0 To UBound(临时数组)
+                If 临时数组(临时数组Index).Contains(StringLookup.ady(305096466)) Then
+                    Dim 临时数组2 As String()
+                    临时数组2 = 临时数组(临时数组Index).Split("&"c)
+                    If 临时数组(0).Length > 0 Then DecodeEntityList &= 临时数组2(0)
+                    临时数组(临时数组Index) = 临时数组(临时数组Index).Substring(临时数组(临时数组Index).IndexOf(StringLookup.ady(305094889)) + 1)
+                    ' A non-numeric code is dropped silently. A code ChrW cannot take throws and
+                    ' empties the whole result.
+                    If IsNumeric(临时数组(临时数组Index)) Then DecodeEntityList &= ChrW(CType(临时数组(临时数组Index), Integer))
+                Else
+                    DecodeEntityList &= 临时数组(临时数组Index)
+                End If
+            Next
+        Catch ex As Exception
+            ' Any failure returns an empty string rather than partial text.
+            Return String.Empty
+        End Try
+
+        Return DecodeEntityList
+    End Function
+
+End Module
