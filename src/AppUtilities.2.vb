@@ -7,7 +7,7 @@ Imports System.CodeDom.Compiler
 
 
 #Disable Warning BC42105 ' 函数没有所有路径返回值
-Public Module AppUtilities
+Partial Public Module AppUtilities
 
     Public Function CompileSource(ByVal sRefAssembly() As String, ByVal sCodeSource() As String) As System.CodeDom.Compiler.CompilerResults
         Try

@@ -396,10 +396,9 @@ Partial Public Module Runing
             Dim jm = New 修改密码
 
 
-            ' The password is the text after the first "文件授权码" in ServerName. If that marker is
-            ' absent, index 1 does not exist. The exception lands in the Catch, and the dialog is
-            ' not shown.
-            jm.Pwd = Split(AppUtilities.ServerName, "文件授权码")(1)
+            ' ServerName is the account record "account<TAB>password<TAB>server" that Loading sets
+            ' and 修改密码.ResetOk rewrites; the password is its second field.
+            jm.Pwd = Split(AppUtilities.ServerName, vbTab)(1)
             jm.Client = GetMainForm().Client
             ' Each opening subscribes this dialog's handlers to the form's result events.
             AddHandler GetMainForm().ResetPasswordOk, AddressOf jm.ResetOk

@@ -53,5 +53,24 @@ Namespace My
                 Me("AutoLogin") = value
             End Set
         End Property
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("127.0.0.1")> _
+        Public Property ServerAddress() As String
+            Get
+                Return CType(Me("ServerAddress"), String)
+            End Get
+            Set(ByVal value As String)
+                Me("ServerAddress") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("8700")> _
+        Public Property ServerPort() As Integer
+            Get
+                Return CType(Me("ServerPort"), Integer)
+            End Get
+            Set(ByVal value As Integer)
+                Me("ServerPort") = value
+            End Set
+        End Property
     End Class
 End Namespace

@@ -1,0 +1,54 @@
+Public Class SignInTests
+    Implements IDisposable
+
+    Private ReadOnly _server As SignInServer = StartSignInServer("0")
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _server.Stop()
+        CloseWindows()
+    End Sub
+
+    <Fact>
+    Public Sub SigningInOpensTheMainWindowAtTheAnsweredLevel()
+        Dim login As Loading = SignIn("demo", "demo")
+        Assert.True(PumpUntil(Function() OpenForm(Of Form1)() IsNot Nothing))
+        Assert.Equal("0", AppUtilities.UserName)
+        Assert.Equal("", AppUtilities.ApplicationTitle)
+        Assert.Equal("demo", Split(AppUtilities.ServerName, vbTab)(1))
+        Assert.False(login.Visible)
+        Assert.True(OpenForm(Of Form1)().Client.IsConnected)
+    End Sub
+
+    <Fact>
+    Public Sub AWrongPasswordIsRefusedAndTheSignInWindowStays()
+        Dim messages As List(Of String) = DismissMessageBoxes()
+        Dim login As Loading = SignIn("demo", "wrong")
+        Assert.True(PumpUntil(Function() messages.Count > 0))
+        Assert.Null(OpenForm(Of Form1)())
+        Assert.True(login.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub ChangingThePasswordChecksTheOldOneAndTakesTheServersAnswer()
+        SignIn("demo", "demo")
+        Assert.True(PumpUntil(Function() OpenForm(Of Form1)() IsNot Nothing))
+        Dim main As Form1 = OpenForm(Of Form1)()
+        Dim messages As List(Of String) = DismissMessageBoxes()
+        ' Wired as Runing's OnChangePasswordClick wires it.
+        Dim dialog As New 修改密码 With {.Client = main.Client, .Pwd = Split(AppUtilities.ServerName, vbTab)(1)}
+        AddHandler main.ResetPasswordOk, AddressOf dialog.ResetOk
+        AddHandler main.ResetPasswordErr, AddressOf dialog.ResetErr
+        dialog.Show()
+        dialog.TextBox1.Text = "wrong"
+        dialog.TextBox2.Text = "secret"
+        dialog.TextBox3.Text = "secret"
+        dialog.Button1.PerformClick()
+        Assert.True(PumpUntil(Function() messages.Count = 1))
+        Assert.Equal("demo", Split(AppUtilities.ServerName, vbTab)(1))
+
+        dialog.TextBox1.Text = "demo"
+        dialog.Button1.PerformClick()
+        Assert.True(PumpUntil(Function() dialog.IsDisposed))
+        Assert.Equal("secret", Split(AppUtilities.ServerName, vbTab)(1))
+    End Sub
+End Class

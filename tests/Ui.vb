@@ -1,0 +1,74 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+
+''' <summary>Helpers for driving the program's windows on the test's own thread.</summary>
+Public Module Ui
+    ''' <summary>Pumps this thread's window messages until the condition holds or ten seconds pass.</summary>
+    Public Function PumpUntil(ByVal condition As Func(Of Boolean)) As Boolean
+        Dim deadline As Date = Date.Now.AddSeconds(10)
+        Do Until condition()
+            If Date.Now > deadline Then Return False
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+        Return True
+    End Function
+
+    Private ReadOnly _messages As New List(Of String)
+    Private _dismisser As Timer
+
+    ''' <summary>From now on closes every message box as it opens; returns their texts, oldest first.</summary>
+    Public Function DismissMessageBoxes() As List(Of String)
+        _messages.Clear()
+        If _dismisser IsNot Nothing Then Return _messages
+        _dismisser = New Timer With {.Interval = 50}
+        AddHandler _dismisser.Tick, Sub()
+                                        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                            If f.GetType().Name.Contains("MessageBox") Then
+                                                _messages.Add(String.Join(" ", f.Controls.Cast(Of Control)().Select(Function(c) c.Text)) & f.Text)
+                                                f.Close()
+                                            End If
+                                        Next
+                                    End Sub
+        _dismisser.Start()
+        Return _messages
+    End Function
+
+    ''' <summary>Starts the sign-in stand-in on a free port of this machine with one account, demo/demo.</summary>
+    Public Function StartSignInServer(ByVal level As String) As SignInServer
+        Dim probe As New TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port As Integer = CType(probe.LocalEndpoint, IPEndPoint).Port
+        probe.Stop()
+        Dim accounts As String = Path.GetTempFileName()
+        File.WriteAllText(accounts, "demo" & vbTab & "demo" & vbLf)
+        Dim server As New SignInServer(accounts, level)
+        server.Start(port)
+        淘客采集大师.My.MySettings.Default.ServerAddress = "127.0.0.1"
+        淘客采集大师.My.MySettings.Default.ServerPort = port
+        Return server
+    End Function
+
+    Public Function SignIn(ByVal account As String, ByVal password As String) As Loading
+        Dim form As New Loading
+        form.Show()
+        form.AccountTextBox.Text = account
+        form.PasswordTextBox.Text = password
+        form.LoginButton.PerformClick()
+        Return form
+    End Function
+
+    ''' <summary>Closes the program's windows and their connections, as quitting would.</summary>
+    Public Sub CloseWindows()
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If TypeOf f Is Loading AndAlso CType(f, Loading).Client IsNot Nothing Then CType(f, Loading).Client.DisConnect()
+            f.Close()
+            f.Dispose()
+        Next
+    End Sub
+
+    Public Function OpenForm(Of T As Form)() As T
+        Return Application.OpenForms.OfType(Of T)().LastOrDefault()
+    End Function
+End Module
