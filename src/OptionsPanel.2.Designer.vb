@@ -21,6 +21,9 @@ Partial Class OptionsPanel
     Public WithEvents FtpSettingsGroupBox As System.Windows.Forms.GroupBox
     Public WithEvents UploadFileRadioButton As System.Windows.Forms.RadioButton
     Public WithEvents CreateFolderRadioButton As System.Windows.Forms.RadioButton
+    ''' <summary>
+    ''' Value is a Decimal; convert it to Integer before passing it as a port number.
+    ''' </summary>
     Public WithEvents FtpPortNumericUpDown As System.Windows.Forms.NumericUpDown
     Public WithEvents FtpTestLoginButton As System.Windows.Forms.Button
     Public WithEvents CaptionLabel26 As System.Windows.Forms.Label

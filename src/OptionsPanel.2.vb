@@ -23,6 +23,10 @@ Partial Public NotInheritable Class OptionsPanel
     ''' Any code can assign these Public fields, not just this class. Changing one to Private or
     ''' Friend breaks every caller outside the class that reaches it.
     ''' </summary>
+    ''' <summary>
+    ''' Act on SelectedPath only when ShowDialog returns DialogResult.OK. After Cancel the property
+    ''' still holds whatever path it had before, so reading it anyway reuses an earlier folder.
+    ''' </summary>
     Public WithEvents fileSaveFolderBrowserDialog As System.Windows.Forms.FolderBrowserDialog
     Public WithEvents clearContextMenuStrip As System.Windows.Forms.ContextMenuStrip
     Public WithEvents clearMenuItem As System.Windows.Forms.ToolStripMenuItem
@@ -31,6 +35,9 @@ Partial Public NotInheritable Class OptionsPanel
     Public WithEvents databaseSettingsNameTextBox As System.Windows.Forms.TextBox
     Public WithEvents captionLabel39 As System.Windows.Forms.Label
     Public WithEvents deleteTaskButton As System.Windows.Forms.Button
+    ''' <summary>
+    ''' Read FileName only when ShowDialog returns DialogResult.OK.
+    ''' </summary>
     Public WithEvents openFileDialog As System.Windows.Forms.OpenFileDialog
     Public WithEvents tagReplaceWithTextBox As System.Windows.Forms.TextBox
     Public WithEvents tagReplaceFromTextBox As System.Windows.Forms.TextBox

@@ -59,5 +59,4 @@ Partial Public NotInheritable Class OptionsPanel
     Public WithEvents _internalLinkSettingsGroupBox As System.Windows.Forms.GroupBox
     Public WithEvents _internalLinkSaveButton As System.Windows.Forms.Button
     Public WithEvents _internalLinkListView As System.Windows.Forms.ListView
-    Public WithEvents _columnHeader1 As System.Windows.Forms.ColumnHeader
 End Class

@@ -31,11 +31,20 @@ Partial Class OptionsPanel
     Friend WithEvents dataEditTabPage As System.Windows.Forms.TabPage
     Friend WithEvents storageEditTabPage As System.Windows.Forms.TabPage
     Friend WithEvents splitPictureBox As System.Windows.Forms.PictureBox
+    ''' <summary>
+    ''' One ToolTip instance serves many controls. Text is attached to each control separately with
+    ''' SetToolTip.
+    ''' </summary>
     Friend WithEvents toolTip1 As System.Windows.Forms.ToolTip
     Friend WithEvents sqlTesterButton As System.Windows.Forms.Button
     Friend WithEvents groupBox6 As System.Windows.Forms.GroupBox
     Friend WithEvents advancedUploadAddButton As System.Windows.Forms.Button
     Friend WithEvents advancedUploadNewButton As System.Windows.Forms.Button
+    ''' <summary>
+    ''' A control that uses ImageIndex finds its picture by position in this list. Inserting or
+    ''' reordering images therefore changes which picture each index shows. Lookups by ImageKey go
+    ''' by name and are unaffected by order.
+    ''' </summary>
     Friend WithEvents imageList1 As System.Windows.Forms.ImageList
     Friend WithEvents groupBox7 As System.Windows.Forms.GroupBox
     Friend WithEvents loopStorageTreeView As System.Windows.Forms.TreeView
@@ -51,6 +60,10 @@ Partial Class OptionsPanel
     Friend WithEvents toolStrip2 As System.Windows.Forms.ToolStrip
     Friend WithEvents toolStripFileMenuButton As System.Windows.Forms.ToolStripDropDownButton
     Friend WithEvents openCollectionFileMenuItem As System.Windows.Forms.ToolStripMenuItem
+    ''' <summary>
+    ''' Clicking the main part of a ToolStripSplitButton raises ButtonClick. Choosing an entry from
+    ''' its drop-down raises that item's own Click instead, so each path needs its own handler.
+    ''' </summary>
     Friend WithEvents advancedUploadDebugSplitButton As System.Windows.Forms.ToolStripSplitButton
     Friend WithEvents stepExecuteMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents continuousExecuteMenuItem As System.Windows.Forms.ToolStripMenuItem

@@ -54,6 +54,10 @@ Partial NotInheritable Class OptionsPanel
     Friend WithEvents shopCollectionSortComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents captionLabel53 As System.Windows.Forms.Label
     Friend WithEvents captionLabel54 As System.Windows.Forms.Label
+    ''' <summary>
+    ''' Each shop lower and upper pair is two independent controls, so neither value limits the
+    ''' other.
+    ''' </summary>
     Friend WithEvents shopCumulativePromotionUpperNumericUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents shopProductCountUpperNumericUpDown As System.Windows.Forms.NumericUpDown
 End Class

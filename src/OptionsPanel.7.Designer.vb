@@ -43,6 +43,10 @@ Partial Class OptionsPanel
     Friend WithEvents advancedUploadRuleDescriptionTextBox As System.Windows.Forms.TextBox
     Friend WithEvents advancedUploadSourceTextBox As System.Windows.Forms.TextBox
     Friend WithEvents sqlStatementTextBox As System.Windows.Forms.TextBox
+    ''' <summary>
+    ''' Like the other Splitter controls, this one resizes the control docked to the same edge just
+    ''' before it in the z-order.
+    ''' </summary>
     Friend WithEvents splitter2 As System.Windows.Forms.Splitter
     Friend WithEvents splitter3 As System.Windows.Forms.Splitter
     Friend WithEvents loopStorageTextBox As System.Windows.Forms.TextBox

@@ -13,6 +13,10 @@ Partial Class OptionsPanel
     Friend WithEvents GroupBox8 As System.Windows.Forms.GroupBox
     Friend WithEvents UploadPidConversionRadioButton As System.Windows.Forms.RadioButton
     Friend WithEvents UploadApiConversionRadioButton As System.Windows.Forms.RadioButton
+    ''' <summary>
+    ''' Clicking raises LinkClicked. The label opens nothing by itself, so any navigation happens
+    ''' only in a handler.
+    ''' </summary>
     Friend WithEvents LinkLabel1 As System.Windows.Forms.LinkLabel
     Friend WithEvents TaobaoSiteApiCollectionPanel As System.Windows.Forms.Panel
     Friend WithEvents TaobaoSiteApiCollectionRadioButton As System.Windows.Forms.RadioButton
@@ -29,6 +33,10 @@ Partial Class OptionsPanel
     Friend WithEvents TaobaoSitePidKeywordTextBox As System.Windows.Forms.TextBox
     Friend WithEvents CaptionLabel60 As System.Windows.Forms.Label
     Friend WithEvents GroupBox10 As System.Windows.Forms.GroupBox
+    ''' <summary>
+    ''' CheckedItems and SelectedItems are independent collections. With CheckOnClick at its default
+    ''' of False, the first click on an item only selects it and a second click toggles its check.
+    ''' </summary>
     Friend WithEvents TaobaoSitePidOtherConditionsCheckedListBox As System.Windows.Forms.CheckedListBox
     Friend WithEvents TaobaoSitePidGetOtherConditionsButton As System.Windows.Forms.Button
     Friend WithEvents RelatedHotWordsComboBox As System.Windows.Forms.ComboBox

@@ -35,18 +35,29 @@ Partial NotInheritable Class OptionsPanel
     Friend WithEvents toolStripSeparator8 As ToolStripSeparator
     Friend WithEvents advancedUploadTableTextBox As TextBox
     Friend WithEvents advancedUploadInsertSqlListView As ListView
+    ''' <summary>
+    ''' The first column shows the ListViewItem's Text, which is SubItems(0); the second shows
+    ''' SubItems(1).
+    ''' </summary>
     Friend WithEvents columnHeader3 As ColumnHeader
     Friend WithEvents columnHeader4 As ColumnHeader
     Public WithEvents articlesOnlyCheckBox As CheckBox
     Friend WithEvents panel2 As Panel
     Public WithEvents panel1 As Panel
     Friend WithEvents taoDianJinUserPidCheckBox As CheckBox
+    ''' <summary>
+    ''' Cell values are typed Object. An empty cell holds Nothing, or DBNull.Value when the grid is
+    ''' bound to a DataTable, so convert each cell only after checking for both.
+    ''' </summary>
     Friend WithEvents column1 As DataGridViewTextBoxColumn
     Friend WithEvents column2 As DataGridViewTextBoxColumn
     Friend WithEvents column3 As DataGridViewTextBoxColumn
     Friend WithEvents column4 As DataGridViewTextBoxColumn
     Friend WithEvents column5 As DataGridViewTextBoxColumn
     Friend WithEvents column6 As DataGridViewTextBoxColumn
+    ''' <summary>
+    ''' Value is a Decimal; convert it to Integer before using it as a port number.
+    ''' </summary>
     Friend WithEvents databasePortNumericUpDown As NumericUpDown
     Public WithEvents captionLabel76 As Label
 

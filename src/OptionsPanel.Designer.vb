@@ -73,6 +73,11 @@ Partial Public NotInheritable Class OptionsPanel
 
     Public WithEvents ElevatedCheckBox As System.Windows.Forms.CheckBox
 
+    ''' <summary>
+    ''' The lower and upper limits are two independent controls. Each is held only to its own
+    ''' Minimum and Maximum, so one does not constrain the other. For example, lower 500 with upper
+    ''' 100 is accepted by both controls.
+    ''' </summary>
     Public WithEvents PriceUpperLimitNumericUpDown As System.Windows.Forms.NumericUpDown
 
     Public WithEvents RetryUpDown As System.Windows.Forms.NumericUpDown

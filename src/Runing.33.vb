@@ -496,6 +496,24 @@ Partial Public Module Runing
         End Class
 
         Public NotInheritable Class CatalogEntry2
+            Public Enum EntryKind
+                None
+                TagList
+                Html
+                Text
+                提取行
+                提取列
+                标签
+                Field
+                Table
+                View
+                Group
+                RecordSet
+                RateSet
+                Value
+                Attribute
+            End Enum
+
             Public Depth As Integer
             Public Template As SourceCatalog
             Public Name As String

@@ -29,6 +29,11 @@ Partial Public Module Runing
             右下 = 8
         End Enum
 
+        Public Enum WatermarkStyle As Byte
+            Image = 0
+            Text = 1
+        End Enum
+
         ''' <summary>
         ''' ConnStr is built once in the constructor. Setting Address, Port or the other properties
         ''' afterwards does not update it.
