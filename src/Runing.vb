@@ -50,6 +50,185 @@ Partial Public Module Runing
     Private WithEvents OpenFileDialog As System.Windows.Forms.OpenFileDialog
     Private WithEvents TaskManageGroup As OptionsPanel
 
+    ''' <summary>Getters return Nothing until the control is built.</summary>
+    Public Function GetMainForm() As Form1
+        Return MainForm
+    End Function
+    Public Function GetCollectTaskButton() As ToolStripButton
+        Return CollectTaskButton
+    End Function
+    Public Sub SetCollectTaskButton(ByVal value As ToolStripButton)
+        CollectTaskButton = value
+    End Sub
+    Public Function GetTaskManageButton() As ToolStripButton
+        Return TaskManageButton
+    End Function
+    Public Sub SetTaskManageButton(ByVal value As ToolStripButton)
+        TaskManageButton = value
+    End Sub
+    Public Function GetViewCollectButton() As ToolStripButton
+        Return ViewCollectButton
+    End Function
+    Public Sub SetViewCollectButton(ByVal value As ToolStripButton)
+        ViewCollectButton = value
+    End Sub
+    Public Function GetOfficialSiteButton() As ToolStripButton
+        Return OfficialSiteButton
+    End Function
+    Public Sub SetOfficialSiteButton(ByVal value As ToolStripButton)
+        OfficialSiteButton = value
+    End Sub
+    Public Function GetVideoTutorialButton() As ToolStripButton
+        Return VideoTutorialButton
+    End Function
+    Public Sub SetVideoTutorialButton(ByVal value As ToolStripButton)
+        VideoTutorialButton = value
+    End Sub
+    Public Function GetAboutUsButton() As ToolStripSplitButton
+        Return AboutUsButton
+    End Function
+    Public Sub SetAboutUsButton(ByVal value As ToolStripSplitButton)
+        AboutUsButton = value
+    End Sub
+    Public Function GetOnlineUpdateMenuItem() As ToolStripMenuItem
+        Return OnlineUpdateMenuItem
+    End Function
+    Public Sub SetOnlineUpdateMenuItem(ByVal value As ToolStripMenuItem)
+        OnlineUpdateMenuItem = value
+    End Sub
+    Public Function GetChangePasswordMenuItem() As ToolStripMenuItem
+        Return ChangePasswordMenuItem
+    End Function
+    Public Sub SetChangePasswordMenuItem(ByVal value As ToolStripMenuItem)
+        ChangePasswordMenuItem = value
+    End Sub
+    Public Function GetUserManageButton() As ToolStripSplitButton
+        Return UserManageButton
+    End Function
+    Public Sub SetUserManageButton(ByVal value As ToolStripSplitButton)
+        UserManageButton = value
+    End Sub
+    Public Function GetCollectTaskGroup() As GroupBox
+        Return CollectTaskGroup
+    End Function
+    Public Sub SetCollectTaskGroup(ByVal value As GroupBox)
+        CollectTaskGroup = value
+    End Sub
+    Public Function GetTaskListGroup() As GroupBox
+        Return TaskListGroup
+    End Function
+    Public Sub SetTaskListGroup(ByVal value As GroupBox)
+        TaskListGroup = value
+    End Sub
+    Public Function GetTaskCustomGroup() As GroupBox
+        Return TaskCustomGroup
+    End Function
+    Public Sub SetTaskCustomGroup(ByVal value As GroupBox)
+        TaskCustomGroup = value
+    End Sub
+    Public Function GetTaskLogGroup() As GroupBox
+        Return TaskLogGroup
+    End Function
+    Public Sub SetTaskLogGroup(ByVal value As GroupBox)
+        TaskLogGroup = value
+    End Sub
+    Public Function GetTaskListGrid() As DataGridView
+        Return TaskListGrid
+    End Function
+    Public Sub SetTaskListGrid(ByVal value As DataGridView)
+        TaskListGrid = value
+    End Sub
+    Public Function GetColumn0() As DataGridViewCheckBoxColumn
+        Return Column0
+    End Function
+    Public Sub SetColumn0(ByVal value As DataGridViewCheckBoxColumn)
+        Column0 = value
+    End Sub
+    Public Function GetTaskLogListBox() As ListBox
+        Return TaskLogListBox
+    End Function
+    Public Sub SetTaskLogListBox(ByVal value As ListBox)
+        TaskLogListBox = value
+    End Sub
+    Public Function GetStartCollectButton() As Button
+        Return StartCollectButton
+    End Function
+    Public Sub SetStartCollectButton(ByVal value As Button)
+        StartCollectButton = value
+    End Sub
+    Public Function GetUploadAfterCollectCheckBox() As CheckBox
+        Return UploadAfterCollectCheckBox
+    End Function
+    Public Sub SetUploadAfterCollectCheckBox(ByVal value As CheckBox)
+        UploadAfterCollectCheckBox = value
+    End Sub
+    Public Function GetLogAutoScrollCheckBox() As CheckBox
+        Return LogAutoScrollCheckBox
+    End Function
+    Public Sub SetLogAutoScrollCheckBox(ByVal value As CheckBox)
+        LogAutoScrollCheckBox = value
+    End Sub
+    Public Function GetViewCollectGroup() As GroupBox
+        Return ViewCollectGroup
+    End Function
+    Public Sub SetViewCollectGroup(ByVal value As GroupBox)
+        ViewCollectGroup = value
+    End Sub
+    Public Function GetViewCollectBrowser() As WebBrowser
+        Return ViewCollectBrowser
+    End Function
+    Public Sub SetViewCollectBrowser(ByVal value As WebBrowser)
+        ViewCollectBrowser = value
+    End Sub
+    Public Function GetViewCollectToolsGroupPanel() As Panel
+        Return ViewCollectToolsGroupPanel
+    End Function
+    Public Sub SetViewCollectToolsGroupPanel(ByVal value As Panel)
+        ViewCollectToolsGroupPanel = value
+    End Sub
+    Public Function GetViewCollectToolPanel() As Panel
+        Return ViewCollectToolPanel
+    End Function
+    Public Sub SetViewCollectToolPanel(ByVal value As Panel)
+        ViewCollectToolPanel = value
+    End Sub
+    Public Function GetViewCollectInfoPanel() As FlowLayoutPanel
+        Return ViewCollectInfoPanel
+    End Function
+    Public Sub SetViewCollectInfoPanel(ByVal value As FlowLayoutPanel)
+        ViewCollectInfoPanel = value
+    End Sub
+    Public Function GetCloseButton() As Button
+        Return CloseButton
+    End Function
+    Public Sub SetCloseButton(ByVal value As Button)
+        CloseButton = value
+    End Sub
+    Public Function GetRepairButton() As Button
+        Return RepairButton
+    End Function
+    Public Sub SetRepairButton(ByVal value As Button)
+        RepairButton = value
+    End Sub
+    Public Function GetOpenFileButton() As Button
+        Return OpenFileButton
+    End Function
+    Public Sub SetOpenFileButton(ByVal value As Button)
+        OpenFileButton = value
+    End Sub
+    Public Function GetOpenFileDialog() As OpenFileDialog
+        Return OpenFileDialog
+    End Function
+    Public Sub SetOpenFileDialog(ByVal value As OpenFileDialog)
+        OpenFileDialog = value
+    End Sub
+    Public Function GetTaskManageGroup() As OptionsPanel
+        Return TaskManageGroup
+    End Function
+    Public Sub SetTaskManageGroup(ByVal value As OptionsPanel)
+        TaskManageGroup = value
+    End Sub
+
 #End Region
 
     ''' <summary>
