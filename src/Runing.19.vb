@@ -331,7 +331,7 @@ Partial Public Module Runing
 
         ' Switch returns the value paired with the first checked radio button. If none is checked
         ' it returns Nothing, which CType turns into the enum value 0.
-        Dim position As ApplicationData.WatermarkPosition = CType(Switch(GetTaskManageGroup().左上.Checked, ApplicationData.WatermarkPosition.左上, _
+        Dim position As ApplicationData.WatermarkPosition = CType(Microsoft.VisualBasic.Switch(GetTaskManageGroup().左上.Checked, ApplicationData.WatermarkPosition.左上, _
                                                                         GetTaskManageGroup().中上.Checked, ApplicationData.WatermarkPosition.中上, _
                                                                         GetTaskManageGroup().右上.Checked, ApplicationData.WatermarkPosition.右上, _
                                                                         GetTaskManageGroup().左中.Checked, ApplicationData.WatermarkPosition.左中, _

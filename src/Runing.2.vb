@@ -122,6 +122,20 @@ Partial Public Module Runing
         AppData.LoadConfig()
     End Sub
 
+    ''' <summary>
+    ''' The start order once the main window loads: the settings, the word list of 辅助词库.ini, the
+    ''' toolbar, the collection panel with its task grid, then the saved tasks.
+    ''' </summary>
+    Private Sub OnMainFormLoad(ByVal sender As Object, ByVal e As EventArgs) Handles MainForm.Load
+        Initialize()
+        Dim wordFile As String = IO.Path.Combine(Application.StartupPath, "config", "辅助词库.ini")
+        _unsafeChars = New List(Of Char)(If(IO.File.Exists(wordFile), IO.File.ReadAllText(wordFile), String.Empty))
+        BuildToolStripButtons()
+        BuildDataGridLayout()
+        AddHandler GetMainForm().StartCollectMenuItem.Click, AddressOf OnStartStopClick
+        LoadTasks()
+    End Sub
+
 
     Public Sub BuildDataGridLayout()
         SetCollectTaskGroup(New GroupBox)
@@ -210,7 +224,7 @@ Partial Public Module Runing
         With GetStartCollectButton()
             .Location = New Point(99, 190)
             .Size = New Size(75, 36)
-            .Text = "清空结果"
+            .Text = "开始采集"
             .TabIndex = 5
             ' A bottom-right anchor keeps the button in the group's corner. In the 186x243 group
             ' it spans x 99 to 174 and y 190 to 226.

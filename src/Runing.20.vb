@@ -438,6 +438,10 @@ Partial Public Module Runing
         End If
     End Sub
 
+    Private Sub 配置_数据库窗体_RenewUI(ByVal sender As Object, ByVal e As EventArgs)
+        RefreshDatabaseLists()
+    End Sub
+
     Private Sub RefreshDatabaseLists()
         ' Only an index above 0 is kept, so having no selection (-1) and having the first item
         ' selected both restore to 0. The index is taken from the delete list alone and

@@ -164,14 +164,14 @@ Partial Public Module Runing
                 ReDim Preserve lines(lines.Length + 1)
                 lines(UBound(lines) - 1) = GetTaskManageGroup().TextBoxKey.Text.Trim()
                 lines(UBound(lines)) = GetTaskManageGroup().TextBoxSecret.Text.Trim()
-                detailThread = New Thread(AddressOf RunGetItemDetails)
+                detailThread = New Thread(Sub(o) FetchAndMatchItems(o))
                 detailThread.Start(lines)
             Else
                 ' This adds one slot for the promoter id, which ResolveItemIds takes from the last
                 ' entry.
                 ReDim Preserve lines(lines.Length)
                 lines(UBound(lines)) = GetTaskManageGroup().TextBoxKey.Text.Trim()
-                encodeThread = New Thread(AddressOf RunEncodeUrls)
+                encodeThread = New Thread(Sub(o) ResolveItemIds(o))
                 encodeThread.Start(lines)
             End If
             ' Start stays disabled until ResetView or EnableStartButton turns it back on.
@@ -218,7 +218,7 @@ Partial Public Module Runing
                 ElseIf url.Contains(StringTable.ady(305101016)) Then
                     ' There is no Exit Do here, so the rewritten url goes round the loop again and
                     ' is classified by the other branches.
-                    url = bdg(url)
+                    url = GetRealUrl(url)
                     itemId = Regex.Match(url, StringTable.ady(305080487)).Groups(1).Value
                 Else
                     If IsNumeric(url) Then
@@ -363,7 +363,7 @@ Partial Public Module Runing
                 ElseIf url.Contains(StringTable.ady(305101016)) Then
                     ' There is no Exit Do here, so the rewritten url is classified again by the
                     ' branches above.
-                    url = bdg(url)
+                    url = GetRealUrl(url)
                     itemId = Regex.Match(url, StringTable.ady(305080487)).Groups(1).Value
                 Else
                     ' A bare number becomes a page url. The second token pattern is tried when the
@@ -477,7 +477,7 @@ Partial Public Module Runing
         GetTaskManageGroup().ListBoxSource.Items.AddRange(IIf(GetTaskManageGroup().RadioButtonShowMatched.Checked, _matchedIds.ToArray(), _ignoredUrls.ToArray()))
     End Sub
 
-    Private Sub HandleCommand(ByVal e As String)
+    Private Sub HandleCommand(ByVal e As String) Handles MainForm.ServerCommand
 
         ' The second command reads D(1), so its message must contain the separator. Unknown
         ' commands are ignored.

@@ -58,7 +58,7 @@ Partial Public Module Runing
         End Try
     End Sub
 
-    Private Sub ToggleAllRows(ByVal e As Object, ByVal s As DataGridViewCellEventArgs)
+    Private Sub ToggleAllRows(ByVal e As Object, ByVal s As DataGridViewCellEventArgs) Handles TaskListGrid.CellClick
         ' Only a click on the first column's header, where the row index is below zero, toggles
         ' all rows.
         If s.ColumnIndex = 0 AndAlso s.RowIndex < 0 Then
@@ -76,7 +76,7 @@ Partial Public Module Runing
         End If
     End Sub
 
-    Private Sub SyncRowCheckState(ByVal e As Object, ByVal s As DataGridViewCellEventArgs)
+    Private Sub SyncRowCheckState(ByVal e As Object, ByVal s As DataGridViewCellEventArgs) Handles TaskListGrid.CellContentClick
         ' This handles body cells of the first column only; header clicks go to ToggleAllRows.
         If s.ColumnIndex = 0 AndAlso s.RowIndex >= 0 Then
             ' EditedFormattedValue is read because during the click the checkbox's new state is

@@ -302,14 +302,14 @@ Partial Public Module Runing
     '//////////////////////////////////////////////////////////////////////////////////
     '上面工具栏切换按钮
 
-    Private Sub OnNewsButtonClick(ByVal e As Object, ByVal s As EventArgs)
+    Private Sub OnNewsButtonClick(ByVal e As Object, ByVal s As EventArgs) Handles CollectTaskButton.Click
 
         ShowOnlyPanel(CType(GetCollectTaskGroup(), Control))
         GetCollectTaskButton().Image = CType(GetMainForm().bg_cj, Image)
 
 
     End Sub
-    Private Sub OnAccountClick(ByVal e As Object, ByVal s As EventArgs)
+    Private Sub OnAccountClick(ByVal e As Object, ByVal s As EventArgs) Handles ViewCollectButton.Click
         ' A value above zero unlocks the browser panels. They are built on first use only.
         If CInt(AppUtilities.UserName) > 0 Then
             If GetViewCollectGroup() Is Nothing Then
@@ -327,7 +327,7 @@ Partial Public Module Runing
 
 
     End Sub
-    Private Sub OnLinkClick(ByVal e As Object, ByVal s As EventArgs)
+    Private Sub OnLinkClick(ByVal e As Object, ByVal s As EventArgs) Handles OfficialSiteButton.Click, VideoTutorialButton.Click
         ' Here e carries the sender, so the button is identified by reference.
         If e Is GetOfficialSiteButton() Then
             Process.Start("http://www.software-site.example/software")
@@ -336,12 +336,12 @@ Partial Public Module Runing
         End If
     End Sub
 
-    Private Sub OnAboutClick(ByVal e As Object, ByVal s As EventArgs)
+    Private Sub OnAboutClick(ByVal e As Object, ByVal s As EventArgs) Handles OnlineUpdateMenuItem.Click
 
         GetMainForm().ShowAbout()
 
     End Sub
-    Private Sub OnHelpFileClick(ByVal e As Object, ByVal s As EventArgs)
+    Private Sub OnHelpFileClick(ByVal e As Object, ByVal s As EventArgs) Handles AboutUsButton.ButtonClick
 
         ' A separator is added only when StartupPath does not already end with one. "C:\App"
         ' becomes "C:\App\taobao.chm", and "C:\App\" gives the same result.
@@ -355,7 +355,7 @@ Partial Public Module Runing
 
 
     End Sub
-    Private Sub OnToolClick(ByVal e As Object, ByVal s As EventArgs)
+    Private Sub OnToolClick(ByVal e As Object, ByVal s As EventArgs) Handles TaskManageButton.Click
 
         ' This guard keeps a second panel from being added, and every handler from being attached
         ' twice.
@@ -391,7 +391,7 @@ Partial Public Module Runing
     End Sub
 
 #Region "右下角"
-    Private Sub OnChangePasswordClick(ByVal e As Object, ByVal s As EventArgs)
+    Private Sub OnChangePasswordClick(ByVal e As Object, ByVal s As EventArgs) Handles ChangePasswordMenuItem.Click
         Try
             Dim jm = New 修改密码
 
@@ -409,7 +409,7 @@ Partial Public Module Runing
 
         End Try
     End Sub
-    Private Sub OnWebsiteClick(ByVal e As Object, ByVal s As EventArgs)
+    Private Sub OnWebsiteClick(ByVal e As Object, ByVal s As EventArgs) Handles UserManageButton.ButtonClick
 
         Process.Start("http://www.vendor.example")
 

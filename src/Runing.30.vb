@@ -200,7 +200,7 @@ Partial Public Module Runing
 
             LoadedCatalog.Add(flaginfo_reg.Groups(2).Value, dic_p1)
         Next
-        GetMainForm().Invoke(New RefreshHandler(AddressOf RunEncodeAll))
+        GetMainForm().Invoke(New BusyStateCallback(AddressOf RefreshList), False)
         GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {False, "提取天猫分类", False, -1, -1})
     End Sub
 

@@ -7,7 +7,7 @@ Partial Public Module Runing
     Private _stateHandler As FlagHandler
     Public All_MainTask As List(Of AcquisitionTask)
 
-    Private Sub OnStartStopClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnStartStopClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StartCollectButton.Click
         ' The button caption doubles as the run state, so the button and the menu item must always
         ' be set to the same caption.
         If GetStartCollectButton().Text = "开始采集" Then
@@ -160,7 +160,7 @@ Partial Public Module Runing
                         采集结果 = RunAcquisition4(Task)
                     End If
                 Case "商品信息网页"
-                    采集结果 = RunDetailPageAcquisition(Task)
+                    采集结果 = RunAcquisition(Task)
             End Select
 
             '处理结果
@@ -233,11 +233,11 @@ Partial Public Module Runing
                 ' After a successful resolve, the link is cut at the first "&" and the ID is read
                 ' from the resolved link. A 300 ms pause follows each resolve.
                 If 临时值.Contains("__invokeArg_placeholder__:") Then
-                    新值 = ResolveDynamicLink(NewRecord(vals).GetLink())
+                    新值 = GetRealUrl(NewRecord(vals).GetLink())
                     If 新值.Length > 0 Then
                         临时值 = 新值
                         NewRecord(vals).SetLink(临时值.Split("&"c)(0))
-                        NewRecord(vals).SetId(Regex.Match(临时值, "http://item.taobao.com/item.htm\?id=\d{6,}").Groups.Item(1).Value)  '地址中的ID 获取数字的ID
+                        NewRecord(vals).SetId(Regex.Match(临时值, "[?&]id=(\d{6,})").Groups.Item(1).Value)  '地址中的ID 获取数字的ID
                         Threading.Thread.Sleep(300)
                     Else
                         ' A failed record is dropped only when the task collects shopping items
@@ -250,7 +250,7 @@ Partial Public Module Runing
 
                     End If
                 ElseIf 临时值.Contains("http://item.taobao.com/item.htm?spm=a21bo.7722867.7778861.1.xP9dHO&disp=&id=") Then
-                    NewRecord(vals).SetId(Regex.Match(NewRecord(vals).GetLink(), "http://item.taobao.com/item.htm\?id=\d{6,}").Groups.Item(1).Value)  '地址中的ID 获取数字的ID
+                    NewRecord(vals).SetId(Regex.Match(NewRecord(vals).GetLink(), "[?&]id=(\d{6,})").Groups.Item(1).Value)  '地址中的ID 获取数字的ID
                 Else
                     If Result.Task.GetOnlyShopping() Then
                         ItemRecord.Add(NewRecord(vals))

@@ -258,4 +258,63 @@ Partial Public Module Runing
 
         Return or_
     End Function
+    ''' <summary>
+    ''' 商品信息JS tasks with API parameters: the item search of the TOP gateway is asked with the
+    ''' task's parameters, page by page from Page.X for Page.Y pages, and each item not collected
+    ''' before becomes a record.
+    ''' </summary>
+    Public Function RunApiAcquisition(ByVal e As AcquisitionTask) As AcquisitionResult
+        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & "_" & e.Line & "_" + e.GetCaseName())
+        Dim k As New AcquisitionResult(e)
+        k.UploadRule = e.GetUploadRules
+        k.CaseName = e.GetCaseName()
+        k.Website = e.GetWebsite()
+        If e.GetUploadRules.axf.Length > 0 Then
+            k.Tags = New AcquisitionResult.TagSet
+            k.Tags.TagText = e.GetUploadRules.axp
+        End If
+        Dim seen As New List(Of String)(e.GetCompleteResultIds())
+        Dim client As New DefaultTopClient(AppKey, e.GetUploadRules.axa, e.GetUploadRules.axb)
+        Dim firstPage As Integer = Math.Max(e.GetPage.X, 1)
+        For page As Integer = firstPage To firstPage + Math.Max(e.GetPage.Y, 1) - 1
+            Dim req As New TaobaokeItemsGetRequest
+            For Each kv As KeyValuePair(Of String, String) In e.ApiAcquisition
+                req.Parameters(kv.Key) = kv.Value
+            Next
+            req.Parameters(StringTable.GetString(305097916)) = CStr(page)
+            Dim rsp As TaobaokeItemsGetResponse = client.Execute(req)
+            If rsp.IsError OrElse rsp.TaobaokeItems.Count = 0 Then Exit For
+            For Each item As Top.Api.Domain.TaobaokeItem In rsp.TaobaokeItems
+                If seen.Contains(CStr(item.NumIid)) Then Continue For
+                seen.Add(CStr(item.NumIid))
+                Dim folder As String = String.Empty
+                If e.GetPicLocation.Length > 0 Then
+                    folder = System.IO.Path.Combine(e.GetPicLocation(), ConvertDateTokens(e.GetUploadRules.axo, Date.Now)) & System.IO.Path.DirectorySeparatorChar
+                    If Not System.IO.Directory.Exists(folder) Then System.IO.Directory.CreateDirectory(folder)
+                End If
+                Dim record As New AcquisitionResult.Record
+                With record
+                    .SetId(CStr(item.NumIid))
+                    .SetTitle(item.Title)
+                    .SetSynopsis(item.Title)
+                    .SetNick(item.Nick)
+                    .SetShopNick(item.Nick)
+                    .SetLink(item.ClickUrl)
+                    .SetShopLink(item.ShopClickUrl)
+                    .SetPicUrl(item.PicUrl)
+                    .SetPrice(CSng(Val(item.Price)))
+                    .SetSendDate(Now())
+                    .SetOnSale(True)
+                    .SetResult(k)
+                    .SetPicAddress(folder)
+                    .SetPicFtpUrl(e.GetUploadRules.axn)
+                End With
+                k.Records.Add(record)
+            Next
+        Next
+        e.SetAcqTimes(seen)
+        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & "_" & e.Line & "_" + "当前任务采集到" & k.Records.Count & "个宝贝数据")
+        Return k
+    End Function
+
 End Module

@@ -88,11 +88,24 @@ End Namespace
 Namespace Top.Api.Domain
     Public Class Item
         <JsonProperty("num_iid")> Public Property NumIid As Long
+        <JsonProperty("nick")> Public Property Nick As String
+        <JsonProperty("approve_status")> Public Property ApproveStatus As String
+    End Class
+
+    Public Class TaobaokeItem
+        <JsonProperty("num_iid")> Public Property NumIid As Long
+        <JsonProperty("title")> Public Property Title As String
+        <JsonProperty("nick")> Public Property Nick As String
+        <JsonProperty("pic_url")> Public Property PicUrl As String
+        <JsonProperty("price")> Public Property Price As String
+        <JsonProperty("click_url")> Public Property ClickUrl As String
+        <JsonProperty("shop_click_url")> Public Property ShopClickUrl As String
     End Class
 
     Public Class TaobaokeItemDetail
         <JsonProperty("item")> Public Property Item As Item
         <JsonProperty("click_url")> Public Property ClickUrl As String
+        <JsonProperty("shop_click_url")> Public Property ShopClickUrl As String
     End Class
 
     Public Class ItemCat
@@ -122,6 +135,12 @@ Namespace Top.Api.Domain
 End Namespace
 
 Namespace Top.Api.Response
+    Public Class TaobaokeItemsGetResponse
+        Inherits TopResponse
+        <JsonProperty("taobaoke_items"), JsonConverter(GetType(WrappedListConverter))>
+        Public Property TaobaokeItems As New List(Of Domain.TaobaokeItem)
+    End Class
+
     Public Class TaobaokeItemsDetailGetResponse
         Inherits TopResponse
         <JsonProperty("taobaoke_item_details"), JsonConverter(GetType(WrappedListConverter))>
@@ -153,6 +172,15 @@ Namespace Top.Api.Response
 End Namespace
 
 Namespace Top.Api.Request
+    Public Class TaobaokeItemsGetRequest
+        Inherits TopRequest(Of Response.TaobaokeItemsGetResponse)
+        Public ReadOnly Property Parameters As New Dictionary(Of String, String)
+        Public Overrides ReadOnly Property ApiName As String = "taobao.taobaoke.items.get"
+        Public Overrides Function GetParameters() As IDictionary(Of String, String)
+            Return Parameters
+        End Function
+    End Class
+
     Public Class TaobaokeItemsDetailGetRequest
         Inherits TopRequest(Of Response.TaobaokeItemsDetailGetResponse)
         Public Property Fields As String
