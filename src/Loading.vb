@@ -59,6 +59,7 @@ Public Class Loading
         Dim main As New Form1
         main.Client = Client
         Client = Nothing
+        Runing.MainForm = main
         Hide()
         main.Show()
     End Sub

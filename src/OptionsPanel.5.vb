@@ -52,7 +52,7 @@ Partial Public NotInheritable Class OptionsPanel
             ' shown, so the user can paste it manually.
             Process.Start(StringTable.GetString(305112229))
         Catch ex As Exception
-            MyServices.GetComputer().Clipboard.SetText(StringTable.GetString(305112229))
+            My.Computer.Clipboard.SetText(StringTable.GetString(305112229))
             MessageBox.Show(StringTable.GetString(305112194), StringTable.GetString(305112565), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
     End Sub

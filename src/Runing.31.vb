@@ -130,6 +130,14 @@ Partial Module Runing
     End Sub
 
     ''' <summary>
+    ''' Runs on the UI thread once LoadCatalog2 has read the whole catalog: fills the category list
+    ''' and enables the edit controls.
+    ''' </summary>
+    Private Sub RunCollectAll()
+        FillCategoryList(False)
+    End Sub
+
+    ''' <summary>
     ''' Each level clears the list below it and selects its first item. The selection cascades down
     ''' until an entry is chosen.
     ''' </summary>
@@ -259,7 +267,7 @@ Partial Module Runing
 
 
         ' Switch returns Nothing when no radio button is checked, and CByte turns that into 0.
-        Dim position As ApplicationData.WatermarkPosition = CType(CByte(Switch(GetTaskManageGroup().TopLeftRadioButton.Checked, ApplicationData.WatermarkPosition.左上, GetTaskManageGroup().TopCenterRadioButton.Checked, ApplicationData.WatermarkPosition.中上, GetTaskManageGroup().TopRightRadioButton.Checked, ApplicationData.WatermarkPosition.右上,
+        Dim position As ApplicationData.WatermarkPosition = CType(CByte(Microsoft.VisualBasic.Switch(GetTaskManageGroup().TopLeftRadioButton.Checked, ApplicationData.WatermarkPosition.左上, GetTaskManageGroup().TopCenterRadioButton.Checked, ApplicationData.WatermarkPosition.中上, GetTaskManageGroup().TopRightRadioButton.Checked, ApplicationData.WatermarkPosition.右上,
             GetTaskManageGroup().MiddleLeftRadioButton.Checked, ApplicationData.WatermarkPosition.左中, GetTaskManageGroup().CenterRadioButton.Checked, ApplicationData.WatermarkPosition.中中, GetTaskManageGroup().MiddleRightRadioButton.Checked, ApplicationData.WatermarkPosition.右中,
             GetTaskManageGroup().BottomLeftRadioButton.Checked, ApplicationData.WatermarkPosition.左下, GetTaskManageGroup().BottomCenterRadioButton.Checked, ApplicationData.WatermarkPosition.中下, GetTaskManageGroup().BottomRightRadioButton.Checked, ApplicationData.WatermarkPosition.右下)), ApplicationData.WatermarkPosition)
 

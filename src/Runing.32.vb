@@ -55,7 +55,7 @@ Partial Public Module Runing
     ''' Loads a saved result file and renders successful records, then error records, as HTML.
     ''' Nothing changes when the dialog is cancelled or LoadFromXml returns False.
     ''' </summary>
-    Private Sub OnOpenResultFile(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnOpenResultFile(ByVal sender As Object, ByVal e As System.EventArgs) Handles OpenFileButton.Click
 
         If GetOpenFileDialog().ShowDialog = DialogResult.OK Then
 
@@ -188,7 +188,7 @@ Partial Public Module Runing
     ''' Disposes the summary controls, blanks the browser and drops the panel's reference to the
     ''' loaded result.
     ''' </summary>
-    Private Sub OnClearResultClick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnClearResultClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles CloseButton.Click
 
         GetCloseButton().Enabled = False
 

@@ -30,11 +30,11 @@ Partial Public Module Runing
                 ' stay checked.
                 Case "未上传"
                     For i As Integer = 0 To result.Records.Count - 1
-                        If result.Records(i).GetAcquisitionInfo() = AcquisitionResult.AcquisitionErrInfo.已上传 Then clb.SetItemChecked(i, True)
+                        If result.Records(i).GetAcquisitionInfo() = AcquisitionResult.AcquisitionErrInfo.采集完成 Then clb.SetItemChecked(i, True)
                     Next
                 Case "已上传"
                     For i As Integer = 0 To result.Records.Count - 1
-                        If result.Records(i).GetAcquisitionInfo() = AcquisitionResult.AcquisitionErrInfo.采集完成 Then clb.SetItemChecked(i, True)
+                        If result.Records(i).GetAcquisitionInfo() = AcquisitionResult.AcquisitionErrInfo.已上传 Then clb.SetItemChecked(i, True)
                     Next
                 Case "更新商品信息"
                     ' Starts after the last record, so it checks only the items that have no
@@ -484,6 +484,86 @@ Partial Public Module Runing
                 Options = New List(Of FieldOption)
             End Sub
 
+            Private _value As String
+
+            ''' <summary>
+            ''' Links a field that this tag's match or separator text refers to; the key is the
+            ''' reference as it stands in that text.
+            ''' </summary>
+            Public Sub AddLink(ByVal key As String, ByVal field As CatalogEntry)
+                If Children Is Nothing Then Children = New Dictionary(Of String, CatalogEntry)
+                Children(key) = field
+            End Sub
+
+            ''' <summary>
+            ''' The value of a system field in the owner's current record: PrimaryFields read the
+            ''' record, SecondaryFields its current rate. The field name while no record is loaded.
+            ''' </summary>
+            Public Function GetValue() As String
+                Dim record As AcquisitionResult.Record = Owner.GetCurrentRecord()
+                If record Is Nothing Then Return Name
+                Select Case Name
+                    Case StringLookup.ady(305087454) : Return record.GetNick()
+                    Case StringLookup.ady(305087443) : Return record.GetSendDate()
+                    Case StringLookup.ady(305086982) : Return record.GetTitle()
+                    Case StringLookup.ady(305087397) : Return record.GetPicUrl()
+                    Case StringLookup.ady(305087019) : Return record.GetPicAddress()
+                    Case StringLookup.ady(305087034) : Return record.GetLitPicAddress()
+                    Case StringLookup.ady(305087416) : Return record.GetPicFtpUrl()
+                    Case StringLookup.ady(305087487) : Return record.GetLink()
+                    Case StringLookup.ady(305087002) : Return CStr(record.GetPrice())
+                    Case StringLookup.ady(305087390) : Return record.GetId()
+                    Case StringLookup.ady(305087470) : Return record.GetSynopsis()
+                    Case StringLookup.ady(305087368) : Return record.GetTag()
+                    Case StringLookup.ady(305087306) : Return CStr(If(record.Rates Is Nothing, 0, record.Rates.Count))
+                    Case StringLookup.ady(305087334) : Return record.GetShopNick()
+                    Case StringLookup.ady(305087381) : Return record.GetShopLink()
+                    Case StringLookup.ady(305089689) : Return record.GetShopTitle()
+                    Case StringLookup.ady(305089641) : Return record.GetShopDesc()
+                    Case StringLookup.ady(305089658) : Return record.GetShopPicPath()
+                End Select
+                Dim rate As AcquisitionResult.Rate = Owner.GetCurrentRate()
+                If rate Is Nothing Then Return String.Empty
+                Select Case Name
+                    Case StringLookup.ady(305089151) : Return rate.Nick
+                    Case StringLookup.ady(305089103) : Return rate.Score
+                    Case StringLookup.ady(305089117) : Return rate.Content
+                    Case StringLookup.ady(305089059) : Return rate.Date
+                    Case StringLookup.ady(305089039) : Return rate.Reply
+                    Case StringLookup.ady(305089052) : Return rate.ReplyDate
+                End Select
+                Return String.Empty
+            End Function
+
+            ''' <summary>
+            ''' The value of a user tag (ExtraFields) for the current record: a number tag gives its
+            ''' number, any other tag its match text (IsNullable) or separator text with each linked
+            ''' reference replaced by the linked field's value. It is kept until ResetValue, and a
+            ''' tag that refers to itself sees an empty value.
+            ''' </summary>
+            Public Function GetExtraValue() As String
+                If _value Is Nothing Then
+                    _value = String.Empty
+                    Dim text As String = If(Kind = ValueKind.数值, CStr(MinLength), If(IsNullable, Hint, DefaultValue))
+                    If text Is Nothing Then text = String.Empty
+                    If Children IsNot Nothing Then
+                        For Each link As KeyValuePair(Of String, CatalogEntry) In Children
+                            text = text.Replace(link.Key, If(Owner.ExtraFields.ContainsValue(link.Value), link.Value.GetExtraValue(), link.Value.GetValue()))
+                        Next
+                    End If
+                    _value = text
+                End If
+                Return _value
+            End Function
+
+            Public Sub ResetValue()
+                _value = Nothing
+            End Sub
+
+            Public Sub ResetState()
+                ResetValue()
+            End Sub
+
             Public NotInheritable Class FieldOption
                 Public Key As String
                 Public Text As String
@@ -578,6 +658,109 @@ Partial Public Module Runing
                 Template = catalog
                 Field = entryField
             End Sub
+
+            Private _table As DataTable
+
+            ''' <summary>
+            ''' Adds a column and its value, wrapped the way the constructor wraps them.
+            ''' </summary>
+            Public Sub AddTag(ByVal tag As String, ByVal value As String)
+                OpenTags.Add(StringLookup.ady(305089533) & tag & StringLookup.ady(305089533))
+                CloseTags.Add(StringLookup.ady(305089244) & value & StringLookup.ady(305089244))
+            End Sub
+
+            ''' <summary>
+            ''' Keeps a field that this entry's tag text refers to, under the reference text.
+            ''' </summary>
+            Public Sub AddTag(ByVal key As String, ByVal linked As CatalogEntry)
+                If Fields Is Nothing Then Fields = New Dictionary(Of String, CatalogEntry)
+                Fields(key) = linked
+            End Sub
+
+            Public Sub AddItem(ByVal tag As String, ByVal value As String)
+                AddTag(tag, value)
+            End Sub
+
+            Public Sub AddItem(ByVal key As String, ByVal linked As CatalogEntry)
+                AddTag(key, linked)
+            End Sub
+
+            ''' <summary>
+            ''' The rows the last query of this entry returned; later entries read their values.
+            ''' </summary>
+            Public Sub SetTable(ByVal table As DataTable)
+                _table = table
+            End Sub
+
+            ''' <summary>
+            ''' The SQL of this entry for the table named in Url: Value and Attribute entries look a
+            ''' row up (SELECT ... WHERE column=value AND ...), the others insert one row. Values are
+            ''' resolved for the current record (ResolveValue) unless forDisplay is True. Empty
+            ''' when the entry has no columns. The callers run it as text, so values are escaped the
+            ''' way the uploaders escape them.
+            ''' </summary>
+            Public Function GetQuery(Optional ByVal forDisplay As Boolean = False) As String
+                If OpenTags.Count = 0 Then Return String.Empty
+                Dim values As New List(Of String)
+                For Each value As String In CloseTags
+                    values.Add(If(forDisplay, value, ResolveValue(value)))
+                Next
+                Dim table As String = StringLookup.ady(305089533) & Url & StringLookup.ady(305089533)
+                If Kind = EntryKind.Value OrElse Kind = EntryKind.Attribute Then
+                    Dim conditions As New List(Of String)
+                    For i As Integer = 0 To OpenTags.Count - 1
+                        conditions.Add(OpenTags(i) & "=" & values(i))
+                    Next
+                    Return "SELECT * FROM " & table & " WHERE " & Join(conditions.ToArray(), " AND ")
+                End If
+                Return "INSERT INTO " & table & " (" & Join(OpenTags.ToArray(), ",") & ") VALUES (" & Join(values.ToArray(), ",") & ")"
+            End Function
+
+            ''' <summary>
+            ''' The tree text: the name (a Field entry shows its label; the tree adds the name),
+            ''' then each column with its value, as stored when forDisplay is True, otherwise as it
+            ''' is for the current record.
+            ''' </summary>
+            Public Function GetDisplayText(ByVal forDisplay As Boolean) As String
+                Dim text As String = If(Kind = EntryKind.Field, Label, Name)
+                Dim pairs As New List(Of String)
+                For i As Integer = 0 To OpenTags.Count - 1
+                    pairs.Add(OpenTags(i) & "=" & If(forDisplay, CloseTags(i), ResolveValue(CloseTags(i))))
+                Next
+                If pairs.Count > 0 Then text &= " " & Join(pairs.ToArray(), ", ")
+                Return text
+            End Function
+
+            ''' <summary>
+            ''' A stored value 'category.field' (as the drop on the field tree stores it) becomes
+            ''' the quoted, escaped value of that field: a system field, a user tag or a rate field
+            ''' by its category, or a column of the row another entry last fetched. Any other value
+            ''' is kept as written.
+            ''' </summary>
+            Private Function ResolveValue(ByVal value As String) As String
+                Dim quote As String = StringLookup.ady(305089244)
+                Dim reference As String = value
+                If reference.Length >= 2 * quote.Length AndAlso reference.StartsWith(quote) AndAlso reference.EndsWith(quote) Then reference = reference.Substring(quote.Length, reference.Length - 2 * quote.Length)
+                Dim separator As String = StringLookup.ady(305094370)
+                Dim at As Integer = reference.IndexOf(separator)
+                If at <= 0 Then Return value
+                Dim category As String = reference.Substring(0, at)
+                Dim name As String = reference.Substring(at + separator.Length)
+                Dim result As String = Nothing
+                Select Case category
+                    Case StringLookup.ady(305089435)
+                        If Template.PrimaryFields.ContainsKey(name) Then result = Template.PrimaryFields(name).GetValue()
+                    Case StringLookup.ady(305089381)
+                        If Template.ExtraFields.ContainsKey(name) Then result = Template.ExtraFields(name).GetExtraValue()
+                    Case StringLookup.ady(305087306)
+                        If Template.SecondaryFields.ContainsKey(name) Then result = Template.SecondaryFields(name).GetValue()
+                    Case Else
+                        Dim source As CatalogEntry2 = FindEntry(Template.Nodes, category)
+                        If source IsNot Nothing AndAlso source._table IsNot Nothing AndAlso source._table.Rows.Count > 0 AndAlso source._table.Columns.Contains(name) Then result = Convert.ToString(source._table.Rows(0)(name))
+                End Select
+                If result Is Nothing Then Return value
+                Return quote & result.Replace(StringLookup.ady(305093644), StringLookup.ady(305088009)).Replace(quote, StringLookup.ady(305089236)) & quote
+            End Function
         End Class
 
         Partial Public NotInheritable Class CatalogBinding

@@ -444,6 +444,8 @@ Partial Public Module Runing
         Public Enum ValueKind As Byte
             数值 = 0
             字符 = 1
+            ' The name the default catalog fields use for 字符.
+            Text = 字符
         End Enum
 
         Public Delegate Sub IndexHandler(ByVal index As Integer)

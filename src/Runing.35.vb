@@ -38,7 +38,7 @@ Partial Public Module Runing
                     For Each str As KeyValuePair(Of String, AcquisitionTag) In Me.Tags.TagMap
                         Dim l As XmlElement = xmldoc.CreateElement("Tag")
 
-                        taglem = xmldoc.CreateElement("word")
+                        taglem = xmldoc.CreateElement("Tag")
                         taglem.InnerText = str.Value.Label
                         l.AppendChild(taglem)
 
@@ -214,7 +214,7 @@ Partial Public Module Runing
 
             '采集条目中说采集物品的状态
             ltemp = doc.CreateElement("State")
-            ' The state is written as the enum's numeric value, 0 to 6 in declaration order.
+            ' The state is written as the enum's numeric value, 0 to 14 in declaration order.
             ' Reordering AcquisitionErrInfo changes what existing files mean.
             ltemp.InnerText = CByte(e.GetAcquisitionInfo())
             Record1.AppendChild(ltemp)
@@ -263,6 +263,35 @@ Partial Public Module Runing
         Public NotInheritable Class TagSet
             Public TagMap As Dictionary(Of String, AcquisitionTag)
             Public TagText As String
+
+            Public Sub New()
+                TagMap = New Dictionary(Of String, AcquisitionTag)
+            End Sub
+
+            ''' <summary>
+            ''' Counts one more use of the tag and keeps the id of the record that carries it.
+            ''' </summary>
+            Public Sub AddTag(ByVal tag As String, ByVal id As Integer)
+                If Not TagMap.ContainsKey(tag) Then TagMap.Add(tag, New AcquisitionTag(tag))
+                TagMap(tag).Count += 1
+                TagMap(tag).GetItemIds().Add(id)
+            End Sub
+
+            Public Sub aua(ByVal tag As String, ByVal id As Integer)
+                AddTag(tag, id)
+            End Sub
+
+            ''' <summary>
+            ''' atz and aub take back an AddTag of a record whose upload failed: the count, then the
+            ''' id.
+            ''' </summary>
+            Public Sub atz(ByVal tag As String, ByVal count As Integer)
+                If TagMap.ContainsKey(tag) Then TagMap(tag).Count -= count
+            End Sub
+
+            Public Sub aub(ByVal tag As String, ByVal id As Integer)
+                If TagMap.ContainsKey(tag) Then TagMap(tag).GetItemIds().Remove(id)
+            End Sub
         End Class
         Partial Public NotInheritable Class AcquisitionTag
             Public Label As String
@@ -475,6 +504,14 @@ Partial Public Module Runing
             上传图片失败
             上传略缩图失败
             导入数据库失败
+            上传失败
+            DownFileError
+            DownPicError
+            TransRecord
+            TransFailed
+            ImageError
+            图片别不完整
+            不符合过滤条件
         End Enum
     End Class
 
@@ -518,12 +555,12 @@ Partial Public Module Runing
         Public Event MissionStart As MissionStartHandler
 
         ''' <summary>
-        ''' The shared queue "all" is created on the first construction, so it exists before any
+        ''' The shared queue All_MainTask is created on the first construction, so it exists before any
         ''' timer tick can add to it.
         ''' </summary>
         Public Sub New()
-            If all Is Nothing Then
-                all = New List(Of AcquisitionTask)
+            If All_MainTask Is Nothing Then
+                All_MainTask = New List(Of AcquisitionTask)
             End If
 
             SetCompleteResultIds(New List(Of String))
@@ -660,11 +697,11 @@ Partial Public Module Runing
             _Execute = value
             If Not _Execute Then
                 TimeRun.Stop()
-                ' A task in 执行中 keeps its state and its place in "all". Only 排队中 and 定时执行 tasks
+                ' A task in 执行中 keeps its state and its place in All_MainTask. Only 排队中 and 定时执行 tasks
                 ' become 停止 and are removed.
                 If GetState() = MissionState.排队中 OrElse GetState() = MissionState.定时执行 Then
                     SetState(MissionState.停止)
-                    all.Remove(Me)
+                    All_MainTask.Remove(Me)
                     RefreshTaskGrid()
                 End If
             End If
@@ -744,17 +781,17 @@ Partial Public Module Runing
                     ' Catch below reports that and skips queuing for this tick.
                     ExecuteMission(CShort(Line))
                 End If
-                ' Nothing here checks whether this task is already in "all". A second tick before
+                ' Nothing here checks whether this task is already in All_MainTask. A second tick before
                 ' it is removed adds a second entry.
-                all.Add(Me)
+                All_MainTask.Add(Me)
 
                 ' A worker starts only when this add made the queue length 1. Otherwise the task
-                ' just waits in "all", and no thread is started here.
-                If all.Count = 1 Then
+                ' just waits in All_MainTask, and no thread is started here.
+                If All_MainTask.Count = 1 Then
                     SetState(MissionState.排队中)
                     RunThread = New Thread(AddressOf ExecuteTask)
-                    ' all(0) is this task, because it is the only entry.
-                    RunThread.Start(all(0))
+                    ' All_MainTask(0) is this task, because it is the only entry.
+                    RunThread.Start(All_MainTask(0))
                     RaiseEvent MissionStart()
                 End If
 

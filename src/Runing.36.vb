@@ -144,11 +144,11 @@ Partial Public Module Runing
             RaiseEvent MissionOver()
             ' The finished task leaves the queue before the next one starts. Index 0 is the next
             ' to run: it is marked as running and started on a new thread.
-            AcquisitionTaskList.Remove(Me)
-            If (AcquisitionTaskList.Count) > 0 Then
-                AcquisitionTaskList.Item(0).SetState(MissionState.采集中)
+            All_MainTask.Remove(Me)
+            If (All_MainTask.Count) > 0 Then
+                All_MainTask.Item(0).SetState(MissionState.采集中)
                 Dim NewTask As New Thread(AddressOf ExecuteTask)
-                NewTask.Start(AcquisitionTaskList.Item(0))
+                NewTask.Start(All_MainTask.Item(0))
                 RaiseEvent MissionStart()
             End If
         End Sub

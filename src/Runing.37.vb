@@ -475,7 +475,7 @@ Partial Public Module Runing
                 xmlDoc.AppendChild(xndRoot)
                 ' The whole document is written in one call after it is fully built. If an earlier
                 ' step throws, nothing is written.
-                AppUtilities.WriteTextFile(xmlDoc.OuterXml, StringTable.ady(305089250), AppUtilities.ConfigKey)
+                AppUtilities.EncryptToFile(xmlDoc.OuterXml, StringTable.ady(305089250), AppUtilities.ConfigKey)
             Catch ex As Exception
                 Return False
             End Try

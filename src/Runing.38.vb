@@ -27,6 +27,16 @@ Partial Public Module Runing
             左下 = 6
             中下 = 7
             右下 = 8
+            ' The names the picture processing uses for the same positions.
+            左上角 = 左上
+            上方居中 = 中上
+            右上角 = 右上
+            左边居中 = 左中
+            正中央 = 中中
+            右边居中 = 右中
+            左下角 = 左下
+            下方居中 = 中下
+            右下角 = 右下
         End Enum
 
         Public Enum WatermarkStyle As Byte
@@ -192,6 +202,19 @@ Partial Public Module Runing
                 Keyword = wt
                 Variants = wl
             End Sub
+
+            ''' <summary>
+            ''' A random non-empty word of the group (the keyword itself included); callers seed Rnd
+            ''' with Randomize first.
+            ''' </summary>
+            Public Function GetReplacement() As String
+                Dim words As List(Of String) = Variants.FindAll(Function(w) w.Length > 0)
+                Return words(CInt(Int(words.Count * Rnd())))
+            End Function
+
+            Public Function GetNewWord() As String
+                Return GetReplacement()
+            End Function
         End Class
 
         ''' <summary>
@@ -436,6 +459,14 @@ Partial Public Module Runing
             If Not s("SpecialVersionNum") Is Nothing Then
                 ' When absent it stays 0.
                 SpecialVersionNum = CInt(s("SpecialVersionNum").InnerText())
+            End If
+
+            If Not s("ItemTable") Is Nothing Then
+                ItemTable = s("ItemTable").InnerText()
+            End If
+
+            If Not s("IsValid") Is Nothing Then
+                IsValid = s("IsValid").InnerText()
             End If
         End Sub
 

@@ -6,7 +6,7 @@ Partial Public Module Runing
 
         ''' <summary>
         ''' Serializes the current field values of this profile into an UpRules document and writes
-        ''' it to Collect\UpRules as "&lt;rulename&gt;.UpRules". Every field added here must also be
+        ''' it to Collect\UpRules as "&lt;Caption&gt;.UpRules". Every field added here must also be
         ''' added to BuildRuleNode so both outputs stay identical.
         ''' </summary>
         Public Sub SaveRules()
@@ -21,164 +21,175 @@ Partial Public Module Runing
             '创建根节点  
             rootNode = xmlDoc.CreateNode(XmlNodeType.Element, "UpRules", String.Empty)
 
-            xmlElem = xmlDoc.CreateElement("RuleName")
-            xmlElem.InnerText = rulename
+            xmlElem = xmlDoc.CreateElement("名称")
+            xmlElem.InnerText = Caption
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("UpUrls")
-            xmlElem.InnerText = upurls
+            xmlElem = xmlDoc.CreateElement("dedecms")
+            xmlElem.InnerText = Database
             rootNode.AppendChild(xmlElem)
-            xmlElem = xmlDoc.CreateElement("GetUrl")
-            xmlElem.InnerText = geturl
+            xmlElem = xmlDoc.CreateElement("淘宝Appkey")
+            xmlElem.InnerText = Appkey
             rootNode.AppendChild(xmlElem)
-            xmlElem = xmlDoc.CreateElement("DataSource")
-            xmlElem.InnerText = datasource
+            xmlElem = xmlDoc.CreateElement("淘宝AppSecret")
+            xmlElem.InnerText = AppSecret
             rootNode.AppendChild(xmlElem)
 
-            ' XmlCode is left out entirely when xpathcode is Nothing, so readers must treat a
-            ' missing element as "no XPath". An empty string still writes an empty element.
-            If xpathcode IsNot Nothing Then
-                xmlElem = xmlDoc.CreateElement("XmlCode")
-                xmlElem.InnerText = xpathcode
+            ' PID is left out entirely when Pid is Nothing, and the reader then leaves Pid unset.
+            ' An empty string still writes an empty element.
+            If Pid IsNot Nothing Then
+                xmlElem = xmlDoc.CreateElement("PID")
+                xmlElem.InnerText = Pid
                 rootNode.AppendChild(xmlElem)
             End If
 
 
-            xmlElem = xmlDoc.CreateElement("UrlEncode")
-            ' Stored as the text of its integer value, not as a name, so readers must parse a
-            ' number.
-            xmlElem.InnerText = CStr(CInt(urlEncode))
+            xmlElem = xmlDoc.CreateElement("IsTDJPid")
+            ' Flags are stored as True or False, which the reader's conversion accepts as well as
+            ' numbers.
+            xmlElem.InnerText = IsTDJPid
             rootNode.AppendChild(xmlElem)
-            xmlElem = xmlDoc.CreateElement("CodeType")
-            xmlElem.InnerText = CodeType
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("GetTitleRule")
-            xmlElem.InnerText = GetTitleRule
+            xmlElem = xmlDoc.CreateElement("LitPicName")
+            xmlElem.InnerText = LitPicName
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("GetTitleRule1")
-            xmlElem.InnerText = GetTitleRule1
+            xmlElem = xmlDoc.CreateElement("KeyLinkName")
+            xmlElem.InnerText = KeyLinkName
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("IsCheckTitle")
-            xmlElem.InnerText = IsCheckTitle
+            xmlElem = xmlDoc.CreateElement("TagName")
+            xmlElem.InnerText = TagName
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("TitleWords")
-            xmlElem.InnerText = TitleWords
+            xmlElem = xmlDoc.CreateElement("PicZoomName")
+            xmlElem.InnerText = PicZoomName
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("IfTitleWordsDo")
-            xmlElem.InnerText = IfTitleWordsDo
-            rootNode.AppendChild(xmlElem)
-            xmlElem = xmlDoc.CreateElement("IfTitleWordsReplace")
-            xmlElem.InnerText = CStr(CInt(IfTitleWordsReplace))
+            xmlElem = xmlDoc.CreateElement("WaterMarkName")
+            xmlElem.InnerText = WaterMarkName
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("GetContentRule")
-            xmlElem.InnerText = CStr(CInt(GetContentRule))
+            xmlElem = xmlDoc.CreateElement("LikeNum")
+            xmlElem.InnerText = LikeNum
+            rootNode.AppendChild(xmlElem)
+            xmlElem = xmlDoc.CreateElement("PseTitle")
+            xmlElem.InnerText = PseTitle
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("GetContentRule1")
-            xmlElem.InnerText = GetContentRule1
+            xmlElem = xmlDoc.CreateElement("PseBody")
+            xmlElem.InnerText = PseBody
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("IsRemoveTitleEqualContent")
-            xmlElem.InnerText = IsRemoveTitleEqualContent
+            xmlElem = xmlDoc.CreateElement("BodyName")
+            xmlElem.InnerText = BodyName
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("IsReplace")
-            xmlElem.InnerText = IsReplace
-            rootNode.AppendChild(xmlElem)
-            xmlElem = xmlDoc.CreateElement("IsCustomReplace")
-            xmlElem.InnerText = IsCustomReplace
+            xmlElem = xmlDoc.CreateElement("Click")
+            xmlElem.InnerText = Click
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("SoukeyReplaceIds")
-            xmlElem.InnerText = SoukeyReplaceIds
+            xmlElem = xmlDoc.CreateElement("Source")
+            xmlElem.InnerText = Source
+            rootNode.AppendChild(xmlElem)
+            xmlElem = xmlDoc.CreateElement("Arcrank")
+            xmlElem.InnerText = Arcrank
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("ContentReplaceIds")
-            xmlElem.InnerText = ContentReplaceIds
+            xmlElem = xmlDoc.CreateElement("MediasDir")
+            xmlElem.InnerText = MediasDir
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("TitleReplaceIds")
-            xmlElem.InnerText = TitleReplaceIds
+            xmlElem = xmlDoc.CreateElement("AddonSavetype")
+            xmlElem.InnerText = AddonSavetype
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("PriceReplaceIds")
-            xmlElem.InnerText = PriceReplaceIds
+            xmlElem = xmlDoc.CreateElement("Typeid")
+            xmlElem.InnerText = Typeid
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("IsSaveImage")
-            xmlElem.InnerText = IsSaveImage
+            xmlElem = xmlDoc.CreateElement("TypeName")
+            xmlElem.InnerText = TypeName
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("IsWatermark")
-            xmlElem.InnerText = IsWatermark
+            xmlElem = xmlDoc.CreateElement("TypeName2")
+            xmlElem.InnerText = TypeName2
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("WatermarkType")
-            xmlElem.InnerText = WatermarkType
+            xmlElem = xmlDoc.CreateElement("Typeid2")
+            xmlElem.InnerText = Typeid2
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("WordContent")
-            xmlElem.InnerText = WordContent
+            xmlElem = xmlDoc.CreateElement("ChannelTypeid")
+            xmlElem.InnerText = ChannelTypeid
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("WordContentStartX")
-            xmlElem.InnerText = WordContentStartX
+            xmlElem = xmlDoc.CreateElement("ChannelTypeid2")
+            xmlElem.InnerText = ChannelTypeid2
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("WordContentStartY")
-            xmlElem.InnerText = WordContentStartY
+            xmlElem = xmlDoc.CreateElement("AddTable")
+            xmlElem.InnerText = AddTable
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("WordFontSize")
-            xmlElem.InnerText = CStr(CInt(WordFontSize))
+            xmlElem = xmlDoc.CreateElement("AddTable2")
+            xmlElem.InnerText = AddTable2
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("WordFontName")
-            xmlElem.InnerText = WordFontName
+            xmlElem = xmlDoc.CreateElement("UpToFtp")
+            xmlElem.InnerText = UpToFtp
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("ImageUrl")
-            xmlElem.InnerText = ImageUrl
+            xmlElem = xmlDoc.CreateElement("FtpServer")
+            xmlElem.InnerText = FtpServer
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("AdjustImageWidth")
-            xmlElem.InnerText = AdjustImageWidth
+            xmlElem = xmlDoc.CreateElement("FtpUser")
+            xmlElem.InnerText = FtpUser
+            rootNode.AppendChild(xmlElem)
+
+            xmlElem = xmlDoc.CreateElement("FtpPwd")
+            xmlElem.InnerText = FtpPwd
             rootNode.AppendChild(xmlElem)
 
             ' The element name is part of the saved format. Renaming it means existing rule files
             ' no longer match.
-            xmlElem = xmlDoc.CreateElement("AjustImageHeight")
-            xmlElem.InnerText = AjustImageHeight
+            xmlElem = xmlDoc.CreateElement("FtpPoint")
+            xmlElem.InnerText = FtpPoint
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("IsRemoveImgRefer")
-            xmlElem.InnerText = IsRemoveImgRefer
+            xmlElem = xmlDoc.CreateElement("FtpAddress")
+            xmlElem.InnerText = FtpAddress
             rootNode.AppendChild(xmlElem)
 
-            ' PageNumberRule is written only for values above zero. Zero or a negative value
-            ' leaves the element out.
-            If pageNumberRule > 0 Then
-                xmlElem = xmlDoc.CreateElement("PageNumberRule")
-                xmlElem.InnerText = pageNumberRule
+            ' SpecialVersionNum is written only for values above zero. Zero or a negative value
+            ' leaves the element out, and the reader then keeps 0.
+            If SpecialVersionNum > 0 Then
+                xmlElem = xmlDoc.CreateElement("SpecialVersionNum")
+                xmlElem.InnerText = SpecialVersionNum
                 rootNode.AppendChild(xmlElem)
             End If
+
+            ' ItemTable is left out while it is Nothing, which the task editor reads as template mode.
+            If ItemTable IsNot Nothing Then
+                xmlElem = xmlDoc.CreateElement("ItemTable")
+                xmlElem.InnerText = ItemTable
+                rootNode.AppendChild(xmlElem)
+            End If
+
+            xmlElem = xmlDoc.CreateElement("IsValid")
+            xmlElem.InnerText = IsValid
+            rootNode.AppendChild(xmlElem)
 
 
             xmlDoc.AppendChild(rootNode)
 
             ' The rule name becomes the file name. For example, "abc" gives "abc.UpRules", so two
             ' profiles with the same name share one file.
-            fileName = rulename + ".UpRules"
+            fileName = Caption + ".UpRules"
             If File.Exists("Collect\UpRules\" + fileName) Then
                 ' Choosing No returns without writing anything, and the built document is
                 ' discarded. Yes falls through and overwrites the file.
-                If MessageBox.Show("文件名为：" + rulename + "的方案已经存在，是否覆盖保存方案？", "注意", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.No Then
+                If MessageBox.Show("文件名为：" + Caption + "的方案已经存在，是否覆盖保存方案？", "注意", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.No Then
                     Exit Sub
                 End If
 
@@ -215,147 +226,158 @@ Partial Public Module Runing
             '创建根节点  
             rootNode = xmlDoc.CreateNode(XmlNodeType.Element, "UpRules", String.Empty)
 
-            xmlElem = xmlDoc.CreateElement("RuleName")
-            xmlElem.InnerText = rulename
+            xmlElem = xmlDoc.CreateElement("名称")
+            xmlElem.InnerText = Caption
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("UpUrls")
-            xmlElem.InnerText = upurls
+            xmlElem = xmlDoc.CreateElement("dedecms")
+            xmlElem.InnerText = Database
             rootNode.AppendChild(xmlElem)
-            xmlElem = xmlDoc.CreateElement("GetUrl")
-            xmlElem.InnerText = geturl
+            xmlElem = xmlDoc.CreateElement("淘宝Appkey")
+            xmlElem.InnerText = Appkey
             rootNode.AppendChild(xmlElem)
-            xmlElem = xmlDoc.CreateElement("DataSource")
-            xmlElem.InnerText = datasource
+            xmlElem = xmlDoc.CreateElement("淘宝AppSecret")
+            xmlElem.InnerText = AppSecret
             rootNode.AppendChild(xmlElem)
 
             ' Same rule as in SaveRules: the element is omitted only for Nothing.
-            If xpathcode IsNot Nothing Then
-                xmlElem = xmlDoc.CreateElement("XmlCode")
-                xmlElem.InnerText = xpathcode
+            If Pid IsNot Nothing Then
+                xmlElem = xmlDoc.CreateElement("PID")
+                xmlElem.InnerText = Pid
                 rootNode.AppendChild(xmlElem)
             End If
 
 
-            xmlElem = xmlDoc.CreateElement("UrlEncode")
-            xmlElem.InnerText = CStr(CInt(urlEncode))
+            xmlElem = xmlDoc.CreateElement("IsTDJPid")
+            xmlElem.InnerText = IsTDJPid
             rootNode.AppendChild(xmlElem)
-            xmlElem = xmlDoc.CreateElement("CodeType")
-            xmlElem.InnerText = CodeType
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("GetTitleRule")
-            xmlElem.InnerText = GetTitleRule
+            xmlElem = xmlDoc.CreateElement("LitPicName")
+            xmlElem.InnerText = LitPicName
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("GetTitleRule1")
-            xmlElem.InnerText = GetTitleRule1
+            xmlElem = xmlDoc.CreateElement("KeyLinkName")
+            xmlElem.InnerText = KeyLinkName
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("IsCheckTitle")
-            xmlElem.InnerText = IsCheckTitle
+            xmlElem = xmlDoc.CreateElement("TagName")
+            xmlElem.InnerText = TagName
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("TitleWords")
-            xmlElem.InnerText = TitleWords
+            xmlElem = xmlDoc.CreateElement("PicZoomName")
+            xmlElem.InnerText = PicZoomName
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("IfTitleWordsDo")
-            xmlElem.InnerText = IfTitleWordsDo
-            rootNode.AppendChild(xmlElem)
-            xmlElem = xmlDoc.CreateElement("IfTitleWordsReplace")
-            xmlElem.InnerText = CStr(CInt(IfTitleWordsReplace))
+            xmlElem = xmlDoc.CreateElement("WaterMarkName")
+            xmlElem.InnerText = WaterMarkName
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("GetContentRule")
-            xmlElem.InnerText = CStr(CInt(GetContentRule))
+            xmlElem = xmlDoc.CreateElement("LikeNum")
+            xmlElem.InnerText = LikeNum
+            rootNode.AppendChild(xmlElem)
+            xmlElem = xmlDoc.CreateElement("PseTitle")
+            xmlElem.InnerText = PseTitle
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("GetContentRule1")
-            xmlElem.InnerText = GetContentRule1
+            xmlElem = xmlDoc.CreateElement("PseBody")
+            xmlElem.InnerText = PseBody
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("IsRemoveTitleEqualContent")
-            xmlElem.InnerText = IsRemoveTitleEqualContent
+            xmlElem = xmlDoc.CreateElement("BodyName")
+            xmlElem.InnerText = BodyName
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("IsReplace")
-            xmlElem.InnerText = IsReplace
-            rootNode.AppendChild(xmlElem)
-            xmlElem = xmlDoc.CreateElement("IsCustomReplace")
-            xmlElem.InnerText = IsCustomReplace
+            xmlElem = xmlDoc.CreateElement("Click")
+            xmlElem.InnerText = Click
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("SoukeyReplaceIds")
-            xmlElem.InnerText = SoukeyReplaceIds
+            xmlElem = xmlDoc.CreateElement("Source")
+            xmlElem.InnerText = Source
+            rootNode.AppendChild(xmlElem)
+            xmlElem = xmlDoc.CreateElement("Arcrank")
+            xmlElem.InnerText = Arcrank
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("ContentReplaceIds")
-            xmlElem.InnerText = ContentReplaceIds
+            xmlElem = xmlDoc.CreateElement("MediasDir")
+            xmlElem.InnerText = MediasDir
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("TitleReplaceIds")
-            xmlElem.InnerText = TitleReplaceIds
+            xmlElem = xmlDoc.CreateElement("AddonSavetype")
+            xmlElem.InnerText = AddonSavetype
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("PriceReplaceIds")
-            xmlElem.InnerText = PriceReplaceIds
+            xmlElem = xmlDoc.CreateElement("Typeid")
+            xmlElem.InnerText = Typeid
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("IsSaveImage")
-            xmlElem.InnerText = IsSaveImage
+            xmlElem = xmlDoc.CreateElement("TypeName")
+            xmlElem.InnerText = TypeName
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("IsWatermark")
-            xmlElem.InnerText = IsWatermark
+            xmlElem = xmlDoc.CreateElement("TypeName2")
+            xmlElem.InnerText = TypeName2
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("WatermarkType")
-            xmlElem.InnerText = WatermarkType
+            xmlElem = xmlDoc.CreateElement("Typeid2")
+            xmlElem.InnerText = Typeid2
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("WordContent")
-            xmlElem.InnerText = WordContent
+            xmlElem = xmlDoc.CreateElement("ChannelTypeid")
+            xmlElem.InnerText = ChannelTypeid
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("WordContentStartX")
-            xmlElem.InnerText = WordContentStartX
+            xmlElem = xmlDoc.CreateElement("ChannelTypeid2")
+            xmlElem.InnerText = ChannelTypeid2
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("WordContentStartY")
-            xmlElem.InnerText = WordContentStartY
+            xmlElem = xmlDoc.CreateElement("AddTable")
+            xmlElem.InnerText = AddTable
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("WordFontSize")
-            xmlElem.InnerText = CStr(CInt(WordFontSize))
+            xmlElem = xmlDoc.CreateElement("AddTable2")
+            xmlElem.InnerText = AddTable2
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("WordFontName")
-            xmlElem.InnerText = WordFontName
+            xmlElem = xmlDoc.CreateElement("UpToFtp")
+            xmlElem.InnerText = UpToFtp
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("ImageUrl")
-            xmlElem.InnerText = ImageUrl
+            xmlElem = xmlDoc.CreateElement("FtpServer")
+            xmlElem.InnerText = FtpServer
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("AdjustImageWidth")
-            xmlElem.InnerText = AdjustImageWidth
+            xmlElem = xmlDoc.CreateElement("FtpUser")
+            xmlElem.InnerText = FtpUser
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("AjustImageHeight")
-            xmlElem.InnerText = AjustImageHeight
+            xmlElem = xmlDoc.CreateElement("FtpPwd")
+            xmlElem.InnerText = FtpPwd
             rootNode.AppendChild(xmlElem)
 
-            xmlElem = xmlDoc.CreateElement("IsRemoveImgRefer")
-            xmlElem.InnerText = IsRemoveImgRefer
+            xmlElem = xmlDoc.CreateElement("FtpPoint")
+            xmlElem.InnerText = FtpPoint
+            rootNode.AppendChild(xmlElem)
+
+            xmlElem = xmlDoc.CreateElement("FtpAddress")
+            xmlElem.InnerText = FtpAddress
             rootNode.AppendChild(xmlElem)
 
             ' Same rule as in SaveRules: the element appears only for values above zero.
-            If pageNumberRule > 0 Then
-                xmlElem = xmlDoc.CreateElement("PageNumberRule")
-                xmlElem.InnerText = pageNumberRule
+            If SpecialVersionNum > 0 Then
+                xmlElem = xmlDoc.CreateElement("SpecialVersionNum")
+                xmlElem.InnerText = SpecialVersionNum
                 rootNode.AppendChild(xmlElem)
             End If
+
+            ' ItemTable is left out while it is Nothing, which the task editor reads as template mode.
+            If ItemTable IsNot Nothing Then
+                xmlElem = xmlDoc.CreateElement("ItemTable")
+                xmlElem.InnerText = ItemTable
+                rootNode.AppendChild(xmlElem)
+            End If
+
+            xmlElem = xmlDoc.CreateElement("IsValid")
+            xmlElem.InnerText = IsValid
+            rootNode.AppendChild(xmlElem)
 
             Return rootNode
 
@@ -378,7 +400,7 @@ Partial Public Module Runing
     Public Delegate Sub ProgressCallback(ByVal state As Boolean, ByVal text As String, ByVal flag As Boolean, ByVal value1 As Integer, ByVal value2 As Integer)
 
     ''' <summary>
-    ''' Backed by Byte, so each state is stored as one of the values 0 to 4.
+    ''' Backed by Byte, so each state is stored as one of the values 0 to 10.
     ''' </summary>
     Public Enum MissionState As Byte
         就绪 = 0
@@ -386,6 +408,12 @@ Partial Public Module Runing
         排队中 = 2
         定时执行 = 3
         忽略 = 4
+        采集出错 = 5
+        停止 = 6
+        停止采集 = 7
+        执行中 = 8
+        休眠中 = 9
+        数据库未设置 = 10
     End Enum
 
 End Module

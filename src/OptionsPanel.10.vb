@@ -1,0 +1,2880 @@
+Partial Public NotInheritable Class OptionsPanel
+    Inherits System.Windows.Forms.UserControl
+
+    ' Further names under which the Runing module and the panel's own handlers reach its
+    ' controls. Each name returns the one control it stands for; controls that had no
+    ' declaration are created here and wait for the layout to place them.
+
+#Region "淘宝站内 API 采集条件"
+    Public ReadOnly Property GetFirstCheckBox As CheckBox
+        Get
+            Return taobaoSitePriceRangeCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property FirstCheckBox As CheckBox
+        Get
+            Return taobaoSitePriceRangeCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNLocationCheck As CheckBox
+        Get
+            Return taobaoSitePriceRangeCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNx1 As NumericUpDown
+        Get
+            Return NumericUpDownFifth
+        End Get
+    End Property
+    Public ReadOnly Property atsNy1 As NumericUpDown
+        Get
+            Return NumericUpDownFirst
+        End Get
+    End Property
+    Public ReadOnly Property GetFourthCheckBox2 As CheckBox
+        Get
+            Return commissionRateCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property FourthCheckBox2 As CheckBox
+        Get
+            Return commissionRateCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNPriceIntervalCheck As CheckBox
+        Get
+            Return commissionRateCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNStartPrice As NumericUpDown
+        Get
+            Return NumericUpDownFourth
+        End Get
+    End Property
+    Public ReadOnly Property atsNEndPrice As NumericUpDown
+        Get
+            Return NumericUpDownThird
+        End Get
+    End Property
+    Public ReadOnly Property GetSecondCheckBox2 As CheckBox
+        Get
+            Return thirtyDayPromotionCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property SecondCheckBox2 As CheckBox
+        Get
+            Return thirtyDayPromotionCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNPriceCheck As CheckBox
+        Get
+            Return thirtyDayPromotionCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property PairTwoLimitSpin As NumericUpDown
+        Get
+            Return NumericUpDownSixth
+        End Get
+    End Property
+    Public ReadOnly Property AddPriceUpDown As NumericUpDown
+        Get
+            Return NumericUpDownSixth
+        End Get
+    End Property
+    Public ReadOnly Property atsNMinPrice As NumericUpDown
+        Get
+            Return NumericUpDownSixth
+        End Get
+    End Property
+    Public ReadOnly Property atsNMaxPrice As NumericUpDown
+        Get
+            Return NumericUpDownSecond
+        End Get
+    End Property
+    Public ReadOnly Property atsNCreditCheck As CheckBox
+        Get
+            Return CheckBoxFirst
+        End Get
+    End Property
+    Public ReadOnly Property atsNcredit1 As NumericUpDown
+        Get
+            Return NumericUpDownNinth
+        End Get
+    End Property
+    Public ReadOnly Property atsNcredit2 As NumericUpDown
+        Get
+            Return NumericUpDownEighth
+        End Get
+    End Property
+    Public ReadOnly Property GetFifthCheckBox2 As CheckBox
+        Get
+            Return collectPageCountCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property FifthCheckBox2 As CheckBox
+        Get
+            Return collectPageCountCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsAutoAcquisitionPages As CheckBox
+        Get
+            Return collectPageCountCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNSPage As NumericUpDown
+        Get
+            Return NumericUpDownSeventh
+        End Get
+    End Property
+    Public ReadOnly Property SixthCheckBox2 As CheckBox
+        Get
+            Return GetSixthCheckBox2
+        End Get
+    End Property
+    Public ReadOnly Property atsOtherData As CheckBox
+        Get
+            Return GetSixthCheckBox2
+        End Get
+    End Property
+    Public ReadOnly Property atsPriceStartSelect As PictureBox
+        Get
+            Return PictureBoxSecond
+        End Get
+    End Property
+    Public ReadOnly Property atsPriceEndSelect As PictureBox
+        Get
+            Return PictureBoxFirst
+        End Get
+    End Property
+    Public ReadOnly Property ArrowImageComboBox As ComboBox
+        Get
+            Return ImagePickerComboBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNsortTypeCombox As ComboBox
+        Get
+            Return ComboBoxFourth
+        End Get
+    End Property
+    Public ReadOnly Property atsNdlZhiDingHost As TextBox
+        Get
+            Return taobaoSiteKeywordTextBox
+        End Get
+    End Property
+    Public ReadOnly Property FirstTreeView As TreeView
+        Get
+            Return GetFirstTreeView
+        End Get
+    End Property
+    Public ReadOnly Property TmallCategoryTree As TreeView
+        Get
+            Return GetFirstTreeView
+        End Get
+    End Property
+    Public ReadOnly Property ztidTree As TreeView
+        Get
+            Return TreeViewSecond
+        End Get
+    End Property
+    Public ReadOnly Property Keyuser As TextBox
+        Get
+            Return TextBoxSecond
+        End Get
+    End Property
+    Public ReadOnly Property SeventhCheckBox2 As CheckBox
+        Get
+            Return autoShipCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property EighthCheckBox As CheckBox
+        Get
+            Return sevenDayReturnCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property NinthCheckBox As CheckBox
+        Get
+            Return overseasProductCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property TenthCheckBox As CheckBox
+        Get
+            Return advancePaymentCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property EleventhCheckBox As CheckBox
+        Get
+            Return vipCardCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property TwelfthCheckBox As CheckBox
+        Get
+            Return thirtyDayRepairCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property ThirteenthCheckBox As CheckBox
+        Get
+            Return couponCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property FourteenthCheckBox As CheckBox
+        Get
+            Return consumerProtectionSellerCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property SixteenthCheckBox As CheckBox
+        Get
+            Return tmallProductCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property NineteenthCheckBox As CheckBox
+        Get
+            Return cashOnDeliveryCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNCredtTypeCheck1 As CheckBox
+        Get
+            Return autoShipCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNCredtTypeCheck2 As CheckBox
+        Get
+            Return consumerProtectionSellerCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNCredtTypeCheck3 As CheckBox
+        Get
+            Return advancePaymentCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNCredtTypeCheck4 As CheckBox
+        Get
+            Return cashOnDeliveryCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNCredtTypeCheck5 As CheckBox
+        Get
+            Return thirtyDayRepairCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNCredtTypeCheck6 As CheckBox
+        Get
+            Return overseasProductCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNCredtTypeCheck7 As CheckBox
+        Get
+            Return tmallProductCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNCredtTypeCheck8 As CheckBox
+        Get
+            Return sevenDayReturnCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNCredtTypeCheck9 As CheckBox
+        Get
+            Return vipCardCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNCredtTypeCheck10 As CheckBox
+        Get
+            Return couponCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property ApiStyleRadio As RadioButton
+        Get
+            Return TaobaoSiteApiCollectionRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property atsNedlOtherData As RadioButton
+        Get
+            Return TaobaoSiteApiCollectionRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property PidStyleRadio As RadioButton
+        Get
+            Return TaobaoSitePidCollectionRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property atsNdlIsApi As RadioButton
+        Get
+            Return RadioButtonFirst
+        End Get
+    End Property
+    Public ReadOnly Property atsNdlTaobaoCategory As RadioButton
+        Get
+            Return RadioButtonSecond
+        End Get
+    End Property
+    Public ReadOnly Property GetFirstSwitchPanel As Panel
+        Get
+            Return TaobaoSiteApiCollectionPanel
+        End Get
+    End Property
+    Public ReadOnly Property GetSecondSwitchPanel As Panel
+        Get
+            Return TaobaoSitePidCollectionPanel
+        End Get
+    End Property
+    Public ReadOnly Property ApiModelNameComboBox As ComboBox
+        Get
+            Return ExistingTemplateComboBox
+        End Get
+    End Property
+    Public ReadOnly Property SeventhCheckBox As CheckBox
+        Get
+            Return onSiteCollectShopCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNyiqizhi As CheckBox
+        Get
+            Return onSiteCollectShopCheckBox
+        End Get
+    End Property
+#End Region
+
+#Region "淘宝站内 PID 采集"
+    Public ReadOnly Property PagesUpDown As NumericUpDown
+        Get
+            Return TaobaoSitePidPageNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property atsNSPageA As NumericUpDown
+        Get
+            Return TaobaoSitePidPageNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property PidModelNameTextBox As TextBox
+        Get
+            Return TaobaoSitePidKeywordTextBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNdyineqishAName As TextBox
+        Get
+            Return TaobaoSitePidKeywordTextBox
+        End Get
+    End Property
+    Public ReadOnly Property PriceRangeCheckBox As CheckBox
+        Get
+            Return TaobaoSitePidPriceRangeCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNLocationCheckA As CheckBox
+        Get
+            Return TaobaoSitePidPriceRangeCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property PriceMinUpDown As NumericUpDown
+        Get
+            Return TaobaoSitePidPriceLowerNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property atsNx1A As NumericUpDown
+        Get
+            Return TaobaoSitePidPriceLowerNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property PriceMaxUpDown As NumericUpDown
+        Get
+            Return TaobaoSitePidPriceUpperNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property atsNy1A As NumericUpDown
+        Get
+            Return TaobaoSitePidPriceUpperNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property PidWhiteListComboBox As ComboBox
+        Get
+            Return TaobaoSitePidSortComboBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNsortTypeCombA As ComboBox
+        Get
+            Return TaobaoSitePidSortComboBox
+        End Get
+    End Property
+    Public ReadOnly Property BrandsCheckedListBox As CheckedListBox
+        Get
+            Return TaobaoSitePidOtherConditionsCheckedListBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNCredtTypeCheck2A As CheckedListBox
+        Get
+            Return TaobaoSitePidOtherConditionsCheckedListBox
+        End Get
+    End Property
+    Public ReadOnly Property GetDetailResultList As CheckedListBox
+        Get
+            Return TaobaoSitePidOtherConditionsCheckedListBox
+        End Get
+    End Property
+    Public ReadOnly Property DetailSearchButton As Button
+        Get
+            Return TaobaoSitePidGetOtherConditionsButton
+        End Get
+    End Property
+    Public ReadOnly Property GetSearchTextBox As TextBox
+        Get
+            Return TaobaoSitePidKeywordTextBox
+        End Get
+    End Property
+    Public ReadOnly Property SearchButton As Button
+        Get
+            Return RelatedHotWordsButton
+        End Get
+    End Property
+    Public ReadOnly Property GetSuggestionList As ComboBox
+        Get
+            Return RelatedHotWordsComboBox
+        End Get
+    End Property
+    Public ReadOnly Property SearchResultListBox As ComboBox
+        Get
+            Return RelatedHotWordsComboBox
+        End Get
+    End Property
+#End Region
+
+#Region "淘宝店铺采集"
+    Public ReadOnly Property FirstRadioButton As RadioButton
+        Get
+            Return GetFirstRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property ckbShopCollection As RadioButton
+        Get
+            Return GetFirstRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property FifthCheckBox As CheckBox
+        Get
+            Return GetFifthCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property checkBoxPriceInterval As CheckBox
+        Get
+            Return GetFifthCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property FirstPictureBox As PictureBox
+        Get
+            Return GetFirstPictureBox
+        End Get
+    End Property
+    Public ReadOnly Property shopPriceStartSelect As PictureBox
+        Get
+            Return GetFirstPictureBox
+        End Get
+    End Property
+    Public ReadOnly Property SecondArrowPictureBox As PictureBox
+        Get
+            Return SecondPreviewPictureBox
+        End Get
+    End Property
+    Public ReadOnly Property ThirdPictureBox As PictureBox
+        Get
+            Return SecondPreviewPictureBox
+        End Get
+    End Property
+    Public ReadOnly Property shopPriceEndSelect As PictureBox
+        Get
+            Return SecondPreviewPictureBox
+        End Get
+    End Property
+    Public ReadOnly Property GetThirdCheckBox As CheckBox
+        Get
+            Return shopCommissionRateCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property ThirdCheckBox As CheckBox
+        Get
+            Return shopCommissionRateCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property checkBoxCommission As CheckBox
+        Get
+            Return shopCommissionRateCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property GetSecondSpinner As NumericUpDown
+        Get
+            Return shopCommissionUpperNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property SecondSpinner As NumericUpDown
+        Get
+            Return shopCommissionUpperNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property numericUpDownMaxCommission As NumericUpDown
+        Get
+            Return shopCommissionUpperNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property PairFiveLimitSpin As NumericUpDown
+        Get
+            Return shopCommissionLowerNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property ShopPriceMinUpDown As NumericUpDown
+        Get
+            Return shopCommissionLowerNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property numericUpDownMinCommission As NumericUpDown
+        Get
+            Return shopCommissionLowerNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property GetSecondCheckBox As CheckBox
+        Get
+            Return shopProductCountCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property SecondCheckBox As CheckBox
+        Get
+            Return shopProductCountCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property checkBoxCredit As CheckBox
+        Get
+            Return shopProductCountCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property GetFourthNumericUpDown As NumericUpDown
+        Get
+            Return shopProductCountUpperNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property FourthNumericUpDown As NumericUpDown
+        Get
+            Return shopProductCountUpperNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property numericUpDownMaxCredit As NumericUpDown
+        Get
+            Return shopProductCountUpperNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property GetFifthSpinner As NumericUpDown
+        Get
+            Return shopProductCountLowerNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property FifthSpinner As NumericUpDown
+        Get
+            Return shopProductCountLowerNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property numericUpDownMinCredit As NumericUpDown
+        Get
+            Return shopProductCountLowerNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property PairSevenCheckBox As CheckBox
+        Get
+            Return shopCumulativePromotionCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property ShopAddCheckBox As CheckBox
+        Get
+            Return shopCumulativePromotionCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property checkBoxSaleNum As CheckBox
+        Get
+            Return shopCumulativePromotionCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property GetThirdNumericUpDown As NumericUpDown
+        Get
+            Return shopCumulativePromotionUpperNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property numericUpDownMaxSaleNum As NumericUpDown
+        Get
+            Return shopCumulativePromotionUpperNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property PairSevenLimitSpin As NumericUpDown
+        Get
+            Return shopCumulativePromotionLowerNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property ShopAddUpDown As NumericUpDown
+        Get
+            Return shopCumulativePromotionLowerNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property numericUpDownMinSaleNum As NumericUpDown
+        Get
+            Return shopCumulativePromotionLowerNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property GetFourthCheckBox As CheckBox
+        Get
+            Return shopPageCountCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property FourthCheckBox As CheckBox
+        Get
+            Return shopPageCountCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property checkBoxPageCollection As CheckBox
+        Get
+            Return shopPageCountCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property GetSixthSpinner As NumericUpDown
+        Get
+            Return shopPageCountNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property SixthSpinner As NumericUpDown
+        Get
+            Return shopPageCountNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property numericUpDownSPage As NumericUpDown
+        Get
+            Return shopPageCountNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property GetFourthSplitContainer As SplitContainer
+        Get
+            Return splitContainer5
+        End Get
+    End Property
+    Public ReadOnly Property SecondTextBox As ComboBox
+        Get
+            Return ExistingTemplateComboBox
+        End Get
+    End Property
+    Public ReadOnly Property SecondTreeView As TreeView
+        Get
+            Return shopCategoryTreeView
+        End Get
+    End Property
+    Public ReadOnly Property GetSecondTreeView As TreeView
+        Get
+            Return shopCategoryTreeView
+        End Get
+    End Property
+    Public ReadOnly Property tvShopTypeSelect As TreeView
+        Get
+            Return shopCategoryTreeView
+        End Get
+    End Property
+    Public ReadOnly Property GetFirstButton As Button
+        Get
+            Return taobaoShopGetCategoryButton
+        End Get
+    End Property
+    Public ReadOnly Property GetFirstTextBox As TextBox
+        Get
+            Return shopCollectionAppKeyTextBox
+        End Get
+    End Property
+    Public ReadOnly Property GetSecondTextBox2 As TextBox
+        Get
+            Return shopCollectionAppSecretTextBox
+        End Get
+    End Property
+    Public ReadOnly Property MirrorTextBox As TextBox
+        Get
+            Return TextBoxSecond
+        End Get
+    End Property
+    Public ReadOnly Property ThirdComboBox2 As ComboBox
+        Get
+            Return shopCollectionSortComboBox
+        End Get
+    End Property
+    Public ReadOnly Property GetThirdComboBox2 As ComboBox
+        Get
+            Return shopCollectionSortComboBox
+        End Get
+    End Property
+    Public ReadOnly Property comboBoxSortSelect As ComboBox
+        Get
+            Return shopCollectionSortComboBox
+        End Get
+    End Property
+    Public ReadOnly Property ThirdRadioButton2 As RadioButton
+        Get
+            Return shopSortDescendingRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property checkBoxPriceSort As RadioButton
+        Get
+            Return shopSortDescendingRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property SecondRadioButton2 As RadioButton
+        Get
+            Return shopSortAscendingRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property SixthCheckBox As CheckBox
+        Get
+            Return tmallShopCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property checkBoxMall As CheckBox
+        Get
+            Return tmallShopCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property textBoxKeyword As TextBox
+        Get
+            Return shopCollectionKeywordTextBox
+        End Get
+    End Property
+    Public ReadOnly Property ModeComboBox As ComboBox
+        Get
+            Return ComboBoxThird
+        End Get
+    End Property
+#End Region
+
+#Region "评论采集"
+    Public ReadOnly Property SeventeenthCheckBox As CheckBox
+        Get
+            Return GetSeventeenthCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsUpdate As CheckBox
+        Get
+            Return GetSeventeenthCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property FirstRadioButton2 As RadioButton
+        Get
+            Return GetFirstRadioButton2
+        End Get
+    End Property
+    Public ReadOnly Property FirstNumericUpDown As NumericUpDown
+        Get
+            Return GetFirstNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property atsNudUpdateSp As NumericUpDown
+        Get
+            Return GetFirstNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property SecondRadioButton As RadioButton
+        Get
+            Return reviewCollectionAllPagesRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property chickNdUpdate As RadioButton
+        Get
+            Return reviewCollectionAllPagesRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property EighteenthCheckBox As CheckBox
+        Get
+            Return deduplicateShuffleCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property checkBoxAutoOdd As CheckBox
+        Get
+            Return deduplicateShuffleCheckBox
+        End Get
+    End Property
+#End Region
+
+#Region "采集设置 (自定义站点)"
+    Public WithEvents 来源确认 As Button = New Button
+    Public WithEvents 添加采集列表 As Button = New Button
+    Public ReadOnly Property SiteComboBox As ComboBox
+        Get
+            Return CollectionSiteComboBox
+        End Get
+    End Property
+    Public ReadOnly Property atsCombShopType As ComboBox
+        Get
+            Return CollectionSiteComboBox
+        End Get
+    End Property
+    Public ReadOnly Property SourceComboBox As ComboBox
+        Get
+            Return CollectionSiteComboBox
+        End Get
+    End Property
+    Public ReadOnly Property 采集来源 As ComboBox
+        Get
+            Return CollectionSiteComboBox
+        End Get
+    End Property
+    Public ReadOnly Property ComboBox11 As ComboBox
+        Get
+            Return CollectionSiteComboBox
+        End Get
+    End Property
+    Public ReadOnly Property TypeListBox1 As ListBox
+        Get
+            Return collectionLevel1CategoryListBox
+        End Get
+    End Property
+    Public ReadOnly Property TypeListBox2 As ListBox
+        Get
+            Return collectionLevel2CategoryListBox
+        End Get
+    End Property
+    Public ReadOnly Property TypeListBox3 As ListBox
+        Get
+            Return collectionLevel3CategoryListBox
+        End Get
+    End Property
+    Public ReadOnly Property TypeListBox4 As ListBox
+        Get
+            Return CollectionLevel4CategoryListBox
+        End Get
+    End Property
+    Public ReadOnly Property ComboBox3 As ListBox
+        Get
+            Return collectionLevel1CategoryListBox
+        End Get
+    End Property
+    Public ReadOnly Property ComboBox4 As ListBox
+        Get
+            Return collectionLevel2CategoryListBox
+        End Get
+    End Property
+    Public ReadOnly Property ComboBox5 As ListBox
+        Get
+            Return collectionLevel3CategoryListBox
+        End Get
+    End Property
+    Public ReadOnly Property ComboBox6 As ListBox
+        Get
+            Return CollectionLevel4CategoryListBox
+        End Get
+    End Property
+    Public ReadOnly Property CategoryComboBox As ListBox
+        Get
+            Return collectionLevel1CategoryListBox
+        End Get
+    End Property
+    Public ReadOnly Property SubcategoryComboBox As ListBox
+        Get
+            Return collectionLevel2CategoryListBox
+        End Get
+    End Property
+    Public ReadOnly Property GroupComboBox As ListBox
+        Get
+            Return collectionLevel3CategoryListBox
+        End Get
+    End Property
+    Public ReadOnly Property EntryComboBox As ListBox
+        Get
+            Return CollectionLevel4CategoryListBox
+        End Get
+    End Property
+    Public ReadOnly Property 结果栏_分类一 As ListBox
+        Get
+            Return collectionLevel1CategoryListBox
+        End Get
+    End Property
+    Public ReadOnly Property 结果栏_分类二 As ListBox
+        Get
+            Return collectionLevel2CategoryListBox
+        End Get
+    End Property
+    Public ReadOnly Property 结果栏_分类三 As ListBox
+        Get
+            Return collectionLevel3CategoryListBox
+        End Get
+    End Property
+    Public ReadOnly Property 结果栏_品牌 As ListBox
+        Get
+            Return CollectionLevel4CategoryListBox
+        End Get
+    End Property
+    Public ReadOnly Property atsCombShop1 As ListBox
+        Get
+            Return collectionLevel1CategoryListBox
+        End Get
+    End Property
+    Public ReadOnly Property atsCombShop2 As ListBox
+        Get
+            Return collectionLevel2CategoryListBox
+        End Get
+    End Property
+    Public ReadOnly Property atsCombShop3 As ListBox
+        Get
+            Return collectionLevel3CategoryListBox
+        End Get
+    End Property
+    Public ReadOnly Property atsCombShop4 As ListBox
+        Get
+            Return CollectionLevel4CategoryListBox
+        End Get
+    End Property
+    Public ReadOnly Property TextBox2 As TextBox
+        Get
+            Return FilterTextBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNycCzdbSdTagName As TextBox
+        Get
+            Return FilterTextBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNycSdTagCheck As CheckBox
+        Get
+            Return ElevatedCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property RichTextBox1 As TextBox
+        Get
+            Return NoteTextBox
+        End Get
+    End Property
+    Public ReadOnly Property UrlTextBox As TextBox
+        Get
+            Return NoteTextBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNdTage As TextBox
+        Get
+            Return NoteTextBox
+        End Get
+    End Property
+    Public ReadOnly Property atsCheckLocation As RadioButton
+        Get
+            Return ViewListRadio
+        End Get
+    End Property
+    Public ReadOnly Property atsLocationX As NumericUpDown
+        Get
+            Return PriorityUpDown
+        End Get
+    End Property
+    Public ReadOnly Property atsLocationY As NumericUpDown
+        Get
+            Return RetryUpDown
+        End Get
+    End Property
+    Public ReadOnly Property RangeEndUpDown As NumericUpDown
+        Get
+            Return MaxLimitUpDown
+        End Get
+    End Property
+    Public ReadOnly Property atsSdOddX As NumericUpDown
+        Get
+            Return LimitUpDown
+        End Get
+    End Property
+    Public ReadOnly Property atsSdOddY As NumericUpDown
+        Get
+            Return MaxLimitUpDown
+        End Get
+    End Property
+    Public ReadOnly Property atsChickCod As CheckBox
+        Get
+            Return ReadOnlyCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property GetPageRadio As CheckBox
+        Get
+            Return ReadOnlyCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property CheckBoxOne As CheckBox
+        Get
+            Return articlesOnlyCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property GetCheckBoxOne As CheckBox
+        Get
+            Return articlesOnlyCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNyds As CheckBox
+        Get
+            Return articlesOnlyCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property AcqShopCheckBox As CheckBox
+        Get
+            Return offSiteCollectShopCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNIsCm As CheckBox
+        Get
+            Return offSiteCollectShopCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property GetProductIdCheckBox As CheckBox
+        Get
+            Return offSiteCollectShopCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property LoadButton As Button
+        Get
+            Return 来源确认
+        End Get
+    End Property
+    Public ReadOnly Property ConfirmButton As Button
+        Get
+            Return 来源确认
+        End Get
+    End Property
+    Public ReadOnly Property ReloadButton As Button
+        Get
+            Return 添加采集列表
+        End Get
+    End Property
+#End Region
+
+#Region "定时采集与保存路径"
+    Public ReadOnly Property EveryDayCheckBox As CheckBox
+        Get
+            Return TimerCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNyhm As CheckBox
+        Get
+            Return EnableCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNyhl As ListBox
+        Get
+            Return ItemsListBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNyp As CheckBox
+        Get
+            Return ShowHiddenCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNyplj As TextBox
+        Get
+            Return TagTextBox
+        End Get
+    End Property
+    Public ReadOnly Property atsDataLocation As TextBox
+        Get
+            Return TitleTextBox
+        End Get
+    End Property
+    Public ReadOnly Property ModeSecondRadio As RadioButton
+        Get
+            Return SpecifiedTimeRadioButton
+        End Get
+    End Property
+#End Region
+
+#Region "上传设置"
+    Public WithEvents 更新文件 As NumericUpDown = New NumericUpDown
+    Public WithEvents atsATable As TextBox = New TextBox
+    Public WithEvents atsSdMainTable As CheckBox = New CheckBox
+    Public WithEvents atsSdSelect As CheckBox = New CheckBox
+    Public ReadOnly Property CheckSlot1 As CheckBox
+        Get
+            Return PseudoOriginalBodyCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property checkBoxCod As CheckBox
+        Get
+            Return PseudoOriginalBodyCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property CheckSlot2 As CheckBox
+        Get
+            Return PseudoOriginalTitleCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property checkBoxCoupon As CheckBox
+        Get
+            Return PseudoOriginalTitleCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property CheckSlot3 As CheckBox
+        Get
+            Return ResizeImageCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsCheckSortType As CheckBox
+        Get
+            Return ResizeImageCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property ComboSlot4 As ComboBox
+        Get
+            Return ResizeImageComboBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNudSortType As ComboBox
+        Get
+            Return ResizeImageComboBox
+        End Get
+    End Property
+    Public ReadOnly Property 规则_采集过滤_删除器 As ComboBox
+        Get
+            Return ResizeImageComboBox
+        End Get
+    End Property
+    Public ReadOnly Property CheckSlot4 As CheckBox
+        Get
+            Return ImageWatermarkCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsCheckCredit As CheckBox
+        Get
+            Return ImageWatermarkCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property ComboSlot5 As ComboBox
+        Get
+            Return ImageWatermarkComboBox
+        End Get
+    End Property
+    Public ReadOnly Property atsCreditSel As ComboBox
+        Get
+            Return ImageWatermarkComboBox
+        End Get
+    End Property
+    Public ReadOnly Property 规则名称 As ComboBox
+        Get
+            Return ImageWatermarkComboBox
+        End Get
+    End Property
+    Public ReadOnly Property CheckSlot5 As CheckBox
+        Get
+            Return ThumbnailCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsCheckB2C As CheckBox
+        Get
+            Return ThumbnailCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property ComboSlot3 As ComboBox
+        Get
+            Return ThumbnailComboBox
+        End Get
+    End Property
+    Public ReadOnly Property atsB2CSel As ComboBox
+        Get
+            Return ThumbnailComboBox
+        End Get
+    End Property
+    Public ReadOnly Property 条件_植入规则_删除器 As ComboBox
+        Get
+            Return ThumbnailComboBox
+        End Get
+    End Property
+    Public ReadOnly Property CheckSlot6 As CheckBox
+        Get
+            Return AddInternalLinkCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsCheckClickPrefix As CheckBox
+        Get
+            Return AddInternalLinkCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property ComboSlot2 As ComboBox
+        Get
+            Return AddInternalLinkComboBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNudClickPrefix As ComboBox
+        Get
+            Return AddInternalLinkComboBox
+        End Get
+    End Property
+    Public ReadOnly Property cb_ImportExistingCL As ComboBox
+        Get
+            Return AddInternalLinkComboBox
+        End Get
+    End Property
+    Public ReadOnly Property CheckSlot7 As CheckBox
+        Get
+            Return AddTagCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsCheckClickValue As CheckBox
+        Get
+            Return AddTagCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property ComboSlot1 As ComboBox
+        Get
+            Return AddTagComboBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNdCrickUirValue As ComboBox
+        Get
+            Return AddTagComboBox
+        End Get
+    End Property
+    Public ReadOnly Property cb_ImportExistingP As ComboBox
+        Get
+            Return AddTagComboBox
+        End Get
+    End Property
+    Public ReadOnly Property ComboSlot6 As ComboBox
+        Get
+            Return ReviewStatusComboBox
+        End Get
+    End Property
+    Public ReadOnly Property atsCombOddEven As ComboBox
+        Get
+            Return ReviewStatusComboBox
+        End Get
+    End Property
+    Public ReadOnly Property ComboSlot7 As ComboBox
+        Get
+            Return DatabaseComboBox
+        End Get
+    End Property
+    Public ReadOnly Property atsDataBase As ComboBox
+        Get
+            Return DatabaseComboBox
+        End Get
+    End Property
+    Public ReadOnly Property 配置_数据库表视图_选择器 As ComboBox
+        Get
+            Return DatabaseComboBox
+        End Get
+    End Property
+    Public ReadOnly Property NumericSlot1 As NumericUpDown
+        Get
+            Return FavoriteCountUpperNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property atsNumSdHt As NumericUpDown
+        Get
+            Return FavoriteCountUpperNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property atsNumSlateDr As NumericUpDown
+        Get
+            Return DelayUpDown
+        End Get
+    End Property
+    Public ReadOnly Property NumericSlot3 As NumericUpDown
+        Get
+            Return ClickCountUpperNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property atsNusHeadReplace As NumericUpDown
+        Get
+            Return ClickCountUpperNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property NumericSlot4 As NumericUpDown
+        Get
+            Return ClickCountLowerNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property atsNudTagName As NumericUpDown
+        Get
+            Return ClickCountLowerNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property CheckSlot8 As CheckBox
+        Get
+            Return EnableFtpUploadCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsCheckOem As CheckBox
+        Get
+            Return EnableFtpUploadCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property TextSlot3 As TextBox
+        Get
+            Return FtpServerTextBox
+        End Get
+    End Property
+    Public ReadOnly Property atsOemHost As TextBox
+        Get
+            Return FtpServerTextBox
+        End Get
+    End Property
+    Public ReadOnly Property 更新地址 As TextBox
+        Get
+            Return FtpServerTextBox
+        End Get
+    End Property
+    Public ReadOnly Property TextSlot2 As TextBox
+        Get
+            Return FtpUsernameTextBox
+        End Get
+    End Property
+    Public ReadOnly Property atsOemUser As TextBox
+        Get
+            Return FtpUsernameTextBox
+        End Get
+    End Property
+    Public ReadOnly Property 用户帐号 As TextBox
+        Get
+            Return FtpUsernameTextBox
+        End Get
+    End Property
+    Public ReadOnly Property TextSlot1 As TextBox
+        Get
+            Return FtpPasswordTextBox
+        End Get
+    End Property
+    Public ReadOnly Property atsOemPassword As TextBox
+        Get
+            Return FtpPasswordTextBox
+        End Get
+    End Property
+    Public ReadOnly Property 用户密码 As TextBox
+        Get
+            Return FtpPasswordTextBox
+        End Get
+    End Property
+    Public ReadOnly Property NumericSlot2 As NumericUpDown
+        Get
+            Return FtpPortNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property atsOemPort As NumericUpDown
+        Get
+            Return FtpPortNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property 端口 As NumericUpDown
+        Get
+            Return FtpPortNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property SuffixTextBox As TextBox
+        Get
+            Return ftpServerFolderTextBox
+        End Get
+    End Property
+    Public ReadOnly Property SubheadTextBox As TextBox
+        Get
+            Return ftpServerFolderTextBox
+        End Get
+    End Property
+    Public ReadOnly Property atsOemPath As TextBox
+        Get
+            Return ftpServerFolderTextBox
+        End Get
+    End Property
+    Public ReadOnly Property TwelfthLabel As Label
+        Get
+            Return ftpDirectoryLabel
+        End Get
+    End Property
+    Public ReadOnly Property ButtonSlot7 As Button
+        Get
+            Return FtpTestLoginButton
+        End Get
+    End Property
+    Public ReadOnly Property 上传 As RadioButton
+        Get
+            Return UploadFileRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property 下载 As RadioButton
+        Get
+            Return CreateFolderRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property TextSlot5 As TextBox
+        Get
+            Return AppKeyTextBox
+        End Get
+    End Property
+    Public ReadOnly Property atsAppKey As TextBox
+        Get
+            Return AppKeyTextBox
+        End Get
+    End Property
+    Public ReadOnly Property TextSlot4 As TextBox
+        Get
+            Return AppSecretTextBox
+        End Get
+    End Property
+    Public ReadOnly Property atsAppSecret As TextBox
+        Get
+            Return AppSecretTextBox
+        End Get
+    End Property
+    Public ReadOnly Property atsOemSearch As TextBox
+        Get
+            Return ArticleSourceTextBox
+        End Get
+    End Property
+    Public ReadOnly Property TemplateRadio As RadioButton
+        Get
+            Return UploadApiConversionRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property atsSecondaryData As RadioButton
+        Get
+            Return UploadApiConversionRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property CategoryRadio As RadioButton
+        Get
+            Return UploadPidConversionRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property CategoryTextBox As TextBox
+        Get
+            Return PidTextBox
+        End Get
+    End Property
+    Public ReadOnly Property SubclassCheckBox As CheckBox
+        Get
+            Return taoDianJinUserPidCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property checkBoxValid As CheckBox
+        Get
+            Return taoDianJinUserPidCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property ToggleViewCheckBox As CheckBox
+        Get
+            Return taoDianJinUserPidCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property CheckedViewPanel As Panel
+        Get
+            Return panel1
+        End Get
+    End Property
+    Public ReadOnly Property UncheckedViewPanel As Panel
+        Get
+            Return panel2
+        End Get
+    End Property
+    Public ReadOnly Property TextSlot6 As TextBox
+        Get
+            Return atsATable
+        End Get
+    End Property
+    Public ReadOnly Property DescriptionCheckBox As CheckBox
+        Get
+            Return enableSpecialUploadCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property GetProductTitleCheckBox As CheckBox
+        Get
+            Return enableSpecialUploadCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNudCategorySelect As CheckBox
+        Get
+            Return enableSpecialUploadCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property SecondNumericUpDown As NumericUpDown
+        Get
+            Return galleryArticleCountNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property GetSecondNumericUpDown As NumericUpDown
+        Get
+            Return galleryArticleCountNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property atsNdApiCateId As NumericUpDown
+        Get
+            Return galleryArticleCountNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property GetFirstLabel As Label
+        Get
+            Return captionLabel48
+        End Get
+    End Property
+    Public ReadOnly Property GetSecondGroupBox2 As GroupBox
+        Get
+            Return galleryColumnGroupBox
+        End Get
+    End Property
+    Public ReadOnly Property GetFirstGroupBox As GroupBox
+        Get
+            Return articleColumnGroupBox
+        End Get
+    End Property
+    Public ReadOnly Property TabControlMain As TabControl
+        Get
+            Return tabControl3
+        End Get
+    End Property
+    Public ReadOnly Property FirstPanel As GroupBox
+        Get
+            Return _uploadColumnGroupBox
+        End Get
+    End Property
+    Public ReadOnly Property RadioButton1 As RadioButton
+        Get
+            Return _uploadColumnRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property ComboBox1 As ComboBox
+        Get
+            Return _uploadColumnComboBox
+        End Get
+    End Property
+    Public ReadOnly Property SetComboBox1 As ComboBox
+        Get
+            Return _uploadColumnComboBox
+        End Get
+    End Property
+    Public ReadOnly Property DescriptionPanel As Panel
+        Get
+            Return galleryColumnPanel
+        End Get
+    End Property
+    Public ReadOnly Property FourthRadioButton As RadioButton
+        Get
+            Return galleryColumnRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property DescriptionComboBox As ComboBox
+        Get
+            Return galleryColumnComboBox
+        End Get
+    End Property
+    Public ReadOnly Property RuleComboBox As ComboBox
+        Get
+            Return galleryColumnComboBox
+        End Get
+    End Property
+    Public ReadOnly Property SecondPanel As Panel
+        Get
+            Return articleColumnPanel
+        End Get
+    End Property
+    Public ReadOnly Property ThirdRadioButton As RadioButton
+        Get
+            Return articleColumnRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property SetFirstComboBox2 As ComboBox
+        Get
+            Return articleColumnComboBox
+        End Get
+    End Property
+    Public ReadOnly Property atsSortSelectChannel As GroupBox
+        Get
+            Return _uploadColumnGroupBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNdSortSelectApi_1 As Panel
+        Get
+            Return galleryColumnPanel
+        End Get
+    End Property
+    Public ReadOnly Property atsNdSortSelectApi_2 As Panel
+        Get
+            Return articleColumnPanel
+        End Get
+    End Property
+    Public ReadOnly Property SampleComboBox As ComboBox
+        Get
+            Return channelModelComboBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNudNewCategory As ComboBox
+        Get
+            Return channelModelComboBox
+        End Get
+    End Property
+    Public ReadOnly Property OptionComboBox As ComboBox
+        Get
+            Return channelModelComboBox
+        End Get
+    End Property
+    Public ReadOnly Property SecondComboBox As ComboBox
+        Get
+            Return galleryChannelModelComboBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNudApiSortSelect As ComboBox
+        Get
+            Return galleryChannelModelComboBox
+        End Get
+    End Property
+    Public ReadOnly Property GetSecondComboBox As ComboBox
+        Get
+            Return galleryChannelModelComboBox
+        End Get
+    End Property
+    Public ReadOnly Property ThirdComboBox As ComboBox
+        Get
+            Return articleChannelModelComboBox
+        End Get
+    End Property
+    Public ReadOnly Property atsNdApiCodSelect As ComboBox
+        Get
+            Return articleChannelModelComboBox
+        End Get
+    End Property
+    Public ReadOnly Property GetThirdComboBox As ComboBox
+        Get
+            Return articleChannelModelComboBox
+        End Get
+    End Property
+#End Region
+
+#Region "任务列表"
+    Public WithEvents TemporaryControl As Control = New Control
+    Public ReadOnly Property TaskGrid As DataGridView
+        Get
+            Return _taskManagementGridView
+        End Get
+    End Property
+    Public ReadOnly Property SetDataGridView1 As DataGridView
+        Get
+            Return _taskManagementGridView
+        End Get
+    End Property
+    Public ReadOnly Property DataGridView1 As DataGridView
+        Get
+            Return _taskManagementGridView
+        End Get
+    End Property
+    Public ReadOnly Property atsCombinationList As DataGridView
+        Get
+            Return _taskManagementGridView
+        End Get
+    End Property
+    Public ReadOnly Property atsCombinationName As TextBox
+        Get
+            Return textBox3
+        End Get
+    End Property
+    Public ReadOnly Property SetButton1 As Button
+        Get
+            Return _saveTaskButton
+        End Get
+    End Property
+    Public ReadOnly Property FourthButton As Button
+        Get
+            Return deleteTaskButton
+        End Get
+    End Property
+    Public ReadOnly Property ShowTaskButton As Button
+        Get
+            Return editTaskButton
+        End Get
+    End Property
+    Public ReadOnly Property TenthLabel As Label
+        Get
+            Return trialNoticeLabel
+        End Get
+    End Property
+#End Region
+
+#Region "数据库设置"
+    Public WithEvents 配置_数据库窗体_自动加载 As CheckBox = New CheckBox
+    Public WithEvents 选择模块 As CheckBox = New CheckBox
+    Public WithEvents 采集模块 As ComboBox = New ComboBox
+    Public WithEvents 采集数据库 As ComboBox = New ComboBox
+    Public WithEvents 采集配置模块 As ComboBox = New ComboBox
+    Public WithEvents 采集分类模块 As ComboBox = New ComboBox
+    Public WithEvents 采集代理模块 As ComboBox = New ComboBox
+    Public WithEvents 主题替换模块 As ComboBox = New ComboBox
+    Public ReadOnly Property 配置_数据库窗体_名称 As TextBox
+        Get
+            Return databaseSettingsNameTextBox
+        End Get
+    End Property
+    Public ReadOnly Property 表前缀 As TextBox
+        Get
+            Return databaseSettingsNameTextBox
+        End Get
+    End Property
+    Public ReadOnly Property 配置_数据库窗体_服务器地址 As TextBox
+        Get
+            Return SizeTextBox
+        End Get
+    End Property
+    Public ReadOnly Property 数据库地址 As TextBox
+        Get
+            Return SizeTextBox
+        End Get
+    End Property
+    Public ReadOnly Property 配置_数据库窗体_连接地址 As TextBox
+        Get
+            Return PathTextBox
+        End Get
+    End Property
+    Public ReadOnly Property 数据库名称 As TextBox
+        Get
+            Return PathTextBox
+        End Get
+    End Property
+    Public ReadOnly Property 配置_数据库窗体_查询密码 As TextBox
+        Get
+            Return DatabaseUserTextBox
+        End Get
+    End Property
+    Public ReadOnly Property 数据库帐号 As TextBox
+        Get
+            Return DatabaseUserTextBox
+        End Get
+    End Property
+    Public ReadOnly Property 配置_数据库窗体_选项框 As TextBox
+        Get
+            Return DatabaseUserTextBox
+        End Get
+    End Property
+    Public ReadOnly Property widget As TextBox
+        Get
+            Return DatabaseUserTextBox
+        End Get
+    End Property
+    Public ReadOnly Property 数据库密码 As TextBox
+        Get
+            Return NameTextBox
+        End Get
+    End Property
+    Public ReadOnly Property 配置_数据库窗体_类型选择 As ComboBox
+        Get
+            Return TypeComboBox
+        End Get
+    End Property
+    Public ReadOnly Property desshow As ComboBox
+        Get
+            Return TypeComboBox
+        End Get
+    End Property
+    Public ReadOnly Property 配置_数据库窗体_间隔器 As NumericUpDown
+        Get
+            Return databasePortNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property 配置_数据库窗体_删除器 As ComboBox
+        Get
+            Return myDatabaseComboBox
+        End Get
+    End Property
+    Public ReadOnly Property FirstComboBox As ComboBox
+        Get
+            Return myDatabaseComboBox
+        End Get
+    End Property
+    Public ReadOnly Property RemoveDatabaseButton As Button
+        Get
+            Return deleteDatabaseInfoButton
+        End Get
+    End Property
+    Public ReadOnly Property SubmitButton As Button
+        Get
+            Return TestConnectionButton
+        End Get
+    End Property
+    Public ReadOnly Property ButtonExecute As Button
+        Get
+            Return SaveButton
+        End Get
+    End Property
+    Public ReadOnly Property TabPage4 As TabPage
+        Get
+            Return FirstTab
+        End Get
+    End Property
+    Public ReadOnly Property OptionCheckBox As CheckBox
+        Get
+            Return 配置_数据库窗体_自动加载
+        End Get
+    End Property
+    Public ReadOnly Property 配置_数据库字段视图_选择器 As ComboBox
+        Get
+            Return ComboBoxSecond
+        End Get
+    End Property
+#End Region
+
+#Region "IP 绑定"
+    Public WithEvents 授权IP As ComboBox = New ComboBox
+    Public WithEvents IP绑定 As GroupBox = New GroupBox
+    Public WithEvents IP As TextBox = New TextBox
+    Public WithEvents 添加标题 As TextBox = New TextBox
+    Public WithEvents ButtonSlot9 As Button = New Button
+    Public WithEvents ButtonSlot8 As Button = New Button
+    Public ReadOnly Property ComboSlot8 As ComboBox
+        Get
+            Return 授权IP
+        End Get
+    End Property
+    Public ReadOnly Property atsBusiness As ComboBox
+        Get
+            Return 授权IP
+        End Get
+    End Property
+    Public ReadOnly Property SetTextBox12 As TextBox
+        Get
+            Return 添加标题
+        End Get
+    End Property
+#End Region
+
+#Region "其他设置: 页签与跳转按钮"
+    Public ReadOnly Property TabControl1 As TabControl
+        Get
+            Return MainTabs
+        End Get
+    End Property
+    Public ReadOnly Property TabPage3 As TabPage
+        Get
+            Return _otherSettingsTabPage
+        End Get
+    End Property
+    Public ReadOnly Property TabPage10 As TabPage
+        Get
+            Return _otherSettingsTabPage
+        End Get
+    End Property
+    Public ReadOnly Property TabControl2 As TabControl
+        Get
+            Return _mainTabControl
+        End Get
+    End Property
+    Public ReadOnly Property TabControl4 As TabControl
+        Get
+            Return secondaryTabControl
+        End Get
+    End Property
+    Public ReadOnly Property TabPage31 As TabPage
+        Get
+            Return tabPage1
+        End Get
+    End Property
+    Public ReadOnly Property TabPage32 As TabPage
+        Get
+            Return tabPage5
+        End Get
+    End Property
+    Public ReadOnly Property ButtonSlot1 As Button
+        Get
+            Return PseudoOriginalSettingsButton
+        End Get
+    End Property
+    Public ReadOnly Property ButtonSlot2 As Button
+        Get
+            Return ResizeImageSettingsButton
+        End Get
+    End Property
+    Public ReadOnly Property ButtonSlot3 As Button
+        Get
+            Return ImageWatermarkSettingsButton
+        End Get
+    End Property
+    Public ReadOnly Property ButtonSlot4 As ComboBox
+        Get
+            Return ComboBoxSecond
+        End Get
+    End Property
+    Public ReadOnly Property ButtonSlot6 As Button
+        Get
+            Return ThumbnailSettingsButton
+        End Get
+    End Property
+#End Region
+
+#Region "伪原创词库"
+    Public ReadOnly Property TextBox26 As TextBox
+        Get
+            Return pseudoOriginalWordTextBox
+        End Get
+    End Property
+    Public ReadOnly Property EighthTextBox As TextBox
+        Get
+            Return pseudoOriginalWordTextBox
+        End Get
+    End Property
+    Public ReadOnly Property TextBox27 As TextBox
+        Get
+            Return pseudoOriginalAddWordTextBox
+        End Get
+    End Property
+    Public ReadOnly Property ListBox4 As ListBox
+        Get
+            Return pseudoOriginalSynonymListBox
+        End Get
+    End Property
+    Public ReadOnly Property TenthButton As Button
+        Get
+            Return pseudoOriginalAddButton
+        End Get
+    End Property
+    Public ReadOnly Property NinthButton As Button
+        Get
+            Return pseudoOriginalSaveButton
+        End Get
+    End Property
+    Public ReadOnly Property EighthButton As Button
+        Get
+            Return pseudoOriginalViewLibraryButton
+        End Get
+    End Property
+    Public ReadOnly Property SeventhButton As Button
+        Get
+            Return pseudoOriginalLoadLibraryButton
+        End Get
+    End Property
+#End Region
+
+#Region "标签库"
+    Public ReadOnly Property TextBox29 As TextBox
+        Get
+            Return _tagLabelSettingsTextBox
+        End Get
+    End Property
+    Public ReadOnly Property SetTextBox4 As TextBox
+        Get
+            Return _tagLabelSettingsTextBox
+        End Get
+    End Property
+    Public ReadOnly Property TextBox47 As TextBox
+        Get
+            Return _tagLibraryNameTextBox
+        End Get
+    End Property
+    Public ReadOnly Property SetButton22 As Button
+        Get
+            Return _tagLibraryOpenButton
+        End Get
+    End Property
+    Public ReadOnly Property SetButton3 As Button
+        Get
+            Return _tagLibrarySaveButton
+        End Get
+    End Property
+    Public ReadOnly Property OpenFileDialog1 As OpenFileDialog
+        Get
+            Return openFileDialog
+        End Get
+    End Property
+    Public ReadOnly Property FifthButton As Button
+        Get
+            Return replaceCharactersButton
+        End Get
+    End Property
+    Public ReadOnly Property SixthTextBox As TextBox
+        Get
+            Return tagReplaceFromTextBox
+        End Get
+    End Property
+    Public ReadOnly Property ReplacementTextBox As TextBox
+        Get
+            Return tagReplaceWithTextBox
+        End Get
+    End Property
+#End Region
+
+#Region "内链库"
+    Public ReadOnly Property ListView1 As ListView
+        Get
+            Return _internalLinkListView
+        End Get
+    End Property
+    Public ReadOnly Property TextBox16 As TextBox
+        Get
+            Return internalLinkKeywordTextBox
+        End Get
+    End Property
+    Public ReadOnly Property TextBox13 As TextBox
+        Get
+            Return internalLinkUrlTextBox
+        End Get
+    End Property
+    Public ReadOnly Property ThirdTextBox As TextBox
+        Get
+            Return internalLinkUrlTextBox
+        End Get
+    End Property
+    Public ReadOnly Property TextBox25 As TextBox
+        Get
+            Return internalLinkLibraryNameTextBox
+        End Get
+    End Property
+    Public ReadOnly Property FirstButton As Button
+        Get
+            Return internalLinkAddButton
+        End Get
+    End Property
+    Public ReadOnly Property SecondButton As Button
+        Get
+            Return internalLinkOpenButton
+        End Get
+    End Property
+    Public ReadOnly Property SetButton7 As Button
+        Get
+            Return _internalLinkSaveButton
+        End Get
+    End Property
+#End Region
+
+#Region "缩略图与缩放方案"
+    Public ReadOnly Property cmbCollectRules As ComboBox
+        Get
+            Return _resizeSchemeListComboBox
+        End Get
+    End Property
+    Public ReadOnly Property SetComboBox2 As ComboBox
+        Get
+            Return _resizeSchemeListComboBox
+        End Get
+    End Property
+    Public ReadOnly Property txtCollectRuleCaption As TextBox
+        Get
+            Return _resizeSchemeNameTextBox
+        End Get
+    End Property
+    Public ReadOnly Property rdoCheckFunc As RadioButton
+        Get
+            Return _resizeThumbnailRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property rdoCollectFunc As RadioButton
+        Get
+            Return _resizeContentImageRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property nudWSwap As NumericUpDown
+        Get
+            Return _resizePixelNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property nudHSwap As NumericUpDown
+        Get
+            Return _resizePixelNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property SetButton4 As Button
+        Get
+            Return _resizeSchemeSaveButton
+        End Get
+    End Property
+    Public ReadOnly Property EleventhButton As Button
+        Get
+            Return deleteResizeImageButton
+        End Get
+    End Property
+#End Region
+
+#Region "水印方案"
+    Public WithEvents SetNumericUpDown12 As NumericUpDown = New NumericUpDown
+    Public ReadOnly Property 规则标题 As ComboBox
+        Get
+            Return _watermarkSchemeListComboBox
+        End Get
+    End Property
+    Public ReadOnly Property SetComboBox3 As ComboBox
+        Get
+            Return _watermarkSchemeListComboBox
+        End Get
+    End Property
+    Public ReadOnly Property 添加标题规则 As TextBox
+        Get
+            Return _watermarkSchemeTextBox
+        End Get
+    End Property
+    Public ReadOnly Property 添加规则名 As TextBox
+        Get
+            Return _watermarkFileTextBox
+        End Get
+    End Property
+    Public ReadOnly Property WatermarkFileTextBox As TextBox
+        Get
+            Return _watermarkFileTextBox
+        End Get
+    End Property
+    Public ReadOnly Property SetTextBox7 As TextBox
+        Get
+            Return _watermarkFileTextBox
+        End Get
+    End Property
+    Public ReadOnly Property 添加规则 As OpenFileDialog
+        Get
+            Return openFileDialog
+        End Get
+    End Property
+    Public ReadOnly Property SetButton52 As Button
+        Get
+            Return _watermarkFileOpenButton
+        End Get
+    End Property
+    Public ReadOnly Property SaveRuleButton As Button
+        Get
+            Return _watermarkSchemeSaveButton
+        End Get
+    End Property
+    Public ReadOnly Property DeleteRuleButton As Button
+        Get
+            Return deleteImageWatermarkButton
+        End Get
+    End Property
+    Public ReadOnly Property X坐标 As NumericUpDown
+        Get
+            Return _xOffsetNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property OffsetXNumeric As NumericUpDown
+        Get
+            Return _xOffsetNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property SetNumericUpDown32 As NumericUpDown
+        Get
+            Return _xOffsetNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property Y坐标 As NumericUpDown
+        Get
+            Return _yOffsetNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property OffsetYNumeric As NumericUpDown
+        Get
+            Return _yOffsetNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property SetNumericUpDown2 As NumericUpDown
+        Get
+            Return _yOffsetNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property 水印预览 As PictureBox
+        Get
+            Return _imageWatermarkPictureBox
+        End Get
+    End Property
+    Public ReadOnly Property PreviewPictureBox As PictureBox
+        Get
+            Return _imageWatermarkPictureBox
+        End Get
+    End Property
+    Public ReadOnly Property 左上 As RadioButton
+        Get
+            Return _basePointTopLeftRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property 中上 As RadioButton
+        Get
+            Return _basePointTopCenterRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property 右上 As RadioButton
+        Get
+            Return _basePointTopRightRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property 左中 As RadioButton
+        Get
+            Return _basePointMiddleLeftRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property 中中 As RadioButton
+        Get
+            Return _basePointMiddleCenterRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property 右中 As RadioButton
+        Get
+            Return _basePointMiddleRightRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property 左下 As RadioButton
+        Get
+            Return _basePointBottomLeftRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property 中下 As RadioButton
+        Get
+            Return _basePointBottomCenterRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property 右下 As RadioButton
+        Get
+            Return _basePointBottomRightRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property TopLeftRadioButton As RadioButton
+        Get
+            Return _basePointTopLeftRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property TopCenterRadioButton As RadioButton
+        Get
+            Return _basePointTopCenterRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property TopRightRadioButton As RadioButton
+        Get
+            Return _basePointTopRightRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property MiddleLeftRadioButton As RadioButton
+        Get
+            Return _basePointMiddleLeftRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property CenterRadioButton As RadioButton
+        Get
+            Return _basePointMiddleCenterRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property MiddleRightRadioButton As RadioButton
+        Get
+            Return _basePointMiddleRightRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property BottomLeftRadioButton As RadioButton
+        Get
+            Return _basePointBottomLeftRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property BottomCenterRadioButton As RadioButton
+        Get
+            Return _basePointBottomCenterRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property BottomRightRadioButton As RadioButton
+        Get
+            Return _basePointBottomRightRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property RuleCheckBox As RadioButton
+        Get
+            Return _basePointBottomRightRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property SetCheckBox3 As RadioButton
+        Get
+            Return _basePointBottomLeftRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property SetFourthCheckBox As RadioButton
+        Get
+            Return _basePointMiddleRightRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property SetCheckBox1 As RadioButton
+        Get
+            Return _basePointMiddleCenterRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property SetFirstCheckBox As RadioButton
+        Get
+            Return _basePointMiddleLeftRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property SetFifthCheckBox As RadioButton
+        Get
+            Return _basePointTopRightRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property SetCheckBox2 As RadioButton
+        Get
+            Return _basePointTopCenterRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property SetSecondCheckBox2 As RadioButton
+        Get
+            Return _basePointTopLeftRadioButton
+        End Get
+    End Property
+#End Region
+
+#Region "链接转换工具"
+    Public ReadOnly Property CheckBoxUseApi As CheckBox
+        Get
+            Return SecondKeywordCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property TextBoxKey As TextBox
+        Get
+            Return KeywordTextBox
+        End Get
+    End Property
+    Public ReadOnly Property TextBoxSecret As TextBox
+        Get
+            Return SecondKeywordTextBox
+        End Get
+    End Property
+    Public ReadOnly Property TextBoxUrls As TextBox
+        Get
+            Return ThirdHintTextBox
+        End Get
+    End Property
+    Public ReadOnly Property ListBoxSource As ListBox
+        Get
+            Return KeyListBox
+        End Get
+    End Property
+    Public ReadOnly Property ListBoxResult As ListBox
+        Get
+            Return LinkListBox
+        End Get
+    End Property
+    Public ReadOnly Property PanelResult As TableLayoutPanel
+        Get
+            Return TableLayoutPanel7
+        End Get
+    End Property
+    Public ReadOnly Property ButtonStart As ToolStripButton
+        Get
+            Return StartConversionButton
+        End Get
+    End Property
+    Public ReadOnly Property StartButton As ToolStripButton
+        Get
+            Return StartConversionButton
+        End Get
+    End Property
+    Public ReadOnly Property ResetViewButton As ToolStripMenuItem
+        Get
+            Return redoMenuItem
+        End Get
+    End Property
+    Public ReadOnly Property MatchedListButton As ToolStripMenuItem
+        Get
+            Return SuccessfulConversionMenuItem
+        End Get
+    End Property
+    Public ReadOnly Property UnmatchedListButton As ToolStripMenuItem
+        Get
+            Return FailedConversionMenuItem
+        End Get
+    End Property
+    Public ReadOnly Property RadioButtonShowUrls As ToolStripMenuItem
+        Get
+            Return GetMenuItemThree
+        End Get
+    End Property
+    Public ReadOnly Property RadioButtonShowMatched As ToolStripMenuItem
+        Get
+            Return FirstModeMenuItem
+        End Get
+    End Property
+    Public ReadOnly Property ButtonShowMatched As ToolStripDropDownButton
+        Get
+            Return ConversionOptionsDropDownButton
+        End Get
+    End Property
+    Public ReadOnly Property ButtonShowUnmatched As ToolStripDropDownButton
+        Get
+            Return copyDropDownButton
+        End Get
+    End Property
+    Public ReadOnly Property ButtonShowUrls As ToolStripDropDownButton
+        Get
+            Return displayDropDownButton
+        End Get
+    End Property
+    Public ReadOnly Property ButtonShowIds As ToolStripSeparator
+        Get
+            Return ToolStripSeparator4
+        End Get
+    End Property
+#End Region
+
+#Region "高级上传"
+    Public WithEvents GetTreeView2 As TreeView = New TreeView
+    Public WithEvents GetTreeView3 As TreeView = New TreeView
+    Public WithEvents ShowDataCheckBox As CheckBox = New CheckBox
+    Public WithEvents PreviewTableCheckBox As CheckBox = New CheckBox
+    Public WithEvents GetLabelTextBox As TextBox = New TextBox
+    Public WithEvents GetFifthTextBox As TextBox = New TextBox
+    Public WithEvents GetInsertItemControl As Button = New Button
+    Public WithEvents GetDeleteTreeItemButton As Button = New Button
+    Public WithEvents GetNodeContextMenu As ContextMenuStrip = New ContextMenuStrip
+    Public WithEvents GetMoveUpMenuItem As ToolStripMenuItem = New ToolStripMenuItem
+    Public WithEvents GetSecondMenuItem As ToolStripMenuItem = New ToolStripMenuItem
+    Public WithEvents GetFirstSeparator As ToolStripSeparator = New ToolStripSeparator
+    Public WithEvents GetDeleteNodeMenuItem As ToolStripMenuItem = New ToolStripMenuItem
+    Public WithEvents GetSortUpMenuItem As ToolStripMenuItem = New ToolStripMenuItem
+    Public WithEvents GetSortDownMenuItem As ToolStripMenuItem = New ToolStripMenuItem
+    Public WithEvents GetGoToCollectedPageMenuItem As ToolStripMenuItem = New ToolStripMenuItem
+    Public WithEvents GetNodePathLabel As Label = New Label
+    Public WithEvents GetSixthTextBox As TextBox = New TextBox
+    Public ReadOnly Property GetTreeView1 As TreeView
+        Get
+            Return pendingImportDataTreeView
+        End Get
+    End Property
+    Public ReadOnly Property RuleTree As TreeView
+        Get
+            Return pendingImportDataTreeView
+        End Get
+    End Property
+    Public ReadOnly Property SourceTreeView As TreeView
+        Get
+            Return pendingImportDataTreeView
+        End Get
+    End Property
+    Public ReadOnly Property GetSourceTreeView As TreeView
+        Get
+            Return pendingImportDataTreeView
+        End Get
+    End Property
+    Public ReadOnly Property atsOtherAPI As TreeView
+        Get
+            Return pendingImportDataTreeView
+        End Get
+    End Property
+    Public ReadOnly Property GetTableTreeView As TreeView
+        Get
+            Return myDatabaseTreeView
+        End Get
+    End Property
+    Public ReadOnly Property CatalogTree As TreeView
+        Get
+            Return GetTreeView2
+        End Get
+    End Property
+    Public ReadOnly Property GetCatalogTree As TreeView
+        Get
+            Return GetTreeView2
+        End Get
+    End Property
+    Public ReadOnly Property RuleTreeView As TreeView
+        Get
+            Return GetTreeView2
+        End Get
+    End Property
+    Public ReadOnly Property AddressTree As TreeView
+        Get
+            Return GetTreeView3
+        End Get
+    End Property
+    Public ReadOnly Property GetGroupTreeView As TreeView
+        Get
+            Return GetTreeView3
+        End Get
+    End Property
+    Public ReadOnly Property GetFieldTree As TreeView
+        Get
+            Return loopStorageTreeView
+        End Get
+    End Property
+    Public ReadOnly Property TargetTreeView As TreeView
+        Get
+            Return loopStorageTreeView
+        End Get
+    End Property
+    Public ReadOnly Property DatabaseTree As TreeView
+        Get
+            Return TreeViewFirst
+        End Get
+    End Property
+    Public ReadOnly Property PreviewTreeView As TreeView
+        Get
+            Return TreeViewFirst
+        End Get
+    End Property
+    Public ReadOnly Property GetTextBox1 As TextBox
+        Get
+            Return advancedUploadSchemeNameTextBox
+        End Get
+    End Property
+    Public ReadOnly Property GetFourthTextBox As TextBox
+        Get
+            Return advancedUploadRuleDescriptionTextBox
+        End Get
+    End Property
+    Public ReadOnly Property GetButton1 As Button
+        Get
+            Return advancedUploadSaveButton
+        End Get
+    End Property
+    Public ReadOnly Property GetButton5 As Button
+        Get
+            Return advancedUploadOpenButton
+        End Get
+    End Property
+    Public ReadOnly Property GetButton2 As Button
+        Get
+            Return sqlTesterButton
+        End Get
+    End Property
+    Public ReadOnly Property GetButton3 As Button
+        Get
+            Return advancedUploadAddButton
+        End Get
+    End Property
+    Public ReadOnly Property GetButton4 As Button
+        Get
+            Return advancedUploadNewButton
+        End Get
+    End Property
+    Public ReadOnly Property SelectDataNodeMenuItem As ToolStripMenuItem
+        Get
+            Return addCustomDataMenuItem
+        End Get
+    End Property
+    Public ReadOnly Property GetMenuItemEight As ToolStripMenuItem
+        Get
+            Return loopAcquisitionDataMenuItem
+        End Get
+    End Property
+    Public ReadOnly Property GetMenuItemNine As ToolStripMenuItem
+        Get
+            Return loopRatesMenuItem
+        End Get
+    End Property
+    Public ReadOnly Property GetOpenFileDialog As OpenFileDialog
+        Get
+            Return openFileDialog
+        End Get
+    End Property
+    Public ReadOnly Property OpenDataFileDialog As OpenFileDialog
+        Get
+            Return openFileDialog
+        End Get
+    End Property
+    Public ReadOnly Property GetToolStripMenuItem1 As ToolStripMenuItem
+        Get
+            Return openCollectionFileMenuItem
+        End Get
+    End Property
+    Public ReadOnly Property RecordComboBox As ComboBox
+        Get
+            Return ComboBoxFirst
+        End Get
+    End Property
+    Public ReadOnly Property PageComboBox As ComboBox
+        Get
+            Return ComboBoxFirst
+        End Get
+    End Property
+    Public ReadOnly Property RecordCountLabel As Label
+        Get
+            Return AdvancedUploadDataCountLabel
+        End Get
+    End Property
+    Public ReadOnly Property DatabaseList As ComboBox
+        Get
+            Return ComboBoxSecond
+        End Get
+    End Property
+    Public ReadOnly Property atsSecondaryDataBase As ComboBox
+        Get
+            Return ComboBoxSecond
+        End Get
+    End Property
+    Public ReadOnly Property LoadTablesButton As Button
+        Get
+            Return getTableButton
+        End Get
+    End Property
+    Public ReadOnly Property LoadTablesMenuItem As ToolStripMenuItem
+        Get
+            Return GetTableMenuItem
+        End Get
+    End Property
+    Public ReadOnly Property LoadColumnsButton As Button
+        Get
+            Return getFieldButton
+        End Get
+    End Property
+    Public ReadOnly Property LoadColumnsMenuItem As ToolStripMenuItem
+        Get
+            Return GetFieldMenuItem
+        End Get
+    End Property
+    Public ReadOnly Property StatusSplitButton As ToolStripSplitButton
+        Get
+            Return advancedUploadDebugSplitButton
+        End Get
+    End Property
+    Public ReadOnly Property RefreshDataButton As ToolStripSplitButton
+        Get
+            Return advancedUploadDebugSplitButton
+        End Get
+    End Property
+    Public ReadOnly Property GetSettingsDropDown As ToolStripSplitButton
+        Get
+            Return advancedUploadDebugSplitButton
+        End Get
+    End Property
+    Public ReadOnly Property GetToolStripMenuItem2 As ToolStripMenuItem
+        Get
+            Return stepExecuteMenuItem
+        End Get
+    End Property
+    Public ReadOnly Property F8ShortcutCheckBox As ToolStripMenuItem
+        Get
+            Return stepExecuteMenuItem
+        End Get
+    End Property
+    Public ReadOnly Property GetToolStripMenuItem3 As ToolStripMenuItem
+        Get
+            Return continuousExecuteMenuItem
+        End Get
+    End Property
+    Public ReadOnly Property GetAlternateMenuItem As ToolStripMenuItem
+        Get
+            Return MenuItemThird
+        End Get
+    End Property
+    Public ReadOnly Property GetFirstToolStripButton As ToolStripButton
+        Get
+            Return advancedUploadStartDebugButton
+        End Get
+    End Property
+    Public ReadOnly Property ConnectDatabaseButton As ToolStripButton
+        Get
+            Return advancedUploadStartDebugButton
+        End Get
+    End Property
+    Public ReadOnly Property TableDataGrid As DataGridView
+        Get
+            Return DataGridFirst
+        End Get
+    End Property
+    Public ReadOnly Property TableNameLabel As Label
+        Get
+            Return CaptionLabel47
+        End Get
+    End Property
+    Public ReadOnly Property ShowTreeCheckBox As CheckBox
+        Get
+            Return enableAdvancedUploadCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property GetLabelCheckBox As CheckBox
+        Get
+            Return enableAdvancedUploadCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property GetLoadButton As CheckBox
+        Get
+            Return enableAdvancedUploadCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property atsStorageSecondaryData As CheckBox
+        Get
+            Return enableAdvancedUploadCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property ProjectRadio As CheckBox
+        Get
+            Return enableAdvancedUploadCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property GetTextBox3 As TextBox
+        Get
+            Return advancedUploadDataNameTextBox
+        End Get
+    End Property
+    Public ReadOnly Property GetTextBox2 As TextBox
+        Get
+            Return advancedUploadRemarkTextBox
+        End Get
+    End Property
+    Public ReadOnly Property GetRadioButton4 As RadioButton
+        Get
+            Return advancedUploadNumberRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property GetRadioButton3 As RadioButton
+        Get
+            Return advancedUploadCharacterRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property GetRadioButton1 As RadioButton
+        Get
+            Return advancedUploadDatabaseRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property GetRadioButton2 As RadioButton
+        Get
+            Return advancedUploadCustomRadioButton
+        End Get
+    End Property
+    Public ReadOnly Property GetPanel1 As Panel
+        Get
+            Return advancedUploadCustomPanel
+        End Get
+    End Property
+    Public ReadOnly Property GetPanel2 As Panel
+        Get
+            Return advancedUploadNumberTypePanel
+        End Get
+    End Property
+    Public ReadOnly Property GetCheckBox3 As CheckBox
+        Get
+            Return advancedUploadIncrementCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property GetNumericUpDown2 As NumericUpDown
+        Get
+            Return advancedUploadIncrementNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property GetCheckBox4 As CheckBox
+        Get
+            Return advancedUploadRangeValueCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property GetCollectWordsToggle As CheckBox
+        Get
+            Return advancedUploadRangeValueCheckBox
+        End Get
+    End Property
+    Public ReadOnly Property GetNumericUpDown3 As NumericUpDown
+        Get
+            Return advancedUploadRangeLowerNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property GetNumericUpDown4 As NumericUpDown
+        Get
+            Return advancedUploadRangeUpperNumericUpDown
+        End Get
+    End Property
+    Public ReadOnly Property GetLabel6 As Label
+        Get
+            Return advancedUploadValueIdLabel
+        End Get
+    End Property
+    Public ReadOnly Property GetToolStripButtonOne As ToolStripButton
+        Get
+            Return insertToolStripButton
+        End Get
+    End Property
+    Public ReadOnly Property GetToolStripButtonTwo As ToolStripButton
+        Get
+            Return updateToolStripButton
+        End Get
+    End Property
+    Public ReadOnly Property GetToolStripButtonThree As ToolStripButton
+        Get
+            Return deleteToolStripButton
+        End Get
+    End Property
+    Public ReadOnly Property GetToolStripButtonFour As ToolStripButton
+        Get
+            Return customStatementToolStripButton
+        End Get
+    End Property
+    Public ReadOnly Property GetToolOptionsPanel As Panel
+        Get
+            Return insertSqlPanel
+        End Get
+    End Property
+    Public ReadOnly Property GetLabelFour As Label
+        Get
+            Return insertSqlLabel
+        End Get
+    End Property
+    Public ReadOnly Property GetPanelTwo As Panel
+        Get
+            Return panel6
+        End Get
+    End Property
+    Public ReadOnly Property GetPanel4 As Panel
+        Get
+            Return executionResultPanel
+        End Get
+    End Property
+    Public ReadOnly Property GetLabel10 As Label
+        Get
+            Return executionResultLabel
+        End Get
+    End Property
+    Public ReadOnly Property GetCollapsiblePanel As Panel
+        Get
+            Return fileInfoPanel
+        End Get
+    End Property
+    Public ReadOnly Property GetLabelOne As Label
+        Get
+            Return fileInfoLabel
+        End Get
+    End Property
+    Public ReadOnly Property GetPanel3 As TreeView
+        Get
+            Return TreeViewFirst
+        End Get
+    End Property
+    Public ReadOnly Property GetLabel8 As Label
+        Get
+            Return sqlStatementLabel
+        End Get
+    End Property
+    Public ReadOnly Property TreeContextMenu As ContextMenuStrip
+        Get
+            Return GetNodeContextMenu
+        End Get
+    End Property
+    Public ReadOnly Property DeleteSelectionMenuItem As ToolStripMenuItem
+        Get
+            Return GetDeleteNodeMenuItem
+        End Get
+    End Property
+    Public ReadOnly Property NodeTextLabel As TextBox
+        Get
+            Return GetSixthTextBox
+        End Get
+    End Property
+#End Region
+
+#Region "提取规则与数据库过滤"
+    Public WithEvents ValueTextBox As TextBox = New TextBox
+    Public WithEvents EntryNameTextBox As TextBox = New TextBox
+    Public WithEvents TagListRadioButton As RadioButton = New RadioButton
+    Public WithEvents HtmlRadioButton As RadioButton = New RadioButton
+    Public WithEvents TextRadioButton As RadioButton = New RadioButton
+    Public WithEvents RuleListView As ListView = New ListView
+    Public WithEvents GetButtonOne As Button = New Button
+    Public WithEvents UseRules As CheckBox = New CheckBox
+    Public WithEvents RulesGroupBox As GroupBox = New GroupBox
+    Public WithEvents filterValue As TextBox = New TextBox
+    Public WithEvents FiltercomboBox As ComboBox = New ComboBox
+#End Region
+
+#Region "搭配套餐与类目"
+    Public WithEvents UsePointCheckBox As CheckBox = New CheckBox
+    Public WithEvents PointXUpDown As NumericUpDown = New NumericUpDown
+    Public WithEvents PointYUpDown As NumericUpDown = New NumericUpDown
+    Public WithEvents PointPickControl As Button = New Button
+    Public WithEvents PointListComboBox As ComboBox = New ComboBox
+    Public WithEvents toalkeCombo As ComboBox = New ComboBox
+    Public WithEvents allCatCheckbox As CheckBox = New CheckBox
+    Public ReadOnly Property FetchPointsButton As Button
+        Get
+            Return PointPickControl
+        End Get
+    End Property
+    Public ReadOnly Property combos As ComboBox
+        Get
+            Return PointListComboBox
+        End Get
+    End Property
+#End Region
+
+    ''' <summary>
+    ''' Credit-level text at a picker index: the inverse of the SharedStrings.IndexOf that puts a
+    ''' stored level back into a picture box Tag when a task is shown.
+    ''' </summary>
+    Public ReadOnly Property PriceCode(ByVal index As Integer) As String
+        Get
+            Return SharedStrings(index)
+        End Get
+    End Property
+
+    ''' <summary> Checked node names, with their texts through checkedTexts (CollectCheckedNames). </summary>
+    Public Function AssignCateToTree(ByVal nodes As TreeNodeCollection, ByRef checkedTexts As String) As String
+        Return CollectCheckedNames(nodes, checkedTexts)
+    End Function
+
+    ''' <summary> Checked node names or texts (GetCheckedNodeValues). </summary>
+    Public Function AssignCateToTree(ByVal nodes As TreeNodeCollection, ByVal useNames As Boolean) As String
+        Return GetCheckedNodeValues(nodes, useNames)
+    End Function
+End Class

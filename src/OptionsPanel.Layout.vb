@@ -1,0 +1,968 @@
+Partial Public NotInheritable Class OptionsPanel
+    Inherits System.Windows.Forms.UserControl
+
+    ''' <summary> 创建并排列设置面板的全部控件 </summary>
+    Public Sub New()
+        _components = New System.ComponentModel.Container()
+        Size = New Size(980, 660)
+        toolTip1 = New ToolTip(_components)
+        imageList1 = New ImageList(_components)
+        For index As Integer = 0 To 15
+            imageList1.Images.Add(New Bitmap(16, 16))
+        Next
+        fileSaveFolderBrowserDialog = New FolderBrowserDialog()
+        openFileDialog = New OpenFileDialog()
+
+        '== 外框与帮助区
+        MainGroup = DockIn(Me, New GroupBox, DockStyle.Fill, "任务管理")
+        MainTabs = DockIn(MainGroup, New TabControl, DockStyle.Fill)
+        taskManagementTipGroupBox = DockIn(MainGroup, New GroupBox, DockStyle.Bottom, "操作提示", 72)
+        helpTitleLabel = Place(taskManagementTipGroupBox, New Label, 8, 18, 160, 18, "提示")
+        SetSecondTextBox2 = Place(taskManagementTipGroupBox, New TextBox, 170, 16, 200, 21)
+        SetSecondTextBox2.ReadOnly = True
+        helpDescriptionLabel = Place(taskManagementTipGroupBox, New Label, 8, 40, 700, 28, "将鼠标移到设置项上可查看说明。")
+        GetPictureBox1 = Place(taskManagementTipGroupBox, New PictureBox, 860, 16, 24, 24)
+        ButtonSlot5 = Place(taskManagementTipGroupBox, New Button, 780, 16, 75, 23, "标签编辑")
+        ButtonSlot5.Visible = False
+        trialNoticeLabel = DockIn(MainGroup, New Label, DockStyle.Top, "试用版：部分功能受限，注册后可使用全部功能。", 20)
+        trialNoticeLabel.ForeColor = Color.Red
+        trialNoticeLabel.Visible = False
+
+        FirstTab = AddPage(MainTabs, New TabPage, "数据库设置")
+        CollectionSettingsTabPage = AddPage(MainTabs, New TabPage, "采集设置")
+        ThirdTab = AddPage(MainTabs, New TabPage, "上传设置")
+        _taskListTabPage = AddPage(MainTabs, New TabPage, "任务列表")
+        _otherSettingsTabPage = AddPage(MainTabs, New TabPage, "其它设置")
+        advancedUploadSettingsTabPage = AddPage(MainTabs, New TabPage, "高级上传")
+        TabPage9 = AddPage(MainTabs, New TabPage, "链接转换")
+
+        '== 数据库设置
+        captionLabel38 = Place(FirstTab, New Label, 20, 23, 90, 18, "已存数据库:")
+        myDatabaseComboBox = Place(FirstTab, New ComboBox, 115, 20, 220, 21)
+        myDatabaseComboBox.DropDownStyle = ComboBoxStyle.DropDownList
+        deleteDatabaseInfoButton = Place(FirstTab, New Button, 345, 19, 75, 23, "删除")
+        captionLabel39 = Place(FirstTab, New Label, 20, 58, 90, 18, "配置名称:")
+        databaseSettingsNameTextBox = Place(FirstTab, New TextBox, 115, 55, 220, 21)
+        SizeLabel = Place(FirstTab, New Label, 20, 88, 90, 18, "数据库地址:")
+        SizeTextBox = Place(FirstTab, New TextBox, 115, 85, 220, 21)
+        captionLabel76 = Place(FirstTab, New Label, 345, 88, 40, 18, "端口:")
+        databasePortNumericUpDown = Spin(FirstTab, 390, 85, 70, 0, 65535, 0, 3306)
+        CaptionLabel2 = Place(FirstTab, New Label, 20, 118, 90, 18, "数据库名:")
+        PathTextBox = Place(FirstTab, New TextBox, 115, 115, 220, 21)
+        NameLabel = Place(FirstTab, New Label, 20, 148, 90, 18, "用户名:")
+        DatabaseUserTextBox = Place(FirstTab, New TextBox, 115, 145, 220, 21)
+        DateLabel = Place(FirstTab, New Label, 20, 178, 90, 18, "密码:")
+        NameTextBox = Place(FirstTab, New TextBox, 115, 175, 220, 21)
+        NameTextBox.PasswordChar = "*"c
+        OwnerLabel = Place(FirstTab, New Label, 20, 208, 90, 18, "网站程序:")
+        TypeComboBox = Place(FirstTab, New ComboBox, 115, 205, 220, 21)
+        TypeComboBox.DropDownStyle = ComboBoxStyle.DropDownList
+        TypeComboBox.Items.Add(StringTable.GetString(305073327))
+        TestConnectionButton = Place(FirstTab, New Button, 115, 240, 100, 25, "测试连接")
+        SaveButton = Place(FirstTab, New Button, 235, 240, 100, 25, "完成")
+        配置_数据库窗体_自动加载 = Place(FirstTab, 配置_数据库窗体_自动加载, 115, 272, 220, 20, "启动时自动加载")
+        选择模块 = Place(FirstTab, 选择模块, 20, 302, 220, 20, "使用采集模块")
+        Dim moduleRow As Integer = 328
+        For Each pair As KeyValuePair(Of String, ComboBox) In New Dictionary(Of String, ComboBox) From {{"采集模块:", 采集模块}, {"采集数据库:", 采集数据库}, {"配置模块:", 采集配置模块}, {"分类模块:", 采集分类模块}, {"代理模块:", 采集代理模块}, {"主题替换:", 主题替换模块}}
+            Place(FirstTab, New Label, 20, moduleRow + 3, 90, 18, pair.Key)
+            Place(FirstTab, pair.Value, 115, moduleRow, 220, 21).DropDownStyle = ComboBoxStyle.DropDownList
+            moduleRow += 28
+        Next
+        Place(FirstTab, New Label, 480, 23, 60, 18, "授权:")
+        授权IP = Place(FirstTab, 授权IP, 545, 20, 220, 21)
+        ButtonSlot8 = Place(FirstTab, ButtonSlot8, 775, 19, 75, 23, "删除")
+        IP绑定 = Place(FirstTab, IP绑定, 480, 50, 370, 110, "IP绑定")
+        Place(IP绑定, New Label, 8, 23, 60, 18, "标题:")
+        添加标题 = Place(IP绑定, 添加标题, 70, 20, 200, 21)
+        Place(IP绑定, New Label, 8, 51, 60, 18, "IP:")
+        IP = Place(IP绑定, IP, 70, 48, 200, 21)
+        ButtonSlot9 = Place(IP绑定, ButtonSlot9, 70, 76, 75, 23, "保存")
+        ButtonSlot9.Enabled = False
+
+        '== 采集设置：采集方式
+        CollectionSettingsTabPage.AutoScroll = True
+        RadioButtonFirst = Place(CollectionSettingsTabPage, New RadioButton, 10, 6, 120, 20, "淘宝站内采集")
+        RadioButtonSecond = Place(CollectionSettingsTabPage, New RadioButton, 140, 6, 120, 20, "自定义站点采集")
+        taobaoShopRadioButton = Place(CollectionSettingsTabPage, New RadioButton, 270, 6, 120, 20, "淘宝店铺采集")
+        RadioButtonSecond.Checked = True
+
+        '== 采集设置：淘宝站内
+        GroupBoxThird = Place(CollectionSettingsTabPage, New GroupBox, 5, 30, 945, 330, "淘宝站内采集")
+        GroupBoxThird.Visible = False
+        SplitContainerFirst = DockIn(GroupBoxThird, New SplitContainer, DockStyle.Fill)
+        Split(SplitContainerFirst, 260)
+        GroupBox9 = DockIn(GroupBoxThird, New GroupBox, DockStyle.Top, "采集接口", 42)
+        TaobaoSiteApiCollectionRadioButton = Place(GroupBox9, New RadioButton, 10, 16, 100, 20, "API采集")
+        TaobaoSitePidCollectionRadioButton = Place(GroupBox9, New RadioButton, 120, 16, 100, 20, "PID采集")
+        TaobaoSiteApiCollectionRadioButton.Checked = True
+        GroupBoxFirst = DockIn(SplitContainerFirst.Panel1, New GroupBox, DockStyle.Fill, "商品类目")
+        taobaoSiteCategoryTreeView = DockIn(GroupBoxFirst, New TreeView, DockStyle.Fill)
+        taobaoSiteCategoryTreeView.CheckBoxes = True
+        ButtonFirst = DockIn(GroupBoxFirst, New Button, DockStyle.Top, "获取类目", 25)
+        FreeSelectCheckBox = DockIn(GroupBoxFirst, New CheckBox, DockStyle.Bottom, "自由选择类目", 20)
+        GroupBoxSecond = DockIn(SplitContainerFirst.Panel1, New GroupBox, DockStyle.Bottom, "所在地区", 130)
+        TreeViewSecond = DockIn(GroupBoxSecond, New TreeView, DockStyle.Fill)
+        TreeViewSecond.CheckBoxes = True
+        TreeViewSecond.Nodes.Add(StringTable.ady(305094166), "【无】").Checked = True
+        ButtonSecond = DockIn(GroupBoxSecond, New Button, DockStyle.Top, "加载地区", 25)
+        Dim sitePanel As SplitterPanel = SplitContainerFirst.Panel2
+        TaobaoSiteApiCollectionPanel = DockIn(sitePanel, New Panel, DockStyle.Top, Nothing, 86)
+        LabelFourth = Place(TaobaoSiteApiCollectionPanel, New Label, 5, 7, 70, 18, "AppKey:")
+        TextBoxSecond = Place(TaobaoSiteApiCollectionPanel, New TextBox, 80, 4, 150, 21)
+        LabelFifth = Place(TaobaoSiteApiCollectionPanel, New Label, 240, 7, 80, 18, "AppSecret:")
+        TextBoxThird = Place(TaobaoSiteApiCollectionPanel, New TextBox, 325, 4, 200, 21)
+        LabelSixth = Place(TaobaoSiteApiCollectionPanel, New Label, 5, 34, 70, 18, "店铺等级:")
+        ComboBoxThird = Place(TaobaoSiteApiCollectionPanel, New ComboBox, 80, 31, 150, 21)
+        ComboBoxThird.DropDownStyle = ComboBoxStyle.DropDownList
+        ComboBoxThird.Items.AddRange(New Object() {"不限", "1(彩色钻石店)", "2(黄金店铺)", "3(旺铺专业版)", "78(C店)", "7(三皇冠账户)", "9(四皇冠账户)", "11(五皇冠账户)", "14(一钻账户)", "16(二钻账户)", "18(三钻账户)", "20五钻账户以及以上所有月币月捷豹客户"})
+        LabelTwelfth = Place(TaobaoSiteApiCollectionPanel, New Label, 240, 34, 80, 18, "排序方式:")
+        ComboBoxFourth = Place(TaobaoSiteApiCollectionPanel, New ComboBox, 325, 31, 200, 21)
+        ComboBoxFourth.DropDownStyle = ComboBoxStyle.DropDownList
+        ComboBoxFourth.Items.AddRange(New Object() {"默认排序", StringTable.GetString(305077048), StringTable.GetString(305076999), StringTable.GetString(305077015), StringTable.GetString(305071333), StringTable.GetString(305071307), StringTable.GetString(305071314), StringTable.GetString(305071289), StringTable.GetString(305071233), StringTable.GetString(305071205), StringTable.GetString(305071178), StringTable.GetString(305071188)})
+        LabelNinth = Place(TaobaoSiteApiCollectionPanel, New Label, 5, 61, 70, 18, "关键字:")
+        taobaoSiteKeywordTextBox = Place(TaobaoSiteApiCollectionPanel, New TextBox, 80, 58, 300, 21)
+        onSiteCollectShopCheckBox = Place(TaobaoSiteApiCollectionPanel, New CheckBox, 390, 59, 130, 20, "同时采集店铺")
+        CheckBoxFirst = Place(sitePanel, New CheckBox, 5, 92, 100, 20, "累计成交")
+        NumericUpDownNinth = Spin(sitePanel, 110, 91, 90, 0, 99999999)
+        LabelThirteenth = Place(sitePanel, New Label, 205, 94, 20, 18, "至")
+        NumericUpDownEighth = Spin(sitePanel, 225, 91, 90, 0, 99999999)
+        taobaoSitePriceRangeCheckBox = Place(sitePanel, New CheckBox, 5, 118, 100, 20, "价格区间")
+        NumericUpDownFifth = Spin(sitePanel, 110, 117, 90, 0, 99999999, 2)
+        LabelTenth = Place(sitePanel, New Label, 205, 120, 20, 18, "至")
+        NumericUpDownFirst = Spin(sitePanel, 225, 117, 90, 0, 99999999, 2)
+        thirtyDayPromotionCheckBox = Place(sitePanel, New CheckBox, 5, 144, 100, 20, "30天推广量")
+        NumericUpDownSixth = Spin(sitePanel, 110, 143, 90, 0, 99999999)
+        LabelEleventh = Place(sitePanel, New Label, 205, 146, 20, 18, "至")
+        NumericUpDownSecond = Spin(sitePanel, 225, 143, 90, 0, 99999999)
+        commissionRateCheckBox = Place(sitePanel, New CheckBox, 5, 170, 100, 20, "佣金比率(%)")
+        NumericUpDownFourth = Spin(sitePanel, 110, 169, 90, 0, 100, 2)
+        LabelFourteenth = Place(sitePanel, New Label, 205, 172, 20, 18, "至")
+        NumericUpDownThird = Spin(sitePanel, 225, 169, 90, 0, 100, 2)
+        collectPageCountCheckBox = Place(sitePanel, New CheckBox, 5, 196, 100, 20, "采集页数")
+        NumericUpDownSeventh = Spin(sitePanel, 110, 195, 90, 1, 9999, 0, 1)
+        creditRangeCheckBox = Place(sitePanel, New CheckBox, 5, 224, 100, 20, "信用范围")
+        TableLayoutFirst = Place(sitePanel, New TableLayoutPanel, 110, 220, 210, 30)
+        TableLayoutFirst.ColumnCount = 4
+        LabelSeventh = Cell(TableLayoutFirst, New Label, 0, 0, "从")
+        PictureBoxSecond = Cell(TableLayoutFirst, New PictureBox, 1, 0)
+        LabelEighth = Cell(TableLayoutFirst, New Label, 2, 0, "到")
+        PictureBoxFirst = Cell(TableLayoutFirst, New PictureBox, 3, 0)
+        PictureBoxSecond.Tag = 0
+        PictureBoxFirst.Tag = 19
+        Dim pointPanel As Panel = Place(sitePanel, New Panel, 5, 252, 560, 54)
+        UsePointCheckBox = Place(pointPanel, UsePointCheckBox, 0, 2, 95, 20, "搭配套餐")
+        toalkeCombo = Place(pointPanel, toalkeCombo, 100, 0, 150, 21)
+        PointPickControl = Place(pointPanel, PointPickControl, 255, 0, 60, 23, "获取")
+        PointListComboBox = Place(pointPanel, PointListComboBox, 320, 0, 200, 21)
+        PointListComboBox.DropDownStyle = ComboBoxStyle.DropDownList
+        PointXUpDown = Place(pointPanel, PointXUpDown, 100, 28, 120, 21)
+        PointYUpDown = Place(pointPanel, PointYUpDown, 225, 28, 120, 21)
+        For Each upDown As NumericUpDown In New NumericUpDown() {PointXUpDown, PointYUpDown}
+            upDown.Maximum = Integer.MaxValue
+        Next
+        allCatCheckbox = Place(pointPanel, allCatCheckbox, 350, 29, 100, 20, "所有类目")
+        For Each c As Control In New Control() {PointXUpDown, PointYUpDown, PointPickControl, PointListComboBox}
+            c.Enabled = False
+        Next
+        autoShipCheckBox = Place(sitePanel, New CheckBox, 340, 92, 110, 20, "自动发货")
+        sevenDayReturnCheckBox = Place(sitePanel, New CheckBox, 340, 118, 110, 20, "7天退换")
+        overseasProductCheckBox = Place(sitePanel, New CheckBox, 340, 144, 110, 20, "海外商品")
+        advancePaymentCheckBox = Place(sitePanel, New CheckBox, 340, 170, 110, 20, "先行赔付")
+        vipCardCheckBox = Place(sitePanel, New CheckBox, 340, 196, 110, 20, "VIP卡")
+        thirtyDayRepairCheckBox = Place(sitePanel, New CheckBox, 340, 222, 110, 20, "30天维修")
+        couponCheckBox = Place(sitePanel, New CheckBox, 460, 92, 110, 20, "优惠券")
+        consumerProtectionSellerCheckBox = Place(sitePanel, New CheckBox, 460, 118, 110, 20, "消保卖家")
+        tmallProductCheckBox = Place(sitePanel, New CheckBox, 460, 144, 110, 20, "天猫商品")
+        cashOnDeliveryCheckBox = Place(sitePanel, New CheckBox, 460, 170, 110, 20, "货到付款")
+        ImagePickerComboBox = Place(sitePanel, New ComboBox, 0, 0, 60, 21)
+        ImagePickerComboBox.DropDownStyle = ComboBoxStyle.DropDownList
+        ImagePickerComboBox.DrawMode = DrawMode.OwnerDrawFixed
+        ImagePickerComboBox.ItemHeight = 18
+        ImagePickerComboBox.Visible = False
+        TaobaoSitePidCollectionPanel = DockIn(sitePanel, New Panel, DockStyle.Fill)
+        TaobaoSitePidCollectionPanel.Visible = False
+        TaobaoSitePidCollectionPanel.BringToFront()
+        splitContainer3 = DockIn(TaobaoSitePidCollectionPanel, New SplitContainer, DockStyle.Fill)
+        Split(splitContainer3, 380)
+        tableLayoutPanel4 = DockIn(splitContainer3.Panel1, New TableLayoutPanel, DockStyle.Fill)
+        tableLayoutPanel4.ColumnCount = 3
+        CaptionLabel60 = Cell(tableLayoutPanel4, New Label, 0, 0, "模板名称:")
+        TaobaoSitePidKeywordTextBox = Cell(tableLayoutPanel4, New TextBox, 1, 0)
+        CaptionLabel72 = Cell(tableLayoutPanel4, New Label, 0, 1, "采集页数:")
+        TaobaoSitePidPageNumericUpDown = Cell(tableLayoutPanel4, Spin(Nothing, 0, 0, 90, 1, 100, 0, 1), 1, 1)
+        TaobaoSitePidPriceRangeCheckBox = Cell(tableLayoutPanel4, New CheckBox, 0, 2, "价格区间")
+        TaobaoSitePidPriceLowerNumericUpDown = Cell(tableLayoutPanel4, Spin(Nothing, 0, 0, 90, 0, 99999999, 2), 1, 2)
+        TaobaoSitePidPriceUpperNumericUpDown = Cell(tableLayoutPanel4, Spin(Nothing, 0, 0, 90, 0, 99999999, 2), 2, 2)
+        CaptionLabel73 = Cell(tableLayoutPanel4, New Label, 0, 3, "排序方式:")
+        TaobaoSitePidSortComboBox = Cell(tableLayoutPanel4, New ComboBox, 1, 3)
+        TaobaoSitePidSortComboBox.DropDownStyle = ComboBoxStyle.DropDownList
+        TaobaoSitePidSortComboBox.Items.AddRange(New Object() {StringTable.GetString(305071167), StringTable.GetString(305071153), StringTable.GetString(305071104), StringTable.GetString(305071120), StringTable.GetString(305071614), StringTable.GetString(305071565), StringTable.GetString(305071580)})
+        CaptionLabel74 = Cell(tableLayoutPanel4, New Label, 0, 4, "市场分析:")
+        TaobaoSiteMarketAnalysisComboBox = Cell(tableLayoutPanel4, New ComboBox, 1, 4)
+        TaobaoSiteMarketAnalysisButton = Cell(tableLayoutPanel4, New Button, 2, 4, "分析")
+        RelatedHotWordsComboBox = Cell(tableLayoutPanel4, New ComboBox, 1, 5)
+        RelatedHotWordsButton = Cell(tableLayoutPanel4, New Button, 2, 5, "相关热词")
+        GroupBox10 = DockIn(splitContainer3.Panel2, New GroupBox, DockStyle.Fill, "其它条件")
+        TaobaoSitePidOtherConditionsCheckedListBox = DockIn(GroupBox10, New CheckedListBox, DockStyle.Fill)
+        TaobaoSitePidOtherConditionsCheckedListBox.CheckOnClick = True
+        TaobaoSitePidGetOtherConditionsButton = DockIn(GroupBox10, New Button, DockStyle.Top, "获取其它条件", 25)
+
+        '== 采集设置：自定义站点
+        GroupBoxFourth = Place(CollectionSettingsTabPage, New GroupBox, 5, 30, 945, 330, "自定义站点采集")
+        splitContainer4 = DockIn(GroupBoxFourth, New SplitContainer, DockStyle.Fill)
+        Split(splitContainer4, 440)
+        WarningLabel = Place(splitContainer4.Panel1, New Label, 0, 3, 75, 18, "采集站点:")
+        CollectionSiteComboBox = Place(splitContainer4.Panel1, New ComboBox, 80, 0, 200, 21)
+        CollectionSiteComboBox.DropDownStyle = ComboBoxStyle.DropDownList
+        CollectionSiteComboBox.Items.AddRange(New Object() {StringTable.GetText(305102183), StringTable.GetText(305102204), StringTable.GetText(305102718)})
+        来源确认 = Place(splitContainer4.Panel1, 来源确认, 285, 0, 70, 23, "确认")
+        添加采集列表 = Place(splitContainer4.Panel1, 添加采集列表, 360, 0, 75, 23, "刷新列表")
+        groupBox1 = Place(splitContainer4.Panel1, New GroupBox, 0, 26, 435, 280, "商品分类")
+        collectionLevel1CategoryListBox = Place(groupBox1, New ListBox, 6, 18, 102, 254)
+        collectionLevel2CategoryListBox = Place(groupBox1, New ListBox, 112, 18, 102, 254)
+        collectionLevel3CategoryListBox = Place(groupBox1, New ListBox, 218, 18, 102, 254)
+        CollectionLevel4CategoryListBox = Place(groupBox1, New ListBox, 324, 18, 102, 254)
+        Dim customPanel As SplitterPanel = splitContainer4.Panel2
+        NoteLabel = Place(customPanel, New Label, 5, 8, 70, 18, "采集链接:")
+        NoteTextBox = Place(customPanel, New TextBox, 80, 5, 400, 21)
+        ElevatedCheckBox = Place(customPanel, New CheckBox, 5, 36, 80, 20, "关键字")
+        FilterTextBox = Place(customPanel, New TextBox, 90, 35, 200, 21)
+        FilterTextBox.Enabled = False
+        CompressCheckBox = Place(customPanel, New CheckBox, 5, 64, 80, 20, "价格区间")
+        LimitUpDown = Spin(customPanel, 90, 63, 90, 0, 99999999, 2)
+        TitleLabel = Place(customPanel, New Label, 185, 66, 20, 18, "至")
+        PriceUpperLimitNumericUpDown = Spin(customPanel, 205, 63, 90, 0, 99999999, 2)
+        LimitUpDown.Enabled = False
+        PriceUpperLimitNumericUpDown.Enabled = False
+        ViewGridRadio = Place(customPanel, New RadioButton, 5, 92, 80, 20, "全部页")
+        ViewListRadio = Place(customPanel, New RadioButton, 90, 92, 80, 20, "指定页")
+        ViewGridRadio.Checked = True
+        PriorityUpDown = Spin(customPanel, 175, 91, 70, 0, 9999)
+        StatusLabel = Place(customPanel, New Label, 250, 94, 20, 18, "至")
+        RetryUpDown = Spin(customPanel, 270, 91, 70, 0, 9999)
+        HintLabel = Place(customPanel, New Label, 345, 94, 20, 18, "页")
+        PriorityUpDown.Enabled = False
+        RetryUpDown.Enabled = False
+        ReadOnlyCheckBox = Place(customPanel, New CheckBox, 5, 120, 150, 20, "只采集导购商品")
+        articlesOnlyCheckBox = Place(customPanel, New CheckBox, 160, 120, 150, 20, "只采集资讯")
+        offSiteCollectShopCheckBox = Place(customPanel, New CheckBox, 5, 146, 150, 20, "同时采集店铺")
+
+        '== 采集设置：淘宝店铺
+        taobaoShopCollectionGroupBox = Place(CollectionSettingsTabPage, New GroupBox, 5, 30, 945, 330, "淘宝店铺采集")
+        taobaoShopCollectionGroupBox.Visible = False
+        splitContainer5 = DockIn(taobaoShopCollectionGroupBox, New SplitContainer, DockStyle.Fill)
+        Split(splitContainer5, 260)
+        groupBox13 = DockIn(splitContainer5.Panel1, New GroupBox, DockStyle.Fill, "店铺类目")
+        shopCategoryTreeView = DockIn(groupBox13, New TreeView, DockStyle.Fill)
+        shopCategoryTreeView.CheckBoxes = True
+        taobaoShopGetCategoryButton = DockIn(groupBox13, New Button, DockStyle.Top, "获取店铺类目", 25)
+        Dim shopPanel As SplitterPanel = splitContainer5.Panel2
+        captionLabel69 = Place(shopPanel, New Label, 5, 7, 70, 18, "AppKey:")
+        shopCollectionAppKeyTextBox = Place(shopPanel, New TextBox, 80, 4, 150, 21)
+        captionLabel70 = Place(shopPanel, New Label, 240, 7, 80, 18, "AppSecret:")
+        shopCollectionAppSecretTextBox = Place(shopPanel, New TextBox, 325, 4, 200, 21)
+        captionLabel52 = Place(shopPanel, New Label, 5, 34, 70, 18, "关键字:")
+        shopCollectionKeywordTextBox = Place(shopPanel, New TextBox, 80, 31, 150, 21)
+        captionLabel53 = Place(shopPanel, New Label, 240, 34, 80, 18, "排序方式:")
+        shopCollectionSortComboBox = Place(shopPanel, New ComboBox, 325, 31, 120, 21)
+        shopCollectionSortComboBox.DropDownStyle = ComboBoxStyle.DropDownList
+        shopCollectionSortComboBox.Items.AddRange(New Object() {"默认排序", StringTable.GetString(305071547), StringTable.GetString(305071493), StringTable.GetString(305071505)})
+        shopSortDescendingRadioButton = Place(shopPanel, New RadioButton, 450, 32, 55, 20, "降序")
+        shopSortAscendingRadioButton = Place(shopPanel, New RadioButton, 505, 32, 55, 20, "升序")
+        shopSortDescendingRadioButton.Checked = True
+        shopCommissionRateCheckBox = Place(shopPanel, New CheckBox, 5, 92, 100, 20, "佣金比率(%)")
+        shopCommissionLowerNumericUpDown = Spin(shopPanel, 110, 91, 90, 0, 100, 2)
+        captionLabel54 = Place(shopPanel, New Label, 205, 94, 20, 18, "至")
+        shopCommissionUpperNumericUpDown = Spin(shopPanel, 225, 91, 90, 0, 100, 2)
+        shopProductCountCheckBox = Place(shopPanel, New CheckBox, 5, 118, 100, 20, "商品数量")
+        shopProductCountLowerNumericUpDown = Spin(shopPanel, 110, 117, 90, 0, 99999999)
+        captionLabel58 = Place(shopPanel, New Label, 205, 120, 20, 18, "至")
+        shopProductCountUpperNumericUpDown = Spin(shopPanel, 225, 117, 90, 0, 99999999)
+        shopCumulativePromotionCheckBox = Place(shopPanel, New CheckBox, 5, 144, 100, 20, "累计推广量")
+        shopCumulativePromotionLowerNumericUpDown = Spin(shopPanel, 110, 143, 90, 0, 99999999)
+        captionLabel63 = Place(shopPanel, New Label, 205, 146, 20, 18, "至")
+        shopCumulativePromotionUpperNumericUpDown = Spin(shopPanel, 225, 143, 90, 0, 99999999)
+        shopPageCountCheckBox = Place(shopPanel, New CheckBox, 5, 170, 100, 20, "采集页数")
+        shopPageCountNumericUpDown = Spin(shopPanel, 110, 169, 90, 1, 9999, 0, 1)
+        captionLabel66 = Place(shopPanel, New Label, 205, 172, 20, 18, "页")
+        shopCreditRangeCheckBox = Place(shopPanel, New CheckBox, 5, 224, 100, 20, "信用范围")
+        tableLayoutPanel5 = Place(shopPanel, New TableLayoutPanel, 110, 220, 210, 30)
+        tableLayoutPanel5.ColumnCount = 4
+        captionLabel67 = Cell(tableLayoutPanel5, New Label, 0, 0, "从")
+        taobaoShopCreditLowerPictureBox = Cell(tableLayoutPanel5, New PictureBox, 1, 0)
+        captionLabel68 = Cell(tableLayoutPanel5, New Label, 2, 0, "到")
+        taobaoShopCreditUpperPictureBox = Cell(tableLayoutPanel5, New PictureBox, 3, 0)
+        taobaoShopCreditLowerPictureBox.Tag = 0
+        taobaoShopCreditUpperPictureBox.Tag = 19
+        For Each c As Control In New Control() {LabelSeventh, LabelEighth, captionLabel67, captionLabel68}
+            c.Width = 24
+        Next
+        For Each c As Control In New Control() {PictureBoxFirst, PictureBoxSecond, taobaoShopCreditLowerPictureBox, taobaoShopCreditUpperPictureBox}
+            c.Size = New Size(60, 22)
+        Next
+        tmallShopCheckBox = Place(shopPanel, New CheckBox, 340, 92, 110, 20, "天猫店铺")
+
+        '== 采集设置：通用（定时、保存、评价）
+        EnableCheckBox = Place(CollectionSettingsTabPage, New CheckBox, 10, 366, 100, 20, "定时采集")
+        ScheduledCollectionGroupBox = Place(CollectionSettingsTabPage, New GroupBox, 5, 388, 470, 170, "采集时间")
+        ItemsListBox = Place(ScheduledCollectionGroupBox, New ListBox, 8, 18, 150, 144)
+        ItemsListBox.SelectionMode = SelectionMode.MultiExtended
+        ModeFirstRadio = Place(ScheduledCollectionGroupBox, New RadioButton, 170, 18, 130, 20, "选中项加时间")
+        SpecifiedTimeRadioButton = Place(ScheduledCollectionGroupBox, New RadioButton, 170, 42, 130, 20, "指定时间")
+        ModeThirdRadio = Place(ScheduledCollectionGroupBox, New RadioButton, 170, 66, 130, 20, "每隔(小时)")
+        ModeFourthRadio = Place(ScheduledCollectionGroupBox, New RadioButton, 170, 90, 130, 20, "每隔(分钟)")
+        ModeFourthRadio.Checked = True
+        StartDatePicker = Place(ScheduledCollectionGroupBox, New DateTimePicker, 310, 40, 100, 21)
+        StartDatePicker.Format = DateTimePickerFormat.Time
+        StartDatePicker.ShowUpDown = True
+        CountUpDown = Spin(ScheduledCollectionGroupBox, 310, 88, 100, 1, 1440, 0, 30)
+        DailyRepeatCheckBox = Place(ScheduledCollectionGroupBox, New CheckBox, 170, 118, 100, 20, "每天重复")
+        BrowseButton = Place(ScheduledCollectionGroupBox, New Button, 310, 134, 100, 25, "生成/添加")
+        ShowHiddenCheckBox = Place(CollectionSettingsTabPage, New CheckBox, 490, 366, 150, 20, "下载图片并保存到本地")
+        ApplyButton = Place(CollectionSettingsTabPage, New Button, 850, 392, 75, 23, "图片目录")
+        TagTextBox = Place(CollectionSettingsTabPage, New TextBox, 490, 393, 350, 21)
+        ResetButton = Place(CollectionSettingsTabPage, New Button, 850, 420, 75, 23, "数据目录")
+        TitleTextBox = Place(CollectionSettingsTabPage, New TextBox, 490, 421, 350, 21)
+        TagTextBox.Enabled = False
+        TitleTextBox.Enabled = False
+        reviewCollectionCheckBox = Place(CollectionSettingsTabPage, New CheckBox, 490, 452, 100, 20, "采集评价")
+        reviewCollectionPanel = Place(CollectionSettingsTabPage, New Panel, 590, 448, 340, 28)
+        reviewCollectionPanel.Enabled = False
+        reviewCollectionAllPagesRadioButton = Place(reviewCollectionPanel, New RadioButton, 0, 4, 80, 20, "全部页")
+        reviewCollectionSpecifiedPagesRadioButton = Place(reviewCollectionPanel, New RadioButton, 85, 4, 80, 20, "指定页数")
+        reviewCollectionAllPagesRadioButton.Checked = True
+        reviewCollectionPageCountNumericUpDown = Spin(reviewCollectionPanel, 170, 3, 80, 1, 998, 0, 1)
+        reviewCollectionPageCountNumericUpDown.Enabled = False
+        deduplicateShuffleCheckBox = Place(CollectionSettingsTabPage, New CheckBox, 490, 480, 200, 20, "评价随机打乱")
+
+        '== 上传设置
+        ThirdTab.AutoScroll = True
+        splitContainer2 = DockIn(ThirdTab, New SplitContainer, DockStyle.Fill)
+        Split(splitContainer2, 470)
+        Dim upPanel As SplitterPanel = splitContainer2.Panel1
+        upPanel.AutoScroll = True
+        CaptionLabel14 = Place(upPanel, New Label, 5, 8, 80, 18, "上传数据库:")
+        DatabaseComboBox = Place(upPanel, New ComboBox, 90, 5, 200, 21)
+        DatabaseComboBox.DropDownStyle = ComboBoxStyle.DropDownList
+        getColumnButton = Place(upPanel, New Button, 300, 4, 80, 23, "获取栏目")
+        _uploadColumnGroupBox = Place(upPanel, New GroupBox, 5, 32, 220, 48, "商品栏目")
+        _uploadColumnRadioButton = Place(_uploadColumnGroupBox, New RadioButton, 6, 18, 20, 20)
+        _uploadColumnComboBox = Place(_uploadColumnGroupBox, New ComboBox, 28, 17, 185, 21)
+        _uploadColumnRadioButton.Checked = True
+        groupBox12 = Place(upPanel, New GroupBox, 235, 32, 220, 48, "频道模型")
+        channelModelComboBox = Place(groupBox12, New ComboBox, 6, 17, 205, 21)
+        CaptionLabel15 = Place(upPanel, New Label, 5, 90, 80, 18, "审核状态:")
+        ReviewStatusComboBox = Place(upPanel, New ComboBox, 90, 87, 120, 21)
+        CaptionLabel16 = Place(upPanel, New Label, 220, 90, 70, 18, "文章来源:")
+        ArticleSourceTextBox = Place(upPanel, New TextBox, 295, 87, 160, 21)
+        LabelSlot1 = Place(upPanel, New Label, 5, 118, 80, 18, "收藏数:")
+        DelayUpDown = Spin(upPanel, 90, 115, 80, 0, 99999999)
+        CaptionLabel19 = Place(upPanel, New Label, 175, 118, 20, 18, "至")
+        FavoriteCountUpperNumericUpDown = Spin(upPanel, 195, 115, 80, 0, 99999999)
+        CaptionLabel17 = Place(upPanel, New Label, 5, 146, 80, 18, "点击数:")
+        ClickCountLowerNumericUpDown = Spin(upPanel, 90, 143, 80, 0, 99999999)
+        CaptionLabel22 = Place(upPanel, New Label, 175, 146, 20, 18, "至")
+        ClickCountUpperNumericUpDown = Spin(upPanel, 195, 143, 80, 0, 99999999)
+        PseudoOriginalTitleCheckBox = Place(upPanel, New CheckBox, 5, 174, 100, 20, "标题伪原创")
+        PseudoOriginalBodyCheckBox = Place(upPanel, New CheckBox, 110, 174, 100, 20, "内容伪原创")
+        PseudoOriginalSettingsButton = Place(upPanel, New Button, 380, 172, 75, 23, "设置")
+        AddTagCheckBox = Place(upPanel, New CheckBox, 5, 202, 100, 20, "添加标签")
+        AddTagComboBox = Place(upPanel, New ComboBox, 110, 201, 260, 21)
+        AddTagSettingsButton = Place(upPanel, New Button, 380, 200, 75, 23, "设置")
+        AddInternalLinkCheckBox = Place(upPanel, New CheckBox, 5, 230, 100, 20, "添加内链")
+        AddInternalLinkComboBox = Place(upPanel, New ComboBox, 110, 229, 260, 21)
+        AddInternalLinkSettingsButton = Place(upPanel, New Button, 380, 228, 75, 23, "设置")
+        ResizeImageCheckBox = Place(upPanel, New CheckBox, 5, 258, 100, 20, "图片缩放")
+        ResizeImageComboBox = Place(upPanel, New ComboBox, 110, 257, 260, 21)
+        ResizeImageSettingsButton = Place(upPanel, New Button, 380, 256, 75, 23, "设置")
+        ThumbnailCheckBox = Place(upPanel, New CheckBox, 5, 286, 100, 20, "生成缩略图")
+        ThumbnailComboBox = Place(upPanel, New ComboBox, 110, 285, 260, 21)
+        ThumbnailSettingsButton = Place(upPanel, New Button, 380, 284, 75, 23, "设置")
+        ImageWatermarkCheckBox = Place(upPanel, New CheckBox, 5, 314, 100, 20, "图片水印")
+        ImageWatermarkComboBox = Place(upPanel, New ComboBox, 110, 313, 260, 21)
+        ImageWatermarkSettingsButton = Place(upPanel, New Button, 380, 312, 75, 23, "设置")
+        For Each box As ComboBox In New ComboBox() {AddTagComboBox, AddInternalLinkComboBox, ResizeImageComboBox, ThumbnailComboBox, ImageWatermarkComboBox}
+            box.DropDownStyle = ComboBoxStyle.DropDownList
+        Next
+        CaptionLabel34 = Place(upPanel, New Label, 5, 342, 450, 18, "以上处理在上传前按顺序执行。")
+        GroupBox8 = Place(upPanel, New GroupBox, 5, 364, 450, 130, "链接转换")
+        UploadPidConversionRadioButton = Place(GroupBox8, New RadioButton, 8, 16, 100, 20, "PID转换")
+        UploadApiConversionRadioButton = Place(GroupBox8, New RadioButton, 120, 16, 100, 20, "API转换")
+        UploadPidConversionRadioButton.Checked = True
+        UploadPidConversionPanel = Place(GroupBox8, New Panel, 4, 40, 440, 86)
+        taoDianJinUserPidCheckBox = Place(UploadPidConversionPanel, New CheckBox, 4, 2, 200, 20, "淘点金用户PID")
+        panel1 = Place(UploadPidConversionPanel, New Panel, 0, 26, 440, 30)
+        CaptionLabel71 = Place(panel1, New Label, 4, 6, 40, 18, "PID:")
+        PidTextBox = Place(panel1, New TextBox, 50, 3, 300, 21)
+        panel2 = Place(UploadPidConversionPanel, New Panel, 0, 56, 440, 28)
+        LinkLabel1 = Place(panel2, New LinkLabel, 4, 6, 200, 18, "如何获取PID?")
+        UploadApiConversionPanel = Place(GroupBox8, New Panel, 4, 40, 440, 86)
+        UploadApiConversionPanel.Visible = False
+        CaptionLabel20 = Place(UploadApiConversionPanel, New Label, 4, 8, 80, 18, "AppKey:")
+        AppKeyTextBox = Place(UploadApiConversionPanel, New TextBox, 90, 5, 250, 21)
+        CaptionLabel21 = Place(UploadApiConversionPanel, New Label, 4, 36, 80, 18, "AppSecret:")
+        AppSecretTextBox = Place(UploadApiConversionPanel, New TextBox, 90, 33, 250, 21)
+        Place(upPanel, New Label, 5, 680, 60, 18, "表名:")
+        atsATable = Place(upPanel, atsATable, 70, 677, 150, 21)
+        atsSdMainTable = Place(upPanel, atsSdMainTable, 230, 678, 100, 20, "存入主表")
+        atsSdSelect = Place(upPanel, atsSdSelect, 335, 678, 110, 20, "存入副表")
+        Place(upPanel, New Label, 5, 708, 60, 18, "更新文件:")
+        更新文件 = Place(upPanel, 更新文件, 70, 705, 100, 21)
+        更新文件.Maximum = 99999999
+        enableSpecialUploadCheckBox = Place(upPanel, New CheckBox, 5, 500, 200, 20, "启用文章/图集上传")
+        tabControl3 = Place(upPanel, New TabControl, 5, 522, 450, 150)
+        tabPage6 = AddPage(tabControl3, New TabPage, "文章")
+        tableLayoutPanel3 = DockIn(tabPage6, New TableLayoutPanel, DockStyle.Fill)
+        tableLayoutPanel3.ColumnCount = 2
+        articleColumnGroupBox = Cell(tableLayoutPanel3, New GroupBox, 0, 0, "文章栏目")
+        articleColumnGroupBox.Size = New Size(210, 60)
+        articleColumnRadioButton = Place(articleColumnGroupBox, New RadioButton, 6, 20, 20, 20)
+        articleColumnRadioButton.Checked = True
+        articleColumnPanel = Place(articleColumnGroupBox, New Panel, 28, 16, 176, 28)
+        articleColumnComboBox = Place(articleColumnPanel, New ComboBox, 0, 2, 170, 21)
+        groupBox15 = Cell(tableLayoutPanel3, New GroupBox, 1, 0, "文章频道模型")
+        groupBox15.Size = New Size(210, 60)
+        articleChannelModelComboBox = Place(groupBox15, New ComboBox, 6, 20, 195, 21)
+        tabPage7 = AddPage(tabControl3, New TabPage, "图集")
+        galleryColumnGroupBox = Place(tabPage7, New GroupBox, 4, 4, 210, 60, "图集栏目")
+        galleryColumnRadioButton = Place(galleryColumnGroupBox, New RadioButton, 6, 20, 20, 20)
+        galleryColumnRadioButton.Checked = True
+        galleryColumnPanel = Place(galleryColumnGroupBox, New Panel, 28, 16, 176, 28)
+        galleryColumnComboBox = Place(galleryColumnPanel, New ComboBox, 0, 2, 170, 21)
+        groupBox14 = Place(tabPage7, New GroupBox, 220, 4, 210, 60, "图集频道模型")
+        galleryChannelModelComboBox = Place(groupBox14, New ComboBox, 6, 20, 195, 21)
+        captionLabel48 = Place(tabPage7, New Label, 4, 74, 110, 18, "每图集文章数:")
+        galleryArticleCountNumericUpDown = Spin(tabPage7, 120, 71, 80, 0, 9999)
+
+        ContentGroupBox = DockIn(splitContainer2.Panel2, New GroupBox, DockStyle.Fill, "内容模板")
+        ContentTabControl = DockIn(ContentGroupBox, New TabControl, DockStyle.Fill)
+        FilesTabPage = AddPage(ContentTabControl, New TabPage, "模板")
+        _codeTabPage = AddPage(ContentTabControl, New TabPage, "代码")
+        _extraTabPage2 = AddPage(ContentTabControl, New TabPage, "预览")
+        CaptionLabel10 = Place(FilesTabPage, New Label, 5, 10, 70, 18, "现有模板:")
+        ExistingTemplateComboBox = Place(FilesTabPage, New ComboBox, 80, 7, 200, 21)
+        ExistingTemplateComboBox.DropDownStyle = ComboBoxStyle.DropDownList
+        DeleteContentTemplateButton = Place(FilesTabPage, New Button, 290, 6, 75, 23, "删除")
+        CaptionLabel23 = Place(FilesTabPage, New Label, 5, 40, 70, 18, "模板名称:")
+        _contentTemplateNameTextBox = Place(FilesTabPage, New TextBox, 80, 37, 200, 21)
+        ContentSaveButton = Place(FilesTabPage, New Button, 290, 36, 75, 23, "保存")
+        _contentTextBox = DockIn(_codeTabPage, New TextBox, DockStyle.Fill)
+        _contentTextBox.Multiline = True
+        _contentTextBox.ScrollBars = ScrollBars.Both
+        _contentWebBrowser = DockIn(_extraTabPage2, New WebBrowser, DockStyle.Fill)
+        EnableFtpUploadCheckBox = DockIn(splitContainer2.Panel2, New CheckBox, DockStyle.Bottom, "启用FTP上传图片", 22)
+        FtpSettingsGroupBox = DockIn(splitContainer2.Panel2, New GroupBox, DockStyle.Bottom, "FTP设置", 200)
+        CaptionLabel24 = Place(FtpSettingsGroupBox, New Label, 8, 22, 70, 18, "服务器:")
+        FtpServerTextBox = Place(FtpSettingsGroupBox, New TextBox, 80, 19, 200, 21)
+        CaptionLabel25 = Place(FtpSettingsGroupBox, New Label, 290, 22, 40, 18, "端口:")
+        FtpPortNumericUpDown = Spin(FtpSettingsGroupBox, 335, 19, 70, 0, 65535, 0, 21)
+        CaptionLabel26 = Place(FtpSettingsGroupBox, New Label, 8, 50, 70, 18, "用户名:")
+        FtpUsernameTextBox = Place(FtpSettingsGroupBox, New TextBox, 80, 47, 200, 21)
+        CaptionLabel27 = Place(FtpSettingsGroupBox, New Label, 8, 78, 70, 18, "密码:")
+        FtpPasswordTextBox = Place(FtpSettingsGroupBox, New TextBox, 80, 75, 200, 21)
+        FtpPasswordTextBox.PasswordChar = "*"c
+        captionLabel7 = Place(FtpSettingsGroupBox, New Label, 8, 106, 70, 18, "目录:")
+        ftpServerFolderTextBox = Place(FtpSettingsGroupBox, New TextBox, 80, 103, 200, 21)
+        ftpDirectoryLabel = Place(FtpSettingsGroupBox, New Label, 8, 132, 440, 18, "")
+        UploadFileRadioButton = Place(FtpSettingsGroupBox, New RadioButton, 8, 156, 120, 20, "上传文件")
+        CreateFolderRadioButton = Place(FtpSettingsGroupBox, New RadioButton, 130, 156, 120, 20, "按日期建目录")
+        UploadFileRadioButton.Checked = True
+        FtpTestLoginButton = Place(FtpSettingsGroupBox, New Button, 290, 74, 90, 25, "测试登录")
+        FtpSettingsGroupBox.Enabled = False
+
+        '== 任务列表
+        _taskManagementGridView = DockIn(_taskListTabPage, New DataGridView, DockStyle.Fill)
+        Dim taskTop As Panel = DockIn(_taskListTabPage, New Panel, DockStyle.Top, Nothing, 34)
+        _captionLabel28 = Place(taskTop, New Label, 5, 9, 70, 18, "任务名称:")
+        _taskNameTextBox = Place(taskTop, New TextBox, 80, 6, 220, 21)
+        _saveTaskButton = Place(taskTop, New Button, 310, 5, 80, 24, "保存任务")
+        editTaskButton = Place(taskTop, New Button, 395, 5, 80, 24, "编辑任务")
+        deleteTaskButton = Place(taskTop, New Button, 480, 5, 80, 24, "删除任务")
+        column1 = TextColumn("任务名称")
+        column2 = TextColumn("分类")
+        column3 = TextColumn("关键字")
+        column4 = TextColumn("价格区间")
+        column5 = TextColumn("采集地址")
+        column6 = TextColumn("页数")
+        With _taskManagementGridView
+            .Columns.AddRange(New DataGridViewColumn() {column1, column2, column3, column4, column5, column6})
+            .AllowUserToAddRows = False
+            .ReadOnly = True
+            .MultiSelect = False
+            .SelectionMode = DataGridViewSelectionMode.FullRowSelect
+            .RowHeadersVisible = False
+            .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill
+        End With
+
+        '== 其它设置
+        secondaryTabControl = DockIn(_otherSettingsTabPage, New TabControl, DockStyle.Fill)
+        _mainTabControl = DockIn(_otherSettingsTabPage, New TabControl, DockStyle.Left, Nothing, 470)
+        _tabPage3 = AddPage(_mainTabControl, New TabPage, "图片缩放")
+        _tabPage4 = AddPage(_mainTabControl, New TabPage, "图片水印")
+        tabPage1 = AddPage(secondaryTabControl, New TabPage, "伪原创词库")
+        tabPage5 = AddPage(secondaryTabControl, New TabPage, "标签与内链")
+        tabPage8 = AddPage(_mainTabControl, New TabPage, "分词字库")
+
+        _captionLabel6 = Place(_tabPage3, New Label, 8, 12, 70, 18, "方案名称:")
+        _resizeSchemeNameTextBox = Place(_tabPage3, New TextBox, 80, 9, 160, 21)
+        _resizeSchemeSaveButton = Place(_tabPage3, New Button, 250, 8, 75, 23, "保存")
+        _resizeSchemeListComboBox = Place(_tabPage3, New ComboBox, 80, 38, 160, 21)
+        _resizeSchemeListComboBox.DropDownStyle = ComboBoxStyle.DropDownList
+        deleteResizeImageButton = Place(_tabPage3, New Button, 250, 37, 75, 23, "删除")
+        Dim resizeTarget As Panel = Place(_tabPage3, New Panel, 8, 66, 300, 24)
+        _resizeContentImageRadioButton = Place(resizeTarget, New RadioButton, 0, 2, 110, 20, "内容图片")
+        _resizeThumbnailRadioButton = Place(resizeTarget, New RadioButton, 120, 2, 110, 20, "缩略图")
+        _resizeContentImageRadioButton.Checked = True
+        Dim resizeSide As Panel = Place(_tabPage3, New Panel, 8, 92, 300, 24)
+        _resizeWidthRadioButton = Place(resizeSide, New RadioButton, 0, 2, 110, 20, "按宽度")
+        _resizeHeightRadioButton = Place(resizeSide, New RadioButton, 120, 2, 110, 20, "按高度")
+        _resizeWidthRadioButton.Checked = True
+        _captionLabel35 = Place(_tabPage3, New Label, 8, 124, 70, 18, "像素:")
+        _resizePixelNumericUpDown = Spin(_tabPage3, 80, 121, 90, 1, 10000, 0, 400)
+        _resizeImagePictureBox = Place(_tabPage3, New PictureBox, 8, 152, 440, 260)
+        _resizeImagePictureBox.SizeMode = PictureBoxSizeMode.Zoom
+
+        _captionLabel36 = Place(_tabPage4, New Label, 8, 12, 70, 18, "方案名称:")
+        _watermarkSchemeTextBox = Place(_tabPage4, New TextBox, 80, 9, 160, 21)
+        _watermarkSchemeSaveButton = Place(_tabPage4, New Button, 250, 8, 75, 23, "保存")
+        _watermarkSchemeListComboBox = Place(_tabPage4, New ComboBox, 80, 38, 160, 21)
+        _watermarkSchemeListComboBox.DropDownStyle = ComboBoxStyle.DropDownList
+        deleteImageWatermarkButton = Place(_tabPage4, New Button, 250, 37, 75, 23, "删除")
+        _captionLabel37 = Place(_tabPage4, New Label, 8, 70, 70, 18, "水印图片:")
+        _watermarkFileTextBox = Place(_tabPage4, New TextBox, 80, 67, 260, 21)
+        _watermarkFileOpenButton = Place(_tabPage4, New Button, 350, 66, 75, 23, "浏览...")
+        _imageWatermarkBaseGroupBox = Place(_tabPage4, New GroupBox, 8, 96, 200, 110, "基准点")
+        _basePointTopLeftRadioButton = Place(_imageWatermarkBaseGroupBox, New RadioButton, 10, 20, 60, 20, "左上")
+        _basePointTopCenterRadioButton = Place(_imageWatermarkBaseGroupBox, New RadioButton, 70, 20, 60, 20, "中上")
+        _basePointTopRightRadioButton = Place(_imageWatermarkBaseGroupBox, New RadioButton, 130, 20, 60, 20, "右上")
+        _basePointMiddleLeftRadioButton = Place(_imageWatermarkBaseGroupBox, New RadioButton, 10, 50, 60, 20, "左中")
+        _basePointMiddleCenterRadioButton = Place(_imageWatermarkBaseGroupBox, New RadioButton, 70, 50, 60, 20, "正中")
+        _basePointMiddleRightRadioButton = Place(_imageWatermarkBaseGroupBox, New RadioButton, 130, 50, 60, 20, "右中")
+        _basePointBottomLeftRadioButton = Place(_imageWatermarkBaseGroupBox, New RadioButton, 10, 80, 60, 20, "左下")
+        _basePointBottomCenterRadioButton = Place(_imageWatermarkBaseGroupBox, New RadioButton, 70, 80, 60, 20, "中下")
+        _basePointBottomRightRadioButton = Place(_imageWatermarkBaseGroupBox, New RadioButton, 130, 80, 60, 20, "右下")
+        _basePointBottomRightRadioButton.Checked = True
+        _xOffsetGroupBox = Place(_tabPage4, New GroupBox, 215, 96, 110, 50, "X偏移")
+        _xOffsetNumericUpDown = Spin(_xOffsetGroupBox, 8, 20, 90, -9999, 9999)
+        _yOffsetGroupBox = Place(_tabPage4, New GroupBox, 215, 156, 110, 50, "Y偏移")
+        _yOffsetNumericUpDown = Spin(_yOffsetGroupBox, 8, 20, 90, -9999, 9999)
+        Place(_tabPage4, New Label, 335, 100, 60, 18, "透明度:")
+        SetNumericUpDown12 = Place(_tabPage4, SetNumericUpDown12, 335, 120, 80, 21)
+        _imageWatermarkPictureBox = Place(_tabPage4, New PictureBox, 8, 214, 440, 200)
+        _imageWatermarkPictureBox.SizeMode = PictureBoxSizeMode.Zoom
+
+        captionLabel40 = Place(tabPage1, New Label, 8, 12, 60, 18, "词语:")
+        pseudoOriginalWordTextBox = Place(tabPage1, New TextBox, 70, 9, 150, 21)
+        captionLabel41 = Place(tabPage1, New Label, 230, 12, 60, 18, "同义词:")
+        pseudoOriginalAddWordTextBox = Place(tabPage1, New TextBox, 290, 9, 150, 21)
+        pseudoOriginalAddButton = Place(tabPage1, New Button, 445, 8, 60, 23, "添加")
+        pseudoOriginalSynonymListBox = Place(tabPage1, New ListBox, 8, 38, 497, 300)
+        pseudoOriginalLoadLibraryButton = Place(tabPage1, New Button, 8, 344, 90, 25, "载入词库")
+        pseudoOriginalViewLibraryButton = Place(tabPage1, New Button, 104, 344, 90, 25, "查看词库")
+        pseudoOriginalSaveButton = Place(tabPage1, New Button, 200, 344, 90, 25, "保存词库")
+
+        _captionLabel32 = Place(tabPage5, New Label, 8, 12, 60, 18, "标签库:")
+        _tagLibraryNameTextBox = Place(tabPage5, New TextBox, 70, 9, 180, 21)
+        _tagLibraryOpenButton = Place(tabPage5, New Button, 255, 8, 60, 23, "打开")
+        _tagLibrarySaveButton = Place(tabPage5, New Button, 320, 8, 60, 23, "保存")
+        _tagLabelSettingsTextBox = Place(tabPage5, New TextBox, 8, 36, 497, 90)
+        _tagLabelSettingsTextBox.Multiline = True
+        _tagLabelSettingsTextBox.ScrollBars = ScrollBars.Vertical
+        tagReplaceFromTextBox = Place(tabPage5, New TextBox, 8, 132, 150, 21)
+        tagReplaceWithTextBox = Place(tabPage5, New TextBox, 165, 132, 150, 21)
+        replaceCharactersButton = Place(tabPage5, New Button, 320, 131, 80, 23, "替换")
+        replaceCharactersButton.Enabled = False
+        _internalLinkSettingsGroupBox = Place(tabPage5, New GroupBox, 8, 160, 497, 230, "内链设置")
+        captionLabel29 = Place(_internalLinkSettingsGroupBox, New Label, 8, 22, 60, 18, "内链库:")
+        internalLinkLibraryNameTextBox = Place(_internalLinkSettingsGroupBox, New TextBox, 70, 19, 150, 21)
+        internalLinkOpenButton = Place(_internalLinkSettingsGroupBox, New Button, 225, 18, 60, 23, "打开")
+        internalLinkImportButton = Place(_internalLinkSettingsGroupBox, New Button, 290, 18, 60, 23, "导入")
+        _internalLinkSaveButton = Place(_internalLinkSettingsGroupBox, New Button, 355, 18, 60, 23, "保存")
+        captionLabel30 = Place(_internalLinkSettingsGroupBox, New Label, 8, 50, 60, 18, "关键字:")
+        internalLinkKeywordTextBox = Place(_internalLinkSettingsGroupBox, New TextBox, 70, 47, 120, 21)
+        captionLabel31 = Place(_internalLinkSettingsGroupBox, New Label, 195, 50, 40, 18, "链接:")
+        internalLinkUrlTextBox = Place(_internalLinkSettingsGroupBox, New TextBox, 235, 47, 180, 21)
+        internalLinkAddButton = Place(_internalLinkSettingsGroupBox, New Button, 420, 46, 60, 23, "添加")
+        _internalLinkListView = Place(_internalLinkSettingsGroupBox, New ListView, 8, 76, 480, 146)
+        columnHeader1 = New ColumnHeader With {.Text = "关键字", .Width = 150}
+        columnHeader2 = New ColumnHeader With {.Text = "链接", .Width = 300}
+        With _internalLinkListView
+            .Columns.AddRange(New ColumnHeader() {columnHeader1, columnHeader2})
+            .View = View.Details
+            .FullRowSelect = True
+        End With
+
+        specialCharacterFilterTextBox = DockIn(tabPage8, New TextBox, DockStyle.Fill)
+        specialCharacterFilterTextBox.Multiline = True
+        specialCharacterFilterTextBox.ScrollBars = ScrollBars.Vertical
+        panel3 = DockIn(tabPage8, New Panel, DockStyle.Bottom, Nothing, 32)
+        saveSpecialFilterButton = Place(panel3, New Button, 4, 4, 90, 24, "保存")
+
+        '== 高级上传
+        advancedUploadSettingsGroupBox = DockIn(advancedUploadSettingsTabPage, New GroupBox, DockStyle.Fill, "高级上传设置")
+        enableAdvancedUploadCheckBox = DockIn(advancedUploadSettingsTabPage, New CheckBox, DockStyle.Top, "启用高级上传", 22)
+        viewEditTabControl = DockIn(advancedUploadSettingsGroupBox, New TabControl, DockStyle.Fill)
+        groupBox5 = DockIn(advancedUploadSettingsGroupBox, New GroupBox, DockStyle.Top, "上传方案", 78)
+        captionLabel42 = Place(groupBox5, New Label, 8, 22, 70, 18, "方案名称:")
+        advancedUploadSchemeNameTextBox = Place(groupBox5, New TextBox, 80, 19, 150, 21)
+        captionLabel43 = Place(groupBox5, New Label, 240, 22, 50, 18, "备注:")
+        advancedUploadRemarkTextBox = Place(groupBox5, New TextBox, 290, 19, 200, 21)
+        captionLabel44 = Place(groupBox5, New Label, 8, 50, 70, 18, "数据名称:")
+        advancedUploadDataNameTextBox = Place(groupBox5, New TextBox, 80, 47, 150, 21)
+        captionLabel9 = Place(groupBox5, New Label, 240, 50, 250, 18, "")
+        advancedUploadNewButton = Place(groupBox5, New Button, 500, 18, 70, 23, "新建")
+        advancedUploadOpenButton = Place(groupBox5, New Button, 575, 18, 70, 23, "打开")
+        advancedUploadSaveButton = Place(groupBox5, New Button, 650, 18, 70, 23, "保存")
+        advancedUploadAddButton = Place(groupBox5, New Button, 725, 18, 70, 23, "添加")
+        sqlTesterButton = Place(groupBox5, New Button, 500, 46, 145, 23, "SQL语句测试")
+        dataEditTabPage = AddPage(viewEditTabControl, New TabPage, "数据编辑")
+        storageEditTabPage = AddPage(viewEditTabControl, New TabPage, "入库编辑")
+        storageTestTabPage = AddPage(viewEditTabControl, New TabPage, "入库测试")
+
+        groupBox6 = DockIn(dataEditTabPage, New GroupBox, DockStyle.Fill, "自定义数据")
+        splitPictureBox = DockIn(dataEditTabPage, New PictureBox, DockStyle.Left, Nothing, 6)
+        groupBox3 = DockIn(dataEditTabPage, New GroupBox, DockStyle.Left, "待导入数据", 220)
+        pendingImportDataTreeView = DockIn(groupBox3, New TreeView, DockStyle.Fill)
+        GetSixthTextBox = DockIn(groupBox3, GetSixthTextBox, DockStyle.Top)
+        GetSixthTextBox.ReadOnly = True
+        GetNodePathLabel = DockIn(groupBox3, GetNodePathLabel, DockStyle.Top, "", 18)
+        GetTreeView3 = DockIn(groupBox3, GetTreeView3, DockStyle.Bottom, Nothing, 120)
+        groupBox4 = DockIn(dataEditTabPage, New GroupBox, DockStyle.Right, "我的数据库", 240)
+        myDatabaseTreeView = DockIn(groupBox4, New TreeView, DockStyle.Fill)
+        tableLayoutPanel1 = DockIn(groupBox4, New TableLayoutPanel, DockStyle.Top, Nothing, 32)
+        tableLayoutPanel1.ColumnCount = 2
+        getTableButton = Cell(tableLayoutPanel1, New Button, 0, 0, "获取表")
+        getFieldButton = Cell(tableLayoutPanel1, New Button, 1, 0, "获取字段")
+        ComboBoxSecond = DockIn(groupBox4, New ComboBox, DockStyle.Top)
+        ComboBoxSecond.DropDownStyle = ComboBoxStyle.DropDownList
+        GetTreeView2 = DockIn(groupBox6, GetTreeView2, DockStyle.Right, Nothing, 180)
+        RulesGroupBox = DockIn(groupBox6, RulesGroupBox, DockStyle.Bottom, "提取规则", 150)
+        Place(RulesGroupBox, New Label, 8, 21, 40, 18, "名称:")
+        EntryNameTextBox = Place(RulesGroupBox, EntryNameTextBox, 50, 18, 120, 21)
+        Place(RulesGroupBox, New Label, 175, 21, 30, 18, "值:")
+        ValueTextBox = Place(RulesGroupBox, ValueTextBox, 205, 18, 120, 21)
+        GetButtonOne = Place(RulesGroupBox, GetButtonOne, 330, 17, 70, 23, "保存规则")
+        Dim ruleKind As Panel = Place(RulesGroupBox, New Panel, 8, 44, 300, 24)
+        TagListRadioButton = Place(ruleKind, TagListRadioButton, 0, 2, 80, 20, "标签列表")
+        HtmlRadioButton = Place(ruleKind, HtmlRadioButton, 85, 2, 70, 20, "HTML")
+        TextRadioButton = Place(ruleKind, TextRadioButton, 160, 2, 70, 20, "文本")
+        TagListRadioButton.Checked = True
+        UseRules = Place(RulesGroupBox, UseRules, 8, 72, 80, 20, "过滤")
+        FiltercomboBox = Place(RulesGroupBox, FiltercomboBox, 90, 71, 110, 21)
+        filterValue = Place(RulesGroupBox, filterValue, 205, 71, 120, 21)
+        RuleListView = Place(RulesGroupBox, RuleListView, 8, 96, 390, 48)
+        RuleListView.View = View.Details
+        RuleListView.Columns.Add("标签", 150)
+        RuleListView.Columns.Add("值", 200)
+        tableLayoutPanel8 = DockIn(groupBox6, New TableLayoutPanel, DockStyle.Top, Nothing, 60)
+        tableLayoutPanel8.ColumnCount = 2
+        captionLabel79 = Cell(tableLayoutPanel8, New Label, 0, 0, "数据:")
+        advancedUploadDataTextBox = Cell(tableLayoutPanel8, New TextBox, 1, 0)
+        captionLabel80 = Cell(tableLayoutPanel8, New Label, 0, 1, "字段:")
+        advancedUploadFieldTextBox = Cell(tableLayoutPanel8, New TextBox, 1, 1)
+        advancedUploadCustomPanel = Place(groupBox6, New Panel, 6, 84, 380, 230)
+        advancedUploadDatabaseRadioButton = Place(advancedUploadCustomPanel, New RadioButton, 4, 4, 110, 20, "数据库数据")
+        advancedUploadCustomRadioButton = Place(advancedUploadCustomPanel, New RadioButton, 120, 4, 110, 20, "自定义数据")
+        advancedUploadDatabaseRadioButton.Checked = True
+        advancedUploadNumberTypePanel = Place(advancedUploadCustomPanel, New Panel, 4, 28, 300, 24)
+        advancedUploadCharacterRadioButton = Place(advancedUploadNumberTypePanel, New RadioButton, 0, 2, 100, 20, "字符")
+        advancedUploadNumberRadioButton = Place(advancedUploadNumberTypePanel, New RadioButton, 110, 2, 100, 20, "数字")
+        advancedUploadCharacterRadioButton.Checked = True
+        captionLabel45 = Place(advancedUploadCustomPanel, New Label, 4, 60, 60, 18, "值:")
+        advancedUploadValueIdLabel = Place(advancedUploadCustomPanel, New Label, 70, 60, 200, 18, "")
+        advancedUploadIncrementCheckBox = Place(advancedUploadCustomPanel, New CheckBox, 4, 86, 80, 20, "递增")
+        advancedUploadIncrementNumericUpDown = Spin(advancedUploadCustomPanel, 90, 85, 90, -99999999, 99999999)
+        advancedUploadRangeValueCheckBox = Place(advancedUploadCustomPanel, New CheckBox, 4, 114, 80, 20, "随机范围")
+        advancedUploadRangeLowerNumericUpDown = Spin(advancedUploadCustomPanel, 90, 113, 90, -99999999, 99999999)
+        advancedUploadRangeBoundsLabel = Place(advancedUploadCustomPanel, New Label, 185, 116, 20, 18, "至")
+        advancedUploadRangeUpperNumericUpDown = Spin(advancedUploadCustomPanel, 205, 113, 90, -99999999, 99999999)
+        GetInsertItemControl = Place(advancedUploadCustomPanel, GetInsertItemControl, 300, 84, 75, 23, "插入")
+        GetInsertItemControl.Visible = False
+        GetDeleteTreeItemButton = Place(advancedUploadCustomPanel, GetDeleteTreeItemButton, 300, 112, 75, 23, "删除节点")
+        GetDeleteTreeItemButton.Enabled = False
+        GetLabelTextBox = Place(advancedUploadCustomPanel, GetLabelTextBox, 4, 142, 290, 21)
+        GetLabelTextBox.Enabled = False
+        GetFifthTextBox = Place(advancedUploadCustomPanel, GetFifthTextBox, 4, 168, 370, 56)
+        GetFifthTextBox.Multiline = True
+
+        groupBox16 = DockIn(storageEditTabPage, New GroupBox, DockStyle.Fill, "入库语句")
+        splitter4 = DockIn(storageEditTabPage, New Splitter, DockStyle.Bottom)
+        insertSqlPanel = DockIn(storageEditTabPage, New Panel, DockStyle.Bottom, Nothing, 170)
+        splitter3 = DockIn(storageEditTabPage, New Splitter, DockStyle.Left)
+        groupBox7 = DockIn(storageEditTabPage, New GroupBox, DockStyle.Left, "循环入库", 230)
+        loopStorageTreeView = DockIn(groupBox7, New TreeView, DockStyle.Fill)
+        toolStrip1 = DockIn(groupBox7, New ToolStrip, DockStyle.Top)
+        sqlStatementTextBox = DockIn(groupBox16, New TextBox, DockStyle.Fill)
+        sqlStatementTextBox.Multiline = True
+        sqlStatementTextBox.ScrollBars = ScrollBars.Both
+        splitter2 = DockIn(groupBox16, New Splitter, DockStyle.Top)
+        loopStorageTextBox = DockIn(groupBox16, New TextBox, DockStyle.Top, Nothing, 50)
+        loopStorageTextBox.Multiline = True
+        advancedUploadSourceTextBox = DockIn(groupBox16, New TextBox, DockStyle.Top)
+        advancedUploadRuleDescriptionTextBox = DockIn(groupBox16, New TextBox, DockStyle.Top)
+        advancedUploadInsertSqlListView = DockIn(insertSqlPanel, New ListView, DockStyle.Fill)
+        columnHeader3 = New ColumnHeader With {.Text = "字段", .Width = 150}
+        columnHeader4 = New ColumnHeader With {.Text = "数据", .Width = 300}
+        With advancedUploadInsertSqlListView
+            .Columns.AddRange(New ColumnHeader() {columnHeader3, columnHeader4})
+            .View = View.Details
+            .FullRowSelect = True
+        End With
+        panel6 = DockIn(insertSqlPanel, New Panel, DockStyle.Top, Nothing, 30)
+        insertSqlLabel = DockIn(insertSqlPanel, New Label, DockStyle.Top, "插入语句", 18)
+        captionLabel75 = Place(panel6, New Label, 4, 7, 40, 18, "表:")
+        advancedUploadTableTextBox = Place(panel6, New TextBox, 45, 4, 140, 21)
+        captionLabel78 = Place(panel6, New Label, 195, 7, 40, 18, "值:")
+        textBox3 = Place(panel6, New TextBox, 235, 4, 180, 21)
+        advancedUploadInsertSqlAddButton = Place(panel6, New Button, 420, 3, 60, 23, "添加")
+        button1 = Place(panel6, New Button, 485, 3, 60, 23, "清空")
+
+        DataGridFirst = DockIn(storageTestTabPage, New DataGridView, DockStyle.Fill)
+        DataGridFirst.AllowUserToAddRows = False
+        DataGridFirst.ReadOnly = True
+        SplitterFirst = DockIn(storageTestTabPage, New Splitter, DockStyle.Left)
+        Dim testLeft As Panel = DockIn(storageTestTabPage, New Panel, DockStyle.Left, Nothing, 300)
+        toolStrip2 = DockIn(storageTestTabPage, New ToolStrip, DockStyle.Top)
+        TreeViewFirst = DockIn(testLeft, New TreeView, DockStyle.Fill)
+        sqlStatementLabel = DockIn(testLeft, New Label, DockStyle.Top, "SQL语句", 20)
+        executionResultLabel = DockIn(testLeft, New Label, DockStyle.Bottom, "执行结果", 20)
+        executionResultPanel = DockIn(testLeft, New Panel, DockStyle.Bottom, Nothing, 110)
+        TextBoxFirst = DockIn(executionResultPanel, New TextBox, DockStyle.Fill)
+        TextBoxFirst.Multiline = True
+        TextBoxFirst.ScrollBars = ScrollBars.Vertical
+        fileInfoPanel = DockIn(testLeft, New Panel, DockStyle.Top, Nothing, 56)
+        fileInfoLabel = DockIn(testLeft, New Label, DockStyle.Top, "文件信息", 20)
+        LabelSecond = Place(fileInfoPanel, New Label, 4, 6, 60, 18, "记录:")
+        ComboBoxFirst = Place(fileInfoPanel, New ComboBox, 66, 3, 120, 21)
+        ComboBoxFirst.DropDownStyle = ComboBoxStyle.DropDownList
+        CaptionLabel47 = Place(fileInfoPanel, New Label, 4, 32, 60, 18, "记录数:")
+        AdvancedUploadDataCountLabel = Place(fileInfoPanel, New Label, 66, 32, 120, 18, "0")
+        ShowDataCheckBox = Place(fileInfoPanel, ShowDataCheckBox, 190, 4, 100, 20, "显示数据")
+        PreviewTableCheckBox = Place(fileInfoPanel, PreviewTableCheckBox, 190, 30, 100, 20, "预览表")
+        For Each header As Label In New Label() {executionResultLabel, sqlStatementLabel, fileInfoLabel, insertSqlLabel}
+            header.ImageList = imageList1
+            header.ImageIndex = 12
+            header.ImageAlign = ContentAlignment.MiddleLeft
+            header.TextAlign = ContentAlignment.MiddleCenter
+            header.BackColor = SystemColors.ControlDark
+        Next
+        For Each tree As TreeView In New TreeView() {pendingImportDataTreeView, myDatabaseTreeView, loopStorageTreeView, TreeViewFirst, GetTreeView2, GetTreeView3}
+            tree.ImageList = imageList1
+            tree.AllowDrop = True
+            tree.HideSelection = False
+        Next
+        For Each box As TextBox In New TextBox() {advancedUploadDataTextBox, advancedUploadFieldTextBox, sqlStatementTextBox, loopStorageTextBox, textBox3, GetFifthTextBox}
+            box.AllowDrop = True
+        Next
+
+        '== 高级上传：菜单与工具栏
+        toolStripMenuButton = New ToolStripDropDownButton("循环")
+        loopAcquisitionDataMenuItem = New ToolStripMenuItem("循环采集数据")
+        loopRatesMenuItem = New ToolStripMenuItem("循环评价")
+        toolStripMenuButton.DropDownItems.AddRange(New ToolStripItem() {loopAcquisitionDataMenuItem, loopRatesMenuItem})
+        toolStripSeparator7 = New ToolStripSeparator()
+        insertToolStripButton = New ToolStripButton("插入")
+        updateToolStripButton = New ToolStripButton("更新")
+        deleteToolStripButton = New ToolStripButton("删除")
+        customStatementToolStripButton = New ToolStripButton("自定义")
+        toolStripSeparator8 = New ToolStripSeparator()
+        toolStripButton3 = New ToolStripButton("刷新")
+        insertToolStripButton.Checked = True
+        toolStrip1.Items.AddRange(New ToolStripItem() {toolStripMenuButton, toolStripSeparator7, insertToolStripButton, updateToolStripButton, deleteToolStripButton, customStatementToolStripButton, toolStripSeparator8, toolStripButton3})
+        toolStripFileMenuButton = New ToolStripDropDownButton("文件")
+        openCollectionFileMenuItem = New ToolStripMenuItem("打开采集结果文件")
+        toolStripFileMenuButton.DropDownItems.Add(openCollectionFileMenuItem)
+        advancedUploadDebugSplitButton = New ToolStripSplitButton("调试设置")
+        stepExecuteMenuItem = New ToolStripMenuItem("默认设置") With {.Checked = True}
+        continuousExecuteMenuItem = New ToolStripMenuItem("自定义设置")
+        SeparatorFirst = New ToolStripSeparator()
+        MenuItemSecond = New ToolStripMenuItem("存储一条记录") With {.Checked = True, .Enabled = False}
+        MenuItemThird = New ToolStripMenuItem("存储全部记录") With {.Enabled = False}
+        advancedUploadDebugSplitButton.DropDownItems.AddRange(New ToolStripItem() {stepExecuteMenuItem, continuousExecuteMenuItem, SeparatorFirst, MenuItemSecond, MenuItemThird})
+        advancedUploadStartDebugButton = New ToolStripButton("开始调试")
+        toolStrip2.Items.AddRange(New ToolStripItem() {toolStripFileMenuButton, advancedUploadDebugSplitButton, advancedUploadStartDebugButton})
+        advancedUploadEditContextMenuStrip = New ContextMenuStrip(_components)
+        addCustomDataMenuItem = New ToolStripMenuItem("添加自定义数据")
+        removeCustomDataMenuItem = New ToolStripMenuItem("删除自定义数据")
+        toolStripSeparator2 = New ToolStripSeparator()
+        RemoveStorageSettingsMenuItem = New ToolStripMenuItem("删除入库设置")
+        ToolStripSeparator3 = New ToolStripSeparator()
+        GetTableMenuItem = New ToolStripMenuItem("获取表")
+        GetFieldMenuItem = New ToolStripMenuItem("获取字段")
+        advancedUploadEditContextMenuStrip.Items.AddRange(New ToolStripItem() {addCustomDataMenuItem, removeCustomDataMenuItem, toolStripSeparator2, RemoveStorageSettingsMenuItem, ToolStripSeparator3, GetTableMenuItem, GetFieldMenuItem})
+        GetMoveUpMenuItem.Text = "上移"
+        GetSecondMenuItem.Text = "删除数据节点"
+        GetDeleteNodeMenuItem.Text = "删除"
+        GetSortUpMenuItem.Text = "升序"
+        GetSortDownMenuItem.Text = "降序"
+        GetGoToCollectedPageMenuItem.Text = "打开采集页面"
+        GetGoToCollectedPageMenuItem.Enabled = False
+        GetNodeContextMenu.Items.AddRange(New ToolStripItem() {GetMoveUpMenuItem, GetSecondMenuItem, GetFirstSeparator, GetDeleteNodeMenuItem, GetSortUpMenuItem, GetSortDownMenuItem, GetGoToCollectedPageMenuItem})
+        pendingImportDataTreeView.ContextMenuStrip = GetNodeContextMenu
+        GetTreeView3.ContextMenuStrip = GetNodeContextMenu
+        loopStorageTreeView.ContextMenuStrip = advancedUploadEditContextMenuStrip
+        myDatabaseTreeView.ContextMenuStrip = advancedUploadEditContextMenuStrip
+        clearContextMenuStrip = New ContextMenuStrip(_components)
+        clearMenuItem = New ToolStripMenuItem("删除选中时间")
+        clearContextMenuStrip.Items.Add(clearMenuItem)
+        ItemsListBox.ContextMenuStrip = clearContextMenuStrip
+
+        '== 链接转换
+        TableLayoutPanel7 = DockIn(TabPage9, New TableLayoutPanel, DockStyle.Fill)
+        TableLayoutPanel7.ColumnCount = 2
+        TableLayoutPanel7.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 50))
+        TableLayoutPanel7.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 50))
+        ConversionToolSourceListBox = Cell(TableLayoutPanel7, New ListBox, 0, 0)
+        ConversionToolResultListBox = Cell(TableLayoutPanel7, New ListBox, 1, 0)
+        ConversionToolSourceListBox.Dock = DockStyle.Fill
+        ConversionToolResultListBox.Dock = DockStyle.Fill
+        ToolStrip3 = DockIn(TabPage9, New ToolStrip, DockStyle.Top)
+        ConversionToolInputTextBox = DockIn(TabPage9, New TextBox, DockStyle.Top, Nothing, 80)
+        ConversionToolInputTextBox.Multiline = True
+        ConversionToolInputTextBox.ScrollBars = ScrollBars.Vertical
+        Panel4 = DockIn(TabPage9, New Panel, DockStyle.Top, Nothing, 32)
+        Panel5 = DockIn(Panel4, New Panel, DockStyle.Left, Nothing, 200)
+        ConversionToolPidRadioButton = Place(Panel5, New RadioButton, 4, 6, 90, 20, "PID转换")
+        ConversionToolApiRadioButton = Place(Panel5, New RadioButton, 100, 6, 90, 20, "API转换")
+        ConversionToolPidRadioButton.Checked = True
+        TableLayoutPanel6 = DockIn(Panel4, New TableLayoutPanel, DockStyle.Fill)
+        TableLayoutPanel6.ColumnCount = 3
+        TableLayoutPanel6.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 50))
+        TableLayoutPanel6.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 50))
+        TableLayoutPanel6.ColumnStyles.Add(New ColumnStyle(SizeType.AutoSize))
+        TableLayoutPanel6.BringToFront()
+        ConversionToolAppKeyTextBox = Cell(TableLayoutPanel6, New TextBox, 0, 0)
+        ConversionToolAppSecretTextBox = Cell(TableLayoutPanel6, New TextBox, 1, 0)
+        SecondKeywordCheckBox = Cell(TableLayoutPanel6, New CheckBox, 2, 0, "API")
+        ConversionToolAppKeyTextBox.Dock = DockStyle.Fill
+        ConversionToolAppSecretTextBox.Dock = DockStyle.Fill
+        TableLayoutPanel6.SetColumnSpan(ConversionToolAppKeyTextBox, 2)
+        ConversionToolAppSecretTextBox.Visible = False
+        StartConversionButton = New ToolStripButton("开始转换")
+        ToolStripSeparator4 = New ToolStripSeparator()
+        ConversionOptionsDropDownButton = New ToolStripDropDownButton("全部结果")
+        SuccessfulConversionMenuItem = New ToolStripMenuItem("转换成功")
+        FailedConversionMenuItem = New ToolStripMenuItem("转换失败")
+        ConversionOptionsDropDownButton.DropDownItems.AddRange(New ToolStripItem() {SuccessfulConversionMenuItem, FailedConversionMenuItem})
+        displayDropDownButton = New ToolStripDropDownButton("显示")
+        showItemIdMenuItem = New ToolStripMenuItem("显示商品ID") With {.Checked = True}
+        showRawDataMenuItem = New ToolStripMenuItem("显示原始数据")
+        displayDropDownButton.DropDownItems.AddRange(New ToolStripItem() {showItemIdMenuItem, showRawDataMenuItem})
+        copyDropDownButton = New ToolStripDropDownButton("操作")
+        redoMenuItem = New ToolStripMenuItem("重新转换")
+        toolStripSeparator5 = New ToolStripSeparator()
+        copyAllMenuItem = New ToolStripMenuItem("复制全部")
+        copySelectedMenuItem = New ToolStripMenuItem("复制选中")
+        toolStripSeparator6 = New ToolStripSeparator()
+        goToSelectedMenuItem = New ToolStripMenuItem("打开选中链接")
+        copyDropDownButton.DropDownItems.AddRange(New ToolStripItem() {redoMenuItem, toolStripSeparator5, copyAllMenuItem, copySelectedMenuItem, toolStripSeparator6, goToSelectedMenuItem})
+        ToolStrip3.Items.AddRange(New ToolStripItem() {StartConversionButton, ToolStripSeparator4, ConversionOptionsDropDownButton, displayDropDownButton, copyDropDownButton})
+
+        '== 同一控件的其它名称
+        _taskManagementGroupBox = MainGroup : _taskManagementTabControl = MainTabs : _databaseSettingsTabPage = FirstTab
+        _completeDatabaseButton = SaveButton : _databasePasswordTextBox = NameTextBox : _websiteProgramComboBox = TypeComboBox
+        _captionLabel1 = NameLabel : _databaseNameTextBox = PathTextBox : _databaseAddressTextBox = SizeTextBox
+        _captionLabel3 = SizeLabel : _captionLabel5 = DateLabel : _captionLabel4 = OwnerLabel
+        _scheduledCollectionCheckBox = EnableCheckBox : _specifiedTimesListBox = ItemsListBox : _addSpecifiedTimeButton = BrowseButton
+        _specifiedTimePicker = StartDatePicker : _addIntervalRadioButton = ModeFirstRadio : _hourRadioButton = ModeThirdRadio
+        _minuteRadioButton = ModeFourthRadio : _scheduledCollectionNumericUpDown = CountUpDown : _dataSaveButton = ResetButton
+        _imageSaveButton = ApplyButton : _dataSaveTextBox = TitleTextBox : _imageSaveTextBox = TagTextBox
+        _downloadImagesCheckBox = ShowHiddenCheckBox : _onlyGuideImagesCheckBox = ReadOnlyCheckBox : _priceRangeCheckBox = CompressCheckBox
+        _keywordCheckBox = ElevatedCheckBox : _endPageNumericUpDown = RetryUpDown : _priceLowerLimitNumericUpDown = LimitUpDown
+        _startPageNumericUpDown = PriorityUpDown : _pageRangeRadioButton = ViewListRadio : _allPagesRadioButton = ViewGridRadio
+        _collectionLinkTextBox = NoteTextBox : _captionLabel11 = NoteLabel : _captionLabel33 = TitleLabel
+        _captionLabel13 = StatusLabel : _captionLabel12 = HintLabel : _captionLabel8 = WarningLabel
+        _uploadSettingsTabPage = ThirdTab : _favoriteCountLowerNumericUpDown = DelayUpDown : CaptionLabel18 = LabelSlot1
+        MenuItemFirst = continuousExecuteMenuItem : _toolStripSeparator1 = SeparatorFirst : _storeOneRecordMenuItem = MenuItemSecond
+        _storeAllRecordsMenuItem = MenuItemThird : _splitter1 = SplitterFirst : _executionResultTextBox = TextBoxFirst
+        _advancedUploadDebugResultGridView = DataGridFirst : _captionLabel46 = LabelSecond : _advancedUploadOpenFileComboBox = ComboBoxFirst
+        _sqlStatementTreeView = TreeViewFirst : _advancedUploadMyDatabaseComboBox = ComboBoxSecond : _groupBox2 = GroupBoxFirst
+        _taobaoSiteGetCategoryButton = ButtonFirst : _splitContainer1 = SplitContainerFirst : _taobaoSiteShopLevelComboBox = ComboBoxThird
+        _taobaoSiteAppKeyTextBox = TextBoxSecond : _taobaoSiteAppSecretTextBox = TextBoxThird : _captionLabel49 = LabelFourth
+        _captionLabel50 = LabelFifth : _captionLabel51 = LabelSixth : _taobaoSiteCreditUpperPictureBox = PictureBoxFirst
+        _taobaoSiteCreditLowerPictureBox = PictureBoxSecond : _tableLayoutPanel2 = TableLayoutFirst : _captionLabel57 = LabelSeventh
+        _captionLabel55 = LabelEighth : _taobaoSitePriceUpperNumericUpDown = NumericUpDownFirst : _taobaoSitePromotionUpperNumericUpDown = NumericUpDownSecond
+        _taobaoSiteCommissionUpperNumericUpDown = NumericUpDownThird : _taobaoSiteCommissionLowerNumericUpDown = NumericUpDownFourth : _taobaoSitePriceLowerNumericUpDown = NumericUpDownFifth
+        _taobaoSitePromotionLowerNumericUpDown = NumericUpDownSixth : _captionLabel61 = LabelNinth : _taobaoSitePageLowerNumericUpDown = NumericUpDownSeventh
+        _captionLabel59 = LabelTenth : _captionLabel56 = LabelEleventh : _groupBox11 = GroupBoxSecond
+        _taobaoSiteLoadRegionButton = ButtonSecond : _taobaoSiteRegionTreeView = TreeViewSecond : _captionLabel65 = LabelTwelfth
+        _taobaoSiteSortComboBox = ComboBoxFourth : _taobaoSiteDealUpperNumericUpDown = NumericUpDownEighth : _taobaoSiteDealLowerNumericUpDown = NumericUpDownNinth
+        _captionLabel64 = LabelThirteenth : _captionLabel62 = LabelFourteenth : _taobaoSiteRadioButton = RadioButtonFirst
+        _taobaoOffSiteRadioButton = RadioButtonSecond : _taobaoSiteGroupBox = GroupBoxThird : _taobaoOffSiteGroupBox = GroupBoxFourth
+        totalDealCheckBox = CheckBoxFirst
+        GetToolTip1 = toolTip1 : FolderDialog = fileSaveFolderBrowserDialog : MenuItem = clearMenuItem
+        GetSeventhTextBox = specialCharacterFilterTextBox : KeyListBox = ConversionToolSourceListBox : LinkListBox = ConversionToolResultListBox
+        GetDropDownButtonOne = displayDropDownButton : GetMenuItemThree = showItemIdMenuItem : GetMenuItemTwo = showRawDataMenuItem
+        ModeDropDownButton = ConversionOptionsDropDownButton : FirstModeMenuItem = SuccessfulConversionMenuItem : SecondModeMenuItem = FailedConversionMenuItem
+        KeywordLayoutPanel = TableLayoutPanel6 : KeywordTextBox = ConversionToolAppKeyTextBox : SecondKeywordTextBox = ConversionToolAppSecretTextBox
+        ThirdHintTextBox = ConversionToolInputTextBox : SearchTypeComboBox = CollectionSiteComboBox
+        SetTextBox2 = _contentTextBox : SetWebBrowser1 = _contentWebBrowser : TimerCheckBox = DailyRepeatCheckBox
+        MaxLimitUpDown = PriceUpperLimitNumericUpDown : GetFirstPanel2 = reviewCollectionPanel : GetSeventeenthCheckBox = reviewCollectionCheckBox
+        GetFirstNumericUpDown = reviewCollectionPageCountNumericUpDown : GetFirstRadioButton2 = reviewCollectionSpecifiedPagesRadioButton
+        GetThirdGroupBox = taobaoShopCollectionGroupBox : GetFirstPictureBox = taobaoShopCreditLowerPictureBox : SecondPreviewPictureBox = taobaoShopCreditUpperPictureBox
+        GetSixthCheckBox2 = creditRangeCheckBox : GetFifthCheckBox = shopCreditRangeCheckBox : GetFirstRadioButton = taobaoShopRadioButton
+        DependentCheckBox = deduplicateShuffleCheckBox : GetFirstTreeView = taobaoSiteCategoryTreeView
+        LevelOneComboBox = New ComboBox : LevelTwoComboBox = New ComboBox : LevelThreeComboBox = New ComboBox : LevelFourComboBox = New ComboBox
+    End Sub
+
+    ''' <summary> 处理器挂接之后的一次性设置 </summary>
+    Private Sub InitializeComponents()
+        ControlGroups = New Dictionary(Of Control, Integer)
+        _entries = New List(Of String)
+    End Sub
+
+    Private Shared Function Place(Of T As Control)(ByVal parent As Control, ByVal c As T, ByVal x As Integer, ByVal y As Integer, ByVal w As Integer, ByVal h As Integer, Optional ByVal text As String = Nothing) As T
+        c.SetBounds(x, y, w, h)
+        If text IsNot Nothing Then c.Text = text
+        parent.Controls.Add(c)
+        Return c
+    End Function
+
+    ''' <summary> size is the height of a Top/Bottom dock or the width of a Left/Right dock </summary>
+    Private Shared Function DockIn(Of T As Control)(ByVal parent As Control, ByVal c As T, ByVal dock As DockStyle, Optional ByVal text As String = Nothing, Optional ByVal size As Integer = 0) As T
+        If text IsNot Nothing Then c.Text = text
+        If size > 0 Then
+            If dock = DockStyle.Left OrElse dock = DockStyle.Right Then c.Width = size Else c.Height = size
+        End If
+        c.Dock = dock
+        parent.Controls.Add(c)
+        Return c
+    End Function
+
+    Private Shared Function Cell(Of T As Control)(ByVal table As TableLayoutPanel, ByVal c As T, ByVal column As Integer, ByVal row As Integer, Optional ByVal text As String = Nothing) As T
+        If text IsNot Nothing Then c.Text = text
+        If TypeOf c Is Label OrElse TypeOf c Is CheckBox Then c.Anchor = AnchorStyles.Left
+        table.Controls.Add(c, column, row)
+        Return c
+    End Function
+
+    Private Shared Function Spin(ByVal parent As Control, ByVal x As Integer, ByVal y As Integer, ByVal w As Integer, ByVal minimum As Decimal, ByVal maximum As Decimal, Optional ByVal places As Integer = 0, Optional ByVal value As Decimal = 0) As NumericUpDown
+        Dim upDown As New NumericUpDown With {.Minimum = minimum, .Maximum = maximum, .DecimalPlaces = places, .Value = Math.Max(minimum, value)}
+        upDown.SetBounds(x, y, w, 21)
+        If parent IsNot Nothing Then parent.Controls.Add(upDown)
+        Return upDown
+    End Function
+
+    ''' <summary> the distance is applied once the container is wide enough, then Panel1 keeps its width </summary>
+    Private Shared Sub Split(ByVal container As SplitContainer, ByVal distance As Integer)
+        Dim applied As Boolean = False
+        container.FixedPanel = FixedPanel.Panel1
+        AddHandler container.SizeChanged, Sub(sender As Object, e As EventArgs)
+                                              If Not applied AndAlso container.Width > distance + 100 Then
+                                                  applied = True
+                                                  container.SplitterDistance = distance
+                                              End If
+                                          End Sub
+    End Sub
+
+    Private Shared Function AddPage(ByVal tabs As TabControl, ByVal page As TabPage, ByVal text As String) As TabPage
+        page.Text = text
+        page.UseVisualStyleBackColor = True
+        tabs.TabPages.Add(page)
+        Return page
+    End Function
+
+    Private Shared Function TextColumn(ByVal header As String) As DataGridViewTextBoxColumn
+        Return New DataGridViewTextBoxColumn With {.HeaderText = header, .Name = header}
+    End Function
+End Class

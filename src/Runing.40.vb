@@ -1,0 +1,986 @@
+Imports System.IO
+Imports System.Xml
+
+Partial Public Module Runing
+
+    ''' <summary>
+    ''' SQL the table browser runs on the chosen MySQL database; the first column of each row is a
+    ''' table name.
+    ''' </summary>
+    Public NotInheritable Class 定义常量
+        Public Const mysqlColumn As String = "SHOW TABLES"
+    End Class
+
+    ''' <summary>
+    ''' The names the collectors, the uploaders and the task editor use for the fields read in
+    ''' New(XmlElement). Each name only reads or writes its field.
+    ''' </summary>
+    Partial Public NotInheritable Class UpRules
+
+        ''' <summary>
+        ''' Table of the custom data when the task stores into it (Nothing: template mode, see the
+        ''' task editor); IsValid goes with it.
+        ''' </summary>
+        Public Property ItemTable As String
+        Public Property IsValid As Boolean
+
+        ' Settings shown by BuildUpRuleEditors; nothing in the program fills them.
+        Public Property DataType As String
+        Public Property UploadUrl As String
+        Public Property SaveName As String
+        Public Property ImageType As String
+        Public Property WaterMarket As Boolean
+        Public Property WaterText As String
+        Public Property WaterFileName As String
+        Public Property WaterPass As String
+        Public Property WaterPath As String
+
+        ' Database
+        Public Function awz() As String
+            Return Database
+        End Function
+        Public Function GetDataBaseKey() As String
+            Return Database
+        End Function
+        Public Function GetDatabaseName() As String
+            Return Database
+        End Function
+        Public Function GetDataBaseId() As String
+            Return Database
+        End Function
+        Public Function GetBaseId() As String
+            Return Database
+        End Function
+        Public Function GetTemplateKey() As String
+            Return Database
+        End Function
+        Public Function PrefixName() As String
+            Return Database
+        End Function
+        Public Function SiteName() As String
+            Return Database
+        End Function
+        Public Sub SetDataBaseKey(ByVal value As String)
+            Database = value
+        End Sub
+
+        ' Caption
+        Public Sub SetSiteName(ByVal value As String)
+            Caption = value
+        End Sub
+
+        ' Appkey, AppSecret
+        Public Function axa() As String
+            Return Appkey
+        End Function
+        Public Function Principal() As String
+            Return Appkey
+        End Function
+        Public Sub SetAppKey(ByVal value As String)
+            Appkey = value
+        End Sub
+        Public Function axb() As String
+            Return AppSecret
+        End Function
+        Public Function Quantity() As String
+            Return AppSecret
+        End Function
+        Public Sub SetAppSecret(ByVal value As String)
+            AppSecret = value
+        End Sub
+
+        ' Pid, IsTDJPid
+        Public Function axc() As String
+            Return Pid
+        End Function
+        Public Function GetBoardId() As String
+            Return Pid
+        End Function
+        Public Function GetExistInsert() As Boolean
+            Return IsTDJPid
+        End Function
+
+        ' Typeid, TypeName, Typeid2, TypeName2
+        Public Function axp() As String
+            Return Typeid
+        End Function
+        Public Function GetTypeId() As String
+            Return Typeid
+        End Function
+        Public Function CategoryId() As String
+            Return Typeid
+        End Function
+        Public Function TopClassId() As String
+            Return Typeid
+        End Function
+        Public Sub SetSortField(ByVal value As String)
+            Typeid = value
+        End Sub
+        Public Function CategoryName() As String
+            Return TypeName
+        End Function
+        Public Function GetSortOrder() As String
+            Return TypeName
+        End Function
+        Public Sub SetSortOrder(ByVal value As String)
+            TypeName = value
+        End Sub
+        Public Function GetSecondTypeId() As String
+            Return Typeid2
+        End Function
+        Public Function SubClassId() As String
+            Return Typeid2
+        End Function
+        Public Sub SetSonSortField(ByVal value As String)
+            Typeid2 = value
+        End Sub
+        Public Sub SetSonSortOrder(ByVal value As String)
+            TypeName2 = value
+        End Sub
+
+        ' ChannelTypeid, ChannelTypeid2, AddTable, AddTable2
+        Public Function axt() As String
+            Return ChannelTypeid
+        End Function
+        Public Function GetMemberId() As String
+            Return ChannelTypeid
+        End Function
+        Public Function GetChannelId() As String
+            Return ChannelTypeid
+        End Function
+        Public Function ItemSamp() As String
+            Return ChannelTypeid
+        End Function
+        Public Sub SetCateSortField(ByVal value As String)
+            ChannelTypeid = value
+        End Sub
+        Public Function GetSecondChannelId() As String
+            Return ChannelTypeid2
+        End Function
+        Public Function ItemMemberPrice() As String
+            Return ChannelTypeid2
+        End Function
+        Public Sub SetCateSonSortField(ByVal value As String)
+            ChannelTypeid2 = value
+        End Sub
+        Public Function GetAddonTable() As String
+            Return AddTable
+        End Function
+        Public Function axu() As String
+            Return AddTable
+        End Function
+        Public Sub SetCateSortOrder(ByVal value As String)
+            AddTable = value
+        End Sub
+        Public Function GetExtraTable() As String
+            Return AddTable2
+        End Function
+        Public Sub SetCateSonSortOrder(ByVal value As String)
+            AddTable2 = value
+        End Sub
+
+        ' Arcrank, Source
+        Public Function axm() As String
+            Return Arcrank
+        End Function
+        Public Function GetArcRank() As String
+            Return Arcrank
+        End Function
+        Public Function GetWriter() As String
+            Return Arcrank
+        End Function
+        Public Function TableModel() As String
+            Return Arcrank
+        End Function
+        Public Sub SetSortOdd(ByVal value As String)
+            Arcrank = value
+        End Sub
+        Public Function GetFlag() As String
+            Return Source
+        End Function
+        Public Function axl() As String
+            Return Source
+        End Function
+        Public Function TableName() As String
+            Return Source
+        End Function
+        Public Sub SetOemSearchUri(ByVal value As String)
+            Source = value
+        End Sub
+
+        ' Click, LikeNum ("a-b" ranges)
+        Public Function GetClickRange() As String
+            Return Click
+        End Function
+        Public Function GetPubSpan() As String
+            Return Click
+        End Function
+        Public Function Timing() As String
+            Return Click
+        End Function
+        Public Sub SetClickIntervalTime(ByVal value As String)
+            Click = value
+        End Sub
+        Public Function GetDayRange() As String
+            Return LikeNum
+        End Function
+        Public Function GetViewCount() As String
+            Return LikeNum
+        End Function
+        Public Function Storage() As String
+            Return LikeNum
+        End Function
+        Public Sub SetOemReplaceValue(ByVal value As String)
+            LikeNum = value
+        End Sub
+
+        ' LitPicName (thumbnail preset), PicZoomName (small picture preset), WaterMarkName (watermark)
+        Public Function axd() As String
+            Return LitPicName
+        End Function
+        Public Function GetThumbSetting() As String
+            Return LitPicName
+        End Function
+        Public Function GetPicPathRule() As String
+            Return LitPicName
+        End Function
+        Public Function GetThumbnailKey() As String
+            Return LitPicName
+        End Function
+        Public Function SellTypeCollection() As String
+            Return LitPicName
+        End Function
+        Public Sub SetBusiness(ByVal value As String)
+            LitPicName = value
+        End Sub
+        Public Function GetSmallPicKey() As String
+            Return PicZoomName
+        End Function
+        Public Function BizCodeCollection() As String
+            Return PicZoomName
+        End Function
+        Public Sub SetSortType(ByVal value As String)
+            PicZoomName = value
+        End Sub
+        Public Function GetWatermarkKey() As String
+            Return WaterMarkName
+        End Function
+        Public Function GetSiteKey() As String
+            Return WaterMarkName
+        End Function
+        Public Function ItemGuarantee() As String
+            Return WaterMarkName
+        End Function
+        Public Sub SetCredit(ByVal value As String)
+            WaterMarkName = value
+        End Sub
+
+        ' BodyName (template), KeyLinkName (link table), TagName (tag list)
+        Public Function GetFilterKey() As String
+            Return BodyName
+        End Function
+        Public Function SpecialType() As String
+            Return BodyName
+        End Function
+        Public Sub SetBusinessSel(ByVal value As String)
+            BodyName = value
+        End Sub
+        Public Function GetConfigTableName() As String
+            Return KeyLinkName
+        End Function
+        Public Function GetSpinRule() As String
+            Return KeyLinkName
+        End Function
+        Public Function GetCodes() As String
+            Return KeyLinkName
+        End Function
+        Public Function LimitMemberCollection() As String
+            Return KeyLinkName
+        End Function
+        Public Sub SetClickUri(ByVal value As String)
+            KeyLinkName = value
+        End Sub
+        Public Function GetListFileName() As String
+            Return TagName
+        End Function
+        Public Function GetTags() As String
+            Return TagName
+        End Function
+        Public Function GetTagRule() As String
+            Return TagName
+        End Function
+        Public Function GetTagField() As String
+            Return TagName
+        End Function
+        Public Function GetTagSetting() As String
+            Return TagName
+        End Function
+        Public Function axf() As String
+            Return TagName
+        End Function
+        Public Function SellerNickCollection() As String
+            Return TagName
+        End Function
+        Public Sub SetClickUriValue(ByVal value As String)
+            TagName = value
+        End Sub
+
+        ' PseTitle, PseBody (rewrite title / content)
+        Public Function GetFilterTitle() As Boolean
+            Return PseTitle
+        End Function
+        Public Function GetSegmentTitle() As Boolean
+            Return PseTitle
+        End Function
+        Public Function GetTitleKey() As Boolean
+            Return PseTitle
+        End Function
+        Public Function AddPicture() As Boolean
+            Return PseTitle
+        End Function
+        Public Sub SetIsCoupon(ByVal value As Boolean)
+            PseTitle = value
+        End Sub
+        Public Function GetFilterContent() As Boolean
+            Return PseBody
+        End Function
+        Public Function GetSegmentSynopsis() As Boolean
+            Return PseBody
+        End Function
+        Public Function GetContentKey() As Boolean
+            Return PseBody
+        End Function
+        Public Function AutomaticDemand() As Boolean
+            Return PseBody
+        End Function
+        Public Sub SetIsCod(ByVal value As Boolean)
+            PseBody = value
+        End Sub
+
+        ' UpToFtp and the FTP account
+        Public Function GetUploadImages() As Boolean
+            Return UpToFtp
+        End Function
+        Public Function Description() As Boolean
+            Return UpToFtp
+        End Function
+        Public Sub SetUseOem(ByVal value As Boolean)
+            UpToFtp = value
+        End Sub
+        Public Function GetFtpHost() As String
+            Return FtpServer
+        End Function
+        Public Function Root() As String
+            Return FtpServer
+        End Function
+        Public Sub SetOemHost(ByVal value As String)
+            FtpServer = value
+        End Sub
+        Public Function GetFtpUser() As String
+            Return FtpUser
+        End Function
+        Public Function ItemName() As String
+            Return FtpUser
+        End Function
+        Public Sub SetOemUser(ByVal value As String)
+            FtpUser = value
+        End Sub
+        Public Function GetFtpPassword() As String
+            Return FtpPwd
+        End Function
+        Public Function ItemNick() As String
+            Return FtpPwd
+        End Function
+        Public Sub SetOemPassword(ByVal value As String)
+            FtpPwd = value
+        End Sub
+        Public Function GetFtpPort() As String
+            Return FtpPoint
+        End Function
+        Public Function Sleep() As String
+            Return FtpPoint
+        End Function
+        Public Sub SetOemPort(ByVal value As String)
+            FtpPoint = value
+        End Sub
+        Public Function GetFtpDirectory() As String
+            Return FtpAddress
+        End Function
+        Public Function GetPicDirectory() As String
+            Return FtpAddress
+        End Function
+        Public Function Subhead() As String
+            Return FtpAddress
+        End Function
+        Public Function GetOemPath() As String
+            Return FtpAddress
+        End Function
+        Public Sub SetOemPath(ByVal value As String)
+            FtpAddress = value
+        End Sub
+
+        ' MediasDir, AddonSavetype (date folder format), SpecialVersionNum
+        Public Function axn() As String
+            Return MediasDir
+        End Function
+        Public Function GetFtpPath() As String
+            Return MediasDir
+        End Function
+        Public Sub SetSiteRoot(ByVal value As String)
+            MediasDir = value
+        End Sub
+        Public Function axo() As String
+            Return AddonSavetype
+        End Function
+        Public Function GetDateFormat() As String
+            Return AddonSavetype
+        End Function
+        Public Function GetDateFolderFormat() As String
+            Return AddonSavetype
+        End Function
+        Public Function GetTimeDelay() As Integer
+            Return SpecialVersionNum
+        End Function
+        Public Function GetViewSpan() As Integer
+            Return SpecialVersionNum
+        End Function
+        Public Function DescriptionCount() As Integer
+            Return SpecialVersionNum
+        End Function
+        Public Sub SetCategoryId(ByVal value As Integer)
+            SpecialVersionNum = value
+        End Sub
+
+        ' ItemTable, IsValid
+        Public Function Category() As String
+            Return ItemTable
+        End Function
+        Public Sub SetItemTable(ByVal value As String)
+            ItemTable = value
+        End Sub
+        Public Function IncludeSubclass() As Boolean
+            Return IsValid
+        End Function
+        Public Sub SetIsValid(ByVal value As Boolean)
+            IsValid = value
+        End Sub
+
+        ''' <summary>
+        ''' These rules hold no mobile publishing rule, so the mobile branch of the processing never
+        ''' runs.
+        ''' </summary>
+        Public Function GetUploadWap() As UpRules
+            Return Nothing
+        End Function
+
+        ''' <summary>
+        ''' These rules hold no switch for taking tags from the synopsis, so tags come from the
+        ''' title.
+        ''' </summary>
+        Public Function GetTagFromSynopsis() As Integer
+            Return 0
+        End Function
+    End Class
+
+    Partial Public NotInheritable Class ApplicationData
+
+        Partial Public NotInheritable Class ConnectionEntry
+            Public Property Label As String
+                Get
+                    Return _label
+                End Get
+                Set(ByVal value As String)
+                    _label = value
+                End Set
+            End Property
+            Public Property Content As String
+                Get
+                    Return _content
+                End Get
+                Set(ByVal value As String)
+                    _content = value
+                End Set
+            End Property
+            Public Function Key() As String
+                Return _label
+            End Function
+            Public Function GetAuthor() As String
+                Return _label
+            End Function
+            Public Function Pattern() As String
+                Return _content
+            End Function
+            Public Function GetRange() As String
+                Return _content
+            End Function
+            Public Function GetTemplate() As String
+                Return _content
+            End Function
+        End Class
+
+        ''' <summary>
+        ''' A picture size preset: Location holds the width in X and the height in Y.
+        ''' </summary>
+        Partial Public NotInheritable Class Category
+            Public Property MarkName As String
+                Get
+                    Return _markName
+                End Get
+                Set(ByVal value As String)
+                    _markName = value
+                End Set
+            End Property
+            Public Property Location As Point
+                Get
+                    Return _location
+                End Get
+                Set(ByVal value As Point)
+                    _location = value
+                End Set
+            End Property
+            Public Function Caption() As String
+                Return _markName
+            End Function
+            Public Function GetTableName() As String
+                Return _markName
+            End Function
+            Public Function Size() As Point
+                Return _location
+            End Function
+            Public Function GetSize() As Point
+                Return _location
+            End Function
+            Public Function GetSelectedIndex() As Point
+                Return _location
+            End Function
+        End Class
+
+        ''' <summary>
+        ''' A watermark preset: image file, anchor position and offset from the anchored edges.
+        ''' </summary>
+        Partial Public NotInheritable Class CollectSite
+            Public Property Name As String
+                Get
+                    Return _name
+                End Get
+                Set(ByVal value As String)
+                    _name = value
+                End Set
+            End Property
+            Public Property ImagePath As String
+                Get
+                    Return _imagePath
+                End Get
+                Set(ByVal value As String)
+                    _imagePath = value
+                End Set
+            End Property
+            Public Property Position As WatermarkPosition
+                Get
+                    Return _position
+                End Get
+                Set(ByVal value As WatermarkPosition)
+                    _position = value
+                End Set
+            End Property
+            Public Property Offset As Point
+                Get
+                    Return _offset
+                End Get
+                Set(ByVal value As Point)
+                    _offset = value
+                End Set
+            End Property
+            Public Property Style As WatermarkStyle
+                Get
+                    Return _style
+                End Get
+                Set(ByVal value As WatermarkStyle)
+                    _style = value
+                End Set
+            End Property
+            Public Function Key() As String
+                Return _name
+            End Function
+            Public Function GetWebName() As String
+                Return _name
+            End Function
+            Public Function GetImagePath() As String
+                Return _imagePath
+            End Function
+            Public Function Path() As String
+                Return _imagePath
+            End Function
+            Public Function GetPath() As String
+                Return _imagePath
+            End Function
+            Public Function GetWebSiteUrl() As String
+                Return _imagePath
+            End Function
+            Public Function GetPosition() As WatermarkPosition
+                Return _position
+            End Function
+            Public Function DockPos() As WatermarkPosition
+                Return _position
+            End Function
+            Public Function GetWebSiteCharset() As WatermarkPosition
+                Return _position
+            End Function
+            Public Function GetOffset() As Point
+                Return _offset
+            End Function
+            Public Function Pos() As Point
+                Return _offset
+            End Function
+            Public Function Point() As Point
+                Return _offset
+            End Function
+            Public Function GetLoginErrorPosition() As Point
+                Return _offset
+            End Function
+            Public Function GetWebScriptType() As WatermarkStyle
+                Return _style
+            End Function
+        End Class
+    End Class
+
+    Partial Public NotInheritable Class SourceCatalog
+
+        ''' <summary>
+        ''' Index into Records2 of the record the fields read.
+        ''' </summary>
+        Public Function GetRecordIndex() As Integer
+            Return _currentPage
+        End Function
+
+        ''' <summary>
+        ''' Moves to another record and tells the index handlers its page number (index + 1).
+        ''' </summary>
+        Public Sub SetRecordIndex(ByVal value As Integer)
+            _currentPage = value
+            If _loader IsNot Nothing Then _loader.Invoke(value + 1)
+            If _validator IsNot Nothing Then _validator.Invoke(value + 1)
+        End Sub
+
+        ''' <summary>
+        ''' A record picked by hand: the user tags are worked out again for it.
+        ''' </summary>
+        Public Sub SelectRecord(ByVal index As Integer)
+            For Each field As CatalogEntry In ExtraFields.Values
+                field.ResetValue()
+            Next
+            SetRecordIndex(index)
+        End Sub
+
+        ''' <summary>
+        ''' Index of the rate the rate fields read within the current record.
+        ''' </summary>
+        Public Function GetRateIndex() As Integer
+            Return _totalPages
+        End Function
+
+        Private Function GetCurrentRecord() As AcquisitionResult.Record
+            If Records2 Is Nothing OrElse _currentPage < 0 OrElse _currentPage >= Records2.Count Then Return Nothing
+            Return Records2(_currentPage)
+        End Function
+
+        Private Function GetCurrentRate() As AcquisitionResult.Rate
+            Dim record As AcquisitionResult.Record = GetCurrentRecord()
+            If record Is Nothing OrElse record.Rates Is Nothing OrElse _totalPages < 0 OrElse _totalPages >= record.Rates.Count Then Return Nothing
+            Return record.Rates(_totalPages)
+        End Function
+
+        <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)>
+        Public Sub AddIndexHandler(ByVal handler As IndexChangedHandler)
+            _loader = CType([Delegate].Combine(_loader, handler), IndexChangedHandler)
+        End Sub
+
+        <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)>
+        Public Sub AddIndexHandler(ByVal handler As IndexHandler)
+            _validator = CType([Delegate].Combine(_validator, handler), IndexHandler)
+        End Sub
+
+        <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)>
+        Public Sub RemoveIndexHandler(ByVal handler As IndexChangedHandler)
+            _loader = CType([Delegate].Remove(_loader, handler), IndexChangedHandler)
+        End Sub
+
+        <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)>
+        Public Sub RemoveIndexHandler(ByVal handler As IndexHandler)
+            _validator = CType([Delegate].Remove(_validator, handler), IndexHandler)
+        End Sub
+
+        ''' <summary>
+        ''' Deletes a user tag and the catalog entry made for it.
+        ''' </summary>
+        Public Sub RemoveTag(ByVal name As String)
+            ExtraFields.Remove(name)
+            Dim entry As CatalogEntry2 = FindEntry(Nodes, name)
+            If entry Is Nothing Then Return
+            If entry.Parent Is Nothing Then
+                Nodes.Remove(name)
+            Else
+                entry.Parent.Children.Remove(name)
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' Back to a new catalog: the default system fields, no user tags and no entries.
+        ''' </summary>
+        Public Sub ResetToDefault()
+            Dim defaults As New SourceCatalog(TemplateName)
+            PrimaryFields = defaults.PrimaryFields
+            SecondaryFields = defaults.SecondaryFields
+            ExtraFields = New Dictionary(Of String, CatalogEntry)
+            Nodes = New Dictionary(Of String, CatalogEntry2)
+            For Each field As CatalogEntry In PrimaryFields.Values.Concat(SecondaryFields.Values)
+                field.Owner = Me
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' Links the entries of a level and below: Parent, Depth, the sibling chain in dictionary
+        ''' order, FirstChild, LastChild and IsLeaf, which CatalogBinding walks.
+        ''' </summary>
+        Public Sub SetParents(ByVal entries As Dictionary(Of String, CatalogEntry2), ByVal parent As CatalogEntry2)
+            Dim previous As CatalogEntry2 = Nothing
+            For Each entry As CatalogEntry2 In entries.Values
+                entry.Parent = parent
+                entry.Depth = If(parent Is Nothing, 0, parent.Depth + 1)
+                entry.PreviousSibling = previous
+                entry.NextSibling = Nothing
+                If previous Is Nothing Then
+                    If parent IsNot Nothing Then parent.FirstChild = entry
+                Else
+                    previous.NextSibling = entry
+                End If
+                entry.IsLeaf = entry.Children.Count = 0
+                If entry.IsLeaf Then
+                    entry.FirstChild = Nothing
+                    entry.LastChild = Nothing
+                End If
+                SetParents(entry.Children, entry)
+                previous = entry
+            Next
+            If parent IsNot Nothing Then parent.LastChild = previous
+        End Sub
+
+        Public Function LoadFile(ByVal fileName As String) As Boolean
+            Return LoadFromFile(fileName)
+        End Function
+
+        ''' <summary>
+        ''' Reads a project written by Save. False when the file cannot be read or decrypted or
+        ''' is not a project; the catalog may then be partly replaced.
+        ''' </summary>
+        Public Function LoadFromFile(ByVal fileName As String) As Boolean
+            Try
+                Dim doc As New XmlDocument
+                doc.LoadXml(AppUtilities.DecryptFile(fileName, AppUtilities.ConfigKey))
+                Dim root As XmlElement = doc.DocumentElement
+                If root.Name <> "Catalog" Then Return False
+                TemplateName = root.GetAttribute("Name")
+                Description = root.GetAttribute("Description")
+                Category = root.GetAttribute("Category")
+                PrimaryFields = ReadFields(root("PrimaryFields"))
+                SecondaryFields = ReadFields(root("SecondaryFields"))
+                ExtraFields = ReadFields(root("ExtraFields"))
+                ' Links are read once every field exists, since a tag may refer to one read later.
+                For Each list As XmlElement In New XmlElement() {root("PrimaryFields"), root("SecondaryFields"), root("ExtraFields")}
+                    For Each item As XmlElement In list.SelectNodes("Field")
+                        For Each link As XmlElement In item.SelectNodes("Link")
+                            GetFieldSet(list.Name)(item.GetAttribute("Key")).AddLink(link.GetAttribute("Key"), GetFieldSet(link.GetAttribute("Set"))(link.GetAttribute("Name")))
+                        Next
+                    Next
+                Next
+                Nodes = ReadNodes(root("Nodes"))
+                SetParents(Nodes, Nothing)
+                Return True
+            Catch ex As Exception
+                Return False
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Writes the project (fields with their options and links, entries with their columns)
+        ''' as XML, encrypted with ConfigKey like the task files, to StartupPath + project folder +
+        ''' TemplateName + extension, where tasks load it from.
+        ''' </summary>
+        Public Sub Save()
+            Dim doc As New XmlDocument
+            Dim root As XmlElement = doc.CreateElement("Catalog")
+            root.SetAttribute("Name", TemplateName)
+            root.SetAttribute("Description", Description)
+            root.SetAttribute("Category", Category)
+            root.AppendChild(WriteFields(doc, "PrimaryFields", PrimaryFields))
+            root.AppendChild(WriteFields(doc, "SecondaryFields", SecondaryFields))
+            root.AppendChild(WriteFields(doc, "ExtraFields", ExtraFields))
+            root.AppendChild(WriteNodes(doc, doc.CreateElement("Nodes"), Nodes))
+            doc.AppendChild(root)
+            Dim fileName As String = Application.StartupPath & StringTable.GetString(305089906) & TemplateName & StringTable.GetString(305089860)
+            Directory.CreateDirectory(Path.GetDirectoryName(fileName))
+            AppUtilities.EncryptToFile(doc.OuterXml, fileName, AppUtilities.ConfigKey)
+        End Sub
+
+        Private Function GetFieldSet(ByVal name As String) As Dictionary(Of String, CatalogEntry)
+            Select Case name
+                Case "PrimaryFields" : Return PrimaryFields
+                Case "SecondaryFields" : Return SecondaryFields
+                Case Else : Return ExtraFields
+            End Select
+        End Function
+
+        ''' <summary>
+        ''' The field set and key a field is kept under, or Nothing for a field of no set.
+        ''' </summary>
+        Private Function FindField(ByVal field As CatalogEntry) As String()
+            For Each setName As String In New String() {"PrimaryFields", "SecondaryFields", "ExtraFields"}
+                For Each pair As KeyValuePair(Of String, CatalogEntry) In GetFieldSet(setName)
+                    If pair.Value Is field Then Return New String() {setName, pair.Key}
+                Next
+            Next
+            Return Nothing
+        End Function
+
+        Private Sub WriteLink(ByVal parent As XmlElement, ByVal elementName As String, ByVal key As String, ByVal field As CatalogEntry)
+            Dim place() As String = FindField(field)
+            If place Is Nothing Then Return
+            Dim link As XmlElement = parent.OwnerDocument.CreateElement(elementName)
+            link.SetAttribute("Key", key)
+            link.SetAttribute("Set", place(0))
+            link.SetAttribute("Name", place(1))
+            parent.AppendChild(link)
+        End Sub
+
+        Private Function WriteFields(ByVal doc As XmlDocument, ByVal name As String, ByVal fields As Dictionary(Of String, CatalogEntry)) As XmlElement
+            Dim list As XmlElement = doc.CreateElement(name)
+            For Each pair As KeyValuePair(Of String, CatalogEntry) In fields
+                Dim f As CatalogEntry = pair.Value
+                Dim item As XmlElement = doc.CreateElement("Field")
+                Dim names() As String = {"Key", "Name", "Caption", "Kind", "IsKey", "MinLength", "MaxLength", "IsHidden", "IsReadOnly", "IsUnique", "DefaultValue", "Hint", "IsNullable"}
+                Dim values() As Object = {pair.Key, f.Name, f.Caption2, CInt(f.Kind), f.IsKey, f.MinLength, f.MaxLength, f.IsHidden, f.IsReadOnly, f.IsUnique, f.DefaultValue, f.Hint, f.IsNullable}
+                For i As Integer = 0 To names.Length - 1
+                    item.SetAttribute(names(i), CStr(values(i)))
+                Next
+                For Each fieldOption As CatalogEntry.FieldOption In f.Options
+                    Dim optionItem As XmlElement = doc.CreateElement("Option")
+                    optionItem.SetAttribute("Key", fieldOption.Key)
+                    optionItem.SetAttribute("Text", fieldOption.Text)
+                    item.AppendChild(optionItem)
+                Next
+                If f.Children IsNot Nothing Then
+                    For Each link As KeyValuePair(Of String, CatalogEntry) In f.Children
+                        WriteLink(item, "Link", link.Key, link.Value)
+                    Next
+                End If
+                list.AppendChild(item)
+            Next
+            Return list
+        End Function
+
+        Private Function ReadFields(ByVal list As XmlElement) As Dictionary(Of String, CatalogEntry)
+            Dim fields As New Dictionary(Of String, CatalogEntry)
+            For Each item As XmlElement In list.SelectNodes("Field")
+                Dim f As New CatalogEntry(item.GetAttribute("Name"), item.GetAttribute("Caption"), CType(CInt(item.GetAttribute("Kind")), ValueKind), Me, CBool(item.GetAttribute("IsKey")))
+                f.MinLength = CInt(item.GetAttribute("MinLength"))
+                f.MaxLength = CInt(item.GetAttribute("MaxLength"))
+                f.IsHidden = CBool(item.GetAttribute("IsHidden"))
+                f.IsReadOnly = CBool(item.GetAttribute("IsReadOnly"))
+                f.IsUnique = CBool(item.GetAttribute("IsUnique"))
+                f.DefaultValue = item.GetAttribute("DefaultValue")
+                f.Hint = item.GetAttribute("Hint")
+                f.IsNullable = CBool(item.GetAttribute("IsNullable"))
+                For Each optionItem As XmlElement In item.SelectNodes("Option")
+                    f.Options.Add(New CatalogEntry.FieldOption(optionItem.GetAttribute("Key"), optionItem.GetAttribute("Text")))
+                Next
+                fields.Add(item.GetAttribute("Key"), f)
+            Next
+            Return fields
+        End Function
+
+        ''' <summary>
+        ''' Url and Label are written only when set, since an entry without Url takes drops as a
+        ''' container.
+        ''' </summary>
+        Private Function WriteNodes(ByVal doc As XmlDocument, ByVal list As XmlElement, ByVal entries As Dictionary(Of String, CatalogEntry2)) As XmlElement
+            For Each pair As KeyValuePair(Of String, CatalogEntry2) In entries
+                Dim entry As CatalogEntry2 = pair.Value
+                Dim item As XmlElement = doc.CreateElement("Node")
+                item.SetAttribute("Key", pair.Key)
+                item.SetAttribute("Name", entry.Name)
+                item.SetAttribute("Kind", CStr(CInt(entry.Kind)))
+                If entry.Url IsNot Nothing Then item.SetAttribute("Url", entry.Url)
+                If entry.Label IsNot Nothing Then item.SetAttribute("Label", entry.Label)
+                If entry.Field IsNot Nothing Then WriteLink(item, "Field", String.Empty, entry.Field)
+                If entry.Fields IsNot Nothing Then
+                    For Each link As KeyValuePair(Of String, CatalogEntry) In entry.Fields
+                        WriteLink(item, "Link", link.Key, link.Value)
+                    Next
+                End If
+                For i As Integer = 0 To entry.OpenTags.Count - 1
+                    Dim tag As XmlElement = doc.CreateElement("Tag")
+                    tag.SetAttribute("Open", entry.OpenTags(i))
+                    tag.SetAttribute("Close", entry.CloseTags(i))
+                    item.AppendChild(tag)
+                Next
+                list.AppendChild(WriteNodes(doc, item, entry.Children))
+            Next
+            Return list
+        End Function
+
+        Private Function ReadNodes(ByVal list As XmlElement) As Dictionary(Of String, CatalogEntry2)
+            Dim entries As New Dictionary(Of String, CatalogEntry2)
+            For Each item As XmlElement In list.SelectNodes("Node")
+                Dim entry As New CatalogEntry2(Me, item.GetAttribute("Name"))
+                entry.Kind = CType(CInt(item.GetAttribute("Kind")), CatalogEntry2.EntryKind)
+                If item.HasAttribute("Url") Then entry.Url = item.GetAttribute("Url")
+                If item.HasAttribute("Label") Then entry.Label = item.GetAttribute("Label")
+                If item("Field") IsNot Nothing Then entry.Field = GetFieldSet(item("Field").GetAttribute("Set"))(item("Field").GetAttribute("Name"))
+                For Each link As XmlElement In item.SelectNodes("Link")
+                    entry.AddTag(link.GetAttribute("Key"), GetFieldSet(link.GetAttribute("Set"))(link.GetAttribute("Name")))
+                Next
+                For Each tag As XmlElement In item.SelectNodes("Tag")
+                    entry.OpenTags.Add(tag.GetAttribute("Open"))
+                    entry.CloseTags.Add(tag.GetAttribute("Close"))
+                Next
+                entry.Children = ReadNodes(item)
+                entries.Add(item.GetAttribute("Key"), entry)
+            Next
+            Return entries
+        End Function
+    End Class
+
+    Partial Public NotInheritable Class AcquisitionTask
+        Public Function GetTimeRun() As System.Windows.Forms.Timer
+            Return TimeRun
+        End Function
+
+        ''' <summary>
+        ''' The collectors hand back the ids they have collected under this name.
+        ''' </summary>
+        Public Sub SetAcqTimes(ByVal value As List(Of String))
+            SetCompleteResultIds(value)
+        End Sub
+    End Class
+
+    Partial Public NotInheritable Class AcquisitionResult
+        ''' <summary>
+        ''' The positions are the ids of the uploaded records that carry this tag.
+        ''' </summary>
+        Partial Public NotInheritable Class AcquisitionTag
+            Public Function GetItemIds() As List(Of Integer)
+                Return _positions
+            End Function
+            Public Function GetIds() As List(Of Integer)
+                Return _positions
+            End Function
+            Public Function aug() As List(Of Integer)
+                Return _positions
+            End Function
+            Public Sub SetPositions(ByVal value As List(Of Integer))
+                _positions = value
+            End Sub
+        End Class
+    End Class
+
+End Module
