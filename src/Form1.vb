@@ -61,7 +61,7 @@ Public Class Form1
         End Select
     End Sub
 
-    Private Sub OnClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub Form1_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
         If Client IsNot Nothing Then Client.DisConnect()
         Application.Exit()
     End Sub
