@@ -74,7 +74,7 @@ a:
                 End Try
             Next
         End If
-        Process.GetCurrentProcess.MinWorkingSet = New IntPtr(5)
+        TrimWorkingSet()
     End Sub
     Public Sub OnUploadFileCompleted(ByVal sender As Object, ByVal e As UploadFileCompletedEventArgs)
         ' The sender must be a DownloadClient whose tag was set to a Record.

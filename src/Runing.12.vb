@@ -201,7 +201,7 @@ Partial Public Module Runing
             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & e.Task.Line & "	上传图片完成。有" & e.ErrRecords.Count & "条失败。"})
             Dim currentProcess As Process = System.Diagnostics.Process.GetCurrentProcess()
             ' Run once after the whole batch to have the process's working set trimmed.
-            currentProcess.MinWorkingSet = New IntPtr(5)
+            TrimWorkingSet()
 
         Else
             Dim client As DownloadClient = Nothing
@@ -256,7 +256,7 @@ Partial Public Module Runing
             ' In the asynchronous branch this runs right after the downloads are started, not
             ' after they finish.
             Dim currentProcess As Process = System.Diagnostics.Process.GetCurrentProcess()
-            currentProcess.MinWorkingSet = New IntPtr(5)
+            TrimWorkingSet()
         End If
     End Sub
 
@@ -272,5 +272,12 @@ Partial Public Module Runing
         record.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.上传失败)
         record.GetResult().ErrRecords.Add(record)
         CType(sender, DownloadClient).Dispose()
+    End Sub
+    ''' <summary>
+    ''' Asks the system to trim the process's working set. Only Windows has that call; elsewhere
+    ''' (Mono on Linux) the setter throws, so nothing is done there.
+    ''' </summary>
+    Private Sub TrimWorkingSet()
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then Process.GetCurrentProcess().MinWorkingSet = New IntPtr(5)
     End Sub
 End Module

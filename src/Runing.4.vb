@@ -266,7 +266,7 @@ Partial Public Module Runing
                 NewRecord.Remove(ItemRecord(val))
             Next
 
-            Process.GetCurrentProcess().MinWorkingSet = CType(5, IntPtr)
+            TrimWorkingSet()
             ' NewRecord is Result.Records itself, so the result passed on already lacks the
             ' removed records.
             ProcessAcquisitionResult(CObj(Result))

@@ -68,6 +68,32 @@ Public Module Ui
         Next
     End Sub
 
+    ''' <summary>Serves one answer on 127.0.0.1 and answers its address.</summary>
+    Public Function ServeOnce(ByVal body() As Byte, ByVal contentType As String) As String
+        Dim listener As New HttpListener
+        Dim port As Integer = New Random().Next(20000, 40000)
+        listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
+        listener.Start()
+        listener.BeginGetContext(Sub(ar)
+                                     Dim context As HttpListenerContext = listener.EndGetContext(ar)
+                                     context.Response.ContentType = contentType
+                                     context.Response.ContentLength64 = body.Length
+                                     context.Response.OutputStream.Write(body, 0, body.Length)
+                                     context.Response.Close()
+                                 End Sub, Nothing)
+        Return "http://127.0.0.1:" & port & "/"
+    End Function
+
+    ''' <summary>Opens the main window as Loading does after a free-level sign-in.</summary>
+    Public Function StartMainWindow() As Form1
+        AppUtilities.UserName = "0"
+        AppUtilities.ApplicationTitle = String.Empty
+        Dim main As New Form1
+        Runing.MainForm = main
+        main.Show()
+        Return main
+    End Function
+
     Public Function OpenForm(Of T As Form)() As T
         Return Application.OpenForms.OfType(Of T)().LastOrDefault()
     End Function
