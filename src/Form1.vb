@@ -63,6 +63,5 @@ Public Class Form1
 
     Private Sub Form1_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
         If Client IsNot Nothing Then Client.DisConnect()
-        Application.Exit()
     End Sub
 End Class

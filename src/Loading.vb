@@ -60,6 +60,9 @@ Public Class Loading
         main.Client = Client
         Client = Nothing
         Runing.MainForm = main
+        ' This window stays the application's main form: closing the main window closes it, and so
+        ' ends the program.
+        AddHandler main.FormClosed, Sub() Close()
         Hide()
         main.Show()
     End Sub

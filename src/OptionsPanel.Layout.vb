@@ -903,10 +903,152 @@ Partial Public NotInheritable Class OptionsPanel
         GetSixthCheckBox2 = creditRangeCheckBox : GetFifthCheckBox = shopCreditRangeCheckBox : GetFirstRadioButton = taobaoShopRadioButton
         DependentCheckBox = deduplicateShuffleCheckBox : GetFirstTreeView = taobaoSiteCategoryTreeView
         LevelOneComboBox = New ComboBox : LevelTwoComboBox = New ComboBox : LevelThreeComboBox = New ComboBox : LevelFourComboBox = New ComboBox
+        '== 页码区间：InitializeMainWindow 在 InitializeItemList 之前的试用设置依赖这三个处理器（勾选后启用页码框，再换上 OnLimitChanged）
+        AddHandler CompressCheckBox.CheckedChanged, AddressOf ToggleRangeControls
+        AddHandler PriorityUpDown.ValueChanged, AddressOf RaiseUpperToLower
+        AddHandler RetryUpDown.ValueChanged, AddressOf LowerLowerToUpper
     End Sub
 
     ''' <summary> 处理器挂接之后的一次性设置 </summary>
     Private Sub InitializeComponents()
+        '== 帮助区标签开关
+        AddHandler GetPictureBox1.Click, AddressOf ToggleOptionsPanel
+        AddHandler GetPictureBox1.MouseEnter, AddressOf UpdateToggleIcon
+        AddHandler GetPictureBox1.MouseLeave, AddressOf UpdateToggleIconReversed
+        '== 采集方式与淘宝站内条件
+        AddHandler RadioButtonFirst.CheckedChanged, AddressOf ApplyRadioSelection
+        AddHandler RadioButtonSecond.CheckedChanged, AddressOf ApplyRadioSelection
+        AddHandler GetFirstRadioButton.CheckedChanged, AddressOf ApplyRadioSelection
+        AddHandler TaobaoSiteApiCollectionRadioButton.CheckedChanged, AddressOf ShowFirstPanel
+        AddHandler TaobaoSitePidCollectionRadioButton.CheckedChanged, AddressOf ShowSecondPanel
+        AddHandler GetFirstTreeView.AfterCheck, AddressOf CheckTreeNodeRecursively
+        AddHandler TreeViewSecond.AfterCheck, AddressOf HandleTreeAfterCheck
+        AddHandler GetFourthCheckBox2.CheckedChanged, AddressOf SyncSpinPair1Enabled
+        AddHandler NumericUpDownFourth.ValueChanged, AddressOf ClampSpinPair1Lower
+        AddHandler NumericUpDownThird.ValueChanged, AddressOf ClampSpinPair1Upper
+        AddHandler GetSecondCheckBox2.CheckedChanged, AddressOf SyncSpinPair2Enabled
+        AddHandler PairTwoLimitSpin.ValueChanged, AddressOf ClampSpinPair2Lower
+        AddHandler NumericUpDownSecond.ValueChanged, AddressOf ClampSpinPair2Upper
+        AddHandler GetFirstCheckBox.CheckedChanged, AddressOf SyncSpinPair3Enabled
+        AddHandler NumericUpDownFifth.ValueChanged, AddressOf ClampSpinPair3Lower
+        AddHandler NumericUpDownFirst.ValueChanged, AddressOf ClampSpinPair3Upper
+        AddHandler CheckBoxFirst.CheckedChanged, AddressOf SyncSpinPair4Enabled
+        AddHandler NumericUpDownNinth.ValueChanged, AddressOf ClampSpinPair4Lower
+        AddHandler NumericUpDownEighth.ValueChanged, AddressOf ClampSpinPair4Upper
+        AddHandler GetFifthCheckBox2.CheckedChanged, AddressOf SyncSpinEnabledA
+        AddHandler UsePointCheckBox.CheckedChanged, AddressOf EnableOptionsWhenChecked
+        AddHandler PointListComboBox.SelectedIndexChanged, AddressOf LoadPointIntoFields
+        '== 信用图标选择（站内与店铺共用一个图片下拉框）
+        AddHandler GetSixthCheckBox2.CheckedChanged, AddressOf ApplyDefaultPictureImages
+        AddHandler GetFifthCheckBox.CheckedChanged, AddressOf ApplySecondDefaultPictureImages
+        AddHandler PictureBoxSecond.Click, AddressOf ShowImagePicker
+        AddHandler PictureBoxFirst.Click, AddressOf ShowImagePicker
+        AddHandler GetFirstPictureBox.Click, AddressOf ShowImagePicker
+        AddHandler SecondPreviewPictureBox.Click, AddressOf ShowImagePicker
+        AddHandler ImagePickerComboBox.DrawItem, AddressOf DrawComboImage
+        AddHandler ImagePickerComboBox.SelectedIndexChanged, AddressOf SwapPictureSlots
+        AddHandler ImagePickerComboBox.SelectionChangeCommitted, AddressOf HideDropdownOnSelect
+        AddHandler ImagePickerComboBox.DropDownClosed, AddressOf HideDropdownOnDismiss
+        '== 淘宝店铺条件
+        AddHandler GetThirdCheckBox.CheckedChanged, AddressOf SyncSpinPair5Enabled
+        AddHandler PairFiveLimitSpin.ValueChanged, AddressOf ClampSpinPair5Lower
+        AddHandler GetSecondSpinner.ValueChanged, AddressOf ClampSpinPair5Upper
+        AddHandler GetSecondCheckBox.CheckedChanged, AddressOf SyncSpinPair6Enabled
+        AddHandler GetFifthSpinner.ValueChanged, AddressOf ClampSpinPair6Lower
+        AddHandler GetFourthNumericUpDown.ValueChanged, AddressOf ClampSpinPair6Upper
+        AddHandler PairSevenCheckBox.CheckedChanged, AddressOf SyncSpinPair7Enabled
+        AddHandler PairSevenLimitSpin.ValueChanged, AddressOf ClampSpinPair7Lower
+        AddHandler GetThirdNumericUpDown.ValueChanged, AddressOf ClampSpinPair7Upper
+        AddHandler GetFourthCheckBox.CheckedChanged, AddressOf SyncSpinEnabledB
+        '== 自定义站点条件（页码三处理器在 New 中挂接）
+        AddHandler FilterTextBox.TextChanged, AddressOf BuildOutputText
+        AddHandler ElevatedCheckBox.CheckedChanged, AddressOf EnableTextWithCheckbox
+        AddHandler LimitUpDown.ValueChanged, AddressOf RaiseLowerToUpper
+        AddHandler MaxLimitUpDown.ValueChanged, AddressOf LowerUpperToLower
+        AddHandler ViewListRadio.CheckedChanged, AddressOf ToggleRangeInputs
+        AddHandler GetPageRadio.CheckedChanged, AddressOf HandleFirstOptionToggled
+        AddHandler GetCheckBoxOne.CheckedChanged, AddressOf HandleSecondOptionToggled
+        '== 定时采集、保存目录、评价
+        AddHandler EnableCheckBox.CheckedChanged, AddressOf EnableWithCheckbox
+        AddHandler EnableCheckBox.CheckedChanged, AddressOf UpdatePickerEnabled
+        AddHandler TimerCheckBox.CheckedChanged, AddressOf UpdatePickerEnabled
+        AddHandler ModeFourthRadio.CheckedChanged, AddressOf UpdateRangeLimits
+        AddHandler ModeThirdRadio.CheckedChanged, AddressOf UpdateRangeLimits
+        AddHandler ItemsListBox.MouseDown, AddressOf EnableOnRightClick
+        AddHandler MenuItem.Click, AddressOf RemoveSelectedItems
+        AddHandler ShowHiddenCheckBox.CheckedChanged, AddressOf ToggleSecondRange
+        AddHandler ApplyButton.Click, AddressOf PickFolderForText
+        AddHandler ResetButton.Click, AddressOf PickFolderForSecond
+        AddHandler GetSeventeenthCheckBox.CheckedChanged, AddressOf EnableFirstOption
+        AddHandler GetFirstRadioButton2.CheckedChanged, AddressOf EnableSecondOption
+        '== 上传设置（SyncSpinPair8..12 按处理器所读的勾选框挂接）
+        AddHandler CheckSlot6.CheckedChanged, AddressOf SyncSpinPair8Enabled
+        AddHandler CheckSlot7.CheckedChanged, AddressOf SyncSpinPair9Enabled
+        AddHandler CheckSlot5.CheckedChanged, AddressOf SyncSpinPair10Enabled
+        AddHandler CheckSlot4.CheckedChanged, AddressOf SyncSpinPair11Enabled
+        AddHandler CheckSlot3.CheckedChanged, AddressOf SyncSpinPair12Enabled
+        AddHandler NumericSlot4.ValueChanged, AddressOf ClampSpinPairMutualFirst
+        AddHandler NumericSlot3.ValueChanged, AddressOf ClampSpinPairMutualFirst
+        AddHandler DelayUpDown.ValueChanged, AddressOf ClampSpinPairMutualSecond
+        AddHandler NumericSlot1.ValueChanged, AddressOf ClampSpinPairMutualSecond
+        AddHandler GetProductTitleCheckBox.CheckedChanged, AddressOf UpdateDependentControlsEnabled
+        AddHandler ToggleViewCheckBox.CheckedChanged, AddressOf ShowFirstPanelWhenChecked
+        AddHandler LinkLabel1.LinkClicked, AddressOf OpenLinkOnClick
+        AddHandler SetTextBox2.TextChanged, AddressOf RefreshPreviewHtml
+        AddHandler TextSlot3.TextChanged, AddressOf ShowPreviewLabel
+        AddHandler NumericSlot2.ValueChanged, AddressOf ShowPreviewLabel
+        AddHandler SuffixTextBox.TextChanged, AddressOf ShowPreviewLabel
+        '== 数据库设置：IP 绑定
+        AddHandler SetTextBox12.TextChanged, AddressOf SyncEnabledWithText
+        '== 其它设置：标签替换、分词字库
+        AddHandler SixthTextBox.TextChanged, AddressOf UpdateButtonEnabledFromTextBoxes
+        AddHandler ReplacementTextBox.TextChanged, AddressOf UpdateButtonEnabledFromTextBoxes
+        AddHandler SetTextBox4.TextChanged, AddressOf UpdateButtonEnabledFromTextBoxes
+        AddHandler FifthButton.Click, AddressOf ReplaceTextInTarget
+        AddHandler saveSpecialFilterButton.Click, AddressOf SaveTextToFile
+        '== 高级上传：自定义数据
+        AddHandler GetCheckBox3().CheckedChanged, AddressOf HandleModeRadioChanged
+        AddHandler GetCollectWordsToggle().CheckedChanged, AddressOf HandleModeRadioChanged
+        AddHandler GetRadioButton1().CheckedChanged, AddressOf UpdateModeVisibility
+        AddHandler GetRadioButton2().CheckedChanged, AddressOf UpdateModeVisibility
+        AddHandler GetRadioButton4().CheckedChanged, AddressOf UpdateModeVisibility
+        AddHandler GetFifthTextBox().MouseClick, AddressOf SelectTextSpanAtMouse
+        '== 高级上传：数据树与右键菜单
+        AddHandler GetTreeView1().AfterSelect, AddressOf ShowSelectedNodeText
+        AddHandler GetTreeView1().AfterSelect, AddressOf UpdateNodePathLabel
+        AddHandler GetTreeView1().NodeMouseClick, AddressOf ShowNodeContextMenu
+        AddHandler GetGroupTreeView().NodeMouseClick, AddressOf ShowNodeContextMenu
+        AddHandler GetNodeContextMenu().Opening, AddressOf ConfigureContextMenuOpening
+        AddHandler GetNodeContextMenu().Closed, AddressOf ResetContextMenuState
+        '== 高级上传：入库语句类型、调试设置、折叠标题
+        AddHandler GetToolStripButtonOne().Click, AddressOf HandleToolStripButtonChecked
+        AddHandler GetToolStripButtonTwo().Click, AddressOf HandleToolStripButtonChecked
+        AddHandler GetToolStripButtonThree().Click, AddressOf HandleToolStripButtonChecked
+        AddHandler GetToolStripButtonFour().Click, AddressOf HandleToolStripButtonChecked
+        AddHandler GetToolStripMenuItem2().Click, AddressOf ApplyDefaultSettings
+        AddHandler GetToolStripMenuItem3().Click, AddressOf SelectCustomSettings
+        AddHandler MenuItemSecond().Click, AddressOf SelectOptionOneTooltip
+        AddHandler GetAlternateMenuItem().Click, AddressOf SelectOptionTwoTooltip
+        AddHandler GetLabel10().Click, AddressOf ToggleFirstPanelVisibility
+        AddHandler GetLabelOne().Click, AddressOf ToggleSecondPanelVisibility
+        AddHandler GetLabel8().Click, AddressOf ToggleThirdPanelVisibility
+        '== 链接转换
+        AddHandler SecondKeywordCheckBox.CheckedChanged, AddressOf ToggleWatermarkRow
+        AddHandler KeywordTextBox.Enter, AddressOf ClearPlaceholderOnEnter
+        AddHandler KeywordTextBox.Leave, AddressOf RestorePlaceholderOnLeave
+        AddHandler SecondKeywordTextBox.Enter, AddressOf ClearSecondaryHintOnEnter
+        AddHandler SecondKeywordTextBox.Leave, AddressOf RestoreSecondaryHintOnLeave
+        AddHandler ThirdHintTextBox.Enter, AddressOf ClearThirdHintOnEnter
+        AddHandler ThirdHintTextBox.Leave, AddressOf RestoreThirdHintOnLeave
+        AddHandler FirstModeMenuItem.Click, AddressOf SelectFirstMode
+        AddHandler SecondModeMenuItem.Click, AddressOf SelectSecondMode
+        AddHandler GetMenuItemThree.Click, AddressOf SelectFirstSource
+        AddHandler GetMenuItemTwo.Click, AddressOf SelectSecondSource
+        AddHandler KeyListBox.SelectedIndexChanged, AddressOf SyncListSelectionLeft
+        AddHandler LinkListBox.SelectedIndexChanged, AddressOf SyncListSelectionRight
+        AddHandler copySelectedMenuItem.Click, AddressOf CopySelectedItem
+        AddHandler copyAllMenuItem.Click, AddressOf CopyAllItems
+        AddHandler goToSelectedMenuItem.Click, AddressOf OpenSelectedItem
         ControlGroups = New Dictionary(Of Control, Integer)
         _entries = New List(Of String)
     End Sub

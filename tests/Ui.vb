@@ -16,9 +16,9 @@ Public Module Ui
     End Function
 
     Private ReadOnly _messages As New List(Of String)
-    Private _dismisser As Timer
+    <ThreadStatic> Private _dismisser As Timer
 
-    ''' <summary>From now on closes every message box as it opens; returns their texts, oldest first.</summary>
+    ''' <summary>From now on closes every message box that this thread opens; returns their texts, oldest first.</summary>
     Public Function DismissMessageBoxes() As List(Of String)
         _messages.Clear()
         If _dismisser IsNot Nothing Then Return _messages
@@ -93,6 +93,16 @@ Public Module Ui
         main.Show()
         Return main
     End Function
+
+    ''' <summary>Brings a button's tab pages to the front, as a user would, and clicks it.</summary>
+    Public Sub ClickOnItsTab(ByVal button As Button)
+        Dim parent As Control = button.Parent
+        While parent IsNot Nothing
+            If TypeOf parent Is TabPage Then CType(parent.Parent, TabControl).SelectedTab = CType(parent, TabPage)
+            parent = parent.Parent
+        End While
+        button.PerformClick()
+    End Sub
 
     Public Function OpenForm(Of T As Form)() As T
         Return Application.OpenForms.OfType(Of T)().LastOrDefault()
