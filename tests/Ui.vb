@@ -94,9 +94,9 @@ Public Module Ui
         Return main
     End Function
 
-    ''' <summary>Brings a button's tab pages to the front, as a user would, and clicks it.</summary>
-    Public Sub ClickOnItsTab(ByVal button As Button)
-        Dim parent As Control = button.Parent
+    ''' <summary>Brings a button's (or tool-strip button's) tab pages to the front, as a user would, and clicks it.</summary>
+    Public Sub ClickOnItsTab(ByVal button As Object)
+        Dim parent As Control = If(TypeOf button Is ToolStripItem, CType(button, ToolStripItem).Owner, CType(button, Control))
         While parent IsNot Nothing
             If TypeOf parent Is TabPage Then CType(parent.Parent, TabControl).SelectedTab = CType(parent, TabPage)
             parent = parent.Parent
