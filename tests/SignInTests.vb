@@ -51,4 +51,16 @@ Public Class SignInTests
         Assert.True(PumpUntil(Function() dialog.IsDisposed))
         Assert.Equal("secret", Split(AppUtilities.ServerName, vbTab)(1))
     End Sub
+
+    <Fact>
+    Public Sub TheServersRefusalOfADatabaseRegistrationIsShownAndChangesNothing()
+        SignIn("demo", "demo")
+        Assert.True(PumpUntil(Function() OpenForm(Of Form1)() IsNot Nothing))
+        Dim messages As List(Of String) = DismissMessageBoxes()
+        OpenForm(Of Form1)().SendMessage(StringTable.GetString(305073313) & "127.0.0.1/taoke")
+        Assert.True(PumpUntil(Function() messages.Count = 1))
+        ' The box of Runing.ShowInfoMessage, under its title.
+        Assert.EndsWith(StringTable.GetString(305070901), messages(0))
+        Assert.Equal(String.Empty, AppUtilities.ApplicationTitle)
+    End Sub
 End Class
