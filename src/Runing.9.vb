@@ -70,7 +70,7 @@ Partial Public Module Runing
                 ' Any failure while parsing one listing, such as CSng on an empty price, skips
                 ' that listing without logging.
                 Try
-                    Dim bft As String = bfs.Groups(2).Value
+                    Dim bft As String = bfs.Groups(1).Value
                     Dim bfu As String = Regex.Matches(bfs.Value, "<div class=""product-thum""><a.+?id=(\d+)")(0).Groups(1).Value.Split("&"c)(0)
                     Dim bfw As String = Regex.Match(bfs.Value, "cy:&apos;(.+?)&apos;").Groups(1).Value
                     Dim bfv As String = Regex.Match(bfs.Value, "月销量(\d+)").Groups(1).Value
