@@ -17,17 +17,23 @@ Public Module Ui
 
     Private ReadOnly _messages As New List(Of String)
     <ThreadStatic> Private _dismisser As Timer
+    Private _answer As String
 
-    ''' <summary>From now on closes every message box that this thread opens; returns their texts, oldest first.</summary>
-    Public Function DismissMessageBoxes() As List(Of String)
+    ''' <summary>
+    ''' From now on closes every message box that this thread opens (or clicks its button whose text
+    ''' is answer, such as "OK"); returns their texts, oldest first.
+    ''' </summary>
+    Public Function DismissMessageBoxes(Optional ByVal answer As String = Nothing) As List(Of String)
         _messages.Clear()
+        _answer = answer
         If _dismisser IsNot Nothing Then Return _messages
         _dismisser = New Timer With {.Interval = 50}
         AddHandler _dismisser.Tick, Sub()
                                         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
                                             If f.GetType().Name.Contains("MessageBox") Then
                                                 _messages.Add(String.Join(" ", f.Controls.Cast(Of Control)().Select(Function(c) c.Text)) & f.Text)
-                                                f.Close()
+                                                Dim button As Button = f.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Text = _answer)
+                                                If button IsNot Nothing Then button.PerformClick() Else f.Close()
                                             End If
                                         Next
                                     End Sub
@@ -88,6 +94,10 @@ Public Module Ui
     Public Function StartMainWindow() As Form1
         AppUtilities.UserName = "0"
         AppUtilities.ApplicationTitle = String.Empty
+        ' One main window a process in the program: a window of an earlier test leaves its panels
+        ' behind, so they are dropped as a new process would not have them.
+        Runing.SetTaskManageGroup(Nothing)
+        Runing.SetViewCollectGroup(Nothing)
         Dim main As New Form1
         Runing.MainForm = main
         main.Show()
