@@ -407,7 +407,7 @@ Partial Module Runing
                                     .ShopAddCheckBox.Checked = True
                                 Case StringTable.GetString(305096834)
                                     .ShopAddCheckBox.Checked = False
-                                    .NumericUpDownSecond.Value = CType(d.Value, Integer)
+                                    .GetThirdNumericUpDown.Value = CType(d.Value, Integer)
                                     .ShopAddCheckBox.Checked = True
                                 Case StringTable.GetString(305096906)
                                     .SecondCheckBox.Checked = False

@@ -186,7 +186,7 @@ Partial Public Module Runing
         With GetColumn0()
             .FillWeight = 5.0!
             .HeaderText = "选择"
-            .Name = "选择"
+            .Name = StringTable.GetString(305102063)
             .Resizable = DataGridViewTriState.True
         End With
         GetTaskListGrid().Columns.Add(GetColumn0())
@@ -201,9 +201,9 @@ Partial Public Module Runing
                 ' reads as a percent of the grid width. Keep all three lists the same length and
                 ' order; Choose gives Nothing past the end.
                 .FillWeight = Choose(i, 15.0!, 8.0!, 12.0!, 9.0!, 9.0!, 9.0!, 9.0!, 9.0!, 6.0!, 9.0!)
-                .HeaderText = Choose(i, "宝贝ID", "一口价", "横幅图片", "掌柜旺旺", "宝贝标题", "关键字", "宝贝描述", "二级域名", "宝贝详情", "宝贝分类")
+                .HeaderText = Choose(i, StringTable.GetString(305102052), StringTable.GetString(305102069), StringTable.GetString(305102022), StringTable.GetString(305102039), StringTable.GetString(305101996), StringTable.GetString(305102013), StringTable.GetString(305102000), StringTable.GetString(305101953), StringTable.GetString(305101970), "下次启动")
                 ' Name matches HeaderText, so cells are looked up by these same strings.
-                .Name = Choose(i, "宝贝ID", "一口价", "横幅图片", "掌柜旺旺", "宝贝标题", "关键字", "宝贝描述", "二级域名", "宝贝详情", "宝贝分类")
+                .Name = .HeaderText
                 .ReadOnly = True
                 .SortMode = DataGridViewColumnSortMode.NotSortable
             End With

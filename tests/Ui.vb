@@ -4,9 +4,9 @@ Imports System.Net.Sockets
 
 ''' <summary>Helpers for driving the program's windows on the test's own thread.</summary>
 Public Module Ui
-    ''' <summary>Pumps this thread's window messages until the condition holds or ten seconds pass.</summary>
+    ''' <summary>Pumps this thread's window messages until the condition holds or thirty seconds pass (a first database connection under Mono can take over ten).</summary>
     Public Function PumpUntil(ByVal condition As Func(Of Boolean)) As Boolean
-        Dim deadline As Date = Date.Now.AddSeconds(10)
+        Dim deadline As Date = Date.Now.AddSeconds(30)
         Do Until condition()
             If Date.Now > deadline Then Return False
             Application.DoEvents()

@@ -1,0 +1,200 @@
+Imports System.IO
+
+''' <summary>The collect-task editor of the settings panel: save, show for editing, delete.</summary>
+Public Class TaskEditorTests
+    Implements IDisposable
+
+    Private ReadOnly _configKey As String = AppUtilities.ConfigKey
+    Private ReadOnly _gateway As String = Runing.AppKey
+    Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "TaskEditorTests" & Guid.NewGuid().ToString("N"))
+    Private _messages As List(Of String)
+
+    ''' <summary>Task files are DES files, which the stand-in's key cannot make.</summary>
+    Public Sub New()
+        AppUtilities.ConfigKey = "TaskKey8"
+        Runing.Tasks = Nothing
+        Directory.CreateDirectory(_folder)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        DismissMessageBoxes()
+        CloseWindows()
+        Runing.Tasks = Nothing
+        Runing.AppKey = _gateway
+        AppUtilities.ConfigKey = _configKey
+        AppUtilities.ApplicationTitle = String.Empty
+        Directory.Delete(_folder, True)
+    End Sub
+
+    ''' <summary>Opens the panel with the tests' website database licensed, as the server grants a paid database.</summary>
+    Private Function OpenPanel() As OptionsPanel
+        StartMainWindow()
+        Dim database As Runing.ApplicationData.DataBaseInfo = DatabaseTests.TestDatabase()
+        Runing.AppData.GetDataBaseInfos()(database.Caption) = database
+        AppUtilities.ApplicationTitle = database.Address & StringTable.GetString(305088618) & database.DataBase
+        _messages = DismissMessageBoxes()
+        Runing.GetTaskManageButton().PerformClick()
+        ' Choosing the database loads its tables in the background, which this database lacks:
+        ' the program says so, and the panel is usable once that message is closed.
+        Assert.True(PumpUntil(Function() _messages.Count = 1 AndAlso Runing.GetMainForm().Enabled))
+        _messages.Clear()
+        Return Runing.GetTaskManageGroup()
+    End Function
+
+    Private Shared Sub ShowItsTab(ByVal control As Control)
+        While control IsNot Nothing
+            If TypeOf control Is TabPage Then CType(control.Parent, TabControl).SelectedTab = CType(control, TabPage)
+            control = control.Parent
+        End While
+    End Sub
+
+    ''' <summary>
+    ''' Fills a task as a user does: a shop-category collection (categories fetched from the open
+    ''' platform's gateway on this machine, 男装 checked), its data folder, and publishing through
+    ''' an advanced-upload project into the licensed database.
+    ''' </summary>
+    Private Sub FillTask(ByVal panel As OptionsPanel, ByVal caption As String)
+        Runing.AppKey = ServeOnce(Text.Encoding.UTF8.GetBytes("{""shopcats_list_get_response"":{""shop_cats"":{""shop_cat"":[{""cid"":11,""name"":""女装""},{""cid"":12,""name"":""男装""}]}}}"), "application/json")
+        panel.ckbShopCollection.Checked = True
+        ShowItsTab(panel.GetFirstButton)
+        panel.GetFirstTextBox.Text = "appkey"
+        panel.GetSecondTextBox2.Text = "secret"
+        panel.GetFirstButton.PerformClick()
+        panel.tvShopTypeSelect.Nodes("12").Checked = True
+        panel.atsCombinationName.Text = caption
+        panel.atsDataLocation.Text = _folder
+        panel.atsATable.Text = "goods"
+        ' The project's tree hangs the list fields under the field named 列表及颜色, a name the
+        ' stand-in hides: the project is given that field as a loaded project has it.
+        Dim project As New Runing.SourceCatalog("方案甲")
+        project.PrimaryFields.Add("列表及颜色", New Runing.SourceCatalog.CatalogEntry("列表及颜色", "列表及颜色", Runing.SourceCatalog.ValueKind.Text, project, False))
+        panel.atsOtherAPI.Tag = project
+        panel.atsStorageSecondaryData.Checked = True
+        panel.atsSecondaryDataBase.SelectedIndex = 0
+    End Sub
+
+    Private Shared Function GridCaptions(ByVal grid As DataGridView) As String()
+        Return grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CType(r.Tag, Runing.AcquisitionTask).GetCaption()).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' The task file itself is not written under the stand-in: the file's XML declaration takes its
+    ''' version from the string table, and XmlDocument refuses the digits.
+    ''' </summary>
+    <Fact>
+    Public Sub SavingAddsTheTaskToTheTasksAndBothGridsAndSavingItsCaptionAgainReplacesIt()
+        Dim panel As OptionsPanel = OpenPanel()
+        FillTask(panel, "任务甲")
+        ClickOnItsTab(panel.SetButton1)
+        Dim task As Runing.AcquisitionTask = Runing.Tasks("任务甲")
+        Assert.Equal(StringTable.GetString(305102658), task.GetWebsite())
+        Assert.Equal("男装", task.GetCaseName())
+        Assert.Equal("12", task.ApiShopAcquisition(StringTable.GetString(305095297)))
+        Assert.Equal(_folder, task.GetDataLocation())
+        Assert.Equal({"任务甲"}, GridCaptions(Runing.GetTaskListGrid()))
+        Assert.Equal({"任务甲"}, GridCaptions(panel.TaskGrid))
+
+        ' A run has finished some items; the task is saved again with another folder.
+        task.GetCompleteResultIds().Add("101")
+        panel.atsDataLocation.Text = Path.Combine(_folder, "新")
+        ClickOnItsTab(panel.SetButton1)
+        Dim replaced As Runing.AcquisitionTask = Runing.Tasks("任务甲")
+        Assert.Equal(1, Runing.Tasks.Count)
+        Assert.Equal(Path.Combine(_folder, "新"), replaced.GetDataLocation())
+        Assert.Equal({"101"}, replaced.GetCompleteResultIds())
+        Assert.Equal({"任务甲"}, GridCaptions(Runing.GetTaskListGrid()))
+        Assert.Equal({"任务甲"}, GridCaptions(panel.TaskGrid))
+    End Sub
+
+    ''' <summary>
+    ''' Under the stand-in the showing stops at the upload rules' "a-b" ranges (their separator is
+    ''' hidden), so only the fields shown before them are checked.
+    ''' </summary>
+    <Fact>
+    Public Sub ShowingASelectedTaskPutsItsValuesBackInThePanel()
+        Dim panel As OptionsPanel = OpenPanel()
+        FillTask(panel, "任务乙")
+        panel.checkBoxSaleNum.Checked = True
+        panel.numericUpDownMinSaleNum.Value = 5
+        panel.numericUpDownMaxSaleNum.Value = 50
+        panel.atsNyp.Checked = True
+        panel.atsNyplj.Text = "pics"
+        panel.atsNyhm.Checked = True
+        panel.atsNyhl.Items.Add("08:30")
+        ClickOnItsTab(panel.SetButton1)
+        Assert.True(Runing.Tasks.ContainsKey("任务乙"))
+
+        ' The user changes the fields, then picks the task again.
+        panel.atsDataLocation.Text = String.Empty
+        panel.checkBoxSaleNum.Checked = False
+        panel.numericUpDownMinSaleNum.Value = 0
+        panel.numericUpDownMaxSaleNum.Value = 0
+        panel.atsNyp.Checked = False
+        panel.atsNyplj.Text = String.Empty
+        panel.atsNyhm.Checked = False
+        panel.atsNyhl.Items.Clear()
+        panel.atsNdlTaobaoCategory.Checked = True
+        ShowItsTab(panel.TaskGrid)
+        panel.TaskGrid.CurrentCell = panel.TaskGrid.Rows(0).Cells(0)
+        ClickOnItsTab(panel.ShowTaskButton)
+
+        Assert.True(panel.ckbShopCollection.Checked)
+        Assert.True(panel.checkBoxSaleNum.Checked)
+        Assert.Equal(5D, panel.numericUpDownMinSaleNum.Value)
+        Assert.Equal(50D, panel.numericUpDownMaxSaleNum.Value)
+        Assert.Equal(_folder, panel.atsDataLocation.Text)
+        Assert.True(panel.atsNyp.Checked)
+        Assert.Equal("pics", panel.atsNyplj.Text)
+        Assert.True(panel.atsNyhm.Checked)
+        Assert.Equal({"08:30:00"}, panel.atsNyhl.Items.Cast(Of Object)().Select(Function(i) i.ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub ATaskMissingARequiredFieldOrOnAnUnlicensedDatabaseIsRefusedAndNotSaved()
+        Dim panel As OptionsPanel = OpenPanel()
+        FillTask(panel, "任务丁")
+        Dim licence As String = AppUtilities.ApplicationTitle
+        Dim refused = Sub(breakIt As Action, mendIt As Action)
+                          breakIt()
+                          _messages.Clear()
+                          ClickOnItsTab(panel.SetButton1)
+                          Assert.True(PumpUntil(Function() _messages.Count = 1))
+                          Assert.True(Runing.Tasks Is Nothing OrElse Runing.Tasks.Count = 0)
+                          mendIt()
+                      End Sub
+        refused(Sub() panel.atsCombinationName.Text = " ", Sub() panel.atsCombinationName.Text = "任务丁")
+        refused(Sub() panel.atsDataLocation.Text = String.Empty, Sub() panel.atsDataLocation.Text = _folder)
+        refused(Sub() panel.atsATable.Text = String.Empty, Sub() panel.atsATable.Text = "goods")
+        refused(Sub() panel.tvShopTypeSelect.Nodes("12").Checked = False, Sub() panel.tvShopTypeSelect.Nodes("12").Checked = True)
+        refused(Sub() panel.atsNyp.Checked = True, Sub() panel.atsNyp.Checked = False)
+        refused(Sub() panel.atsNyhm.Checked = True, Sub() panel.atsNyhm.Checked = False)
+        refused(Sub() AppUtilities.ApplicationTitle = String.Empty, Sub() AppUtilities.ApplicationTitle = licence)
+
+        ClickOnItsTab(panel.SetButton1)
+        Assert.True(Runing.Tasks.ContainsKey("任务丁"))
+    End Sub
+
+    <Fact>
+    Public Sub DeletingTheSelectedTaskRemovesItAndItsFiles()
+        Dim panel As OptionsPanel = OpenPanel()
+        FillTask(panel, "任务丙")
+        ClickOnItsTab(panel.SetButton1)
+        ' The file the save writes (which the stand-in keeps from being written), and the list of
+        ' the items its runs finished beside it.
+        Dim taskFile As String = Path.Combine(_folder, "任务丙.task")
+        Dim doneFile As String = Path.Combine(_folder, "任务丙" & StringTable.GetString(305093687))
+        File.WriteAllText(taskFile, "task")
+        File.WriteAllText(doneFile, "101")
+        Runing.Tasks("任务丙").SetTaskFileName(taskFile)
+
+        ShowItsTab(panel.TaskGrid)
+        panel.TaskGrid.CurrentCell = panel.TaskGrid.Rows(0).Cells(0)
+        _messages = DismissMessageBoxes("OK")
+        ClickOnItsTab(panel.FourthButton)
+        Assert.True(PumpUntil(Function() Not Runing.Tasks.ContainsKey("任务丙")), String.Join("|", _messages))
+        Assert.Empty(Runing.GetTaskListGrid().Rows)
+        Assert.Empty(panel.TaskGrid.Rows)
+        Assert.False(File.Exists(taskFile))
+        Assert.False(File.Exists(doneFile))
+    End Sub
+End Class
