@@ -1,0 +1,68 @@
+''' <summary>The settings panel's rules that the task editor rests on.</summary>
+Public Class PanelTests
+    Implements IDisposable
+
+    Private _server As SignInServer
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        CloseWindows()
+        If _server IsNot Nothing Then _server.Stop()
+    End Sub
+
+    ''' <summary>Signs in at the level the sign-in stand-in answers and opens 参数设置.</summary>
+    Private Function OpenPanelAtLevel(ByVal level As String) As OptionsPanel
+        _server = StartSignInServer(level)
+        SignIn("demo", "demo")
+        Assert.True(PumpUntil(Function() OpenForm(Of Form1)() IsNot Nothing))
+        Runing.SetTaskManageGroup(Nothing)
+        Runing.GetTaskManageButton().PerformClick()
+        Return Runing.GetTaskManageGroup()
+    End Function
+
+    Private Shared Function CategoryTree(ByVal panel As OptionsPanel) As TreeView
+        Dim tree As TreeView = panel.GetFirstTreeView
+        tree.Nodes.Clear()
+        Dim clothes As TreeNode = tree.Nodes.Add("16", "女装")
+        clothes.Nodes.Add("1601", "连衣裙")
+        clothes.Nodes.Add("1602", "半身裙")
+        tree.Nodes.Add("30", "男装")
+        Return tree
+    End Function
+
+    <Fact>
+    Public Sub ARangesUpperValueNeverStaysBelowItsLower()
+        Dim panel As OptionsPanel = OpenPanelAtLevel("0")
+        panel.GetFourthCheckBox2.Checked = True
+        panel.NumericUpDownThird.Value = 5
+        panel.NumericUpDownFourth.Value = 10
+        Assert.Equal(10D, panel.NumericUpDownThird.Value)
+        panel.NumericUpDownThird.Value = 4
+        Assert.Equal(4D, panel.NumericUpDownFourth.Value)
+    End Sub
+
+    <Fact>
+    Public Sub AtTheFreeLevelOnlyOneCategoryStaysChecked()
+        Dim tree As TreeView = CategoryTree(OpenPanelAtLevel("0"))
+        tree.Nodes("16").Nodes("1601").Checked = True
+        tree.Nodes("30").Checked = True
+        Dim checkedNodes As New List(Of String)
+        For Each node As TreeNode In tree.Nodes
+            If node.Checked Then checkedNodes.Add(node.Name)
+            checkedNodes.AddRange(node.Nodes.Cast(Of TreeNode)().Where(Function(n) n.Checked).Select(Function(n) n.Name))
+        Next
+        Assert.Equal({"30"}, checkedNodes)
+    End Sub
+
+    <Fact>
+    Public Sub AtAPaidLevelCheckingCascadesThroughTheCategoryTree()
+        Dim tree As TreeView = CategoryTree(OpenPanelAtLevel("1"))
+        Dim clothes As TreeNode = tree.Nodes("16")
+        clothes.Checked = True
+        Assert.True(clothes.Nodes.Cast(Of TreeNode)().All(Function(n) n.Checked))
+        clothes.Nodes("1602").Checked = False
+        Assert.False(clothes.Checked)
+        Assert.True(clothes.Nodes("1601").Checked)
+        clothes.Nodes("1602").Checked = True
+        Assert.True(clothes.Checked)
+    End Sub
+End Class
