@@ -52,7 +52,7 @@ Partial Public Module Runing
             AddHandler .SecondTextBox.KeyDown, AddressOf AddListItemOnEnter
             AddHandler .SetButton7.Click, AddressOf ExportListToFile
             AddHandler .SecondButton.Click, AddressOf LoadListFromFile
-            AddHandler .SetDataGridView1.KeyDown, AddressOf DeleteSelectedItemsOnKey
+            AddHandler .ListView1.KeyDown, AddressOf DeleteSelectedItemsOnKey
             AddHandler .ButtonSlot4.Click, AddressOf ShowListTab
             AddHandler .SetButton3.Click, AddressOf SaveTextFile
             AddHandler .SetButton22.Click, AddressOf OpenTextFile
