@@ -6,182 +6,18 @@ Partial Public Module Runing
 
         ''' <summary>
         ''' Serializes the current field values of this profile into an UpRules document and writes
-        ''' it to Collect\UpRules as "&lt;Caption&gt;.UpRules". Every field added here must also be
-        ''' added to BuildRuleNode so both outputs stay identical.
+        ''' it to Collect\UpRules as "&lt;Caption&gt;.UpRules". The document's element is the one
+        ''' BuildRuleNode builds.
         ''' </summary>
         Public Sub SaveRules()
             Dim xmlDoc As New XmlDocument
             Dim fileName As String
-            Dim rootNode As XmlNode
-            Dim xmlElem As XmlElement
             Dim declaration As XmlDeclaration
             '创建类型声明节点  
             declaration = xmlDoc.CreateXmlDeclaration("1.0", String.Empty, String.Empty)
             declaration.Encoding = "utf-8"
             '创建根节点  
-            rootNode = xmlDoc.CreateNode(XmlNodeType.Element, "UpRules", String.Empty)
-
-            xmlElem = xmlDoc.CreateElement("名称")
-            xmlElem.InnerText = Caption
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("dedecms")
-            xmlElem.InnerText = Database
-            rootNode.AppendChild(xmlElem)
-            xmlElem = xmlDoc.CreateElement("淘宝Appkey")
-            xmlElem.InnerText = Appkey
-            rootNode.AppendChild(xmlElem)
-            xmlElem = xmlDoc.CreateElement("淘宝AppSecret")
-            xmlElem.InnerText = AppSecret
-            rootNode.AppendChild(xmlElem)
-
-            ' PID is left out entirely when Pid is Nothing, and the reader then leaves Pid unset.
-            ' An empty string still writes an empty element.
-            If Pid IsNot Nothing Then
-                xmlElem = xmlDoc.CreateElement("PID")
-                xmlElem.InnerText = Pid
-                rootNode.AppendChild(xmlElem)
-            End If
-
-
-            xmlElem = xmlDoc.CreateElement("IsTDJPid")
-            ' Flags are stored as True or False, which the reader's conversion accepts as well as
-            ' numbers.
-            xmlElem.InnerText = IsTDJPid
-            rootNode.AppendChild(xmlElem)
-            xmlElem = xmlDoc.CreateElement("LitPicName")
-            xmlElem.InnerText = LitPicName
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("KeyLinkName")
-            xmlElem.InnerText = KeyLinkName
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("TagName")
-            xmlElem.InnerText = TagName
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("PicZoomName")
-            xmlElem.InnerText = PicZoomName
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("WaterMarkName")
-            xmlElem.InnerText = WaterMarkName
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("LikeNum")
-            xmlElem.InnerText = LikeNum
-            rootNode.AppendChild(xmlElem)
-            xmlElem = xmlDoc.CreateElement("PseTitle")
-            xmlElem.InnerText = PseTitle
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("PseBody")
-            xmlElem.InnerText = PseBody
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("BodyName")
-            xmlElem.InnerText = BodyName
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("Click")
-            xmlElem.InnerText = Click
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("Source")
-            xmlElem.InnerText = Source
-            rootNode.AppendChild(xmlElem)
-            xmlElem = xmlDoc.CreateElement("Arcrank")
-            xmlElem.InnerText = Arcrank
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("MediasDir")
-            xmlElem.InnerText = MediasDir
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("AddonSavetype")
-            xmlElem.InnerText = AddonSavetype
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("Typeid")
-            xmlElem.InnerText = Typeid
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("TypeName")
-            xmlElem.InnerText = TypeName
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("TypeName2")
-            xmlElem.InnerText = TypeName2
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("Typeid2")
-            xmlElem.InnerText = Typeid2
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("ChannelTypeid")
-            xmlElem.InnerText = ChannelTypeid
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("ChannelTypeid2")
-            xmlElem.InnerText = ChannelTypeid2
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("AddTable")
-            xmlElem.InnerText = AddTable
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("AddTable2")
-            xmlElem.InnerText = AddTable2
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("UpToFtp")
-            xmlElem.InnerText = UpToFtp
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("FtpServer")
-            xmlElem.InnerText = FtpServer
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("FtpUser")
-            xmlElem.InnerText = FtpUser
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("FtpPwd")
-            xmlElem.InnerText = FtpPwd
-            rootNode.AppendChild(xmlElem)
-
-            ' The element name is part of the saved format. Renaming it means existing rule files
-            ' no longer match.
-            xmlElem = xmlDoc.CreateElement("FtpPoint")
-            xmlElem.InnerText = FtpPoint
-            rootNode.AppendChild(xmlElem)
-
-            xmlElem = xmlDoc.CreateElement("FtpAddress")
-            xmlElem.InnerText = FtpAddress
-            rootNode.AppendChild(xmlElem)
-
-            ' SpecialVersionNum is written only for values above zero. Zero or a negative value
-            ' leaves the element out, and the reader then keeps 0.
-            If SpecialVersionNum > 0 Then
-                xmlElem = xmlDoc.CreateElement("SpecialVersionNum")
-                xmlElem.InnerText = SpecialVersionNum
-                rootNode.AppendChild(xmlElem)
-            End If
-
-            ' ItemTable is left out while it is Nothing, which the task editor reads as template mode.
-            If ItemTable IsNot Nothing Then
-                xmlElem = xmlDoc.CreateElement("ItemTable")
-                xmlElem.InnerText = ItemTable
-                rootNode.AppendChild(xmlElem)
-            End If
-
-            xmlElem = xmlDoc.CreateElement("IsValid")
-            xmlElem.InnerText = IsValid
-            rootNode.AppendChild(xmlElem)
-
-
-            xmlDoc.AppendChild(rootNode)
+            xmlDoc.AppendChild(BuildRuleNode(xmlDoc))
 
             ' The rule name becomes the file name. For example, "abc" gives "abc.UpRules", so two
             ' profiles with the same name share one file.
@@ -213,9 +49,9 @@ Partial Public Module Runing
         End Sub
 
         ''' <summary>
-        ''' Builds the same UpRules element as SaveRules inside the caller's document, with the same
-        ''' order and the same optional elements. The node is created by that document but not
-        ''' attached, so the caller must append it.
+        ''' Builds the UpRules element that SaveRules, the task files and the result files hold,
+        ''' inside the caller's document. The node is created by that document but not attached, so
+        ''' the caller must append it.
         ''' </summary>
         Public Function BuildRuleNode(ByVal e As XmlDocument) As XmlNode
             Dim xmlDoc As XmlDocument = e
@@ -240,7 +76,7 @@ Partial Public Module Runing
             xmlElem.InnerText = AppSecret
             rootNode.AppendChild(xmlElem)
 
-            ' Same rule as in SaveRules: the element is omitted only for Nothing.
+            ' The element is omitted only for Nothing, and the reader then leaves Pid unset.
             If Pid IsNot Nothing Then
                 xmlElem = xmlDoc.CreateElement("PID")
                 xmlElem.InnerText = Pid
@@ -361,7 +197,7 @@ Partial Public Module Runing
             xmlElem.InnerText = FtpAddress
             rootNode.AppendChild(xmlElem)
 
-            ' Same rule as in SaveRules: the element appears only for values above zero.
+            ' The element appears only for values above zero; without it the reader keeps 0.
             If SpecialVersionNum > 0 Then
                 xmlElem = xmlDoc.CreateElement("SpecialVersionNum")
                 xmlElem.InnerText = SpecialVersionNum
