@@ -129,10 +129,10 @@ Partial Public Module Runing
             ' A non-empty errorText is reported as a missing table. Binding still goes ahead
             ' afterwards.
             Dim moduleTable As DataTable = AppUtilities.QueryTable(info.ConnStr, "Select Top 1 * from [" & info.TablePrefix & "collectpara]", errorText)
-            If errorText.Length > 0 Then MessageBox.Show("数据库中找不到模块存放表！", "错误提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            If errorText.Length > 0 Then GetMainForm().BeginInvoke(New UiCallback(AddressOf ShowMissingTable), "数据库中找不到模块存放表！")
 
             Dim proxyTable As DataTable = AppUtilities.QueryTable(info.ConnStr, "Select Top 1 * from [" & info.TablePrefix & "collectpara]", errorText)
-            If errorText.Length > 0 Then MessageBox.Show("数据库中找不到代理服务器存放表！", "错误提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            If errorText.Length > 0 Then GetMainForm().BeginInvoke(New UiCallback(AddressOf ShowMissingTable), "数据库中找不到代理服务器存放表！")
 
             ' BeginInvoke queues the bind without waiting, and the worker ends right after.
             GetMainForm().BeginInvoke(New FillTablesDelegate(AddressOf BindFourTables), configTable, categoryTable, moduleTable, proxyTable)
@@ -142,11 +142,15 @@ Partial Public Module Runing
 
             Dim errorText As String = String.Empty
             Dim databaseTable As DataTable = AppUtilities.QueryTable(info.ConnStr, "Select Top 1 * from [" & info.TablePrefix & "collectpara]", errorText)
-            If errorText.Length > 0 Then MessageBox.Show("数据库中找不到模块存放表！", "错误提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            If errorText.Length > 0 Then GetMainForm().BeginInvoke(New UiCallback(AddressOf ShowMissingTable), "数据库中找不到模块存放表！")
 
             GetMainForm().BeginInvoke(New FillTwoTablesDelegate(AddressOf BindTwoTables), collectTable, databaseTable)
         End If
 
+    End Sub
+
+    Private Sub ShowMissingTable(ByVal text As String)
+        MessageBox.Show(text, "错误提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
     End Sub
 
     Private Sub BindTwoTables(ByVal collectTable As DataTable, ByVal databaseTable As DataTable)

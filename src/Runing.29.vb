@@ -107,7 +107,7 @@ Partial Public Module Runing
 
 #Region "线程开始按钮事件"
 
-    Private Sub OnOptionCheckedChanged(ByVal e As Object, ByVal s As System.EventArgs)
+    Private Sub OnOptionCheckedChanged(ByVal e As Object, ByVal s As System.EventArgs) Handles UploadAfterCollectCheckBox.CheckedChanged
         OptionEnabled = GetUploadAfterCollectCheckBox().Checked
     End Sub
 

@@ -265,8 +265,8 @@ Partial Public Module Runing
                     .ComboSlot1.SelectedIndex = 0
                 End If
             End If
-            If System.IO.File.Exists(Application.StartupPath & "\config.txt") Then
-                Dim configstr As String = System.IO.File.ReadAllText(Application.StartupPath & "\config.txt")
+            If System.IO.File.Exists(Application.StartupPath & "\config\辅助词库.ini") Then
+                Dim configstr As String = System.IO.File.ReadAllText(Application.StartupPath & "\config\辅助词库.ini")
                 .GetSeventhTextBox.Text = configstr
             End If
 

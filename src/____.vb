@@ -1,12 +1,12 @@
 Partial Public Class 修改密码
     Public Client As MyClient
     Public Pwd As String = String.Empty
-    Private Sub Reset(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+    Private Sub Reset(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         TextBox1.Text = String.Empty
         TextBox2.Text = String.Empty
         TextBox3.Text = String.Empty
     End Sub
-    Private Sub BtnOK(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+    Private Sub BtnOK(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         If Client IsNot Nothing Then
             If Client.IsConnected = False Then
                 If Client.Connet() = False Then

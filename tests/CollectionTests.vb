@@ -12,6 +12,15 @@ Public Class CollectionTests
     End Sub
 
     <Fact>
+    Public Sub Unticking查重TurnsPublishingOff()
+        StartMainWindow()
+        Runing.GetUploadAfterCollectCheckBox().Checked = False
+        Assert.False(Runing.OptionEnabled)
+        Runing.GetUploadAfterCollectCheckBox().Checked = True
+        Assert.True(Runing.OptionEnabled)
+    End Sub
+
+    <Fact>
     Public Sub AnApiTaskCollectsTheSearchedItemsItHasNotCollectedBefore()
         ' The open platform's gateway on this machine answers one page of the item search.
         Runing.AppKey = ServeOnce(Encoding.UTF8.GetBytes("{""taobaoke_items_get_response"":{""taobaoke_items"":{""taobaoke_item"":[" &

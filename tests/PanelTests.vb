@@ -65,4 +65,35 @@ Public Class PanelTests
         clothes.Nodes("1602").Checked = True
         Assert.True(clothes.Checked)
     End Sub
+
+    <Fact>
+    Public Sub WordsSavedIn分词字库AreInTheBoxAfterARestart()
+        ' The program's output ships this file; the test runner's folder is given it.
+        Dim wordFile As String = IO.Path.Combine(Application.StartupPath, "config", "辅助词库.ini")
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(wordFile))
+        IO.File.WriteAllText(wordFile, String.Empty)
+        Try
+            Dim panel As OptionsPanel = OpenPanelAtLevel("0")
+            DismissMessageBoxes()
+            panel.GetSeventhTextBox.Text = "的了"
+            ClickOnItsTab(panel.saveSpecialFilterButton)
+            CloseWindows()
+            _server.Stop()
+            Assert.Equal("的了", OpenPanelAtLevel("0").GetSeventhTextBox.Text)
+            Assert.Equal("的了".ToCharArray(), Runing._unsafeChars)
+        Finally
+            IO.Directory.Delete(IO.Path.GetDirectoryName(wordFile), True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AMissingTableOfTheChosenDatabaseIsReportedOnTheWindowsThread()
+        StartMainWindow()
+        Dim database As Runing.ApplicationData.DataBaseInfo = DatabaseTests.TestDatabase()
+        Runing.AppData.GetDataBaseInfos()(database.Caption) = database
+        Dim messages As List(Of String) = DismissMessageBoxes()
+        Runing.GetTaskManageButton().PerformClick()
+        Assert.True(PumpUntil(Function() messages.Count = 1))
+        Assert.Equal(0, BoxesOffThisThread)
+    End Sub
 End Class

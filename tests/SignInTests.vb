@@ -42,14 +42,32 @@ Public Class SignInTests
         dialog.TextBox1.Text = "wrong"
         dialog.TextBox2.Text = "secret"
         dialog.TextBox3.Text = "secret"
-        dialog.Button1.PerformClick()
+        ' Button2 is the one labelled 确认.
+        dialog.Button2.PerformClick()
         Assert.True(PumpUntil(Function() messages.Count = 1))
         Assert.Equal("demo", Split(AppUtilities.ServerName, vbTab)(1))
 
         dialog.TextBox1.Text = "demo"
-        dialog.Button1.PerformClick()
+        dialog.Button2.PerformClick()
         Assert.True(PumpUntil(Function() dialog.IsDisposed))
         Assert.Equal("secret", Split(AppUtilities.ServerName, vbTab)(1))
+    End Sub
+
+    <Fact>
+    Public Sub TheSettingsSavedOnExitAreReadAtTheNextStart()
+        Dim settings As 淘客采集大师.My.MySettings = 淘客采集大师.My.MySettings.Default
+        ' A first start: no settings file yet (Mono keeps it in a folder named after the program),
+        ' so every setting is its default when the program saves them on exit.
+        For Each file As String In IO.Directory.GetFiles(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "user.config", IO.SearchOption.AllDirectories)
+            If IO.Path.GetFileName(IO.Path.GetDirectoryName(file)).StartsWith(AppDomain.CurrentDomain.FriendlyName & "_") Then IO.File.Delete(file)
+        Next
+        settings.Reload()
+        ' A sign-in without 记住密码.
+        settings.AutoLogin = String.Empty
+        settings.Save()
+        settings.Reload()
+        Assert.Equal("127.0.0.1", settings.ServerAddress)
+        Assert.Equal(8700, settings.ServerPort)
     End Sub
 
     <Fact>

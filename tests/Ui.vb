@@ -18,6 +18,8 @@ Public Module Ui
     Private ReadOnly _messages As New List(Of String)
     <ThreadStatic> Private _dismisser As Timer
     Private _answer As String
+    ''' <summary>How many of the closed message boxes another thread had opened.</summary>
+    Public BoxesOffThisThread As Integer
 
     ''' <summary>
     ''' From now on closes every message box that this thread opens (or clicks its button whose text
@@ -25,12 +27,14 @@ Public Module Ui
     ''' </summary>
     Public Function DismissMessageBoxes(Optional ByVal answer As String = Nothing) As List(Of String)
         _messages.Clear()
+        BoxesOffThisThread = 0
         _answer = answer
         If _dismisser IsNot Nothing Then Return _messages
         _dismisser = New Timer With {.Interval = 50}
         AddHandler _dismisser.Tick, Sub()
                                         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
                                             If f.GetType().Name.Contains("MessageBox") Then
+                                                If f.InvokeRequired Then BoxesOffThisThread += 1
                                                 _messages.Add(String.Join(" ", f.Controls.Cast(Of Control)().Select(Function(c) c.Text)) & f.Text)
                                                 Dim button As Button = f.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Text = _answer)
                                                 If button IsNot Nothing Then button.PerformClick() Else f.Close()
