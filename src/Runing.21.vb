@@ -942,6 +942,7 @@ Partial Public Module Runing
                 ' otherwise.
                 .SetDataLocation(GetTaskManageGroup().atsDataLocation.Text)
                 .SetExecute(True)
+                .SetEveryDay(GetTaskManageGroup().EveryDayCheckBox.Checked)
                 .SetPicLocation(CStr(IIf(GetTaskManageGroup().atsNyp.Checked, GetTaskManageGroup().atsNyplj.Text, String.Empty)))
                 .SetUploadRules(ruleGroup)
             End With

@@ -101,7 +101,7 @@ Partial Public Module Runing
                 End If
             End If
         End If
-        ' Only a new name gets a node under "标签"; an existing entry keeps its node and its old
+        ' Only a new name gets a node under "运营商标签"; an existing entry keeps its node and its old
         ' tooltip.
         If Not tag.ExtraFields.ContainsKey(fenge.Name) Then
             tag.ExtraFields.Add(fenge.Name, fenge)
@@ -109,7 +109,7 @@ Partial Public Module Runing
             Dim treenode As New System.Windows.Forms.TreeNode(fenge.Name)
             treenode.Name = fenge.Name
             treenode.ToolTipText = fenge.Caption2
-            current.GetTreeView1().Nodes("标签").Nodes.Add(treenode)
+            current.GetTreeView1().Nodes("运营商标签").Nodes.Add(treenode)
             current.GetTreeView1().ExpandAll()
         End If
         current = Nothing
@@ -268,7 +268,7 @@ Partial Public Module Runing
             Dim yuming As String = tag.Category
             ' A category not found in the database list leaves the combo box selection unchanged.
             If AppData.GetDataBaseInfos().ContainsKey(yuming) Then
-                GetTaskManageGroup().ComboBoxSecond().SelectedItem = AppData.GetDataBaseInfos()(yuming)
+                GetTaskManageGroup().ComboBoxSecond().SelectedItem = New KeyValuePair(Of String, ApplicationData.DataBaseInfo)(yuming, AppData.GetDataBaseInfos()(yuming))
             End If
             GetTaskManageGroup().GetTextBox1().Text = tag.TemplateName
             GetTaskManageGroup().GetTreeView1().Tag = tag

@@ -172,7 +172,7 @@ Partial Public Module Runing
             For Each aa As KeyValuePair(Of String, ApplicationData.ConnectionEntry) In AppData.GetFilters()
                 .ComboSlot8.Items.Add(aa)
             Next
-            .ComboSlot8.DisplayMember = "Label"
+            .ComboSlot8.DisplayMember = "Key"
             If AppData.GetFilters.Count > 0 Then
                 .ComboSlot8.SelectedIndex = 0
             End If
@@ -180,8 +180,8 @@ Partial Public Module Runing
                 .ComboSlot3.Items.Add(kvp)
                 .SetComboBox2.Items.Add(kvp)
             Next
-            .ComboSlot3.DisplayMember = "Label"
-            .SetComboBox2.DisplayMember = "Label"
+            .ComboSlot3.DisplayMember = "Key"
+            .SetComboBox2.DisplayMember = "Key"
             If AppData.GetCategories.Count > 0 Then
                 .ComboSlot3.SelectedIndex = 0
             End If
@@ -191,7 +191,7 @@ Partial Public Module Runing
             For Each kvp As KeyValuePair(Of String, ApplicationData.Category) In AppData.GetShopCategories()
                 .ComboSlot4.Items.Add(kvp)
             Next
-            .ComboSlot4.DisplayMember = "Label"
+            .ComboSlot4.DisplayMember = "Key"
             If AppData.GetShopCategories.Count > 0 Then
                 .ComboSlot4.SelectedIndex = 0
             End If
@@ -199,8 +199,8 @@ Partial Public Module Runing
                 .SetComboBox3.Items.Add(kvp)
                 .ComboSlot5.Items.Add(kvp)
             Next
-            .SetComboBox3.DisplayMember = "Label"
-            .ComboSlot5.DisplayMember = "Label"
+            .SetComboBox3.DisplayMember = "Key"
+            .ComboSlot5.DisplayMember = "Key"
             If AppData.GetSites.Count > 0 Then
                 .SetComboBox3.SelectedIndex = 0
             End If
@@ -212,9 +212,9 @@ Partial Public Module Runing
                 .ComboSlot7.Items.Add(kvp)
                 .ComboBoxSecond.Items.Add(kvp)
             Next
-            .FirstComboBox.DisplayMember = "Label"
-            .ComboSlot7.DisplayMember = "Label"
-            .ComboBoxSecond.DisplayMember = "Label"
+            .FirstComboBox.DisplayMember = "Key"
+            .ComboSlot7.DisplayMember = "Key"
+            .ComboBoxSecond.DisplayMember = "Key"
             If AppData.GetDataBaseInfos.Count > 0 Then
                 .FirstComboBox.SelectedIndex = 0
             End If
@@ -227,12 +227,12 @@ Partial Public Module Runing
             .ComboSlot6.Items.AddRange(New String() {"标题敏感词", "内容敏感词"})
 
             .ComboSlot6.SelectedIndex = 0
-            .SetComboBox1.DisplayMember = "Label"
-            .OptionComboBox.DisplayMember = "Label"
-            .RuleComboBox.DisplayMember = "Label"
-            .SetFirstComboBox2.DisplayMember = "Label"
-            .GetSecondComboBox.DisplayMember = "Label"
-            .GetThirdComboBox.DisplayMember = "Label"
+            .SetComboBox1.DisplayMember = "Key"
+            .OptionComboBox.DisplayMember = "Key"
+            .RuleComboBox.DisplayMember = "Key"
+            .SetFirstComboBox2.DisplayMember = "Key"
+            .GetSecondComboBox.DisplayMember = "Key"
+            .GetThirdComboBox.DisplayMember = "Key"
             ' These three bindings form a loop. Text typed into any of SetComboBox3,
             ' GetFirstTextBox or MirrorTextBox is carried to the other two. The same holds for the
             ' SetComboBox2 group below.

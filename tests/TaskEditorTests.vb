@@ -121,6 +121,7 @@ Public Class TaskEditorTests
         panel.atsNyplj.Text = "pics"
         panel.atsNyhm.Checked = True
         panel.atsNyhl.Items.Add("08:30")
+        panel.EveryDayCheckBox.Checked = True
         ClickOnItsTab(panel.SetButton1)
         Assert.True(Runing.Tasks.ContainsKey("任务乙"))
 
@@ -133,6 +134,7 @@ Public Class TaskEditorTests
         panel.atsNyplj.Text = String.Empty
         panel.atsNyhm.Checked = False
         panel.atsNyhl.Items.Clear()
+        panel.EveryDayCheckBox.Checked = False
         panel.atsNdlTaobaoCategory.Checked = True
         ShowItsTab(panel.TaskGrid)
         panel.TaskGrid.CurrentCell = panel.TaskGrid.Rows(0).Cells(0)
@@ -147,6 +149,7 @@ Public Class TaskEditorTests
         Assert.Equal("pics", panel.atsNyplj.Text)
         Assert.True(panel.atsNyhm.Checked)
         Assert.Equal({"08:30:00"}, panel.atsNyhl.Items.Cast(Of Object)().Select(Function(i) i.ToString()))
+        Assert.True(panel.EveryDayCheckBox.Checked)
     End Sub
 
     <Fact>
@@ -196,5 +199,34 @@ Public Class TaskEditorTests
         Assert.Empty(panel.TaskGrid.Rows)
         Assert.False(File.Exists(taskFile))
         Assert.False(File.Exists(doneFile))
+    End Sub
+
+    <Fact>
+    Public Sub TheDatabaseListsShowTheProfileNamesAndDeletingRemovesTheChosenProfile()
+        Dim panel As OptionsPanel = OpenPanel()
+        Assert.Equal("测试库", panel.配置_数据库窗体_删除器.Text)
+        Assert.Equal("测试库", panel.ComboBoxSecond.Text)
+        _messages = DismissMessageBoxes("OK")
+        ClickOnItsTab(panel.RemoveDatabaseButton)
+        Assert.True(PumpUntil(Function() Not Runing.AppData.GetDataBaseInfos().ContainsKey("测试库")))
+        Assert.Empty(panel.配置_数据库窗体_删除器.Items)
+    End Sub
+
+    <Fact>
+    Public Sub AnAdvancedUploadProjectSavedAndOpenedAgainKeepsItsDatabase()
+        Dim panel As OptionsPanel = OpenPanel()
+        Dim project As New Runing.SourceCatalog("方案" & Guid.NewGuid().ToString("N"))
+        panel.GetTreeView1().Tag = project
+        panel.GetTextBox1().Text = project.TemplateName
+        ClickOnItsTab(panel.GetButton1)
+        Dim projectFile As String = Application.StartupPath & StringTable.GetString(305089906) & project.TemplateName & StringTable.GetString(305089860)
+        Try
+            panel.ComboBoxSecond.SelectedIndex = -1
+            ' What 打开 does with the file the dialog gives it.
+            GetType(Runing).GetMethod("LoadProject", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, {projectFile})
+        Finally
+            File.Delete(projectFile)
+        End Try
+        Assert.Equal("测试库", panel.ComboBoxSecond.Text)
     End Sub
 End Class
