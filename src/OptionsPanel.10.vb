@@ -316,9 +316,9 @@ Partial Public NotInheritable Class OptionsPanel
             Return TaobaoSitePidCollectionPanel
         End Get
     End Property
-    Public ReadOnly Property ApiModelNameComboBox As ComboBox
+    Public ReadOnly Property ApiModelNameComboBox As TextBox
         Get
-            Return ExistingTemplateComboBox
+            Return taobaoSiteKeywordTextBox
         End Get
     End Property
     Public ReadOnly Property SeventhCheckBox As CheckBox
@@ -647,9 +647,9 @@ Partial Public NotInheritable Class OptionsPanel
             Return splitContainer5
         End Get
     End Property
-    Public ReadOnly Property SecondTextBox As ComboBox
+    Public ReadOnly Property SecondTextBox As TextBox
         Get
-            Return ExistingTemplateComboBox
+            Return shopCollectionKeywordTextBox
         End Get
     End Property
     Public ReadOnly Property SecondTreeView As TreeView
@@ -1017,7 +1017,7 @@ Partial Public NotInheritable Class OptionsPanel
     End Property
     Public ReadOnly Property LoadButton As Button
         Get
-            Return 来源确认
+            Return 添加采集列表
         End Get
     End Property
     Public ReadOnly Property ConfirmButton As Button
@@ -1055,7 +1055,7 @@ Partial Public NotInheritable Class OptionsPanel
     End Property
     Public ReadOnly Property atsNyplj As TextBox
         Get
-            Return TagTextBox
+            Return _imageSaveTextBox
         End Get
     End Property
     Public ReadOnly Property atsDataLocation As TextBox
@@ -1252,12 +1252,12 @@ Partial Public NotInheritable Class OptionsPanel
     End Property
     Public ReadOnly Property atsNumSdHt As NumericUpDown
         Get
-            Return FavoriteCountUpperNumericUpDown
+            Return ClickCountUpperNumericUpDown
         End Get
     End Property
     Public ReadOnly Property atsNumSlateDr As NumericUpDown
         Get
-            Return DelayUpDown
+            Return ClickCountLowerNumericUpDown
         End Get
     End Property
     Public ReadOnly Property NumericSlot3 As NumericUpDown
@@ -1267,7 +1267,7 @@ Partial Public NotInheritable Class OptionsPanel
     End Property
     Public ReadOnly Property atsNusHeadReplace As NumericUpDown
         Get
-            Return ClickCountUpperNumericUpDown
+            Return FavoriteCountUpperNumericUpDown
         End Get
     End Property
     Public ReadOnly Property NumericSlot4 As NumericUpDown
@@ -1277,7 +1277,7 @@ Partial Public NotInheritable Class OptionsPanel
     End Property
     Public ReadOnly Property atsNudTagName As NumericUpDown
         Get
-            Return ClickCountLowerNumericUpDown
+            Return DelayUpDown
         End Get
     End Property
     Public ReadOnly Property CheckSlot8 As CheckBox
@@ -1427,7 +1427,7 @@ Partial Public NotInheritable Class OptionsPanel
     End Property
     Public ReadOnly Property CategoryTextBox As TextBox
         Get
-            Return PidTextBox
+            Return atsATable
         End Get
     End Property
     Public ReadOnly Property SubclassCheckBox As CheckBox
@@ -1457,7 +1457,7 @@ Partial Public NotInheritable Class OptionsPanel
     End Property
     Public ReadOnly Property TextSlot6 As TextBox
         Get
-            Return atsATable
+            Return ArticleSourceTextBox
         End Get
     End Property
     Public ReadOnly Property DescriptionCheckBox As CheckBox
@@ -1651,7 +1651,7 @@ Partial Public NotInheritable Class OptionsPanel
     End Property
     Public ReadOnly Property atsCombinationName As TextBox
         Get
-            Return textBox3
+            Return _taskNameTextBox
         End Get
     End Property
     Public ReadOnly Property SetButton1 As Button
@@ -1806,17 +1806,17 @@ Partial Public NotInheritable Class OptionsPanel
     Public WithEvents ButtonSlot8 As Button = New Button
     Public ReadOnly Property ComboSlot8 As ComboBox
         Get
-            Return 授权IP
+            Return ExistingTemplateComboBox
         End Get
     End Property
     Public ReadOnly Property atsBusiness As ComboBox
         Get
-            Return 授权IP
+            Return ExistingTemplateComboBox
         End Get
     End Property
     Public ReadOnly Property SetTextBox12 As TextBox
         Get
-            Return 添加标题
+            Return _contentTemplateNameTextBox
         End Get
     End Property
 #End Region
@@ -1839,7 +1839,7 @@ Partial Public NotInheritable Class OptionsPanel
     End Property
     Public ReadOnly Property TabControl2 As TabControl
         Get
-            Return _mainTabControl
+            Return MainTabs
         End Get
     End Property
     Public ReadOnly Property TabControl4 As TabControl
@@ -2419,7 +2419,7 @@ Partial Public NotInheritable Class OptionsPanel
     End Property
     Public ReadOnly Property GetSourceTreeView As TreeView
         Get
-            Return pendingImportDataTreeView
+            Return loopStorageTreeView
         End Get
     End Property
     Public ReadOnly Property atsOtherAPI As TreeView
@@ -2459,12 +2459,12 @@ Partial Public NotInheritable Class OptionsPanel
     End Property
     Public ReadOnly Property GetFieldTree As TreeView
         Get
-            Return loopStorageTreeView
+            Return myDatabaseTreeView
         End Get
     End Property
     Public ReadOnly Property TargetTreeView As TreeView
         Get
-            Return loopStorageTreeView
+            Return myDatabaseTreeView
         End Get
     End Property
     Public ReadOnly Property DatabaseTree As TreeView

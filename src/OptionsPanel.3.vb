@@ -59,7 +59,7 @@ Partial Public NotInheritable Class OptionsPanel
             ' The entry is split at the first separator only. The text after it may contain
             ' further separators, and the +1 assumes the separator is one character long.
             Me.SetSecondTextBox2.Text = 数据.Substring(0, 分隔符号)
-            Me.TextBoxSecond.Text = 数据.Substring(分隔符号 + 1)
+            Me.helpDescriptionLabel.Text = 数据.Substring(分隔符号 + 1)
         End If
     End Sub
 
@@ -334,7 +334,7 @@ Partial Public NotInheritable Class OptionsPanel
 
     Private Sub PickFolderForText(ByVal sender As Object, ByVal e As EventArgs)
         If FolderDialog.ShowDialog = DialogResult.OK Then
-            TagTextBox.Text = FolderDialog.SelectedPath
+            _imageSaveTextBox.Text = FolderDialog.SelectedPath
         End If
     End Sub
 
@@ -362,8 +362,8 @@ Partial Public NotInheritable Class OptionsPanel
     End Sub
 
     Private Sub ToggleRangeControls(ByVal sender As Object, ByVal e As EventArgs)
-        PriorityUpDown.Enabled = CompressCheckBox.Checked
-        RetryUpDown.Enabled = CompressCheckBox.Checked
+        PriorityUpDown.Enabled = ViewListRadio.Checked
+        RetryUpDown.Enabled = ViewListRadio.Checked
     End Sub
 
     Private Sub RaiseLowerToUpper(ByVal sender As Object, ByVal e As EventArgs)
@@ -383,8 +383,8 @@ Partial Public NotInheritable Class OptionsPanel
     End Sub
 
     Private Sub ToggleRangeInputs(ByVal sender As Object, ByVal e As EventArgs)
-        MaxLimitUpDown.Enabled = ViewListRadio.Checked
-        LimitUpDown.Enabled = ViewListRadio.Checked
+        MaxLimitUpDown.Enabled = CompressCheckBox.Checked
+        LimitUpDown.Enabled = CompressCheckBox.Checked
     End Sub
 
     Private Sub EnableTextWithCheckbox(ByVal sender As Object, ByVal e As EventArgs)
@@ -392,7 +392,7 @@ Partial Public NotInheritable Class OptionsPanel
     End Sub
 
     Private Sub ToggleSecondRange(ByVal sender As Object, ByVal e As EventArgs)
-        TagTextBox.Enabled = ShowHiddenCheckBox.Checked
+        _imageSaveTextBox.Enabled = ShowHiddenCheckBox.Checked
         TitleTextBox.Enabled = ShowHiddenCheckBox.Checked
     End Sub
 

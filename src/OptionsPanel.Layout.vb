@@ -68,16 +68,6 @@ Partial Public NotInheritable Class OptionsPanel
             Place(FirstTab, pair.Value, 115, moduleRow, 220, 21).DropDownStyle = ComboBoxStyle.DropDownList
             moduleRow += 28
         Next
-        Place(FirstTab, New Label, 480, 23, 60, 18, "授权:")
-        授权IP = Place(FirstTab, 授权IP, 545, 20, 220, 21)
-        ButtonSlot8 = Place(FirstTab, ButtonSlot8, 775, 19, 75, 23, "删除")
-        IP绑定 = Place(FirstTab, IP绑定, 480, 50, 370, 110, "IP绑定")
-        Place(IP绑定, New Label, 8, 23, 60, 18, "标题:")
-        添加标题 = Place(IP绑定, 添加标题, 70, 20, 200, 21)
-        Place(IP绑定, New Label, 8, 51, 60, 18, "IP:")
-        IP = Place(IP绑定, IP, 70, 48, 200, 21)
-        ButtonSlot9 = Place(IP绑定, ButtonSlot9, 70, 76, 75, 23, "保存")
-        ButtonSlot9.Enabled = False
 
         '== 采集设置：采集方式
         CollectionSettingsTabPage.AutoScroll = True
@@ -320,10 +310,10 @@ Partial Public NotInheritable Class OptionsPanel
         BrowseButton = Place(ScheduledCollectionGroupBox, New Button, 310, 134, 100, 25, "生成/添加")
         ShowHiddenCheckBox = Place(CollectionSettingsTabPage, New CheckBox, 490, 366, 150, 20, "下载图片并保存到本地")
         ApplyButton = Place(CollectionSettingsTabPage, New Button, 850, 392, 75, 23, "图片目录")
-        TagTextBox = Place(CollectionSettingsTabPage, New TextBox, 490, 393, 350, 21)
+        _imageSaveTextBox = Place(CollectionSettingsTabPage, New TextBox, 490, 393, 350, 21)
         ResetButton = Place(CollectionSettingsTabPage, New Button, 850, 420, 75, 23, "数据目录")
         TitleTextBox = Place(CollectionSettingsTabPage, New TextBox, 490, 421, 350, 21)
-        TagTextBox.Enabled = False
+        _imageSaveTextBox.Enabled = False
         TitleTextBox.Enabled = False
         reviewCollectionCheckBox = Place(CollectionSettingsTabPage, New CheckBox, 490, 452, 100, 20, "采集评价")
         reviewCollectionPanel = Place(CollectionSettingsTabPage, New Panel, 590, 448, 340, 28)
@@ -416,19 +406,19 @@ Partial Public NotInheritable Class OptionsPanel
         tableLayoutPanel3.ColumnCount = 2
         articleColumnGroupBox = Cell(tableLayoutPanel3, New GroupBox, 0, 0, "文章栏目")
         articleColumnGroupBox.Size = New Size(210, 60)
-        articleColumnRadioButton = Place(articleColumnGroupBox, New RadioButton, 6, 20, 20, 20)
+        articleColumnPanel = Place(articleColumnGroupBox, New Panel, 4, 16, 202, 40)
+        articleColumnRadioButton = Place(articleColumnPanel, New RadioButton, 2, 4, 20, 20)
         articleColumnRadioButton.Checked = True
-        articleColumnPanel = Place(articleColumnGroupBox, New Panel, 28, 16, 176, 28)
-        articleColumnComboBox = Place(articleColumnPanel, New ComboBox, 0, 2, 170, 21)
+        articleColumnComboBox = Place(articleColumnPanel, New ComboBox, 24, 3, 170, 21)
         groupBox15 = Cell(tableLayoutPanel3, New GroupBox, 1, 0, "文章频道模型")
         groupBox15.Size = New Size(210, 60)
         articleChannelModelComboBox = Place(groupBox15, New ComboBox, 6, 20, 195, 21)
         tabPage7 = AddPage(tabControl3, New TabPage, "图集")
         galleryColumnGroupBox = Place(tabPage7, New GroupBox, 4, 4, 210, 60, "图集栏目")
-        galleryColumnRadioButton = Place(galleryColumnGroupBox, New RadioButton, 6, 20, 20, 20)
+        galleryColumnPanel = Place(galleryColumnGroupBox, New Panel, 4, 16, 202, 40)
+        galleryColumnRadioButton = Place(galleryColumnPanel, New RadioButton, 2, 4, 20, 20)
         galleryColumnRadioButton.Checked = True
-        galleryColumnPanel = Place(galleryColumnGroupBox, New Panel, 28, 16, 176, 28)
-        galleryColumnComboBox = Place(galleryColumnPanel, New ComboBox, 0, 2, 170, 21)
+        galleryColumnComboBox = Place(galleryColumnPanel, New ComboBox, 24, 3, 170, 21)
         groupBox14 = Place(tabPage7, New GroupBox, 220, 4, 210, 60, "图集频道模型")
         galleryChannelModelComboBox = Place(groupBox14, New ComboBox, 6, 20, 195, 21)
         captionLabel48 = Place(tabPage7, New Label, 4, 74, 110, 18, "每图集文章数:")
@@ -468,7 +458,6 @@ Partial Public NotInheritable Class OptionsPanel
         CreateFolderRadioButton = Place(FtpSettingsGroupBox, New RadioButton, 130, 156, 120, 20, "按日期建目录")
         UploadFileRadioButton.Checked = True
         FtpTestLoginButton = Place(FtpSettingsGroupBox, New Button, 290, 74, 90, 25, "测试登录")
-        FtpSettingsGroupBox.Enabled = False
 
         '== 任务列表
         _taskManagementGridView = DockIn(_taskListTabPage, New DataGridView, DockStyle.Fill)
@@ -512,7 +501,7 @@ Partial Public NotInheritable Class OptionsPanel
         Dim resizeTarget As Panel = Place(_tabPage3, New Panel, 8, 66, 300, 24)
         _resizeContentImageRadioButton = Place(resizeTarget, New RadioButton, 0, 2, 110, 20, "内容图片")
         _resizeThumbnailRadioButton = Place(resizeTarget, New RadioButton, 120, 2, 110, 20, "缩略图")
-        _resizeContentImageRadioButton.Checked = True
+        _resizeThumbnailRadioButton.Checked = True
         Dim resizeSide As Panel = Place(_tabPage3, New Panel, 8, 92, 300, 24)
         _resizeWidthRadioButton = Place(resizeSide, New RadioButton, 0, 2, 110, 20, "按宽度")
         _resizeHeightRadioButton = Place(resizeSide, New RadioButton, 120, 2, 110, 20, "按高度")
@@ -647,7 +636,7 @@ Partial Public NotInheritable Class OptionsPanel
         HtmlRadioButton = Place(ruleKind, HtmlRadioButton, 85, 2, 70, 20, "HTML")
         TextRadioButton = Place(ruleKind, TextRadioButton, 160, 2, 70, 20, "文本")
         TagListRadioButton.Checked = True
-        UseRules = Place(RulesGroupBox, UseRules, 8, 72, 80, 20, "过滤")
+        UseRules = DockIn(groupBox6, UseRules, DockStyle.Bottom, "过滤", 20)
         FiltercomboBox = Place(RulesGroupBox, FiltercomboBox, 90, 71, 110, 21)
         filterValue = Place(RulesGroupBox, filterValue, 205, 71, 120, 21)
         RuleListView = Place(RulesGroupBox, RuleListView, 8, 96, 390, 48)
@@ -845,8 +834,8 @@ Partial Public NotInheritable Class OptionsPanel
         FailedConversionMenuItem = New ToolStripMenuItem("转换失败")
         ConversionOptionsDropDownButton.DropDownItems.AddRange(New ToolStripItem() {SuccessfulConversionMenuItem, FailedConversionMenuItem})
         displayDropDownButton = New ToolStripDropDownButton("显示")
-        showItemIdMenuItem = New ToolStripMenuItem("显示商品ID") With {.Checked = True}
-        showRawDataMenuItem = New ToolStripMenuItem("显示原始数据")
+        showItemIdMenuItem = New ToolStripMenuItem("显示商品ID")
+        showRawDataMenuItem = New ToolStripMenuItem("显示原始数据") With {.Checked = True}
         displayDropDownButton.DropDownItems.AddRange(New ToolStripItem() {showItemIdMenuItem, showRawDataMenuItem})
         copyDropDownButton = New ToolStripDropDownButton("操作")
         redoMenuItem = New ToolStripMenuItem("重新转换")
@@ -866,7 +855,7 @@ Partial Public NotInheritable Class OptionsPanel
         _scheduledCollectionCheckBox = EnableCheckBox : _specifiedTimesListBox = ItemsListBox : _addSpecifiedTimeButton = BrowseButton
         _specifiedTimePicker = StartDatePicker : _addIntervalRadioButton = ModeFirstRadio : _hourRadioButton = ModeThirdRadio
         _minuteRadioButton = ModeFourthRadio : _scheduledCollectionNumericUpDown = CountUpDown : _dataSaveButton = ResetButton
-        _imageSaveButton = ApplyButton : _dataSaveTextBox = TitleTextBox : _imageSaveTextBox = TagTextBox
+        _imageSaveButton = ApplyButton : _dataSaveTextBox = TitleTextBox : TagTextBox = advancedUploadFieldTextBox
         _downloadImagesCheckBox = ShowHiddenCheckBox : _onlyGuideImagesCheckBox = ReadOnlyCheckBox : _priceRangeCheckBox = CompressCheckBox
         _keywordCheckBox = ElevatedCheckBox : _endPageNumericUpDown = RetryUpDown : _priceLowerLimitNumericUpDown = LimitUpDown
         _startPageNumericUpDown = PriorityUpDown : _pageRangeRadioButton = ViewListRadio : _allPagesRadioButton = ViewGridRadio
@@ -890,9 +879,11 @@ Partial Public NotInheritable Class OptionsPanel
         _captionLabel64 = LabelThirteenth : _captionLabel62 = LabelFourteenth : _taobaoSiteRadioButton = RadioButtonFirst
         _taobaoOffSiteRadioButton = RadioButtonSecond : _taobaoSiteGroupBox = GroupBoxThird : _taobaoOffSiteGroupBox = GroupBoxFourth
         totalDealCheckBox = CheckBoxFirst
+        授权IP = ExistingTemplateComboBox : 添加标题 = _contentTemplateNameTextBox : IP = _contentTextBox : ButtonSlot9 = ContentSaveButton : ButtonSlot8 = DeleteContentTemplateButton
+        ButtonSlot9.Enabled = False
         GetToolTip1 = toolTip1 : FolderDialog = fileSaveFolderBrowserDialog : MenuItem = clearMenuItem
         GetSeventhTextBox = specialCharacterFilterTextBox : KeyListBox = ConversionToolSourceListBox : LinkListBox = ConversionToolResultListBox
-        GetDropDownButtonOne = displayDropDownButton : GetMenuItemThree = showItemIdMenuItem : GetMenuItemTwo = showRawDataMenuItem
+        GetDropDownButtonOne = displayDropDownButton : GetMenuItemThree = showRawDataMenuItem : GetMenuItemTwo = showItemIdMenuItem
         ModeDropDownButton = ConversionOptionsDropDownButton : FirstModeMenuItem = SuccessfulConversionMenuItem : SecondModeMenuItem = FailedConversionMenuItem
         KeywordLayoutPanel = TableLayoutPanel6 : KeywordTextBox = ConversionToolAppKeyTextBox : SecondKeywordTextBox = ConversionToolAppSecretTextBox
         ThirdHintTextBox = ConversionToolInputTextBox : SearchTypeComboBox = CollectionSiteComboBox
@@ -904,7 +895,7 @@ Partial Public NotInheritable Class OptionsPanel
         DependentCheckBox = deduplicateShuffleCheckBox : GetFirstTreeView = taobaoSiteCategoryTreeView
         LevelOneComboBox = New ComboBox : LevelTwoComboBox = New ComboBox : LevelThreeComboBox = New ComboBox : LevelFourComboBox = New ComboBox
         '== 页码区间：InitializeMainWindow 在 InitializeItemList 之前的试用设置依赖这三个处理器（勾选后启用页码框，再换上 OnLimitChanged）
-        AddHandler CompressCheckBox.CheckedChanged, AddressOf ToggleRangeControls
+        AddHandler ViewListRadio.CheckedChanged, AddressOf ToggleRangeControls
         AddHandler PriorityUpDown.ValueChanged, AddressOf RaiseUpperToLower
         AddHandler RetryUpDown.ValueChanged, AddressOf LowerLowerToUpper
     End Sub
@@ -965,7 +956,7 @@ Partial Public NotInheritable Class OptionsPanel
         AddHandler ElevatedCheckBox.CheckedChanged, AddressOf EnableTextWithCheckbox
         AddHandler LimitUpDown.ValueChanged, AddressOf RaiseLowerToUpper
         AddHandler MaxLimitUpDown.ValueChanged, AddressOf LowerUpperToLower
-        AddHandler ViewListRadio.CheckedChanged, AddressOf ToggleRangeInputs
+        AddHandler CompressCheckBox.CheckedChanged, AddressOf ToggleRangeInputs
         AddHandler GetPageRadio.CheckedChanged, AddressOf HandleFirstOptionToggled
         AddHandler GetCheckBoxOne.CheckedChanged, AddressOf HandleSecondOptionToggled
         '== 定时采集、保存目录、评价

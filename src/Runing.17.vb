@@ -197,6 +197,7 @@ Partial Module Runing
     Private Sub ShowListTab(ByVal sender As Object, ByVal e As System.EventArgs)
 
         GetTaskManageGroup().TabControl2.SelectedTab = GetTaskManageGroup().TabPage10
+        GetTaskManageGroup().TabControl4.SelectedTab = GetTaskManageGroup().TabPage32
         GetTaskManageGroup().TextBox16.Focus()
     End Sub
 

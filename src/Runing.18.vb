@@ -268,7 +268,6 @@ Partial Module Runing
                         Next
                         ' These run once after the loop, whatever keys the dictionary held.
                         .SeventhCheckBox.Checked = CurrentTask.GetAcqShop()
-                        .TemplateRadio.Checked = True
                     ElseIf Not CurrentTask.PidAcquisition Is Nothing Then
                         .RadioButtonFirst.Checked = True
                         .PidStyleRadio.Checked = True
@@ -335,9 +334,6 @@ Partial Module Runing
                                     .BrandsCheckedListBox.Tag = logBrands
                             End Select
                         Next
-                        .CategoryRadio.Checked = True
-                        .CategoryTextBox.Text = CurrentTask.GetUploadRules().Category
-                        .SubclassCheckBox.Checked = CurrentTask.GetUploadRules().IncludeSubclass
                     ElseIf Not CurrentTask.ApiShopAcquisition Is Nothing Then
                         .FirstRadioButton.Checked = True
                         .ResetSecondOptionPanel()
@@ -452,7 +448,7 @@ Partial Module Runing
                 .EighteenthCheckBox.Checked = CurrentTask.GetRateRandom()
                 .ShowHiddenCheckBox.Checked = CurrentTask.GetPicLocation().Length > 0
 
-                .TagTextBox.Text = CurrentTask.GetPicLocation()
+                ._imageSaveTextBox.Text = CurrentTask.GetPicLocation()
                 .TitleTextBox.Text = CurrentTask.GetDataLocation()
                 ' Scheduling is enabled whenever at least one acquisition time is stored.
                 .EnableCheckBox.Checked = CurrentTask.GetAcqTimes().Count > 0
@@ -623,7 +619,7 @@ Partial Module Runing
 
 
                 FormStep = 17
-                .TextBox3.Text = CurrentTask.GetCaption()
+                .atsCombinationName.Text = CurrentTask.GetCaption()
                 If CurrentTask.GetHUpRules() Is Nothing Then
                     Dim topcategory As New List(Of String)
                     Dim CategoryDtb As New List(Of DataTable)
@@ -729,7 +725,7 @@ Partial Module Runing
                             If topcategory.Count > 0 Then
                                 topcategory.Reverse()
                                 CategoryDtb.Reverse()
-                                BuildRadioRows(topcategory, CategoryDtb, .SecondPanel, .ThirdRadioButton, .FirstComboBox)
+                                BuildRadioRows(topcategory, CategoryDtb, .SecondPanel, .ThirdRadioButton, .SetFirstComboBox2)
                             Else
                                 MessageBox.Show("区域范围内没有类目记录!!!")
                             End If

@@ -313,8 +313,7 @@ Partial Public Module Runing
     End Sub
 
     Private Sub BrowseForFile(ByVal sender As Object, ByVal e As EventArgs)
-        ' Only .exe files are offered in the dialog.
-        GetTaskManageGroup().添加规则.Filter = "资源管理器|*.exe"
+        GetTaskManageGroup().添加规则.Filter = "图片文件|*.png;*.jpg;*.jpeg;*.gif;*.bmp"
         If GetTaskManageGroup().添加规则.ShowDialog = DialogResult.OK Then
             GetTaskManageGroup().添加规则名.Text = GetTaskManageGroup().添加规则.FileName
         End If

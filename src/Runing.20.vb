@@ -12,7 +12,7 @@ Partial Public Module Runing
 #Region "事件 - 窗体 - 主窗体"
     Private Sub ShowSettingsTab(ByVal sender As Object, ByVal e As EventArgs)
         GetTaskManageGroup().TabControl1.SelectedTab = GetTaskManageGroup().TabPage3
-        GetTaskManageGroup().TabControl2.SelectedTab = GetTaskManageGroup().TabPage8
+        GetTaskManageGroup()._mainTabControl.SelectedTab = GetTaskManageGroup()._tabPage4
         GetTaskManageGroup().txtCollectRuleCaption.Focus()
     End Sub
 
@@ -83,14 +83,14 @@ Partial Public Module Runing
 
     Private Sub ShowAddEntryTab(ByVal sender As Object, ByVal e As EventArgs)
         GetTaskManageGroup().TabControl1.SelectedTab = GetTaskManageGroup().TabPage3
-        GetTaskManageGroup().TabControl2.SelectedTab = GetTaskManageGroup().TabPage7
+        GetTaskManageGroup()._mainTabControl.SelectedTab = GetTaskManageGroup()._tabPage3
         GetTaskManageGroup().rdoCheckFunc.Checked = True
         GetTaskManageGroup().rdoCheckFunc.Focus()
     End Sub
 
     Private Sub ShowNewPageTab(ByVal sender As Object, ByVal e As EventArgs)
         GetTaskManageGroup().TabControl1.SelectedTab = GetTaskManageGroup().TabPage3
-        GetTaskManageGroup().TabControl2.SelectedTab = GetTaskManageGroup().TabPage7
+        GetTaskManageGroup()._mainTabControl.SelectedTab = GetTaskManageGroup()._tabPage3
         GetTaskManageGroup().rdoCollectFunc.Checked = True
         GetTaskManageGroup().rdoCheckFunc.Focus()
     End Sub
@@ -197,7 +197,7 @@ Partial Public Module Runing
                             Dim issueBox = StringTable.GetString(305088626) & GetTaskManageGroup().配置_数据库窗体_服务器地址.Text.Trim & StringTable.GetString(305088595) &
                                            CStr(Convert.ToInt32(GetTaskManageGroup().配置_数据库窗体_间隔器.Value)) & StringTable.GetString(305088580)
                             issueBox = issueBox & GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim & StringTable.GetString(305088550)
-                            issueBox = issueBox & GetTaskManageGroup().配置_数据库窗体_查询密码.Text.Trim & StringTable.GetString(305088570) & GetTaskManageGroup().配置_数据库窗体_类型选择.Text &
+                            issueBox = issueBox & GetTaskManageGroup().配置_数据库窗体_查询密码.Text.Trim & StringTable.GetString(305088570) & GetTaskManageGroup().数据库密码.Text &
                                        StringTable.GetString(305088526)
                             Dim sqlString = String.Empty
                             ' Only the type that matches this table string runs
@@ -403,7 +403,7 @@ Partial Public Module Runing
 
     Private Sub SaveDatabaseInfo(ByVal sqlString As String)
         Dim caption As String = GetTaskManageGroup().配置_数据库窗体_名称.Text.Trim
-        Dim info As New ApplicationData.DataBaseInfo(GetTaskManageGroup().配置_数据库窗体_名称.Text.Trim, GetTaskManageGroup().配置_数据库窗体_服务器地址.Text.Trim, CStr(Convert.ToInt32(GetTaskManageGroup().配置_数据库窗体_间隔器.Value)), GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim, GetTaskManageGroup().配置_数据库窗体_查询密码.Text.Trim, GetTaskManageGroup().配置_数据库窗体_类型选择.Text, sqlString, ApplicationData.DataType.MySql)
+        Dim info As New ApplicationData.DataBaseInfo(GetTaskManageGroup().配置_数据库窗体_名称.Text.Trim, GetTaskManageGroup().配置_数据库窗体_服务器地址.Text.Trim, CStr(Convert.ToInt32(GetTaskManageGroup().配置_数据库窗体_间隔器.Value)), GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim, GetTaskManageGroup().配置_数据库窗体_查询密码.Text.Trim, GetTaskManageGroup().数据库密码.Text, sqlString, ApplicationData.DataType.MySql)
         Dim key As String
         Dim bases As List(Of String)
         ' An existing caption is overwritten instead of being added twice. The lookup uses the

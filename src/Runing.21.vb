@@ -896,7 +896,7 @@ Partial Public Module Runing
                                 .SetPage(CType(IIf(GetTaskManageGroup().atsCheckLocation.Checked, New Point(CInt(GetTaskManageGroup().atsLocationX.Value), CInt(GetTaskManageGroup().atsLocationY.Value)), Point.Empty), Point))
                             End If
 
-                            .SetPriceRange(CType(IIf(GetTaskManageGroup().atsCheckLocation.Checked, New PointF(CSng(GetTaskManageGroup().atsSdOddX.Value), CSng(GetTaskManageGroup().atsSdOddY.Value)), PointF.Empty), PointF))
+                            .SetPriceRange(CType(IIf(GetTaskManageGroup().CompressCheckBox.Checked, New PointF(CSng(GetTaskManageGroup().atsSdOddX.Value), CSng(GetTaskManageGroup().atsSdOddY.Value)), PointF.Empty), PointF))
                             .SetWebsite(CStr(GetTaskManageGroup().atsCombShopType.SelectedItem))
                             .SetAcqShop(GetTaskManageGroup().atsNIsCm.Checked)
 

@@ -411,7 +411,7 @@ Partial Public Module Runing
         Dim fhs As Boolean() = CType(GetTaskManageGroup.widget.Tag, Boolean())
         ' In VB, CInt(True) is -1, so each flag is sent as "-1" or "0". The flags fill positions 5
         ' to 10, and desshow.Text is the only text value not trimmed.
-        Dim infos() As String = {GetTaskManageGroup.ComboSlot2.Text.Trim, GetTaskManageGroup.ComboSlot1.Text.Trim, GetTaskManageGroup.widget.Text.Trim, GetTaskManageGroup.desshow.Text, CStr(GetTaskManageGroup.desshow.Tag), CStr(CInt(fhs(1))), CStr(CInt(fhs(2))), CStr(CInt(fhs(3))), CStr(CInt(fhs(4))), CStr(CInt(fhs(5))), CStr(CInt(fhs(6)))}
+        Dim infos() As String = {GetTaskManageGroup.配置_数据库窗体_服务器地址.Text.Trim, GetTaskManageGroup.配置_数据库窗体_连接地址.Text.Trim, GetTaskManageGroup.widget.Text.Trim, GetTaskManageGroup.数据库密码.Text, CStr(GetTaskManageGroup.desshow.Tag), CStr(CInt(fhs(1))), CStr(CInt(fhs(2))), CStr(CInt(fhs(3))), CStr(CInt(fhs(4))), CStr(CInt(fhs(5))), CStr(CInt(fhs(6)))}
 
         ' This is a foreground thread by default, so the process stays alive until RunExportJob
         ' returns.

@@ -25,8 +25,8 @@ Partial Public Module Runing
             ' stop that.
             AddHandler .SourceComboBox.SelectedIndexChanged, AddressOf OnSourceIndexChanged
             AddHandler .LoadButton.Click, AddressOf StartSelectedLoad
-            AddHandler .CheckSlot5.CheckedChanged, AddressOf RefreshEntryLists
-            AddHandler .CheckSlot4.CheckedChanged, AddressOf RefreshEntryLists
+            AddHandler .rdoCheckFunc.CheckedChanged, AddressOf RefreshEntryLists
+            AddHandler .rdoCollectFunc.CheckedChanged, AddressOf RefreshEntryLists
             AddHandler .SetComboBox2.SelectedIndexChanged, AddressOf LoadEntryIntoForm
             AddHandler .SetButton4.Click, AddressOf SaveEntry
             AddHandler .ButtonSlot2.Click, AddressOf ShowNewPageTab
@@ -49,14 +49,14 @@ Partial Public Module Runing
             AddHandler .ComboSlot7.SelectedIndexChanged, AddressOf StartBackgroundLoad
             AddHandler .FirstButton.Click, AddressOf AddListItem
             AddHandler .ThirdTextBox.KeyDown, AddressOf AddListItemOnEnter
-            AddHandler .SecondTextBox.KeyDown, AddressOf AddListItemOnEnter
+            AddHandler .TextBox16.KeyDown, AddressOf AddListItemOnEnter
             AddHandler .SetButton7.Click, AddressOf ExportListToFile
             AddHandler .SecondButton.Click, AddressOf LoadListFromFile
             AddHandler .ListView1.KeyDown, AddressOf DeleteSelectedItemsOnKey
-            AddHandler .ButtonSlot4.Click, AddressOf ShowListTab
+            AddHandler .AddInternalLinkSettingsButton.Click, AddressOf ShowListTab
             AddHandler .SetButton3.Click, AddressOf SaveTextFile
             AddHandler .SetButton22.Click, AddressOf OpenTextFile
-            AddHandler .ButtonSlot5.Click, AddressOf ShowEditorTab
+            AddHandler .AddTagSettingsButton.Click, AddressOf ShowEditorTab
             AddHandler .SetButton1.Click, AddressOf OnRunClick
             AddHandler .FourthButton.Click, AddressOf OnDeleteClick
             AddHandler .SetButton52.Click, AddressOf BrowseForFile
@@ -69,9 +69,7 @@ Partial Public Module Runing
             AddHandler .SetNumericUpDown32.ValueChanged, AddressOf OnPreviewClick
             AddHandler .SetNumericUpDown2.ValueChanged, AddressOf OnPreviewClick
             AddHandler .RuleCheckBox.CheckedChanged, AddressOf OnPreviewClick
-            ' CheckSlot8 also gets OnDatabaseSelected further down. Both handlers run on each
-            ' change, in the order they were attached.
-            AddHandler .CheckSlot8.CheckedChanged, AddressOf OnPreviewClick
+            AddHandler .BottomCenterRadioButton.CheckedChanged, AddressOf OnPreviewClick
             AddHandler .SetCheckBox3.CheckedChanged, AddressOf OnPreviewClick
             AddHandler .SetFourthCheckBox.CheckedChanged, AddressOf OnPreviewClick
             AddHandler .SetCheckBox1.CheckedChanged, AddressOf OnPreviewClick
@@ -85,7 +83,7 @@ Partial Public Module Runing
             AddHandler .TenthButton.Click, AddressOf AddWordPair
             AddHandler .NinthButton.Click, AddressOf ExportWordGroups
             AddHandler .ButtonSlot1.Click, AddressOf ShowSearchTab
-            AddHandler .CheckSlot8.CheckedChanged, AddressOf OnDatabaseSelected
+            AddHandler .UseRules.CheckedChanged, AddressOf OnDatabaseSelected
             AddHandler .LoadTablesButton.Click, AddressOf OnLoadTablesClick
             AddHandler .LoadTablesMenuItem.Click, AddressOf OnLoadTablesClick
             AddHandler .LoadColumnsButton.Click, AddressOf OnLoadColumnsClick
@@ -110,7 +108,7 @@ Partial Public Module Runing
             AddHandler .ButtonSecond.Click, AddressOf OnLoadAreasClick
             AddHandler .GetFirstButton.Click, AddressOf OnLoadShopCatsClick
             AddHandler .OptionCheckBox.CheckedChanged, AddressOf OnOptionChecked
-            AddHandler .SourceTreeView.DragDrop, AddressOf HandleTreeDrop
+            AddHandler .CatalogTree.DragDrop, AddressOf HandleTreeDrop
             AddHandler .GetMenuItemEight.Click, AddressOf AddCategoryClick
             AddHandler .GetMenuItemNine.Click, AddressOf AddRuleClick
             AddHandler .GetButton5.Click, AddressOf OpenProjectClick
@@ -139,7 +137,7 @@ Partial Public Module Runing
                 .SourceComboBox.Enabled = False
                 .TenthLabel.Visible = True
                 .ComboSlot4.Enabled = False
-                .CompressCheckBox.Checked = True
+                .ViewListRadio.Checked = True
                 .PriorityUpDown.Value = 1
                 .RetryUpDown.Value = 1
                 ' RemoveHandler must name the same methods the form attached. Otherwise nothing is
@@ -233,15 +231,15 @@ Partial Public Module Runing
             .SetFirstComboBox2.DisplayMember = "Key"
             .GetSecondComboBox.DisplayMember = "Key"
             .GetThirdComboBox.DisplayMember = "Key"
-            ' These three bindings form a loop. Text typed into any of SetComboBox3,
+            ' These three bindings form a loop. Text typed into any of atsAppKey,
             ' GetFirstTextBox or MirrorTextBox is carried to the other two. The same holds for the
-            ' SetComboBox2 group below.
-            .GetFirstTextBox.DataBindings.Add("Text", .SetComboBox3, "Text")
+            ' atsAppSecret group below.
+            .GetFirstTextBox.DataBindings.Add("Text", .atsAppKey, "Text")
             .MirrorTextBox.DataBindings.Add("Text", .GetFirstTextBox, "Text")
-            .SetComboBox3.DataBindings.Add("Text", .MirrorTextBox, "Text")
-            .GetSecondTextBox2.DataBindings.Add("Text", .SetComboBox2, "Text")
+            .atsAppKey.DataBindings.Add("Text", .MirrorTextBox, "Text")
+            .GetSecondTextBox2.DataBindings.Add("Text", .atsAppSecret, "Text")
             .TextBoxThird.DataBindings.Add("Text", .GetSecondTextBox2, "Text")
-            .SetComboBox2.DataBindings.Add("Text", .TextBoxThird, "Text")
+            .atsAppSecret.DataBindings.Add("Text", .TextBoxThird, "Text")
 
             ' Only file names without their extension are listed. Files that differ only by
             ' extension appear as repeated entries. If the folder is missing, the list stays

@@ -120,7 +120,7 @@ Partial Module Runing
         Else
             GetTaskManageGroup().ReloadButton.Enabled = True
         End If
-        GetTaskManageGroup().PreviewPictureBox.Enabled = True
+        GetTaskManageGroup().采集来源.Enabled = True
         GetTaskManageGroup().ConfirmButton.Enabled = True
         GetTaskManageGroup().CategoryComboBox.Enabled = True
         GetTaskManageGroup().SubcategoryComboBox.Enabled = True

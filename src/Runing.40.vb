@@ -216,7 +216,7 @@ Partial Public Module Runing
             Return Click
         End Function
         Public Function Timing() As String
-            Return Click
+            Return LikeNum
         End Function
         Public Sub SetClickIntervalTime(ByVal value As String)
             Click = value
@@ -228,7 +228,7 @@ Partial Public Module Runing
             Return LikeNum
         End Function
         Public Function Storage() As String
-            Return LikeNum
+            Return Click
         End Function
         Public Sub SetOemReplaceValue(ByVal value As String)
             LikeNum = value
