@@ -1798,12 +1798,12 @@ Partial Public NotInheritable Class OptionsPanel
 #End Region
 
 #Region "IP 绑定"
-    Public WithEvents 授权IP As ComboBox = New ComboBox
+    Public WithEvents 授权IP As ComboBox
     Public WithEvents IP绑定 As GroupBox = New GroupBox
-    Public WithEvents IP As TextBox = New TextBox
-    Public WithEvents 添加标题 As TextBox = New TextBox
-    Public WithEvents ButtonSlot9 As Button = New Button
-    Public WithEvents ButtonSlot8 As Button = New Button
+    Public WithEvents IP As TextBox
+    Public WithEvents 添加标题 As TextBox
+    Public WithEvents ButtonSlot9 As Button
+    Public WithEvents ButtonSlot8 As Button
     Public ReadOnly Property ComboSlot8 As ComboBox
         Get
             Return ExistingTemplateComboBox
@@ -2384,22 +2384,22 @@ Partial Public NotInheritable Class OptionsPanel
 #End Region
 
 #Region "高级上传"
-    Public WithEvents GetTreeView2 As TreeView = New TreeView
-    Public WithEvents GetTreeView3 As TreeView = New TreeView
+    Public WithEvents GetTreeView2 As TreeView
+    Public WithEvents GetTreeView3 As TreeView
     Public WithEvents ShowDataCheckBox As CheckBox = New CheckBox
     Public WithEvents PreviewTableCheckBox As CheckBox = New CheckBox
     Public WithEvents GetLabelTextBox As TextBox = New TextBox
     Public WithEvents GetFifthTextBox As TextBox = New TextBox
     Public WithEvents GetInsertItemControl As Button = New Button
     Public WithEvents GetDeleteTreeItemButton As Button = New Button
-    Public WithEvents GetNodeContextMenu As ContextMenuStrip = New ContextMenuStrip
-    Public WithEvents GetMoveUpMenuItem As ToolStripMenuItem = New ToolStripMenuItem
-    Public WithEvents GetSecondMenuItem As ToolStripMenuItem = New ToolStripMenuItem
-    Public WithEvents GetFirstSeparator As ToolStripSeparator = New ToolStripSeparator
-    Public WithEvents GetDeleteNodeMenuItem As ToolStripMenuItem = New ToolStripMenuItem
-    Public WithEvents GetSortUpMenuItem As ToolStripMenuItem = New ToolStripMenuItem
-    Public WithEvents GetSortDownMenuItem As ToolStripMenuItem = New ToolStripMenuItem
-    Public WithEvents GetGoToCollectedPageMenuItem As ToolStripMenuItem = New ToolStripMenuItem
+    Public WithEvents GetNodeContextMenu As ContextMenuStrip
+    Public WithEvents GetMoveUpMenuItem As ToolStripMenuItem
+    Public WithEvents GetSecondMenuItem As ToolStripMenuItem
+    Public WithEvents GetFirstSeparator As ToolStripSeparator
+    Public WithEvents GetDeleteNodeMenuItem As ToolStripMenuItem
+    Public WithEvents GetSortUpMenuItem As ToolStripSeparator
+    Public WithEvents GetSortDownMenuItem As ToolStripMenuItem
+    Public WithEvents GetGoToCollectedPageMenuItem As ToolStripMenuItem
     Public WithEvents GetNodePathLabel As Label = New Label
     Public WithEvents GetSixthTextBox As TextBox = New TextBox
     Public ReadOnly Property GetTreeView1 As TreeView

@@ -615,7 +615,6 @@ Partial Public NotInheritable Class OptionsPanel
         GetSixthTextBox = DockIn(groupBox3, GetSixthTextBox, DockStyle.Top)
         GetSixthTextBox.ReadOnly = True
         GetNodePathLabel = DockIn(groupBox3, GetNodePathLabel, DockStyle.Top, "", 18)
-        GetTreeView3 = DockIn(groupBox3, GetTreeView3, DockStyle.Bottom, Nothing, 120)
         groupBox4 = DockIn(dataEditTabPage, New GroupBox, DockStyle.Right, "我的数据库", 240)
         myDatabaseTreeView = DockIn(groupBox4, New TreeView, DockStyle.Fill)
         tableLayoutPanel1 = DockIn(groupBox4, New TableLayoutPanel, DockStyle.Top, Nothing, 32)
@@ -624,7 +623,6 @@ Partial Public NotInheritable Class OptionsPanel
         getFieldButton = Cell(tableLayoutPanel1, New Button, 1, 0, "获取字段")
         ComboBoxSecond = DockIn(groupBox4, New ComboBox, DockStyle.Top)
         ComboBoxSecond.DropDownStyle = ComboBoxStyle.DropDownList
-        GetTreeView2 = DockIn(groupBox6, GetTreeView2, DockStyle.Right, Nothing, 180)
         RulesGroupBox = DockIn(groupBox6, RulesGroupBox, DockStyle.Bottom, "提取规则", 150)
         Place(RulesGroupBox, New Label, 8, 21, 40, 18, "名称:")
         EntryNameTextBox = Place(RulesGroupBox, EntryNameTextBox, 50, 18, 120, 21)
@@ -653,18 +651,18 @@ Partial Public NotInheritable Class OptionsPanel
         advancedUploadDatabaseRadioButton = Place(advancedUploadCustomPanel, New RadioButton, 4, 4, 110, 20, "数据库数据")
         advancedUploadCustomRadioButton = Place(advancedUploadCustomPanel, New RadioButton, 120, 4, 110, 20, "自定义数据")
         advancedUploadDatabaseRadioButton.Checked = True
-        advancedUploadNumberTypePanel = Place(advancedUploadCustomPanel, New Panel, 4, 28, 300, 24)
-        advancedUploadCharacterRadioButton = Place(advancedUploadNumberTypePanel, New RadioButton, 0, 2, 100, 20, "字符")
-        advancedUploadNumberRadioButton = Place(advancedUploadNumberTypePanel, New RadioButton, 110, 2, 100, 20, "数字")
+        advancedUploadNumberTypePanel = Place(advancedUploadCustomPanel, New Panel, 4, 84, 294, 52)
+        advancedUploadCharacterRadioButton = Place(advancedUploadCustomPanel, New RadioButton, 4, 30, 100, 20, "字符")
+        advancedUploadNumberRadioButton = Place(advancedUploadCustomPanel, New RadioButton, 114, 30, 100, 20, "数字")
         advancedUploadCharacterRadioButton.Checked = True
         captionLabel45 = Place(advancedUploadCustomPanel, New Label, 4, 60, 60, 18, "值:")
         advancedUploadValueIdLabel = Place(advancedUploadCustomPanel, New Label, 70, 60, 200, 18, "")
-        advancedUploadIncrementCheckBox = Place(advancedUploadCustomPanel, New CheckBox, 4, 86, 80, 20, "递增")
-        advancedUploadIncrementNumericUpDown = Spin(advancedUploadCustomPanel, 90, 85, 90, -99999999, 99999999)
-        advancedUploadRangeValueCheckBox = Place(advancedUploadCustomPanel, New CheckBox, 4, 114, 80, 20, "随机范围")
-        advancedUploadRangeLowerNumericUpDown = Spin(advancedUploadCustomPanel, 90, 113, 90, -99999999, 99999999)
-        advancedUploadRangeBoundsLabel = Place(advancedUploadCustomPanel, New Label, 185, 116, 20, 18, "至")
-        advancedUploadRangeUpperNumericUpDown = Spin(advancedUploadCustomPanel, 205, 113, 90, -99999999, 99999999)
+        advancedUploadIncrementCheckBox = Place(advancedUploadNumberTypePanel, New CheckBox, 0, 2, 80, 20, "递增")
+        advancedUploadIncrementNumericUpDown = Spin(advancedUploadNumberTypePanel, 86, 1, 90, -99999999, 99999999)
+        advancedUploadRangeValueCheckBox = Place(advancedUploadNumberTypePanel, New CheckBox, 0, 30, 80, 20, "随机范围")
+        advancedUploadRangeLowerNumericUpDown = Spin(advancedUploadNumberTypePanel, 86, 29, 90, -99999999, 99999999)
+        advancedUploadRangeBoundsLabel = Place(advancedUploadNumberTypePanel, New Label, 181, 32, 20, 18, "至")
+        advancedUploadRangeUpperNumericUpDown = Spin(advancedUploadNumberTypePanel, 201, 29, 90, -99999999, 99999999)
         GetInsertItemControl = Place(advancedUploadCustomPanel, GetInsertItemControl, 300, 84, 75, 23, "插入")
         GetInsertItemControl.Visible = False
         GetDeleteTreeItemButton = Place(advancedUploadCustomPanel, GetDeleteTreeItemButton, 300, 112, 75, 23, "删除节点")
@@ -735,7 +733,7 @@ Partial Public NotInheritable Class OptionsPanel
             header.TextAlign = ContentAlignment.MiddleCenter
             header.BackColor = SystemColors.ControlDark
         Next
-        For Each tree As TreeView In New TreeView() {pendingImportDataTreeView, myDatabaseTreeView, loopStorageTreeView, TreeViewFirst, GetTreeView2, GetTreeView3}
+        For Each tree As TreeView In New TreeView() {pendingImportDataTreeView, myDatabaseTreeView, loopStorageTreeView, TreeViewFirst}
             tree.ImageList = imageList1
             tree.AllowDrop = True
             tree.HideSelection = False
@@ -779,17 +777,8 @@ Partial Public NotInheritable Class OptionsPanel
         GetTableMenuItem = New ToolStripMenuItem("获取表")
         GetFieldMenuItem = New ToolStripMenuItem("获取字段")
         advancedUploadEditContextMenuStrip.Items.AddRange(New ToolStripItem() {addCustomDataMenuItem, removeCustomDataMenuItem, toolStripSeparator2, RemoveStorageSettingsMenuItem, ToolStripSeparator3, GetTableMenuItem, GetFieldMenuItem})
-        GetMoveUpMenuItem.Text = "上移"
-        GetSecondMenuItem.Text = "删除数据节点"
-        GetDeleteNodeMenuItem.Text = "删除"
-        GetSortUpMenuItem.Text = "升序"
-        GetSortDownMenuItem.Text = "降序"
-        GetGoToCollectedPageMenuItem.Text = "打开采集页面"
-        GetGoToCollectedPageMenuItem.Enabled = False
-        GetNodeContextMenu.Items.AddRange(New ToolStripItem() {GetMoveUpMenuItem, GetSecondMenuItem, GetFirstSeparator, GetDeleteNodeMenuItem, GetSortUpMenuItem, GetSortDownMenuItem, GetGoToCollectedPageMenuItem})
-        pendingImportDataTreeView.ContextMenuStrip = GetNodeContextMenu
-        GetTreeView3.ContextMenuStrip = GetNodeContextMenu
-        loopStorageTreeView.ContextMenuStrip = advancedUploadEditContextMenuStrip
+        GetFieldMenuItem.Enabled = False
+        pendingImportDataTreeView.ContextMenuStrip = advancedUploadEditContextMenuStrip
         myDatabaseTreeView.ContextMenuStrip = advancedUploadEditContextMenuStrip
         clearContextMenuStrip = New ContextMenuStrip(_components)
         clearMenuItem = New ToolStripMenuItem("删除选中时间")
@@ -881,6 +870,9 @@ Partial Public NotInheritable Class OptionsPanel
         totalDealCheckBox = CheckBoxFirst
         授权IP = ExistingTemplateComboBox : 添加标题 = _contentTemplateNameTextBox : IP = _contentTextBox : ButtonSlot9 = ContentSaveButton : ButtonSlot8 = DeleteContentTemplateButton
         ButtonSlot9.Enabled = False
+        GetTreeView2 = loopStorageTreeView : GetTreeView3 = myDatabaseTreeView : GetNodeContextMenu = advancedUploadEditContextMenuStrip
+        GetMoveUpMenuItem = addCustomDataMenuItem : GetSecondMenuItem = removeCustomDataMenuItem : GetFirstSeparator = toolStripSeparator2 : GetDeleteNodeMenuItem = RemoveStorageSettingsMenuItem
+        GetSortUpMenuItem = ToolStripSeparator3 : GetSortDownMenuItem = GetTableMenuItem : GetGoToCollectedPageMenuItem = GetFieldMenuItem
         GetToolTip1 = toolTip1 : FolderDialog = fileSaveFolderBrowserDialog : MenuItem = clearMenuItem
         GetSeventhTextBox = specialCharacterFilterTextBox : KeyListBox = ConversionToolSourceListBox : LinkListBox = ConversionToolResultListBox
         GetDropDownButtonOne = displayDropDownButton : GetMenuItemThree = showRawDataMenuItem : GetMenuItemTwo = showItemIdMenuItem
@@ -1011,6 +1003,8 @@ Partial Public NotInheritable Class OptionsPanel
         AddHandler GetGroupTreeView().NodeMouseClick, AddressOf ShowNodeContextMenu
         AddHandler GetNodeContextMenu().Opening, AddressOf ConfigureContextMenuOpening
         AddHandler GetNodeContextMenu().Closed, AddressOf ResetContextMenuState
+        AddHandler GetSourceTreeView().ItemDrag, AddressOf BeginTreeNodeDrag
+        AddHandler GetSourceTreeView().DragEnter, AddressOf ValidateTreeNodeDrag
         '== 高级上传：入库语句类型、调试设置、折叠标题
         AddHandler GetToolStripButtonOne().Click, AddressOf HandleToolStripButtonChecked
         AddHandler GetToolStripButtonTwo().Click, AddressOf HandleToolStripButtonChecked
