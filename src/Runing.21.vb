@@ -465,6 +465,8 @@ Partial Public Module Runing
                     ' The sort parity is the negated combo index. Index 0 gives "0", index 2 gives
                     ' "-2", and no selection (-1) gives "1".
                     .SetSortOdd(CStr(-GetTaskManageGroup().atsCombOddEven.SelectedIndex))
+                    ' The pictures' and the FTP uploads' folder is named by the day, the program's own dated-name pattern.
+                    .AddonSavetype = "yyyyMMdd"
                     .SetSortField(SortField)
                     .SetSortOrder(SortType)
                     .SetSonSortField(SonSortField)

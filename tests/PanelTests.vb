@@ -96,4 +96,62 @@ Public Class PanelTests
         Assert.True(PumpUntil(Function() messages.Count = 1))
         Assert.Equal(0, BoxesOffThisThread)
     End Sub
+
+    <Fact>
+    Public Sub 价格区间EnablesThePriceSpinnersAnd指定页ThePageSpinners()
+        Dim panel As OptionsPanel = OpenPanelAtLevel("1")
+        panel.CompressCheckBox.Checked = True
+        Assert.Equal({True, True, False, False}, {panel.LimitUpDown.Enabled, panel.MaxLimitUpDown.Enabled, panel.PriorityUpDown.Enabled, panel.RetryUpDown.Enabled})
+        panel.CompressCheckBox.Checked = False
+        panel.ViewListRadio.Checked = True
+        Assert.Equal({False, False, True, True}, {panel.LimitUpDown.Enabled, panel.MaxLimitUpDown.Enabled, panel.PriorityUpDown.Enabled, panel.RetryUpDown.Enabled})
+    End Sub
+
+    <Fact>
+    Public Sub Each设置ButtonOpensItsPageOf其它设置()
+        Dim panel As OptionsPanel = OpenPanelAtLevel("1")
+        For Each jump In {Tuple.Create(panel.ResizeImageSettingsButton, panel._mainTabControl, panel._tabPage3),
+                          Tuple.Create(panel.ThumbnailSettingsButton, panel._mainTabControl, panel._tabPage3),
+                          Tuple.Create(panel.ImageWatermarkSettingsButton, panel._mainTabControl, panel._tabPage4),
+                          Tuple.Create(panel.PseudoOriginalSettingsButton, panel.secondaryTabControl, panel.tabPage1),
+                          Tuple.Create(panel.AddTagSettingsButton, panel.secondaryTabControl, panel.tabPage5),
+                          Tuple.Create(panel.AddInternalLinkSettingsButton, panel.secondaryTabControl, panel.tabPage5)}
+            jump.Item2.SelectedIndex = If(jump.Item3 Is jump.Item2.TabPages(0), 1, 0)
+            ClickOnItsTab(jump.Item1)
+            Assert.Same(panel._otherSettingsTabPage, panel.MainTabs.SelectedTab)
+            Assert.Same(jump.Item3, jump.Item2.SelectedTab)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub TheFtpBoxLeaves提取规则AloneAnd过滤SwitchesThem()
+        Dim panel As OptionsPanel = OpenPanelAtLevel("1")
+        panel.CheckSlot8.Checked = True
+        Assert.True(panel.FtpSettingsGroupBox.Enabled)
+        Assert.True(panel.RulesGroupBox.Enabled)
+        panel.filterValue.Text = "1"
+        panel.UseRules.Checked = True
+        panel.UseRules.Checked = False
+        Assert.False(panel.RulesGroupBox.Enabled)
+        panel.UseRules.Checked = True
+        Assert.True(panel.RulesGroupBox.Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub ChoosingContentPicturesOrThumbnailsRefillsTheSchemeList()
+        Dim panel As OptionsPanel = OpenPanelAtLevel("1")
+        DismissMessageBoxes()
+        ' A thumbnail scheme by width and a content-picture scheme by height, alone in their lists.
+        Runing.AppData.GetCategories().Clear()
+        Runing.AppData.GetShopCategories().Clear()
+        Runing.AppData.GetCategories()("缩略图甲") = New Runing.ApplicationData.Category("缩略图甲", New Drawing.Point(100, 0))
+        Runing.AppData.GetShopCategories()("缩放甲") = New Runing.ApplicationData.Category("缩放甲", New Drawing.Point(0, 300))
+        Dim schemes = Function() panel.cmbCollectRules.Items.Cast(Of KeyValuePair(Of String, Runing.ApplicationData.Category))().Select(Function(k) k.Key).ToList()
+        panel.rdoCollectFunc.Checked = True
+        Assert.Contains("缩放甲", schemes())
+        Assert.DoesNotContain("缩略图甲", schemes())
+        panel.rdoCheckFunc.Checked = True
+        Assert.Contains("缩略图甲", schemes())
+        Assert.DoesNotContain("缩放甲", schemes())
+    End Sub
 End Class

@@ -61,17 +61,34 @@ Public Class TaskEditorTests
         panel.GetSecondTextBox2.Text = "secret"
         panel.GetFirstButton.PerformClick()
         panel.tvShopTypeSelect.Nodes("12").Checked = True
-        panel.atsCombinationName.Text = caption
+        ' The 任务名称 box beside 保存任务.
+        panel._taskNameTextBox.Text = caption
         panel.atsDataLocation.Text = _folder
         panel.atsATable.Text = "goods"
-        ' The project's tree hangs the list fields under the field named 列表及颜色, a name the
-        ' stand-in hides: the project is given that field as a loaded project has it.
-        Dim project As New Runing.SourceCatalog("方案甲")
-        project.PrimaryFields.Add("列表及颜色", New Runing.SourceCatalog.CatalogEntry("列表及颜色", "列表及颜色", Runing.SourceCatalog.ValueKind.Text, project, False))
-        panel.atsOtherAPI.Tag = project
+        panel.atsOtherAPI.Tag = NewProject()
         panel.atsStorageSecondaryData.Checked = True
         panel.atsSecondaryDataBase.SelectedIndex = 0
     End Sub
+
+    ''' <summary>
+    ''' An advanced-upload project. Its tree hangs the list fields under the field named 列表及颜色,
+    ''' a name the stand-in hides: the project is given that field as a loaded project has it.
+    ''' </summary>
+    Private Shared Function NewProject() As Runing.SourceCatalog
+        Dim project As New Runing.SourceCatalog("方案甲")
+        project.PrimaryFields.Add("列表及颜色", New Runing.SourceCatalog.CatalogEntry("列表及颜色", "列表及颜色", Runing.SourceCatalog.ValueKind.Text, project, False))
+        Return project
+    End Function
+
+    ''' <summary>The panel with 启用高级上传 ticked on a project, whose label tree it builds.</summary>
+    Private Function OpenProject() As OptionsPanel
+        Dim panel As OptionsPanel = OpenPanel()
+        panel.GetTreeView1().Tag = NewProject()
+        panel.ShowTreeCheckBox.Checked = True
+        ' The trees of the rules look the system labels' root up by a name the stand-in hides.
+        panel.GetTreeView1().Nodes("系统标签").Name = StringLookup.GetString(305089435)
+        Return panel
+    End Function
 
     Private Shared Function GridCaptions(ByVal grid As DataGridView) As String()
         Return grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CType(r.Tag, Runing.AcquisitionTask).GetCaption()).ToArray()
@@ -150,6 +167,7 @@ Public Class TaskEditorTests
         Assert.True(panel.atsNyhm.Checked)
         Assert.Equal({"08:30:00"}, panel.atsNyhl.Items.Cast(Of Object)().Select(Function(i) i.ToString()))
         Assert.True(panel.EveryDayCheckBox.Checked)
+        Assert.Equal("goods", panel.atsATable.Text)
     End Sub
 
     <Fact>
@@ -228,5 +246,94 @@ Public Class TaskEditorTests
             File.Delete(projectFile)
         End Try
         Assert.Equal("测试库", panel.ComboBoxSecond.Text)
+    End Sub
+
+    <Fact>
+    Public Sub TheKeysTypedFor淘宝店铺采集AreTheKeysTheTaskIsSavedWith()
+        Dim panel As OptionsPanel = OpenPanel()
+        FillTask(panel, "任务戊")
+        ' 上传设置 ▸ 链接转换 ▸ API转换, whose key boxes follow the shop's.
+        panel.TemplateRadio.Checked = True
+        ClickOnItsTab(panel.SetButton1)
+        Dim rules As Runing.UpRules = Runing.Tasks("任务戊").GetUploadRules()
+        Assert.Equal({"appkey", "secret"}, {rules.Principal(), rules.Quantity()})
+    End Sub
+
+    <Fact>
+    Public Sub ATaskSavedInTheEditorRunsFromTheCollectionPanelToItsPicturesAndResultFile()
+        Dim panel As OptionsPanel = OpenPanel()
+        FillTask(panel, "任务庚")
+        Dim pictures As String = Path.Combine(_folder, "pics")
+        panel.atsNyp.Checked = True
+        panel.atsNyplj.Text = pictures
+        ClickOnItsTab(panel.SetButton1)
+        ' The site and search that the stand-in hides, as an API task of the open platform has them.
+        Dim task As Runing.AcquisitionTask = Runing.Tasks("任务庚")
+        task.SetWebsite("商品信息JS")
+        task.ApiAcquisition = New Dictionary(Of String, String) From {{"cid", "16"}}
+        task.SetPage(New Drawing.Point(1, 1))
+        ' The run's licence check joins address and database with "/", the editor's with a hidden separator.
+        AppUtilities.ApplicationTitle &= ",127.0.0.1/taoke"
+        Dim png As New MemoryStream
+        Call New Drawing.Bitmap(40, 20).Save(png, Drawing.Imaging.ImageFormat.Png)
+        Dim picture As String = ServeOnce(png.ToArray(), "image/png") & "1.png"
+        Runing.AppKey = ServeOnce(Text.Encoding.UTF8.GetBytes("{""taobaoke_items_get_response"":{""taobaoke_items"":{""taobaoke_item"":[" &
+            "{""num_iid"":111,""title"":""连衣裙"",""nick"":""小店"",""price"":""99.50"",""pic_url"":""" & picture & """,""click_url"":""http://s.click.example/1""}]}}}"), "application/json")
+        ' 查重 off: the records are exported, not published.
+        Runing.GetUploadAfterCollectCheckBox().Checked = False
+        Dim log = Function() String.Join("|", Runing.GetTaskLogListBox().Items.Cast(Of String)())
+        Dim project As Runing.SourceCatalog = panel.atsOtherAPI.Tag
+        project.Save()
+        Try
+            Runing.GetCollectTaskButton().PerformClick()
+            Runing.GetStartCollectButton().PerformClick()
+            Assert.True(PumpUntil(Function() Directory.Exists(pictures) AndAlso Directory.GetFiles(pictures, "*", SearchOption.AllDirectories).Length = 1), log())
+            Assert.True(PumpUntil(Function() Directory.GetFiles(_folder).Length > 0), log())
+        Finally
+            Runing.GetUploadAfterCollectCheckBox().Checked = True
+            File.Delete(Application.StartupPath & StringTable.GetString(305089906) & project.TemplateName & StringTable.GetString(305089860))
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SavingARuleStoresTheFieldTypedIn字段()
+        Dim panel As OptionsPanel = OpenProject()
+        Dim project As Runing.SourceCatalog = panel.GetTreeView1().Tag
+        Dim titleKey As String = StringLookup.ady(305086982)
+        panel.EntryNameTextBox.Text = "goods"
+        panel.advancedUploadFieldTextBox.Text = "title"
+        panel.ValueTextBox.Text = StringTable.GetString(305089435) & "." & titleKey
+        ClickOnItsTab(panel.GetButtonOne)
+        Dim stored As Runing.SourceCatalog.CatalogEntry.FieldOption = project.PrimaryFields(titleKey).Options.Last()
+        Assert.Equal({"goods", "title"}, {stored.Key, stored.Text})
+    End Sub
+
+    <Fact>
+    Public Sub AFieldDroppedOnAColumnOf我的数据库IsStoredForThatColumn()
+        Dim panel As OptionsPanel = OpenProject()
+        Dim project As Runing.SourceCatalog = panel.GetTreeView1().Tag
+        Dim titleKey As String = StringLookup.ady(305086982)
+        ' 我的数据库 as 获取表 and 获取字段 fill it.
+        Dim tree As TreeView = panel.myDatabaseTreeView
+        Dim column As TreeNode = tree.Nodes.Add("goods", "goods").Nodes.Add("title", "title")
+        ShowItsTab(tree)
+        tree.ExpandAll()
+        Application.DoEvents()
+        ' The label dragged from 待导入数据: a primary field under its category node.
+        Dim label As TreeNode = New TreeNode(StringLookup.GetString(305089435)) With {.Name = StringLookup.GetString(305089435)}.Nodes.Add(titleKey, titleKey)
+        Dim at As Drawing.Point = tree.PointToScreen(New Drawing.Point(column.Bounds.X + 2, column.Bounds.Y + 2))
+        Dim drop As New DragEventArgs(New DataObject(GetType(Object()).FullName, New Object() {label, titleKey}), 0, at.X, at.Y, DragDropEffects.All, DragDropEffects.Move)
+        GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tree, {drop})
+        Dim stored As Runing.SourceCatalog.CatalogEntry.FieldOption = project.PrimaryFields(titleKey).Options.Last()
+        Assert.Equal({"goods", "title"}, {stored.Key, stored.Text})
+    End Sub
+
+    <Fact>
+    Public Sub ANewTagIsAddedUnder运营商标签()
+        Dim panel As OptionsPanel = OpenProject()
+        panel.GetTextBox3().Text = "尺码"
+        panel.GetFifthTextBox().Text = ","
+        ClickOnItsTab(panel.GetButton3)
+        Assert.NotNull(panel.GetTreeView1().Nodes("运营商标签").Nodes("尺码"))
     End Sub
 End Class
