@@ -13,7 +13,7 @@ Partial Public Module Runing
     Private Sub ShowSettingsTab(ByVal sender As Object, ByVal e As EventArgs)
         GetTaskManageGroup().TabControl1.SelectedTab = GetTaskManageGroup().TabPage3
         GetTaskManageGroup()._mainTabControl.SelectedTab = GetTaskManageGroup()._tabPage4
-        GetTaskManageGroup().txtCollectRuleCaption.Focus()
+        GetTaskManageGroup().添加标题规则.Focus()
     End Sub
 
     ''' <summary>
@@ -92,7 +92,7 @@ Partial Public Module Runing
         GetTaskManageGroup().TabControl1.SelectedTab = GetTaskManageGroup().TabPage3
         GetTaskManageGroup()._mainTabControl.SelectedTab = GetTaskManageGroup()._tabPage3
         GetTaskManageGroup().rdoCollectFunc.Checked = True
-        GetTaskManageGroup().rdoCheckFunc.Focus()
+        GetTaskManageGroup().rdoCollectFunc.Focus()
     End Sub
 
     Private Sub LoadEntryIntoForm(ByVal sender As Object, ByVal e As EventArgs)
