@@ -87,17 +87,6 @@ Public Class PanelTests
     End Sub
 
     <Fact>
-    Public Sub AMissingTableOfTheChosenDatabaseIsReportedOnTheWindowsThread()
-        StartMainWindow()
-        Dim database As Runing.ApplicationData.DataBaseInfo = DatabaseTests.TestDatabase()
-        Runing.AppData.GetDataBaseInfos()(database.Caption) = database
-        Dim messages As List(Of String) = DismissMessageBoxes()
-        Runing.GetTaskManageButton().PerformClick()
-        Assert.True(PumpUntil(Function() messages.Count = 1))
-        Assert.Equal(0, BoxesOffThisThread)
-    End Sub
-
-    <Fact>
     Public Sub 价格区间EnablesThePriceSpinnersAnd指定页ThePageSpinners()
         Dim panel As OptionsPanel = OpenPanelAtLevel("1")
         panel.CompressCheckBox.Checked = True

@@ -35,8 +35,10 @@ Public Class TaskEditorTests
         _messages = DismissMessageBoxes()
         Runing.GetTaskManageButton().PerformClick()
         ' Choosing the database loads its tables in the background, which this database lacks:
-        ' the program says so, and the panel is usable once that message is closed.
+        ' the program says so on the window's thread, and the panel is usable once that message
+        ' is closed.
         Assert.True(PumpUntil(Function() _messages.Count = 1 AndAlso Runing.GetMainForm().Enabled))
+        Assert.Equal(0, BoxesOffThisThread)
         _messages.Clear()
         Return Runing.GetTaskManageGroup()
     End Function
