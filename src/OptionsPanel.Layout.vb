@@ -436,6 +436,8 @@ Partial Public NotInheritable Class OptionsPanel
         CaptionLabel23 = Place(FilesTabPage, New Label, 5, 40, 70, 18, "模板名称:")
         _contentTemplateNameTextBox = Place(FilesTabPage, New TextBox, 80, 37, 200, 21)
         ContentSaveButton = Place(FilesTabPage, New Button, 290, 36, 75, 23, "保存")
+        IP绑定 = Place(FilesTabPage, IP绑定, 5, 66, 360, 50, "IP绑定")
+        IP = Place(IP绑定, New TextBox, 8, 20, 340, 21)
         _contentTextBox = DockIn(_codeTabPage, New TextBox, DockStyle.Fill)
         _contentTextBox.Multiline = True
         _contentTextBox.ScrollBars = ScrollBars.Both
@@ -652,8 +654,9 @@ Partial Public NotInheritable Class OptionsPanel
         advancedUploadCustomRadioButton = Place(advancedUploadCustomPanel, New RadioButton, 120, 4, 110, 20, "自定义数据")
         advancedUploadDatabaseRadioButton.Checked = True
         advancedUploadNumberTypePanel = Place(advancedUploadCustomPanel, New Panel, 4, 84, 294, 52)
-        advancedUploadCharacterRadioButton = Place(advancedUploadCustomPanel, New RadioButton, 4, 30, 100, 20, "字符")
-        advancedUploadNumberRadioButton = Place(advancedUploadCustomPanel, New RadioButton, 114, 30, 100, 20, "数字")
+        Dim valueKind As Panel = Place(advancedUploadCustomPanel, New Panel, 4, 28, 220, 24)
+        advancedUploadCharacterRadioButton = Place(valueKind, New RadioButton, 0, 2, 100, 20, "字符")
+        advancedUploadNumberRadioButton = Place(valueKind, New RadioButton, 110, 2, 100, 20, "数字")
         advancedUploadCharacterRadioButton.Checked = True
         captionLabel45 = Place(advancedUploadCustomPanel, New Label, 4, 60, 60, 18, "值:")
         advancedUploadValueIdLabel = Place(advancedUploadCustomPanel, New Label, 70, 60, 200, 18, "")
@@ -868,7 +871,7 @@ Partial Public NotInheritable Class OptionsPanel
         _captionLabel64 = LabelThirteenth : _captionLabel62 = LabelFourteenth : _taobaoSiteRadioButton = RadioButtonFirst
         _taobaoOffSiteRadioButton = RadioButtonSecond : _taobaoSiteGroupBox = GroupBoxThird : _taobaoOffSiteGroupBox = GroupBoxFourth
         totalDealCheckBox = CheckBoxFirst
-        授权IP = ExistingTemplateComboBox : 添加标题 = _contentTemplateNameTextBox : IP = _contentTextBox : ButtonSlot9 = ContentSaveButton : ButtonSlot8 = DeleteContentTemplateButton
+        授权IP = ExistingTemplateComboBox : 添加标题 = _contentTemplateNameTextBox : ButtonSlot9 = ContentSaveButton : ButtonSlot8 = DeleteContentTemplateButton
         ButtonSlot9.Enabled = False
         GetTreeView2 = loopStorageTreeView : GetTreeView3 = myDatabaseTreeView : GetNodeContextMenu = advancedUploadEditContextMenuStrip
         GetMoveUpMenuItem = addCustomDataMenuItem : GetSecondMenuItem = removeCustomDataMenuItem : GetFirstSeparator = toolStripSeparator2 : GetDeleteNodeMenuItem = RemoveStorageSettingsMenuItem

@@ -465,8 +465,9 @@ Partial Public Module Runing
                     ' The sort parity is the negated combo index. Index 0 gives "0", index 2 gives
                     ' "-2", and no selection (-1) gives "1".
                     .SetSortOdd(CStr(-GetTaskManageGroup().atsCombOddEven.SelectedIndex))
-                    ' The pictures' and the FTP uploads' folder is named by the day, the program's own dated-name pattern.
-                    .AddonSavetype = "yyyyMMdd"
+                    ' The pictures' and the FTP uploads' folder is named by the month: ConvertDateTokens keeps
+                    ' y and M as they are (a "d" would become its "第N第" text).
+                    .AddonSavetype = "yyyyMM"
                     .SetSortField(SortField)
                     .SetSortOrder(SortType)
                     .SetSonSortField(SonSortField)

@@ -398,9 +398,13 @@ Partial Public Module Runing
             ' and 修改密码.ResetOk rewrites; the password is its second field.
             jm.Pwd = Split(AppUtilities.ServerName, vbTab)(1)
             jm.Client = GetMainForm().Client
-            ' Each opening subscribes this dialog's handlers to the form's result events.
+            ' Each opening subscribes this dialog's handlers to the form's result events, until it closes.
             AddHandler GetMainForm().ResetPasswordOk, AddressOf jm.ResetOk
             AddHandler GetMainForm().ResetPasswordErr, AddressOf jm.ResetErr
+            AddHandler jm.FormClosed, Sub()
+                                          RemoveHandler GetMainForm().ResetPasswordOk, AddressOf jm.ResetOk
+                                          RemoveHandler GetMainForm().ResetPasswordErr, AddressOf jm.ResetErr
+                                      End Sub
             jm.Show()
         Catch ex As Exception
 

@@ -127,6 +127,21 @@ Public Class PanelTests
     End Sub
 
     <Fact>
+    Public Sub AnIpBindingShowsAndSavesItsOwnPattern()
+        Dim panel As OptionsPanel = OpenPanelAtLevel("1")
+        Dim entries = Function() panel.授权IP.Items.Cast(Of KeyValuePair(Of String, Runing.ApplicationData.ConnectionEntry))().Select(Function(k) k.Key).ToList()
+        panel.授权IP.SelectedIndex = entries().IndexOf("默认")
+        Assert.Equal("何*", panel.IP.Text)
+        panel.添加标题.Text = "绑定甲"
+        panel.IP.Text = "[甲]*"
+        ClickOnItsTab(panel.ButtonSlot9)
+        panel.授权IP.SelectedIndex = entries().IndexOf("默认")
+        panel.授权IP.SelectedIndex = entries().IndexOf("绑定甲")
+        Assert.Equal("[甲]*", panel.IP.Text)
+        Runing.AppData.GetFilters().Remove("绑定甲")
+    End Sub
+
+    <Fact>
     Public Sub ChoosingContentPicturesOrThumbnailsRefillsTheSchemeList()
         Dim panel As OptionsPanel = OpenPanelAtLevel("1")
         DismissMessageBoxes()

@@ -6,6 +6,7 @@ Public Class SignInTests
     Public Sub Dispose() Implements IDisposable.Dispose
         _server.Stop()
         CloseWindows()
+        淘客采集大师.My.MySettings.Default.AutoLogin = String.Empty
     End Sub
 
     <Fact>
@@ -28,29 +29,45 @@ Public Class SignInTests
         Assert.True(login.Visible)
     End Sub
 
-    <Fact>
-    Public Sub ChangingThePasswordChecksTheOldOneAndTakesTheServersAnswer()
-        SignIn("demo", "demo")
-        Assert.True(PumpUntil(Function() OpenForm(Of Form1)() IsNot Nothing))
-        Dim main As Form1 = OpenForm(Of Form1)()
-        Dim messages As List(Of String) = DismissMessageBoxes()
-        ' Wired as Runing's OnChangePasswordClick wires it.
-        Dim dialog As New 修改密码 With {.Client = main.Client, .Pwd = Split(AppUtilities.ServerName, vbTab)(1)}
-        AddHandler main.ResetPasswordOk, AddressOf dialog.ResetOk
-        AddHandler main.ResetPasswordErr, AddressOf dialog.ResetErr
-        dialog.Show()
-        dialog.TextBox1.Text = "wrong"
-        dialog.TextBox2.Text = "secret"
-        dialog.TextBox3.Text = "secret"
-        ' Button2 is the one labelled 确认.
+    ''' <summary>Opens 修改密码 from the main window's menu and clicks 确认 (Button2) on the passwords.</summary>
+    Private Shared Function ChangePassword(ByVal oldPassword As String, ByVal newPassword As String) As 修改密码
+        Runing.GetChangePasswordMenuItem().PerformClick()
+        Dim dialog As 修改密码 = OpenForm(Of 修改密码)()
+        dialog.TextBox1.Text = oldPassword
+        dialog.TextBox2.Text = newPassword
+        dialog.TextBox3.Text = newPassword
         dialog.Button2.PerformClick()
+        Return dialog
+    End Function
+
+    <Fact>
+    Public Sub EachPasswordChangeChecksTheOldOneAnswersOnceAndIsTheRememberedPassword()
+        Dim login As New Loading
+        login.Show()
+        login.AccountTextBox.Text = "demo"
+        login.PasswordTextBox.Text = "demo"
+        login.RememberCheckBox.Checked = True
+        login.LoginButton.PerformClick()
+        Assert.True(PumpUntil(Function() OpenForm(Of Form1)() IsNot Nothing))
+        Dim messages As List(Of String) = DismissMessageBoxes()
+        Dim dialog As 修改密码 = ChangePassword("wrong", "secret")
         Assert.True(PumpUntil(Function() messages.Count = 1))
         Assert.Equal("demo", Split(AppUtilities.ServerName, vbTab)(1))
-
-        dialog.TextBox1.Text = "demo"
-        dialog.Button2.PerformClick()
-        Assert.True(PumpUntil(Function() dialog.IsDisposed))
-        Assert.Equal("secret", Split(AppUtilities.ServerName, vbTab)(1))
+        dialog.Close()
+        ' Closed dialogs answer no more: each change shows one box.
+        For Each change As String() In {New String() {"demo", "secret"}, New String() {"secret", "abc123"}}
+            messages.Clear()
+            dialog = ChangePassword(change(0), change(1))
+            Assert.True(PumpUntil(Function() dialog.IsDisposed))
+            Assert.Equal(1, messages.Count)
+            Assert.Equal(change(1), Split(AppUtilities.ServerName, vbTab)(1))
+        Next
+        ' The next start signs in with the fields it fills in.
+        CloseWindows()
+        login = New Loading
+        login.Show()
+        login.LoginButton.PerformClick()
+        Assert.True(PumpUntil(Function() OpenForm(Of Form1)() IsNot Nothing))
     End Sub
 
     <Fact>

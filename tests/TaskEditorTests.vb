@@ -291,6 +291,8 @@ Public Class TaskEditorTests
             Runing.GetStartCollectButton().PerformClick()
             Assert.True(PumpUntil(Function() Directory.Exists(pictures) AndAlso Directory.GetFiles(pictures, "*", SearchOption.AllDirectories).Length = 1), log())
             Assert.True(PumpUntil(Function() Directory.GetFiles(_folder).Length > 0), log())
+            ' Under a folder named by the date.
+            Assert.Equal(Path.Combine(pictures, Format(Date.Now, "yyyyMM")), Path.GetDirectoryName(Directory.GetFiles(pictures, "*", SearchOption.AllDirectories)(0)))
         Finally
             Runing.GetUploadAfterCollectCheckBox().Checked = True
             File.Delete(Application.StartupPath & StringTable.GetString(305089906) & project.TemplateName & StringTable.GetString(305089860))
@@ -331,11 +333,18 @@ Public Class TaskEditorTests
     End Sub
 
     <Fact>
-    Public Sub ANewTagIsAddedUnder运营商标签()
+    Public Sub ANewTagIsAddedUnder运营商标签AndShownAgainWithItsKindAndSource()
         Dim panel As OptionsPanel = OpenProject()
         panel.GetTextBox3().Text = "尺码"
-        panel.GetFifthTextBox().Text = ","
+        panel.GetRadioButton4().Checked = True
+        panel.GetRadioButton2().Checked = True
         ClickOnItsTab(panel.GetButton3)
-        Assert.NotNull(panel.GetTreeView1().Nodes("运营商标签").Nodes("尺码"))
+        Dim tags As TreeNode = panel.GetTreeView1().Nodes("运营商标签")
+        Assert.NotNull(tags.Nodes("尺码"))
+        panel.GetRadioButton3().Checked = True
+        panel.GetRadioButton1().Checked = True
+        panel.GetTreeView1().SelectedNode = tags
+        panel.GetTreeView1().SelectedNode = tags.Nodes("尺码")
+        Assert.Equal({True, True}, {panel.GetRadioButton4().Checked, panel.GetRadioButton2().Checked})
     End Sub
 End Class
