@@ -45,9 +45,10 @@ Partial Module Runing
                 ' Every failure in the branches below, including an Add the collection refuses,
                 ' ends in the generic warning in the Catch.
                 If AppData.GetReportItems().ContainsKey(Smain) Then
-                    If Not AppData.GetReportItems()(Smain).Variants.Contains(Sother) Then
+                    If Not AppData.GetReportItems()(Smain).Variants.Contains(Sother) AndAlso Not AppData.GetReportItems().ContainsKey(Sother) Then
                         ' The second word joins the first word's group. Then it gets its own entry
-                        ' built from that same variant list, so either word looks up the group.
+                        ' built from that same variant list, so either word looks up the group. A
+                        ' second word that already heads another group gets the warning instead.
                         AppData.GetReportItems()(Smain).Variants.Add(Sother)
                         Dim listTemp As List(Of String) = AppData.GetReportItems()(Smain).Variants
                         Dim pateTmp As ApplicationData.KeywordGroup = New ApplicationData.KeywordGroup(Sother, listTemp)
@@ -281,7 +282,6 @@ Partial Module Runing
                 If Not (Strin.Contains(StringLookup.ady(305076804)) AndAlso Strin.Contains(StringLookup.ady(305076822))) Then
                     Strin = StringLookup.ady(305076804) & Strin
                 End If
-                Strin = GetTaskManageGroup().TextBox13.Text.Trim
                 itemL.SubItems.Add(Strin)
                 GetTaskManageGroup().ListView1.Items.Add(itemL)
                 GetTaskManageGroup().TextBox16.Text = String.Empty

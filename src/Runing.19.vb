@@ -187,7 +187,7 @@ Partial Public Module Runing
                 client.Credentials = New System.Net.NetworkCredential(GetTaskManageGroup().用户帐号.Text, GetTaskManageGroup().用户密码.Text)
 
                 Dim url As String = IIf(Not GetTaskManageGroup().更新地址.Text.StartsWith("http://"), "http://", String.Empty) & GetTaskManageGroup().更新地址.Text & "/" & GetTaskManageGroup().更新文件.Value
-                If GetTaskManageGroup().端口.Text.Trim.Length > 0 Then url &= ":" & GetTaskManageGroup().端口.Text
+                If GetTaskManageGroup().端口.Text.Trim.Length > 0 Then url = url.Insert(url.IndexOfAny("/\".ToCharArray(), url.IndexOf("//") + 2), ":" & GetTaskManageGroup().端口.Text)
                 url = url.Replace("http://", String.Empty).Replace("\", "/")
                 If Not url.Contains("http://") Then url = "http://" & url
                 ' The trailing slash lets a file name be appended directly, as the upload and log

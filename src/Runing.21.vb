@@ -505,16 +505,15 @@ Partial Public Module Runing
 
                     DsSkip = 12
                     If GetTaskManageGroup().atsCheckOem.Checked Then
-                        ' The prefix string is prepended unless the first six characters of the
-                        ' host already equal it.
-                        .SetOemHost(CStr(IIf(GetTaskManageGroup().atsOemHost.Text.Substring(0, 6) <> StringTable.GetString(305075334), StringTable.GetString(305075334), String.Empty) & GetTaskManageGroup().atsOemHost.Text))
+                        ' The prefix string is prepended unless the host already starts with it.
+                        .SetOemHost(CStr(IIf(Not GetTaskManageGroup().atsOemHost.Text.StartsWith(StringTable.GetString(305075334)), StringTable.GetString(305075334), String.Empty) & GetTaskManageGroup().atsOemHost.Text))
                         .SetOemUser(GetTaskManageGroup().atsOemUser.Text)
                         .SetOemPassword(GetTaskManageGroup().atsOemPassword.Text)
                         .SetOemPort(CStr(GetTaskManageGroup().atsOemPort.Value))
                         .SetOemPath(GetTaskManageGroup().atsOemPath.Text)
                         ' The path is normalised to start with the separator string and to lose
                         ' one trailing separator. Only a single trailing separator is removed.
-                        If .GetOemPath().Substring(0, 1) <> StringTable.GetString(305088049) Then
+                        If Not .GetOemPath().StartsWith(StringTable.GetString(305088049)) Then
                             .SetOemPath(StringTable.GetString(305088049) & .GetOemPath())
                         End If
                         If .GetOemPath().Substring(.GetOemPath().Length - 1, 1) = StringTable.GetString(305088049) Then

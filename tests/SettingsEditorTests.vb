@@ -1,0 +1,129 @@
+Imports System.IO
+
+''' <summary>The settings panel's synonym groups, link list and update upload, and the task editor's FTP fields.</summary>
+Public Class SettingsEditorTests
+    Implements IDisposable
+
+    Private ReadOnly _configKey As String = AppUtilities.ConfigKey
+    Private ReadOnly _gateway As String = Runing.AppKey
+    Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "SettingsEditorTests" & Guid.NewGuid().ToString("N"))
+    Private _messages As List(Of String)
+
+    ''' <summary>Task files are DES files, which the stand-in's key cannot make.</summary>
+    Public Sub New()
+        AppUtilities.ConfigKey = "TaskKey8"
+        Runing.Tasks = Nothing
+        Directory.CreateDirectory(_folder)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        DismissMessageBoxes()
+        CloseWindows()
+        Runing.Tasks = Nothing
+        Runing.AppKey = _gateway
+        AppUtilities.ConfigKey = _configKey
+        AppUtilities.ApplicationTitle = String.Empty
+        Directory.Delete(_folder, True)
+    End Sub
+
+    ''' <summary>Opens the panel with the tests' website database licensed, as TaskEditorTests does.</summary>
+    Private Function OpenPanel() As OptionsPanel
+        StartMainWindow()
+        Dim database As Runing.ApplicationData.DataBaseInfo = DatabaseTests.TestDatabase()
+        Runing.AppData.GetDataBaseInfos()(database.Caption) = database
+        AppUtilities.ApplicationTitle = database.Address & StringTable.GetString(305088618) & database.DataBase
+        _messages = DismissMessageBoxes()
+        Runing.GetTaskManageButton().PerformClick()
+        ' The missing tables of this database are reported once the panel is open.
+        Assert.True(PumpUntil(Function() _messages.Count = 1 AndAlso Runing.GetMainForm().Enabled))
+        _messages.Clear()
+        Return Runing.GetTaskManageGroup()
+    End Function
+
+    <Fact>
+    Public Sub ALinkAddedWithoutItsMarkersIsStoredWithThePrefix()
+        Dim panel As OptionsPanel = OpenPanel()
+        panel.TextBox16.Text = "连衣裙"
+        panel.TextBox13.Text = "item.example/1"
+        ClickOnItsTab(panel.FirstButton)
+        Assert.Equal(StringLookup.ady(305076804) & "item.example/1", panel.ListView1.Items.Cast(Of ListViewItem)().Last().SubItems(1).Text)
+    End Sub
+
+    <Fact>
+    Public Sub PairingWordsOfTwoGroupsLeavesBothGroupsAsTheyWere()
+        Dim panel As OptionsPanel = OpenPanel()
+        Dim groups As Dictionary(Of String, Runing.ApplicationData.KeywordGroup) = Runing.AppData.GetReportItems()
+        Runing.AppData.SetCategories(New Dictionary(Of String, Runing.ApplicationData.KeywordGroup))
+        Try
+            For Each pair As String() In New String()() {New String() {"美丽", "漂亮"}, New String() {"便宜", "实惠"}, New String() {"美丽", "便宜"}}
+                panel.TextBox26.Text = pair(0)
+                panel.TextBox27.Text = pair(1)
+                ClickOnItsTab(panel.TenthButton)
+            Next
+            Assert.Equal({"美丽", "漂亮"}, Runing.AppData.GetReportItems()("美丽").Variants)
+            Assert.Equal({"便宜", "实惠"}, Runing.AppData.GetReportItems()("便宜").Variants)
+            Assert.Equal(4, Runing.AppData.GetReportItems().Count)
+        Finally
+            Runing.AppData.SetCategories(groups)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheUpdateFileGoesToThePortOfTheUpdateAddress()
+        Dim panel As OptionsPanel = OpenPanel()
+        Dim program As String = Path.Combine(Application.StartupPath, "淘客采集大师.exe")
+        Dim placed As Boolean = Not File.Exists(program)
+        If placed Then File.WriteAllText(program, "exe")
+        ' The upload and failure messages share their title, so the server tells what arrived.
+        Dim port As Integer = New Random().Next(20000, 40000)
+        Dim listener As New Net.HttpListener
+        listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
+        listener.Start()
+        Dim received As String = Nothing
+        listener.BeginGetContext(Sub(ar)
+                                     Dim context As Net.HttpListenerContext = listener.EndGetContext(ar)
+                                     received = Uri.UnescapeDataString(context.Request.Url.AbsolutePath)
+                                     context.Response.Close()
+                                 End Sub, Nothing)
+        Try
+            panel.更新地址.Text = "127.0.0.1"
+            panel.端口.Value = port
+            panel.用户帐号.Text = "u"
+            panel.上传.Checked = True
+            ClickOnItsTab(panel.ButtonSlot7)
+            Assert.True(PumpUntil(Function() _messages.Count = 1))
+            Assert.Equal("/0/淘客采集大师" & Format(Now, "yyyyMMdd") & ".exe", received)
+        Finally
+            listener.Close()
+            If placed Then File.Delete(program)
+        End Try
+    End Sub
+
+    ''' <summary>A shop-category task published through an advanced-upload project, as TaskEditorTests fills one, with its FTP box ticked.</summary>
+    <Fact>
+    Public Sub ATaskWithAShortFtpHostAndNoFtpFolderIsSaved()
+        Dim panel As OptionsPanel = OpenPanel()
+        Runing.AppKey = ServeOnce(Text.Encoding.UTF8.GetBytes("{""shopcats_list_get_response"":{""shop_cats"":{""shop_cat"":[{""cid"":12,""name"":""男装""}]}}}"), "application/json")
+        panel.ckbShopCollection.Checked = True
+        panel.GetFirstTextBox.Text = "appkey"
+        panel.GetSecondTextBox2.Text = "secret"
+        ClickOnItsTab(panel.GetFirstButton)
+        panel.tvShopTypeSelect.Nodes("12").Checked = True
+        panel._taskNameTextBox.Text = "任务甲"
+        panel.atsDataLocation.Text = _folder
+        panel.atsATable.Text = "goods"
+        ' An advanced-upload project; its tree hangs the list fields under 列表及颜色, a name the stand-in hides.
+        Dim project As New Runing.SourceCatalog("方案甲")
+        project.PrimaryFields.Add("列表及颜色", New Runing.SourceCatalog.CatalogEntry("列表及颜色", "列表及颜色", Runing.SourceCatalog.ValueKind.Text, project, False))
+        panel.atsOtherAPI.Tag = project
+        panel.atsStorageSecondaryData.Checked = True
+        panel.atsSecondaryDataBase.SelectedIndex = 0
+        panel.atsCheckOem.Checked = True
+        panel.atsOemHost.Text = "a.cn"
+        panel.atsOemUser.Text = "u"
+        panel.atsOemPath.Text = String.Empty
+        ClickOnItsTab(panel.SetButton1)
+        Assert.True(Runing.Tasks IsNot Nothing AndAlso Runing.Tasks.ContainsKey("任务甲"), String.Join("|", _messages))
+        Assert.Equal(StringTable.GetString(305075334) & "a.cn", Runing.Tasks("任务甲").GetUploadRules().GetFtpHost())
+    End Sub
+End Class
