@@ -224,7 +224,7 @@ EndFor:
         ' Words are searched in the title, or in the first 30 characters of the synopsis when the
         ' title is empty and the rule allows it.
         If record.GetResult().UploadRule.GetTagFromSynopsis() > 0 AndAlso record.GetTitle().Length = 0 Then
-            text = CStr(IIf(record.GetSynopsis().Length > 30, record.GetSynopsis().Substring(0, 30), record.GetSynopsis()))
+            text = If(record.GetSynopsis().Length > 30, record.GetSynopsis().Substring(0, 30), record.GetSynopsis())
         Else
             text = record.GetTitle()
         End If

@@ -11,15 +11,15 @@ Partial Public Module Runing
         时间字典.Add("yyyy", "yyyy")
         时间字典.Add("yy", "yyyy")
 
-        时间字典.Add("mm", Choose(Month(当前时间), "01", "02", "03", "04", "04", "04", "04", "04", "04", "04", "04", "04"))
+        时间字典.Add("mm", Choose(Month(当前时间), "01", "02", "03", "04", "05", "06", "07", "08", "09", "10", "11", "12"))
 
-        时间字典.Add("w", "第" & DatePart("n", 当前时间) & "第")
+        时间字典.Add("w", "第" & DatePart("w", 当前时间) & "第")
 
         时间字典.Add("ddd", "周一-周日")
         时间字典.Add("dddd", "星期一-星期日")
 
-        时间字典.Add("ww", "第" & IIf(DatePart("d", 当前时间) + 6 > 7, DatePart("d", 当前时间) - 1, DatePart("d", 当前时间) + 6) & "第")
-        时间字典.Add("d", "第" & IIf(DatePart("d", 当前时间) - 1 < 0, DatePart("d", 当前时间) + 6, DatePart("d", 当前时间) - 1) & "第")
+        时间字典.Add("ww", "第" & IIf(DatePart("w", 当前时间) + 6 > 7, DatePart("w", 当前时间) - 1, DatePart("w", 当前时间) + 6) & "第")
+        时间字典.Add("d", "第" & IIf(DatePart("w", 当前时间) - 1 < 0, DatePart("w", 当前时间) + 6, DatePart("w", 当前时间) - 1) & "第")
 
         时间字典.Add("schoolweek", "第" & DatePart(DateInterval.WeekOfYear, 当前时间) & "第")
 
@@ -50,11 +50,15 @@ Partial Public Module Runing
         Dim 开始 As Integer = 0
         ' An empty pattern gives UBound -1, so the loop body never runs.
         For 格式 As Integer = 开始 To UBound(时间)
-            ' Each Char becomes a one-character String key, so only single-character entries can
-            ' match here.
-            Dim value As Boolean = 时间字典.ContainsKey(时间(格式))
+            ' The longest key that starts here is replaced whole, and the loop goes on after it.
+            Dim 长度 As Integer = 时间.Length - 格式
+            Do While 长度 > 1 AndAlso Not 时间字典.ContainsKey(时间格式.Substring(格式, 长度))
+                长度 -= 1
+            Loop
+            Dim value As Boolean = 时间字典.ContainsKey(时间格式.Substring(格式, 长度))
             If value = True Then
-                格式化后时间 += 时间字典(时间(格式))
+                格式化后时间 += 时间字典(时间格式.Substring(格式, 长度))
+                格式 += 长度 - 1
             Else
                 格式化后时间 += 时间(格式)
             End If

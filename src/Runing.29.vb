@@ -312,91 +312,98 @@ Partial Public Module Runing
 
     ''' <summary>
     ''' Builds CachedCatalog as category name, then group name, then entry name, then a two-key map.
-    ''' CachedCatalog is assigned before any request, so it is non-Nothing for the whole load.
+    ''' CachedCatalog is assigned before any request, so it is non-Nothing for the whole load; a
+    ''' failed load sets it back to Nothing.
     ''' </summary>
     Private Sub LoadXmlCategories()
         GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, "正在创建采集器...", False, -1, -1)
-        CachedCatalog = New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String))))
-        Dim homeUrl As String = "http://brands.taobao.com/"
-        Dim homePage As String = GetHtml(homeUrl, Nothing, Nothing, Nothing, True)
-        Dim html As String = Regex.Match(homePage, StringTable.ady(305081261)).Groups(0).Value
-        If Not html Is Nothing Then
-            Dim linkMatches As MatchCollection = Regex.Matches(html, StringTable.ady(305081236))
-            ' Links and names are paired by position, so nameMatches needs at least as many
-            ' matches as linkMatches.
-            Dim nameMatches As MatchCollection = Regex.Matches(html, StringTable.ady(305081212))
-            Dim index As Integer = 0
-            For Each link As Match In linkMatches
-                Dim categoryName As String = nameMatches(index).Groups(1).Value
-                GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.ady(305081319) & categoryName, False, -1, -1)
-                Dim groups As New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))
-                Dim categoryUrl As String = link.Groups(1).Value
-                ' Pages are decoded with the system's ANSI code page.
-                Dim xml As Xml.XmlDocument = AppUtilities.FetchWebPageAsXml(categoryUrl, System.Text.Encoding.Default, Nothing, Nothing)
-                Dim brandsList As Xml.XmlNodeList = xml.SelectNodes("//div[@class='mainnav']")
-                Dim map As New Dictionary(Of String, String)
-                ' Every link used here must contain "?". The part after the first "?" is appended
-                ' to both fixed strings, and a link without one throws.
-                map.Add("下载分类地址", StringTable.ady(305081140) & categoryUrl.Split("?")(1))
-                map.Add(StringTable.ady(305124579), StringTable.ady(305124600) & categoryUrl.Split("?")(1))
-                Dim allEntries As New Dictionary(Of String, Dictionary(Of String, String))
-                allEntries.Add(StringTable.ady(305124518), map)
-                groups.Add(StringTable.ady(305124518), allEntries)
-                If brandsList.Count > 0 Then
-                    For Each c As Xml.XmlNode In brandsList
-                        Dim entries As New Dictionary(Of String, Dictionary(Of String, String))
-                        ' Each mainnav div is read by position as a title node followed by a list
-                        ' node.
-                        Dim titleNode As Xml.XmlNode = c.ChildNodes(0)
-                        Dim listNode As Xml.XmlNode = c.ChildNodes(1)
-                        If listNode.ChildNodes.Count > 0 Then
-                            ' A title without an href gets no group-wide entry, but its list items
-                            ' are still added.
-                            If Not titleNode.ChildNodes(0).Attributes("href") Is Nothing Then
-                                ' A new dictionary is made because the previous one is already
-                                ' stored under the category-wide entry.
-                                map = New Dictionary(Of String, String)
-                                map.Add("下载分类地址", StringTable.ady(305081140) & titleNode.ChildNodes(0).Attributes("href").Value.Split("?")(1))
-                                map.Add(StringTable.ady(305124579), StringTable.ady(305124600) & titleNode.ChildNodes(0).Attributes("href").Value.Split("?")(1))
-                                entries.Add(StringTable.ady(305124518), map)
+        Try
+            CachedCatalog = New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String))))
+            Dim homeUrl As String = "http://brands.taobao.com/"
+            Dim homePage As String = GetHtml(homeUrl, Nothing, Nothing, Nothing, True)
+            Dim html As String = Regex.Match(homePage, StringTable.ady(305081261)).Groups(0).Value
+            If Not html Is Nothing Then
+                Dim linkMatches As MatchCollection = Regex.Matches(html, StringTable.ady(305081236))
+                ' Links and names are paired by position, so nameMatches needs at least as many
+                ' matches as linkMatches.
+                Dim nameMatches As MatchCollection = Regex.Matches(html, StringTable.ady(305081212))
+                Dim index As Integer = 0
+                For Each link As Match In linkMatches
+                    Dim categoryName As String = nameMatches(index).Groups(1).Value
+                    GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.ady(305081319) & categoryName, False, -1, -1)
+                    Dim groups As New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))
+                    Dim categoryUrl As String = link.Groups(1).Value
+                    ' Pages are decoded with the system's ANSI code page.
+                    Dim xml As Xml.XmlDocument = AppUtilities.FetchWebPageAsXml(categoryUrl, System.Text.Encoding.Default, Nothing, Nothing)
+                    Dim brandsList As Xml.XmlNodeList = xml.SelectNodes("//div[@class='mainnav']")
+                    Dim map As New Dictionary(Of String, String)
+                    ' Every link used here must contain "?". The part after the first "?" is appended
+                    ' to both fixed strings, and a link without one throws.
+                    map.Add("下载分类地址", StringTable.ady(305081140) & categoryUrl.Split("?")(1))
+                    map.Add(StringTable.ady(305124579), StringTable.ady(305124600) & categoryUrl.Split("?")(1))
+                    Dim allEntries As New Dictionary(Of String, Dictionary(Of String, String))
+                    allEntries.Add(StringTable.ady(305124518), map)
+                    groups.Add(StringTable.ady(305124518), allEntries)
+                    If brandsList.Count > 0 Then
+                        For Each c As Xml.XmlNode In brandsList
+                            Dim entries As New Dictionary(Of String, Dictionary(Of String, String))
+                            ' Each mainnav div is read by position as a title node followed by a list
+                            ' node.
+                            Dim titleNode As Xml.XmlNode = c.ChildNodes(0)
+                            Dim listNode As Xml.XmlNode = c.ChildNodes(1)
+                            If listNode.ChildNodes.Count > 0 Then
+                                ' A title without an href gets no group-wide entry, but its list items
+                                ' are still added.
+                                If Not titleNode.ChildNodes(0).Attributes("href") Is Nothing Then
+                                    ' A new dictionary is made because the previous one is already
+                                    ' stored under the category-wide entry.
+                                    map = New Dictionary(Of String, String)
+                                    map.Add("下载分类地址", StringTable.ady(305081140) & titleNode.ChildNodes(0).Attributes("href").Value.Split("?")(1))
+                                    map.Add(StringTable.ady(305124579), StringTable.ady(305124600) & titleNode.ChildNodes(0).Attributes("href").Value.Split("?")(1))
+                                    entries.Add(StringTable.ady(305124518), map)
+                                End If
+                                For Each node As Xml.XmlNode In listNode.ChildNodes
+                                    Dim entry As New Dictionary(Of String, String)
+                                    entry.Add("下载分类地址", StringTable.ady(305081140) & node.Attributes("href").Value.Split("?")(1))
+                                    entry.Add(StringTable.ady(305124579), StringTable.ady(305124600) & node.Attributes("href").Value.Split("?")(1))
+                                    ' Entries are keyed by link text, so a repeated text within one
+                                    ' group throws.
+                                    entries.Add(node.InnerText, entry)
+                                Next
+                            Else
+                                listNode = c.ChildNodes(1)
                             End If
-                            For Each node As Xml.XmlNode In listNode.ChildNodes
-                                Dim entry As New Dictionary(Of String, String)
-                                entry.Add("下载分类地址", StringTable.ady(305081140) & node.Attributes("href").Value.Split("?")(1))
-                                entry.Add(StringTable.ady(305124579), StringTable.ady(305124600) & node.Attributes("href").Value.Split("?")(1))
-                                ' Entries are keyed by link text, so a repeated text within one
-                                ' group throws.
-                                entries.Add(node.InnerText, entry)
-                            Next
-                        Else
-                            listNode = c.ChildNodes(1)
-                        End If
-                        ' A group that gathered no entries is left out.
-                        If entries.Count > 0 Then
-                            groups.Add(titleNode.InnerText, entries)
-                        End If
-                    Next
-                Else
-                    ' Pages without mainnav divs fall back to one list, where each item becomes a
-                    ' group holding one entry of the same name.
-                    Dim filterNode As Xml.XmlNode = xml.SelectSingleNode(StringTable.ady(305124528))
-                    For Each li As Xml.XmlNode In filterNode.ChildNodes
-                        Dim entries As New Dictionary(Of String, Dictionary(Of String, String))
-                        Dim entry As New Dictionary(Of String, String)
-                        entry.Add("下载分类地址", StringTable.ady(305081140) & li.ChildNodes(0).Attributes("href").Value.Split("?")(1))
-                        entry.Add(StringTable.ady(305124579), StringTable.ady(305124600) & li.ChildNodes(0).Attributes("href").Value.Split("?")(1))
-                        entries.Add(li.InnerText, entry)
-                        If entries.Count > 0 Then
-                            groups.Add(li.InnerText, entries)
-                        End If
-                    Next
-                End If
-                CachedCatalog.Add(categoryName, groups)
-                index += 1
-            Next
-        End If
-        GetMainForm().Invoke(New RefreshHandler(AddressOf PopulateCachedRoots))
-        GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), False, "采集完成", False, -1, -1)
+                            ' A group that gathered no entries is left out.
+                            If entries.Count > 0 Then
+                                groups.Add(titleNode.InnerText, entries)
+                            End If
+                        Next
+                    Else
+                        ' Pages without mainnav divs fall back to one list, where each item becomes a
+                        ' group holding one entry of the same name.
+                        Dim filterNode As Xml.XmlNode = xml.SelectSingleNode(StringTable.ady(305124528))
+                        For Each li As Xml.XmlNode In filterNode.ChildNodes
+                            Dim entries As New Dictionary(Of String, Dictionary(Of String, String))
+                            Dim entry As New Dictionary(Of String, String)
+                            entry.Add("下载分类地址", StringTable.ady(305081140) & li.ChildNodes(0).Attributes("href").Value.Split("?")(1))
+                            entry.Add(StringTable.ady(305124579), StringTable.ady(305124600) & li.ChildNodes(0).Attributes("href").Value.Split("?")(1))
+                            entries.Add(li.InnerText, entry)
+                            If entries.Count > 0 Then
+                                groups.Add(li.InnerText, entries)
+                            End If
+                        Next
+                    End If
+                    CachedCatalog.Add(categoryName, groups)
+                    index += 1
+                Next
+            End If
+            GetMainForm().Invoke(New RefreshHandler(AddressOf PopulateCachedRoots))
+            GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), False, "采集完成", False, -1, -1)
+        Catch ex As Exception
+            ' A page that fails to load or parse discards the catalog, so the next load starts again.
+            CachedCatalog = Nothing
+            GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), False, ex.Message, False, -1, -1)
+        End Try
     End Sub
 
 #End Region

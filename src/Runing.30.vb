@@ -101,107 +101,115 @@ Partial Public Module Runing
         ' This method runs off the UI thread, so every control update goes through the main form.
         ' Invoke waits for the update, while BeginInvoke only posts the progress text.
         GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, "正在分析中..", False, -1, -1})
-        Dim flaginfo As String = "http://www.taobao.com/?style=anony"
-        Dim homecode As String = GetHtml(flaginfo, Nothing, Nothing, Encoding.UTF8, True)
-        ' Without RegexOptions.Singleline "." does not match a newline, so each block must sit on
-        ' one line of the page to be found. This applies to every pattern in this method.
-        Dim flaginfo_regex As MatchCollection = Regex.Matches(homecode, "<dl class=""category-alink"">.*?</em></dt>(.*?)</dl>")
-        LoadedCatalog = New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String))))
-        For Each flaginfo_reg As Match In flaginfo_regex
-            Dim dic_p1 As New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))
-            ' The captured group is appended straight onto the home URL, so it must already be a
-            ' valid continuation of that URL.
-            Dim flaginfo_html As String = GetHtml(flaginfo & flaginfo_reg.Groups(1).Value, Nothing, Nothing, Encoding.UTF8, True)
+        Try
+            Dim flaginfo As String = "http://www.taobao.com/?style=anony"
+            Dim homecode As String = GetHtml(flaginfo, Nothing, Nothing, Encoding.UTF8, True)
+            ' Without RegexOptions.Singleline "." does not match a newline, so each block must sit on
+            ' one line of the page to be found. This applies to every pattern in this method.
+            Dim flaginfo_regex As MatchCollection = Regex.Matches(homecode, "<dl class=""category-alink"">.*?<a.*?href=""(.*?)"".*?>(.*?)</a>.*?</em></dt>.*?</dl>")
+            LoadedCatalog = New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String))))
+            For Each flaginfo_reg As Match In flaginfo_regex
+                Dim dic_p1 As New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))
+                ' The block's link (group 1) is appended straight onto the home URL, so it must already
+                ' be a valid continuation of that URL. The link's text (group 2) names the block.
+                Dim flaginfo_html As String = GetHtml(flaginfo & flaginfo_reg.Groups(1).Value, Nothing, Nothing, Encoding.UTF8, True)
 
-            ' Pages come in two layouts. If there is no J_Cat block, the J_NavCommonCate list is
-            ' parsed instead.
-            Dim flaginfo_uttltxt As String = Regex.Match(flaginfo_html, "<div.*?id=""J_Cat"".*?>.*?</div>").Value
-            If flaginfo_uttltxt.Length = 0 Then
-                Dim regex_first As String = Regex.Match(flaginfo_html, "<ul.*?id=""J_NavCommonCate"".*?>.*?</ul>").Value
-                Dim flaginfo_li As MatchCollection = Regex.Matches(regex_first, "<li[^>]*?>.*?</li>")
-                Dim flaginfo_href As MatchCollection = Regex.Matches(regex_first, "<a[^>]*?>.*?</a>")
-                For t As Integer = 0 To flaginfo_li.Count - 1
-                    Dim dic_p2 As New Dictionary(Of String, Dictionary(Of String, String))
-                    Dim li1 As String = Regex.Match(flaginfo_href(t).Value, "<li.*?data-value=""(.*?)"".*?>").Groups(1).Value
-                    GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, "正在分析：" & li1, False, -1, -1})
-                    Dim p2_li_meta As MatchCollection = Regex.Matches(flaginfo_li(t).Value, "<a.*?data-value=""(.*?)"".*?>(.*?)</a>")
-                    For Each p2_li As Match In p2_li_meta
+                ' Pages come in two layouts. If there is no J_Cat block, the J_NavCommonCate list is
+                ' parsed instead.
+                Dim flaginfo_uttltxt As String = Regex.Match(flaginfo_html, "<div.*?id=""J_Cat"".*?>.*?</div>").Value
+                If flaginfo_uttltxt.Length = 0 Then
+                    Dim regex_first As String = Regex.Match(flaginfo_html, "<ul.*?id=""J_NavCommonCate"".*?>.*?</ul>").Value
+                    Dim flaginfo_li As MatchCollection = Regex.Matches(regex_first, "<li[^>]*?>.*?</li>")
+                    Dim flaginfo_href As MatchCollection = Regex.Matches(regex_first, "<a[^>]*?>.*?</a>")
+                    For t As Integer = 0 To flaginfo_li.Count - 1
+                        Dim dic_p2 As New Dictionary(Of String, Dictionary(Of String, String))
+                        Dim li1 As String = Regex.Match(flaginfo_li(t).Value, "<li.*?data-value=""(.*?)"".*?>").Groups(1).Value
+                        GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, "正在分析：" & li1, False, -1, -1})
+                        Dim p2_li_meta As MatchCollection = Regex.Matches(flaginfo_li(t).Value, "<a.*?data-value=""(.*?)"".*?>(.*?)</a>")
+                        For Each p2_li As Match In p2_li_meta
+                            Dim dic_p3 As New Dictionary(Of String, String)
+                            Dim p2_href As String = flaginfo & StringLookup.ady(305124608) & Regex.Match(p2_li.Value, "href=""(.*?)""").Groups(1).Value
+                            ' Order matters. "&amp;" is removed outright, not turned into "&". The
+                            ' fragment and everything from "sort=" on are cut, and only then is one
+                            ' trailing "&" dropped. Example: "list?cat=50&sort=d#x" becomes
+                            ' "list?cat=50".
+                            p2_href = Regex.Replace(p2_href, "&amp;", String.Empty)
+                            p2_href = Regex.Replace(p2_href, "#.*$", String.Empty)
+                            p2_href = Regex.Replace(p2_href, "sort=.*$", String.Empty)
+                            p2_href = Regex.Replace(p2_href, "&$", String.Empty)
+                            Dim p1 As String = Regex.Match(p2_li.Value, StringLookup.ady(305125005)).Groups(1).Value
+                            ' Each leaf holds two entries, "链接" and "id", so the fourth list offers
+                            ' those two keys and the text box shows the chosen URL.
+                            dic_p3.Add("链接", p2_href & "&bcoffset=0&")
+                            dic_p3.Add("id", p2_href & StringLookup.ady(305124989))
+                            ' Dictionary.Add throws ArgumentException on a repeated name, so a
+                            ' duplicate category on the page ends the whole load.
+                            dic_p2.Add(p1, dic_p3)
+                            GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, "正在分析：" & p1, False, -1, -1})
+                        Next
+                        dic_p1.Add(li1, dic_p2)
+                    Next
+                Else
+                    Dim p1_flaginfo_regex As MatchCollection = Regex.Matches(flaginfo_uttltxt, "<dl id=""cat-.*?>.*?</dl>")
+                    For Each p1_flaginfo_reg As Match In p1_flaginfo_regex
+                        Dim dic_p2 As New Dictionary(Of String, Dictionary(Of String, String))
+                        Dim p3_tt As Match = Regex.Match(p1_flaginfo_reg.Value, "<a.*?href=""(.*?)"".*?>(.*?)</a>")
+                        Dim p1 As String = Regex.Match(p3_tt.Value, StringLookup.ady(305125005)).Groups(1).Value
                         Dim dic_p3 As New Dictionary(Of String, String)
-                        Dim p2_href As String = flaginfo & StringLookup.ady(305124608) & Regex.Match(p2_li.Value, "href=""(.*?)""").Groups(1).Value
-                        ' Order matters. "&amp;" is removed outright, not turned into "&". The
-                        ' fragment and everything from "sort=" on are cut, and only then is one
-                        ' trailing "&" dropped. Example: "list?cat=50&sort=d#x" becomes
-                        ' "list?cat=50".
-                        p2_href = Regex.Replace(p2_href, "&amp;", String.Empty)
-                        p2_href = Regex.Replace(p2_href, "#.*$", String.Empty)
-                        p2_href = Regex.Replace(p2_href, "sort=.*$", String.Empty)
-                        p2_href = Regex.Replace(p2_href, "&$", String.Empty)
-                        Dim p1 As String = Regex.Match(p2_li.Value, StringLookup.ady(305125005)).Groups(1).Value
-                        ' Each leaf holds two entries, "链接" and "id", so the fourth list offers
-                        ' those two keys and the text box shows the chosen URL.
-                        dic_p3.Add("链接", p2_href & "&bcoffset=0&")
-                        dic_p3.Add("id", p2_href & StringLookup.ady(305124989))
-                        ' Dictionary.Add throws ArgumentException on a repeated name, so a
-                        ' duplicate category on the page ends the whole load.
-                        dic_p2.Add(p1, dic_p3)
+                        Dim p2_uttltxt As String = Regex.Match(p1_flaginfo_reg.Value, "<ul.*?>.*?</ul>").Value
+                        ' When the heading name is not found, the alternate pattern names it and no
+                        ' entry for the heading link itself is added.
+                        If p1.Length = 0 Then
+                            p1 = Regex.Match(p3_tt.Value, StringLookup.ady(305125341)).Groups(1).Value.Trim()
+                        Else
+                            Dim p1_href As String = Regex.Match(p2_uttltxt, "<a.*?href="".*?"".*?>(.*?)</a>").Value
+                            Dim p3_request_cc As String = flaginfo & Regex.Match(p2_uttltxt, "href=""(.*?)""").Groups(1).Value
+                            Dim p3 As String = Regex.Match(p1_href, StringLookup.ady(305125005)).Groups(1).Value
+                            dic_p3.Add("链接", p3_request_cc & "&bcoffset=0&")
+                            dic_p3.Add("id", p3_request_cc & StringLookup.ady(305124989))
+                            dic_p2.Add(p3, dic_p3)
+                        End If
                         GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, "正在分析：" & p1, False, -1, -1})
+                        Dim p2_uttlregex As MatchCollection = Regex.Matches(p2_uttltxt, "<a.*?href="".*?"".*?>(.*?)</a>")
+                        For Each p1_uttlreg As Match In p2_uttlregex
+                            Dim dic_p4 As New Dictionary(Of String, String)
+                            Dim p4_tt As String = flaginfo & Regex.Match(p1_uttlreg.Value, "href=""(.*?)""").Groups(1).Value
+                            p4_tt = Regex.Replace(p4_tt, "&amp;", String.Empty)
+                            p4_tt = Regex.Replace(p4_tt, "#.*$", String.Empty)
+                            p4_tt = Regex.Replace(p4_tt, "sort=.*$", String.Empty)
+                            p4_tt = Regex.Replace(p4_tt, "&$", String.Empty)
+                            Dim p4 As String = Regex.Match(p1_uttlreg.Value, StringLookup.ady(305125005)).Groups(1).Value
+                            dic_p4.Add("链接", p4_tt & "&bcoffset=0&")
+                            dic_p4.Add("id", p4_tt & StringLookup.ady(305124989))
+                            dic_p2.Add(p4, dic_p4)
+                            GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, "正在分析：" & p4, False, -1, -1})
+                        Next
+                        dic_p1.Add(p1, dic_p2)
                     Next
-                    dic_p1.Add(li1, dic_p2)
-                Next
-            Else
-                Dim p1_flaginfo_regex As MatchCollection = Regex.Matches(flaginfo_uttltxt, "<dl id=""cat-.*?>.*?</dl>")
-                For Each p1_flaginfo_reg As Match In p1_flaginfo_regex
-                    Dim dic_p2 As New Dictionary(Of String, Dictionary(Of String, String))
-                    Dim p3_tt As Match = Regex.Match(p1_flaginfo_reg.Value, "<a.*?href=""(.*?)"".*?>(.*?)</a>")
-                    Dim p1 As String = Regex.Match(p3_tt.Value, StringLookup.ady(305125005)).Groups(1).Value
-                    Dim dic_p3 As New Dictionary(Of String, String)
-                    Dim p2_uttltxt As String = Regex.Match(p1_flaginfo_reg.Value, "<ul.*?>.*?</ul>").Value
-                    ' When the heading name is not found, the alternate pattern names it and no
-                    ' entry for the heading link itself is added.
-                    If p1.Length = 0 Then
-                        p1 = Regex.Match(p3_tt.Value, StringLookup.ady(305125341)).Groups(1).Value.Trim()
-                    Else
-                        Dim p1_href As String = Regex.Match(p2_uttltxt, "<a.*?href="".*?"".*?>(.*?)</a>").Value
-                        Dim p3_request_cc As String = flaginfo & Regex.Match(p2_uttltxt, "href=""(.*?)""").Groups(1).Value
-                        Dim p3 As String = Regex.Match(p1_href, StringLookup.ady(305125005)).Groups(1).Value
-                        dic_p3.Add("链接", p3_request_cc & "&bcoffset=0&")
-                        dic_p3.Add("id", p3_request_cc & StringLookup.ady(305124989))
-                        dic_p2.Add(p3, dic_p3)
-                    End If
-                    GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, "正在分析：" & p1, False, -1, -1})
-                    Dim p2_uttlregex As MatchCollection = Regex.Matches(p2_uttltxt, "<a.*?href="".*?"".*?>(.*?)</a>")
-                    For Each p1_uttlreg As Match In p2_uttlregex
-                        Dim dic_p4 As New Dictionary(Of String, String)
-                        Dim p4_tt As String = flaginfo & Regex.Match(p1_uttlreg.Value, "href=""(.*?)""").Groups(1).Value
-                        p4_tt = Regex.Replace(p4_tt, "&amp;", String.Empty)
-                        p4_tt = Regex.Replace(p4_tt, "#.*$", String.Empty)
-                        p4_tt = Regex.Replace(p4_tt, "sort=.*$", String.Empty)
-                        p4_tt = Regex.Replace(p4_tt, "&$", String.Empty)
-                        Dim p4 As String = Regex.Match(p1_uttlreg.Value, StringLookup.ady(305125005)).Groups(1).Value
-                        dic_p4.Add("链接", p4_tt & "&bcoffset=0&")
-                        dic_p4.Add("id", p4_tt & StringLookup.ady(305124989))
-                        dic_p2.Add(p4, dic_p4)
-                        GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, "正在分析：" & p4, False, -1, -1})
-                    Next
-                    dic_p1.Add(p1, dic_p2)
-                Next
-            End If
-            ' An empty second level is taken to mean the server refused the requests. All roots
-            ' read so far are discarded, not just this one.
-            If dic_p1.Count = 0 Then
-                MessageBox.Show("[TMALL000]分析太猛烈,服务器已将我拒之门外.", "友情提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                LoadedCatalog = Nothing
-                ' True makes RefreshList leave ComboBox3 empty, because LoadedCatalog is now
-                ' Nothing.
-                GetMainForm().Invoke(New BusyStateCallback(AddressOf RefreshList), New Object() {True})
-                GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {False, "提取天猫分类", False, -1, -1})
-                Exit Sub
-            End If
+                End If
+                ' An empty second level is taken to mean the server refused the requests. All roots
+                ' read so far are discarded, not just this one.
+                If dic_p1.Count = 0 Then
+                    MessageBox.Show("[TMALL000]分析太猛烈,服务器已将我拒之门外.", "友情提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    LoadedCatalog = Nothing
+                    ' True makes RefreshList leave ComboBox3 empty, because LoadedCatalog is now
+                    ' Nothing.
+                    GetMainForm().Invoke(New BusyStateCallback(AddressOf RefreshList), New Object() {True})
+                    GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {False, "提取天猫分类", False, -1, -1})
+                    Exit Sub
+                End If
 
-            LoadedCatalog.Add(flaginfo_reg.Groups(2).Value, dic_p1)
-        Next
-        GetMainForm().Invoke(New BusyStateCallback(AddressOf RefreshList), False)
-        GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {False, "提取天猫分类", False, -1, -1})
+                LoadedCatalog.Add(flaginfo_reg.Groups(2).Value, dic_p1)
+            Next
+            GetMainForm().Invoke(New BusyStateCallback(AddressOf RefreshList), False)
+            GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {False, "提取天猫分类", False, -1, -1})
+        Catch ex As Exception
+            ' A page that fails to load or parse discards the catalog, as a refused request does above,
+            ' so the next load starts again.
+            LoadedCatalog = Nothing
+            GetMainForm().Invoke(New BusyStateCallback(AddressOf RefreshList), New Object() {True})
+            GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {False, ex.Message, False, -1, -1})
+        End Try
     End Sub
 
     Private Sub RefreshList(ByVal val As Boolean)

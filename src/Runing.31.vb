@@ -180,6 +180,8 @@ Partial Module Runing
             GetTaskManageGroup().EntryComboBox.Items.Clear()
             Dim pageUrl As String = Catalog(GetTaskManageGroup().CategoryComboBox.SelectedItem.ToString())(GetTaskManageGroup().SubcategoryComboBox.SelectedItem.ToString())(GetTaskManageGroup().GroupComboBox.SelectedItem.ToString())(StringTable.GetString(305123384))
             Dim page As XmlDocument = AppUtilities.FetchWebPageAsXml(pageUrl, System.Text.Encoding.UTF8, Nothing, Nothing)
+            ' A fetch that fails keeps the marker, so the next selection fetches again.
+            If page Is Nothing Then Return
             Dim listNode As XmlNode = page.SelectSingleNode(StringTable.GetString(305123341))
             ' A page without the expected list drops the group. The group list is then rebuilt, so
             ' the dead entry cannot be picked again.
