@@ -80,8 +80,10 @@ a:
         ' The sender must be a DownloadClient whose tag was set to a Record.
         Dim record As AcquisitionResult.Record = CType(CType(sender, DownloadClient).GetTag(), AcquisitionResult.Record)
         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringLookup.GetString(305089584) & record.GetResult().Task.Line & StringLookup.GetString(305075668) & IIf(e.Error Is Nothing, StringLookup.GetString(305075619), StringLookup.GetString(305075640)) & StringLookup.GetString(305075597) & Path.GetFileName(record.GetPicAddress())})
-        If e.Error IsNot Nothing Then record.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.DownFileError)
-        record.GetResult().ErrRecords.Add(record)
+        If e.Error IsNot Nothing Then
+            record.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.DownFileError)
+            record.GetResult().ErrRecords.Add(record)
+        End If
         CType(sender, DownloadClient).Dispose()
     End Sub
     Public Function ListFtpDirectory(ByVal FtpDir As String, ByVal UserName As String, ByVal Pwd As String) As List(Of String)

@@ -43,7 +43,13 @@ Partial Public Module Runing
                 Dim thumb As Bitmap = Nothing
                 Try
                     GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & e.Task.Line & "	下载图片：" & Path.GetFileName(record.GetPicAddress())})
-                    source = New Bitmap(Net.WebRequest.Create(record.GetPicUrl()).GetResponse().GetResponseStream())
+                    ' The picture is copied out of the response, which is closed at once; the
+                    ' bitmap keeps its copy for as long as it is in use.
+                    Using response As Net.WebResponse = Net.WebRequest.Create(record.GetPicUrl()).GetResponse()
+                        Dim data As New MemoryStream
+                        response.GetResponseStream().CopyTo(data)
+                        source = New Bitmap(data)
+                    End Using
                 Catch ex As Exception
                     If thumb Is Nothing = False Then source.Dispose()
                     record.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.上传失败)
@@ -248,6 +254,8 @@ Partial Public Module Runing
                         If client Is Nothing = False Then
                             client.Dispose()
                         End If
+                        record.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.上传失败)
+                        e.ErrRecords.Add(record)
                     End Try
                 Next
 
@@ -269,8 +277,10 @@ Partial Public Module Runing
         ' The log is sent to the main form with BeginInvoke, so writing it neither waits for the
         ' UI thread nor needs to run on it.
         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & record.GetResult().Task.Line & "	下载图片" & IIf(e.Error Is Nothing, "完成。", "失败。") & "  存放在:" & Path.GetFileName(record.GetPicAddress())})
-        record.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.上传失败)
-        record.GetResult().ErrRecords.Add(record)
+        If e.Error IsNot Nothing Then
+            record.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.上传失败)
+            record.GetResult().ErrRecords.Add(record)
+        End If
         CType(sender, DownloadClient).Dispose()
     End Sub
     ''' <summary>

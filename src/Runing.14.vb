@@ -42,6 +42,8 @@ Partial Public Module Runing
             Randomize()
             Dim rnd As New Random
             Dim batches As New List(Of TextPair)
+            Dim batchRecords As New List(Of AcquisitionResult.Record)
+            Dim batchValues As New List(Of List(Of String))
             For Each replayResult As AcquisitionResult.Record In e.Records
                 If e.ErrRecords.Contains(replayResult) Then Continue For
                 arandata += 1
@@ -75,6 +77,7 @@ Partial Public Module Runing
 
                 Dim sqls As New List(Of String)
                 Dim sqljgs As New List(Of String)
+                Dim pv As New List(Of String)
 
                 stage = 4
 
@@ -84,15 +87,15 @@ Partial Public Module Runing
                                        replayResult.GetTitle().Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129)), StringTable.GetString(305074649), _
                                        replayResult.GetNick().Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129)), StringTable.GetString(305074649), _
                                        IIf(e.UploadRule.GetWriter().Trim.Length = 0, StringTable.GetString(305074614), e.UploadRule.GetWriter().Trim), StringTable.GetString(305074649), _
-                                       IIf(e.UploadRule.GetThumbSetting().Length > 0, replayResult.GetPicFtpUrl().Substring(0, replayResult.GetPicFtpUrl().LastIndexOf(StringTable.GetString(305088049)) + 1) & System.IO.Path.GetFileName(replayResult.GetLitPicAddress()), IIf(replayResult.GetPicAddress().Length > 0, replayResult.GetPicFtpUrl(), replayResult.GetPicUrl())) _
-                                       , StringTable.GetString(305074649), adddate2, StringTable.GetString(305074649), ztmp, StringTable.GetString(305074571), dbcontent, StringTable.GetString(305074649), replayResult.GetTag(), StringTable.GetString(305074581), IIf(daysum <> StringTable.GetString(305094166), adddate, StringTable.GetString(305094166)), StringTable.GetString(305074649), daysum, StringTable.GetString(305074649), dbcourseMayWord, StringTable.GetString(305074528)))
+                                       SqlValue(pv, IIf(e.UploadRule.GetThumbSetting().Length > 0, replayResult.GetPicFtpUrl().Substring(0, replayResult.GetPicFtpUrl().LastIndexOf(StringTable.GetString(305088049)) + 1) & System.IO.Path.GetFileName(replayResult.GetLitPicAddress()), IIf(replayResult.GetPicAddress().Length > 0, replayResult.GetPicFtpUrl(), replayResult.GetPicUrl()))) _
+                                       , StringTable.GetString(305074649), adddate2, StringTable.GetString(305074649), ztmp, StringTable.GetString(305074571), dbcontent, StringTable.GetString(305074649), SqlValue(pv, replayResult.GetTag()), StringTable.GetString(305074581), IIf(daysum <> StringTable.GetString(305094166), adddate, StringTable.GetString(305094166)), StringTable.GetString(305074649), daysum, StringTable.GetString(305074649), dbcourseMayWord, StringTable.GetString(305074528)))
 
                 stage = 5
 
                 sqljgs.Add(String.Concat(StringTable.GetString(305074551), dbInfo.TablePrefix, StringTable.GetString(305074500), arandata, StringTable.GetString(305089244)))
                 sqls.Add(String.Concat(StringTable.GetString(305074339), addonTable, StringTable.GetString(305074474), arandata, StringTable.GetString(305074649), e.UploadRule.GetTypeId(), StringTable.GetString(305074649), _
                                        AppData.GetFilters()(e.UploadRule.GetFilterKey()).GetTemplate().Replace(StringTable.GetString(305074925), IIf(e.Task.GetPicLocation().Length > 0, replayResult.GetPicFtpUrl(), replayResult.GetPicUrl())).Replace(StringTable.GetString(305074942), dbcontent).Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129)), StringTable.GetString(305074649), _
-                                       replayResult.GetLink(), StringTable.GetString(305074649), CStr(replayResult.GetPrice()), StringTable.GetString(305074649), replayResult.GetId(), StringTable.GetString(305074528)))
+                                       SqlValue(pv, replayResult.GetLink()), StringTable.GetString(305074649), CStr(replayResult.GetPrice()), StringTable.GetString(305074649), SqlValue(pv, replayResult.GetId()), StringTable.GetString(305074528)))
                 sqljgs.Add(String.Concat(StringTable.GetString(305074551), addonTable, StringTable.GetString(305074895), arandata, StringTable.GetString(305089244)))
 
 
@@ -100,7 +103,9 @@ Partial Public Module Runing
                 If replayResult.GetPicAddress().Length > 0 Then
                     Dim im As Bitmap
                     Try
-                        im = CType(Bitmap.FromStream(New System.IO.FileStream(replayResult.GetPicAddress(), IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite), False, False), Bitmap)
+                        Using picStream As New System.IO.FileStream(replayResult.GetPicAddress(), IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
+                            im = CType(Bitmap.FromStream(picStream, False, False), Bitmap)
+                        End Using
                     Catch ex As Exception
                         im = Nothing
                     End Try
@@ -112,9 +117,10 @@ Partial Public Module Runing
                     End If
 
                     sqls.Add(String.Concat(StringTable.GetString(305074339), tablePrefix, StringTable.GetString(305074908), arandata, StringTable.GetString(305074649), replayResult.GetTitle().Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129)), StringTable.GetString(305074649), _
-                                           IIf(e.Task.GetPicLocation().Length > 0, replayResult.GetPicFtpUrl(), replayResult.GetPicUrl()), _
+                                           SqlValue(pv, IIf(e.Task.GetPicLocation().Length > 0, replayResult.GetPicFtpUrl(), replayResult.GetPicUrl())), _
                                            StringTable.GetString(305074784), im.Width, StringTable.GetString(305074649), im.Height, StringTable.GetString(305074596), New System.IO.FileInfo(replayResult.GetPicAddress()).Length, StringTable.GetString(305074649), adddate2, StringTable.GetString(305074802)))
                     sqljgs.Add(String.Concat(StringTable.GetString(305074551), tablePrefix, StringTable.GetString(305074757), arandata, StringTable.GetString(305089244)))
+                    im.Dispose()
                 End If
 
                 stage = 7
@@ -124,12 +130,14 @@ Partial Public Module Runing
                 stage = 8
                 If Not replayResult.Rates Is Nothing Then
                     For i As Integer = 0 To replayResult.Rates.Count - 1
-                        sqls.Add(String.Concat(StringTable.GetString(305074339), tablePrefix, StringTable.GetString(305075143), arandata, StringTable.GetString(305074649), e.UploadRule.GetTypeId(), StringTable.GetString(305074649), replayResult.Rates(i).Nick, StringTable.GetString(305074649), _
-                                               replayResult.GetTitle().Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129)), StringTable.GetString(305075047), CStr(DateTime.Parse(replayResult.Rates(i).Date)), StringTable.GetString(305075020), replayResult.Rates(i).Reply, StringTable.GetString(305074649), replayResult.Rates(i).Score, StringTable.GetString(305074649), replayResult.Rates(i).Content, StringTable.GetString(305074649), replayResult.Rates(i).ReplyDate, StringTable.GetString(305074528)))
+                        sqls.Add(String.Concat(StringTable.GetString(305074339), tablePrefix, StringTable.GetString(305075143), arandata, StringTable.GetString(305074649), e.UploadRule.GetTypeId(), StringTable.GetString(305074649), SqlValue(pv, replayResult.Rates(i).Nick), StringTable.GetString(305074649), _
+                                               replayResult.GetTitle().Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129)), StringTable.GetString(305075047), CStr(DateTime.Parse(replayResult.Rates(i).Date)), StringTable.GetString(305075020), SqlValue(pv, replayResult.Rates(i).Reply), StringTable.GetString(305074649), SqlValue(pv, replayResult.Rates(i).Score), StringTable.GetString(305074649), SqlValue(pv, replayResult.Rates(i).Content), StringTable.GetString(305074649), SqlValue(pv, replayResult.Rates(i).ReplyDate), StringTable.GetString(305074528)))
                     Next
                     sqljgs.Add(String.Concat(StringTable.GetString(305074551), tablePrefix, StringTable.GetString(305075009), arandata, StringTable.GetString(305089244)))
                 End If
                 batches.Add(New TextPair(Join(sqls.ToArray, StringTable.GetString(305089400)), Join(sqljgs.ToArray, StringTable.GetString(305089400))))
+                batchRecords.Add(replayResult)
+                batchValues.Add(pv)
                 replayResult.SetTotalId(arandata)
 
                 If setdef Then
@@ -139,7 +147,7 @@ Partial Public Module Runing
             Next
 
 
-            Dim ct As Boolean = ExecuteSqlBatch(dbInfo.ConnStr, batches, e.Records, errMsg)
+            Dim ct As Boolean = ExecuteSqlBatch(dbInfo.ConnStr, batches, batchRecords, errMsg, batchValues)
             If ct Then
                 If setdef Then
                     sql = String.Concat(StringTable.GetString(305074982), tablePrefix, StringTable.GetString(305074950))
@@ -164,7 +172,7 @@ Partial Public Module Runing
 
                             For Each tagPair In e.Tags.TagMap
                                 Try
-                                    Dim rows As DataRow() = dtb.Select(String.Concat(StringTable.GetString(305077471), tagPair.Value.Label, StringTable.GetString(305089244)))
+                                    Dim rows As DataRow() = dtb.Select(String.Concat(StringTable.GetString(305077471), tagPair.Value.Label.Replace(StringTable.GetString(305089244), StringTable.GetString(305089244) & StringTable.GetString(305089244)), StringTable.GetString(305089244)))
 
                                     stage = 10
                                     If rows.Length > 0 Then

@@ -62,6 +62,8 @@ Partial Module Runing
             Dim xs As Boolean
 
             Dim kvz As New List(Of TextPair)
+            Dim kvzRecords As New List(Of AcquisitionResult.Record)
+            Dim kvzValues As New List(Of List(Of String))
 
             Dim ResultRecord As AcquisitionResult.Record
 
@@ -81,21 +83,25 @@ Partial Module Runing
 
                 Dim ciarr As New List(Of String)
                 Dim liarr As New List(Of String)
+                Dim pv As New List(Of String)
                 cbse = 4
-                ciarr.Add(StringTable.ady(305074339) & dbInfo.TablePrefix & StringTable.ady(305074413) & StringTable.ady(305074352) & index & StringTable.ady(305074649) & e.UploadRule.axp() & StringTable.ady(305074649) & kz & StringTable.ady(305074649) & StringTable.ady(305074607) & z & StringTable.ady(305074649) & e.UploadRule.axt() & StringTable.ady(305074649) & e.UploadRule.axm() & StringTable.ady(305074649) & StringTable.ady(305077669) & ResultRecord.GetShopTitle() & StringTable.ady(305074649) & StringTable.ady(305074649) & IIf(e.UploadRule.axl().Trim().Length = 0, StringTable.ady(305074614), e.UploadRule.axl().Trim()) & StringTable.ady(305074649) & IIf(e.UploadRule.axd().Length > 0, ResultRecord.GetPicFtpUrl().Substring(0, ResultRecord.GetPicFtpUrl().LastIndexOf(StringTable.ady(305088049)) + 1) & IO.Path.GetFileName(ResultRecord.GetLitPicAddress()), IIf(ResultRecord.GetPicAddress().Length > 0, ResultRecord.GetPicFtpUrl(), ResultRecord.GetPicUrl())) & StringTable.ady(305074649) & rkz & StringTable.ady(305074649) & zrkz & StringTable.ady(305074571) & StringTable.ady(305074649) & ResultRecord.GetTag() & StringTable.ady(305077686))
+                ciarr.Add(StringTable.ady(305074339) & dbInfo.TablePrefix & StringTable.ady(305074413) & StringTable.ady(305074352) & index & StringTable.ady(305074649) & e.UploadRule.axp() & StringTable.ady(305074649) & kz & StringTable.ady(305074649) & StringTable.ady(305074607) & z & StringTable.ady(305074649) & e.UploadRule.axt() & StringTable.ady(305074649) & e.UploadRule.axm() & StringTable.ady(305074649) & StringTable.ady(305077669) & SqlValue(pv, ResultRecord.GetShopTitle()) & StringTable.ady(305074649) & StringTable.ady(305074649) & IIf(e.UploadRule.axl().Trim().Length = 0, StringTable.ady(305074614), e.UploadRule.axl().Trim()) & StringTable.ady(305074649) & SqlValue(pv, IIf(e.UploadRule.axd().Length > 0, ResultRecord.GetPicFtpUrl().Substring(0, ResultRecord.GetPicFtpUrl().LastIndexOf(StringTable.ady(305088049)) + 1) & IO.Path.GetFileName(ResultRecord.GetLitPicAddress()), IIf(ResultRecord.GetPicAddress().Length > 0, ResultRecord.GetPicFtpUrl(), ResultRecord.GetPicUrl()))) & StringTable.ady(305074649) & rkz & StringTable.ady(305074649) & zrkz & StringTable.ady(305074571) & StringTable.ady(305074649) & SqlValue(pv, ResultRecord.GetTag()) & StringTable.ady(305077686))
                 cbse = 5
                 liarr.Add(StringTable.ady(305074551) & dbInfo.TablePrefix & StringTable.ady(305074500) & index & StringTable.ady(305089244))
-                ciarr.Add(StringTable.ady(305074339) & rulePrefix & StringTable.ady(305077654) & index & StringTable.ady(305074649) & e.UploadRule.axp() & StringTable.ady(305074649) & ResultRecord.GetShopLink() & StringTable.ady(305074649) & ResultRecord.GetShopDesc() & StringTable.ady(305074528))
+                ciarr.Add(StringTable.ady(305074339) & rulePrefix & StringTable.ady(305077654) & index & StringTable.ady(305074649) & e.UploadRule.axp() & StringTable.ady(305074649) & SqlValue(pv, ResultRecord.GetShopLink()) & StringTable.ady(305074649) & SqlValue(pv, ResultRecord.GetShopDesc()) & StringTable.ady(305074528))
                 liarr.Add(StringTable.ady(305074551) & rulePrefix & StringTable.ady(305074895) & index & StringTable.ady(305089244))
 
                 cbse = 6
 
                 If ResultRecord.GetPicAddress().Length > 0 Then '如果有图片信息
 
-                    photo = Image.FromStream(New FileStream(ResultRecord.GetPicAddress(), FileMode.Open, FileAccess.Read, FileShare.ReadWrite), False, False)
+                    Using picStream As New FileStream(ResultRecord.GetPicAddress(), FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+                        photo = Image.FromStream(picStream, False, False)
+                    End Using
 
-                    ciarr.Add(StringTable.ady(305074339) & tablePrefix & StringTable.ady(305074908) & index & StringTable.ady(305074649) & ResultRecord.GetTitle().Replace(StringTable.ady(305093644), StringTable.ady(305088009)).Replace(StringTable.ady(305089244), StringTable.ady(305089236)).Replace(StringTable.ady(305088034), StringTable.ady(305088043)).Replace(StringTable.ady(305089195), StringTable.ady(305089187)).Replace(StringTable.ady(305088092), StringTable.ady(305089210)).Replace(StringTable.ady(305088111), StringTable.ady(305089200)).Replace(StringTable.ady(305088152), StringTable.ady(305089158)).Replace(StringTable.ady(305088126), StringTable.ady(305089180)).Replace(StringTable.ady(305089170), StringTable.ady(305089129)) & StringTable.ady(305074649) & IIf(e.Task.GetPicLocation().Length > 0, ResultRecord.GetPicFtpUrl(), ResultRecord.GetPicUrl()) & StringTable.ady(305074784) & photo.Width & StringTable.ady(305074649) & photo.Height & StringTable.ady(305074596) & (New FileInfo(ResultRecord.GetPicAddress())).Length & StringTable.ady(305074649) & rkz & StringTable.ady(305074802))
+                    ciarr.Add(StringTable.ady(305074339) & tablePrefix & StringTable.ady(305074908) & index & StringTable.ady(305074649) & ResultRecord.GetTitle().Replace(StringTable.ady(305093644), StringTable.ady(305088009)).Replace(StringTable.ady(305089244), StringTable.ady(305089236)).Replace(StringTable.ady(305088034), StringTable.ady(305088043)).Replace(StringTable.ady(305089195), StringTable.ady(305089187)).Replace(StringTable.ady(305088092), StringTable.ady(305089210)).Replace(StringTable.ady(305088111), StringTable.ady(305089200)).Replace(StringTable.ady(305088152), StringTable.ady(305089158)).Replace(StringTable.ady(305088126), StringTable.ady(305089180)).Replace(StringTable.ady(305089170), StringTable.ady(305089129)) & StringTable.ady(305074649) & SqlValue(pv, IIf(e.Task.GetPicLocation().Length > 0, ResultRecord.GetPicFtpUrl(), ResultRecord.GetPicUrl())) & StringTable.ady(305074784) & photo.Width & StringTable.ady(305074649) & photo.Height & StringTable.ady(305074596) & (New FileInfo(ResultRecord.GetPicAddress())).Length & StringTable.ady(305074649) & rkz & StringTable.ady(305074802))
                     liarr.Add(StringTable.ady(305074551) & tablePrefix & StringTable.ady(305074757) & index & StringTable.ady(305089244))
+                    photo.Dispose()
 
                 End If
 
@@ -105,6 +111,8 @@ Partial Module Runing
 
                 cbse = 8
                 kvz.Add(New TextPair(Join(ciarr.ToArray(), StringTable.ady(305089400)), Join(liarr.ToArray(), StringTable.ady(305089400))))
+                kvzRecords.Add(ResultRecord)
+                kvzValues.Add(pv)
 
                 ResultRecord.SetTotalId(index)
 
@@ -116,7 +124,7 @@ Partial Module Runing
 
             Next
 
-            xs = ExecuteSqlBatch(dbInfo.ConnStr, kvz, e.Records, mbsb)
+            xs = ExecuteSqlBatch(dbInfo.ConnStr, kvz, kvzRecords, mbsb, kvzValues)
 
             If xs Then
 
@@ -146,7 +154,7 @@ Partial Module Runing
                             '遍歷所有的標籤名稱
                             For Each Tag As KeyValuePair(Of String, AcquisitionResult.AcquisitionTag) In e.Tags.TagMap
 
-                                Dim res() As DataRow = kds.Select(String.Concat(StringTable.ady(305077471), Tag.Value.Label, StringTable.ady(305089244)))
+                                Dim res() As DataRow = kds.Select(String.Concat(StringTable.ady(305077471), Tag.Value.Label.Replace(StringTable.ady(305089244), StringTable.ady(305089244) & StringTable.ady(305089244)), StringTable.ady(305089244)))
 
                                 cbse = 10
                                 If res.Length > 0 Then
@@ -202,7 +210,23 @@ Partial Module Runing
         End Try
     End Sub
 
-    Public Function ExecuteSqlBatch(connString As String, sqlPairs As List(Of TextPair), records As List(Of AcquisitionResult.Record), ByRef errMsg As String) As Boolean
+    ''' <summary>
+    ''' Keeps a value for the statements of one record and answers the parameter that stands for
+    ''' it in their SQL text, in the place of the value between the text's quotes (Nothing is kept
+    ''' as empty text, as joining it would give). ExecuteSqlBatch takes those quotes off and binds
+    ''' the value, so quotes in it are never read as SQL.
+    ''' </summary>
+    Public Function SqlValue(ByVal values As List(Of String), ByVal value As String) As String
+        values.Add(If(value, String.Empty))
+        Return "@v" & (values.Count - 1)
+    End Function
+
+    ''' <summary>
+    ''' Runs the statements of each pair on one connection. records(kj) is the record of the pair
+    ''' at kj, so callers pass the records of their pairs in the same order; values(kj), when
+    ''' given, are the values SqlValue kept for that pair.
+    ''' </summary>
+    Public Function ExecuteSqlBatch(connString As String, sqlPairs As List(Of TextPair), records As List(Of AcquisitionResult.Record), ByRef errMsg As String, Optional ByVal values As List(Of List(Of String)) = Nothing) As Boolean
 
         errMsg = String.Empty
 
@@ -249,6 +273,12 @@ Partial Module Runing
                     End If
 
                     cm = New MySql.Data.MySqlClient.MySqlCommand(ep(ci), conn)
+                    If values IsNot Nothing Then
+                        For vi As Integer = 0 To values(kj).Count - 1
+                            cm.CommandText = cm.CommandText.Replace(StringTable.ady(305089244) & "@v" & vi & StringTable.ady(305089244), "@v" & vi)
+                            cm.Parameters.AddWithValue("@v" & vi, values(kj)(vi))
+                        Next
+                    End If
                     rs = cm.ExecuteReader
                     rs.Close()
                     cm.Dispose()

@@ -25,6 +25,9 @@ Partial Module Runing
         Dim timerTicks As String
         Dim timerTicksNew As String
         Dim catalogType As List(Of TextPair)
+        Dim catalogRecords As New List(Of AcquisitionResult.Record)
+        Dim catalogValues As New List(Of List(Of String))
+        Dim pv As List(Of String)
         Dim item As AcquisitionResult.Record
         Dim values() As String
         Dim tdBanner() As String
@@ -110,6 +113,7 @@ Partial Module Runing
                         If picDisplace.Length > 30 Then picDisplace = picDisplace.Substring(0, 30)
                         imgAttachMents = New List(Of String)
                         sheetData = New List(Of String)
+                        pv = New List(Of String)
                         sa = 4
                         imgAttachMents.Add(StringTable.GetString(305074339) & db.TablePrefix & StringTable.GetString(305074413) & StringTable.GetString(305077542) & record_id & StringTable.GetString(305074649) &
                             IIf(hasGone, e.UploadRule.GetSecondTypeId(), e.UploadRule.GetTypeId()) & StringTable.GetString(305074649) & dtce & StringTable.GetString(305074649) & StringTable.GetString(305074607) & templet_id & StringTable.GetString(305074649) &
@@ -117,8 +121,8 @@ Partial Module Runing
                             r.Next(values(0), values(1)) & StringTable.GetString(305074596) & picDisplace & StringTable.GetString(305074649) &
                             item.GetNick().Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129)) & StringTable.GetString(305074649) &
                             IIf(e.UploadRule.GetFlag().Trim().Length = 0, StringTable.GetString(305074614), e.UploadRule.GetFlag().Trim()) & StringTable.GetString(305074649) &
-                            IIf(e.UploadRule.GetPicPathRule().Length > 0, item.GetPicFtpUrl().Substring(0, item.GetPicFtpUrl().LastIndexOf(StringTable.GetString(305088049)) + 1) & Path.GetFileName(item.GetLitPicAddress()), IIf(item.GetPicAddress().Length > 0, item.GetPicFtpUrl(), item.GetPicUrl())) & StringTable.GetString(305074649) &
-                            timerTicks & StringTable.GetString(305074649) & timerTicksNew & StringTable.GetString(305074571) & minPrice & StringTable.GetString(305074649) & item.GetTag() & StringTable.GetString(305074581) &
+                            SqlValue(pv, IIf(e.UploadRule.GetPicPathRule().Length > 0, item.GetPicFtpUrl().Substring(0, item.GetPicFtpUrl().LastIndexOf(StringTable.GetString(305088049)) + 1) & Path.GetFileName(item.GetLitPicAddress()), IIf(item.GetPicAddress().Length > 0, item.GetPicFtpUrl(), item.GetPicUrl()))) & StringTable.GetString(305074649) &
+                            timerTicks & StringTable.GetString(305074649) & timerTicksNew & StringTable.GetString(305074571) & minPrice & StringTable.GetString(305074649) & SqlValue(pv, item.GetTag()) & StringTable.GetString(305074581) &
                             IIf(banner <> StringTable.GetString(305094166), dtce, StringTable.GetString(305094166)) & StringTable.GetString(305074649) & banner & StringTable.GetString(305074649) & users & StringTable.GetString(305074528))
                         sa = 5
                         sheetData.Add(StringTable.GetString(305074551) & db.TablePrefix & StringTable.GetString(305074500) & record_id & StringTable.GetString(305089244))
@@ -126,13 +130,15 @@ Partial Module Runing
                             imgAttachMents.Add(StringTable.GetString(305074339) & addonPrefix & StringTable.GetString(305074474) & record_id & StringTable.GetString(305074649) &
                                 IIf(hasGone, e.UploadRule.GetSecondTypeId(), e.UploadRule.GetTypeId()) & StringTable.GetString(305074649) &
                                 AppData.GetFilters()(e.UploadRule.GetFilterKey()).GetTemplate().Replace(StringTable.GetString(305074925), CStr(IIf(e.Task.GetPicLocation().Length > 0, item.GetPicFtpUrl(), item.GetPicUrl()))).Replace(StringTable.GetString(305074942), item.GetSynopsis()).Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129)) & StringTable.GetString(305074649) &
-                                item.GetLink() & StringTable.GetString(305074649) & item.GetPrice() & StringTable.GetString(305074649) & item.GetId() & StringTable.GetString(305074528))
+                                SqlValue(pv, item.GetLink()) & StringTable.GetString(305074649) & item.GetPrice() & StringTable.GetString(305074649) & SqlValue(pv, item.GetId()) & StringTable.GetString(305074528))
                             sheetData.Add(StringTable.GetString(305074551) & addonPrefix & StringTable.GetString(305074895) & record_id & StringTable.GetString(305089244))
                         End If
                         sa = 6
                         If item.GetPicAddress().Length > 0 Then
                             Try
-                                picSize = Bitmap.FromStream(New FileStream(item.GetPicAddress(), FileMode.Open, FileAccess.Read, FileShare.ReadWrite), False, False).Size
+                                Using picStream As New FileStream(item.GetPicAddress(), FileMode.Open, FileAccess.Read, FileShare.ReadWrite), picture As Image = Bitmap.FromStream(picStream, False, False)
+                                    picSize = picture.Size
+                                End Using
                             Catch eo
                                 picSize = Size.Empty
                             End Try
@@ -142,7 +148,7 @@ Partial Module Runing
                                 Continue For
                             End If
                             imgAttachMents.Add(StringTable.GetString(305074339) & p_rule_id & StringTable.GetString(305074908) & record_id & StringTable.GetString(305074649) & picDisplace & StringTable.GetString(305074649) &
-                                IIf(e.Task.GetPicLocation().Length > 0, item.GetPicFtpUrl(), item.GetPicUrl()) & StringTable.GetString(305074596) & picSize.Width & StringTable.GetString(305074649) & picSize.Height & StringTable.GetString(305074596) &
+                                SqlValue(pv, IIf(e.Task.GetPicLocation().Length > 0, item.GetPicFtpUrl(), item.GetPicUrl())) & StringTable.GetString(305074596) & picSize.Width & StringTable.GetString(305074649) & picSize.Height & StringTable.GetString(305074596) &
                                 New FileInfo(item.GetPicAddress()).Length & StringTable.GetString(305074649) & timerTicks & StringTable.GetString(305074802))
                             sheetData.Add(StringTable.GetString(305074551) & p_rule_id & StringTable.GetString(305074757) & record_id & StringTable.GetString(305089244))
                         End If
@@ -165,13 +171,15 @@ Partial Module Runing
                         If Not item.Rates Is Nothing Then
                             For n = 0 To item.Rates.Count - 1
                                 imgAttachMents.Add(StringTable.GetString(305074339) & p_rule_id & StringTable.GetString(305075143) & record_id & StringTable.GetString(305074649) &
-                                    IIf(hasGone, e.UploadRule.GetSecondTypeId(), e.UploadRule.GetTypeId()) & StringTable.GetString(305074649) & item.Rates(n).Nick & StringTable.GetString(305074649) & picDisplace & StringTable.GetString(305076424) & StringTable.GetString(305076445) &
-                                    Date.Parse(item.Rates(n).Date) & StringTable.GetString(305075020) & item.Rates(n).Reply & StringTable.GetString(305074649) & item.Rates(n).Score & StringTable.GetString(305074649) &
-                                    item.Rates(n).Content & StringTable.GetString(305074649) & item.Rates(n).ReplyDate & StringTable.GetString(305074528))
+                                    IIf(hasGone, e.UploadRule.GetSecondTypeId(), e.UploadRule.GetTypeId()) & StringTable.GetString(305074649) & SqlValue(pv, item.Rates(n).Nick) & StringTable.GetString(305074649) & picDisplace & StringTable.GetString(305076424) & StringTable.GetString(305076445) &
+                                    Date.Parse(item.Rates(n).Date) & StringTable.GetString(305075020) & SqlValue(pv, item.Rates(n).Reply) & StringTable.GetString(305074649) & SqlValue(pv, item.Rates(n).Score) & StringTable.GetString(305074649) &
+                                    SqlValue(pv, item.Rates(n).Content) & StringTable.GetString(305074649) & SqlValue(pv, item.Rates(n).ReplyDate) & StringTable.GetString(305074528))
                             Next
                             sheetData.Add(StringTable.GetString(305074551) & p_rule_id & StringTable.GetString(305075009) & record_id & StringTable.GetString(305089244))
                         End If
                         catalogType.Add(New TextPair(Join(imgAttachMents.ToArray(), StringTable.GetString(305089400)), Join(sheetData.ToArray(), StringTable.GetString(305089400))))
+                        catalogRecords.Add(item)
+                        catalogValues.Add(pv)
                         indexIndex = catalogType.Count - 1
                         item.SetTotalId(record_id)
                         If battenSets Then e.Tags.AddTag(item.GetTag(), record_id)
@@ -180,7 +188,9 @@ Partial Module Runing
                         sa = 6
                         If item.GetPicAddress().Length > 0 Then
                             Try
-                                imgSize = Bitmap.FromStream(New FileStream(item.GetPicAddress(), FileMode.Open, FileAccess.Read, FileShare.ReadWrite), False, False).Size
+                                Using picStream As New FileStream(item.GetPicAddress(), FileMode.Open, FileAccess.Read, FileShare.ReadWrite), picture As Image = Bitmap.FromStream(picStream, False, False)
+                                    imgSize = picture.Size
+                                End Using
                             Catch eError
                                 imgSize = Size.Empty
                             End Try
@@ -209,7 +219,7 @@ Partial Module Runing
                     Exit Do
                 End If
             Loop
-            b = ExecuteSqlBatch(db.ConnStr, catalogType, e.Records, errInfo)
+            b = ExecuteSqlBatch(db.ConnStr, catalogType, catalogRecords, errInfo, catalogValues)
             If b Then
                 If battenSets Then
                     sql = StringTable.GetString(305074982) & p_rule_id & StringTable.GetString(305074950)
@@ -228,7 +238,7 @@ Partial Module Runing
                             tempSql = New List(Of String)
                             tagsSql = e.Tags.TagText
                             For Each Rate In e.Tags.TagMap
-                                tempRows = tempDtb.Select(StringTable.GetString(305077471) & Rate.Value.Label & StringTable.GetString(305089244))
+                                tempRows = tempDtb.Select(StringTable.GetString(305077471) & Rate.Value.Label.Replace(StringTable.GetString(305089244), StringTable.GetString(305089244) & StringTable.GetString(305089244)) & StringTable.GetString(305089244))
                                 sa = 10
                                 If tempRows.Length > 0 Then
                                     tempSql.Add(StringTable.GetString(305077459) & p_rule_id & StringTable.GetString(305077413) & Rate.Value.Count & StringTable.GetString(305077381) & Rate.Value.Label & StringTable.GetString(305089244))
