@@ -53,9 +53,9 @@ Partial Public Module Runing
                 ' pattern are loaded.
                 If CInt(AppUtilities.UserName) = 0 AndAlso i >= 3 Then Exit For
                 Dim task As New AcquisitionTask()
-                If task.LoadTaskConfig(files(i)) Then
-                    ' The caption is the dictionary key, so a second file with an already loaded
-                    ' caption makes Add throw, and LoadTasks does not catch it.
+                ' The caption is the dictionary key: a file whose caption is already loaded is
+                ' skipped, so the entry loaded first is kept.
+                If task.LoadTaskConfig(files(i)) AndAlso Not Tasks.ContainsKey(task.GetCaption()) Then
                     Tasks.Add(task.GetCaption(), task)
                 End If
             Next
@@ -63,7 +63,7 @@ Partial Public Module Runing
             For i As Integer = 0 To UBound(files)
                 If CInt(AppUtilities.UserName) = 0 AndAlso i >= 3 Then Exit For
                 Dim task As New AcquisitionTask()
-                If task.LoadTaskConfig(files(i)) Then
+                If task.LoadTaskConfig(files(i)) AndAlso Not Tasks.ContainsKey(task.GetCaption()) Then
                     Tasks.Add(task.GetCaption(), task)
                 End If
             Next
@@ -137,7 +137,8 @@ Partial Public Module Runing
         If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
             Dim rb As RadioButton = Nothing
             Dim cb As ComboBox = Nothing
-            For Each c As Control In DirectCast(sender, Control).Parent.Controls
+            ' A copy is enumerated, because disposing a control removes it from Parent.Controls.
+            For Each c As Control In DirectCast(sender, Control).Parent.Controls.Cast(Of Control)().ToList()
                 If CInt(c.Tag) > clcount Then c.Dispose()
                 If TypeOf c Is RadioButton AndAlso CInt(c.Tag) = clcount Then
                     rb = CType(c, RadioButton)
@@ -225,16 +226,17 @@ Partial Public Module Runing
         Dim fieldPath As String = GetTaskManageGroup().ValueTextBox.Text
         Dim parts() As String = fieldPath.Split("."c)
         Dim catalog As SourceCatalog = CType(GetTaskManageGroup().SourceTreeView.Tag, SourceCatalog)
-        Dim entry As SourceCatalog.CatalogEntry
+        Dim entry As SourceCatalog.CatalogEntry = Nothing
         ' The first path segment picks the field set. The first two cases need a second segment,
-        ' while the third uses the whole text as the key.
+        ' while the third uses the whole text as the key. A path without its segment or naming no
+        ' field of the set saves nothing, as an unknown set does.
         Select Case parts(0)
             Case StringTable.GetString(305089435)
-                entry = catalog.PrimaryFields(parts(1))
+                If parts.Length < 2 OrElse Not catalog.PrimaryFields.TryGetValue(parts(1), entry) Then Return
             Case StringTable.GetString(305089381)
-                entry = catalog.ExtraFields(parts(1))
+                If parts.Length < 2 OrElse Not catalog.ExtraFields.TryGetValue(parts(1), entry) Then Return
             Case StringTable.GetString(305089608)
-                entry = catalog.SecondaryFields(GetTaskManageGroup().ValueTextBox.Text)
+                If Not catalog.SecondaryFields.TryGetValue(GetTaskManageGroup().ValueTextBox.Text, entry) Then Return
             Case Else
                 Return
         End Select

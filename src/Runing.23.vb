@@ -342,6 +342,10 @@ Partial Public Module Runing
                 MessageBox.Show("系统预定义的标签，用户不能删除或修改。", "标签", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Exit Sub
             End If
+            If GetTaskManageGroup().ButtonSlot4().SelectedItem Is Nothing Then
+                MessageBox.Show("没有选择链接！", Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Exit Sub
+            End If
             Dim err As String = String.Empty
             Dim dns = CType(GetTaskManageGroup().ButtonSlot4().SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo))
             Dim dti As ApplicationData.DataBaseInfo = dns.Value

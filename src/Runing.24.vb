@@ -22,8 +22,19 @@ Partial Public Module Runing
         Else
             fenge = New SourceCatalog.CatalogEntry(current.GetTextBox3().Text.Trim(), IIf(current.GetRadioButton4().Checked, SourceCatalog.ValueKind.数值, SourceCatalog.ValueKind.字符), tag, True)
         End If
-        ' For an existing entry these assignments take effect at once; the early Returns below do
-        ' not undo them.
+        ' The text box is checked before anything is assigned, so a refused save leaves an
+        ' existing entry as it was. RadioButton1 selects match mode, where the match text may not
+        ' be empty; an empty delimiter is kept only once the user answers Yes.
+        If current.GetRadioButton1().Checked AndAlso current.GetFifthTextBox().Text.Trim().Length = 0 Then
+            MessageBox.Show("没有填写用于匹配的文本...", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            current.GetFifthTextBox().Focus()
+            Return
+        ElseIf Not current.GetRadioButton1().Checked AndAlso fenge.Kind <> SourceCatalog.ValueKind.数值 AndAlso current.GetFifthTextBox().Text.Trim().Length = 0 Then
+            If MessageBox.Show("分隔符没有填写，是否继续？", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Error) = DialogResult.No Then
+                current.GetFifthTextBox().Focus()
+                Return
+            End If
+        End If
         fenge.Caption2 = current.GetTextBox2().Text.Trim()
         fenge.IsNullable = current.GetRadioButton1().Checked
         fenge.IsHidden = current.GetCheckBox3().Checked
@@ -36,15 +47,10 @@ Partial Public Module Runing
             fenge.MaxLength = Convert.ToInt32(current.GetNumericUpDown4().Value)
             fenge.DefaultValue = current.GetNumericUpDown3().Value
         End If
-        ' RadioButton1 selects match mode, where Hint holds the match text and may not be empty.
-        ' Otherwise the entry is a delimiter rule.
+        ' RadioButton1 selects match mode, where Hint holds the match text. Otherwise the entry is
+        ' a delimiter rule.
         If fenge.IsNullable Then
             fenge.Hint = current.GetFifthTextBox().Text.Trim()
-            If fenge.Hint.Length = 0 Then
-                MessageBox.Show("没有填写用于匹配的文本...", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                current.GetFifthTextBox().Focus()
-                Return
-            End If
             ' Each reference is routed by the text before its first "." to PrimaryFields,
             ' SecondaryFields or ExtraFields, keyed by the text after its first ":". For "过滤.x:y"
             ' that is SecondaryFields("y"). A match with no ":", or with ":" at position 0, is
@@ -73,13 +79,7 @@ Partial Public Module Runing
                 fenge.MinLength = Convert.ToInt32(current.GetNumericUpDown3().Value)
             Else
                 fenge.DefaultValue = current.GetFifthTextBox().Text.Trim()
-                If fenge.DefaultValue.Length = 0 Then
-                    ' An empty delimiter is kept once the user answers Yes.
-                    If MessageBox.Show("分隔符没有填写，是否继续？", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Error) = DialogResult.No Then
-                        current.GetFifthTextBox().Focus()
-                        Return
-                    End If
-                Else
+                If fenge.DefaultValue.Length > 0 Then
                     Dim matchIndetify As MatchCollection = System.Text.RegularExpressions.Regex.Matches(fenge.DefaultValue, StringLookup.ady(305084910))
                     For Each item As Match In matchIndetify
                         If item.Length > 0 Then

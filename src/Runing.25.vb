@@ -31,7 +31,7 @@ Partial Public Module Runing
                                 ' The replacement-word group sits under the content group, so its
                                 ' entries are reached one level deeper.
                                 Dim nd As TreeNode = node.Nodes("标题内容替换词组").Nodes(pair.Value.Name)
-                                ClearEntryNodes(catalog, fieldName, pair.Value, node)
+                                ClearEntryNodes(catalog, fieldName, pair.Value, nd)
                             Next
                         Case "过滤关键字"
                             For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogEntry) In catalog.ExtraFields
@@ -65,10 +65,11 @@ Partial Public Module Runing
                 ' node changes nothing.
                 Select Case node.Name
                     Case "标题内容替换词组"
+                        ' The node is the group itself, so its entries are its own children.
                         For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogEntry) In catalog.SecondaryFields
                             Dim fieldName As String = "tjjih"
-                            Dim nd As TreeNode = node.Nodes("标题内容替换词组").Nodes(pair.Value.Name)
-                            ClearEntryNodes(catalog, fieldName, pair.Value, node)
+                            Dim nd As TreeNode = node.Nodes(pair.Value.Name)
+                            ClearEntryNodes(catalog, fieldName, pair.Value, nd)
                         Next
                 End Select
             End If
@@ -197,7 +198,8 @@ restartScan:
                 ntemp = GetTaskManageGroup.RuleTree.Nodes(kind).Nodes(nd.Name.Replace(kind & StringLookup.GetString(305094370), String.Empty))
             Case "标题内容替换词组"
                 entry = catalog.SecondaryFields(nd.Name.Replace(kind & StringLookup.GetString(305094370), String.Empty))
-                ntemp = GetTaskManageGroup.RuleTree.Nodes(kind).Nodes("标题内容替换词组").Nodes(nd.Name)
+                ' The replacement-word group is no root: it sits under the content group.
+                ntemp = GetTaskManageGroup.RuleTree.Nodes("采集内容").Nodes(kind).Nodes(nd.Name.Replace(kind & StringLookup.GetString(305094370), String.Empty))
         End Select
         If entry Is Nothing Then Return
         If ntemp IsNot Nothing Then
@@ -251,11 +253,13 @@ restartScan:
         Dim dbInfo As ApplicationData.DataBaseInfo = CType(GetTaskManageGroup.DatabaseList.SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo)).Value
         Dim catalog As SourceCatalog = GetTaskManageGroup.RuleTree.Tag
         Dim binding As SourceCatalog.CatalogBinding = GetTaskManageGroup.DatabaseTree.Tag
-        ' The binding is created once and kept in DatabaseTree.Tag. Later calls reuse it even if
-        ' another database is selected.
+        ' The binding is created once and kept in DatabaseTree.Tag. Later calls reuse it with the
+        ' database selected now.
         If binding Is Nothing Then
             binding = New SourceCatalog.CatalogBinding(catalog.Nodes, dbInfo, GetTaskManageGroup.DatabaseTree.Nodes)
             GetTaskManageGroup.DatabaseTree.Tag = binding
+        Else
+            binding.DataBase2 = dbInfo
         End If
         ' Each call toggles the binding. When it is built, Reset is called and the page and index
         ' handlers are attached. When it is not, the handlers are swapped the other way, but only
@@ -381,6 +385,13 @@ restartScan:
         Dim de As TreeNode = GetTaskManageGroup.CatalogTree.GetNodeAt(pos)
         ' Drops onto the AllDenodes node are ignored.
         If de IsNot Nothing AndAlso de.Name = "AllDenodes" Then Return
+        ' So are drops onto the dragged node or into its subtree, where the clone would be removed
+        ' together with the original.
+        Dim up As TreeNode = de
+        Do While up IsNot Nothing AndAlso up IsNot dragged
+            up = up.Parent
+        Loop
+        If up IsNot Nothing Then Return
         Dim xx As TreeNodeCollection
         If dragged.Parent Is Nothing Then
             xx = GetTaskManageGroup.CatalogTree.Nodes
@@ -464,11 +475,9 @@ restartScan:
         Dim entries As New Dictionary(Of String, SourceCatalog.CatalogEntry2)
         For i As Integer = 0 To nodes.Count - 1
             entries.Add(nodes(i).Name, nodes(i).Tag)
-            If nodes(i).Nodes.Count > 0 Then
-                ' Children is replaced only when the node has child nodes. A leaf entry keeps its
-                ' existing Children.
-                entries(nodes(i).Name).Children = BuildEntryMap(nodes(i).Nodes)
-            End If
+            ' Children always follows the child nodes, so an entry whose last child was dragged
+            ' out is left with an empty map.
+            entries(nodes(i).Name).Children = BuildEntryMap(nodes(i).Nodes)
         Next
         Return entries
     End Function

@@ -110,9 +110,8 @@ Public Class TestSQL
             If Me.SqlTextBox.SelectedText.Length = 0 Then
                 Me.SqlTextBox.Text = Me.SqlTextBox.Text.Insert(Me.SqlTextBox.SelectionStart, sql_item)
             Else
-                ' Replace swaps every occurrence of the selected text anywhere in the box, not
-                ' only the selected range, so repeated fragments all change.
-                Me.SqlTextBox.Text = Me.SqlTextBox.Text.Replace(Me.SqlTextBox.SelectedText, sql_item)
+                ' Only the selected range is replaced; the same text elsewhere in the box stays.
+                Me.SqlTextBox.Text = Me.SqlTextBox.Text.Remove(Me.SqlTextBox.SelectionStart, Me.SqlTextBox.SelectionLength).Insert(Me.SqlTextBox.SelectionStart, sql_item)
             End If
             ' Assigning Text resets the caret, so it is moved to the end.
             Me.SqlTextBox.SelectionStart = Me.SqlTextBox.TextLength

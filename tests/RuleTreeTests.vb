@@ -1,0 +1,215 @@
+Imports 淘客采集大师.Runing.SourceCatalog
+
+''' <summary>高级上传's trees of the rules, the catalog and 我的数据库: delete, drag-drop, connect, 获取字段, and the SQL test window.</summary>
+Public Class RuleTreeTests
+    Implements IDisposable
+
+    Private _messages As List(Of String)
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        DismissMessageBoxes()
+        CloseWindows()
+        AppUtilities.ApplicationTitle = String.Empty
+    End Sub
+
+    ''' <summary>Opens the panel with the tests' website database licensed, as TaskEditorTests does.</summary>
+    Private Function OpenPanel() As OptionsPanel
+        StartMainWindow()
+        Dim database As Runing.ApplicationData.DataBaseInfo = DatabaseTests.TestDatabase()
+        Runing.AppData.GetDataBaseInfos()(database.Caption) = database
+        AppUtilities.ApplicationTitle = database.Address & StringTable.GetString(305088618) & database.DataBase
+        _messages = DismissMessageBoxes()
+        Runing.GetTaskManageButton().PerformClick()
+        ' The database lacks the tables the panel loads in the background, which it says once.
+        Assert.True(PumpUntil(Function() _messages.Count = 1 AndAlso Runing.GetMainForm().Enabled))
+        _messages.Clear()
+        Return Runing.GetTaskManageGroup()
+    End Function
+
+    Private Shared Sub ShowItsTab(ByVal control As Control)
+        While control IsNot Nothing
+            If TypeOf control Is TabPage Then CType(control.Parent, TabControl).SelectedTab = CType(control, TabPage)
+            control = control.Parent
+        End While
+    End Sub
+
+    ''' <summary>
+    ''' A project with the field 标题 and the replacement word 词A, and the tree of the rules as the
+    ''' delete reads it: 标题 and the group 标题内容替换词组 under 采集内容, 词A in the group.
+    ''' </summary>
+    Private Shared Function NewRuleTree(ByVal panel As OptionsPanel, ByVal word As String) As TreeNode
+        Dim project As New Runing.SourceCatalog()
+        project.PrimaryFields.Add("标题", New CatalogEntry("标题", "标题", ValueKind.Text, project, False))
+        project.SecondaryFields.Add(word, New CatalogEntry(word, word, ValueKind.Text, project, False))
+        panel.GetTreeView1().Tag = project
+        panel.GetTreeView1().Nodes.Clear()
+        Dim content As TreeNode = panel.GetTreeView1().Nodes.Add("采集内容", "采集内容")
+        content.Nodes.Add("标题", "标题")
+        Return content.Nodes.Add("标题内容替换词组", "标题内容替换词组").Nodes.Add(word, word)
+    End Function
+
+    ''' <summary>A link node in 我的数据库 under goods ▸ title, listed in the Tag of the rule node it links.</summary>
+    Private Shared Function Link(ByVal panel As OptionsPanel, ByVal ruleNode As TreeNode, ByVal name As String) As TreeNode
+        Dim column As TreeNode = panel.myDatabaseTreeView.Nodes.Add("goods", "goods").Nodes.Add("title", "title")
+        Dim node As TreeNode = column.Nodes.Add(name, name)
+        ruleNode.Tag = New List(Of TreeNode) From {node}
+        Return node
+    End Function
+
+    Private Shared Sub DeleteFromMenu(ByVal panel As OptionsPanel, ByVal node As TreeNode)
+        panel.TreeContextMenu.Tag = node
+        panel.DeleteSelectionMenuItem.PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub DeletingTheReplacementWordsRemovesEachWordsLinks()
+        Dim panel As OptionsPanel = OpenPanel()
+        Dim word As TreeNode = NewRuleTree(panel, "词A")
+        _messages = DismissMessageBoxes("OK")
+        ' Through the group node itself.
+        Dim linked As TreeNode = Link(panel, word, "词A")
+        DeleteFromMenu(panel, word.Parent)
+        Assert.Null(linked.TreeView)
+        Assert.Null(word.Tag)
+        ' Through the root 采集内容, which asks first.
+        linked = Link(panel, word, "词A")
+        DeleteFromMenu(panel, word.Parent.Parent)
+        Assert.Equal(1, _messages.Count)
+        Assert.Null(linked.TreeView)
+        Assert.Null(word.Tag)
+    End Sub
+
+    ''' <summary>
+    ''' The link's name is the group, the hidden separator and the word; the stand-in's digits are not
+    ''' stripped from it, so the word is keyed by the whole name.
+    ''' </summary>
+    <Fact>
+    Public Sub DeletingAReplacementWordsLinkIn我的数据库UnlistsItFromTheWord()
+        Dim panel As OptionsPanel = OpenPanel()
+        Dim word As TreeNode = NewRuleTree(panel, "标题内容替换词组.词A")
+        Dim linked As TreeNode = Link(panel, word, "标题内容替换词组.词A")
+        _messages = DismissMessageBoxes("OK")
+        DeleteFromMenu(panel, linked)
+        Assert.Null(linked.TreeView)
+        Assert.Empty(CType(word.Tag, List(Of TreeNode)))
+    End Sub
+
+    <Fact>
+    Public Sub DraggingInTheCatalogTreeKeepsEachEntryOnceAndNeverIntoItself()
+        Dim panel As OptionsPanel = OpenPanel()
+        Dim project As New Runing.SourceCatalog()
+        Dim a As New CatalogEntry2(project, "甲"), b As New CatalogEntry2(project, "乙")
+        a.Children.Add("乙", b)
+        project.Nodes.Add("甲", a)
+        panel.GetTreeView1().Tag = project
+        Dim tree As TreeView = panel.CatalogTree
+        Dim nodeA As TreeNode = tree.Nodes.Add("甲", "甲")
+        nodeA.Tag = a
+        Dim nodeB As TreeNode = nodeA.Nodes.Add("乙", "乙")
+        nodeB.Tag = b
+        ShowItsTab(tree)
+        tree.ExpandAll()
+        Application.DoEvents()
+        Dim drop = Sub(dragged As TreeNode, at As Drawing.Point)
+                       Dim screen As Drawing.Point = tree.PointToScreen(at)
+                       Dim e As New DragEventArgs(New DataObject(dragged), 0, screen.X, screen.Y, DragDropEffects.All, DragDropEffects.Move)
+                       GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tree, {e})
+                   End Sub
+        ' The container 甲 onto the middle of its own child.
+        drop(nodeA, New Drawing.Point(nodeB.Bounds.X + 2, nodeB.Bounds.Y + nodeB.Bounds.Height \ 2))
+        Assert.Same(nodeA, tree.Nodes("甲"))
+        Assert.Same(nodeB, nodeA.Nodes("乙"))
+        Assert.True(project.Nodes.ContainsKey("甲"))
+        ' Its last child 乙 out onto empty space.
+        drop(nodeB, New Drawing.Point(2, tree.ClientSize.Height - 2))
+        Assert.Empty(project.Nodes("甲").Children)
+        Assert.Equal(0, panel.DatabaseTree.Nodes("甲").Nodes.Count)
+        Assert.NotNull(panel.DatabaseTree.Nodes("乙"))
+    End Sub
+
+    <Fact>
+    Public Sub ConnectingAgainAfterChoosingAnotherDatabaseUsesThatDatabase()
+        Dim panel As OptionsPanel = OpenPanel()
+        Dim project As New Runing.SourceCatalog()
+        project.Nodes.Add("甲", New CatalogEntry2(project, "甲"))
+        project.Records2 = New List(Of Runing.AcquisitionResult.Record)
+        panel.GetTreeView1().Tag = project
+        Dim other As New Runing.ApplicationData.DataBaseInfo("库乙", "127.0.0.1", "3306", "other", "taoke", "taoke", String.Empty, Runing.ApplicationData.DataType.MySql)
+        panel.ComboBoxSecond.Items.Add(New KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)("库乙", other))
+        panel.ComboBoxSecond.SelectedIndex = 0
+        ClickOnItsTab(panel.ConnectDatabaseButton)
+        ClickOnItsTab(panel.ConnectDatabaseButton)
+        panel.ComboBoxSecond.SelectedIndex = 1
+        ClickOnItsTab(panel.ConnectDatabaseButton)
+        Dim binding As CatalogBinding = panel.DatabaseTree.Tag
+        Assert.True(binding.IsBuilt())
+        Assert.Same(other, binding.DataBase2)
+    End Sub
+
+    <Fact>
+    Public Sub SavingARuleWhosePathNamesNoFieldSavesNothing()
+        Dim panel As OptionsPanel = OpenPanel()
+        Dim project As New Runing.SourceCatalog("方案甲")
+        panel.GetTreeView1().Tag = project
+        panel.EntryNameTextBox.Text = "goods"
+        For Each path As String In {StringTable.GetString(305089435), StringTable.GetString(305089435) & ".无此字段"}
+            panel.ValueTextBox.Text = path
+            ClickOnItsTab(panel.GetButtonOne)
+            Assert.Empty(project.Nodes)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ATagEditRefusedForAnEmptyTextLeavesTheTagAsItWas()
+        Dim panel As OptionsPanel = OpenPanel()
+        ' The label tree hangs the list fields under 列表及颜色, a name the stand-in hides.
+        Dim project As New Runing.SourceCatalog("方案甲")
+        project.PrimaryFields.Add("列表及颜色", New CatalogEntry("列表及颜色", "列表及颜色", ValueKind.Text, project, False))
+        panel.GetTreeView1().Tag = project
+        panel.ShowTreeCheckBox.Checked = True
+        panel.GetTextBox3().Text = "颜色"
+        panel.GetRadioButton3().Checked = True
+        panel.GetRadioButton1().Checked = True
+        panel.GetFifthTextBox().Text = "红"
+        ClickOnItsTab(panel.GetButton3)
+        Dim tag As CatalogEntry = project.ExtraFields("颜色")
+
+        ' The match text emptied and the tag hidden: the save is refused.
+        _messages = DismissMessageBoxes()
+        panel.GetCheckBox3().Checked = True
+        panel.GetFifthTextBox().Text = String.Empty
+        ClickOnItsTab(panel.GetButton3)
+        Assert.Equal(1, _messages.Count)
+        Assert.Equal({"红", "False"}, {tag.Hint, tag.IsHidden.ToString()})
+
+        ' As a delimiter rule with no delimiter, answered No.
+        _messages = DismissMessageBoxes("No")
+        panel.GetRadioButton2().Checked = True
+        ClickOnItsTab(panel.GetButton3)
+        Assert.Equal(1, _messages.Count)
+        Assert.Equal({"True", "False"}, {tag.IsNullable.ToString(), tag.IsHidden.ToString()})
+    End Sub
+
+    <Fact>
+    Public Sub 获取字段WithNoConnectionChosenSaysSo()
+        Dim panel As OptionsPanel = OpenPanel()
+        panel.GetTreeView1().Tag = New Runing.SourceCatalog()
+        Dim tree As TreeView = panel.myDatabaseTreeView
+        ShowItsTab(tree)
+        tree.SelectedNode = tree.Nodes.Add("goods", "goods")
+        panel.ComboBoxSecond.SelectedIndex = -1
+        panel.LoadColumnsButton.PerformClick()
+        Assert.True(PumpUntil(Function() _messages.Count = 1))
+        Assert.Empty(tree.Nodes("goods").Nodes)
+    End Sub
+
+    <Fact>
+    Public Sub AFragmentReplacesOnlyTheSelectedText()
+        Dim window As New TestSQL With {.Dti = DatabaseTests.TestDatabase()}
+        window.Show()
+        window.SqlTextBox.Text = "SELECT a FROM t WHERE a > 0"
+        window.SqlTextBox.Select(7, 1)
+        window.MinMenuItem.PerformClick()
+        Assert.Equal("SELECT SELECT MIN(列名) FROM 表名 WHERE 条件 FROM t WHERE a > 0", window.SqlTextBox.Text)
+    End Sub
+End Class
