@@ -53,10 +53,11 @@ Module AppUtilities
                             reader.Close() : command.Dispose()
                         End If
                     Catch ex As Exception
+                        errorMessage = ex.Message
                     End Try
                 Next
                 connection.Close() : connection.Dispose()
-                Return True
+                Return errorMessage.Length = 0
             Catch ex As MySql.Data.MySqlClient.MySqlException
                 connection.Close() : connection.Dispose()
                 command.Dispose()
@@ -116,7 +117,7 @@ Module AppUtilities
         Dim buffer(CInt(stream.Length) - 1) As Byte
         stream.Read(buffer, 0, CInt(stream.Length))
         Dim fileEncoding As Text.Encoding = detectedEncoding : stream.Close() : stream = Nothing
-        Dim content As String = New String(fileEncoding.GetChars(buffer))
+        Dim content As String = New StreamReader(New MemoryStream(buffer), fileEncoding).ReadToEnd()
         Return content
     End Function
 
@@ -284,8 +285,9 @@ Module AppUtilities
                 Return result
             End If
         Catch ex As Exception
-            If xmlWriter Is Nothing = False Then : xmlWriter.Close() : End If : If sgmlReader Is Nothing = False Then : sgmlReader.Close() : End If : If writer Is Nothing = False Then : writer.Close() : End If : If reader Is Nothing = False Then : reader.Close() : End If
             Return ex.Message
+        Finally
+            If xmlWriter Is Nothing = False Then : xmlWriter.Close() : End If : If sgmlReader Is Nothing = False Then : sgmlReader.Close() : End If : If writer Is Nothing = False Then : writer.Close() : End If : If reader Is Nothing = False Then : reader.Close() : End If
         End Try
     End Function
 
@@ -301,6 +303,8 @@ Module AppUtilities
                 Return Nothing
             End If
             Dim request As System.Net.HttpWebRequest = System.Net.WebRequest.Create(url)
+            request.CookieContainer = cookies
+            If proxy IsNot Nothing Then request.Proxy = proxy
             Dim response As System.Net.HttpWebResponse = request.GetResponse()
             reader = New System.IO.StreamReader(response.GetResponseStream, pageEncoding)
             sgmlReader = New Sgml.SgmlReader()

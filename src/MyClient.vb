@@ -164,19 +164,25 @@ Public Class MyClient
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub Listen()
-        If mNetStream Is Nothing Then
+        Dim stream As NetworkStream = mNetStream
+        If stream Is Nothing Then
             IsConnected = False
             mControl.Invoke(New ClientStatusHandler(AddressOf Raise_StateChangeed), ClientStatus.连接断开, String.Empty)
+            Exit Sub
         End If
-        mBinaryReader = New BinaryReader(mNetStream)
+        Dim reader As New BinaryReader(stream)
+        mBinaryReader = reader
         Dim Message As String
         While True
             Try
-                Message = mBinaryReader.ReadString
+                Message = reader.ReadString
                 mControl.Invoke(New ReceivedDataHandler(AddressOf Raise_ReceivMessage), Message)
             Catch ex As Exception
-                mNetStream = Nothing
                 Threading.Thread.Sleep(50)
+                ' Connet has since put a new connection in place (or Dispose dropped it): this
+                ' thread leaves it alone.
+                If mNetStream IsNot stream Then Exit While
+                mNetStream = Nothing
                 mBinaryReader = Nothing
                 If IsConnected Then
                     mControl.Invoke(New ClientStatusHandler(AddressOf Raise_StateChangeed), ClientStatus.接收数据错误, ex.Message)

@@ -5,8 +5,8 @@ Partial Public Module Runing
     Partial Public NotInheritable Class AcquisitionResult
         ''' <summary>
         ''' Writes this result as one encrypted XML file and then tells the task. Any exception is
-        ''' caught here, so a failed export returns normally. In that case no file is written and
-        ''' WriteResultFile is not called.
+        ''' caught here and logged, so a failed export returns normally. In that case no file is
+        ''' written and WriteResultFile is not called.
         ''' </summary>
         Public Sub ExportRecordsToFile(ByVal e As AcquisitionTask)
             Try
@@ -54,15 +54,14 @@ Partial Public Module Runing
                 If FileAdd.Length = 0 Then
                     Dim fold As String = e.GetDataLocation()
                     Dim filename As String = e.GetCaseName()
-                    ' GetInvalidPathChars does not include '/', so slashes survive this loop and
-                    ' are handled on the next step.
-                    Dim c() As Char = Path.GetInvalidPathChars
-                    For i As Integer = 0 To c.Length - 1
-                        filename = filename.Replace(c(i), "")
-                    Next
                     ' Turning '/' into '-' keeps a case name such as "a/b" from being read as a
                     ' subfolder.
                     filename = filename.Replace("/"c, "-"c)
+                    ' Any other character a file name cannot hold ('\', ':', '?', '*' ...) is dropped.
+                    Dim c() As Char = Path.GetInvalidFileNameChars
+                    For i As Integer = 0 To c.Length - 1
+                        filename = filename.Replace(c(i), "")
+                    Next
 
                     ' The data location must be non-empty, because Substring(fold.Length - 1, 1)
                     ' needs at least one character. A separator is added only if the folder lacks
@@ -72,10 +71,11 @@ Partial Public Module Runing
                 End If
                 ' The file holds the encrypted text, not readable XML, so readers must decrypt
                 ' with the same ConfigKey.
-                AppUtilities.EncryptToFile(xmldoc.OuterXml, FileAdd, AppUtilities.ConfigKey)
+                If Not AppUtilities.EncryptToFile(xmldoc.OuterXml, FileAdd, AppUtilities.ConfigKey) Then Throw New IOException(FileAdd)
                 ' This runs only after the encrypted write has succeeded.
                 e.WriteResultFile()
             Catch ex As Exception
+                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & e.Line & " " & ex.Message)
             End Try
         End Sub
         ''' <summary>
@@ -187,23 +187,24 @@ Partial Public Module Runing
                     ltemp.InnerText = e.Rates(i).Nick
                     r.AppendChild(ltemp)
 
-                    ltemp = doc.CreateElement("Rater")
+                    ' The names LoadFromXml reads each field from.
+                    ltemp = doc.CreateElement(StringTable.GetString(305087326))
                     ltemp.InnerText = e.Rates(i).Score
                     r.AppendChild(ltemp)
 
-                    ltemp = doc.CreateElement("RateDate")
+                    ltemp = doc.CreateElement(StringTable.GetString(305087313))
                     ltemp.InnerText = e.Rates(i).Content
                     r.AppendChild(ltemp)
 
-                    ltemp = doc.CreateElement("RateResult")
+                    ltemp = doc.CreateElement(StringTable.GetString(305087292))
                     ltemp.InnerText = e.Rates(i).[Date]
                     r.AppendChild(ltemp)
 
-                    ltemp = doc.CreateElement("Title")
+                    ltemp = doc.CreateElement(StringTable.GetString(305087245))
                     ltemp.InnerText = e.Rates(i).Reply
                     r.AppendChild(ltemp)
 
-                    ltemp = doc.CreateElement("content")
+                    ltemp = doc.CreateElement(StringTable.GetString(305087263))
                     ltemp.InnerText = e.Rates(i).ReplyDate
                     r.AppendChild(ltemp)
 
@@ -773,9 +774,9 @@ Partial Public Module Runing
         ''' </summary>
         Private Sub OnTimerTick(ByVal sender As Object, ByVal e As EventArgs) Handles TimeRun.Tick
             Try
-                ' The state is set to 执行中 before the task is queued. It stays that way unless this
-                ' tick starts the worker.
-                SetState(MissionState.执行中)
+                ' The task is marked as queued before it joins All_MainTask. It stays that way unless
+                ' this tick starts the worker, which marks it as collecting.
+                SetState(MissionState.排队中)
                 If GetAcqTimes().Count > 0 Then
                     ' CShort throws OverflowException for a Line outside the Short range. The
                     ' Catch below reports that and skips queuing for this tick.
@@ -788,7 +789,7 @@ Partial Public Module Runing
                 ' A worker starts only when this add made the queue length 1. Otherwise the task
                 ' just waits in All_MainTask, and no thread is started here.
                 If All_MainTask.Count = 1 Then
-                    SetState(MissionState.排队中)
+                    SetState(MissionState.采集中)
                     RunThread = New Thread(AddressOf ExecuteTask)
                     ' All_MainTask(0) is this task, because it is the only entry.
                     RunThread.Start(All_MainTask(0))

@@ -7,8 +7,8 @@ Partial Public Module Runing
         ''' <summary>
         ''' Checks that the site file, config table, keyword list, keyword data and source catalog
         ''' are present, loading any not yet loaded. It then runs at once or arms the timer for the
-        ''' next daily time. The first failed check logs, marks the task as failed and stops. Any
-        ''' exception is swallowed with no log entry or state change.
+        ''' next daily time. The first failed check logs, marks the task as failed and stops. So does
+        ''' any exception, with its message in the log.
         ''' </summary>
         Public Sub ExecuteMission(ByVal Line As Int16)
             Try
@@ -45,10 +45,10 @@ Partial Public Module Runing
                     SetHur(New SourceCatalog())
                     Dim MissionFile As String = System.Windows.Forms.Application.StartupPath & StringTable.GetString(305089906) & GetHUpRules() & StringTable.GetString(305089860)
                     If Not System.IO.File.Exists(MissionFile) Then
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305089881)) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305089881)) : SetHur(Nothing) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
                     End If
                     If Not GetHur().LoadFile(MissionFile) Then
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305089794)) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305089794)) : SetHur(Nothing) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
                     End If
                 End If
                 ' With no scheduled times the task runs at once through the timer handler.
@@ -93,6 +93,7 @@ Partial Public Module Runing
                     RefreshTaskGrid()
                 End If
             Catch ex As Exception
+                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & " " & ex.Message) : SetState(MissionState.采集出错) : RefreshTaskGrid()
             End Try
 
         End Sub
@@ -306,7 +307,7 @@ Partial Public Module Runing
                 Dim FilePath As String = System.Windows.Forms.Application.StartupPath & IIf(System.Windows.Forms.Application.StartupPath.Substring(System.Windows.Forms.Application.StartupPath.Length - 1, 1) <> IO.Path.DirectorySeparatorChar, IO.Path.DirectorySeparatorChar, String.Empty) & StringTable.GetString(305088685)
                 If Not System.IO.Directory.Exists(FilePath) Then System.IO.Directory.CreateDirectory(FilePath)
                 ' LoadTaskConfig later uses the extension picked here to choose the decryption
-                ' key, so it must agree with the key passed to EncryptToFile below.
+                ' key, as EncryptToFile below does.
                 NewXmlName = GetCaption() & IIf(UseEncryption, StringTable.GetString(305090258), StringTable.GetString(305089713))
                 SetTaskFileName(FilePath & StringTable.GetString(305093644) & NewXmlName)
             Else
@@ -316,7 +317,7 @@ Partial Public Module Runing
             Try
                 ' If writing fails, the error goes to the form and a message box, and the task
                 ' file name set above stays in place.
-                AppUtilities.EncryptToFile(GetXmlDoc().OuterXml, GetTaskFileName(), IIf(UseEncryption, StringTable.GetString(305090215), AppUtilities.ConfigKey))
+                If Not AppUtilities.EncryptToFile(GetXmlDoc().OuterXml, GetTaskFileName(), IIf(System.IO.Path.GetExtension(GetTaskFileName()) = StringTable.GetString(305090258), StringTable.GetString(305090215), AppUtilities.ConfigKey)) Then Throw New IOException(GetTaskFileName())
             Catch ex As Exception : SendToForm(StringTable.GetString(305088702) & ex.Message) : MessageBox.Show(ex.Message, StringTable.GetString(305088641), MessageBoxButtons.OK, MessageBoxIcon.Error) : End Try
         End Sub
     End Class
