@@ -101,7 +101,6 @@ Public Class DataTests
         task.SetCaseName("女装/连衣裙")
         Dim result As New AcquisitionResult(task) With {.UploadRule = New UpRules("规则") With {.Typeid = "1"}, .Website = "http://shop.example", .CaseName = "女装/连衣裙"}
         Dim good As Record = NewRecord(1), failed As Record = NewRecord(2)
-        good.Rates = New List(Of Rate) From {New Rate With {.Nick = "买家", .Score = "5", .Content = "很好", .Date = "2024-05-02", .Reply = "谢谢", .ReplyDate = "2024-05-03"}}
         result.Records.AddRange({good, failed})
         result.ErrRecords.Add(failed)
         result.Tags = New TagSet With {.TagText = "夏装"}
@@ -121,10 +120,10 @@ Public Class DataTests
         ' On sale is written as CInt(True), the state as the enum's number.
         Assert.Equal({"Nick=会员1", "Sendate=2024-05-01", "Title=标题1", "PicUrl=http://pic.example/1.jpg", "PicAddress=/pics/1.jpg", "LitPicAddress=/pics/s1.jpg",
                       "PicFtpUrl=ftp://ftp.example/1.jpg", "Link=http://item.example/1", "Price=" & CStr(1.5F), "Id=1001", "ShopNick=店主1", "ShopLink=http://shop.example/1",
-                      "ShopTitle=", "ShopDesc=", "ShopPicPath=", "OnSale=-1", "Synopsis=摘要1", "Tag=标签1", "Rates=买家5很好2024-05-02谢谢2024-05-03", "State=1"},
+                      "ShopTitle=", "ShopDesc=", "ShopPicPath=", "OnSale=-1", "Synopsis=摘要1", "Tag=标签1", "State=1"},
                      Fields(root("Records").ChildNodes(0)))
-        Assert.Equal({"Nick=买家", "Rater=5", "RateDate=很好", "RateResult=2024-05-02", "Title=谢谢", "content=2024-05-03"}, Fields(root("Records")("Record")("Rates")("Rate")))
-        ' A record without rates has no Rates element.
+        ' A record without rates has no Rates element (ResultExportTests checks the rates' names).
+        Assert.Null(root("Records")("Record")("Rates"))
         Dim failedNode As XmlNode = root("ErrRecords")("Record")
         Assert.Equal({"标题2", "0", CStr(CByte(AcquisitionErrInfo.TransFailed))}, {failedNode("Title").InnerText, failedNode("OnSale").InnerText, failedNode("State").InnerText})
         Assert.Null(failedNode("Rates"))
