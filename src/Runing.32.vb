@@ -28,19 +28,25 @@ Partial Public Module Runing
         ' cast.
         Dim kv = CType(GetTaskManageGroup().FiltercomboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo))
         Dim Database = kv.Value
-        ' The table name is the prefix plus "category" in brackets. A prefix of "shop_" gives
-        ' [shop_category].
-        Dim Sql As String = "SELECT Distinct category FROM [" & Database.TablePrefix & "category]"
+        ' The table name is the prefix plus "category" in MySQL's backquotes. A prefix of "shop_"
+        ' gives `shop_category`.
+        Dim Sql As String = "SELECT Distinct category, categoryid FROM `" & Database.TablePrefix & "category`"
         Dim ErrMessage As String = String.Empty
         ' An empty ErrMessage is taken as a successful query.
         Dim dt = AppUtilities.QueryTable(Database.ConnStr, Sql, ErrMessage)
         If ErrMessage.Length = 0 Then
 
-            _lastQueryResult = dt.Select("category=' '")(0)("categoryid").ToString
+            ' Without a matching category the box stays empty.
+            Dim rows As DataRow() = dt.Select("category=' '")
+            If rows.Length > 0 Then
 
-            GetTaskManageGroup().filterValue.Tag = _lastQueryResult
+                _lastQueryResult = rows(0)("categoryid").ToString
 
-            GetTaskManageGroup().filterValue.Text = _lastQueryResult
+                GetTaskManageGroup().filterValue.Tag = _lastQueryResult
+
+                GetTaskManageGroup().filterValue.Text = _lastQueryResult
+
+            End If
 
         Else
 
@@ -357,7 +363,8 @@ Partial Public Module Runing
     ''' <summary>
     ''' DataType holds semicolon-separated key=value pairs, and the first four are read in order:
     ''' type, separator, suffix, password. Each value is the text after the first "=" up to any
-    ''' further "=". For "a=1;b=2;c=3;d=4" the boxes get 1, 2, 3 and 4.
+    ''' further "=". For "a=1;b=2;c=3;d=4" the boxes get 1, 2, 3 and 4. Labels and boxes alternate,
+    ''' so the label or box above a new one is the control added two before it.
     ''' </summary>
     Private Sub BuildUpRuleEditors(ByVal e As Control, ByVal upin As UpRules)
 
@@ -383,14 +390,14 @@ Partial Public Module Runing
         With DataTypeLabel
             .AutoSize = True
             .Text = "分隔符："
-            .Location = New Point(6, DataTypeLabel.Bottom + 11)
+            .Location = New Point(6, e.Controls(e.Controls.Count - 2).Bottom + 11)
         End With
         e.Controls.Add(DataTypeLabel)
 
         DataTypeText = New TextBox
         With DataTypeText
             .Width = 75
-            .Location = New Point(53, DataTypeText.Bottom + 2)
+            .Location = New Point(53, e.Controls(e.Controls.Count - 2).Bottom + 2)
             .Text = str.Split(";"c)(1).Split("="c)(1)
         End With
         e.Controls.Add(DataTypeText)
@@ -399,14 +406,14 @@ Partial Public Module Runing
         With DataTypeLabel
             .AutoSize = True
             .Text = "后缀："
-            .Location = New Point(6, DataTypeLabel.Bottom + 11)
+            .Location = New Point(6, e.Controls(e.Controls.Count - 2).Bottom + 11)
         End With
         e.Controls.Add(DataTypeLabel)
 
         DataTypeText = New TextBox
         With DataTypeText
             .Width = 75
-            .Location = New Point(53, DataTypeText.Bottom + 2)
+            .Location = New Point(53, e.Controls(e.Controls.Count - 2).Bottom + 2)
             .Text = str.Split(";"c)(2).Split("="c)(1)
         End With
         e.Controls.Add(DataTypeText)
@@ -415,14 +422,14 @@ Partial Public Module Runing
         With DataTypeLabel
             .AutoSize = True
             .Text = "密码："
-            .Location = New Point(6, DataTypeLabel.Bottom + 11)
+            .Location = New Point(6, e.Controls(e.Controls.Count - 2).Bottom + 11)
         End With
         e.Controls.Add(DataTypeLabel)
 
         DataTypeText = New TextBox
         With DataTypeText
             .Width = 75
-            .Location = New Point(53, DataTypeText.Bottom + 2)
+            .Location = New Point(53, e.Controls(e.Controls.Count - 2).Bottom + 2)
             .Text = str.Split(";"c)(3).Split("="c)(1)
             .PasswordChar = "-"c
         End With
@@ -432,14 +439,14 @@ Partial Public Module Runing
         With DataTypeLabel
             .AutoSize = True
             .Text = "图片路径："
-            .Location = New Point(6, DataTypeLabel.Bottom + 11)
+            .Location = New Point(6, e.Controls(e.Controls.Count - 2).Bottom + 11)
         End With
         e.Controls.Add(DataTypeLabel)
 
         DataTypeText = New TextBox
         With DataTypeText
             .Width = 75
-            .Location = New Point(53, DataTypeText.Bottom + 2)
+            .Location = New Point(53, e.Controls(e.Controls.Count - 2).Bottom + 2)
             .Text = upin.UploadUrl.Split("="c)(1)
         End With
         e.Controls.Add(DataTypeText)
@@ -448,14 +455,14 @@ Partial Public Module Runing
         With DataTypeLabel
             .AutoSize = True
             .Text = "文件名："
-            .Location = New Point(6, DataTypeLabel.Bottom + 11)
+            .Location = New Point(6, e.Controls(e.Controls.Count - 2).Bottom + 11)
         End With
         e.Controls.Add(DataTypeLabel)
 
         DataTypeText = New TextBox
         With DataTypeText
             .Width = 75
-            .Location = New Point(53, DataTypeText.Bottom + 2)
+            .Location = New Point(53, e.Controls(e.Controls.Count - 2).Bottom + 2)
             .Text = upin.SaveName.Split("="c)(1)
         End With
         e.Controls.Add(DataTypeText)
@@ -464,7 +471,7 @@ Partial Public Module Runing
         With DataTypeLabel
             .AutoSize = True
             .Text = "文件类型："
-            .Location = New Point(6, DataTypeLabel.Bottom + 11)
+            .Location = New Point(6, e.Controls(e.Controls.Count - 2).Bottom + 11)
         End With
         e.Controls.Add(DataTypeLabel)
 
@@ -515,14 +522,14 @@ Partial Public Module Runing
         With DataTypeLabel
             .AutoSize = True
             .Text = "后缀："
-            .Location = New Point(6, DataTypeLabel.Bottom + 11)
+            .Location = New Point(6, e.Controls(e.Controls.Count - 2).Bottom + 11)
         End With
         e.Controls.Add(DataTypeLabel)
 
         DataTypeText = New TextBox
         With DataTypeText
             .Width = 75
-            .Location = New Point(53, DataTypeText.Bottom + 2)
+            .Location = New Point(53, e.Controls(e.Controls.Count - 2).Bottom + 2)
             .Text = upin.WaterFileName
             .Enabled = cbx.Checked
         End With
@@ -534,14 +541,14 @@ Partial Public Module Runing
         With DataTypeLabel
             .AutoSize = True
             .Text = "密码："
-            .Location = New Point(6, DataTypeLabel.Bottom + 11)
+            .Location = New Point(6, e.Controls(e.Controls.Count - 2).Bottom + 11)
         End With
         e.Controls.Add(DataTypeLabel)
 
         DataTypeText = New TextBox
         With DataTypeText
             .Width = 75
-            .Location = New Point(53, DataTypeText.Bottom + 2)
+            .Location = New Point(53, e.Controls(e.Controls.Count - 2).Bottom + 2)
             .Text = upin.WaterPass
             .PasswordChar = "-"c
             .Enabled = cbx.Checked
@@ -555,14 +562,14 @@ Partial Public Module Runing
         With DataTypeLabel
             .AutoSize = True
             .Text = "透明度："
-            .Location = New Point(6, DataTypeLabel.Bottom + 11)
+            .Location = New Point(6, e.Controls(e.Controls.Count - 2).Bottom + 11)
         End With
         e.Controls.Add(DataTypeLabel)
 
         DataTypeText = New TextBox
         With DataTypeText
             .Width = 75
-            .Location = New Point(53, DataTypeText.Bottom + 2)
+            .Location = New Point(53, e.Controls(e.Controls.Count - 2).Bottom + 2)
             .Text = upin.WaterPath
             .Enabled = cbx.Checked
         End With
@@ -586,7 +593,10 @@ Partial Public Module Runing
     Private Sub OnRecordListSelectionChanged(ByVal sender As Object, ByVal e As EventArgs)
 
         Dim cbx As CheckedListBox = CType(sender, CheckedListBox)
-        GetViewCollectBrowser().Document.Window.ScrollTo(0, GetViewCollectBrowser().Document.GetElementById(cbx.SelectedIndex).OffsetRectangle.Top)
+        ' Without a loaded page, or an element of that id in it, the page stays as it is.
+        Dim page As HtmlDocument = GetViewCollectBrowser().Document
+        Dim element As HtmlElement = If(page Is Nothing, Nothing, page.GetElementById(cbx.SelectedIndex))
+        If element IsNot Nothing Then page.Window.ScrollTo(0, element.OffsetRectangle.Top)
 
     End Sub
 

@@ -68,6 +68,8 @@ Partial Public Module Runing
             If item.GetAcquisitionInfo() = AcquisitionResult.AcquisitionErrInfo.下载图片失败 Then
                 Try
                     MyDownLoad.DownloadFile(New Uri(item.GetPicUrl()), item.GetPicAddress())
+                    ' The picture is there now, so the record is a collected one again.
+                    item.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.采集完成)
                 Catch ex As Exception
                     ' A failed retry leaves the record marked as a failed download, so the next
                     ' call tries it again.
@@ -79,7 +81,7 @@ Partial Public Module Runing
 
 
     Public Function GetHtml(ByVal url As String, ByVal cookiecollection As CookieContainer, ByVal proxy As WebProxy, ByVal textEncoding As Encoding, ByVal isGetRealUrl As Boolean) As String
-        If url.IndexOf("http://") = -1 Then url = "http://" & url
+        If url.IndexOf("http://") = -1 AndAlso url.IndexOf("https://") = -1 Then url = "http://" & url
         If isGetRealUrl = True Then
             url = UrlEncodeText(url, String.Empty)
         End If
@@ -234,7 +236,7 @@ Partial Public Module Runing
             Dim rep As HttpWebResponse = CType(CreateRequest(target).GetResponse(), HttpWebResponse)
             rep.Close()
             Dim oldurl As String = rep.Headers(HttpResponseHeader.Location)
-            Dim num As String = oldurl.Substring(oldurl.IndexOf("num_iid=") + 1)
+            Dim num As String = oldurl.Substring(oldurl.IndexOf("num_iid="))
             For Each item As String In num.Split("&"c)
                 If item.Length > 0 Then
                     Dim Params As String() = item.Split("="c)

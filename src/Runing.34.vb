@@ -27,6 +27,8 @@ Partial Public Module Runing
                         Do While (True)
                             If entry.Kind = CatalogEntry2.EntryKind.RecordSet OrElse entry.Kind = CatalogEntry2.EntryKind.RateSet Then
                                 records = CollectEntries(entry)
+                                ' A value lookup that failed while collecting stops the run.
+                                If records Is Nothing Then Return False
 
                                 '写入所有数据到一个默认的表中
                                 Dim connStr As String = AppData.GetDataBaseInfos()(entry.Template.Category).ConnStr
@@ -41,6 +43,8 @@ Partial Public Module Runing
                                 ' A Value entry's table is loaded here, in chain order, so it
                                 ' is filled before any later sibling is collected.
                                 entry.SetTable(AppUtilities.QueryTable(AppData.GetDataBaseInfos()(entry.Template.Category).ConnStr, entry.GetQuery(), queryError))
+                                ' A failed lookup stops the run, as a failed batch does.
+                                If queryError.Length > 0 Then Return False
                             End If
 
                             If entry.NextSibling Is Nothing Then Exit Do
@@ -59,7 +63,7 @@ Partial Public Module Runing
 
             ''' <summary>
             ''' Only a RecordSet entry produces output. Any other kind, RateSet included, gets
-            ''' an empty list.
+            ''' an empty list. Nothing when a Value or Attribute child's query fails.
             ''' </summary>
             Public Function CollectEntries(ByVal entry As CatalogEntry2) As List(Of TextPair)
                 Dim result As New List(Of TextPair)
@@ -92,10 +96,15 @@ Partial Public Module Runing
                                 If child.Kind = CatalogEntry2.EntryKind.RecordSet OrElse child.Kind = CatalogEntry2.EntryKind.RateSet Then
                                     ' Rows from a nested set are added before this record's
                                     ' own joined line.
-                                    result.AddRange(CollectEntries(child).ToArray)
+                                    Dim nested As List(Of TextPair) = CollectEntries(child)
+                                    If nested Is Nothing Then Return Nothing
+                                    result.AddRange(nested.ToArray)
                                 ElseIf child.Kind = CatalogEntry2.EntryKind.Value OrElse child.Kind = CatalogEntry2.EntryKind.Attribute Then
                                     queryError = String.Empty
                                     child.SetTable(AppUtilities.QueryTable(AppData.GetDataBaseInfos()(child.Template.Category).ConnStr, child.GetQuery(), queryError))
+                                    ' The later children would read the missing table, so the
+                                    ' record stops here.
+                                    If queryError.Length > 0 Then Exit Do
                                 Else
                                     parts.Add(child.GetQuery())
                                 End If
@@ -114,6 +123,9 @@ Partial Public Module Runing
                             For Each field As KeyValuePair(Of String, CatalogEntry) In catalog.ExtraFields
                                 field.Value.ResetValue()
                             Next
+
+                            ' A failed value lookup gives no lines at all.
+                            If Not String.IsNullOrEmpty(queryError) Then Return Nothing
                         End If
                     Next
                 End If
