@@ -25,7 +25,20 @@ Module AppUtilities
 
 
     '描述：连接数据库，执行（多）SQL。
-    Public Function ExecuteScript(ByVal connectionString As String, ByVal script As String, ByRef errorMessage As String) As Boolean
+    ''' <summary>
+    ''' Takes the quotes off each @vN that Runing.SqlValue put in the command's text and binds
+    ''' values(N) to it, so quotes in a value are never read as SQL.
+    ''' </summary>
+    Public Sub BindValues(ByVal command As MySqlCommand, ByVal values As List(Of String))
+        If values Is Nothing Then Exit Sub
+        Dim quote As String = RegularExpressions.Regex.Escape(StringTable.GetString(305089244))
+        For Each m As RegularExpressions.Match In RegularExpressions.Regex.Matches(command.CommandText, quote & "@v(\d+)" & quote)
+            command.CommandText = command.CommandText.Replace(m.Value, "@v" & m.Groups(1).Value)
+            command.Parameters.AddWithValue("@v" & m.Groups(1).Value, values(CInt(m.Groups(1).Value)))
+        Next
+    End Sub
+
+    Public Function ExecuteScript(ByVal connectionString As String, ByVal script As String, ByRef errorMessage As String, Optional ByVal values As List(Of String) = Nothing) As Boolean
         errorMessage = String.Empty
         Dim connString As String = connectionString
         Dim connection As MySqlConnection = New MySqlConnection(connString)
@@ -49,6 +62,7 @@ Module AppUtilities
                         If statements(index) = String.Empty Then
                         Else
                             command = New MySqlCommand(statements(index), connection)
+                            BindValues(command, values)
                             reader = command.ExecuteReader()
                             reader.Close() : command.Dispose()
                         End If
@@ -72,7 +86,7 @@ Module AppUtilities
 
 
     '描述：连接数据库，返回DataTable。
-    Public Function QueryTable(ByVal connectionString As String, ByVal sql As String, ByRef errorMessage As String) As DataTable
+    Public Function QueryTable(ByVal connectionString As String, ByVal sql As String, ByRef errorMessage As String, Optional ByVal values As List(Of String) = Nothing) As DataTable
         errorMessage = String.Empty
         Dim connString As String = connectionString
         Dim connection As MySqlConnection = New MySqlConnection(connString)
@@ -83,6 +97,7 @@ Module AppUtilities
         Try
             connection.Open()
             adapter = New MySqlDataAdapter(sql, connection)
+            BindValues(adapter.SelectCommand, values)
             builder = New MySqlCommandBuilder(adapter)
             table = New DataTable() : adapter.Fill(table)
         Catch ex As MySql.Data.MySqlClient.MySqlException

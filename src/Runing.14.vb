@@ -164,8 +164,9 @@ Partial Public Module Runing
 
 
                         stage = 9
-                        sql = String.Concat(StringTable.GetString(305074967), tablePrefix, StringTable.GetString(305077501), e.Tags.TagText, StringTable.GetString(305089244))
-                        dtb = AppUtilities.QueryTable(dbInfo.ConnStr, sql, errMsg)
+                        Dim tagValues As New List(Of String)
+                        sql = String.Concat(StringTable.GetString(305074967), tablePrefix, StringTable.GetString(305077501), SqlValue(tagValues, e.Tags.TagText), StringTable.GetString(305089244))
+                        dtb = AppUtilities.QueryTable(dbInfo.ConnStr, sql, errMsg, tagValues)
                         If errMsg.Length = 0 Then
                             Dim tagSqls As New List(Of String)
                             Dim tagText = e.Tags.TagText
@@ -176,12 +177,12 @@ Partial Public Module Runing
 
                                     stage = 10
                                     If rows.Length > 0 Then
-                                        tagSqls.Add(String.Concat(StringTable.GetString(305077459), tablePrefix, StringTable.GetString(305077413), tagPair.Value.Count, StringTable.GetString(305077381), tagPair.Value.Label, StringTable.GetString(305089244)))
+                                        tagSqls.Add(String.Concat(StringTable.GetString(305077459), tablePrefix, StringTable.GetString(305077413), tagPair.Value.Count, StringTable.GetString(305077381), SqlValue(tagValues, tagPair.Value.Label), StringTable.GetString(305089244)))
                                         tagPair.Value.Total = CInt(rows(0)(StringTable.GetString(305077394)))
                                     Else
                                         Dim adddate2 = ToUnixTime(DateTime.Now)
                                         stage = 11
-                                        tagSqls.Add(String.Concat(StringTable.GetString(305074339), tablePrefix, StringTable.GetString(305077353), ztags, StringTable.GetString(305074649), tagPair.Value.Label, StringTable.GetString(305074649), tagText, StringTable.GetString(305074649), tagPair.Value.Count, StringTable.GetString(305074649), adddate2, StringTable.GetString(305074649), adddate2, StringTable.GetString(305074649), adddate2, StringTable.GetString(305074528)))
+                                        tagSqls.Add(String.Concat(StringTable.GetString(305074339), tablePrefix, StringTable.GetString(305077353), ztags, StringTable.GetString(305074649), SqlValue(tagValues, tagPair.Value.Label), StringTable.GetString(305074649), SqlValue(tagValues, tagText), StringTable.GetString(305074649), tagPair.Value.Count, StringTable.GetString(305074649), adddate2, StringTable.GetString(305074649), adddate2, StringTable.GetString(305074649), adddate2, StringTable.GetString(305074528)))
                                         tagPair.Value.Total = ztags
                                         ztags += 1
                                     End If
@@ -189,7 +190,7 @@ Partial Public Module Runing
                                     stage = 12
                                     For i As Integer = 0 To tagPair.Value.GetItemIds().Count - 1
                                         Try
-                                            tagSqls.Add(String.Concat(StringTable.GetString(305074339), tablePrefix, StringTable.GetString(305077284), tagPair.Value.Total, StringTable.GetString(305074649), CStr(tagPair.Value.GetItemIds()(i)), StringTable.GetString(305074649), tagText, StringTable.GetString(305074649), tagPair.Value.Label, StringTable.GetString(305074528)))
+                                            tagSqls.Add(String.Concat(StringTable.GetString(305074339), tablePrefix, StringTable.GetString(305077284), tagPair.Value.Total, StringTable.GetString(305074649), SqlValue(tagValues, CStr(tagPair.Value.GetItemIds()(i))), StringTable.GetString(305074649), SqlValue(tagValues, tagText), StringTable.GetString(305074649), SqlValue(tagValues, tagPair.Value.Label), StringTable.GetString(305074528)))
                                         Catch ex As Exception
                                         End Try
                                     Next
@@ -199,7 +200,7 @@ Partial Public Module Runing
                             Next
                             dtb.Dispose()
 
-                            AppUtilities.ExecuteScript(dbInfo.ConnStr, Join(tagSqls.ToArray, StringTable.GetString(305089400)), errMsg)
+                            AppUtilities.ExecuteScript(dbInfo.ConnStr, Join(tagSqls.ToArray, StringTable.GetString(305089400)), errMsg, tagValues)
 
                         Else
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringTable.GetString(305089584) & e.Task.Line & StringTable.GetString(305077272)})

@@ -145,8 +145,9 @@ Partial Module Runing
                         kds.Dispose()
 
                         cbse = 9
-                        sqlstr = String.Concat(StringTable.ady(305074967), tablePrefix, StringTable.ady(305077501), e.Tags.TagText, StringTable.ady(305089244))
-                        kds = AppUtilities.QueryTable(dbInfo.ConnStr, sqlstr, mbsb)
+                        Dim tagValues As New List(Of String)
+                        sqlstr = String.Concat(StringTable.ady(305074967), tablePrefix, StringTable.ady(305077501), SqlValue(tagValues, e.Tags.TagText), StringTable.ady(305089244))
+                        kds = AppUtilities.QueryTable(dbInfo.ConnStr, sqlstr, mbsb, tagValues)
 
                         If mbsb.Length = 0 Then
                             Dim dmlarr As New List(Of String)
@@ -159,7 +160,7 @@ Partial Module Runing
                                 cbse = 10
                                 If res.Length > 0 Then
 
-                                    dmlarr.Add(StringTable.ady(305077459) & tablePrefix & StringTable.ady(305077413) & Tag.Value.Count & StringTable.ady(305077381) & Tag.Value.Label & StringTable.ady(305089244))
+                                    dmlarr.Add(StringTable.ady(305077459) & tablePrefix & StringTable.ady(305077413) & Tag.Value.Count & StringTable.ady(305077381) & SqlValue(tagValues, Tag.Value.Label) & StringTable.ady(305089244))
 
                                     Tag.Value.Total = CInt(res(0)(StringTable.ady(305077394)))
 
@@ -167,7 +168,7 @@ Partial Module Runing
 
                                     Dim today As String = ToUnixTime(Now)
                                     cbse = 11
-                                    dmlarr.Add(StringTable.ady(305074339) & tablePrefix & StringTable.ady(305077353) & dni & StringTable.ady(305074649) & Tag.Value.Label & StringTable.ady(305074649) & tousername & StringTable.ady(305074649) & Tag.Value.Count & StringTable.ady(305074649) & today & StringTable.ady(305074649) & today & StringTable.ady(305074649) & today & StringTable.ady(305074528))
+                                    dmlarr.Add(StringTable.ady(305074339) & tablePrefix & StringTable.ady(305077353) & dni & StringTable.ady(305074649) & SqlValue(tagValues, Tag.Value.Label) & StringTable.ady(305074649) & SqlValue(tagValues, tousername) & StringTable.ady(305074649) & Tag.Value.Count & StringTable.ady(305074649) & today & StringTable.ady(305074649) & today & StringTable.ady(305074649) & today & StringTable.ady(305074528))
 
                                     Tag.Value.Total = dni
 
@@ -178,7 +179,7 @@ Partial Module Runing
                                 cbse = 12
                                 For i As Integer = 0 To Tag.Value.aug().Count - 1
 
-                                    dmlarr.Add(StringTable.ady(305074339) & tablePrefix & StringTable.ady(305077284) & Tag.Value.Total & StringTable.ady(305074649) & Tag.Value.aug()(i) & StringTable.ady(305074649) & tousername & StringTable.ady(305074649) & Tag.Value.Label & StringTable.ady(305074528))
+                                    dmlarr.Add(StringTable.ady(305074339) & tablePrefix & StringTable.ady(305077284) & Tag.Value.Total & StringTable.ady(305074649) & SqlValue(tagValues, Tag.Value.aug()(i)) & StringTable.ady(305074649) & SqlValue(tagValues, tousername) & StringTable.ady(305074649) & SqlValue(tagValues, Tag.Value.Label) & StringTable.ady(305074528))
 
                                 Next
 
@@ -186,7 +187,7 @@ Partial Module Runing
 
                             kds.Dispose()
 
-                            AppUtilities.ExecuteScript(dbInfo.ConnStr, Join(dmlarr.ToArray(), StringTable.ady(305089400)), mbsb)
+                            AppUtilities.ExecuteScript(dbInfo.ConnStr, Join(dmlarr.ToArray(), StringTable.ady(305089400)), mbsb, tagValues)
 
                         Else
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & StringTable.ady(305089584) & e.Task.Line & StringTable.ady(305077272))
@@ -213,8 +214,8 @@ Partial Module Runing
     ''' <summary>
     ''' Keeps a value for the statements of one record and answers the parameter that stands for
     ''' it in their SQL text, in the place of the value between the text's quotes (Nothing is kept
-    ''' as empty text, as joining it would give). ExecuteSqlBatch takes those quotes off and binds
-    ''' the value, so quotes in it are never read as SQL.
+    ''' as empty text, as joining it would give). AppUtilities.BindValues takes those quotes off and
+    ''' binds the value, so quotes in it are never read as SQL.
     ''' </summary>
     Public Function SqlValue(ByVal values As List(Of String), ByVal value As String) As String
         values.Add(If(value, String.Empty))
@@ -273,12 +274,7 @@ Partial Module Runing
                     End If
 
                     cm = New MySql.Data.MySqlClient.MySqlCommand(ep(ci), conn)
-                    If values IsNot Nothing Then
-                        For vi As Integer = 0 To values(kj).Count - 1
-                            cm.CommandText = cm.CommandText.Replace(StringTable.ady(305089244) & "@v" & vi & StringTable.ady(305089244), "@v" & vi)
-                            cm.Parameters.AddWithValue("@v" & vi, values(kj)(vi))
-                        Next
-                    End If
+                    If values IsNot Nothing Then AppUtilities.BindValues(cm, values(kj))
                     rs = cm.ExecuteReader
                     rs.Close()
                     cm.Dispose()

@@ -232,8 +232,9 @@ Partial Module Runing
                         End If
                         tempDtb.Dispose()
                         sa = 9
-                        sql = StringTable.GetString(305074967) & p_rule_id & StringTable.GetString(305077501) & e.Tags.TagText & StringTable.GetString(305089244)
-                        tempDtb = AppUtilities.QueryTable(db.ConnStr, sql, errInfo)
+                        Dim tagValues As New List(Of String)
+                        sql = StringTable.GetString(305074967) & p_rule_id & StringTable.GetString(305077501) & SqlValue(tagValues, e.Tags.TagText) & StringTable.GetString(305089244)
+                        tempDtb = AppUtilities.QueryTable(db.ConnStr, sql, errInfo, tagValues)
                         If errInfo.Length = 0 Then
                             tempSql = New List(Of String)
                             tagsSql = e.Tags.TagText
@@ -241,22 +242,22 @@ Partial Module Runing
                                 tempRows = tempDtb.Select(StringTable.GetString(305077471) & Rate.Value.Label.Replace(StringTable.GetString(305089244), StringTable.GetString(305089244) & StringTable.GetString(305089244)) & StringTable.GetString(305089244))
                                 sa = 10
                                 If tempRows.Length > 0 Then
-                                    tempSql.Add(StringTable.GetString(305077459) & p_rule_id & StringTable.GetString(305077413) & Rate.Value.Count & StringTable.GetString(305077381) & Rate.Value.Label & StringTable.GetString(305089244))
+                                    tempSql.Add(StringTable.GetString(305077459) & p_rule_id & StringTable.GetString(305077413) & Rate.Value.Count & StringTable.GetString(305077381) & SqlValue(tagValues, Rate.Value.Label) & StringTable.GetString(305089244))
                                     Rate.Value.Total = CInt(tempRows(0).Item(StringTable.GetString(305077394)))
                                 Else
                                     cache = ToUnixTime(Now)
                                     sa = 11
-                                    tempSql.Add(StringTable.GetString(305074339) & p_rule_id & StringTable.GetString(305077353) & recordPlus & StringTable.GetString(305074649) & Rate.Value.Label & StringTable.GetString(305074649) & tagsSql & StringTable.GetString(305074649) & Rate.Value.Count & StringTable.GetString(305074649) & cache & StringTable.GetString(305074649) & cache & StringTable.GetString(305074649) & cache & StringTable.GetString(305074528))
+                                    tempSql.Add(StringTable.GetString(305074339) & p_rule_id & StringTable.GetString(305077353) & recordPlus & StringTable.GetString(305074649) & SqlValue(tagValues, Rate.Value.Label) & StringTable.GetString(305074649) & SqlValue(tagValues, tagsSql) & StringTable.GetString(305074649) & Rate.Value.Count & StringTable.GetString(305074649) & cache & StringTable.GetString(305074649) & cache & StringTable.GetString(305074649) & cache & StringTable.GetString(305074528))
                                     Rate.Value.Total = recordPlus
                                     recordPlus += 1
                                 End If
                                 sa = 12
                                 For recordIndex = 0 To Rate.Value.GetIds().Count - 1
-                                    tempSql.Add(StringTable.GetString(305074339) & p_rule_id & StringTable.GetString(305077284) & Rate.Value.Total & StringTable.GetString(305074649) & Rate.Value.GetIds()(recordIndex) & StringTable.GetString(305074649) & tagsSql & StringTable.GetString(305074649) & Rate.Value.Label & StringTable.GetString(305074528))
+                                    tempSql.Add(StringTable.GetString(305074339) & p_rule_id & StringTable.GetString(305077284) & Rate.Value.Total & StringTable.GetString(305074649) & SqlValue(tagValues, Rate.Value.GetIds()(recordIndex)) & StringTable.GetString(305074649) & SqlValue(tagValues, tagsSql) & StringTable.GetString(305074649) & SqlValue(tagValues, Rate.Value.Label) & StringTable.GetString(305074528))
                                 Next
                             Next
                             tempDtb.Dispose()
-                            AppUtilities.ExecuteScript(db.ConnStr, Join(tempSql.ToArray(), StringTable.GetString(305089400)), errInfo)
+                            AppUtilities.ExecuteScript(db.ConnStr, Join(tempSql.ToArray(), StringTable.GetString(305089400)), errInfo, tagValues)
                         Else
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & e.Task.Line & StringTable.GetString(305077272)})
                         End If
