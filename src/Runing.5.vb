@@ -394,7 +394,7 @@ Partial Public Module Runing
                 '对所有的记录进行过滤分割，把逗号分割的去掉一个商品，但是，仍然提交原始采集的记录到数据库
                 For i As Integer = 0 To records.Count - 1
                     For k As Integer = 0 To _unsafeChars.Count - 1
-                        records(i).SetShopDesc(Regex.Replace(records(i).GetTitle(), StringLookup.GetString(305101272), String.Empty))
+                        records(i).SetShopDesc(Regex.Replace(records(i).GetShopDesc(), StringLookup.GetString(305101272), String.Empty))
                         records(i).SetShopTitle(records(i).GetShopTitle().Replace(CStr(_unsafeChars(k)), String.Empty))
                         records(i).SetShopDesc(records(i).GetShopDesc().Replace(CStr(_unsafeChars(k)), String.Empty))
                     Next

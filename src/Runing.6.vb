@@ -28,8 +28,8 @@ Partial Public Module Runing
             pageUrlPrefix = Regex.Match(Regex.Match(firstPagerHtml, StringLookup.ady(305101651)).Value, StringLookup.ady(305101628)).Groups(1).Value.Replace(StringLookup.ady(305101577), String.Empty)
 
             ' Drops the last character of the prefix so the page number can be appended, e.g.
-            ' prefix + 2.
-            pageUrlPrefix = pageUrlPrefix.Substring(0, pageUrlPrefix.Length - 1)
+            ' prefix + 2. A first page without a pager gives no prefix.
+            If pageUrlPrefix.Length > 0 Then pageUrlPrefix = pageUrlPrefix.Substring(0, pageUrlPrefix.Length - 1)
         End If
         stage = 2
         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringLookup.ady(305089584) & e.Line & StringLookup.ady(305101598)})

@@ -85,8 +85,8 @@ Partial Public Module Runing
                 If 采集列表 Is Nothing Then
                     页码 += 1
                     ' With an end page set, stop once the counter passes end page × 4. Without
-                    ' one, a page with no list only moves the counter on.
-                    If 任务.GetPage.Y > 0 AndAlso 页码 > 任务.GetPage.Y * 4 Then
+                    ' one, a page with no list is past the last page and ends the run.
+                    If 任务.GetPage.Y = 0 OrElse 页码 > 任务.GetPage.Y * 4 Then
                         Exit While
                     End If
                 Else

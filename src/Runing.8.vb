@@ -70,7 +70,7 @@ Partial Public Module Runing
                             ' skips items whose detail data comes back empty.
                             Dim 采集页面Source2Reg As Match = Regex.Match(采集页面Source2, """json_url"":""([\S]+)""")
                             Dim 采集页面Source2Url As String = 采集页面Source2Reg.Groups(1).Value
-                            Dim 采集页面Source2Sax As New ValueHolder(采集页面Source2Url)
+                            Dim 采集页面Source2Sax As New ValueHolder(GetHtml(采集页面Source2Url, Nothing, Nothing, Encoding.UTF8, False))
                             Dim 采集页面Source2Data As Hashtable = 采集页面Source2Sax.bz
                             步骤 = 7
                             If 采集页面Source2Data Is Nothing OrElse 采集页面Source2Data.Count = 0 Then
@@ -146,7 +146,7 @@ Class过虑:
                                 .SetPicFtpUrl(e.GetUploadRules.axn)
                                 .SetPicUrl(已删减商品priceRange)
                                 .SetSynopsis(已删减商品EMS费用)
-                                .SetTitle(采集页面Source2Data_result_from_shop)
+                                .SetTitle(已删减商品title)
                                 .SetResult(Result)
                                 .SetPrice(CSng(已删减商品价格))
                                 .SetId(已删减商品List)
@@ -167,6 +167,8 @@ Class过虑:
                     Next
                     步骤 = 14
                 Catch ex As Exception
+                    ' A list that cannot be requested or read ends the run, as an empty one does.
+                    Exit Do
                 End Try
                 _isTaskDirty = False
                 ' Eight sub-page requests (0 to 7) are made for each list index before it
@@ -287,10 +289,14 @@ Class过虑:
                     Dim 采集页面 As String = e.GetUrl.Replace(StringTable.ady(305095020), CStr(页码))
                     Dim 网页HTML As XmlDocument = AppUtilities.FetchWebPageAsXml(采集页面, Encoding.UTF8, Nothing, Nothing)
                     Dim 结果列表 As XmlNodeList = 网页HTML.SelectNodes("//*[@class=""bd""]/div")
+                    ' A page with no result list ends the run, even before page Y is reached.
+                    If 结果列表.Count = 0 Then Exit Do
                     步骤 = 4
                     步骤 = 5
                     步骤 = 14
                 Catch ex As Exception
+                    ' A page that cannot be fetched or read ends the run.
+                    Exit Do
                 End Try
                 _isInitialized = False
                 步骤 = 15

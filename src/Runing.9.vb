@@ -197,7 +197,7 @@ Partial Public Module Runing
         Do
             Dim and_ As String = add_ & on_
             Dim bfp As String = GetHtml(and_, Nothing, Nothing, Nothing, True)
-            Dim bfq As MatchCollection = Regex.Matches(bfp, "<div class=""rate-detail-container"">.+?<div class=""J_MEmberDetail"">")
+            Dim bfq As MatchCollection = Regex.Matches(bfp, "<div class=""rate-detail-container"">(.+?)<div class=""J_MEmberDetail"">")
             If bfq.Count > 0 Then
                 For bfr As Integer = 0 To bfq.Count - 1
                     Dim bfs As MatchCollection = Regex.Matches(bfq(bfr).Groups(1).Value, "<div class=""user-nick""><a href=""(.+?)"" class=""member-info"".*?>(.+?)</a>")
@@ -210,10 +210,10 @@ Partial Public Module Runing
                     Try
                         Dim bfy As New AcquisitionResult.Rate
                         With bfy
-                            .Nick = bfs(0).Groups(1).Value
+                            .Nick = bfs(0).Groups(2).Value
                             .Score = bft(0).Groups(1).Value
-                            .Content = "http://rate.taobao.com/" & bfu(0).Groups(1).Value
-                            .Date = bfv(0).Groups(1).Value
+                            .Content = bft(0).Groups(1).Value
+                            .Date = bfu(0).Groups(1).Value
                             .Reply = bfw(0).Groups(1).Value
                             .ReplyDate = bfx(0).Groups(1).Value.Replace("&gt;", "").Replace("&lt;", "")
                         End With
