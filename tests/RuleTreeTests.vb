@@ -12,27 +12,6 @@ Public Class RuleTreeTests
         AppUtilities.ApplicationTitle = String.Empty
     End Sub
 
-    ''' <summary>Opens the panel with the tests' website database licensed, as TaskEditorTests does.</summary>
-    Private Function OpenPanel() As OptionsPanel
-        StartMainWindow()
-        Dim database As Runing.ApplicationData.DataBaseInfo = DatabaseTests.TestDatabase()
-        Runing.AppData.GetDataBaseInfos()(database.Caption) = database
-        AppUtilities.ApplicationTitle = database.Address & StringTable.GetString(305088618) & database.DataBase
-        _messages = DismissMessageBoxes()
-        Runing.GetTaskManageButton().PerformClick()
-        ' The database lacks the tables the panel loads in the background, which it says once.
-        Assert.True(PumpUntil(Function() _messages.Count = 1 AndAlso Runing.GetMainForm().Enabled))
-        _messages.Clear()
-        Return Runing.GetTaskManageGroup()
-    End Function
-
-    Private Shared Sub ShowItsTab(ByVal control As Control)
-        While control IsNot Nothing
-            If TypeOf control Is TabPage Then CType(control.Parent, TabControl).SelectedTab = CType(control, TabPage)
-            control = control.Parent
-        End While
-    End Sub
-
     ''' <summary>
     ''' A project with the field 标题 and the replacement word 词A, and the tree of the rules as the
     ''' delete reads it: 标题 and the group 标题内容替换词组 under 采集内容, 词A in the group.
@@ -63,7 +42,7 @@ Public Class RuleTreeTests
 
     <Fact>
     Public Sub DeletingTheReplacementWordsRemovesEachWordsLinks()
-        Dim panel As OptionsPanel = OpenPanel()
+        Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         Dim word As TreeNode = NewRuleTree(panel, "词A")
         _messages = DismissMessageBoxes("OK")
         ' Through the group node itself.
@@ -85,7 +64,7 @@ Public Class RuleTreeTests
     ''' </summary>
     <Fact>
     Public Sub DeletingAReplacementWordsLinkIn我的数据库UnlistsItFromTheWord()
-        Dim panel As OptionsPanel = OpenPanel()
+        Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         Dim word As TreeNode = NewRuleTree(panel, "标题内容替换词组.词A")
         Dim linked As TreeNode = Link(panel, word, "标题内容替换词组.词A")
         _messages = DismissMessageBoxes("OK")
@@ -96,7 +75,7 @@ Public Class RuleTreeTests
 
     <Fact>
     Public Sub DraggingInTheCatalogTreeKeepsEachEntryOnceAndNeverIntoItself()
-        Dim panel As OptionsPanel = OpenPanel()
+        Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         Dim project As New Runing.SourceCatalog()
         Dim a As New CatalogEntry2(project, "甲"), b As New CatalogEntry2(project, "乙")
         a.Children.Add("乙", b)
@@ -129,7 +108,7 @@ Public Class RuleTreeTests
 
     <Fact>
     Public Sub ConnectingAgainAfterChoosingAnotherDatabaseUsesThatDatabase()
-        Dim panel As OptionsPanel = OpenPanel()
+        Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         Dim project As New Runing.SourceCatalog()
         project.Nodes.Add("甲", New CatalogEntry2(project, "甲"))
         project.Records2 = New List(Of Runing.AcquisitionResult.Record)
@@ -148,7 +127,7 @@ Public Class RuleTreeTests
 
     <Fact>
     Public Sub SavingARuleWhosePathNamesNoFieldSavesNothing()
-        Dim panel As OptionsPanel = OpenPanel()
+        Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         Dim project As New Runing.SourceCatalog("方案甲")
         panel.GetTreeView1().Tag = project
         panel.EntryNameTextBox.Text = "goods"
@@ -161,7 +140,7 @@ Public Class RuleTreeTests
 
     <Fact>
     Public Sub ATagEditRefusedForAnEmptyTextLeavesTheTagAsItWas()
-        Dim panel As OptionsPanel = OpenPanel()
+        Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         ' The label tree hangs the list fields under 列表及颜色, a name the stand-in hides.
         Dim project As New Runing.SourceCatalog("方案甲")
         project.PrimaryFields.Add("列表及颜色", New CatalogEntry("列表及颜色", "列表及颜色", ValueKind.Text, project, False))
@@ -192,7 +171,7 @@ Public Class RuleTreeTests
 
     <Fact>
     Public Sub 获取字段WithNoConnectionChosenSaysSo()
-        Dim panel As OptionsPanel = OpenPanel()
+        Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         panel.GetTreeView1().Tag = New Runing.SourceCatalog()
         Dim tree As TreeView = panel.myDatabaseTreeView
         ShowItsTab(tree)

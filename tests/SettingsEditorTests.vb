@@ -26,23 +26,9 @@ Public Class SettingsEditorTests
         Directory.Delete(_folder, True)
     End Sub
 
-    ''' <summary>Opens the panel with the tests' website database licensed, as TaskEditorTests does.</summary>
-    Private Function OpenPanel() As OptionsPanel
-        StartMainWindow()
-        Dim database As Runing.ApplicationData.DataBaseInfo = DatabaseTests.TestDatabase()
-        Runing.AppData.GetDataBaseInfos()(database.Caption) = database
-        AppUtilities.ApplicationTitle = database.Address & StringTable.GetString(305088618) & database.DataBase
-        _messages = DismissMessageBoxes()
-        Runing.GetTaskManageButton().PerformClick()
-        ' The missing tables of this database are reported once the panel is open.
-        Assert.True(PumpUntil(Function() _messages.Count = 1 AndAlso Runing.GetMainForm().Enabled))
-        _messages.Clear()
-        Return Runing.GetTaskManageGroup()
-    End Function
-
     <Fact>
     Public Sub ALinkAddedWithoutItsMarkersIsStoredWithThePrefix()
-        Dim panel As OptionsPanel = OpenPanel()
+        Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         panel.TextBox16.Text = "连衣裙"
         panel.TextBox13.Text = "item.example/1"
         ClickOnItsTab(panel.FirstButton)
@@ -51,7 +37,7 @@ Public Class SettingsEditorTests
 
     <Fact>
     Public Sub PairingWordsOfTwoGroupsLeavesBothGroupsAsTheyWere()
-        Dim panel As OptionsPanel = OpenPanel()
+        Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         Dim groups As Dictionary(Of String, Runing.ApplicationData.KeywordGroup) = Runing.AppData.GetReportItems()
         Runing.AppData.SetCategories(New Dictionary(Of String, Runing.ApplicationData.KeywordGroup))
         Try
@@ -70,7 +56,7 @@ Public Class SettingsEditorTests
 
     <Fact>
     Public Sub TheUpdateFileGoesToThePortOfTheUpdateAddress()
-        Dim panel As OptionsPanel = OpenPanel()
+        Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         Dim program As String = Path.Combine(Application.StartupPath, "淘客采集大师.exe")
         Dim placed As Boolean = Not File.Exists(program)
         If placed Then File.WriteAllText(program, "exe")
@@ -102,7 +88,7 @@ Public Class SettingsEditorTests
     ''' <summary>A shop-category task published through an advanced-upload project, as TaskEditorTests fills one, with its FTP box ticked.</summary>
     <Fact>
     Public Sub ATaskWithAShortFtpHostAndNoFtpFolderIsSaved()
-        Dim panel As OptionsPanel = OpenPanel()
+        Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         Runing.AppKey = ServeOnce(Text.Encoding.UTF8.GetBytes("{""shopcats_list_get_response"":{""shop_cats"":{""shop_cat"":[{""cid"":12,""name"":""男装""}]}}}"), "application/json")
         panel.ckbShopCollection.Checked = True
         panel.GetFirstTextBox.Text = "appkey"

@@ -26,30 +26,6 @@ Public Class TaskEditorTests
         Directory.Delete(_folder, True)
     End Sub
 
-    ''' <summary>Opens the panel with the tests' website database licensed, as the server grants a paid database.</summary>
-    Private Function OpenPanel() As OptionsPanel
-        StartMainWindow()
-        Dim database As Runing.ApplicationData.DataBaseInfo = DatabaseTests.TestDatabase()
-        Runing.AppData.GetDataBaseInfos()(database.Caption) = database
-        AppUtilities.ApplicationTitle = database.Address & StringTable.GetString(305088618) & database.DataBase
-        _messages = DismissMessageBoxes()
-        Runing.GetTaskManageButton().PerformClick()
-        ' Choosing the database loads its tables in the background, which this database lacks:
-        ' the program says so on the window's thread, and the panel is usable once that message
-        ' is closed.
-        Assert.True(PumpUntil(Function() _messages.Count = 1 AndAlso Runing.GetMainForm().Enabled))
-        Assert.Equal(0, BoxesOffThisThread)
-        _messages.Clear()
-        Return Runing.GetTaskManageGroup()
-    End Function
-
-    Private Shared Sub ShowItsTab(ByVal control As Control)
-        While control IsNot Nothing
-            If TypeOf control Is TabPage Then CType(control.Parent, TabControl).SelectedTab = CType(control, TabPage)
-            control = control.Parent
-        End While
-    End Sub
-
     ''' <summary>
     ''' Fills a task as a user does: a shop-category collection (categories fetched from the open
     ''' platform's gateway on this machine, 男装 checked), its data folder, and publishing through
@@ -84,7 +60,7 @@ Public Class TaskEditorTests
 
     ''' <summary>The panel with 启用高级上传 ticked on a project, whose label tree it builds.</summary>
     Private Function OpenProject() As OptionsPanel
-        Dim panel As OptionsPanel = OpenPanel()
+        Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         panel.GetTreeView1().Tag = NewProject()
         panel.ShowTreeCheckBox.Checked = True
         ' The trees of the rules look the system labels' root up by a name the stand-in hides.
@@ -102,7 +78,7 @@ Public Class TaskEditorTests
     ''' </summary>
     <Fact>
     Public Sub SavingAddsTheTaskToTheTasksAndBothGridsAndSavingItsCaptionAgainReplacesIt()
-        Dim panel As OptionsPanel = OpenPanel()
+        Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         FillTask(panel, "任务甲")
         ClickOnItsTab(panel.SetButton1)
         Dim task As Runing.AcquisitionTask = Runing.Tasks("任务甲")
@@ -131,7 +107,7 @@ Public Class TaskEditorTests
     ''' </summary>
     <Fact>
     Public Sub ShowingASelectedTaskPutsItsValuesBackInThePanel()
-        Dim panel As OptionsPanel = OpenPanel()
+        Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         FillTask(panel, "任务乙")
         panel.checkBoxSaleNum.Checked = True
         panel.numericUpDownMinSaleNum.Value = 5
@@ -174,7 +150,7 @@ Public Class TaskEditorTests
 
     <Fact>
     Public Sub ATaskMissingARequiredFieldOrOnAnUnlicensedDatabaseIsRefusedAndNotSaved()
-        Dim panel As OptionsPanel = OpenPanel()
+        Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         FillTask(panel, "任务丁")
         Dim licence As String = AppUtilities.ApplicationTitle
         Dim refused = Sub(breakIt As Action, mendIt As Action)
@@ -199,7 +175,7 @@ Public Class TaskEditorTests
 
     <Fact>
     Public Sub DeletingTheSelectedTaskRemovesItAndItsFiles()
-        Dim panel As OptionsPanel = OpenPanel()
+        Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         FillTask(panel, "任务丙")
         ClickOnItsTab(panel.SetButton1)
         ' The file the save writes (which the stand-in keeps from being written), and the list of
@@ -223,7 +199,7 @@ Public Class TaskEditorTests
 
     <Fact>
     Public Sub TheDatabaseListsShowTheProfileNamesAndDeletingRemovesTheChosenProfile()
-        Dim panel As OptionsPanel = OpenPanel()
+        Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         Assert.Equal("测试库", panel.配置_数据库窗体_删除器.Text)
         Assert.Equal("测试库", panel.ComboBoxSecond.Text)
         _messages = DismissMessageBoxes("OK")
@@ -234,7 +210,7 @@ Public Class TaskEditorTests
 
     <Fact>
     Public Sub AnAdvancedUploadProjectSavedAndOpenedAgainKeepsItsDatabase()
-        Dim panel As OptionsPanel = OpenPanel()
+        Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         Dim project As New Runing.SourceCatalog("方案" & Guid.NewGuid().ToString("N"))
         panel.GetTreeView1().Tag = project
         panel.GetTextBox1().Text = project.TemplateName
@@ -252,7 +228,7 @@ Public Class TaskEditorTests
 
     <Fact>
     Public Sub TheKeysTypedFor淘宝店铺采集AreTheKeysTheTaskIsSavedWith()
-        Dim panel As OptionsPanel = OpenPanel()
+        Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         FillTask(panel, "任务戊")
         ' 上传设置 ▸ 链接转换 ▸ API转换, whose key boxes follow the shop's.
         panel.TemplateRadio.Checked = True
@@ -263,7 +239,7 @@ Public Class TaskEditorTests
 
     <Fact>
     Public Sub ATaskSavedInTheEditorRunsFromTheCollectionPanelToItsPicturesAndResultFile()
-        Dim panel As OptionsPanel = OpenPanel()
+        Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         FillTask(panel, "任务庚")
         Dim pictures As String = Path.Combine(_folder, "pics")
         panel.atsNyp.Checked = True

@@ -108,14 +108,40 @@ Public Module Ui
         Return main
     End Function
 
+    ''' <summary>
+    ''' Opens the main window and its settings panel with the tests' website database licensed, as
+    ''' the server grants a paid database. messages is the list DismissMessageBoxes fills, cleared
+    ''' once the panel is usable.
+    ''' </summary>
+    Public Function OpenPanelOnTheTestDatabase(ByRef messages As List(Of String)) As OptionsPanel
+        StartMainWindow()
+        Dim database As Runing.ApplicationData.DataBaseInfo = DatabaseTests.TestDatabase()
+        Runing.AppData.GetDataBaseInfos()(database.Caption) = database
+        AppUtilities.ApplicationTitle = database.Address & StringTable.GetString(305088618) & database.DataBase
+        Dim shown As List(Of String) = DismissMessageBoxes()
+        messages = shown
+        Runing.GetTaskManageButton().PerformClick()
+        ' Choosing the database loads its tables in the background, which this database lacks:
+        ' the program says so on the window's thread, and the panel is usable once that message
+        ' is closed.
+        Assert.True(PumpUntil(Function() shown.Count = 1 AndAlso Runing.GetMainForm().Enabled))
+        Assert.Equal(0, BoxesOffThisThread)
+        shown.Clear()
+        Return Runing.GetTaskManageGroup()
+    End Function
+
     ''' <summary>Brings a button's (or tool-strip button's) tab pages to the front, as a user would, and clicks it.</summary>
     Public Sub ClickOnItsTab(ByVal button As Object)
-        Dim parent As Control = If(TypeOf button Is ToolStripItem, CType(button, ToolStripItem).Owner, CType(button, Control))
-        While parent IsNot Nothing
-            If TypeOf parent Is TabPage Then CType(parent.Parent, TabControl).SelectedTab = CType(parent, TabPage)
-            parent = parent.Parent
-        End While
+        ShowItsTab(If(TypeOf button Is ToolStripItem, CType(button, ToolStripItem).Owner, CType(button, Control)))
         button.PerformClick()
+    End Sub
+
+    ''' <summary>Brings the tab pages that hold a control to the front.</summary>
+    Public Sub ShowItsTab(ByVal control As Control)
+        While control IsNot Nothing
+            If TypeOf control Is TabPage Then CType(control.Parent, TabControl).SelectedTab = CType(control, TabPage)
+            control = control.Parent
+        End While
     End Sub
 
     Public Function OpenForm(Of T As Form)() As T
