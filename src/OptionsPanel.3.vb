@@ -55,7 +55,7 @@ Partial Public NotInheritable Class OptionsPanel
         ' returning -1 would make the first Substring call fail.
         If Me.ControlGroups.ContainsKey(sender) Then
             Dim 数据 As String = Me._entries(Me.ControlGroups(sender))
-            Dim 分隔符号 As Integer = 数据.IndexOf(StringTable.GetText(305075597))   '查找字符的位置
+            Dim 分隔符号 As Integer = 数据.IndexOf(StringTable.GetString(305075597))   '查找字符的位置
             ' The entry is split at the first separator only. The text after it may contain
             ' further separators, and the +1 assumes the separator is one character long.
             Me.SetSecondTextBox2.Text = 数据.Substring(0, 分隔符号)
@@ -125,15 +125,15 @@ Partial Public NotInheritable Class OptionsPanel
             KeywordLayoutPanel.SetColumnSpan(KeywordTextBox, 1)
             ' Only an empty box or the other mode's placeholder is replaced, so text the user
             ' typed survives a mode switch.
-            If KeywordTextBox.Text.Trim.Length = 0 OrElse KeywordTextBox.Text = StringTable.GetText(305082224) Then
-                KeywordTextBox.Text = StringTable.GetText(305082280)
+            If KeywordTextBox.Text.Trim.Length = 0 OrElse KeywordTextBox.Text = StringTable.GetString(305082224) Then
+                KeywordTextBox.Text = StringTable.GetString(305082280)
                 KeywordTextBox.ForeColor = Color.DarkGray
             End If
             SecondKeywordTextBox.Visible = True
         Else
             KeywordLayoutPanel.SetColumnSpan(KeywordTextBox, 2)
-            If KeywordTextBox.Text.Trim.Length = 0 OrElse KeywordTextBox.Text = StringTable.GetText(305082280) Then
-                KeywordTextBox.Text = StringTable.GetText(305082224)
+            If KeywordTextBox.Text.Trim.Length = 0 OrElse KeywordTextBox.Text = StringTable.GetString(305082280) Then
+                KeywordTextBox.Text = StringTable.GetString(305082224)
                 KeywordTextBox.ForeColor = Color.DarkGray
             End If
             SecondKeywordTextBox.Visible = False
@@ -143,7 +143,7 @@ Partial Public NotInheritable Class OptionsPanel
     Private Sub ClearPlaceholderOnEnter(ByVal sender As Object, ByVal e As EventArgs)
         ' Either placeholder clears the box, so text the user typed that equals a placeholder is
         ' also treated as empty.
-        If KeywordTextBox.Text.Trim = StringTable.GetText(305082280) OrElse KeywordTextBox.Text.Trim = StringTable.GetText(305082224) Then
+        If KeywordTextBox.Text.Trim = StringTable.GetString(305082280) OrElse KeywordTextBox.Text.Trim = StringTable.GetString(305082224) Then
             KeywordTextBox.Text = String.Empty
             KeywordTextBox.ForeColor = SystemColors.WindowText
         End If
@@ -152,13 +152,13 @@ Partial Public NotInheritable Class OptionsPanel
     Private Sub RestorePlaceholderOnLeave(ByVal sender As Object, ByVal e As EventArgs)
         If KeywordTextBox.Text.Trim.Length = 0 Then
             ' This picks the same placeholder that ToggleWatermarkRow uses for the current mode.
-            KeywordTextBox.Text = CStr(IIf(SecondKeywordCheckBox.Checked, StringTable.GetText(305082280), StringTable.GetText(305082224)))
+            KeywordTextBox.Text = CStr(IIf(SecondKeywordCheckBox.Checked, StringTable.GetString(305082280), StringTable.GetString(305082224)))
             KeywordTextBox.ForeColor = Color.DarkGray
         End If
     End Sub
 
     Private Sub ClearSecondaryHintOnEnter(ByVal sender As Object, ByVal e As EventArgs)
-        If SecondKeywordTextBox.Text.Trim = StringTable.GetText(305098973) Then
+        If SecondKeywordTextBox.Text.Trim = StringTable.GetString(305098973) Then
             SecondKeywordTextBox.Text = String.Empty
             SecondKeywordTextBox.ForeColor = SystemColors.WindowText
         End If
@@ -166,13 +166,13 @@ Partial Public NotInheritable Class OptionsPanel
 
     Private Sub RestoreSecondaryHintOnLeave(ByVal sender As Object, ByVal e As EventArgs)
         If SecondKeywordTextBox.Text.Trim.Length = 0 Then
-            SecondKeywordTextBox.Text = StringTable.GetText(305098973)
+            SecondKeywordTextBox.Text = StringTable.GetString(305098973)
             SecondKeywordTextBox.ForeColor = Color.DarkGray
         End If
     End Sub
 
     Private Sub ClearThirdHintOnEnter(ByVal sender As Object, ByVal e As EventArgs)
-        If ThirdHintTextBox.Text.Trim = StringTable.GetText(305082150) Then
+        If ThirdHintTextBox.Text.Trim = StringTable.GetString(305082150) Then
             ThirdHintTextBox.Text = String.Empty
             ThirdHintTextBox.ForeColor = SystemColors.WindowText
         End If
@@ -180,31 +180,31 @@ Partial Public NotInheritable Class OptionsPanel
 
     Private Sub RestoreThirdHintOnLeave(ByVal sender As Object, ByVal e As EventArgs)
         If ThirdHintTextBox.Text.Trim.Length = 0 Then
-            ThirdHintTextBox.Text = StringTable.GetText(305082150)
+            ThirdHintTextBox.Text = StringTable.GetString(305082150)
             ThirdHintTextBox.ForeColor = Color.DarkGray
         End If
     End Sub
 
     Private Sub SelectFirstMode(ByVal sender As Object, ByVal e As EventArgs)
-        ModeDropDownButton.Text = StringTable.GetText(305103779)
+        ModeDropDownButton.Text = StringTable.GetString(305103779)
         FirstModeMenuItem.Checked = True
         SecondModeMenuItem.Checked = False
     End Sub
 
     Private Sub SelectSecondMode(ByVal sender As Object, ByVal e As EventArgs)
-        ModeDropDownButton.Text = StringTable.GetText(305118091)
+        ModeDropDownButton.Text = StringTable.GetString(305118091)
         FirstModeMenuItem.Checked = False
         SecondModeMenuItem.Checked = True
     End Sub
 
     Private Sub SelectFirstSource(ByVal sender As Object, ByVal e As EventArgs)
-        GetDropDownButtonOne.Text = StringTable.GetText(305106146)
+        GetDropDownButtonOne.Text = StringTable.GetString(305106146)
         GetMenuItemThree.Checked = True
         GetMenuItemTwo.Checked = False
     End Sub
 
     Private Sub SelectSecondSource(ByVal sender As Object, ByVal e As EventArgs)
-        GetDropDownButtonOne.Text = StringTable.GetText(305118102)
+        GetDropDownButtonOne.Text = StringTable.GetString(305118102)
         GetMenuItemThree.Checked = False
         GetMenuItemTwo.Checked = True
     End Sub
@@ -242,7 +242,7 @@ Partial Public NotInheritable Class OptionsPanel
             ' The upper bound is Count - 1, so the array holds exactly Count items.
             Dim items(LinkListBox.Items.Count - 1) As String
             LinkListBox.Items.CopyTo(items, 0)
-            My.Computer.Clipboard.SetText(Join(items, StringTable.GetText(305088171)))
+            My.Computer.Clipboard.SetText(Join(items, StringTable.GetString(305088171)))
         End If
     End Sub
 
@@ -253,25 +253,25 @@ Partial Public NotInheritable Class OptionsPanel
                 ' being raised.
                 Process.Start(LinkListBox.SelectedItem.ToString)
             Catch ex As Exception
-                MessageBox.Show(StringTable.GetText(305118051), StringTable.GetText(305118024), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                MessageBox.Show(StringTable.GetString(305118051), StringTable.GetString(305118024), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End Try
         Else
-            MessageBox.Show(StringTable.GetText(305118041), StringTable.GetText(305118024), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            MessageBox.Show(StringTable.GetString(305118041), StringTable.GetString(305118024), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End If
     End Sub
 
     Private Sub BuildOutputText(ByVal sender As Object, ByVal e As EventArgs)
-        If SearchTypeComboBox.Text = StringTable.GetText(305102183) AndAlso FilterTextBox.Text.Trim.Length > 0 Then
+        If SearchTypeComboBox.Text = StringTable.GetString(305102183) AndAlso FilterTextBox.Text.Trim.Length > 0 Then
             ' A link is built only when all four category levels are chosen, the search type
             ' matches, and the filter is not blank. Otherwise NoteTextBox keeps its previous text.
             If LevelOneComboBox.SelectedItem IsNot Nothing AndAlso LevelTwoComboBox.SelectedItem IsNot Nothing AndAlso LevelThreeComboBox.SelectedItem IsNot Nothing AndAlso LevelFourComboBox.SelectedItem IsNot Nothing Then
-                Dim prefix As String = StringTable.GetText(305124462)
+                Dim prefix As String = StringTable.GetString(305124462)
                 Dim link As String = 淘客采集大师.Runing.CachedCatalog(LevelOneComboBox.SelectedItem.ToString)(LevelTwoComboBox.SelectedItem.ToString)(LevelThreeComboBox.SelectedItem.ToString)(LevelFourComboBox.SelectedItem.ToString)
-                link = Regex.Replace(link, StringTable.GetText(305124407), String.Empty)
+                link = Regex.Replace(link, StringTable.GetString(305124407), String.Empty)
                 ' If the marker is not found, IndexOf returns -1 and the +1 makes it 0, so the
                 ' whole stripped link is kept. The result is prefix + tail + middle text + trimmed
                 ' filter + suffix.
-                link = prefix & link.Substring(link.IndexOf(StringTable.GetText(305096330)) + 1) & StringTable.GetText(305097777) & FilterTextBox.Text.Trim & StringTable.GetText(305124355)
+                link = prefix & link.Substring(link.IndexOf(StringTable.GetString(305096330)) + 1) & StringTable.GetString(305097777) & FilterTextBox.Text.Trim & StringTable.GetString(305124355)
                 link = 淘客采集大师.Runing.UrlEncodeText(link, 25)
                 NoteTextBox.Text = link
             End If
@@ -281,15 +281,15 @@ Partial Public NotInheritable Class OptionsPanel
     Private Sub RefreshPreviewHtml(ByVal sender As Object, ByVal e As EventArgs)
         ' The Static value survives across calls and always holds the last template that contained
         ' both markers. A template missing either marker is replaced by this value.
-        Static _cachedSource As String = StringTable.GetText(305117988)
-        If SetTextBox2.Text.IndexOf(StringTable.GetText(305074925)) < 0 OrElse SetTextBox2.Text.IndexOf(StringTable.GetText(305074942)) < 0 Then
+        Static _cachedSource As String = StringTable.GetString(305117988)
+        If SetTextBox2.Text.IndexOf(StringTable.GetString(305074925)) < 0 OrElse SetTextBox2.Text.IndexOf(StringTable.GetString(305074942)) < 0 Then
             SetTextBox2.Text = _cachedSource
         Else
             _cachedSource = SetTextBox2.Text
             ' The first marker is replaced with a path that depends on whether the template
             ' matches the local-path pattern. The second marker is replaced with fixed text.
-            Dim usesLocalPath As Boolean = Regex.IsMatch(_cachedSource, StringTable.GetText(305070742), RegexOptions.IgnoreCase)
-            SetWebBrowser1.DocumentText = SetTextBox2.Text.Replace(StringTable.GetText(305074925), CStr(IIf(usesLocalPath, Application.StartupPath & StringTable.GetText(305117979), StringTable.GetText(305112299) & Application.StartupPath & StringTable.GetText(305112314)))).Replace(StringTable.GetText(305074942), StringTable.GetText(305112262))
+            Dim usesLocalPath As Boolean = Regex.IsMatch(_cachedSource, StringTable.GetString(305070742), RegexOptions.IgnoreCase)
+            SetWebBrowser1.DocumentText = SetTextBox2.Text.Replace(StringTable.GetString(305074925), CStr(IIf(usesLocalPath, Application.StartupPath & StringTable.GetString(305117979), StringTable.GetString(305112299) & Application.StartupPath & StringTable.GetString(305112314)))).Replace(StringTable.GetString(305074942), StringTable.GetString(305112262))
         End If
     End Sub
 
@@ -515,16 +515,16 @@ Partial Public NotInheritable Class OptionsPanel
             _suppressTreeEvents = True
             Me.SetCheckedRecursive(GetFirstTreeView.Nodes, False, e.Node)
             _suppressTreeEvents = False
-        ElseIf e.Node.Name = StringTable.GetText(305102144) AndAlso e.Node.Checked Then
+        ElseIf e.Node.Name = StringTable.GetString(305102144) AndAlso e.Node.Checked Then
             _suppressTreeEvents = True
             Me.SetCheckedRecursive(GetFirstTreeView.Nodes, False, e.Node)
             _suppressTreeEvents = False
-        ElseIf e.Node.Name <> StringTable.GetText(305102144) AndAlso e.Node.Checked Then
+        ElseIf e.Node.Name <> StringTable.GetString(305102144) AndAlso e.Node.Checked Then
             ' Checking any other node unchecks the special top-level node. The string key is
             ' looked up among root nodes only, and a missing node returns Nothing.
-            If GetFirstTreeView.Nodes(StringTable.GetText(305102144)) IsNot Nothing Then
+            If GetFirstTreeView.Nodes(StringTable.GetString(305102144)) IsNot Nothing Then
                 _suppressTreeEvents = True
-                GetFirstTreeView.Nodes(StringTable.GetText(305102144)).Checked = False
+                GetFirstTreeView.Nodes(StringTable.GetString(305102144)).Checked = False
                 _suppressTreeEvents = False
             End If
             If e.Node.Nodes.Count > 0 Then
@@ -543,7 +543,7 @@ Partial Public NotInheritable Class OptionsPanel
                 e.Node.Parent.Checked = True
                 _suppressTreeEvents = False
             End If
-        ElseIf e.Node.Name <> StringTable.GetText(305102144) AndAlso Not e.Node.Checked Then
+        ElseIf e.Node.Name <> StringTable.GetString(305102144) AndAlso Not e.Node.Checked Then
             ' Unchecking a node unchecks its immediate parent and passes its children to
             ' SetCheckedRecursive. Unchecking the node with the special name matches no branch and
             ' changes nothing else.

@@ -31,19 +31,19 @@ Partial Public NotInheritable Class OptionsPanel
         End If
         ' The node with this name acts as an exclusive choice. Checking it clears every other
         ' top-level node. Because events are suppressed, their children keep their marks.
-        If e.Node.Name = StringTable.ady(305094166) AndAlso e.Node.Checked = True Then '更新选中项
+        If e.Node.Name = StringTable.GetString(305094166) AndAlso e.Node.Checked = True Then '更新选中项
             For Each node As TreeNode In Me.TreeViewSecond.Nodes
-                If node.Name <> StringTable.ady(305094166) Then
+                If node.Name <> StringTable.GetString(305094166) Then
                     _suppressCheckEvents = True
                     node.Checked = False
                     _suppressCheckEvents = False
                 End If
             Next
-        ElseIf e.Node.Name <> StringTable.ady(305094166) AndAlso e.Node.Checked = True Then
+        ElseIf e.Node.Name <> StringTable.GetString(305094166) AndAlso e.Node.Checked = True Then
             _suppressCheckEvents = True
             ' Checking any other node clears the exclusive node. The key indexer returns Nothing
             ' when no top-level node has that name, so that node must exist.
-            Me.TreeViewSecond.Nodes(StringTable.ady(305094166)).Checked = False
+            Me.TreeViewSecond.Nodes(StringTable.GetString(305094166)).Checked = False
             _suppressCheckEvents = False
 
             ' Only direct children are checked. Events are suppressed, so grandchildren are left
@@ -69,7 +69,7 @@ Partial Public NotInheritable Class OptionsPanel
                 _suppressCheckEvents = False
             End If
 
-        ElseIf e.Node.Name <> StringTable.ady(305094166) AndAlso Not e.Node.Checked Then
+        ElseIf e.Node.Name <> StringTable.GetString(305094166) AndAlso Not e.Node.Checked Then
             ' Unchecking a node clears its parent and its direct children, one level each way.
             If Not e.Node.Parent Is Nothing Then
                 _suppressCheckEvents = True
@@ -191,7 +191,7 @@ Partial Public NotInheritable Class OptionsPanel
         Dim index As Integer = 0
         While index <= nodes.Count - 1
             ' Nodes with these two names are skipped together with their whole subtrees.
-            If nodes(index).Name = StringTable.ady(305102144) OrElse nodes(index).Name = StringTable.ady(305078761) Then
+            If nodes(index).Name = StringTable.GetString(305102144) OrElse nodes(index).Name = StringTable.GetString(305078761) Then
             ElseIf nodes(index).Checked Then
                 names.Add(nodes(index).Name)
                 texts.Add(nodes(index).Text)
@@ -212,8 +212,8 @@ Partial Public NotInheritable Class OptionsPanel
             End If
             index += 1
         End While
-        checkedTexts = Join(texts.ToArray(), StringTable.ady(305089496))
-        Return Join(names.ToArray(), StringTable.ady(305089496))
+        checkedTexts = Join(texts.ToArray(), StringTable.GetString(305089496))
+        Return Join(names.ToArray(), StringTable.GetString(305089496))
     End Function
 
     Public Function GetCheckedNodeValues(ByVal nodes As System.Windows.Forms.TreeNodeCollection, ByVal useNames As Boolean) As String
@@ -221,7 +221,7 @@ Partial Public NotInheritable Class OptionsPanel
         Dim index As Integer = 0
         While index <= nodes.Count - 1
             ' Skips the exclusive node and its subtree.
-            If nodes(index).Name = StringTable.ady(305094166) Then
+            If nodes(index).Name = StringTable.GetString(305094166) Then
             ElseIf nodes(index).Checked Then
                 values.Add(IIf(useNames, nodes(index).Name, nodes(index).Text))
             ElseIf nodes(index).Nodes.Count > 0 Then
@@ -238,7 +238,7 @@ Partial Public NotInheritable Class OptionsPanel
             End If
             index += 1
         End While
-        Return Join(values.ToArray(), StringTable.ady(305089496))
+        Return Join(values.ToArray(), StringTable.GetString(305089496))
     End Function
 
     ''' <summary>
@@ -459,7 +459,7 @@ Partial Public NotInheritable Class OptionsPanel
             ' A non-blank suffix gets the separator only if it does not already start with it. A
             ' blank suffix is replaced by the SuffixTextBox Tag text, or by nothing when Tag is
             ' Nothing.
-            Me.TwelfthLabel.Text = StringTable.ady(305107178) & IIf(Me.TextSlot3.Text.Substring(0, 6) <> StringTable.ady(305075334), StringTable.ady(305075334), String.Empty) & Me.TextSlot3.Text & StringTable.ady(305075353) & Me.NumericSlot2.Value & IIf(Me.SuffixTextBox.Text.Trim.Length > 0, IIf(Me.SuffixTextBox.Text.Length > 0 AndAlso Me.SuffixTextBox.Text.Substring(0, 1) = StringTable.ady(305088049), String.Empty, StringTable.ady(305088049)) & Me.SuffixTextBox.Text, suffixTag)
+            Me.TwelfthLabel.Text = StringTable.GetString(305107178) & IIf(Me.TextSlot3.Text.Substring(0, 6) <> StringTable.GetString(305075334), StringTable.GetString(305075334), String.Empty) & Me.TextSlot3.Text & StringTable.GetString(305075353) & Me.NumericSlot2.Value & IIf(Me.SuffixTextBox.Text.Trim.Length > 0, IIf(Me.SuffixTextBox.Text.Length > 0 AndAlso Me.SuffixTextBox.Text.Substring(0, 1) = StringTable.GetString(305088049), String.Empty, StringTable.GetString(305088049)) & Me.SuffixTextBox.Text, suffixTag)
         End If
     End Sub
 

@@ -67,26 +67,26 @@ Partial NotInheritable Class OptionsPanel
         SharedStrings = New List(Of String)
         For index As Integer = 0 To 19
             SharedStrings.Add(CStr(Choose(index + 1, _
-                StringTable.ady(305117945), _
-                StringTable.ady(305117900), _
-                StringTable.ady(305117919), _
-                StringTable.ady(305117906), _
-                StringTable.ady(305117861), _
-                StringTable.ady(305117880), _
-                StringTable.ady(305117833), _
-                StringTable.ady(305117850), _
-                StringTable.ady(305117803), _
-                StringTable.ady(305117820), _
-                StringTable.ady(305117773), _
-                StringTable.ady(305117760), _
-                StringTable.ady(305117779), _
-                StringTable.ady(305117734), _
-                StringTable.ady(305117753), _
-                StringTable.ady(305117708), _
-                StringTable.ady(305117721), _
-                StringTable.ady(305118182), _
-                StringTable.ady(305118195), _
-                StringTable.ady(305118144))))
+                StringTable.GetString(305117945), _
+                StringTable.GetString(305117900), _
+                StringTable.GetString(305117919), _
+                StringTable.GetString(305117906), _
+                StringTable.GetString(305117861), _
+                StringTable.GetString(305117880), _
+                StringTable.GetString(305117833), _
+                StringTable.GetString(305117850), _
+                StringTable.GetString(305117803), _
+                StringTable.GetString(305117820), _
+                StringTable.GetString(305117773), _
+                StringTable.GetString(305117760), _
+                StringTable.GetString(305117779), _
+                StringTable.GetString(305117734), _
+                StringTable.GetString(305117753), _
+                StringTable.GetString(305117708), _
+                StringTable.GetString(305117721), _
+                StringTable.GetString(305118182), _
+                StringTable.GetString(305118195), _
+                StringTable.GetString(305118144))))
         Next
     End Sub
 

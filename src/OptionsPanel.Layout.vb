@@ -93,7 +93,7 @@ Partial Public NotInheritable Class OptionsPanel
         GroupBoxSecond = DockIn(SplitContainerFirst.Panel1, New GroupBox, DockStyle.Bottom, "所在地区", 130)
         TreeViewSecond = DockIn(GroupBoxSecond, New TreeView, DockStyle.Fill)
         TreeViewSecond.CheckBoxes = True
-        TreeViewSecond.Nodes.Add(StringTable.ady(305094166), "【无】").Checked = True
+        TreeViewSecond.Nodes.Add(StringTable.GetString(305094166), "【无】").Checked = True
         ButtonSecond = DockIn(GroupBoxSecond, New Button, DockStyle.Top, "加载地区", 25)
         Dim sitePanel As SplitterPanel = SplitContainerFirst.Panel2
         TaobaoSiteApiCollectionPanel = DockIn(sitePanel, New Panel, DockStyle.Top, Nothing, 86)
@@ -204,7 +204,7 @@ Partial Public NotInheritable Class OptionsPanel
         WarningLabel = Place(splitContainer4.Panel1, New Label, 0, 3, 75, 18, "采集站点:")
         CollectionSiteComboBox = Place(splitContainer4.Panel1, New ComboBox, 80, 0, 200, 21)
         CollectionSiteComboBox.DropDownStyle = ComboBoxStyle.DropDownList
-        CollectionSiteComboBox.Items.AddRange(New Object() {StringTable.GetText(305102183), StringTable.GetText(305102204), StringTable.GetText(305102718)})
+        CollectionSiteComboBox.Items.AddRange(New Object() {StringTable.GetString(305102183), StringTable.GetString(305102204), StringTable.GetString(305102718)})
         来源确认 = Place(splitContainer4.Panel1, 来源确认, 285, 0, 70, 23, "确认")
         添加采集列表 = Place(splitContainer4.Panel1, 添加采集列表, 360, 0, 75, 23, "刷新列表")
         groupBox1 = Place(splitContainer4.Panel1, New GroupBox, 0, 26, 435, 280, "商品分类")

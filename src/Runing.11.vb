@@ -8,11 +8,11 @@ Partial Public Module Runing
             ftp.Credentials = New NetworkCredential(Result.UploadRule.GetFtpUser(), Result.UploadRule.GetFtpPassword())
             ' The date folder is fixed once from DateTime.Now, so a run that crosses midnight
             ' still uploads into a single folder.
-            Dim datepath As String = StringLookup.GetString(305088049) & ConvertDateTokens(Result.UploadRule.GetDateFormat(), DateTime.Now) & StringLookup.GetString(305088049)
+            Dim datepath As String = StringTable.GetString(305088049) & ConvertDateTokens(Result.UploadRule.GetDateFormat(), DateTime.Now) & StringTable.GetString(305088049)
             ' The host must be at least six characters long, or Substring throws before any upload
             ' starts. The prefix is added only when the host does not already begin with it.
-            Dim webpath As String = IIf(Result.UploadRule.GetFtpHost().Substring(0, 6) <> StringLookup.GetString(305075334), StringLookup.GetString(305075334), String.Empty) _
-                                    & Result.UploadRule.GetFtpHost() & StringLookup.GetString(305075353) & Result.UploadRule.GetFtpPort() & IIf(Result.UploadRule.GetFtpDirectory().Length > 0, (IIf(Result.UploadRule.GetFtpDirectory().Substring(0, 1) <> StringLookup.GetString(305088049), StringLookup.GetString(305088049), String.Empty) & Result.UploadRule.GetFtpDirectory()), String.Empty) & datepath
+            Dim webpath As String = IIf(Result.UploadRule.GetFtpHost().Substring(0, 6) <> StringTable.GetString(305075334), StringTable.GetString(305075334), String.Empty) _
+                                    & Result.UploadRule.GetFtpHost() & StringTable.GetString(305075353) & Result.UploadRule.GetFtpPort() & IIf(Result.UploadRule.GetFtpDirectory().Length > 0, (IIf(Result.UploadRule.GetFtpDirectory().Substring(0, 1) <> StringTable.GetString(305088049), StringTable.GetString(305088049), String.Empty) & Result.UploadRule.GetFtpDirectory()), String.Empty) & datepath
             ' The target folder has to exist before any file goes into it. The Boolean result is
             ' ignored, so a failure here only shows up later as per-file upload errors.
             CheckFtpPath(webpath, Result.UploadRule.GetFtpUser(), Result.UploadRule.GetFtpPassword())
@@ -28,35 +28,35 @@ Partial Public Module Runing
                 ' straight to Next.
                 If Result.ErrRecords.Contains(record) Then GoTo a
                 Try
-                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringLookup.GetString(305089584) & Result.Task.Line & StringLookup.GetString(305075345) & Path.GetFileName(record.GetPicAddress())})
+                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringTable.GetString(305089584) & Result.Task.Line & StringTable.GetString(305075345) & Path.GetFileName(record.GetPicAddress())})
                     ftp.UploadFile(webpath & Path.GetFileName(record.GetPicAddress()), record.GetPicAddress())
-                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringLookup.GetString(305089584) & Result.Task.Line & StringLookup.GetString(305075322) & Path.GetFileName(record.GetPicAddress()) & StringLookup.GetString(305075267) & i & StringLookup.GetString(305075282)})
+                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringTable.GetString(305089584) & Result.Task.Line & StringTable.GetString(305075322) & Path.GetFileName(record.GetPicAddress()) & StringTable.GetString(305075267) & i & StringTable.GetString(305075282)})
                 Catch ex As Exception
                     ' A failed main picture marks the record as failed, but its thumbnail is still
                     ' attempted below.
                     record.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.DownFileError)
                     Result.ErrRecords.Add(record)
-                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringLookup.GetString(305089584) & Result.Task.Line & StringLookup.GetString(305075239) & Path.GetFileName(record.GetPicAddress()) & StringLookup.GetString(305075267) & i & StringLookup.GetString(305075282)})
+                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringTable.GetString(305089584) & Result.Task.Line & StringTable.GetString(305075239) & Path.GetFileName(record.GetPicAddress()) & StringTable.GetString(305075267) & i & StringTable.GetString(305075282)})
                 End Try
                 If record.GetLitPicAddress() IsNot Nothing AndAlso record.GetLitPicAddress().Length > 0 Then
                     Try
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringLookup.GetString(305089584) & Result.Task.Line & StringLookup.GetString(305075248) & Path.GetFileName(record.GetLitPicAddress())})
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringTable.GetString(305089584) & Result.Task.Line & StringTable.GetString(305075248) & Path.GetFileName(record.GetLitPicAddress())})
                         ftp.UploadFile(webpath & Path.GetFileName(record.GetLitPicAddress()), record.GetLitPicAddress())
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringLookup.GetString(305089584) & Result.Task.Line & StringLookup.GetString(305075219) & Path.GetFileName(record.GetLitPicAddress())})
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringTable.GetString(305089584) & Result.Task.Line & StringTable.GetString(305075219) & Path.GetFileName(record.GetLitPicAddress())})
                     Catch ex As Exception
                         record.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.DownPicError)
                         Result.ErrRecords.Add(record)
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringLookup.GetString(305089584) & Result.Task.Line & StringLookup.GetString(305075219) & Path.GetFileName(record.GetLitPicAddress())})
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringTable.GetString(305089584) & Result.Task.Line & StringTable.GetString(305075219) & Path.GetFileName(record.GetLitPicAddress())})
                     End Try
                 End If
 a:
             Next
             ' This total is read after every synchronous upload has returned.
-            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringLookup.GetString(305089584) & Result.Task.Line & StringLookup.GetString(305075706) & Result.ErrRecords.Count & StringLookup.GetString(305075649)})
+            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringTable.GetString(305089584) & Result.Task.Line & StringTable.GetString(305075706) & Result.ErrRecords.Count & StringTable.GetString(305075649)})
         Else
             ' Unlike the branch above, no scheme prefix or leading separator is added here, so the
             ' host and picture directory must already supply them.
-            Dim webpath As String = Result.UploadRule.GetFtpHost() & StringLookup.GetString(305075353) & Result.UploadRule.GetFtpPort() & Result.UploadRule.GetPicDirectory() & ConvertDateTokens(Result.UploadRule.GetDateFormat(), DateTime.Now) & StringLookup.GetString(305088049)
+            Dim webpath As String = Result.UploadRule.GetFtpHost() & StringTable.GetString(305075353) & Result.UploadRule.GetFtpPort() & Result.UploadRule.GetPicDirectory() & ConvertDateTokens(Result.UploadRule.GetDateFormat(), DateTime.Now) & StringTable.GetString(305088049)
             CheckFtpPath(webpath, Result.UploadRule.GetFtpUser(), Result.UploadRule.GetFtpPassword())
             For Each record As AcquisitionResult.Record In Result.Records
                 ' Each record gets its own client because its uploads run at the same time. The
@@ -67,10 +67,10 @@ a:
                 ftp.Credentials = New NetworkCredential(Result.UploadRule.GetFtpUser(), Result.UploadRule.GetFtpPassword())
                 AddHandler ftp.UploadFileCompleted, AddressOf OnUploadFileCompleted
                 Try
-                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringLookup.GetString(305089584) & Result.Task.Line & StringLookup.GetString(305075345) & Path.GetFileName(record.GetPicAddress())})
+                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringTable.GetString(305089584) & Result.Task.Line & StringTable.GetString(305075345) & Path.GetFileName(record.GetPicAddress())})
                     ftp.UploadFileAsync(New Uri(webpath & Path.GetFileName(record.GetPicAddress())), record.GetPicAddress())
                 Catch ex As Exception
-                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringLookup.GetString(305089584) & Result.Task.Line & StringLookup.GetString(305075239) & Path.GetFileName(record.GetPicAddress())})
+                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringTable.GetString(305089584) & Result.Task.Line & StringTable.GetString(305075239) & Path.GetFileName(record.GetPicAddress())})
                 End Try
             Next
         End If
@@ -79,7 +79,7 @@ a:
     Public Sub OnUploadFileCompleted(ByVal sender As Object, ByVal e As UploadFileCompletedEventArgs)
         ' The sender must be a DownloadClient whose tag was set to a Record.
         Dim record As AcquisitionResult.Record = CType(CType(sender, DownloadClient).GetTag(), AcquisitionResult.Record)
-        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringLookup.GetString(305089584) & record.GetResult().Task.Line & StringLookup.GetString(305075668) & IIf(e.Error Is Nothing, StringLookup.GetString(305075619), StringLookup.GetString(305075640)) & StringLookup.GetString(305075597) & Path.GetFileName(record.GetPicAddress())})
+        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringTable.GetString(305089584) & record.GetResult().Task.Line & StringTable.GetString(305075668) & IIf(e.Error Is Nothing, StringTable.GetString(305075619), StringTable.GetString(305075640)) & StringTable.GetString(305075597) & Path.GetFileName(record.GetPicAddress())})
         If e.Error IsNot Nothing Then
             record.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.DownFileError)
             record.GetResult().ErrRecords.Add(record)
@@ -98,7 +98,7 @@ a:
                 .Credentials = New NetworkCredential(UserName, Pwd)
                 ' Each request closes its control connection once its response has been received.
                 .KeepAlive = False
-                .Method = StringLookup.GetString(305075588)
+                .Method = StringTable.GetString(305075588)
                 response = .GetResponse
                 responseStream = New StreamReader(response.GetResponseStream(), System.Text.Encoding.Default)
                 fileList = responseStream.ReadToEnd
@@ -129,7 +129,7 @@ a:
                 .UseBinary = True
                 .Credentials = New NetworkCredential(UserName, Pwd)
                 .KeepAlive = False
-                .Method = StringLookup.GetString(305075609)
+                .Method = StringTable.GetString(305075609)
                 .GetResponse()
             End With
             Return True

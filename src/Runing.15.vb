@@ -20,20 +20,20 @@ Partial Module Runing
                 dbInfo = AppData.GetDataBaseInfos()(e.UploadRule.awz())
             End If
 
-            sqlstr = String.Concat(StringTable.ady(305075982), dbInfo.TablePrefix, StringTable.ady(305074413))
+            sqlstr = String.Concat(StringTable.GetString(305075982), dbInfo.TablePrefix, StringTable.GetString(305074413))
             kds = AppUtilities.QueryTable(dbInfo.ConnStr, sqlstr, mbsb)
 
             If kds Is Nothing OrElse kds.Rows.Count = 0 Then
-                MessageBox.Show(StringTable.ady(305074430), StringTable.ady(305074391), MessageBoxButtons.OK, MessageBoxIcon.Hand)
+                MessageBox.Show(StringTable.GetString(305074430), StringTable.GetString(305074391), MessageBoxButtons.OK, MessageBoxIcon.Hand)
                 Return
             End If
 
             Dim index As Integer
 
-            If IsDBNull(kds.Rows(0)(StringTable.ady(305074348))) Then
+            If IsDBNull(kds.Rows(0)(StringTable.GetString(305074348))) Then
                 index = 0
             Else
-                index = CInt(kds.Rows(0)(StringTable.ady(305074348)))
+                index = CInt(kds.Rows(0)(StringTable.GetString(305074348)))
             End If
 
             kds.Dispose()
@@ -85,11 +85,11 @@ Partial Module Runing
                 Dim liarr As New List(Of String)
                 Dim pv As New List(Of String)
                 cbse = 4
-                ciarr.Add(StringTable.ady(305074339) & dbInfo.TablePrefix & StringTable.ady(305074413) & StringTable.ady(305074352) & index & StringTable.ady(305074649) & e.UploadRule.axp() & StringTable.ady(305074649) & kz & StringTable.ady(305074649) & StringTable.ady(305074607) & z & StringTable.ady(305074649) & e.UploadRule.axt() & StringTable.ady(305074649) & e.UploadRule.axm() & StringTable.ady(305074649) & StringTable.ady(305077669) & SqlValue(pv, ResultRecord.GetShopTitle()) & StringTable.ady(305074649) & StringTable.ady(305074649) & IIf(e.UploadRule.axl().Trim().Length = 0, StringTable.ady(305074614), e.UploadRule.axl().Trim()) & StringTable.ady(305074649) & SqlValue(pv, IIf(e.UploadRule.axd().Length > 0, ResultRecord.GetPicFtpUrl().Substring(0, ResultRecord.GetPicFtpUrl().LastIndexOf(StringTable.ady(305088049)) + 1) & IO.Path.GetFileName(ResultRecord.GetLitPicAddress()), IIf(ResultRecord.GetPicAddress().Length > 0, ResultRecord.GetPicFtpUrl(), ResultRecord.GetPicUrl()))) & StringTable.ady(305074649) & rkz & StringTable.ady(305074649) & zrkz & StringTable.ady(305074571) & StringTable.ady(305074649) & SqlValue(pv, ResultRecord.GetTag()) & StringTable.ady(305077686))
+                ciarr.Add(StringTable.GetString(305074339) & dbInfo.TablePrefix & StringTable.GetString(305074413) & StringTable.GetString(305074352) & index & StringTable.GetString(305074649) & e.UploadRule.axp() & StringTable.GetString(305074649) & kz & StringTable.GetString(305074649) & StringTable.GetString(305074607) & z & StringTable.GetString(305074649) & e.UploadRule.axt() & StringTable.GetString(305074649) & e.UploadRule.axm() & StringTable.GetString(305074649) & StringTable.GetString(305077669) & SqlValue(pv, ResultRecord.GetShopTitle()) & StringTable.GetString(305074649) & StringTable.GetString(305074649) & IIf(e.UploadRule.axl().Trim().Length = 0, StringTable.GetString(305074614), e.UploadRule.axl().Trim()) & StringTable.GetString(305074649) & SqlValue(pv, IIf(e.UploadRule.axd().Length > 0, ResultRecord.GetPicFtpUrl().Substring(0, ResultRecord.GetPicFtpUrl().LastIndexOf(StringTable.GetString(305088049)) + 1) & IO.Path.GetFileName(ResultRecord.GetLitPicAddress()), IIf(ResultRecord.GetPicAddress().Length > 0, ResultRecord.GetPicFtpUrl(), ResultRecord.GetPicUrl()))) & StringTable.GetString(305074649) & rkz & StringTable.GetString(305074649) & zrkz & StringTable.GetString(305074571) & StringTable.GetString(305074649) & SqlValue(pv, ResultRecord.GetTag()) & StringTable.GetString(305077686))
                 cbse = 5
-                liarr.Add(StringTable.ady(305074551) & dbInfo.TablePrefix & StringTable.ady(305074500) & index & StringTable.ady(305089244))
-                ciarr.Add(StringTable.ady(305074339) & rulePrefix & StringTable.ady(305077654) & index & StringTable.ady(305074649) & e.UploadRule.axp() & StringTable.ady(305074649) & SqlValue(pv, ResultRecord.GetShopLink()) & StringTable.ady(305074649) & SqlValue(pv, ResultRecord.GetShopDesc()) & StringTable.ady(305074528))
-                liarr.Add(StringTable.ady(305074551) & rulePrefix & StringTable.ady(305074895) & index & StringTable.ady(305089244))
+                liarr.Add(StringTable.GetString(305074551) & dbInfo.TablePrefix & StringTable.GetString(305074500) & index & StringTable.GetString(305089244))
+                ciarr.Add(StringTable.GetString(305074339) & rulePrefix & StringTable.GetString(305077654) & index & StringTable.GetString(305074649) & e.UploadRule.axp() & StringTable.GetString(305074649) & SqlValue(pv, ResultRecord.GetShopLink()) & StringTable.GetString(305074649) & SqlValue(pv, ResultRecord.GetShopDesc()) & StringTable.GetString(305074528))
+                liarr.Add(StringTable.GetString(305074551) & rulePrefix & StringTable.GetString(305074895) & index & StringTable.GetString(305089244))
 
                 cbse = 6
 
@@ -99,18 +99,18 @@ Partial Module Runing
                         photo = Image.FromStream(picStream, False, False)
                     End Using
 
-                    ciarr.Add(StringTable.ady(305074339) & tablePrefix & StringTable.ady(305074908) & index & StringTable.ady(305074649) & ResultRecord.GetTitle().Replace(StringTable.ady(305093644), StringTable.ady(305088009)).Replace(StringTable.ady(305089244), StringTable.ady(305089236)).Replace(StringTable.ady(305088034), StringTable.ady(305088043)).Replace(StringTable.ady(305089195), StringTable.ady(305089187)).Replace(StringTable.ady(305088092), StringTable.ady(305089210)).Replace(StringTable.ady(305088111), StringTable.ady(305089200)).Replace(StringTable.ady(305088152), StringTable.ady(305089158)).Replace(StringTable.ady(305088126), StringTable.ady(305089180)).Replace(StringTable.ady(305089170), StringTable.ady(305089129)) & StringTable.ady(305074649) & SqlValue(pv, IIf(e.Task.GetPicLocation().Length > 0, ResultRecord.GetPicFtpUrl(), ResultRecord.GetPicUrl())) & StringTable.ady(305074784) & photo.Width & StringTable.ady(305074649) & photo.Height & StringTable.ady(305074596) & (New FileInfo(ResultRecord.GetPicAddress())).Length & StringTable.ady(305074649) & rkz & StringTable.ady(305074802))
-                    liarr.Add(StringTable.ady(305074551) & tablePrefix & StringTable.ady(305074757) & index & StringTable.ady(305089244))
+                    ciarr.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305074908) & index & StringTable.GetString(305074649) & ResultRecord.GetTitle().Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129)) & StringTable.GetString(305074649) & SqlValue(pv, IIf(e.Task.GetPicLocation().Length > 0, ResultRecord.GetPicFtpUrl(), ResultRecord.GetPicUrl())) & StringTable.GetString(305074784) & photo.Width & StringTable.GetString(305074649) & photo.Height & StringTable.GetString(305074596) & (New FileInfo(ResultRecord.GetPicAddress())).Length & StringTable.GetString(305074649) & rkz & StringTable.GetString(305074802))
+                    liarr.Add(StringTable.GetString(305074551) & tablePrefix & StringTable.GetString(305074757) & index & StringTable.GetString(305089244))
                     photo.Dispose()
 
                 End If
 
                 cbse = 7
-                ciarr.Add(StringTable.ady(305074339) & tablePrefix & StringTable.ady(305074729) & index & StringTable.ady(305074649) & e.UploadRule.axp() & StringTable.ady(305074649) & e.UploadRule.axm() & StringTable.ady(305074649) & e.UploadRule.axt() & StringTable.ady(305074649) & rkz & StringTable.ady(305074649) & kz & StringTable.ady(305074802))
-                liarr.Add(StringTable.ady(305074551) & tablePrefix & StringTable.ady(305075168) & index & StringTable.ady(305089244))
+                ciarr.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305074729) & index & StringTable.GetString(305074649) & e.UploadRule.axp() & StringTable.GetString(305074649) & e.UploadRule.axm() & StringTable.GetString(305074649) & e.UploadRule.axt() & StringTable.GetString(305074649) & rkz & StringTable.GetString(305074649) & kz & StringTable.GetString(305074802))
+                liarr.Add(StringTable.GetString(305074551) & tablePrefix & StringTable.GetString(305075168) & index & StringTable.GetString(305089244))
 
                 cbse = 8
-                kvz.Add(New TextPair(Join(ciarr.ToArray(), StringTable.ady(305089400)), Join(liarr.ToArray(), StringTable.ady(305089400))))
+                kvz.Add(New TextPair(Join(ciarr.ToArray(), StringTable.GetString(305089400)), Join(liarr.ToArray(), StringTable.GetString(305089400))))
                 kvzRecords.Add(ResultRecord)
                 kvzValues.Add(pv)
 
@@ -130,23 +130,23 @@ Partial Module Runing
 
                 If hn Then
 
-                    sqlstr = String.Concat(StringTable.ady(305074982), tablePrefix, StringTable.ady(305074950))
+                    sqlstr = String.Concat(StringTable.GetString(305074982), tablePrefix, StringTable.GetString(305074950))
                     kds = AppUtilities.QueryTable(dbInfo.ConnStr, sqlstr, mbsb)
                     If mbsb.Length = 0 Then
 
-                        If IsDBNull(kds.Rows(0)(StringTable.ady(305076178))) Then
+                        If IsDBNull(kds.Rows(0)(StringTable.GetString(305076178))) Then
 
                             dni = 0
                         Else
 
-                            dni = CInt(kds.Rows(0)(StringTable.ady(305076178)))
+                            dni = CInt(kds.Rows(0)(StringTable.GetString(305076178)))
                         End If
 
                         kds.Dispose()
 
                         cbse = 9
                         Dim tagValues As New List(Of String)
-                        sqlstr = String.Concat(StringTable.ady(305074967), tablePrefix, StringTable.ady(305077501), SqlValue(tagValues, e.Tags.TagText), StringTable.ady(305089244))
+                        sqlstr = String.Concat(StringTable.GetString(305074967), tablePrefix, StringTable.GetString(305077501), SqlValue(tagValues, e.Tags.TagText), StringTable.GetString(305089244))
                         kds = AppUtilities.QueryTable(dbInfo.ConnStr, sqlstr, mbsb, tagValues)
 
                         If mbsb.Length = 0 Then
@@ -155,20 +155,20 @@ Partial Module Runing
                             '遍歷所有的標籤名稱
                             For Each Tag As KeyValuePair(Of String, AcquisitionResult.AcquisitionTag) In e.Tags.TagMap
 
-                                Dim res() As DataRow = kds.Select(String.Concat(StringTable.ady(305077471), Tag.Value.Label.Replace(StringTable.ady(305089244), StringTable.ady(305089244) & StringTable.ady(305089244)), StringTable.ady(305089244)))
+                                Dim res() As DataRow = kds.Select(String.Concat(StringTable.GetString(305077471), Tag.Value.Label.Replace(StringTable.GetString(305089244), StringTable.GetString(305089244) & StringTable.GetString(305089244)), StringTable.GetString(305089244)))
 
                                 cbse = 10
                                 If res.Length > 0 Then
 
-                                    dmlarr.Add(StringTable.ady(305077459) & tablePrefix & StringTable.ady(305077413) & Tag.Value.Count & StringTable.ady(305077381) & SqlValue(tagValues, Tag.Value.Label) & StringTable.ady(305089244))
+                                    dmlarr.Add(StringTable.GetString(305077459) & tablePrefix & StringTable.GetString(305077413) & Tag.Value.Count & StringTable.GetString(305077381) & SqlValue(tagValues, Tag.Value.Label) & StringTable.GetString(305089244))
 
-                                    Tag.Value.Total = CInt(res(0)(StringTable.ady(305077394)))
+                                    Tag.Value.Total = CInt(res(0)(StringTable.GetString(305077394)))
 
                                 Else
 
                                     Dim today As String = ToUnixTime(Now)
                                     cbse = 11
-                                    dmlarr.Add(StringTable.ady(305074339) & tablePrefix & StringTable.ady(305077353) & dni & StringTable.ady(305074649) & SqlValue(tagValues, Tag.Value.Label) & StringTable.ady(305074649) & SqlValue(tagValues, tousername) & StringTable.ady(305074649) & Tag.Value.Count & StringTable.ady(305074649) & today & StringTable.ady(305074649) & today & StringTable.ady(305074649) & today & StringTable.ady(305074528))
+                                    dmlarr.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305077353) & dni & StringTable.GetString(305074649) & SqlValue(tagValues, Tag.Value.Label) & StringTable.GetString(305074649) & SqlValue(tagValues, tousername) & StringTable.GetString(305074649) & Tag.Value.Count & StringTable.GetString(305074649) & today & StringTable.GetString(305074649) & today & StringTable.GetString(305074649) & today & StringTable.GetString(305074528))
 
                                     Tag.Value.Total = dni
 
@@ -179,7 +179,7 @@ Partial Module Runing
                                 cbse = 12
                                 For i As Integer = 0 To Tag.Value.aug().Count - 1
 
-                                    dmlarr.Add(StringTable.ady(305074339) & tablePrefix & StringTable.ady(305077284) & Tag.Value.Total & StringTable.ady(305074649) & SqlValue(tagValues, Tag.Value.aug()(i)) & StringTable.ady(305074649) & SqlValue(tagValues, tousername) & StringTable.ady(305074649) & SqlValue(tagValues, Tag.Value.Label) & StringTable.ady(305074528))
+                                    dmlarr.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305077284) & Tag.Value.Total & StringTable.GetString(305074649) & SqlValue(tagValues, Tag.Value.aug()(i)) & StringTable.GetString(305074649) & SqlValue(tagValues, tousername) & StringTable.GetString(305074649) & SqlValue(tagValues, Tag.Value.Label) & StringTable.GetString(305074528))
 
                                 Next
 
@@ -187,26 +187,26 @@ Partial Module Runing
 
                             kds.Dispose()
 
-                            AppUtilities.ExecuteScript(dbInfo.ConnStr, Join(dmlarr.ToArray(), StringTable.ady(305089400)), mbsb, tagValues)
+                            AppUtilities.ExecuteScript(dbInfo.ConnStr, Join(dmlarr.ToArray(), StringTable.GetString(305089400)), mbsb, tagValues)
 
                         Else
-                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & StringTable.ady(305089584) & e.Task.Line & StringTable.ady(305077272))
+                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & StringTable.GetString(305089584) & e.Task.Line & StringTable.GetString(305077272))
 
                         End If
                     Else
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & StringTable.ady(305089584) & e.Task.Line & StringTable.ady(305077272))
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & StringTable.GetString(305089584) & e.Task.Line & StringTable.GetString(305077272))
                     End If
 
                 End If
 
-                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & StringTable.ady(305089584) & e.Task.Line & StringTable.ady(305077753) & e.ErrRecords.Count & StringTable.ady(305075649))
+                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & StringTable.GetString(305089584) & e.Task.Line & StringTable.GetString(305077753) & e.ErrRecords.Count & StringTable.GetString(305075649))
             Else
-                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & StringTable.ady(305089584) & e.Task.Line & StringTable.ady(305077726))
+                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & StringTable.GetString(305089584) & e.Task.Line & StringTable.GetString(305077726))
             End If
 
         Catch ex As Exception
 
-            SendToForm(StringTable.ady(305101337) & ex.Message & StringTable.ady(305077617) & cbse)
+            SendToForm(StringTable.GetString(305101337) & ex.Message & StringTable.GetString(305077617) & cbse)
 
         End Try
     End Sub
@@ -246,7 +246,7 @@ Partial Module Runing
 
             conn.Open()
 
-            cm = New MySql.Data.MySqlClient.MySqlCommand(StringTable.ady(305077594), conn)
+            cm = New MySql.Data.MySqlClient.MySqlCommand(StringTable.GetString(305077594), conn)
             rs = cm.ExecuteReader
             rs.Close()
             cm.Dispose()
@@ -262,7 +262,7 @@ Partial Module Runing
 
         For kj As Integer = 0 To sqlPairs.Count - 1
 
-            ep = Split(sqlPairs(kj).Text, StringTable.ady(305089400))
+            ep = Split(sqlPairs(kj).Text, StringTable.GetString(305089400))
 
             Try
 
@@ -301,7 +301,7 @@ Partial Module Runing
 
                 End If
 
-                ep = Split(sqlPairs(kj).Tag, StringTable.ady(305089400))
+                ep = Split(sqlPairs(kj).Tag, StringTable.GetString(305089400))
 
                 For ci = 0 To ep.Length - 1
 

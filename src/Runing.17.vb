@@ -22,16 +22,16 @@ Partial Module Runing
                 ' keys A and B that both hold A and B give one identical line, and Contains below
                 ' keeps it once.
                 qList.Sort()
-                Dim itemS As String = Join(qList.ToArray, StringLookup.ady(305089496))
+                Dim itemS As String = Join(qList.ToArray, StringTable.GetString(305089496))
                 If Not list.Contains(itemS) Then list.Add(itemS)
             Next
             ' Lines are written in sorted order, and each export replaces the whole file.
             list.Sort()
-            File.WriteAllText(StringLookup.ady(305076325), Join(list.ToArray, StringLookup.ady(305088171)))
+            File.WriteAllText(StringTable.GetString(305076325), Join(list.ToArray, StringTable.GetString(305088171)))
 
-            System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076303))
+            System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076303))
         Catch ex As Exception
-            System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076316), StringLookup.ady(305076263), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076316), StringTable.GetString(305076263), MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
     End Sub
 
@@ -54,7 +54,7 @@ Partial Module Runing
                         Dim pateTmp As ApplicationData.KeywordGroup = New ApplicationData.KeywordGroup(Sother, listTemp)
                         AppData.GetReportItems().Add(Sother, pateTmp)
                     Else
-                        System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076280), StringLookup.ady(305076249), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                        System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076280), StringTable.GetString(305076249), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     End If
                 Else
                     ' Here only the second word is already known, so the first word joins its
@@ -82,11 +82,11 @@ Partial Module Runing
                 ' whole group.
                 GetTaskManageGroup().ListBox4.Items.AddRange(AppData.GetReportItems()(Smain).Variants.ToArray)
             Else
-                System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076714), StringLookup.ady(305076249), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076714), StringTable.GetString(305076249), MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End If
         Catch ex As Exception
 
-            System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076667), StringLookup.ady(305076249), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076667), StringTable.GetString(305076249), MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
     End Sub
 
@@ -101,20 +101,20 @@ Partial Module Runing
 
     '  打开关联词文件
     Private Sub OpenExportFile(ByVal sender As Object, ByVal e As System.EventArgs)
-        If (File.Exists(StringLookup.ady(305076325))) Then
-            System.Diagnostics.Process.Start(StringLookup.ady(305076325))
+        If (File.Exists(StringTable.GetString(305076325))) Then
+            System.Diagnostics.Process.Start(StringTable.GetString(305076325))
         Else
-            System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076620), StringLookup.ady(305076629), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076620), StringTable.GetString(305076629), MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End If
     End Sub
 
     Private Sub ValidateDataFile(ByVal sender As Object, ByVal e As System.EventArgs)
         ' LoadKeywords reports success as a Boolean, and that result alone picks which message is
         ' shown.
-        If AppData.LoadKeywords(System.Windows.Forms.Application.StartupPath & StringLookup.ady(305089970)) Then
-            System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076584))
+        If AppData.LoadKeywords(System.Windows.Forms.Application.StartupPath & StringTable.GetString(305089970)) Then
+            System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076584))
         Else
-            System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076593), StringLookup.ady(305076629), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076593), StringTable.GetString(305076629), MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End If
     End Sub
 
@@ -128,7 +128,7 @@ Partial Module Runing
     '  导入采集文件
 
     Private Sub OpenTextFile(ByVal sender As Object, ByVal e As System.EventArgs)
-        GetTaskManageGroup().OpenFileDialog1.Filter = StringLookup.ady(305076568)
+        GetTaskManageGroup().OpenFileDialog1.Filter = StringTable.GetString(305076568)
         ' The file name is cleared so the dialog does not offer the last chosen file.
         GetTaskManageGroup().OpenFileDialog1.FileName = String.Empty
         If GetTaskManageGroup().OpenFileDialog1.ShowDialog = DialogResult.OK Then
@@ -146,7 +146,7 @@ Partial Module Runing
                 ' Text over 100000 characters needs confirmation. Answering No leaves without
                 ' writing anything.
                 If GetTaskManageGroup().TextBox29.Text.Length > 100000 Then
-                    If System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076541), StringLookup.ady(305076912), MessageBoxButtons.YesNo) = DialogResult.No Then
+                    If System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076541), StringTable.GetString(305076912), MessageBoxButtons.YesNo) = DialogResult.No Then
                         Exit Sub
                     End If
                 End If
@@ -156,7 +156,7 @@ Partial Module Runing
                 If Not Spath.Substring(Spath.Length - 1, 1) = Path.DirectorySeparatorChar Then
                     Spath = Spath & Path.DirectorySeparatorChar
                 End If
-                Spath = Spath & StringLookup.ady(305088997)
+                Spath = Spath & StringTable.GetString(305088997)
                 ' The target folder is created on first save. An existing file with the same name
                 ' is overwritten.
                 If Not Directory.Exists(Spath) Then
@@ -164,19 +164,19 @@ Partial Module Runing
                 End If
                 Dim Strin As String = GetTaskManageGroup().TextBox29.Text
                 ' The file name is the trimmed name box text plus a fixed suffix.
-                File.WriteAllText(Spath & GetTaskManageGroup().TextBox47.Text.Trim & StringLookup.ady(305093687), Strin)
+                File.WriteAllText(Spath & GetTaskManageGroup().TextBox47.Text.Trim & StringTable.GetString(305093687), Strin)
                 ' Each name is listed in the combo box only once, so repeated saves don't add
                 ' duplicates.
                 If Not GetTaskManageGroup().cb_ImportExistingP.Items.Contains(GetTaskManageGroup().TextBox47.Text) Then
                     GetTaskManageGroup().cb_ImportExistingP.Items.Add(GetTaskManageGroup().TextBox47.Text)
                 End If
-                System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076895))
+                System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076895))
             Else
-                System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076846))
+                System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076846))
                 GetTaskManageGroup().TextBox47.Focus()
             End If
         Else
-            System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076857))
+            System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076857))
             GetTaskManageGroup().TextBox29.Focus()
         End If
     End Sub
@@ -204,7 +204,7 @@ Partial Module Runing
 
     '  导入采集列表
     Private Sub LoadListFromFile(ByVal sender As Object, ByVal e As System.EventArgs)
-        GetTaskManageGroup().OpenFileDialog1.Filter = StringLookup.ady(305076568)
+        GetTaskManageGroup().OpenFileDialog1.Filter = StringTable.GetString(305076568)
         If GetTaskManageGroup().OpenFileDialog1.ShowDialog = DialogResult.OK Then
             Dim Sline As String = File.ReadAllText(GetTaskManageGroup().OpenFileDialog1.FileName)
             ' With a String argument this Split uses only the first character of vbCrLf, the
@@ -232,7 +232,7 @@ Partial Module Runing
     End Sub
 
     Private Sub BrowseFile(ByVal sender As Object, ByVal e As System.EventArgs)
-        GetTaskManageGroup().OpenFileDialog1.Filter = StringLookup.ady(305076568)
+        GetTaskManageGroup().OpenFileDialog1.Filter = StringTable.GetString(305076568)
         If GetTaskManageGroup().OpenFileDialog1.ShowDialog = DialogResult.OK Then
 
         End If
@@ -246,7 +246,7 @@ Partial Module Runing
                 If Not Spath.Substring(Spath.Length - 1, 1) = Path.DirectorySeparatorChar Then
                     Spath = Spath & Path.DirectorySeparatorChar
                 End If
-                Spath = Spath & StringLookup.ady(305088535)
+                Spath = Spath & StringTable.GetString(305088535)
                 If Not Directory.Exists(Spath) Then
                     Directory.CreateDirectory(Spath)
                 End If
@@ -255,19 +255,19 @@ Partial Module Runing
                     ' The separator goes before every item except the first, so the text never
                     ' starts with it. Each item is its name, a fixed separator and the second
                     ' column.
-                    Strin = Strin & IIf(i > 0, StringLookup.ady(305088171), String.Empty) & GetTaskManageGroup().ListView1.Items(i).Text & StringLookup.ady(305088618) & GetTaskManageGroup().ListView1.Items(i).SubItems(1).Text
+                    Strin = Strin & IIf(i > 0, StringTable.GetString(305088171), String.Empty) & GetTaskManageGroup().ListView1.Items(i).Text & StringTable.GetString(305088618) & GetTaskManageGroup().ListView1.Items(i).SubItems(1).Text
                 Next
-                File.WriteAllText(Spath & GetTaskManageGroup().TextBox25.Text.Trim & StringLookup.ady(305093687), Strin)
+                File.WriteAllText(Spath & GetTaskManageGroup().TextBox25.Text.Trim & StringTable.GetString(305093687), Strin)
                 If Not GetTaskManageGroup().cb_ImportExistingCL.Items.Contains(GetTaskManageGroup().TextBox25.Text) Then
                     GetTaskManageGroup().cb_ImportExistingCL.Items.Add(GetTaskManageGroup().TextBox25.Text)
                 End If
-                System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076895))
+                System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076895))
             Else
-                System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076846))
+                System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076846))
                 GetTaskManageGroup().TextBox25.Focus()
             End If
         Else
-            System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076857))
+            System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076857))
         End If
 
     End Sub
@@ -279,8 +279,8 @@ Partial Module Runing
                 Dim itemL As ListViewItem
                 itemL = New ListViewItem(GetTaskManageGroup().TextBox16.Text.Trim)
                 Dim Strin As String = GetTaskManageGroup().TextBox13.Text.Trim
-                If Not (Strin.Contains(StringLookup.ady(305076804)) AndAlso Strin.Contains(StringLookup.ady(305076822))) Then
-                    Strin = StringLookup.ady(305076804) & Strin
+                If Not (Strin.Contains(StringTable.GetString(305076804)) AndAlso Strin.Contains(StringTable.GetString(305076822))) Then
+                    Strin = StringTable.GetString(305076804) & Strin
                 End If
                 itemL.SubItems.Add(Strin)
                 GetTaskManageGroup().ListView1.Items.Add(itemL)
@@ -288,10 +288,10 @@ Partial Module Runing
                 GetTaskManageGroup().TextBox13.Text = String.Empty
                 GetTaskManageGroup().TextBox16.Focus()
             Else
-                System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076775))
+                System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076775))
             End If
         Else
-            System.Windows.Forms.MessageBox.Show(StringLookup.ady(305076790))
+            System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076790))
         End If
     End Sub
     Private Sub AddListItemOnEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)

@@ -55,7 +55,7 @@ Partial Public Module Runing
             ' SecondaryFields or ExtraFields, keyed by the text after its first ":". For "过滤.x:y"
             ' that is SecondaryFields("y"). A match with no ":", or with ":" at position 0, is
             ' skipped.
-            Dim matchIndetify As MatchCollection = System.Text.RegularExpressions.Regex.Matches(fenge.Hint, StringLookup.ady(305084910))
+            Dim matchIndetify As MatchCollection = System.Text.RegularExpressions.Regex.Matches(fenge.Hint, StringTable.GetString(305084910))
             For Each item As Match In matchIndetify
                 If item.Length > 0 Then
                     Dim s1 As String = item.Value.Split(New Char() {"."c})(0)
@@ -80,7 +80,7 @@ Partial Public Module Runing
             Else
                 fenge.DefaultValue = current.GetFifthTextBox().Text.Trim()
                 If fenge.DefaultValue.Length > 0 Then
-                    Dim matchIndetify As MatchCollection = System.Text.RegularExpressions.Regex.Matches(fenge.DefaultValue, StringLookup.ady(305084910))
+                    Dim matchIndetify As MatchCollection = System.Text.RegularExpressions.Regex.Matches(fenge.DefaultValue, StringTable.GetString(305084910))
                     For Each item As Match In matchIndetify
                         If item.Length > 0 Then
                             Dim s1 As String = item.Value.Split(New Char() {"."c})(0)

@@ -16,7 +16,7 @@ Partial Public Module Runing
             '根节点则删除其下所有的规则数据
             If node.Parent Is Nothing Then
                 ' Choosing Cancel returns before anything is changed.
-                If MessageBox.Show(StringLookup.GetString(305084956) & node.Name & StringLookup.GetString(305085415), "提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.Cancel Then
+                If MessageBox.Show(StringTable.GetString(305084956) & node.Name & StringTable.GetString(305085415), "提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.Cancel Then
                     Return
                 Else
                     Select Case node.Name
@@ -58,7 +58,7 @@ Partial Public Module Runing
                 End Select
                 ' A parent name outside the three groups leaves everything unchanged.
                 If entry Is Nothing Then Return
-                If MessageBox.Show(StringLookup.GetString(305085325) & node.Name & "]规则数据", "提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.Cancel Then Return
+                If MessageBox.Show(StringTable.GetString(305085325) & node.Name & "]规则数据", "提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.Cancel Then Return
                 ClearEntryNodes(catalog, fieldName, entry, node)
             Else
                 ' Among inner nodes, only the replacement-word group is handled. Any other inner
@@ -76,7 +76,7 @@ Partial Public Module Runing
         Else
             If node.TreeView Is GetTaskManageGroup.AddressTree Then
                 If node.Parent Is Nothing Then
-                    If MessageBox.Show(StringLookup.GetString(305085309) & node.Name & StringLookup.GetString(305085258), "提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.Cancel Then
+                    If MessageBox.Show(StringTable.GetString(305085309) & node.Name & StringTable.GetString(305085258), "提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.Cancel Then
                         Return
                     Else
                         Dim i As Integer = 0
@@ -138,7 +138,7 @@ Partial Public Module Runing
 ' scan restarts from zero. Without the restart it would skip items or run past the end.
 restartScan:
                 For n As Integer = 0 To target.CloseTags.Count - 1
-                    If target.CloseTags(n) = StringLookup.GetString(305089244) & fieldName & entry.Name & StringLookup.GetString(305089244) Then
+                    If target.CloseTags(n) = StringTable.GetString(305089244) & fieldName & entry.Name & StringTable.GetString(305089244) Then
                         target.CloseTags.RemoveAt(n)
                         target.OpenTags.RemoveAt(n)
                         ' Once a target has no close tags left, it is dropped from the catalog:
@@ -191,15 +191,15 @@ restartScan:
                 ' Child names are the group name, the lookup string and the field name. Stripping
                 ' that prefix gives the key into the field map, which is the same form
                 ' StartNodeDrag builds.
-                entry = catalog.PrimaryFields(nd.Name.Replace(kind & StringLookup.GetString(305094370), String.Empty))
-                ntemp = GetTaskManageGroup.RuleTree.Nodes(kind).Nodes(nd.Name.Replace(kind & StringLookup.GetString(305094370), String.Empty))
+                entry = catalog.PrimaryFields(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
+                ntemp = GetTaskManageGroup.RuleTree.Nodes(kind).Nodes(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
             Case "过滤关键字"
-                entry = catalog.ExtraFields(nd.Name.Replace(kind & StringLookup.GetString(305094370), String.Empty))
-                ntemp = GetTaskManageGroup.RuleTree.Nodes(kind).Nodes(nd.Name.Replace(kind & StringLookup.GetString(305094370), String.Empty))
+                entry = catalog.ExtraFields(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
+                ntemp = GetTaskManageGroup.RuleTree.Nodes(kind).Nodes(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
             Case "标题内容替换词组"
-                entry = catalog.SecondaryFields(nd.Name.Replace(kind & StringLookup.GetString(305094370), String.Empty))
+                entry = catalog.SecondaryFields(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
                 ' The replacement-word group is no root: it sits under the content group.
-                ntemp = GetTaskManageGroup.RuleTree.Nodes("采集内容").Nodes(kind).Nodes(nd.Name.Replace(kind & StringLookup.GetString(305094370), String.Empty))
+                ntemp = GetTaskManageGroup.RuleTree.Nodes("采集内容").Nodes(kind).Nodes(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
         End Select
         If entry Is Nothing Then Return
         If ntemp IsNot Nothing Then
@@ -215,7 +215,7 @@ restartScan:
             ' Only the first matching tag pair is removed. Exit For stops the loop before any
             ' index can shift.
             For n As Integer = 0 To target.OpenTags.Count - 1
-                If target.OpenTags(n) = StringLookup.GetString(305089533) & path.Substring(path.IndexOf(StringLookup.GetString(305094370)) + 1) & StringLookup.GetString(305089533) Then
+                If target.OpenTags(n) = StringTable.GetString(305089533) & path.Substring(path.IndexOf(StringTable.GetString(305094370)) + 1) & StringTable.GetString(305089533) Then
                     target.OpenTags.RemoveAt(n)
                     target.CloseTags.RemoveAt(n)
                     Exit For
@@ -236,7 +236,7 @@ restartScan:
 ' path is removed, duplicates included.
 restartScan:
         For i As Integer = 0 To entry.Options.Count - 1
-            If entry.Options(i).Key & StringLookup.GetString(305094370) & entry.Options(i).Text = path Then
+            If entry.Options(i).Key & StringTable.GetString(305094370) & entry.Options(i).Text = path Then
                 entry.Options.RemoveAt(i)
                 GoTo restartScan
             End If
@@ -247,7 +247,7 @@ restartScan:
 #Region "数据库信息窗体"
     Private Sub BindSelectedDatabase(ByVal e As Object, ByVal [as] As System.EventArgs)
         If GetTaskManageGroup.DatabaseList.SelectedItem Is Nothing Then
-            MessageBox.Show("请先选择数据库信息再进行操作", StringLookup.GetString(305079547), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show("请先选择数据库信息再进行操作", StringTable.GetString(305079547), MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return
         End If
         Dim dbInfo As ApplicationData.DataBaseInfo = CType(GetTaskManageGroup.DatabaseList.SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo)).Value
@@ -267,7 +267,7 @@ restartScan:
         If binding.IsBuilt() Then
             binding.Reset()
             GetTaskManageGroup.ConnectDatabaseButton.Image = ResourceStrings.StopImage
-            GetTaskManageGroup.ConnectDatabaseButton.Text = StringLookup.GetString(305079547)
+            GetTaskManageGroup.ConnectDatabaseButton.Text = StringTable.GetString(305079547)
             GetTaskManageGroup.ConnectDatabaseButton.ToolTipText = GetTaskManageGroup.ConnectDatabaseButton.Text
             AddHandler GetTaskManageGroup.PageComboBox.SelectedIndexChanged, AddressOf OnRecordSelected
 
@@ -323,9 +323,9 @@ restartScan:
                     binding.LoadTable(tableName, dt)
                     ' An empty table name shows the alternate label instead of a name.
                     If tableName.Length > 0 Then
-                        GetTaskManageGroup.TableNameLabel.Text = StringLookup.GetString(305079517) & tableName
+                        GetTaskManageGroup.TableNameLabel.Text = StringTable.GetString(305079517) & tableName
                     Else
-                        GetTaskManageGroup.TableNameLabel.Text = StringLookup.GetString(305079456)
+                        GetTaskManageGroup.TableNameLabel.Text = StringTable.GetString(305079456)
                     End If
                     GetTaskManageGroup.TableDataGrid.DataSource = dt
                 Else
@@ -337,14 +337,14 @@ restartScan:
                 If Not binding.IsBuilt() Then BindSelectedDatabase(Nothing, Nothing)
                 Dim tableName As String = String.Empty
                 If binding.RunSteps(tableName) Then
-                    GetTaskManageGroup.TableNameLabel.Text = StringLookup.GetString(305079456)
+                    GetTaskManageGroup.TableNameLabel.Text = StringTable.GetString(305079456)
                 Else
-                    GetTaskManageGroup.TableNameLabel.Text = StringLookup.GetString(305079517) & tableName
+                    GetTaskManageGroup.TableNameLabel.Text = StringTable.GetString(305079517) & tableName
                 End If
             End If
         Else
             If binding.RunAll() Then
-                GetTaskManageGroup.TableNameLabel.Text = StringLookup.GetString(305079456)
+                GetTaskManageGroup.TableNameLabel.Text = StringTable.GetString(305079456)
             Else
                 GetTaskManageGroup.TableNameLabel.Text = "表名称：聚合所有数据库表"
             End If
@@ -434,7 +434,7 @@ restartScan:
                 ' The clone keeps the original name, and the original is renamed before it is
                 ' removed, so the two nodes never share a name while both are in the tree.
                 Dim cde As TreeNode = dragged.Clone()
-                Dim us As String = dragged.Name & StringLookup.GetString(305079408)
+                Dim us As String = dragged.Name & StringTable.GetString(305079408)
                 dragged.Name = us
                 If y = 0 Then
                     siblings.Insert(de.Index, cde)
@@ -444,7 +444,7 @@ restartScan:
                 xx.Remove(dragged)
             Else
                 Dim cde As TreeNode = dragged.Clone()
-                Dim us As String = dragged.Name & StringLookup.GetString(305079408)
+                Dim us As String = dragged.Name & StringTable.GetString(305079408)
                 dragged.Name = us
                 If y = 0 Then
                     siblings.Insert(de.Index, cde)
@@ -492,7 +492,7 @@ restartScan:
             canDrag = 1
         End If
         If canDrag Then
-            Dim strs As String = node.Parent.Name & StringLookup.GetString(305094370) & node.Name
+            Dim strs As String = node.Parent.Name & StringTable.GetString(305094370) & node.Name
             Dim obj As Object() = New Object(1) {}
             obj(0) = node
             obj(1) = strs

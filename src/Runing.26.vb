@@ -23,11 +23,11 @@ Partial Public Module Runing
         ' The dragged node's category decides which catalog dictionary holds the entry. An unknown
         ' category exits before anything is changed.
         Select Case draggedNode.Parent.Name
-            Case StringLookup.GetString(305089435)
+            Case StringTable.GetString(305089435)
                 entry = catalog.PrimaryFields(draggedNode.Name)
-            Case StringLookup.GetString(305089381)
+            Case StringTable.GetString(305089381)
                 entry = catalog.ExtraFields(draggedNode.Name)
-            Case StringLookup.GetString(305087306)
+            Case StringTable.GetString(305087306)
                 entry = catalog.SecondaryFields(draggedNode.Name)
             Case Else : Exit Sub
         End Select
@@ -54,9 +54,9 @@ Partial Public Module Runing
         If parentEntry Is Nothing Then
             ' A new table entry starts with the target field mapped to "category, separator,
             ' source field".
-            catalog.Nodes.Add(targetNode.Parent.Name, New SourceCatalog.CatalogEntry2(catalog, targetNode.Parent.Name, targetNode.Parent.Name, targetNode.Name, draggedNode.Parent.Name & StringLookup.GetString(305094370) & draggedNode.Name))
+            catalog.Nodes.Add(targetNode.Parent.Name, New SourceCatalog.CatalogEntry2(catalog, targetNode.Parent.Name, targetNode.Parent.Name, targetNode.Name, draggedNode.Parent.Name & StringTable.GetString(305094370) & draggedNode.Name))
         Else
-            parentEntry.AddItem(targetNode.Name, draggedNode.Parent.Name & StringLookup.GetString(305094370) & draggedNode.Name)
+            parentEntry.AddItem(targetNode.Name, draggedNode.Parent.Name & StringTable.GetString(305094370) & draggedNode.Name)
         End If
         ' The field tree is rebuilt first. The catalog tree is then filled without clearing, which
         ' reuses existing nodes by name. TreeViewFirst is cleared and refilled in display mode, so
@@ -99,22 +99,22 @@ Partial Public Module Runing
                     If tableNode Is Nothing Then
                         tableNode = New TreeNode(pair.Value.Options(index).Key)
                         tableNode.Name = pair.Value.Options(index).Key
-                        tableNode.ToolTipText = StringLookup.GetString(305086232) & tableNode.Text
+                        tableNode.ToolTipText = StringTable.GetString(305086232) & tableNode.Text
                         GetTaskManageGroup().GetFieldTree().Nodes.Add(tableNode)
                     End If
                     Dim fieldNode As TreeNode = tableNode.Nodes(pair.Value.Options(index).Text)
                     If fieldNode Is Nothing Then
                         fieldNode = New TreeNode(pair.Value.Options(index).Text)
                         fieldNode.Name = pair.Value.Options(index).Text
-                        fieldNode.ToolTipText = StringLookup.GetString(305084543) & fieldNode.Text
+                        fieldNode.ToolTipText = StringTable.GetString(305084543) & fieldNode.Text
                         fieldNode.ImageIndex = 4
                         tableNode.Nodes.Add(fieldNode)
                     End If
                     ' Link names carry a per-category prefix, so a primary field and an extra
                     ' field with the same name can both link to one target field.
-                    If fieldNode.Nodes(StringLookup.GetString(305085393) & pair.Value.Name) Is Nothing Then
+                    If fieldNode.Nodes(StringTable.GetString(305085393) & pair.Value.Name) Is Nothing Then
                         Dim linkNode As New TreeNode(pair.Value.Name)
-                        linkNode.Name = StringLookup.GetString(305085393) & pair.Value.Name
+                        linkNode.Name = StringTable.GetString(305085393) & pair.Value.Name
                         linkNode.ToolTipText = pair.Value.Caption2
                         linkNode.ImageIndex = 5
                         linkNode.ForeColor = Color.Blue
@@ -122,7 +122,7 @@ Partial Public Module Runing
                         fieldNode.Expand()
                         ' The source node must exist under its category node; otherwise the next
                         ' line fails.
-                        Dim sourceNode As TreeNode = GetTaskManageGroup().GetTreeView1().Nodes(StringLookup.GetString(305089435)).Nodes(pair.Value.Name)
+                        Dim sourceNode As TreeNode = GetTaskManageGroup().GetTreeView1().Nodes(StringTable.GetString(305089435)).Nodes(pair.Value.Name)
                         sourceNode.ImageIndex = 6
                         Dim links As List(Of TreeNode)
                         ' The source node's Tag collects every link node made for it. The list is
@@ -147,26 +147,26 @@ Partial Public Module Runing
                     If tableNode Is Nothing Then
                         tableNode = New TreeNode(pair.Value.Options(index).Key)
                         tableNode.Name = pair.Value.Options(index).Key
-                        tableNode.ToolTipText = StringLookup.GetString(305086232) & tableNode.Text
+                        tableNode.ToolTipText = StringTable.GetString(305086232) & tableNode.Text
                         GetTaskManageGroup().GetFieldTree().Nodes.Add(tableNode)
                     End If
                     Dim fieldNode As TreeNode = tableNode.Nodes(pair.Value.Options(index).Text)
                     If fieldNode Is Nothing Then
                         fieldNode = New TreeNode(pair.Value.Options(index).Text)
                         fieldNode.Name = pair.Value.Options(index).Text
-                        fieldNode.ToolTipText = StringLookup.GetString(305084543) & fieldNode.Text
+                        fieldNode.ToolTipText = StringTable.GetString(305084543) & fieldNode.Text
                         fieldNode.ImageIndex = 4
                         tableNode.Nodes.Add(fieldNode)
                     End If
-                    If fieldNode.Nodes(StringLookup.GetString(305100614) & pair.Value.Name) Is Nothing Then
+                    If fieldNode.Nodes(StringTable.GetString(305100614) & pair.Value.Name) Is Nothing Then
                         Dim linkNode As New TreeNode(pair.Value.Name)
-                        linkNode.Name = StringLookup.GetString(305100614) & pair.Value.Name
+                        linkNode.Name = StringTable.GetString(305100614) & pair.Value.Name
                         linkNode.ToolTipText = pair.Value.Caption2
                         linkNode.ImageIndex = 5
                         linkNode.ForeColor = Color.Blue
                         fieldNode.Nodes.Add(linkNode)
                         fieldNode.Expand()
-                        Dim sourceNode As TreeNode = GetTaskManageGroup().GetTreeView1().Nodes(StringLookup.GetString(305089381)).Nodes(pair.Value.Name)
+                        Dim sourceNode As TreeNode = GetTaskManageGroup().GetTreeView1().Nodes(StringTable.GetString(305089381)).Nodes(pair.Value.Name)
                         sourceNode.ImageIndex = 6
                         Dim links As List(Of TreeNode)
                         If sourceNode.Tag Is Nothing Then
@@ -188,14 +188,14 @@ Partial Public Module Runing
                     If tableNode Is Nothing Then
                         tableNode = New TreeNode(pair.Value.Options(index).Key)
                         tableNode.Name = pair.Value.Options(index).Key
-                        tableNode.ToolTipText = StringLookup.GetString(305086232) & tableNode.Text
+                        tableNode.ToolTipText = StringTable.GetString(305086232) & tableNode.Text
                         GetTaskManageGroup().GetFieldTree().Nodes.Add(tableNode)
                     End If
                     Dim fieldNode As TreeNode = tableNode.Nodes(pair.Value.Options(index).Text)
                     If fieldNode Is Nothing Then
                         fieldNode = New TreeNode(pair.Value.Options(index).Text)
                         fieldNode.Name = pair.Value.Options(index).Text
-                        fieldNode.ToolTipText = StringLookup.GetString(305084543) & fieldNode.Text
+                        fieldNode.ToolTipText = StringTable.GetString(305084543) & fieldNode.Text
                         fieldNode.ImageIndex = 4
                         tableNode.Nodes.Add(fieldNode)
                     End If
@@ -211,7 +211,7 @@ Partial Public Module Runing
                         fieldNode.Expand()
                         ' Secondary source nodes live inside the secondary category node, which
                         ' itself sits under the primary category node in TreeView1.
-                        Dim sourceNode As TreeNode = GetTaskManageGroup().GetTreeView1().Nodes(StringLookup.GetString(305089435)).Nodes(StringLookup.GetString(305087306)).Nodes(pair.Value.Name)
+                        Dim sourceNode As TreeNode = GetTaskManageGroup().GetTreeView1().Nodes(StringTable.GetString(305089435)).Nodes(StringTable.GetString(305087306)).Nodes(pair.Value.Name)
                         sourceNode.ImageIndex = 6
                         Dim links As List(Of TreeNode)
                         If sourceNode.Tag Is Nothing Then
@@ -256,7 +256,7 @@ Partial Public Module Runing
             Else
                 ' Only Field entries get the name wrapped in the prefix and suffix. Other kinds
                 ' show only their display text.
-                node.Text = IIf(pair.Value.Kind = SourceCatalog.CatalogEntry2.EntryKind.Field, StringLookup.GetString(305089517) & pair.Value.Name & StringLookup.GetString(305084832), String.Empty) & pair.Value.GetDisplayText(forDisplay)
+                node.Text = IIf(pair.Value.Kind = SourceCatalog.CatalogEntry2.EntryKind.Field, StringTable.GetString(305089517) & pair.Value.Name & StringTable.GetString(305084832), String.Empty) & pair.Value.GetDisplayText(forDisplay)
             End If
         Next
     End Sub
@@ -299,10 +299,10 @@ Partial Public Module Runing
         ' A root node sends only its own text. A first-level node also sends its parent's text.
         ' Deeper nodes start no drag.
         If node IsNot Nothing AndAlso node.Parent Is Nothing Then
-            Dim path As String = StringLookup.GetString(305079366) & node.Text & StringLookup.GetString(305079376) '为节点传递路径
+            Dim path As String = StringTable.GetString(305079366) & node.Text & StringTable.GetString(305079376) '为节点传递路径
             GetTaskManageGroup().GetFieldTree().DoDragDrop(path, DragDropEffects.Copy)
         ElseIf node IsNot Nothing AndAlso node.Parent IsNot Nothing AndAlso node.Parent.Parent Is Nothing Then
-            Dim path As String = StringLookup.GetString(305079328) & node.Text & StringLookup.GetString(305079345) & node.Parent.Text & StringLookup.GetString(305079376) '为节点传递路径
+            Dim path As String = StringTable.GetString(305079328) & node.Text & StringTable.GetString(305079345) & node.Parent.Text & StringTable.GetString(305079376) '为节点传递路径
             GetTaskManageGroup().GetFieldTree().DoDragDrop(path, DragDropEffects.Copy)
         End If
     End Sub
@@ -324,7 +324,7 @@ Partial Public Module Runing
             ' e.X and e.Y are screen coordinates. They are converted to text box coordinates to
             ' find the character index where the token is inserted.
             Dim pos As New Point(e.X, e.Y)
-            GetTaskManageGroup().GetFifthTextBox().Text = GetTaskManageGroup().GetFifthTextBox().Text.Insert(GetTaskManageGroup().GetFifthTextBox().GetCharIndexFromPosition(GetTaskManageGroup().GetFifthTextBox().PointToClient(pos)), StringLookup.GetString(305089517) & CStr(data(1)) & StringLookup.GetString(305089509))
+            GetTaskManageGroup().GetFifthTextBox().Text = GetTaskManageGroup().GetFifthTextBox().Text.Insert(GetTaskManageGroup().GetFifthTextBox().GetCharIndexFromPosition(GetTaskManageGroup().GetFifthTextBox().PointToClient(pos)), StringTable.GetString(305089517) & CStr(data(1)) & StringTable.GetString(305089509))
         ElseIf e.Data.GetDataPresent(GetType(String)) Then
             ' A plain string replaces the whole text instead of being inserted.
             GetTaskManageGroup().GetFifthTextBox().Text = e.Data.GetData(DataFormats.Text)
@@ -336,24 +336,24 @@ Partial Public Module Runing
             ' A blank or whitespace-only keyword exits before the progress display is shown, so
             ' the closing call at the end is not needed on this path.
             If .GetSearchTextBox().Text.Trim.Length = 0 Then
-                MessageBox.Show(StringLookup.GetString(305079298), StringLookup.GetString(305079783), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                MessageBox.Show(StringTable.GetString(305079298), StringTable.GetString(305079783), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 .GetSearchTextBox().Focus()
                 Exit Sub
             End If
 
             Dim keyword As String = .GetSearchTextBox().Text.Trim
-            Dim url As String = StringLookup.GetString(305079800) & keyword
+            Dim url As String = StringTable.GetString(305079800) & keyword
             Try
                 ' Invoke blocks until UpdateProgress has run on the main form's thread.
-                GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, StringLookup.GetString(305079762), False, -1, -1})
+                GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, StringTable.GetString(305079762), False, -1, -1})
                 Dim html As String = GetHtml(url, CreateCookies(), Nothing, Nothing, True)
-                Dim block As String = Regex.Match(html, StringLookup.GetString(305079733), RegexOptions.Singleline).Value
+                Dim block As String = Regex.Match(html, StringTable.GetString(305079733), RegexOptions.Singleline).Value
                 If block.Length > 0 Then
-                    Dim matches As MatchCollection = Regex.Matches(block, StringLookup.GetString(305079673), RegexOptions.Singleline)
+                    Dim matches As MatchCollection = Regex.Matches(block, StringTable.GetString(305079673), RegexOptions.Singleline)
                     .GetSuggestionList().Items.Clear()
                     For Each m As Match In matches
                         ' Only capture group 1 of each match is kept, trimmed.
-                        Dim word As String = Regex.Match(m.Value, StringLookup.GetString(305079617)).Groups(1).Value.Trim
+                        Dim word As String = Regex.Match(m.Value, StringTable.GetString(305079617)).Groups(1).Value.Trim
                         .GetSuggestionList().Items.Add(word)
                     Next
                     ' Tag is set before SelectedIndex on purpose. The selection change that
@@ -362,16 +362,16 @@ Partial Public Module Runing
                     .GetSuggestionList().Tag = 0
                     .GetSuggestionList().SelectedIndex = 0
                 Else
-                    MessageBox.Show(StringLookup.GetString(305079595), StringLookup.GetString(305079783), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    MessageBox.Show(StringTable.GetString(305079595), StringTable.GetString(305079783), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 End If
             Catch ex As Exception
-                MessageBox.Show(StringLookup.GetString(305079554), StringLookup.GetString(305079783), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                MessageBox.Show(StringTable.GetString(305079554), StringTable.GetString(305079783), MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End Try
         End With
 
         ' This runs after both success and any exception caught above, closing the progress
         ' display opened at the start.
-        GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {False, StringLookup.GetString(305092415), False, -1, -1})
+        GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {False, StringTable.GetString(305092415), False, -1, -1})
     End Sub
 
     Private Sub SyncSearchSelection(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -388,7 +388,7 @@ Partial Public Module Runing
     Private Sub RunDetailSearch(ByVal sender As System.Object, ByVal e As System.EventArgs)
         With GetTaskManageGroup()
             If .GetSearchTextBox().Text.Trim.Length = 0 Then
-                MessageBox.Show(StringLookup.GetString(305079298), StringLookup.GetString(305080033), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                MessageBox.Show(StringTable.GetString(305079298), StringTable.GetString(305080033), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 .GetSearchTextBox().Focus()
                 Exit Sub
             End If
@@ -396,39 +396,39 @@ Partial Public Module Runing
             Dim keyword As String = .GetSearchTextBox().Text.Trim
             ' This is the same request URL as RunSearch. Only the patterns applied to the page
             ' differ.
-            Dim url As String = StringLookup.GetString(305079800) & keyword
+            Dim url As String = StringTable.GetString(305079800) & keyword
             Try
-                GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, StringLookup.GetString(305080014), False, -1, -1})
+                GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, StringTable.GetString(305080014), False, -1, -1})
                 Dim html As String = GetHtml(url, CreateCookies(), Nothing, Nothing, True)
                 '开始获取分类列表
-                Dim block As String = Regex.Match(html, StringLookup.GetString(305080017), RegexOptions.Singleline).Value
+                Dim block As String = Regex.Match(html, StringTable.GetString(305080017), RegexOptions.Singleline).Value
                 If block.Length > 0 Then
-                    Dim matches As MatchCollection = Regex.Matches(block, StringLookup.GetString(305079958), RegexOptions.Singleline)
+                    Dim matches As MatchCollection = Regex.Matches(block, StringTable.GetString(305079958), RegexOptions.Singleline)
                     Dim results As New List(Of String)
                     .GetDetailResultList().Items.Clear()
                     For Each m As Match In matches
                         ' An unmatched group yields an empty string, so a link can be partly empty
                         ' without throwing.
-                        Dim link As String = Regex.Match(m.Value, StringLookup.GetString(305079878)).Groups(1).Value & StringLookup.GetString(305090434) & Regex.Match(m.Value, StringLookup.GetString(305079853)).Groups(1).Value
-                        Dim title As String = Regex.Match(m.Value, StringLookup.GetString(305079859), RegexOptions.Singleline).Groups(1).Value.Trim
+                        Dim link As String = Regex.Match(m.Value, StringTable.GetString(305079878)).Groups(1).Value & StringTable.GetString(305090434) & Regex.Match(m.Value, StringTable.GetString(305079853)).Groups(1).Value
+                        Dim title As String = Regex.Match(m.Value, StringTable.GetString(305079859), RegexOptions.Singleline).Groups(1).Value.Trim
                         ' Skipped titles are left out of both the list and results, which keeps
                         ' the two aligned by index.
-                        If title.Contains(StringLookup.GetString(305080301)) Then Continue For
+                        If title.Contains(StringTable.GetString(305080301)) Then Continue For
                         .GetDetailResultList().Items.Add(title)
-                        results.Add(link & StringLookup.GetString(305088618) & title)
+                        results.Add(link & StringTable.GetString(305088618) & title)
                     Next
                     ' Tag holds the "link, separator, title" strings in list order. When no block
                     ' is found, the previous items and Tag stay as they were.
                     .GetDetailResultList().Tag = results
                 Else
-                    MessageBox.Show(StringLookup.GetString(305079595), StringLookup.GetString(305080033), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    MessageBox.Show(StringTable.GetString(305079595), StringTable.GetString(305080033), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 End If
             Catch ex As Exception
-                MessageBox.Show(StringLookup.GetString(305079554), StringLookup.GetString(305080033), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                MessageBox.Show(StringTable.GetString(305079554), StringTable.GetString(305080033), MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End Try
         End With
 
-        GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {False, StringLookup.GetString(305092415), False, -1, -1})
+        GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {False, StringTable.GetString(305092415), False, -1, -1})
     End Sub
 
 End Module

@@ -25,10 +25,10 @@ Partial Public Module Runing
             Dim IList() As String
             Dim value As String
             Dim oList As New List(Of String)
-            GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.ady(305079075), False, -1, -1)
-            Opstr = StringTable.ady(305088626) & Param(0) & StringTable.ady(305088580) & Param(1) & StringTable.ady(305088550) & Param(2) & StringTable.ady(305088570) & Param(3) & StringTable.ady(305088526)
+            GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.GetString(305079075), False, -1, -1)
+            Opstr = StringTable.GetString(305088626) & Param(0) & StringTable.GetString(305088580) & Param(1) & StringTable.GetString(305088550) & Param(2) & StringTable.GetString(305088570) & Param(3) & StringTable.GetString(305088526)
             value = String.Empty
-            strsql = StringTable.ady(305079044) & Param(4) & StringTable.ady(305081576)
+            strsql = StringTable.GetString(305079044) & Param(4) & StringTable.GetString(305081576)
             pn = 1
             dt = AppUtilities.QueryTable(Opstr, strsql, value)
 
@@ -39,18 +39,18 @@ Partial Public Module Runing
                 ' The delete step runs only when flags 5, 6 and 7 are all false.
                 If Not CBool(Param(5)) AndAlso Not CBool(Param(6)) AndAlso Not CBool(Param(7)) Then
                     Dim MemberId As String = CStr(dt.Rows(0)(0))
-                    Dim DelList As String = MemberId & StringTable.ady(305081538)
-                    strsql = StringTable.ady(305077459) & Param(4) & StringTable.ady(305081743) & DelList.Replace(StringTable.ady(305088034), StringTable.ady(305088043)) & StringTable.ady(305081710)
+                    Dim DelList As String = MemberId & StringTable.GetString(305081538)
+                    strsql = StringTable.GetString(305077459) & Param(4) & StringTable.GetString(305081743) & DelList.Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)) & StringTable.GetString(305081710)
                     pn = 3
                     If False = AppUtilities.ExecuteScript(Opstr, strsql, value) Then
                         GetMainForm().BeginInvoke(New BusyStateCallback(AddressOf SetBusyState), True)
-                        MessageBox.Show(StringTable.ady(305081714), StringTable.ady(305081639), MessageBoxButtons.OK, MessageBoxIcon.[Error])
+                        MessageBox.Show(StringTable.GetString(305081714), StringTable.GetString(305081639), MessageBoxButtons.OK, MessageBoxIcon.[Error])
                         Return
                     End If
                 End If
                 IList = New String() {
-                    StringTable.ady(305081654) & Param(4) & StringTable.ady(305081603), StringTable.ady(305081654) & Param(4) & StringTable.ady(305082060), StringTable.ady(305081654) & Param(4) & StringTable.ady(305082044), StringTable.ady(305081654) & Param(4) & StringTable.ady(305081964), StringTable.ady(305081654) & Param(4) & StringTable.ady(305081921),
-                    StringTable.ady(305081654) & Param(4) & StringTable.ady(305081911)
+                    StringTable.GetString(305081654) & Param(4) & StringTable.GetString(305081603), StringTable.GetString(305081654) & Param(4) & StringTable.GetString(305082060), StringTable.GetString(305081654) & Param(4) & StringTable.GetString(305082044), StringTable.GetString(305081654) & Param(4) & StringTable.GetString(305081964), StringTable.GetString(305081654) & Param(4) & StringTable.GetString(305081921),
+                    StringTable.GetString(305081654) & Param(4) & StringTable.GetString(305081911)
                 }
                 ' Each true flag in Param(5) to Param(10) leaves out the matching statement of
                 ' IList.
@@ -75,24 +75,24 @@ Partial Public Module Runing
 
                 ' The chosen statements run as one script, so a single failure reports the whole
                 ' step as failed.
-                strsql = Join(oList.ToArray(), StringTable.ady(305089400))
+                strsql = Join(oList.ToArray(), StringTable.GetString(305089400))
                 pn = 4
                 If AppUtilities.ExecuteScript(Opstr, strsql, value) Then
                     ' False disables Execute and saves the database info named by the button's
                     ' Tag. The failure paths pass True to enable it again.
                     GetMainForm().BeginInvoke(New BusyStateCallback(AddressOf SetBusyState), False)
-                    MessageBox.Show(StringTable.ady(305082348), StringTable.ady(305081639), MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    MessageBox.Show(StringTable.GetString(305082348), StringTable.GetString(305081639), MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Else
                     GetMainForm().BeginInvoke(New BusyStateCallback(AddressOf SetBusyState), True)
-                    MessageBox.Show(StringTable.ady(305081714), StringTable.ady(305081639), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    MessageBox.Show(StringTable.GetString(305081714), StringTable.GetString(305081639), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             Else
                 GetMainForm().BeginInvoke(New BusyStateCallback(AddressOf SetBusyState), True)
-                MessageBox.Show(StringTable.ady(305081714), StringTable.ady(305081639), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(StringTable.GetString(305081714), StringTable.GetString(305081639), MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
-            GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), False, StringTable.ady(305092415), False, -1, -1)
+            GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), False, StringTable.GetString(305092415), False, -1, -1)
         Catch ex As Exception
-            Call SendToForm(StringTable.ady(305101337) & ex.Message & StringTable.ady(305082315) & CStr(pn))
+            Call SendToForm(StringTable.GetString(305101337) & ex.Message & StringTable.GetString(305082315) & CStr(pn))
         End Try
     End Sub
 
@@ -116,7 +116,7 @@ Partial Public Module Runing
         Dim strsql As String
         Try
             value = String.Empty
-            strsql = StringTable.ady(305079022)
+            strsql = StringTable.GetString(305079022)
             dt = AppUtilities.QueryTable(connectString, strsql, value)
             ' Success depends only on value being empty, not on any rows returned.
             If value.Length = 0 Then
@@ -136,23 +136,23 @@ Partial Public Module Runing
         Dim encodeThread As Thread
         If GetTaskManageGroup().CheckBoxUseApi.Checked Then
             ' Text equal to the prompt string counts as no key.
-            If GetTaskManageGroup().TextBoxKey.Text.Trim().Length = 0 OrElse GetTaskManageGroup().TextBoxKey.Text.Trim() = StringTable.ady(305082280) Then
-                MessageBox.Show(StringTable.ady(305082299), StringTable.ady(305082240), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            If GetTaskManageGroup().TextBoxKey.Text.Trim().Length = 0 OrElse GetTaskManageGroup().TextBoxKey.Text.Trim() = StringTable.GetString(305082280) Then
+                MessageBox.Show(StringTable.GetString(305082299), StringTable.GetString(305082240), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
-            If GetTaskManageGroup().TextBoxSecret.Text.Trim().Length = 0 OrElse GetTaskManageGroup().TextBoxSecret.Text.Trim() = StringTable.ady(305098973) Then
-                MessageBox.Show(StringTable.ady(305082257), StringTable.ady(305082240), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            If GetTaskManageGroup().TextBoxSecret.Text.Trim().Length = 0 OrElse GetTaskManageGroup().TextBoxSecret.Text.Trim() = StringTable.GetString(305098973) Then
+                MessageBox.Show(StringTable.GetString(305082257), StringTable.GetString(305082240), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
         Else
-            If GetTaskManageGroup().TextBoxKey.Text.Trim().Length = 0 OrElse GetTaskManageGroup().TextBoxKey.Text.Trim() = StringTable.ady(305082224) Then
-                MessageBox.Show(StringTable.ady(305082207), StringTable.ady(305082240), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            If GetTaskManageGroup().TextBoxKey.Text.Trim().Length = 0 OrElse GetTaskManageGroup().TextBoxKey.Text.Trim() = StringTable.GetString(305082224) Then
+                MessageBox.Show(StringTable.GetString(305082207), StringTable.GetString(305082240), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
         End If
         ' Text equal to the grey prompt that ResetView puts in the box counts as empty input.
-        If GetTaskManageGroup().TextBoxUrls.Text.Trim().Length = 0 OrElse GetTaskManageGroup().TextBoxUrls.Text.Trim() = StringTable.ady(305082150) Then
-            MessageBox.Show(StringTable.ady(305080571), StringTable.ady(305082240), MessageBoxButtons.OK, MessageBoxIcon.Error)
+        If GetTaskManageGroup().TextBoxUrls.Text.Trim().Length = 0 OrElse GetTaskManageGroup().TextBoxUrls.Text.Trim() = StringTable.GetString(305082150) Then
+            MessageBox.Show(StringTable.GetString(305080571), StringTable.GetString(305082240), MessageBoxButtons.OK, MessageBoxIcon.Error)
         Else
             GetTaskManageGroup().ListBoxSource.Items.Clear()
             GetTaskManageGroup().ListBoxResult.Items.Clear()
@@ -212,14 +212,14 @@ Partial Public Module Runing
             url = e(i)
             itemId = String.Empty
             Do
-                If url.Contains(StringTable.ady(305100909)) OrElse url.Contains(StringTable.ady(305080542)) Then
-                    itemId = Regex.Match(url, StringTable.ady(305080487)).Groups(1).Value
+                If url.Contains(StringTable.GetString(305100909)) OrElse url.Contains(StringTable.GetString(305080542)) Then
+                    itemId = Regex.Match(url, StringTable.GetString(305080487)).Groups(1).Value
                     Exit Do
-                ElseIf url.Contains(StringTable.ady(305101016)) Then
+                ElseIf url.Contains(StringTable.GetString(305101016)) Then
                     ' There is no Exit Do here, so the rewritten url goes round the loop again and
                     ' is classified by the other branches.
                     url = GetRealUrl(url)
-                    itemId = Regex.Match(url, StringTable.ady(305080487)).Groups(1).Value
+                    itemId = Regex.Match(url, StringTable.GetString(305080487)).Groups(1).Value
                 Else
                     If IsNumeric(url) Then
                         itemId = url
@@ -269,8 +269,8 @@ Partial Public Module Runing
             _ignoredUrls = unmatchedIds
             GetMainForm().Invoke(New RefreshHandler(AddressOf ShowResults))
         Catch ex As Exception
-            MessageBox.Show(StringTable.ady(305080497), StringTable.ady(305082240), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-            GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), False, StringTable.ady(305092415), False, -1, -1)
+            MessageBox.Show(StringTable.GetString(305080497), StringTable.GetString(305082240), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), False, StringTable.GetString(305092415), False, -1, -1)
             GetMainForm().Invoke(New RefreshHandler(AddressOf EnableStartButton))
         End Try
     End Sub
@@ -292,10 +292,10 @@ Partial Public Module Runing
             If pending.Count > 10 Then
                 part = New String(9) {}
                 Array.Copy(pending.ToArray(), part, 10)
-                joined = Join(part, StringTable.ady(305089496))
+                joined = Join(part, StringTable.GetString(305089496))
                 pending.RemoveRange(0, 10)
             Else
-                joined = Join(pending.ToArray(), StringTable.ady(305089496))
+                joined = Join(pending.ToArray(), StringTable.GetString(305089496))
                 pending.Clear()
             End If
             ' A failed batch is dropped without notice, so its ids later count as unmatched. An
@@ -310,7 +310,7 @@ Partial Public Module Runing
 
     Public Function FetchItemDetails(ByVal numIids As String, ByVal key As String, ByVal secret As String) As TaobaokeItemsDetailGetResponse
         Dim client As ITopClient
-        Dim fields As String = StringTable.ady(305080448)
+        Dim fields As String = StringTable.GetString(305080448)
         ' DefaultTopClient takes the server address first, then the app key and secret, so AppKey
         ' supplies the address and key is the app key.
         client = New DefaultTopClient(AppKey, key, secret)
@@ -336,7 +336,7 @@ Partial Public Module Runing
         Dim url As String
         Dim token As String
         Dim html As String
-        GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.ady(305080415) & CStr(e.Length) & StringTable.ady(305080356), True, 0, e.Length)
+        GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.GetString(305080415) & CStr(e.Length) & StringTable.GetString(305080356), True, 0, e.Length)
         pid = e(UBound(e))
         ReDim Preserve e(UBound(e) - 1)
         matchedUrls = New List(Of String)
@@ -350,31 +350,31 @@ Partial Public Module Runing
             url = e(n)
             itemId = String.Empty
             Do
-                If url.Contains(StringTable.ady(305100909)) Then
+                If url.Contains(StringTable.GetString(305100909)) Then
                     html = GetHtml(url, Nothing, Nothing, Nothing, True)
-                    token = Regex.Match(html, StringTable.ady(305080371)).Groups(1).Value
-                    itemId = Regex.Match(url, StringTable.ady(305080487)).Groups(1).Value
+                    token = Regex.Match(html, StringTable.GetString(305080371)).Groups(1).Value
+                    itemId = Regex.Match(url, StringTable.GetString(305080487)).Groups(1).Value
                     Exit Do
-                ElseIf url.Contains(StringTable.ady(305080542)) Then
+                ElseIf url.Contains(StringTable.GetString(305080542)) Then
                     html = GetHtml(url, Nothing, Nothing, Nothing, True)
-                    token = Regex.Match(html, StringTable.ady(305080343)).Groups(1).Value
-                    itemId = Regex.Match(url, StringTable.ady(305080487)).Groups(1).Value
+                    token = Regex.Match(html, StringTable.GetString(305080343)).Groups(1).Value
+                    itemId = Regex.Match(url, StringTable.GetString(305080487)).Groups(1).Value
                     Exit Do
-                ElseIf url.Contains(StringTable.ady(305101016)) Then
+                ElseIf url.Contains(StringTable.GetString(305101016)) Then
                     ' There is no Exit Do here, so the rewritten url is classified again by the
                     ' branches above.
                     url = GetRealUrl(url)
-                    itemId = Regex.Match(url, StringTable.ady(305080487)).Groups(1).Value
+                    itemId = Regex.Match(url, StringTable.GetString(305080487)).Groups(1).Value
                 Else
                     ' A bare number becomes a page url. The second token pattern is tried when the
                     ' first finds nothing.
                     If IsNumeric(url) Then
                         itemId = url
-                        url = StringTable.ady(305095080) & url
+                        url = StringTable.GetString(305095080) & url
                         html = GetHtml(url, Nothing, Nothing, Nothing, True)
-                        token = Regex.Match(html, StringTable.ady(305080371)).Groups(1).Value
+                        token = Regex.Match(html, StringTable.GetString(305080371)).Groups(1).Value
                         If token.Length = 0 Then
-                            token = Regex.Match(html, StringTable.ady(305080343)).Groups(1).Value
+                            token = Regex.Match(html, StringTable.GetString(305080343)).Groups(1).Value
                         End If
                     End If
                     Exit Do
@@ -384,7 +384,7 @@ Partial Public Module Runing
             ' An item is matched only when a page token and an id were both found and
             ' FetchFirstMatch returned a url. Otherwise it lands in the unmatched lists.
             If token.Length > 0 AndAlso itemId.Length > 0 Then
-                url = FetchFirstMatch(StringTable.ady(305098116) & pid & StringTable.ady(305097777) & token, itemId)
+                url = FetchFirstMatch(StringTable.GetString(305098116) & pid & StringTable.GetString(305097777) & token, itemId)
                 If url.Length > 0 Then
                     ' The three matched lists grow together, so one index stays paired across
                     ' them.
@@ -399,7 +399,7 @@ Partial Public Module Runing
                 unmatchedUrls.Add(e(n))
                 unmatchedIds.Add(itemId)
             End If
-            GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.ady(305080795) & CStr(e.Length) & StringTable.ady(305080356), True, n, -1)
+            GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.GetString(305080795) & CStr(e.Length) & StringTable.GetString(305080356), True, n, -1)
         Next
 
         _logLines = matchedUrls
@@ -423,7 +423,7 @@ Partial Public Module Runing
         GetTaskManageGroup().ButtonShowUnmatched.Visible = True
         GetTaskManageGroup().ButtonShowUrls.Visible = True
         GetTaskManageGroup().ButtonShowIds.Visible = True
-        GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), False, StringTable.ady(305092415), False, -1, -1)
+        GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), False, StringTable.GetString(305092415), False, -1, -1)
     End Sub
 
     ''' <summary>
@@ -436,7 +436,7 @@ Partial Public Module Runing
         _failedUrls = Nothing
         _doneUrls = Nothing
         _ignoredUrls = Nothing
-        GetTaskManageGroup().TextBoxUrls.Text = StringTable.ady(305082150)
+        GetTaskManageGroup().TextBoxUrls.Text = StringTable.GetString(305082150)
         GetTaskManageGroup().TextBoxUrls.ForeColor = Color.DarkGray
         GetTaskManageGroup().TextBoxUrls.Visible = True
         GetTaskManageGroup().PanelResult.Visible = False
@@ -481,11 +481,11 @@ Partial Public Module Runing
 
         ' The second command reads D(1), so its message must contain the separator. Unknown
         ' commands are ignored.
-        Dim D() As String = Split(e, StringTable.ady(305094351))
+        Dim D() As String = Split(e, StringTable.GetString(305094351))
         Select Case D(0)
-            Case StringTable.ady(305080753)
+            Case StringTable.GetString(305080753)
                 Call ApplyPendingChanges()
-            Case StringTable.ady(305080711)
+            Case StringTable.GetString(305080711)
                 Call ShowInfoMessage(D(1))
         End Select
     End Sub

@@ -11,10 +11,10 @@ Partial Public Module Runing
                 ' example, 30 minutes gives 47 and 48 entries. "/" yields a Double, so zero
                 ' minutes gives Infinity, CInt throws, and the Catch reports it.
                 Dim slotCount As Integer = CInt(1440 / minutes - 1)
-                Dim slotTime As DateTime = DateTime.Parse(StringTable.ady(305080733))
+                Dim slotTime As DateTime = DateTime.Parse(StringTable.GetString(305080733))
                 GetTaskManageGroup().ItemsListBox.Items.Clear()
                 For index As Integer = 0 To slotCount
-                    GetTaskManageGroup().ItemsListBox.Items.Add(Format(slotTime, StringTable.ady(305088732)))
+                    GetTaskManageGroup().ItemsListBox.Items.Add(Format(slotTime, StringTable.GetString(305088732)))
                     slotTime = slotTime.AddMinutes(minutes)
                 Next
             ElseIf GetTaskManageGroup().ModeThirdRadio.Checked Then
@@ -22,16 +22,16 @@ Partial Public Module Runing
                 ' The same rule applies in hours: 6 hours gives 3, so four entries. A non-divisor
                 ' is rounded by CInt; for example, 5 hours gives CInt(3.8) = 4, so five entries.
                 Dim slotCount As Integer = CInt(24 / hours - 1)
-                Dim slotTime As DateTime = DateTime.Parse(StringTable.ady(305080733))
+                Dim slotTime As DateTime = DateTime.Parse(StringTable.GetString(305080733))
                 GetTaskManageGroup().ItemsListBox.Items.Clear()
                 For index As Integer = 0 To slotCount
-                    GetTaskManageGroup().ItemsListBox.Items.Add(Format(slotTime, StringTable.ady(305088732)))
+                    GetTaskManageGroup().ItemsListBox.Items.Add(Format(slotTime, StringTable.GetString(305088732)))
                     slotTime = slotTime.AddHours(hours)
                 Next
             ElseIf GetTaskManageGroup().ModeSecondRadio.Checked Then
                 ' This mode appends one entry and keeps what the list already holds, unlike the
                 ' interval modes, which clear it.
-                GetTaskManageGroup().ItemsListBox.Items.Add(Format(GetTaskManageGroup().StartDatePicker.Value, StringTable.ady(305088732)))
+                GetTaskManageGroup().ItemsListBox.Items.Add(Format(GetTaskManageGroup().StartDatePicker.Value, StringTable.GetString(305088732)))
             ElseIf GetTaskManageGroup().ModeFirstRadio.Checked Then
                 ' With nothing selected, a message is shown and the list is left as is.
                 If GetTaskManageGroup().ItemsListBox.SelectedIndices.Count > 0 Then
@@ -46,15 +46,15 @@ Partial Public Module Runing
                         ' time of day is added to it. Text that does not parse throws into the
                         ' Catch.
                         Dim itemTime As DateTime = DateTime.Parse(GetTaskManageGroup().ItemsListBox.Items(selected(j)).ToString())
-                        GetTaskManageGroup().ItemsListBox.Items(selected(j)) = Format(itemTime.Add(GetTaskManageGroup().StartDatePicker.Value.TimeOfDay), StringTable.ady(305088732))
+                        GetTaskManageGroup().ItemsListBox.Items(selected(j)) = Format(itemTime.Add(GetTaskManageGroup().StartDatePicker.Value.TimeOfDay), StringTable.GetString(305088732))
                     Next
                 Else
-                    MessageBox.Show(StringTable.ady(305080684))
+                    MessageBox.Show(StringTable.GetString(305080684))
                     Return
                 End If
             End If
         Catch ex As Exception
-            SendToForm(StringTable.ady(305101337) & ex.Message & StringTable.ady(305080693))
+            SendToForm(StringTable.GetString(305101337) & ex.Message & StringTable.GetString(305080693))
         End Try
     End Sub
 
@@ -68,7 +68,7 @@ Partial Public Module Runing
                 GetTaskListGrid().CurrentRow.Cells(1).Selected = True
             End If
             For row As Integer = 0 To GetTaskListGrid().Rows.Count - 1
-                GetTaskListGrid().Rows(row).Cells(StringTable.ady(305102063)).Value = _allRowsChecked
+                GetTaskListGrid().Rows(row).Cells(StringTable.GetString(305102063)).Value = _allRowsChecked
                 ' Every row's Tag must hold an AcquisitionTask. The cell and the task's execute
                 ' flag are set together so they stay in step.
                 CType(GetTaskListGrid().Rows(row).Tag, AcquisitionTask).SetExecute(_allRowsChecked)
@@ -81,7 +81,7 @@ Partial Public Module Runing
         If s.ColumnIndex = 0 AndAlso s.RowIndex >= 0 Then
             ' EditedFormattedValue is read because during the click the checkbox's new state is
             ' still a pending edit, and Value would still hold the state from before the click.
-            Dim isChecked As Boolean = CBool(GetTaskListGrid().Rows(s.RowIndex).Cells(StringTable.ady(305102063)).EditedFormattedValue)
+            Dim isChecked As Boolean = CBool(GetTaskListGrid().Rows(s.RowIndex).Cells(StringTable.GetString(305102063)).EditedFormattedValue)
             CType(GetTaskListGrid().Rows(s.RowIndex).Tag, AcquisitionTask).SetExecute(isChecked)
         End If
     End Sub
@@ -251,53 +251,53 @@ Partial Public Module Runing
         CachedCatalogA = New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))
         Dim catalogUrl As String = "http://brand.tmall.com/brandCatalog.htm"
         Dim catalogPage As String = GetHtml(catalogUrl, Nothing, Nothing, Nothing, True)
-        Dim html As String = Regex.Match(catalogPage, StringTable.ady(305081068)).Groups(0).Value
+        Dim html As String = Regex.Match(catalogPage, StringTable.GetString(305081068)).Groups(0).Value
         If Not html Is Nothing Then
-            Dim categoryMatches As MatchCollection = Regex.Matches(html, StringTable.ady(305081049))
+            Dim categoryMatches As MatchCollection = Regex.Matches(html, StringTable.GetString(305081049))
             For Each match As Match In categoryMatches
                 Dim areas As New Dictionary(Of String, Dictionary(Of String, String))
                 ' The category link has its query string cut off; area and brand links keep
                 ' theirs.
-                Dim categoryUrl As String = Regex.Match(match.Value, StringTable.ady(305081022)).Value.Replace("href=""", String.Empty).Replace("""", String.Empty).Split("?")(0)
+                Dim categoryUrl As String = Regex.Match(match.Value, StringTable.GetString(305081022)).Value.Replace("href=""", String.Empty).Replace("""", String.Empty).Split("?")(0)
                 Dim categoryPage As String = GetHtml(categoryUrl, Nothing, Nothing, Nothing, True)
-                Dim areaHtml As String = Regex.Match(categoryPage, StringTable.ady(305080986)).Groups(0).Value
+                Dim areaHtml As String = Regex.Match(categoryPage, StringTable.GetString(305080986)).Groups(0).Value
                 If Not areaHtml Is Nothing Then
                     Dim categoryEntry As New Dictionary(Of String, String)
                     ' The same key holds the page's own link at both levels: in areas it maps to a
                     ' one-entry dictionary with the category link, and in brands it maps directly
                     ' to the area link.
-                    categoryEntry.Add(StringTable.ady(305080927), categoryUrl)
-                    areas.Add(StringTable.ady(305080927), categoryEntry)
-                    Dim areaMatches As MatchCollection = Regex.Matches(areaHtml, StringTable.ady(305081049))
+                    categoryEntry.Add(StringTable.GetString(305080927), categoryUrl)
+                    areas.Add(StringTable.GetString(305080927), categoryEntry)
+                    Dim areaMatches As MatchCollection = Regex.Matches(areaHtml, StringTable.GetString(305081049))
                     For Each match1 As Match In areaMatches
                         Dim brands As New Dictionary(Of String, String)
-                        Dim areaUrl As String = Regex.Match(match1.Value, StringTable.ady(305081022)).Value.Replace("href=""", String.Empty).Replace("""", String.Empty)
+                        Dim areaUrl As String = Regex.Match(match1.Value, StringTable.GetString(305081022)).Value.Replace("href=""", String.Empty).Replace("""", String.Empty)
                         Dim areaPage As String = GetHtml(areaUrl, Nothing, Nothing, Nothing, True)
-                        Dim brandHtml As String = Regex.Match(areaPage, StringTable.ady(305080916)).Groups(0).Value
+                        Dim brandHtml As String = Regex.Match(areaPage, StringTable.GetString(305080916)).Groups(0).Value
                         If Not brandHtml Is Nothing Then
-                            Dim brandMatches As MatchCollection = Regex.Matches(brandHtml, StringTable.ady(305081049))
-                            brands.Add(StringTable.ady(305080927), areaUrl)
+                            Dim brandMatches As MatchCollection = Regex.Matches(brandHtml, StringTable.GetString(305081049))
+                            brands.Add(StringTable.GetString(305080927), areaUrl)
                             For Each match2 As Match In brandMatches
-                                Dim brandName As String = Regex.Match(match2.Value, StringTable.ady(305080858)).Value.Replace(StringTable.ady(305098669), String.Empty).Replace(StringTable.ady(305098682), String.Empty)
-                                brands.Add(brandName, Regex.Match(match2.Value, StringTable.ady(305081022)).Value.Replace("href=""", String.Empty).Replace("""", String.Empty))
+                                Dim brandName As String = Regex.Match(match2.Value, StringTable.GetString(305080858)).Value.Replace(StringTable.GetString(305098669), String.Empty).Replace(StringTable.GetString(305098682), String.Empty)
+                                brands.Add(brandName, Regex.Match(match2.Value, StringTable.GetString(305081022)).Value.Replace("href=""", String.Empty).Replace("""", String.Empty))
                                 ' BeginInvoke does not wait for the form, so progress text is
                                 ' posted without holding up the requests. The closing calls use
                                 ' Invoke and wait.
-                                GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.ady(305081319) & brandName, False, -1, -1)
+                                GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.GetString(305081319) & brandName, False, -1, -1)
                             Next
-                            Dim areaName As String = Regex.Match(match1.Value, StringTable.ady(305080858)).Value.Replace(StringTable.ady(305098669), String.Empty).Replace(StringTable.ady(305098682), String.Empty)
+                            Dim areaName As String = Regex.Match(match1.Value, StringTable.GetString(305080858)).Value.Replace(StringTable.GetString(305098669), String.Empty).Replace(StringTable.GetString(305098682), String.Empty)
                             ' Only area names are checked for duplicates. A repeated brand name
                             ' within an area, or a repeated category name, makes Add throw, and
                             ' nothing in this method catches it.
                             If Not areas.ContainsKey(areaName) Then
                                 areas.Add(areaName, brands)
                             End If
-                            GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.ady(305081319) & areaName, False, -1, -1)
+                            GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.GetString(305081319) & areaName, False, -1, -1)
                         End If
                     Next
-                    Dim categoryName As String = Regex.Match(match.Value, StringTable.ady(305080858)).Value.Replace(StringTable.ady(305098669), String.Empty).Replace(StringTable.ady(305098682), String.Empty)
+                    Dim categoryName As String = Regex.Match(match.Value, StringTable.GetString(305080858)).Value.Replace(StringTable.GetString(305098669), String.Empty).Replace(StringTable.GetString(305098682), String.Empty)
                     CachedCatalogA.Add(categoryName, areas)
-                    GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.ady(305081319) & categoryName, False, -1, -1)
+                    GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.GetString(305081319) & categoryName, False, -1, -1)
                 End If
             Next
         End If
@@ -321,16 +321,16 @@ Partial Public Module Runing
             CachedCatalog = New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String))))
             Dim homeUrl As String = "http://brands.taobao.com/"
             Dim homePage As String = GetHtml(homeUrl, Nothing, Nothing, Nothing, True)
-            Dim html As String = Regex.Match(homePage, StringTable.ady(305081261)).Groups(0).Value
+            Dim html As String = Regex.Match(homePage, StringTable.GetString(305081261)).Groups(0).Value
             If Not html Is Nothing Then
-                Dim linkMatches As MatchCollection = Regex.Matches(html, StringTable.ady(305081236))
+                Dim linkMatches As MatchCollection = Regex.Matches(html, StringTable.GetString(305081236))
                 ' Links and names are paired by position, so nameMatches needs at least as many
                 ' matches as linkMatches.
-                Dim nameMatches As MatchCollection = Regex.Matches(html, StringTable.ady(305081212))
+                Dim nameMatches As MatchCollection = Regex.Matches(html, StringTable.GetString(305081212))
                 Dim index As Integer = 0
                 For Each link As Match In linkMatches
                     Dim categoryName As String = nameMatches(index).Groups(1).Value
-                    GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.ady(305081319) & categoryName, False, -1, -1)
+                    GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.GetString(305081319) & categoryName, False, -1, -1)
                     Dim groups As New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))
                     Dim categoryUrl As String = link.Groups(1).Value
                     ' Pages are decoded with the system's ANSI code page.
@@ -339,11 +339,11 @@ Partial Public Module Runing
                     Dim map As New Dictionary(Of String, String)
                     ' Every link used here must contain "?". The part after the first "?" is appended
                     ' to both fixed strings, and a link without one throws.
-                    map.Add("下载分类地址", StringTable.ady(305081140) & categoryUrl.Split("?")(1))
-                    map.Add(StringTable.ady(305124579), StringTable.ady(305124600) & categoryUrl.Split("?")(1))
+                    map.Add("下载分类地址", StringTable.GetString(305081140) & categoryUrl.Split("?")(1))
+                    map.Add(StringTable.GetString(305124579), StringTable.GetString(305124600) & categoryUrl.Split("?")(1))
                     Dim allEntries As New Dictionary(Of String, Dictionary(Of String, String))
-                    allEntries.Add(StringTable.ady(305124518), map)
-                    groups.Add(StringTable.ady(305124518), allEntries)
+                    allEntries.Add(StringTable.GetString(305124518), map)
+                    groups.Add(StringTable.GetString(305124518), allEntries)
                     If brandsList.Count > 0 Then
                         For Each c As Xml.XmlNode In brandsList
                             Dim entries As New Dictionary(Of String, Dictionary(Of String, String))
@@ -358,14 +358,14 @@ Partial Public Module Runing
                                     ' A new dictionary is made because the previous one is already
                                     ' stored under the category-wide entry.
                                     map = New Dictionary(Of String, String)
-                                    map.Add("下载分类地址", StringTable.ady(305081140) & titleNode.ChildNodes(0).Attributes("href").Value.Split("?")(1))
-                                    map.Add(StringTable.ady(305124579), StringTable.ady(305124600) & titleNode.ChildNodes(0).Attributes("href").Value.Split("?")(1))
-                                    entries.Add(StringTable.ady(305124518), map)
+                                    map.Add("下载分类地址", StringTable.GetString(305081140) & titleNode.ChildNodes(0).Attributes("href").Value.Split("?")(1))
+                                    map.Add(StringTable.GetString(305124579), StringTable.GetString(305124600) & titleNode.ChildNodes(0).Attributes("href").Value.Split("?")(1))
+                                    entries.Add(StringTable.GetString(305124518), map)
                                 End If
                                 For Each node As Xml.XmlNode In listNode.ChildNodes
                                     Dim entry As New Dictionary(Of String, String)
-                                    entry.Add("下载分类地址", StringTable.ady(305081140) & node.Attributes("href").Value.Split("?")(1))
-                                    entry.Add(StringTable.ady(305124579), StringTable.ady(305124600) & node.Attributes("href").Value.Split("?")(1))
+                                    entry.Add("下载分类地址", StringTable.GetString(305081140) & node.Attributes("href").Value.Split("?")(1))
+                                    entry.Add(StringTable.GetString(305124579), StringTable.GetString(305124600) & node.Attributes("href").Value.Split("?")(1))
                                     ' Entries are keyed by link text, so a repeated text within one
                                     ' group throws.
                                     entries.Add(node.InnerText, entry)
@@ -381,12 +381,12 @@ Partial Public Module Runing
                     Else
                         ' Pages without mainnav divs fall back to one list, where each item becomes a
                         ' group holding one entry of the same name.
-                        Dim filterNode As Xml.XmlNode = xml.SelectSingleNode(StringTable.ady(305124528))
+                        Dim filterNode As Xml.XmlNode = xml.SelectSingleNode(StringTable.GetString(305124528))
                         For Each li As Xml.XmlNode In filterNode.ChildNodes
                             Dim entries As New Dictionary(Of String, Dictionary(Of String, String))
                             Dim entry As New Dictionary(Of String, String)
-                            entry.Add("下载分类地址", StringTable.ady(305081140) & li.ChildNodes(0).Attributes("href").Value.Split("?")(1))
-                            entry.Add(StringTable.ady(305124579), StringTable.ady(305124600) & li.ChildNodes(0).Attributes("href").Value.Split("?")(1))
+                            entry.Add("下载分类地址", StringTable.GetString(305081140) & li.ChildNodes(0).Attributes("href").Value.Split("?")(1))
+                            entry.Add(StringTable.GetString(305124579), StringTable.GetString(305124600) & li.ChildNodes(0).Attributes("href").Value.Split("?")(1))
                             entries.Add(li.InnerText, entry)
                             If entries.Count > 0 Then
                                 groups.Add(li.InnerText, entries)

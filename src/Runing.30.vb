@@ -128,7 +128,7 @@ Partial Public Module Runing
                         Dim p2_li_meta As MatchCollection = Regex.Matches(flaginfo_li(t).Value, "<a.*?data-value=""(.*?)"".*?>(.*?)</a>")
                         For Each p2_li As Match In p2_li_meta
                             Dim dic_p3 As New Dictionary(Of String, String)
-                            Dim p2_href As String = flaginfo & StringLookup.ady(305124608) & Regex.Match(p2_li.Value, "href=""(.*?)""").Groups(1).Value
+                            Dim p2_href As String = flaginfo & StringTable.GetString(305124608) & Regex.Match(p2_li.Value, "href=""(.*?)""").Groups(1).Value
                             ' Order matters. "&amp;" is removed outright, not turned into "&". The
                             ' fragment and everything from "sort=" on are cut, and only then is one
                             ' trailing "&" dropped. Example: "list?cat=50&sort=d#x" becomes
@@ -137,11 +137,11 @@ Partial Public Module Runing
                             p2_href = Regex.Replace(p2_href, "#.*$", String.Empty)
                             p2_href = Regex.Replace(p2_href, "sort=.*$", String.Empty)
                             p2_href = Regex.Replace(p2_href, "&$", String.Empty)
-                            Dim p1 As String = Regex.Match(p2_li.Value, StringLookup.ady(305125005)).Groups(1).Value
+                            Dim p1 As String = Regex.Match(p2_li.Value, StringTable.GetString(305125005)).Groups(1).Value
                             ' Each leaf holds two entries, "链接" and "id", so the fourth list offers
                             ' those two keys and the text box shows the chosen URL.
                             dic_p3.Add("链接", p2_href & "&bcoffset=0&")
-                            dic_p3.Add("id", p2_href & StringLookup.ady(305124989))
+                            dic_p3.Add("id", p2_href & StringTable.GetString(305124989))
                             ' Dictionary.Add throws ArgumentException on a repeated name, so a
                             ' duplicate category on the page ends the whole load.
                             dic_p2.Add(p1, dic_p3)
@@ -154,19 +154,19 @@ Partial Public Module Runing
                     For Each p1_flaginfo_reg As Match In p1_flaginfo_regex
                         Dim dic_p2 As New Dictionary(Of String, Dictionary(Of String, String))
                         Dim p3_tt As Match = Regex.Match(p1_flaginfo_reg.Value, "<a.*?href=""(.*?)"".*?>(.*?)</a>")
-                        Dim p1 As String = Regex.Match(p3_tt.Value, StringLookup.ady(305125005)).Groups(1).Value
+                        Dim p1 As String = Regex.Match(p3_tt.Value, StringTable.GetString(305125005)).Groups(1).Value
                         Dim dic_p3 As New Dictionary(Of String, String)
                         Dim p2_uttltxt As String = Regex.Match(p1_flaginfo_reg.Value, "<ul.*?>.*?</ul>").Value
                         ' When the heading name is not found, the alternate pattern names it and no
                         ' entry for the heading link itself is added.
                         If p1.Length = 0 Then
-                            p1 = Regex.Match(p3_tt.Value, StringLookup.ady(305125341)).Groups(1).Value.Trim()
+                            p1 = Regex.Match(p3_tt.Value, StringTable.GetString(305125341)).Groups(1).Value.Trim()
                         Else
                             Dim p1_href As String = Regex.Match(p2_uttltxt, "<a.*?href="".*?"".*?>(.*?)</a>").Value
                             Dim p3_request_cc As String = flaginfo & Regex.Match(p2_uttltxt, "href=""(.*?)""").Groups(1).Value
-                            Dim p3 As String = Regex.Match(p1_href, StringLookup.ady(305125005)).Groups(1).Value
+                            Dim p3 As String = Regex.Match(p1_href, StringTable.GetString(305125005)).Groups(1).Value
                             dic_p3.Add("链接", p3_request_cc & "&bcoffset=0&")
-                            dic_p3.Add("id", p3_request_cc & StringLookup.ady(305124989))
+                            dic_p3.Add("id", p3_request_cc & StringTable.GetString(305124989))
                             dic_p2.Add(p3, dic_p3)
                         End If
                         GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, "正在分析：" & p1, False, -1, -1})
@@ -178,9 +178,9 @@ Partial Public Module Runing
                             p4_tt = Regex.Replace(p4_tt, "#.*$", String.Empty)
                             p4_tt = Regex.Replace(p4_tt, "sort=.*$", String.Empty)
                             p4_tt = Regex.Replace(p4_tt, "&$", String.Empty)
-                            Dim p4 As String = Regex.Match(p1_uttlreg.Value, StringLookup.ady(305125005)).Groups(1).Value
+                            Dim p4 As String = Regex.Match(p1_uttlreg.Value, StringTable.GetString(305125005)).Groups(1).Value
                             dic_p4.Add("链接", p4_tt & "&bcoffset=0&")
-                            dic_p4.Add("id", p4_tt & StringLookup.ady(305124989))
+                            dic_p4.Add("id", p4_tt & StringTable.GetString(305124989))
                             dic_p2.Add(p4, dic_p4)
                             GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, "正在分析：" & p4, False, -1, -1})
                         Next

@@ -410,36 +410,36 @@ Partial Public Module Runing
             With PrimaryFields
                 ' Dictionary.Add throws if two lookups return the same key, so every key here must
                 ' differ.
-                .Add(StringLookup.ady(305087454), New CatalogEntry(StringLookup.ady(305087454), StringLookup.ady(305089285), ValueKind.Text, Me, False))
-                .Add(StringLookup.ady(305087443), New CatalogEntry(StringLookup.ady(305087443), StringLookup.ady(305089300), ValueKind.Text, Me, False))
-                .Add(StringLookup.ady(305086982), New CatalogEntry(StringLookup.ady(305086982), StringLookup.ady(305100001), ValueKind.Text, Me, False))
-                .Add(StringLookup.ady(305087397), New CatalogEntry(StringLookup.ady(305087397), StringLookup.ady(305100018), ValueKind.Text, Me, False))
-                .Add(StringLookup.ady(305087019), New CatalogEntry(StringLookup.ady(305087019), StringLookup.ady(305099997), ValueKind.Text, Me, False))
-                .Add(StringLookup.ady(305087034), New CatalogEntry(StringLookup.ady(305087034), StringLookup.ady(305099942), ValueKind.Text, Me, False))
-                .Add(StringLookup.ady(305087416), New CatalogEntry(StringLookup.ady(305087416), StringLookup.ady(305099913), ValueKind.Text, Me, False))
-                .Add(StringLookup.ady(305087487), New CatalogEntry(StringLookup.ady(305087487), StringLookup.ady(305099920), ValueKind.Text, Me, False))
-                .Add(StringLookup.ady(305087002), New CatalogEntry(StringLookup.ady(305087002), StringLookup.ady(305099899), ValueKind.Text, Me, False))
-                .Add(StringLookup.ady(305087390), New CatalogEntry(StringLookup.ady(305087390), StringLookup.ady(305099852), ValueKind.Text, Me, False))
-                .Add(StringLookup.ady(305087470), New CatalogEntry(StringLookup.ady(305087470), StringLookup.ady(305099869), ValueKind.Text, Me, False))
-                .Add(StringLookup.ady(305087368), New CatalogEntry(StringLookup.ady(305087368), StringLookup.ady(305099822), ValueKind.Text, Me, False))
-                .Add(StringLookup.ady(305087306), New CatalogEntry(StringLookup.ady(305087306), StringLookup.ady(305099837), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087454), New CatalogEntry(StringTable.GetString(305087454), StringTable.GetString(305089285), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087443), New CatalogEntry(StringTable.GetString(305087443), StringTable.GetString(305089300), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305086982), New CatalogEntry(StringTable.GetString(305086982), StringTable.GetString(305100001), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087397), New CatalogEntry(StringTable.GetString(305087397), StringTable.GetString(305100018), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087019), New CatalogEntry(StringTable.GetString(305087019), StringTable.GetString(305099997), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087034), New CatalogEntry(StringTable.GetString(305087034), StringTable.GetString(305099942), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087416), New CatalogEntry(StringTable.GetString(305087416), StringTable.GetString(305099913), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087487), New CatalogEntry(StringTable.GetString(305087487), StringTable.GetString(305099920), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087002), New CatalogEntry(StringTable.GetString(305087002), StringTable.GetString(305099899), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087390), New CatalogEntry(StringTable.GetString(305087390), StringTable.GetString(305099852), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087470), New CatalogEntry(StringTable.GetString(305087470), StringTable.GetString(305099869), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087368), New CatalogEntry(StringTable.GetString(305087368), StringTable.GetString(305099822), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087306), New CatalogEntry(StringTable.GetString(305087306), StringTable.GetString(305099837), ValueKind.Text, Me, False))
                 ' IsUnique can only be set after the entry is added; Item throws for a key that is
                 ' not present.
-                .Item(StringLookup.ady(305087306)).IsUnique = True
-                .Add(StringLookup.ady(305087334), New CatalogEntry(StringLookup.ady(305087334), StringLookup.ady(305099790), ValueKind.Text, Me, False))
-                .Add(StringLookup.ady(305087381), New CatalogEntry(StringLookup.ady(305087381), StringLookup.ady(305099803), ValueKind.Text, Me, False))
-                .Add(StringLookup.ady(305089689), New CatalogEntry(StringLookup.ady(305089689), StringLookup.ady(305100264), ValueKind.Text, Me, False))
-                .Add(StringLookup.ady(305089641), New CatalogEntry(StringLookup.ady(305089641), StringLookup.ady(305100281), ValueKind.Text, Me, False))
-                .Add(StringLookup.ady(305089658), New CatalogEntry(StringLookup.ady(305089658), StringLookup.ady(305100234), ValueKind.Text, Me, False))
+                .Item(StringTable.GetString(305087306)).IsUnique = True
+                .Add(StringTable.GetString(305087334), New CatalogEntry(StringTable.GetString(305087334), StringTable.GetString(305099790), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087381), New CatalogEntry(StringTable.GetString(305087381), StringTable.GetString(305099803), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305089689), New CatalogEntry(StringTable.GetString(305089689), StringTable.GetString(305100264), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305089641), New CatalogEntry(StringTable.GetString(305089641), StringTable.GetString(305100281), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305089658), New CatalogEntry(StringTable.GetString(305089658), StringTable.GetString(305100234), ValueKind.Text, Me, False))
             End With
             SecondaryFields = New Dictionary(Of String, CatalogEntry)
             With SecondaryFields
-                .Add(StringLookup.ady(305089151), New CatalogEntry(StringLookup.ady(305089151), StringLookup.ady(305100207), ValueKind.Text, Me, False))
-                .Add(StringLookup.ady(305089103), New CatalogEntry(StringLookup.ady(305089103), StringLookup.ady(305100222), ValueKind.Text, Me, False))
-                .Add(StringLookup.ady(305089117), New CatalogEntry(StringLookup.ady(305089117), StringLookup.ady(305100169), ValueKind.Text, Me, False))
-                .Add(StringLookup.ady(305089059), New CatalogEntry(StringLookup.ady(305089059), StringLookup.ady(305100176), ValueKind.Text, Me, False))
-                .Add(StringLookup.ady(305089039), New CatalogEntry(StringLookup.ady(305089039), StringLookup.ady(305100129), ValueKind.Text, Me, False))
-                .Add(StringLookup.ady(305089052), New CatalogEntry(StringLookup.ady(305089052), StringLookup.ady(305100146), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305089151), New CatalogEntry(StringTable.GetString(305089151), StringTable.GetString(305100207), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305089103), New CatalogEntry(StringTable.GetString(305089103), StringTable.GetString(305100222), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305089117), New CatalogEntry(StringTable.GetString(305089117), StringTable.GetString(305100169), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305089059), New CatalogEntry(StringTable.GetString(305089059), StringTable.GetString(305100176), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305089039), New CatalogEntry(StringTable.GetString(305089039), StringTable.GetString(305100129), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305089052), New CatalogEntry(StringTable.GetString(305089052), StringTable.GetString(305100146), ValueKind.Text, Me, False))
             End With
         End Sub
 
@@ -505,34 +505,34 @@ Partial Public Module Runing
                 Dim record As AcquisitionResult.Record = Owner.GetCurrentRecord()
                 If record Is Nothing Then Return Name
                 Select Case Name
-                    Case StringLookup.ady(305087454) : Return record.GetNick()
-                    Case StringLookup.ady(305087443) : Return record.GetSendDate()
-                    Case StringLookup.ady(305086982) : Return record.GetTitle()
-                    Case StringLookup.ady(305087397) : Return record.GetPicUrl()
-                    Case StringLookup.ady(305087019) : Return record.GetPicAddress()
-                    Case StringLookup.ady(305087034) : Return record.GetLitPicAddress()
-                    Case StringLookup.ady(305087416) : Return record.GetPicFtpUrl()
-                    Case StringLookup.ady(305087487) : Return record.GetLink()
-                    Case StringLookup.ady(305087002) : Return CStr(record.GetPrice())
-                    Case StringLookup.ady(305087390) : Return record.GetId()
-                    Case StringLookup.ady(305087470) : Return record.GetSynopsis()
-                    Case StringLookup.ady(305087368) : Return record.GetTag()
-                    Case StringLookup.ady(305087306) : Return CStr(If(record.Rates Is Nothing, 0, record.Rates.Count))
-                    Case StringLookup.ady(305087334) : Return record.GetShopNick()
-                    Case StringLookup.ady(305087381) : Return record.GetShopLink()
-                    Case StringLookup.ady(305089689) : Return record.GetShopTitle()
-                    Case StringLookup.ady(305089641) : Return record.GetShopDesc()
-                    Case StringLookup.ady(305089658) : Return record.GetShopPicPath()
+                    Case StringTable.GetString(305087454) : Return record.GetNick()
+                    Case StringTable.GetString(305087443) : Return record.GetSendDate()
+                    Case StringTable.GetString(305086982) : Return record.GetTitle()
+                    Case StringTable.GetString(305087397) : Return record.GetPicUrl()
+                    Case StringTable.GetString(305087019) : Return record.GetPicAddress()
+                    Case StringTable.GetString(305087034) : Return record.GetLitPicAddress()
+                    Case StringTable.GetString(305087416) : Return record.GetPicFtpUrl()
+                    Case StringTable.GetString(305087487) : Return record.GetLink()
+                    Case StringTable.GetString(305087002) : Return CStr(record.GetPrice())
+                    Case StringTable.GetString(305087390) : Return record.GetId()
+                    Case StringTable.GetString(305087470) : Return record.GetSynopsis()
+                    Case StringTable.GetString(305087368) : Return record.GetTag()
+                    Case StringTable.GetString(305087306) : Return CStr(If(record.Rates Is Nothing, 0, record.Rates.Count))
+                    Case StringTable.GetString(305087334) : Return record.GetShopNick()
+                    Case StringTable.GetString(305087381) : Return record.GetShopLink()
+                    Case StringTable.GetString(305089689) : Return record.GetShopTitle()
+                    Case StringTable.GetString(305089641) : Return record.GetShopDesc()
+                    Case StringTable.GetString(305089658) : Return record.GetShopPicPath()
                 End Select
                 Dim rate As AcquisitionResult.Rate = Owner.GetCurrentRate()
                 If rate Is Nothing Then Return String.Empty
                 Select Case Name
-                    Case StringLookup.ady(305089151) : Return rate.Nick
-                    Case StringLookup.ady(305089103) : Return rate.Score
-                    Case StringLookup.ady(305089117) : Return rate.Content
-                    Case StringLookup.ady(305089059) : Return rate.Date
-                    Case StringLookup.ady(305089039) : Return rate.Reply
-                    Case StringLookup.ady(305089052) : Return rate.ReplyDate
+                    Case StringTable.GetString(305089151) : Return rate.Nick
+                    Case StringTable.GetString(305089103) : Return rate.Score
+                    Case StringTable.GetString(305089117) : Return rate.Content
+                    Case StringTable.GetString(305089059) : Return rate.Date
+                    Case StringTable.GetString(305089039) : Return rate.Reply
+                    Case StringTable.GetString(305089052) : Return rate.ReplyDate
                 End Select
                 Return String.Empty
             End Function
@@ -639,8 +639,8 @@ Partial Public Module Runing
                 CloseTags = New List(Of String)
                 Children = New Dictionary(Of String, CatalogEntry2)
                 Name = entryName
-                OpenTags.Add(StringLookup.ady(305089533) & openTag & StringLookup.ady(305089533))
-                CloseTags.Add(StringLookup.ady(305089244) & closeTag & StringLookup.ady(305089244))
+                OpenTags.Add(StringTable.GetString(305089533) & openTag & StringTable.GetString(305089533))
+                CloseTags.Add(StringTable.GetString(305089244) & closeTag & StringTable.GetString(305089244))
                 Url = address
                 Template = catalog
             End Sub
@@ -667,8 +667,8 @@ Partial Public Module Runing
             ''' Adds a column and its value, wrapped the way the constructor wraps them.
             ''' </summary>
             Public Sub AddTag(ByVal tag As String, ByVal value As String)
-                OpenTags.Add(StringLookup.ady(305089533) & tag & StringLookup.ady(305089533))
-                CloseTags.Add(StringLookup.ady(305089244) & value & StringLookup.ady(305089244))
+                OpenTags.Add(StringTable.GetString(305089533) & tag & StringTable.GetString(305089533))
+                CloseTags.Add(StringTable.GetString(305089244) & value & StringTable.GetString(305089244))
             End Sub
 
             ''' <summary>
@@ -707,7 +707,7 @@ Partial Public Module Runing
                 For Each value As String In CloseTags
                     values.Add(If(forDisplay, value, ResolveValue(value)))
                 Next
-                Dim table As String = StringLookup.ady(305089533) & Url & StringLookup.ady(305089533)
+                Dim table As String = StringTable.GetString(305089533) & Url & StringTable.GetString(305089533)
                 If Kind = EntryKind.Value OrElse Kind = EntryKind.Attribute Then
                     Dim conditions As New List(Of String)
                     For i As Integer = 0 To OpenTags.Count - 1
@@ -740,28 +740,28 @@ Partial Public Module Runing
             ''' is kept as written.
             ''' </summary>
             Private Function ResolveValue(ByVal value As String) As String
-                Dim quote As String = StringLookup.ady(305089244)
+                Dim quote As String = StringTable.GetString(305089244)
                 Dim reference As String = value
                 If reference.Length >= 2 * quote.Length AndAlso reference.StartsWith(quote) AndAlso reference.EndsWith(quote) Then reference = reference.Substring(quote.Length, reference.Length - 2 * quote.Length)
-                Dim separator As String = StringLookup.ady(305094370)
+                Dim separator As String = StringTable.GetString(305094370)
                 Dim at As Integer = reference.IndexOf(separator)
                 If at <= 0 Then Return value
                 Dim category As String = reference.Substring(0, at)
                 Dim name As String = reference.Substring(at + separator.Length)
                 Dim result As String = Nothing
                 Select Case category
-                    Case StringLookup.ady(305089435)
+                    Case StringTable.GetString(305089435)
                         If Template.PrimaryFields.ContainsKey(name) Then result = Template.PrimaryFields(name).GetValue()
-                    Case StringLookup.ady(305089381)
+                    Case StringTable.GetString(305089381)
                         If Template.ExtraFields.ContainsKey(name) Then result = Template.ExtraFields(name).GetExtraValue()
-                    Case StringLookup.ady(305087306)
+                    Case StringTable.GetString(305087306)
                         If Template.SecondaryFields.ContainsKey(name) Then result = Template.SecondaryFields(name).GetValue()
                     Case Else
                         Dim source As CatalogEntry2 = FindEntry(Template.Nodes, category)
                         If source IsNot Nothing AndAlso source._table IsNot Nothing AndAlso source._table.Rows.Count > 0 AndAlso source._table.Columns.Contains(name) Then result = Convert.ToString(source._table.Rows(0)(name))
                 End Select
                 If result Is Nothing Then Return value
-                Return quote & result.Replace(StringLookup.ady(305093644), StringLookup.ady(305088009)).Replace(quote, StringLookup.ady(305089236)) & quote
+                Return quote & result.Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(quote, StringTable.GetString(305089236)) & quote
             End Function
         End Class
 

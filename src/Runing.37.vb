@@ -17,79 +17,79 @@ Partial Public Module Runing
         ''' </summary>
         Private Sub SaveConfigXml()
             Dim xmlDoc As New XmlDocument
-            Dim xmlDec As XmlDeclaration = xmlDoc.CreateXmlDeclaration(StringTable.ady(305089629), String.Empty, String.Empty)
-            xmlDec.Encoding = StringTable.ady(305089619)
+            Dim xmlDec As XmlDeclaration = xmlDoc.CreateXmlDeclaration(StringTable.GetString(305089629), String.Empty, String.Empty)
+            xmlDec.Encoding = StringTable.GetString(305089619)
 
-            Dim xndRoot As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.ady(305090232), String.Empty)
+            Dim xndRoot As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.GetString(305090232), String.Empty)
 
             Dim xnl As XmlElement
 
-            xnl = xmlDoc.CreateElement(StringTable.ady(305090166))
+            xnl = xmlDoc.CreateElement(StringTable.GetString(305090166))
             xnl.InnerText = GetCaption()
             xndRoot.AppendChild(xnl)
 
-            xnl = xmlDoc.CreateElement(StringTable.ady(305087074))
+            xnl = xmlDoc.CreateElement(StringTable.GetString(305087074))
             xnl.InnerText = GetWebsite()
             xndRoot.AppendChild(xnl)
 
-            xnl = xmlDoc.CreateElement(StringTable.ady(305087121))
+            xnl = xmlDoc.CreateElement(StringTable.GetString(305087121))
             xnl.InnerText = GetCaseName()
             xndRoot.AppendChild(xnl)
 
-            xnl = xmlDoc.CreateElement(StringTable.ady(305090120))
+            xnl = xmlDoc.CreateElement(StringTable.GetString(305090120))
             xnl.InnerText = GetUrl()
             xndRoot.AppendChild(xnl)
 
-            xnl = xmlDoc.CreateElement(StringTable.ady(305090142))
+            xnl = xmlDoc.CreateElement(StringTable.GetString(305090142))
             xnl.InnerText = GetKeyword()
             xndRoot.AppendChild(xnl)
 
-            xnl = xmlDoc.CreateElement(StringTable.ady(305090552))
+            xnl = xmlDoc.CreateElement(StringTable.GetString(305090552))
             xnl.InnerText = GetPicLocation()
             xndRoot.AppendChild(xnl)
 
-            xnl = xmlDoc.CreateElement(StringTable.ady(305090128))
+            xnl = xmlDoc.CreateElement(StringTable.GetString(305090128))
             xnl.InnerText = GetDataLocation()
             xndRoot.AppendChild(xnl)
 
             ' This element is written only when the rules are not Nothing, so anything that reads
             ' the file must handle it being absent.
             If (Not GetHUpRules() Is Nothing) Then
-                xnl = xmlDoc.CreateElement(StringTable.ady(305090535))
+                xnl = xmlDoc.CreateElement(StringTable.GetString(305090535))
                 xnl.InnerText = GetHUpRules()
                 xndRoot.AppendChild(xnl)
             End If
 
-            xnl = xmlDoc.CreateElement(StringTable.ady(305090063))
+            xnl = xmlDoc.CreateElement(StringTable.GetString(305090063))
             ' CInt of a Boolean gives -1 for True and 0 for False, so flags are stored as "-1" or
             ' "0", not "1".
             xnl.InnerText = CStr(CInt(GetOnlyShopping()))
             xndRoot.AppendChild(xnl)
 
-            xnl = xmlDoc.CreateElement(StringTable.ady(305090076))
+            xnl = xmlDoc.CreateElement(StringTable.GetString(305090076))
             xnl.InnerText = CStr(CInt(GetOnlyInfomation()))
             xndRoot.AppendChild(xnl)
 
-            xnl = xmlDoc.CreateElement(StringTable.ady(305090109))
+            xnl = xmlDoc.CreateElement(StringTable.GetString(305090109))
             xnl.InnerText = CStr(CInt(GetExecute()))
             xndRoot.AppendChild(xnl)
 
-            Dim xndPage As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.ady(305090178), String.Empty)
-            xnl = xmlDoc.CreateElement(StringTable.ady(305090199))
+            Dim xndPage As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.GetString(305090178), String.Empty)
+            xnl = xmlDoc.CreateElement(StringTable.GetString(305090199))
             ' IIf evaluates both branches and returns Object. Zero or negative bounds are saved as
             ' 0, so X = -3 is written as "0".
             xnl.InnerText = IIf(GetPage().X > 0, GetPage().X, 0)
             xndPage.AppendChild(xnl)
-            xnl = xmlDoc.CreateElement(StringTable.ady(305090159))
+            xnl = xmlDoc.CreateElement(StringTable.GetString(305090159))
             xnl.InnerText = IIf(GetPage().Y > 0, GetPage().Y, 0)
             xndPage.AppendChild(xnl)
             xndRoot.AppendChild(xndPage)
 
-            Dim xndPriceRange As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.ady(305090151), String.Empty)
-            xnl = xmlDoc.CreateElement(StringTable.ady(305090199))
+            Dim xndPriceRange As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.GetString(305090151), String.Empty)
+            xnl = xmlDoc.CreateElement(StringTable.GetString(305090199))
             xnl.InnerText = IIf(GetPriceRange().X > 0, GetPriceRange().X, 0)
             xndPriceRange.AppendChild(xnl)
-            xnl = xmlDoc.CreateElement(StringTable.ady(305090159))
+            xnl = xmlDoc.CreateElement(StringTable.GetString(305090159))
             xnl.InnerText = IIf(GetPriceRange().Y > 0, GetPriceRange().Y, 0)
             xndPriceRange.AppendChild(xnl)
 
@@ -98,7 +98,7 @@ Partial Public Module Runing
             ' The section is skipped when the dictionary is Nothing. An empty dictionary still
             ' writes an empty parent element.
             If (Not ApiAcquisition Is Nothing) Then
-                Dim xndApiID As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.ady(305090519), String.Empty)
+                Dim xndApiID As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.GetString(305090519), String.Empty)
                 For Each ele In ApiAcquisition
                     xnl = xmlDoc.CreateElement(ele.Key)
                     xnl.InnerText = ele.Value
@@ -108,11 +108,11 @@ Partial Public Module Runing
             End If
 
             If (Not PidAcquisition Is Nothing) Then
-                Dim xndApiPID As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.ady(305090466), String.Empty)
+                Dim xndApiPID As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.GetString(305090466), String.Empty)
                 For Each ele In PidAcquisition
                     ' Because of the Replace, reading the file back gives the replaced names
                     ' unless the same substitution is reversed.
-                    xnl = xmlDoc.CreateElement(ele.Key.Replace(StringTable.ady(305090434), StringTable.ady(305090445)))
+                    xnl = xmlDoc.CreateElement(ele.Key.Replace(StringTable.GetString(305090434), StringTable.GetString(305090445)))
                     xnl.InnerText = ele.Value
                     xndApiPID.AppendChild(xnl)
                 Next
@@ -120,7 +120,7 @@ Partial Public Module Runing
             End If
 
             If (Not ApiShopAcquisition Is Nothing) Then
-                Dim xndApiApiShop As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.ady(305090458), String.Empty)
+                Dim xndApiApiShop As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.GetString(305090458), String.Empty)
                 For Each ele In ApiShopAcquisition
                     xnl = xmlDoc.CreateElement(ele.Key)
                     xnl.InnerText = ele.Value
@@ -130,31 +130,31 @@ Partial Public Module Runing
             End If
 
             '定时
-            Dim xndTimer As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.ady(305087092), String.Empty)
+            Dim xndTimer As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.GetString(305087092), String.Empty)
             ' One child element is written per time. Only TimeOfDay is kept and the date is
             ' dropped, so 08:30 on any day is saved as "08:30:00".
             For i As Integer = 0 To GetAcqTimes().Count - 1
-                xnl = xmlDoc.CreateElement(StringTable.ady(305090800))
+                xnl = xmlDoc.CreateElement(StringTable.GetString(305090800))
                 xnl.InnerText = GetAcqTimes().Item(i).TimeOfDay.ToString()
                 xndTimer.AppendChild(xnl)
             Next
             xndRoot.AppendChild(xndTimer)
 
-            xnl = xmlDoc.CreateElement(StringTable.ady(305090502))
+            xnl = xmlDoc.CreateElement(StringTable.GetString(305090502))
             xnl.InnerText = CStr(CInt(GetEveryDay()))
             xndRoot.AppendChild(xnl)
 
-            xnl = xmlDoc.CreateElement(StringTable.ady(305090401))
+            xnl = xmlDoc.CreateElement(StringTable.GetString(305090401))
             ' Unlike the flags around it, this value is saved without CInt, as its own string
             ' form.
             xnl.InnerText = CStr(GetRatePage())
             xndRoot.AppendChild(xnl)
 
-            xnl = xmlDoc.CreateElement(StringTable.ady(305090418))
+            xnl = xmlDoc.CreateElement(StringTable.GetString(305090418))
             xnl.InnerText = CStr(CInt(GetRateRandom()))
             xndRoot.AppendChild(xnl)
 
-            xnl = xmlDoc.CreateElement(StringTable.ady(305090372))
+            xnl = xmlDoc.CreateElement(StringTable.GetString(305090372))
             xnl.InnerText = CStr(CInt(GetAcqShop()))
             xndRoot.AppendChild(xnl)
 
@@ -178,17 +178,17 @@ Partial Public Module Runing
 
             Dim myLogger As String = String.Empty
             If GetCompleteResultIds().Count > 0 Then
-                myLogger = Join(GetCompleteResultIds().ToArray(), StringTable.ady(305088658))
+                myLogger = Join(GetCompleteResultIds().ToArray(), StringTable.GetString(305088658))
             End If
             If GetCompleteShopIds().Count > 0 Then
                 ' The separator between the two groups is added only when result ids were already
                 ' written, so a shop-only list does not start with it.
-                myLogger &= IIf(myLogger.Length > 0, StringTable.ady(305088618), String.Empty) & Join(GetCompleteShopIds().ToArray(), StringTable.ady(305088658))
+                myLogger &= IIf(myLogger.Length > 0, StringTable.GetString(305088618), String.Empty) & Join(GetCompleteShopIds().ToArray(), StringTable.GetString(305088658))
             End If
 
             ' When both lists are empty, no file is written and any earlier file stays as it was.
             If myLogger.Length > 0 Then
-                System.IO.File.WriteAllText(StringTable.ady(305088610) & Path.GetFileNameWithoutExtension(GetTaskFileName()) & StringTable.ady(305093687), myLogger)
+                System.IO.File.WriteAllText(StringTable.GetString(305088610) & Path.GetFileNameWithoutExtension(GetTaskFileName()) & StringTable.GetString(305093687), myLogger)
             End If
 
         End Sub
@@ -296,15 +296,15 @@ Partial Public Module Runing
         Public Function LoadConfigTable(ByVal TemplateName As String) As Boolean
             Dim myPath As String = Application.StartupPath
             If Not myPath.Substring(myPath.Length - 1, 1) = Path.DirectorySeparatorChar Then
-                myPath &= StringTable.ady(305093644)
+                myPath &= StringTable.GetString(305093644)
             End If
             ' Returns False when the template file is missing, and leaves the collection
             ' unchanged.
-            If File.Exists(myPath & StringTable.ady(305088535) & TemplateName & StringTable.ady(305093687)) Then
+            If File.Exists(myPath & StringTable.GetString(305088535) & TemplateName & StringTable.GetString(305093687)) Then
                 If GetConfigTables() Is Nothing Then
                     SetCategories(New Dictionary(Of String, Dictionary(Of String, String)))
                 End If
-                Dim myTemplate As String = File.ReadAllText(myPath & StringTable.ady(305088535) & TemplateName & StringTable.ady(305093687))
+                Dim myTemplate As String = File.ReadAllText(myPath & StringTable.GetString(305088535) & TemplateName & StringTable.GetString(305093687))
                 ' Lines are split on CR only. With CRLF text the LF begins the next line, and Trim
                 ' removes it from the key, so "a|b" CR LF "c|d" gives keys "a" and "c".
                 Dim Ds() As String = myTemplate.Split(New Char() {Chr(13)})
@@ -329,14 +329,14 @@ Partial Public Module Runing
         Public Function LoadListFile(ByVal TaxonomyName As String) As Boolean
             Dim myPath As String = Application.StartupPath
             If Not myPath.Substring(myPath.Length - 1, 1) = Path.DirectorySeparatorChar Then
-                myPath &= StringTable.ady(305093644)
+                myPath &= StringTable.GetString(305093644)
             End If
-            If File.Exists(myPath & StringTable.ady(305088997) & TaxonomyName & StringTable.ady(305093687)) Then
+            If File.Exists(myPath & StringTable.GetString(305088997) & TaxonomyName & StringTable.GetString(305093687)) Then
                 If GetListSettings() Is Nothing Then
                     SetCategories(New Dictionary(Of String, List(Of String)))
                 End If
                 Dim ce As New List(Of String)
-                Dim myTaxonomy As String = File.ReadAllText(myPath & StringTable.ady(305088997) & TaxonomyName & StringTable.ady(305093687))
+                Dim myTaxonomy As String = File.ReadAllText(myPath & StringTable.GetString(305088997) & TaxonomyName & StringTable.GetString(305093687))
                 ' Entries are not trimmed and empty entries are kept. An empty file gives a list
                 ' holding one empty string.
                 Dim ds() As String = myTaxonomy.Split(New Char() {","c})
@@ -359,62 +359,62 @@ Partial Public Module Runing
         Public Function SaveApplicationData() As Boolean
             Try
                 Dim xmlDoc As New XmlDocument
-                Dim xmlDec As XmlDeclaration = xmlDoc.CreateXmlDeclaration(StringTable.ady(305089629), String.Empty, String.Empty)
-                xmlDec.Encoding = StringTable.ady(305089619)
-                Dim xndRoot As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.ady(305089015), String.Empty)
-                Dim xndDataBase As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.ady(305088961), String.Empty)
-                Dim xndWebSite As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.ady(305088977), String.Empty)
-                Dim xndWhiteList As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.ady(305088956), String.Empty)
-                Dim xndFilterWord As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.ady(305088905), String.Empty)
-                Dim xndApplicationdataTaxonomy As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.ady(305088916), String.Empty)
+                Dim xmlDec As XmlDeclaration = xmlDoc.CreateXmlDeclaration(StringTable.GetString(305089629), String.Empty, String.Empty)
+                xmlDec.Encoding = StringTable.GetString(305089619)
+                Dim xndRoot As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.GetString(305089015), String.Empty)
+                Dim xndDataBase As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.GetString(305088961), String.Empty)
+                Dim xndWebSite As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.GetString(305088977), String.Empty)
+                Dim xndWhiteList As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.GetString(305088956), String.Empty)
+                Dim xndFilterWord As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.GetString(305088905), String.Empty)
+                Dim xndApplicationdataTaxonomy As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.GetString(305088916), String.Empty)
                 Dim xnl, xndItem As XmlElement
                 For Each ele In GetDataBaseInfos()
-                    xndItem = xmlDoc.CreateElement(StringTable.ady(305090390))
-                    xnl = xmlDoc.CreateElement(StringTable.ady(305090166))
+                    xndItem = xmlDoc.CreateElement(StringTable.GetString(305090390))
+                    xnl = xmlDoc.CreateElement(StringTable.GetString(305090166))
                     xnl.InnerText = ele.Value.Caption
                     xndItem.AppendChild(xnl)
-                    xnl = xmlDoc.CreateElement(StringTable.ady(305088719))
+                    xnl = xmlDoc.CreateElement(StringTable.GetString(305088719))
                     xnl.InnerText = ele.Value.DataBaseType
                     xndItem.AppendChild(xnl)
-                    xnl = xmlDoc.CreateElement(StringTable.ady(305090317))
+                    xnl = xmlDoc.CreateElement(StringTable.GetString(305090317))
                     xnl.InnerText = ele.Value.Address
                     xndItem.AppendChild(xnl)
-                    xnl = xmlDoc.CreateElement(StringTable.ady(305090335))
+                    xnl = xmlDoc.CreateElement(StringTable.GetString(305090335))
                     xnl.InnerText = ele.Value.DataBase
                     xndItem.AppendChild(xnl)
-                    xnl = xmlDoc.CreateElement(StringTable.ady(305090360))
+                    xnl = xmlDoc.CreateElement(StringTable.GetString(305090360))
                     xnl.InnerText = ele.Value.Port
                     xndItem.AppendChild(xnl)
-                    xnl = xmlDoc.CreateElement(StringTable.ady(305086727))
+                    xnl = xmlDoc.CreateElement(StringTable.GetString(305086727))
                     xnl.InnerText = ele.Value.User
                     xndItem.AppendChild(xnl)
-                    xnl = xmlDoc.CreateElement(StringTable.ady(305090320))
+                    xnl = xmlDoc.CreateElement(StringTable.GetString(305090320))
                     xnl.InnerText = ele.Value.Password
                     xndItem.AppendChild(xnl)
-                    xnl = xmlDoc.CreateElement(StringTable.ady(305088737))
+                    xnl = xmlDoc.CreateElement(StringTable.GetString(305088737))
                     xnl.InnerText = ele.Value.TablePrefix
                     xndItem.AppendChild(xnl)
                     xndDataBase.AppendChild(xndItem)
                 Next
                 For Each ele In GetSites()
-                    Dim xndDes As XmlNode = xmlDoc.CreateElement(StringTable.ady(305088868))
-                    xnl = xmlDoc.CreateElement(StringTable.ady(305090166))
+                    Dim xndDes As XmlNode = xmlDoc.CreateElement(StringTable.GetString(305088868))
+                    xnl = xmlDoc.CreateElement(StringTable.GetString(305090166))
                     xnl.InnerText = ele.Value.GetWebName()
                     xndDes.AppendChild(xnl)
-                    xnl = xmlDoc.CreateElement(StringTable.ady(305088884))
+                    xnl = xmlDoc.CreateElement(StringTable.GetString(305088884))
                     xnl.InnerText = ele.Value.GetWebScriptType()
                     xndDes.AppendChild(xnl)
-                    xnl = xmlDoc.CreateElement(StringTable.ady(305087019))
+                    xnl = xmlDoc.CreateElement(StringTable.GetString(305087019))
                     xnl.InnerText = ele.Value.GetWebSiteUrl()
                     xndDes.AppendChild(xnl)
-                    xnl = xmlDoc.CreateElement(StringTable.ady(305088835))
+                    xnl = xmlDoc.CreateElement(StringTable.GetString(305088835))
                     xnl.InnerText = ele.Value.GetWebSiteCharset()
                     xndDes.AppendChild(xnl)
-                    Dim xndLoadError As XmlElement = xmlDoc.CreateElement(StringTable.ady(305088855))
-                    xnl = xmlDoc.CreateElement(StringTable.ady(305088810))
+                    Dim xndLoadError As XmlElement = xmlDoc.CreateElement(StringTable.GetString(305088855))
+                    xnl = xmlDoc.CreateElement(StringTable.GetString(305088810))
                     xnl.InnerText = ele.Value.GetLoginErrorPosition().X
                     xndLoadError.AppendChild(xnl)
-                    xnl = xmlDoc.CreateElement(StringTable.ady(305088802))
+                    xnl = xmlDoc.CreateElement(StringTable.GetString(305088802))
                     xnl.InnerText = ele.Value.GetLoginErrorPosition().Y
                     xndLoadError.AppendChild(xnl)
                     xndDes.AppendChild(xndLoadError)
@@ -423,15 +423,15 @@ Partial Public Module Runing
                 ' Categories and shop categories use the same element names. Only their parent
                 ' section tells them apart when the file is read.
                 For Each ele In GetCategories()
-                    Dim xndDes As XmlNode = xmlDoc.CreateElement(StringTable.ady(305088826))
-                    xnl = xmlDoc.CreateElement(StringTable.ady(305090166))
+                    Dim xndDes As XmlNode = xmlDoc.CreateElement(StringTable.GetString(305088826))
+                    xnl = xmlDoc.CreateElement(StringTable.GetString(305090166))
                     xnl.InnerText = ele.Value.GetTableName()
                     xndDes.AppendChild(xnl)
-                    Dim xndPosition As XmlNode = xmlDoc.CreateElement(StringTable.ady(305088780))
-                    xnl = xmlDoc.CreateElement(StringTable.ady(305088810))
+                    Dim xndPosition As XmlNode = xmlDoc.CreateElement(StringTable.GetString(305088780))
+                    xnl = xmlDoc.CreateElement(StringTable.GetString(305088810))
                     xnl.InnerText = ele.Value.GetSelectedIndex().X
                     xndPosition.AppendChild(xnl)
-                    xnl = xmlDoc.CreateElement(StringTable.ady(305088802))
+                    xnl = xmlDoc.CreateElement(StringTable.GetString(305088802))
                     xnl.InnerText = ele.Value.GetSelectedIndex().Y
                     xndPosition.AppendChild(xnl)
                     xndDes.AppendChild(xndPosition)
@@ -439,15 +439,15 @@ Partial Public Module Runing
                 Next
 
                 For Each ele In GetShopCategories()
-                    Dim xndDes As XmlNode = xmlDoc.CreateElement(StringTable.ady(305088826))
-                    xnl = xmlDoc.CreateElement(StringTable.ady(305090166))
+                    Dim xndDes As XmlNode = xmlDoc.CreateElement(StringTable.GetString(305088826))
+                    xnl = xmlDoc.CreateElement(StringTable.GetString(305090166))
                     xnl.InnerText = ele.Value.GetTableName()
                     xndDes.AppendChild(xnl)
-                    Dim xndPosition As XmlNode = xmlDoc.CreateElement(StringTable.ady(305088780))
-                    xnl = xmlDoc.CreateElement(StringTable.ady(305088810))
+                    Dim xndPosition As XmlNode = xmlDoc.CreateElement(StringTable.GetString(305088780))
+                    xnl = xmlDoc.CreateElement(StringTable.GetString(305088810))
                     xnl.InnerText = ele.Value.GetSelectedIndex().X
                     xndPosition.AppendChild(xnl)
-                    xnl = xmlDoc.CreateElement(StringTable.ady(305088802))
+                    xnl = xmlDoc.CreateElement(StringTable.GetString(305088802))
                     xnl.InnerText = ele.Value.GetSelectedIndex().Y
                     xndPosition.AppendChild(xnl)
                     xndDes.AppendChild(xndPosition)
@@ -455,11 +455,11 @@ Partial Public Module Runing
                 Next
 
                 For Each taxonomy As KeyValuePair(Of String, ConnectionEntry) In GetFilters()
-                    Dim xndApplicationdataTaxonomyChild As XmlNode = xmlDoc.CreateElement(StringTable.ady(305088796))
-                    xnl = xmlDoc.CreateElement(StringTable.ady(305090166))
+                    Dim xndApplicationdataTaxonomyChild As XmlNode = xmlDoc.CreateElement(StringTable.GetString(305088796))
+                    xnl = xmlDoc.CreateElement(StringTable.GetString(305090166))
                     xnl.InnerText = taxonomy.Value.GetAuthor()
                     xndApplicationdataTaxonomyChild.AppendChild(xnl)
-                    xnl = xmlDoc.CreateElement(StringTable.ady(305089261))
+                    xnl = xmlDoc.CreateElement(StringTable.GetString(305089261))
                     xnl.InnerText = taxonomy.Value.GetRange()
                     xndApplicationdataTaxonomyChild.AppendChild(xnl)
                     xndApplicationdataTaxonomy.AppendChild(xndApplicationdataTaxonomyChild)
@@ -475,7 +475,7 @@ Partial Public Module Runing
                 xmlDoc.AppendChild(xndRoot)
                 ' The whole document is written in one call after it is fully built. If an earlier
                 ' step throws, nothing is written.
-                AppUtilities.EncryptToFile(xmlDoc.OuterXml, StringTable.ady(305089250), AppUtilities.ConfigKey)
+                AppUtilities.EncryptToFile(xmlDoc.OuterXml, StringTable.GetString(305089250), AppUtilities.ConfigKey)
             Catch ex As Exception
                 Return False
             End Try

@@ -35,11 +35,11 @@ Partial Public Module Runing
                     ProcessRecords2(result)
                     ' Log lines are posted to the main form with BeginInvoke, so this method does
                     ' not wait for the UI to write them.
-                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305100866))
+                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100866))
                     ' Images are fetched only when a picture location is set, and uploaded only
                     ' when OptionEnabled and the rule's image-upload flag are both true.
                     If result.Task.GetPicLocation().Length > 0 Then
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305100843))
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100843))
                         ProcessRecords(result, True)
                         If OptionEnabled AndAlso result.UploadRule.GetUploadImages() Then
                             RunUpload(result, True)
@@ -49,15 +49,15 @@ Partial Public Module Runing
                     ' OptionEnabled gates all publishing; when it is False, the records are only
                     ' exported at the end.
                     If OptionEnabled Then
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305100848))
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100848))
                         '发布到术语部落
                         If result.Task.GetHUpRules() IsNot Nothing Then
                             result.Task.GetHur().Records2 = result.Records '给shuyuaction添加结果
                             Dim q_action As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetTemplateKey()), Nothing)
                             If q_action.RunAll() Then
-                                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305100819) & result.ErrRecords.Count & StringLookup.GetString(305101308))
+                                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100819) & result.ErrRecords.Count & StringTable.GetString(305101308))
                             Else
-                                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305101261))
+                                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101261))
                             End If
                             '发布到术语结束
                         Else
@@ -81,8 +81,8 @@ Partial Public Module Runing
                     ' synopsis.
                     For i As Integer = 0 To records.Count - 1
                         For k As Integer = 0 To _unsafeChars.Count - 1
-                            records(i).SetTitle(Regex.Replace(records(i).GetTitle(), StringLookup.GetString(305101272), String.Empty))
-                            records(i).SetSynopsis(Regex.Replace(records(i).GetSynopsis(), StringLookup.GetString(305101272), String.Empty))
+                            records(i).SetTitle(Regex.Replace(records(i).GetTitle(), StringTable.GetString(305101272), String.Empty))
+                            records(i).SetSynopsis(Regex.Replace(records(i).GetSynopsis(), StringTable.GetString(305101272), String.Empty))
                             records(i).SetTitle(records(i).GetTitle().Replace(CStr(_unsafeChars(k)), String.Empty))
                             records(i).SetSynopsis(records(i).GetSynopsis().Replace(CStr(_unsafeChars(k)), String.Empty))
                         Next
@@ -93,13 +93,13 @@ Partial Public Module Runing
                         End If
                     Next
                     stepNo = 1
-                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305101102))
+                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101102))
                     Try
                         ' If the lookup throws, the job logs the failure and jumps to MissionEnd,
                         ' so nothing is published or exported.
                         Goods = GetItemDetailsBatch(keywords.ToArray, result.UploadRule)
                     Catch ex As Exception
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305101109))
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101109))
                         GoTo MissionEnd
                     End Try
                     stepNo = 2
@@ -127,7 +127,7 @@ Partial Public Module Runing
                                             records(k).SetShopNick(Goods(i).TaobaokeItemDetails(j).Item.Nick)
                                             ' OnSale is True only when ApproveStatus equals the
                                             ' looked-up status string exactly.
-                                            records(k).SetOnSale(Goods(i).TaobaokeItemDetails(j).Item.ApproveStatus = StringLookup.GetString(305087351))
+                                            records(k).SetOnSale(Goods(i).TaobaokeItemDetails(j).Item.ApproveStatus = StringTable.GetString(305087351))
                                             success_records.Add(records(k)) : Exit For
                                         End If
                                     Next
@@ -213,15 +213,15 @@ Partial Public Module Runing
                                 ' records.Count - i includes the current record, so with 10
                                 ' records and i = 3 it shows 7.
                                 If result.Task.GetRatePage() > 0 Then
-                                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305101550) & records(i).GetId() & StringLookup.GetString(305101559))
+                                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101550) & records(i).GetId() & StringTable.GetString(305101559))
                                     ' An empty URL only logs a message, and Rates is left unset
                                     ' for that record.
                                     Dim url As String = GetRegexValueFromUrl(records(i).GetId())
                                     If url.Length > 0 Then
                                         records(i).Rates = ParseRates(url, records(i).GetId(), result.Task, result.Task.GetRatePage())
-                                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305101512) & records(i).Rates.Count & StringLookup.GetString(305101527) & (records.Count - i) & StringLookup.GetString(305100995))
+                                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101512) & records(i).Rates.Count & StringTable.GetString(305101527) & (records.Count - i) & StringTable.GetString(305100995))
                                     Else
-                                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305101472) & records(i).GetId() & StringLookup.GetString(305101453) & (records.Count - i) & StringLookup.GetString(305100995))
+                                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101472) & records(i).GetId() & StringTable.GetString(305101453) & (records.Count - i) & StringTable.GetString(305100995))
                                     End If
                                 End If
                             End If
@@ -234,10 +234,10 @@ Partial Public Module Runing
                             records.Remove(error_records(i))
                         Next
                         stepNo = 10
-                        If error_records.Count > 0 Then GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305101458) & error_records.Count & StringLookup.GetString(305101411))
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305100866))
+                        If error_records.Count > 0 Then GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101458) & error_records.Count & StringTable.GetString(305101411))
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100866))
                         If result.Task.GetPicLocation().Length > 0 Then
-                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305100843))
+                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100843))
                             ProcessRecords(result, True)
                             If OptionEnabled AndAlso result.UploadRule.GetUploadImages() Then
                                 RunUpload(result, True)
@@ -245,15 +245,15 @@ Partial Public Module Runing
                         End If
                         stepNo = 11
                         If OptionEnabled Then
-                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305100848))
+                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100848))
                             '发布到术语部落
                             If result.Task.GetHUpRules() IsNot Nothing Then
                                 result.Task.GetHur().Records2 = result.Records '给shuyuaction添加结果
                                 Dim q_action As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetTemplateKey()), Nothing)
                                 If q_action.RunAll() Then
-                                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305100819) & result.ErrRecords.Count & StringLookup.GetString(305101308))
+                                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100819) & result.ErrRecords.Count & StringTable.GetString(305101308))
                                 Else
-                                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305101261))
+                                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101261))
                                 End If
                                 '发布到术语结束
                             Else
@@ -267,7 +267,7 @@ Partial Public Module Runing
                             End If
                         End If
                     Else
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305101388))
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101388))
                     End If
                 End If
             ElseIf result.Task.ApiAcquisition IsNot Nothing OrElse result.Task.PidAcquisition IsNot Nothing Then '按标题的关键词
@@ -336,31 +336,31 @@ Partial Public Module Runing
                     ' non-empty id.
                     If result.Task.GetRatePage() > 0 AndAlso records(i).GetId().Length > 0 Then
                         '一个个的请求页面，效率实在太慢
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305101550) & records(i).GetId() & StringLookup.GetString(305101559))
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101550) & records(i).GetId() & StringTable.GetString(305101559))
                         Dim url As String = GetRegexValueFromUrl(records(i).GetId())
                         If url.Length > 0 Then
                             records(i).Rates = ParseRates(url, records(i).GetId(), result.Task, result.Task.GetRatePage())
-                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305101512) & records(i).Rates.Count & StringLookup.GetString(305101527) & (records.Count - i) & StringLookup.GetString(305100995))
+                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101512) & records(i).Rates.Count & StringTable.GetString(305101527) & (records.Count - i) & StringTable.GetString(305100995))
                         Else
-                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305101472) & records(i).GetId() & StringLookup.GetString(305101453) & (records.Count - i) & StringLookup.GetString(305100995))
+                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101472) & records(i).GetId() & StringTable.GetString(305101453) & (records.Count - i) & StringTable.GetString(305100995))
                         End If
                     End If
                 Next
                 '***************开始执行发布的任务
                 If result.Task.GetPicLocation().Length > 0 Then '如果采集后要下载图片，则先下载图片
-                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305100843))
+                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100843))
                     ' A failed image download ends the job at MissionEnd, skipping publishing and
                     ' export.
                     Try
                         '下载图片
                         ProcessRecords(result, True)
                     Catch ex As Exception
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305101353))
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101353))
                         GoTo MissionEnd
                     End Try
                     ' If no records are left after image processing, nothing is published.
                     If result.Records.Count = 0 Then
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305101353))
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101353))
                         GoTo MissionEnd
                     End If
                     If OptionEnabled AndAlso result.UploadRule.GetUploadImages() Then
@@ -369,15 +369,15 @@ Partial Public Module Runing
                 End If
                 stepNo = 11
                 If OptionEnabled Then
-                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305100848))
+                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100848))
                     '发布到术语部落
                     If result.Task.GetHUpRules() IsNot Nothing Then
                         result.Task.GetHur().Records2 = result.Records '给shuyuaction添加结果
                         Dim q_action As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetTemplateKey()), Nothing)
                         If q_action.RunAll() Then
-                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305100819) & result.ErrRecords.Count & StringLookup.GetString(305101308))
+                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100819) & result.ErrRecords.Count & StringTable.GetString(305101308))
                         Else
-                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305101261))
+                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101261))
                         End If
                         '发布到术语结束
                     Else
@@ -394,7 +394,7 @@ Partial Public Module Runing
                 '对所有的记录进行过滤分割，把逗号分割的去掉一个商品，但是，仍然提交原始采集的记录到数据库
                 For i As Integer = 0 To records.Count - 1
                     For k As Integer = 0 To _unsafeChars.Count - 1
-                        records(i).SetShopDesc(Regex.Replace(records(i).GetShopDesc(), StringLookup.GetString(305101272), String.Empty))
+                        records(i).SetShopDesc(Regex.Replace(records(i).GetShopDesc(), StringTable.GetString(305101272), String.Empty))
                         records(i).SetShopTitle(records(i).GetShopTitle().Replace(CStr(_unsafeChars(k)), String.Empty))
                         records(i).SetShopDesc(records(i).GetShopDesc().Replace(CStr(_unsafeChars(k)), String.Empty))
                     Next
@@ -408,16 +408,16 @@ Partial Public Module Runing
                 Next
                 '***************开始执行发布的任务
                 If result.Task.GetPicLocation().Length > 0 Then '如果采集内容中的URL 图片
-                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305100843))
+                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100843))
                     Try
                         '下载图片
                         ProcessRecords(result, True)
                     Catch ex As Exception
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305101353))
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101353))
                         GoTo MissionEnd
                     End Try
                     If result.Records.Count = 0 Then
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305101353))
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101353))
                         GoTo MissionEnd
                     End If
                     If OptionEnabled AndAlso result.UploadRule.GetUploadImages() Then
@@ -426,15 +426,15 @@ Partial Public Module Runing
                 End If
                 stepNo = 11
                 If OptionEnabled Then
-                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305100848))
+                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100848))
                     '发布到术语部落
                     If result.Task.GetHUpRules() IsNot Nothing Then
                         result.Task.GetHur().Records2 = result.Records '给shuyuaction添加结果
                         Dim q_action As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetTemplateKey()), Nothing)
                         If q_action.RunAll() Then
-                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305100819) & result.ErrRecords.Count & StringLookup.GetString(305101308))
+                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100819) & result.ErrRecords.Count & StringTable.GetString(305101308))
                         Else
-                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305101261))
+                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101261))
                         End If
                         '发布到术语结束
                     Else
@@ -450,14 +450,14 @@ Partial Public Module Runing
 ' FinishMission is not called for it.
 MissionEnd:
             stepNo = 13
-            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringLookup.GetString(305089584) & result.Task.Line & StringLookup.GetString(305101322))
+            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101322))
             '更新任务.
             result.Task.FinishMission()
             username = String.Empty
         Catch ex As Exception
             ' The message includes stepNo, so the log shows the last checkpoint reached before the
             ' exception.
-            SendToForm(StringLookup.GetString(305101337) & ex.Message & StringLookup.GetString(305101804) & stepNo)
+            SendToForm(StringTable.GetString(305101337) & ex.Message & StringTable.GetString(305101804) & stepNo)
         End Try
     End Sub
 End Module

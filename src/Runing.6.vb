@@ -10,8 +10,8 @@ Partial Public Module Runing
     Public Function RunAcquisition(ByVal e As AcquisitionTask) As AcquisitionResult
         Dim stage As Integer = 0
 
-        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringLookup.ady(305089584) & e.Line & StringLookup.ady(305101816) & e.GetCaseName()})
-        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringLookup.ady(305089584) & e.Line & StringLookup.ady(305101777)})
+        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & e.Line & StringTable.GetString(305101816) & e.GetCaseName()})
+        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & e.Line & StringTable.GetString(305101777)})
         Dim pageUrlPrefix As String = String.Empty
         ' A start page of 0 means the first page.
         Dim pageIndex As Integer = CType(IIf(e.GetPage().X = 0, 1, e.GetPage().X), Integer)
@@ -24,15 +24,15 @@ Partial Public Module Runing
             pageHtml = GetHtml(e.GetUrl() & pageIndex, Nothing, Nothing, Nothing, True)
         Else
             pageHtml = GetHtml(e.GetUrl(), Nothing, Nothing, Nothing, True)
-            Dim firstPagerHtml As String = Regex.Match(pageHtml, StringLookup.ady(305101750)).Value
-            pageUrlPrefix = Regex.Match(Regex.Match(firstPagerHtml, StringLookup.ady(305101651)).Value, StringLookup.ady(305101628)).Groups(1).Value.Replace(StringLookup.ady(305101577), String.Empty)
+            Dim firstPagerHtml As String = Regex.Match(pageHtml, StringTable.GetString(305101750)).Value
+            pageUrlPrefix = Regex.Match(Regex.Match(firstPagerHtml, StringTable.GetString(305101651)).Value, StringTable.GetString(305101628)).Groups(1).Value.Replace(StringTable.GetString(305101577), String.Empty)
 
             ' Drops the last character of the prefix so the page number can be appended, e.g.
             ' prefix + 2. A first page without a pager gives no prefix.
             If pageUrlPrefix.Length > 0 Then pageUrlPrefix = pageUrlPrefix.Substring(0, pageUrlPrefix.Length - 1)
         End If
         stage = 2
-        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringLookup.ady(305089584) & e.Line & StringLookup.ady(305101598)})
+        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & e.Line & StringTable.GetString(305101598)})
         Dim result As New AcquisitionResult(e)
         With result
             .UploadRule = e.GetUploadRules()
@@ -67,17 +67,17 @@ Partial Public Module Runing
                 End If
             End If
 
-            Dim idMatches As MatchCollection = Regex.Matches(pageHtml, StringLookup.ady(305095907))
+            Dim idMatches As MatchCollection = Regex.Matches(pageHtml, StringTable.GetString(305095907))
             ' A page with no item ids ends collection, even before the last page.
             If idMatches.Count = 0 Then Exit While
-            Dim pagerHtml As String = Regex.Match(pageHtml, StringLookup.ady(305101750)).Value
+            Dim pagerHtml As String = Regex.Match(pageHtml, StringTable.GetString(305101750)).Value
             stage = 4
             ' Read before the items so that the loop stops only after this page has been
             ' processed.
-            Dim stopPaging As Boolean = Regex.IsMatch(pagerHtml, StringLookup.ady(305095921))
-            Dim listMatches1 As MatchCollection = Regex.Matches(pageHtml, StringLookup.ady(305095862))
-            Dim listMatches2 As MatchCollection = Regex.Matches(pageHtml, StringLookup.ady(305095808))
-            Dim nickMatches As MatchCollection = Regex.Matches(pageHtml, StringLookup.ady(305095786))
+            Dim stopPaging As Boolean = Regex.IsMatch(pagerHtml, StringTable.GetString(305095921))
+            Dim listMatches1 As MatchCollection = Regex.Matches(pageHtml, StringTable.GetString(305095862))
+            Dim listMatches2 As MatchCollection = Regex.Matches(pageHtml, StringTable.GetString(305095808))
+            Dim nickMatches As MatchCollection = Regex.Matches(pageHtml, StringTable.GetString(305095786))
             stage = 5
             Dim picFolder As String = String.Empty
             If e.GetPicLocation().Length > 0 Then
@@ -89,11 +89,11 @@ Partial Public Module Runing
                 End If
 
             End If
-            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringLookup.ady(305089584) & e.Line & StringLookup.ady(305095797) & pageIndex & StringLookup.ady(305095744)})
+            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & e.Line & StringTable.GetString(305095797) & pageIndex & StringTable.GetString(305095744)})
             stage = 6
-            Dim picUrlMatches As MatchCollection = Regex.Matches(pageHtml, StringLookup.ady(305095761))
-            Dim sendDateMatches As MatchCollection = Regex.Matches(pageHtml, StringLookup.ady(305095732))
-            Dim synopsisMatches As MatchCollection = Regex.Matches(pageHtml, StringLookup.ady(305095711))
+            Dim picUrlMatches As MatchCollection = Regex.Matches(pageHtml, StringTable.GetString(305095761))
+            Dim sendDateMatches As MatchCollection = Regex.Matches(pageHtml, StringTable.GetString(305095732))
+            Dim synopsisMatches As MatchCollection = Regex.Matches(pageHtml, StringTable.GetString(305095711))
             stage = 7
             Dim i As Integer
             For i = 0 To idMatches.Count - 1
@@ -103,11 +103,11 @@ Partial Public Module Runing
 
                 ' The token is matched on the whole list page, so every item on the page uses the
                 ' same one.
-                Dim detailToken As String = Regex.Match(pageHtml, StringLookup.ady(305096170)).Groups(1).Value
+                Dim detailToken As String = Regex.Match(pageHtml, StringTable.GetString(305096170)).Groups(1).Value
                 If detailToken.Length = 0 Then Continue For
 
-                Dim detailHtml As String = GetHtml(StringLookup.ady(305096188) & idMatches(i).Groups(1).Value & StringLookup.ady(305096077) & detailToken, Nothing, Nothing, Nothing, True)
-                Dim title As String = Regex.Match(detailHtml, StringLookup.ady(305096091)).Groups(1).Value
+                Dim detailHtml As String = GetHtml(StringTable.GetString(305096188) & idMatches(i).Groups(1).Value & StringTable.GetString(305096077) & detailToken, Nothing, Nothing, Nothing, True)
+                Dim title As String = Regex.Match(detailHtml, StringTable.GetString(305096091)).Groups(1).Value
                 stage = 8
                 ' The title must contain at least one comma-separated keyword. A match jumps past
                 ' the skip below.
@@ -123,13 +123,13 @@ Partial Public Module Runing
 
 KeywordMatched:
                 stage = 9
-                Dim priceText As String = Regex.Match(detailHtml, StringLookup.ady(305096032)).Groups(1).Value
+                Dim priceText As String = Regex.Match(detailHtml, StringTable.GetString(305096032)).Groups(1).Value
                 ' A non-numeric price becomes 0. In shopping-only mode the item is dropped and the
                 ' notice is logged once until a valid price or the next page resets it.
                 If Not IsNumeric(priceText) Then
                     priceText = 0
                     If result.Task.GetOnlyShopping() Then
-                        If Not _alertShown Then GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringLookup.ady(305089584) & e.Line & StringLookup.ady(305096005)})
+                        If Not _alertShown Then GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & e.Line & StringTable.GetString(305096005)})
                         _alertShown = True
 
                         Continue For
@@ -150,7 +150,7 @@ KeywordMatched:
                     ' one match per item in the same order.
                     .SetNick(nickMatches(i).Groups(1).Value)
                     .SetSendDate(sendDateMatches(i).Groups(1).Value)
-                    .SetLink(Regex.Match(detailHtml, StringLookup.ady(305095978)).Groups(1).Value)
+                    .SetLink(Regex.Match(detailHtml, StringTable.GetString(305095978)).Groups(1).Value)
                     .SetPicAddress(picFolder)
                     .SetPicFtpUrl(e.GetUploadRules().axn())
                     .SetPicUrl(picUrlMatches(i).Groups(1).Value)
@@ -165,7 +165,7 @@ KeywordMatched:
                     result.Records.Add(record)
                     collectedIds.Add(idMatches(i).Groups(1).Value)
                     collectedTitles.Add(record.GetTitle())
-                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringLookup.ady(305089584) & e.Line & StringLookup.ady(305095984) & record.GetTitle()})
+                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & e.Line & StringTable.GetString(305095984) & record.GetTitle()})
 
                 End If
             Next
@@ -180,7 +180,7 @@ KeywordMatched:
             If stopPaging Then Exit While
         End While
         result.Task.SetAcqTimes(collectedIds)
-        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringLookup.ady(305089584) & e.Line & StringLookup.ady(305095961) & result.Records.Count & StringLookup.ady(305096442)})
+        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & e.Line & StringTable.GetString(305095961) & result.Records.Count & StringTable.GetString(305096442)})
         stage = 14
         Return result
     End Function

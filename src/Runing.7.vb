@@ -21,8 +21,8 @@ Partial Public Module Runing
 
             ' BeginInvoke posts the log line to the window's thread without waiting, so collection
             ' is not blocked by the UI.
-            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringLookup.ady(305089584) & 任务.Line & StringLookup.ady(305101816) & 任务.GetCaseName)
-            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringLookup.ady(305089584) & 任务.Line & StringLookup.ady(305101777))
+            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & 任务.Line & StringTable.GetString(305101816) & 任务.GetCaseName)
+            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & 任务.Line & StringTable.GetString(305101777))
 
             ' The page counter runs four times faster than the page the user sees. Start page 1 or
             ' less begins at 1, and start page 3 begins at 12.
@@ -32,10 +32,10 @@ Partial Public Module Runing
             Dim 是否网址编码 As Boolean = 任务.GetKeyword Is Nothing OrElse 任务.GetKeyword.Length > 0
 
             层数 = 1
-            Dim 临时共享部分POST前部分 As String = StringLookup.ady(305096395)
+            Dim 临时共享部分POST前部分 As String = StringTable.GetString(305096395)
             层数 = 2
 
-            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringLookup.ady(305089584) & 任务.Line & StringLookup.ady(305101598))
+            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & 任务.Line & StringTable.GetString(305101598))
 
             If 任务.GetUploadRules.axf.Length > 0 Then
                 RunAcquisition2.Tags = New AcquisitionResult.TagSet
@@ -58,12 +58,12 @@ Partial Public Module Runing
                 If 是否网址编码 Then
                     临时返回字符串 = GetHtml(任务.GetUrl & 页码, Nothing, Nothing, Nothing, True)
                 Else
-                    Dim 临时网址 As String = 临时共享部分POST前部分 & 任务.GetUrl.Substring(任务.GetUrl.IndexOf(StringLookup.ady(305096330)) + 1) & 页码
+                    Dim 临时网址 As String = 临时共享部分POST前部分 & 任务.GetUrl.Substring(任务.GetUrl.IndexOf(StringTable.GetString(305096330)) + 1) & 页码
                     If 任务.GetOnlyShopping Then
                         If 任务.GetPriceRange <> System.Drawing.PointF.Empty Then
-                            临时网址 &= StringLookup.ady(305096322) & 任务.GetPriceRange.Y & StringLookup.ady(305096337) & 任务.GetPriceRange.X
+                            临时网址 &= StringTable.GetString(305096322) & 任务.GetPriceRange.Y & StringTable.GetString(305096337) & 任务.GetPriceRange.X
                         Else
-                            临时网址 &= StringLookup.ady(305096288)
+                            临时网址 &= StringTable.GetString(305096288)
                         End If
                     End If
 
@@ -80,7 +80,7 @@ Partial Public Module Runing
                 Dim 返回内容 As Hashtable
                 返回内容 = 读取转换模块.bz()
                 Dim 采集列表 As ArrayList
-                采集列表 = CType(CType(返回内容(StringLookup.ady(305096258)), Hashtable)(StringLookup.ady(305096258)), ArrayList)
+                采集列表 = CType(CType(返回内容(StringTable.GetString(305096258)), Hashtable)(StringTable.GetString(305096258)), ArrayList)
 
                 If 采集列表 Is Nothing Then
                     页码 += 1
@@ -94,7 +94,7 @@ Partial Public Module Runing
                     ' The log shows the user's page number, ceiling(counter / 4). A counter of 12
                     ' logs page 3, and a counter of 13 logs nothing.
                     If 页码 = 1 OrElse 页码 Mod 4 = 0 Then
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringLookup.ady(305089584) & 任务.Line & StringLookup.ady(305095797) & Decimal.Ceiling(New Decimal(页码 / 4)) & StringLookup.ady(305095744))
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & 任务.Line & StringTable.GetString(305095797) & Decimal.Ceiling(New Decimal(页码 / 4)) & StringTable.GetString(305095744))
                     End If
 
                     For 采集列表Index As Integer = 0 To 采集列表.Count - 1
@@ -103,21 +103,21 @@ Partial Public Module Runing
                             ' Each value passes through Long before becoming a string. A missing
                             ' or non-numeric field throws, and the outer catch drops just that
                             ' list entry.
-                            Dim 开始ID As String = CType(CType(采集列表(采集列表Index), Hashtable)(StringLookup.ady(305096279)), Long)
-                            Dim 结束ID As String = CType(CType(采集列表(采集列表Index), Hashtable)(StringLookup.ady(305096226)), Long)
-                            Dim 采集网址 As String = CType(CType(采集列表(采集列表Index), Hashtable)(StringLookup.ady(305096248)), Long)
-                            Dim 记录ID As String = CType(CType(采集列表(采集列表Index), Hashtable)(StringLookup.ady(305096206)), Long)
+                            Dim 开始ID As String = CType(CType(采集列表(采集列表Index), Hashtable)(StringTable.GetString(305096279)), Long)
+                            Dim 结束ID As String = CType(CType(采集列表(采集列表Index), Hashtable)(StringTable.GetString(305096226)), Long)
+                            Dim 采集网址 As String = CType(CType(采集列表(采集列表Index), Hashtable)(StringTable.GetString(305096248)), Long)
+                            Dim 记录ID As String = CType(CType(采集列表(采集列表Index), Hashtable)(StringTable.GetString(305096206)), Long)
                             ' A known record id is skipped only in shopping-only mode. Otherwise
                             ' it is fetched again and the title check below catches repeats.
                             If 临时关键字部分.Contains(记录ID) AndAlso 任务.GetOnlyShopping Then Continue For
 
-                            Dim 临时WEB网址 As String = StringLookup.ady(305096193) & 结束ID & StringLookup.ady(305096647) & 采集网址 & StringLookup.ady(305096667) & 开始ID & StringLookup.ady(305096623)
+                            Dim 临时WEB网址 As String = StringTable.GetString(305096193) & 结束ID & StringTable.GetString(305096647) & 采集网址 & StringTable.GetString(305096667) & 开始ID & StringTable.GetString(305096623)
 
                             Dim 返回的信息 As String = GetHtml(临时WEB网址, Nothing, Nothing, Nothing, True)
 
                             Dim 读取转换模块信息 As New ValueHolder(返回的信息)
                             Dim 保存数据信息 As Hashtable = 读取转换模块信息.bz()
-                            Dim 保存的数据 As ArrayList = CType(CType(保存数据信息(StringLookup.ady(305096258)), Hashtable)(StringLookup.ady(305096635)), ArrayList)
+                            Dim 保存的数据 As ArrayList = CType(CType(保存数据信息(StringTable.GetString(305096258)), Hashtable)(StringTable.GetString(305096635)), ArrayList)
 
                             If 保存的数据 Is Nothing Then Continue For
 
@@ -125,7 +125,7 @@ Partial Public Module Runing
 
                                 Try
 
-                                    Dim 临时标签 As ArrayList = CType(CType(保存的数据(保存的数据Index), Hashtable)(StringLookup.ady(305096590)), ArrayList)
+                                    Dim 临时标签 As ArrayList = CType(CType(保存的数据(保存的数据Index), Hashtable)(StringTable.GetString(305096590)), ArrayList)
                                     If 临时标签 Is Nothing Then Continue For
                                     If 临时标签.Count = 0 AndAlso 任务.GetOnlyShopping Then Continue For
 
@@ -139,9 +139,9 @@ Partial Public Module Runing
                                                 ' Only tag entries whose id matches this record
                                                 ' become results, so one record yields at most its
                                                 ' own tags.
-                                                If CType(临时标签(临时标签Index), Hashtable)(StringLookup.ady(305096206)).ToString = 记录ID Then
+                                                If CType(临时标签(临时标签Index), Hashtable)(StringTable.GetString(305096206)).ToString = 记录ID Then
 
-                                                    临时值 = CType(临时标签(临时标签Index), Hashtable)(StringLookup.ady(305096607))
+                                                    临时值 = CType(临时标签(临时标签Index), Hashtable)(StringTable.GetString(305096607))
                                                     ' A non-numeric price becomes 0. In shopping-only
                                                     ' mode the tag is skipped, and the flag keeps the
                                                     ' log line to one per run of bad prices until a good
@@ -150,7 +150,7 @@ Partial Public Module Runing
                                                         临时值 = 0
                                                         If RunAcquisition2.Task.GetOnlyShopping Then
                                                             If Not _isCollectRunning Then
-                                                                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringLookup.ady(305089584) & 任务.Line & StringLookup.ady(305096005))
+                                                                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & 任务.Line & StringTable.GetString(305096005))
                                                             End If
                                                             _isCollectRunning = True
                                                             Continue For
@@ -172,8 +172,8 @@ Partial Public Module Runing
 
                                                     Dim 临时结果 As New AcquisitionResult.Record
                                                     With 临时结果
-                                                        .SetNick(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringLookup.ady(305096595)), String))
-                                                        .SetSendDate(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringLookup.ady(305096552)), String))
+                                                        .SetNick(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringTable.GetString(305096595)), String))
+                                                        .SetSendDate(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringTable.GetString(305096552)), String))
                                                         ' The send date arrives as Unix time text. When it
                                                         ' is missing or empty, today's short date is used
                                                         ' instead.
@@ -182,17 +182,17 @@ Partial Public Module Runing
                                                         Else
                                                             .SetSendDate(Now.ToShortDateString)
                                                         End If
-                                                        .SetLink(CType(CType(临时标签(临时标签Index), Hashtable)(StringLookup.ady(305096567)), String))
+                                                        .SetLink(CType(CType(临时标签(临时标签Index), Hashtable)(StringTable.GetString(305096567)), String))
                                                         .SetLink(UnescapeText(临时结果.GetLink()))
                                                         .SetPicAddress(临时地址)
                                                         .SetPicFtpUrl(任务.GetUploadRules.axn)
-                                                        .SetPicUrl(CType(CType(临时标签(临时标签Index), Hashtable)(StringLookup.ady(305096525)), String))
-                                                        .SetSynopsis(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringLookup.ady(305096512)), String))
-                                                        .SetTitle(CType(CType(临时标签(临时标签Index), Hashtable)(StringLookup.ady(305096494)), String))
+                                                        .SetPicUrl(CType(CType(临时标签(临时标签Index), Hashtable)(StringTable.GetString(305096525)), String))
+                                                        .SetSynopsis(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringTable.GetString(305096512)), String))
+                                                        .SetTitle(CType(CType(临时标签(临时标签Index), Hashtable)(StringTable.GetString(305096494)), String))
                                                         .SetResult(RunAcquisition2)
                                                         .SetPrice(CType(临时值, Single))
-                                                        Dim 图片 As ArrayList = CType(CType(保存的数据(保存的数据Index), Hashtable)(StringLookup.ady(305096482)), ArrayList)
-                                                        .SetTag(Join(图片.ToArray, StringLookup.ady(305089496)))
+                                                        Dim 图片 As ArrayList = CType(CType(保存的数据(保存的数据Index), Hashtable)(StringTable.GetString(305096482)), ArrayList)
+                                                        .SetTag(Join(图片.ToArray, StringTable.GetString(305089496)))
                                                     End With
 
                                                     ' Duplicates are judged by title, not by id, so two
@@ -201,7 +201,7 @@ Partial Public Module Runing
                                                         RunAcquisition2.Records.Add(临时结果)
                                                         临时关键字部分.Add(记录ID)
                                                         临时采集网址.Add(临时结果.GetTitle)
-                                                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringLookup.ady(305089584) & 任务.Line & StringLookup.ady(305095984) & 临时结果.GetTitle)
+                                                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & 任务.Line & StringTable.GetString(305095984) & 临时结果.GetTitle)
                                                     End If
                                                 End If
                                             Catch ex As Exception
@@ -212,8 +212,8 @@ Partial Public Module Runing
                                         If Not 任务.GetOnlyShopping Then
                                             Dim 临时结果 As New AcquisitionResult.Record
                                             With 临时结果
-                                                .SetNick(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringLookup.ady(305096595)), String))
-                                                .SetSendDate(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringLookup.ady(305096552)), String))
+                                                .SetNick(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringTable.GetString(305096595)), String))
+                                                .SetSendDate(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringTable.GetString(305096552)), String))
                                                 If .GetSendDate IsNot Nothing AndAlso .GetSendDate.Length > 0 Then
                                                     .SetSendDate(FromUnixTime(.GetSendDate).ToString)
                                                 Else
@@ -221,12 +221,12 @@ Partial Public Module Runing
                                                 End If
                                                 .SetPicAddress(临时地址)
                                                 .SetPicFtpUrl(任务.GetUploadRules.axn)
-                                                .SetPicUrl(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringLookup.ady(305096500)), String))
-                                                .SetSynopsis(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringLookup.ady(305096512)), String))
+                                                .SetPicUrl(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringTable.GetString(305096500)), String))
+                                                .SetSynopsis(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringTable.GetString(305096512)), String))
                                                 .SetTitle(.GetSynopsis())
                                                 .SetResult(RunAcquisition2)
-                                                Dim 图片 As ArrayList = CType(CType(保存的数据(保存的数据Index), Hashtable)(StringLookup.ady(305096482)), ArrayList)
-                                                .SetTag(Join(图片.ToArray, StringLookup.ady(305089496)))
+                                                Dim 图片 As ArrayList = CType(CType(保存的数据(保存的数据Index), Hashtable)(StringTable.GetString(305096482)), ArrayList)
+                                                .SetTag(Join(图片.ToArray, StringTable.GetString(305089496)))
                                             End With
 
                                             ' An untagged record takes its title from the
@@ -235,7 +235,7 @@ Partial Public Module Runing
                                                 RunAcquisition2.Records.Add(临时结果)
                                                 临时关键字部分.Add(记录ID)
                                                 临时采集网址.Add(临时结果.GetTitle)
-                                                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringLookup.ady(305089584) & 任务.Line & StringLookup.ady(305095984) & 临时结果.GetTitle)
+                                                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & 任务.Line & StringTable.GetString(305095984) & 临时结果.GetTitle)
                                             End If
                                         End If
                                     End If
@@ -264,12 +264,12 @@ Partial Public Module Runing
 
             RunAcquisition2.Task.SetAcqTimes(临时关键字部分)
 
-            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringLookup.ady(305089584) & 任务.Line & StringLookup.ady(305095961) & RunAcquisition2.Records.Count & StringLookup.ady(305096442))
+            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & 任务.Line & StringTable.GetString(305095961) & RunAcquisition2.Records.Count & StringTable.GetString(305096442))
             层数 = 14
         Catch ex As Exception
             ' The stage counter in the message shows how far the run got (1, 2, 3, 10 or 14)
             ' before the failure. The partly filled result is still returned.
-            SendToForm(StringLookup.ady(305101337) & ex.Message & StringLookup.ady(305096453) & 层数)
+            SendToForm(StringTable.GetString(305101337) & ex.Message & StringTable.GetString(305096453) & 层数)
         End Try
     End Function
 
@@ -286,11 +286,11 @@ Partial Public Module Runing
         Try
 
             For 临时数组Index As Integer = 0 To UBound(临时数组)
-                If 临时数组(临时数组Index).Contains(StringLookup.ady(305096466)) Then
+                If 临时数组(临时数组Index).Contains(StringTable.GetString(305096466)) Then
                     Dim 临时数组2 As String()
                     临时数组2 = 临时数组(临时数组Index).Split("&"c)
                     If 临时数组(0).Length > 0 Then DecodeEntityList &= 临时数组2(0)
-                    临时数组(临时数组Index) = 临时数组(临时数组Index).Substring(临时数组(临时数组Index).IndexOf(StringLookup.ady(305094889)) + 1)
+                    临时数组(临时数组Index) = 临时数组(临时数组Index).Substring(临时数组(临时数组Index).IndexOf(StringTable.GetString(305094889)) + 1)
                     ' A non-numeric code is dropped silently. A code ChrW cannot take throws and
                     ' empties the whole result.
                     If IsNumeric(临时数组(临时数组Index)) Then DecodeEntityList &= ChrW(CType(临时数组(临时数组Index), Integer))

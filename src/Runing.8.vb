@@ -38,7 +38,7 @@ Partial Public Module Runing
             ' Zero-based list index. X of 0 or 1 gives 0 and X=5 gives 4; the log adds 1 back.
             Dim 起始页码 As Integer = IIf(e.GetPage.X = 0, 0, e.GetPage.X - 1)
             Dim 已误计算页数 As Integer = 0
-            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & e.Line & "|开始采集，起始页码：" & (起始页码 + 1) & StringTable.ady(305095744)})
+            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & e.Line & "|开始采集，起始页码：" & (起始页码 + 1) & StringTable.GetString(305095744)})
 
             Dim List As New List(Of String)
             ' With no earlier ids this declares Arr(-1), an empty array, so the copy adds nothing.
@@ -65,7 +65,7 @@ Partial Public Module Runing
                     For i As Integer = 0 To 商品集合.Count - 1
                         Try
                             步骤 = 6
-                            Dim 采集页面Source2 As String = GetHtml("http://item.taobao.com/item.htm?id=" & CallByName(CType(商品集合(i), Hashtable)("item_id"), StringTable.ady(305094781), CallType.Get, StringTable.ady(305093644), String.Empty), Nothing, Nothing, Encoding.UTF8, False)
+                            Dim 采集页面Source2 As String = GetHtml("http://item.taobao.com/item.htm?id=" & CallByName(CType(商品集合(i), Hashtable)("item_id"), StringTable.GetString(305094781), CallType.Get, StringTable.GetString(305093644), String.Empty), Nothing, Nothing, Encoding.UTF8, False)
                             ' With no match the group value is an empty string; the check below
                             ' skips items whose detail data comes back empty.
                             Dim 采集页面Source2Reg As Match = Regex.Match(采集页面Source2, """json_url"":""([\S]+)""")
@@ -91,7 +91,7 @@ Partial Public Module Runing
                             End If
                             步骤 = 8
 Class过虑:
-                            Dim 已删减商品价格 As String = CallByName(CType(采集页面Source2Data("store"), Hashtable)(StringTable.ady(305096607)), StringTable.ady(305094781), CallType.Get, StringTable.ady(305094713), String.Empty)
+                            Dim 已删减商品价格 As String = CallByName(CType(采集页面Source2Data("store"), Hashtable)(StringTable.GetString(305096607)), StringTable.GetString(305094781), CallType.Get, StringTable.GetString(305094713), String.Empty)
                             ' A non-numeric price becomes 0. In shopping-only mode the item is
                             ' skipped and the notice is logged once until the flag is reset.
                             If Not IsNumeric(已删减商品价格) Then
@@ -110,9 +110,9 @@ Class过虑:
                             步骤 = 9
                             Dim 已删减商品Pager As String = 采集页面Source2Data("item_id")
                             Dim 已删减商品title As String = CType(采集页面Source2Data("itemInfoModel"), Hashtable)("title")
-                            Dim 已删减商品EMS费用 As String = 采集页面Source2Data(StringTable.ady(305094678))
-                            Dim 已删减商品priceRange As String = 采集页面Source2Data(StringTable.ady(305095136))
-                            Dim 已删减商品起名称 As String = 采集页面Source2Data(StringTable.ady(305095153))
+                            Dim 已删减商品EMS费用 As String = 采集页面Source2Data(StringTable.GetString(305094678))
+                            Dim 已删减商品priceRange As String = 采集页面Source2Data(StringTable.GetString(305095136))
+                            Dim 已删减商品起名称 As String = 采集页面Source2Data(StringTable.GetString(305095153))
 
                             Dim 已删减商品List As String '捕获地址
                             步骤 = 10
@@ -182,7 +182,7 @@ Class过虑:
                     If e.GetPage.Y > 0 AndAlso 起始页码 >= e.GetPage.Y Then
                         Exit Do
                     End If
-                Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & e.Line & "|开始采集，起始页码：" & (起始页码 + 1) & StringTable.ady(305095744)})
+                Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & e.Line & "|开始采集，起始页码：" & (起始页码 + 1) & StringTable.GetString(305095744)})
                 Else
                     步骤 = 16
                     已误计算页数 += 1
@@ -274,7 +274,7 @@ Class过虑:
             步骤 = 2
             ' Unlike the other mode, this page number is one-based; X of 0 is treated as 1.
             Dim 页码 As Integer = IIf(e.GetPage.X = 0, 1, e.GetPage.X)
-            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & e.Line & "|开始采集，起始页码：" & 页码 & StringTable.ady(305095744)})
+            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & e.Line & "|开始采集，起始页码：" & 页码 & StringTable.GetString(305095744)})
 
             Dim List As New List(Of String)
             Dim Arr(e.GetCompleteResultIds().Count - 1) As String
@@ -286,7 +286,7 @@ Class过虑:
                 Try
                     步骤 = 3
                     ' The placeholder token in the task URL is replaced with the page number.
-                    Dim 采集页面 As String = e.GetUrl.Replace(StringTable.ady(305095020), CStr(页码))
+                    Dim 采集页面 As String = e.GetUrl.Replace(StringTable.GetString(305095020), CStr(页码))
                     Dim 网页HTML As XmlDocument = AppUtilities.FetchWebPageAsXml(采集页面, Encoding.UTF8, Nothing, Nothing)
                     Dim 结果列表 As XmlNodeList = 网页HTML.SelectNodes("//*[@class=""bd""]/div")
                     ' A page with no result list ends the run, even before page Y is reached.
@@ -305,7 +305,7 @@ Class过虑:
                 If e.GetPage.Y > 0 AndAlso 页码 >= e.GetPage.Y Then
                     Exit Do
                 Else
-                    Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & e.Line & "|开始采集，起始页码：" & 页码 & StringTable.ady(305095744)})
+                    Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & e.Line & "|开始采集，起始页码：" & 页码 & StringTable.GetString(305095744)})
                 End If
             Loop
             步骤 = 17

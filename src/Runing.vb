@@ -285,9 +285,9 @@ Partial Public Module Runing
     ''' These three values are looked up once, in declaration order, when the module is first
     ''' touched. Changing them later affects only reads made after the change.
     ''' </summary>
-    Public AppKey As String = StringLookup.ady(305099334)
-    Public _versionUrl As String = StringLookup.ady(305099323)
-    Public _configUrl As String = StringLookup.ady(305099276)
+    Public AppKey As String = StringTable.GetString(305099334)
+    Public _versionUrl As String = StringTable.GetString(305099323)
+    Public _configUrl As String = StringTable.GetString(305099276)
 
     Public Function ComputeMd5Hex(ByVal text As String) As String
         Dim hashBytes As Byte()
@@ -301,7 +301,7 @@ Partial Public Module Runing
         For index = 0 To hashBytes.Length - 1
             ' All 16 digest bytes use the same format string, so the output has a fixed length
             ' only if that format always gives the same width per byte.
-            builder.Append(hashBytes(index).ToString(StringLookup.ady(305099749)))
+            builder.Append(hashBytes(index).ToString(StringTable.GetString(305099749)))
         Next
         result = builder.ToString()
         Return result

@@ -192,12 +192,12 @@ Public Class DataTests
 
     ''' <summary>A value as the drop on the field tree stores it: category, separator, field name.</summary>
     Private Shared Function Reference(ByVal category As Integer, ByVal name As String) As String
-        Return StringLookup.ady(category) & StringLookup.ady(305094370) & name
+        Return StringTable.GetString(category) & StringTable.GetString(305094370) & name
     End Function
 
     <Fact>
     Public Sub ASavedProjectIsLoadedWithItsEntriesAndBuildsTheEscapedInsert()
-        Dim titleKey As String = StringLookup.ady(305086982)
+        Dim titleKey As String = StringTable.GetString(305086982)
         Dim catalog As New SourceCatalog("连衣裙项目" & Guid.NewGuid().ToString("N")) With {.Description = "说明", .Category = "主站"}
         Dim size As New CatalogEntry("尺码", "尺码标签", ValueKind.Text, catalog, False) With {.DefaultValue = "{标题}-大号"}
         size.AddLink("{标题}", catalog.PrimaryFields(titleKey))
@@ -231,12 +231,12 @@ Public Class DataTests
 
         ' The row for the current record: field references become quoted values with the quote
         ' and the escape character escaped; other values are kept as written.
-        Dim q As String = StringLookup.ady(305089244), bs As String = StringLookup.ady(305093644), bt As String = StringLookup.ady(305089533)
+        Dim q As String = StringTable.GetString(305089244), bs As String = StringTable.GetString(305093644), bt As String = StringTable.GetString(305089533)
         Dim record As New Record
         record.SetTitle("It" & q & "s" & bs)
         read.Records2 = New List(Of Record) From {record}
         read.SetRecordIndex(0)
-        Dim title As String = "It" & StringLookup.ady(305089236) & "s" & StringLookup.ady(305088009)
+        Dim title As String = "It" & StringTable.GetString(305089236) & "s" & StringTable.GetString(305088009)
         Assert.Equal("INSERT INTO " & bt & "goods" & bt & " (" & bt & "title" & bt & "," & bt & "size" & bt & "," & bt & "price" & bt & ") VALUES (" &
                      q & title & q & "," & q & title & "-大号" & q & "," & q & "9.5" & q & ")", entry.GetQuery())
     End Sub

@@ -56,8 +56,8 @@ Public Class PublishingTests
 
         RunUpload(result, False)
 
-        Assert.True(PumpUntil(Function() Logged(StringLookup.GetString(305075668))))
-        Assert.True(Logged(StringLookup.GetString(305075668) & StringLookup.GetString(305075619)))
+        Assert.True(PumpUntil(Function() Logged(StringTable.GetString(305075668))))
+        Assert.True(Logged(StringTable.GetString(305075668) & StringTable.GetString(305075619)))
         Assert.Empty(result.ErrRecords)
     End Sub
 End Class

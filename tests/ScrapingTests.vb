@@ -83,7 +83,7 @@ Public Class ScrapingTests
     Public Sub CollectionWithoutAnEndPageStopsWhereNoResultListCanBeRead()
         StartMainWindow()
         ' A category page whose data holds no list.
-        Dim url As String = ServeAlways("{""" & StringLookup.ady(305096258) & """:{}}")
+        Dim url As String = ServeAlways("{""" & StringTable.GetString(305096258) & """:{}}")
         Assert.True(Returns(Function() Runing.RunAcquisition2(NewTask(url & "?page=", "裙"))))
         _site.Close()
         ' A task address without a query part.

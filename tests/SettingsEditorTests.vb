@@ -32,7 +32,7 @@ Public Class SettingsEditorTests
         panel.TextBox16.Text = "连衣裙"
         panel.TextBox13.Text = "item.example/1"
         ClickOnItsTab(panel.FirstButton)
-        Assert.Equal(StringLookup.ady(305076804) & "item.example/1", panel.ListView1.Items.Cast(Of ListViewItem)().Last().SubItems(1).Text)
+        Assert.Equal(StringTable.GetString(305076804) & "item.example/1", panel.ListView1.Items.Cast(Of ListViewItem)().Last().SubItems(1).Text)
     End Sub
 
     <Fact>

@@ -64,7 +64,7 @@ Public Class TaskEditorTests
         panel.GetTreeView1().Tag = NewProject()
         panel.ShowTreeCheckBox.Checked = True
         ' The trees of the rules look the system labels' root up by a name the stand-in hides.
-        panel.GetTreeView1().Nodes("系统标签").Name = StringLookup.GetString(305089435)
+        panel.GetTreeView1().Nodes("系统标签").Name = StringTable.GetString(305089435)
         Return panel
     End Function
 
@@ -279,7 +279,7 @@ Public Class TaskEditorTests
     Public Sub SavingARuleStoresTheFieldTypedIn字段()
         Dim panel As OptionsPanel = OpenProject()
         Dim project As Runing.SourceCatalog = panel.GetTreeView1().Tag
-        Dim titleKey As String = StringLookup.ady(305086982)
+        Dim titleKey As String = StringTable.GetString(305086982)
         panel.EntryNameTextBox.Text = "goods"
         panel.advancedUploadFieldTextBox.Text = "title"
         panel.ValueTextBox.Text = StringTable.GetString(305089435) & "." & titleKey
@@ -292,7 +292,7 @@ Public Class TaskEditorTests
     Public Sub AFieldDroppedOnAColumnOf我的数据库IsStoredForThatColumn()
         Dim panel As OptionsPanel = OpenProject()
         Dim project As Runing.SourceCatalog = panel.GetTreeView1().Tag
-        Dim titleKey As String = StringLookup.ady(305086982)
+        Dim titleKey As String = StringTable.GetString(305086982)
         ' 我的数据库 as 获取表 and 获取字段 fill it.
         Dim tree As TreeView = panel.myDatabaseTreeView
         Dim column As TreeNode = tree.Nodes.Add("goods", "goods").Nodes.Add("title", "title")
@@ -300,7 +300,7 @@ Public Class TaskEditorTests
         tree.ExpandAll()
         Application.DoEvents()
         ' The label dragged from 待导入数据: a primary field under its category node.
-        Dim label As TreeNode = New TreeNode(StringLookup.GetString(305089435)) With {.Name = StringLookup.GetString(305089435)}.Nodes.Add(titleKey, titleKey)
+        Dim label As TreeNode = New TreeNode(StringTable.GetString(305089435)) With {.Name = StringTable.GetString(305089435)}.Nodes.Add(titleKey, titleKey)
         Dim at As Drawing.Point = tree.PointToScreen(New Drawing.Point(column.Bounds.X + 2, column.Bounds.Y + 2))
         Dim drop As New DragEventArgs(New DataObject(GetType(Object()).FullName, New Object() {label, titleKey}), 0, at.X, at.Y, DragDropEffects.All, DragDropEffects.Move)
         GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tree, {drop})
