@@ -40,9 +40,9 @@ Partial Public Module Runing
                     ' when OptionEnabled and the rule's image-upload flag are both true.
                     If result.Task.GetPicLocation().Length > 0 Then
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100843))
-                        ProcessRecords(result, True)
+                        FetchPictures(result, True)
                         If OptionEnabled AndAlso result.UploadRule.GetUploadImages() Then
-                            RunUpload(result, True)
+                            UploadPictures(result, True)
                         End If
                     End If
                     stepNo = 11
@@ -64,9 +64,9 @@ Partial Public Module Runing
                             '直接发布到网站数据库
                             '提交成功的信息进库
                             If result.UploadRule.GetTimeDelay() > 0 Then '有时间差
-                                ' With a time delay, this method is re-entered with the same
-                                ' result instead of uploading right away.
-                                ProcessAcquisitionResult(result)
+                                ' With a time delay, the records are published through
+                                ' UploadRecordsInGroups instead of UploadRecords.
+                                UploadRecordsInGroups(result)
                             Else
                                 UploadRecords(result)
                             End If
@@ -238,9 +238,9 @@ Partial Public Module Runing
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100866))
                         If result.Task.GetPicLocation().Length > 0 Then
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100843))
-                            ProcessRecords(result, True)
+                            FetchPictures(result, True)
                             If OptionEnabled AndAlso result.UploadRule.GetUploadImages() Then
-                                RunUpload(result, True)
+                                UploadPictures(result, True)
                             End If
                         End If
                         stepNo = 11
@@ -260,7 +260,7 @@ Partial Public Module Runing
                                 '直接发布到网站数据库
                                 '提交成功的信息进库
                                 If result.UploadRule.GetTimeDelay() > 0 Then '有时间差
-                                    ProcessAcquisitionResult(result)
+                                    UploadRecordsInGroups(result)
                                 Else
                                     UploadRecords(result)
                                 End If
@@ -353,7 +353,7 @@ Partial Public Module Runing
                     ' export.
                     Try
                         '下载图片
-                        ProcessRecords(result, True)
+                        FetchPictures(result, True)
                     Catch ex As Exception
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101353))
                         GoTo MissionEnd
@@ -364,7 +364,7 @@ Partial Public Module Runing
                         GoTo MissionEnd
                     End If
                     If OptionEnabled AndAlso result.UploadRule.GetUploadImages() Then
-                        RunUpload(result, True)
+                        UploadPictures(result, True)
                     End If
                 End If
                 stepNo = 11
@@ -384,7 +384,7 @@ Partial Public Module Runing
                         '直接发布到网站数据库
                         '提交成功的信息进库
                         If result.UploadRule.GetTimeDelay() > 0 Then '有时间差
-                            ProcessAcquisitionResult(result)
+                            UploadRecordsInGroups(result)
                         Else
                             UploadRecords(result)
                         End If
@@ -411,7 +411,7 @@ Partial Public Module Runing
                     GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100843))
                     Try
                         '下载图片
-                        ProcessRecords(result, True)
+                        FetchPictures(result, True)
                     Catch ex As Exception
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101353))
                         GoTo MissionEnd
@@ -421,7 +421,7 @@ Partial Public Module Runing
                         GoTo MissionEnd
                     End If
                     If OptionEnabled AndAlso result.UploadRule.GetUploadImages() Then
-                        RunUpload(result, True)
+                        UploadPictures(result, True)
                     End If
                 End If
                 stepNo = 11
@@ -439,7 +439,7 @@ Partial Public Module Runing
                         '发布到术语结束
                     Else
                         '现发布到网站再发布到术语
-                        UploadAcquiredRecords(result)
+                        UploadShopRecords(result)
                     End If
                 End If
             End If

@@ -3,7 +3,7 @@ Imports System.Web
 Imports System.IO
 
 Partial Module Runing
-    Sub ProcessAcquisitionResult(ByVal e As AcquisitionResult)
+    Sub UploadRecordsInGroups(ByVal e As AcquisitionResult)
         Dim db As ApplicationData.DataBaseInfo
         Dim errInfo As String = String.Empty
         Dim tempDtb As DataTable

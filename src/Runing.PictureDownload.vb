@@ -10,7 +10,7 @@ Partial Public Module Runing
     ''' memory and processed. Otherwise the file is downloaded directly, one by one when synchronous
     ''' is True, or all started at once with results arriving in OnDownloadFileCompleted.
     ''' </summary>
-    Public Sub ProcessRecords(ByVal e As AcquisitionResult, ByVal synchronous As Boolean)
+    Public Sub FetchPictures(ByVal e As AcquisitionResult, ByVal synchronous As Boolean)
         If e.UploadRule.GetThumbnailKey().Length > 0 OrElse e.UploadRule.GetWatermarkKey().Length > 0 OrElse e.UploadRule.GetSmallPicKey().Length > 0 Then
             ' Built once per call, so every record in this batch shares the date folder of the
             ' moment processing started.

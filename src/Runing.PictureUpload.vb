@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Net
 Partial Public Module Runing
-    Public Sub RunUpload(ByVal Result As AcquisitionResult, ByVal IsUseLink As Boolean)
+    Public Sub UploadPictures(ByVal Result As AcquisitionResult, ByVal IsUseLink As Boolean)
         If IsUseLink = True Then
             Dim ftp As New DownloadClient
             ftp.SetTimeoutSeconds(10)

@@ -3,7 +3,7 @@ Partial Public Module Runing
     ''' <summary>
     ''' 填充采集条件
     ''' </summary>
-    Private Sub OnDatabaseSelected(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnUseRulesCheckedChanged(ByVal sender As Object, ByVal e As EventArgs)
 
         ' The rules group follows the check box even when the method stops early below.
         GetTaskManageGroup().RulesGroupBox.Enabled = GetTaskManageGroup().UseRules.Checked

@@ -3,7 +3,7 @@ Imports System.IO
 Partial Module Runing
 
     '向数据库中提交分析结果数据
-    Public Sub UploadAcquiredRecords(ByVal e As AcquisitionResult)
+    Public Sub UploadShopRecords(ByVal e As AcquisitionResult)
         Dim cbse As Integer = 0
 
         Try

@@ -83,7 +83,7 @@ Partial Public Module Runing
             AddHandler .TenthButton.Click, AddressOf AddWordPair
             AddHandler .NinthButton.Click, AddressOf ExportWordGroups
             AddHandler .ButtonSlot1.Click, AddressOf ShowSearchTab
-            AddHandler .UseRules.CheckedChanged, AddressOf OnDatabaseSelected
+            AddHandler .UseRules.CheckedChanged, AddressOf OnUseRulesCheckedChanged
             AddHandler .LoadTablesButton.Click, AddressOf OnLoadTablesClick
             AddHandler .LoadTablesMenuItem.Click, AddressOf OnLoadTablesClick
             AddHandler .LoadColumnsButton.Click, AddressOf OnLoadColumnsClick

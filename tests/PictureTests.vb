@@ -41,7 +41,7 @@ Public Class PictureTests
         Dim rules As New Runing.UpRules("规则") With {.LitPicName = "宽200", .WaterMarkName = "水印", .PicZoomName = "50x40", .MediasDir = "/uploads", .AddonSavetype = String.Empty}
         Dim result As Runing.AcquisitionResult = Collected(rules, folder)
 
-        Runing.ProcessRecords(result, True)
+        Runing.FetchPictures(result, True)
 
         Assert.Empty(result.ErrRecords)
         Dim record As Runing.AcquisitionResult.Record = result.Records(0)
@@ -67,7 +67,7 @@ Public Class PictureTests
         record.SetPicAddress(Path.GetTempPath())
         result.Records.Add(record)
 
-        Runing.ProcessRecords(result, True)
+        Runing.FetchPictures(result, True)
 
         Assert.Equal({record}, result.ErrRecords)
     End Sub

@@ -38,7 +38,7 @@ Public Class PublishingTests
         Dim fetched As Record = NewRecord(result, ServeOnce({1, 2, 3}, "image/png") & "item.png", _folder)
         Dim malformed As Record = NewRecord(result, "no address", _folder)
 
-        ProcessRecords(result, False)
+        FetchPictures(result, False)
 
         Assert.True(PumpUntil(Function() Logged("下载图片完成。") OrElse Logged("下载图片失败。")))
         Assert.Equal({malformed}, result.ErrRecords)
@@ -54,7 +54,7 @@ Public Class PublishingTests
         File.WriteAllBytes(_folder & "item.png", {1, 2, 3})
         NewRecord(result, String.Empty, _folder & "item.png")
 
-        RunUpload(result, False)
+        UploadPictures(result, False)
 
         Assert.True(PumpUntil(Function() Logged(StringTable.GetString(305075668))))
         Assert.True(Logged(StringTable.GetString(305075668) & StringTable.GetString(305075619)))
