@@ -396,7 +396,7 @@ Partial Public Module Runing
 
             ' ServerName is the account record "account<TAB>password<TAB>server" that Loading sets
             ' and 修改密码.ResetOk rewrites; the password is its second field.
-            jm.Pwd = Split(AppUtilities.ServerName, vbTab)(1)
+            jm.CurrentPassword = Split(AppUtilities.ServerName, vbTab)(1)
             jm.Client = GetMainForm().Client
             ' Each opening subscribes this dialog's handlers to the form's result events, until it closes.
             AddHandler GetMainForm().ResetPasswordOk, AddressOf jm.ResetOk

@@ -22,130 +22,130 @@ Partial Class 修改密码
     '不要使用代码编辑器修改它。
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.Label1 = New System.Windows.Forms.Label()
-        Me.GroupBox1 = New System.Windows.Forms.GroupBox()
-        Me.Button2 = New System.Windows.Forms.Button()
-        Me.Button1 = New System.Windows.Forms.Button()
-        Me.TextBox3 = New System.Windows.Forms.TextBox()
-        Me.TextBox2 = New System.Windows.Forms.TextBox()
-        Me.TextBox1 = New System.Windows.Forms.TextBox()
-        Me.Label3 = New System.Windows.Forms.Label()
-        Me.Label2 = New System.Windows.Forms.Label()
-        Me.GroupBox1.SuspendLayout()
+        Me.OldPasswordLabel = New System.Windows.Forms.Label()
+        Me.PasswordGroupBox = New System.Windows.Forms.GroupBox()
+        Me.ConfirmButton = New System.Windows.Forms.Button()
+        Me.ResetButton = New System.Windows.Forms.Button()
+        Me.ConfirmPasswordTextBox = New System.Windows.Forms.TextBox()
+        Me.NewPasswordTextBox = New System.Windows.Forms.TextBox()
+        Me.OldPasswordTextBox = New System.Windows.Forms.TextBox()
+        Me.ConfirmPasswordLabel = New System.Windows.Forms.Label()
+        Me.NewPasswordLabel = New System.Windows.Forms.Label()
+        Me.PasswordGroupBox.SuspendLayout()
         Me.SuspendLayout()
         '
-        'Label1
+        'OldPasswordLabel
         '
-        Me.Label1.AutoSize = True
-        Me.Label1.Location = New System.Drawing.Point(74, 38)
-        Me.Label1.Name = "Label1"
-        Me.Label1.Size = New System.Drawing.Size(59, 12)
-        Me.Label1.TabIndex = 0
-        Me.Label1.Text = "原密码："
+        Me.OldPasswordLabel.AutoSize = True
+        Me.OldPasswordLabel.Location = New System.Drawing.Point(74, 38)
+        Me.OldPasswordLabel.Name = "OldPasswordLabel"
+        Me.OldPasswordLabel.Size = New System.Drawing.Size(59, 12)
+        Me.OldPasswordLabel.TabIndex = 0
+        Me.OldPasswordLabel.Text = "原密码："
         '
-        'GroupBox1
+        'PasswordGroupBox
         '
-        Me.GroupBox1.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+        Me.PasswordGroupBox.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
                     Or System.Windows.Forms.AnchorStyles.Left) _
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.GroupBox1.Controls.Add(Me.Button2)
-        Me.GroupBox1.Controls.Add(Me.Button1)
-        Me.GroupBox1.Controls.Add(Me.TextBox3)
-        Me.GroupBox1.Controls.Add(Me.TextBox2)
-        Me.GroupBox1.Controls.Add(Me.TextBox1)
-        Me.GroupBox1.Controls.Add(Me.Label3)
-        Me.GroupBox1.Controls.Add(Me.Label2)
-        Me.GroupBox1.Controls.Add(Me.Label1)
-        Me.GroupBox1.Location = New System.Drawing.Point(12, 12)
-        Me.GroupBox1.Name = "GroupBox1"
-        Me.GroupBox1.Size = New System.Drawing.Size(338, 173)
-        Me.GroupBox1.TabIndex = 1
-        Me.GroupBox1.TabStop = False
+        Me.PasswordGroupBox.Controls.Add(Me.ConfirmButton)
+        Me.PasswordGroupBox.Controls.Add(Me.ResetButton)
+        Me.PasswordGroupBox.Controls.Add(Me.ConfirmPasswordTextBox)
+        Me.PasswordGroupBox.Controls.Add(Me.NewPasswordTextBox)
+        Me.PasswordGroupBox.Controls.Add(Me.OldPasswordTextBox)
+        Me.PasswordGroupBox.Controls.Add(Me.ConfirmPasswordLabel)
+        Me.PasswordGroupBox.Controls.Add(Me.NewPasswordLabel)
+        Me.PasswordGroupBox.Controls.Add(Me.OldPasswordLabel)
+        Me.PasswordGroupBox.Location = New System.Drawing.Point(12, 12)
+        Me.PasswordGroupBox.Name = "PasswordGroupBox"
+        Me.PasswordGroupBox.Size = New System.Drawing.Size(338, 173)
+        Me.PasswordGroupBox.TabIndex = 1
+        Me.PasswordGroupBox.TabStop = False
         '
-        'Button2
+        'ConfirmButton
         '
-        Me.Button2.Location = New System.Drawing.Point(108, 115)
-        Me.Button2.Name = "Button2"
-        Me.Button2.Size = New System.Drawing.Size(75, 23)
-        Me.Button2.TabIndex = 4
-        Me.Button2.Text = "确认(&O)"
-        Me.Button2.UseVisualStyleBackColor = True
+        Me.ConfirmButton.Location = New System.Drawing.Point(108, 115)
+        Me.ConfirmButton.Name = "ConfirmButton"
+        Me.ConfirmButton.Size = New System.Drawing.Size(75, 23)
+        Me.ConfirmButton.TabIndex = 4
+        Me.ConfirmButton.Text = "确认(&O)"
+        Me.ConfirmButton.UseVisualStyleBackColor = True
         '
-        'Button1
+        'ResetButton
         '
-        Me.Button1.Location = New System.Drawing.Point(189, 115)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(75, 23)
-        Me.Button1.TabIndex = 3
-        Me.Button1.Text = "取消(&C)"
-        Me.Button1.UseVisualStyleBackColor = True
+        Me.ResetButton.Location = New System.Drawing.Point(189, 115)
+        Me.ResetButton.Name = "ResetButton"
+        Me.ResetButton.Size = New System.Drawing.Size(75, 23)
+        Me.ResetButton.TabIndex = 3
+        Me.ResetButton.Text = "取消(&C)"
+        Me.ResetButton.UseVisualStyleBackColor = True
         '
-        'TextBox3
+        'ConfirmPasswordTextBox
         '
-        Me.TextBox3.Location = New System.Drawing.Point(139, 88)
-        Me.TextBox3.Name = "TextBox3"
-        Me.TextBox3.PasswordChar = Global.Microsoft.VisualBasic.ChrW(42)
-        Me.TextBox3.Size = New System.Drawing.Size(125, 21)
-        Me.TextBox3.TabIndex = 2
+        Me.ConfirmPasswordTextBox.Location = New System.Drawing.Point(139, 88)
+        Me.ConfirmPasswordTextBox.Name = "ConfirmPasswordTextBox"
+        Me.ConfirmPasswordTextBox.PasswordChar = Global.Microsoft.VisualBasic.ChrW(42)
+        Me.ConfirmPasswordTextBox.Size = New System.Drawing.Size(125, 21)
+        Me.ConfirmPasswordTextBox.TabIndex = 2
         '
-        'TextBox2
+        'NewPasswordTextBox
         '
-        Me.TextBox2.Location = New System.Drawing.Point(139, 61)
-        Me.TextBox2.Name = "TextBox2"
-        Me.TextBox2.PasswordChar = Global.Microsoft.VisualBasic.ChrW(42)
-        Me.TextBox2.Size = New System.Drawing.Size(125, 21)
-        Me.TextBox2.TabIndex = 1
+        Me.NewPasswordTextBox.Location = New System.Drawing.Point(139, 61)
+        Me.NewPasswordTextBox.Name = "NewPasswordTextBox"
+        Me.NewPasswordTextBox.PasswordChar = Global.Microsoft.VisualBasic.ChrW(42)
+        Me.NewPasswordTextBox.Size = New System.Drawing.Size(125, 21)
+        Me.NewPasswordTextBox.TabIndex = 1
         '
-        'TextBox1
+        'OldPasswordTextBox
         '
-        Me.TextBox1.Location = New System.Drawing.Point(139, 34)
-        Me.TextBox1.Name = "TextBox1"
-        Me.TextBox1.PasswordChar = Global.Microsoft.VisualBasic.ChrW(42)
-        Me.TextBox1.Size = New System.Drawing.Size(125, 21)
-        Me.TextBox1.TabIndex = 0
+        Me.OldPasswordTextBox.Location = New System.Drawing.Point(139, 34)
+        Me.OldPasswordTextBox.Name = "OldPasswordTextBox"
+        Me.OldPasswordTextBox.PasswordChar = Global.Microsoft.VisualBasic.ChrW(42)
+        Me.OldPasswordTextBox.Size = New System.Drawing.Size(125, 21)
+        Me.OldPasswordTextBox.TabIndex = 0
         '
-        'Label3
+        'ConfirmPasswordLabel
         '
-        Me.Label3.AutoSize = True
-        Me.Label3.Location = New System.Drawing.Point(74, 92)
-        Me.Label3.Name = "Label3"
-        Me.Label3.Size = New System.Drawing.Size(59, 12)
-        Me.Label3.TabIndex = 0
-        Me.Label3.Text = "确认密码："
+        Me.ConfirmPasswordLabel.AutoSize = True
+        Me.ConfirmPasswordLabel.Location = New System.Drawing.Point(74, 92)
+        Me.ConfirmPasswordLabel.Name = "ConfirmPasswordLabel"
+        Me.ConfirmPasswordLabel.Size = New System.Drawing.Size(59, 12)
+        Me.ConfirmPasswordLabel.TabIndex = 0
+        Me.ConfirmPasswordLabel.Text = "确认密码："
         '
-        'Label2
+        'NewPasswordLabel
         '
-        Me.Label2.AutoSize = True
-        Me.Label2.Location = New System.Drawing.Point(74, 65)
-        Me.Label2.Name = "Label2"
-        Me.Label2.Size = New System.Drawing.Size(59, 12)
-        Me.Label2.TabIndex = 0
-        Me.Label2.Text = "新密码："
+        Me.NewPasswordLabel.AutoSize = True
+        Me.NewPasswordLabel.Location = New System.Drawing.Point(74, 65)
+        Me.NewPasswordLabel.Name = "NewPasswordLabel"
+        Me.NewPasswordLabel.Size = New System.Drawing.Size(59, 12)
+        Me.NewPasswordLabel.TabIndex = 0
+        Me.NewPasswordLabel.Text = "新密码："
         '
         '修改密码
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 12.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(362, 197)
-        Me.Controls.Add(Me.GroupBox1)
+        Me.Controls.Add(Me.PasswordGroupBox)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.Name = "修改密码"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         Me.Text = "修改密码"
-        Me.GroupBox1.ResumeLayout(False)
-        Me.GroupBox1.PerformLayout()
+        Me.PasswordGroupBox.ResumeLayout(False)
+        Me.PasswordGroupBox.PerformLayout()
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents Label1 As System.Windows.Forms.Label
-    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
-    Friend WithEvents Button2 As System.Windows.Forms.Button
-    Friend WithEvents Button1 As System.Windows.Forms.Button
-    Friend WithEvents TextBox3 As System.Windows.Forms.TextBox
-    Friend WithEvents TextBox2 As System.Windows.Forms.TextBox
-    Friend WithEvents TextBox1 As System.Windows.Forms.TextBox
-    Friend WithEvents Label3 As System.Windows.Forms.Label
-    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents OldPasswordLabel As System.Windows.Forms.Label
+    Friend WithEvents PasswordGroupBox As System.Windows.Forms.GroupBox
+    Friend WithEvents ConfirmButton As System.Windows.Forms.Button
+    Friend WithEvents ResetButton As System.Windows.Forms.Button
+    Friend WithEvents ConfirmPasswordTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents NewPasswordTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents OldPasswordTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents ConfirmPasswordLabel As System.Windows.Forms.Label
+    Friend WithEvents NewPasswordLabel As System.Windows.Forms.Label
 End Class

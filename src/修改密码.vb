@@ -1,12 +1,12 @@
 Partial Public Class 修改密码
     Public Client As MyClient
-    Public Pwd As String = String.Empty
-    Private Sub Reset(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
-        TextBox1.Text = String.Empty
-        TextBox2.Text = String.Empty
-        TextBox3.Text = String.Empty
+    Public CurrentPassword As String = String.Empty
+    Private Sub Reset(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ResetButton.Click
+        OldPasswordTextBox.Text = String.Empty
+        NewPasswordTextBox.Text = String.Empty
+        ConfirmPasswordTextBox.Text = String.Empty
     End Sub
-    Private Sub BtnOK(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+    Private Sub OnConfirmClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ConfirmButton.Click
         If Client IsNot Nothing Then
             If Client.IsConnected = False Then
                 If Client.Connet() = False Then
@@ -14,31 +14,31 @@ Partial Public Class 修改密码
                     Return
                 End If
             End If
-            If TextBox1.Text.Length > 0 Then
-                If TextBox2.Text.Length > 0 Then
-                    If TextBox3.Text.Length > 0 Then
-                        If TextBox2.Text = TextBox3.Text Then
-                            If TextBox1.Text = Pwd Then
-                                Client.SetMessage("[修改密码]" & TextBox2.Text)
+            If OldPasswordTextBox.Text.Length > 0 Then
+                If NewPasswordTextBox.Text.Length > 0 Then
+                    If ConfirmPasswordTextBox.Text.Length > 0 Then
+                        If NewPasswordTextBox.Text = ConfirmPasswordTextBox.Text Then
+                            If OldPasswordTextBox.Text = CurrentPassword Then
+                                Client.SetMessage("[修改密码]" & NewPasswordTextBox.Text)
                             Else
                                 MessageBox.Show("原密码错误！", "修改密码", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                                TextBox1.Focus()
+                                OldPasswordTextBox.Focus()
                             End If
                         Else
                             MessageBox.Show("两次输入密码不一致！", "修改密码", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                            TextBox3.Focus()
+                            ConfirmPasswordTextBox.Focus()
                         End If
                     Else
                         MessageBox.Show("确认密码不能为空！", "修改密码", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                        TextBox3.Focus()
+                        ConfirmPasswordTextBox.Focus()
                     End If
                 Else
                     MessageBox.Show("新密码不能为空！", "修改密码", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                    TextBox2.Focus()
+                    NewPasswordTextBox.Focus()
                 End If
             Else
                 MessageBox.Show("旧密码不能为空！", "修改密码", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                TextBox1.Focus()
+                OldPasswordTextBox.Focus()
             End If
         End If
     End Sub

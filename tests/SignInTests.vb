@@ -29,14 +29,14 @@ Public Class SignInTests
         Assert.True(login.Visible)
     End Sub
 
-    ''' <summary>Opens 修改密码 from the main window's menu and clicks 确认 (Button2) on the passwords.</summary>
+    ''' <summary>Opens 修改密码 from the main window's menu and clicks 确认 (ConfirmButton) on the passwords.</summary>
     Private Shared Function ChangePassword(ByVal oldPassword As String, ByVal newPassword As String) As 修改密码
         Runing.GetChangePasswordMenuItem().PerformClick()
         Dim dialog As 修改密码 = OpenForm(Of 修改密码)()
-        dialog.TextBox1.Text = oldPassword
-        dialog.TextBox2.Text = newPassword
-        dialog.TextBox3.Text = newPassword
-        dialog.Button2.PerformClick()
+        dialog.OldPasswordTextBox.Text = oldPassword
+        dialog.NewPasswordTextBox.Text = newPassword
+        dialog.ConfirmPasswordTextBox.Text = newPassword
+        dialog.ConfirmButton.PerformClick()
         Return dialog
     End Function
 
