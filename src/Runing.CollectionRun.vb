@@ -148,19 +148,19 @@ Partial Public Module Runing
             ' finished.
             Select Case Task.GetWebsite()
                 Case "分类参数JS"
-                    采集结果 = RunAcquisition2(Task)
+                    采集结果 = RunCategoryJsAcquisition(Task)
                 Case "分类参数API"
-                    采集结果 = RunAcquisition3(Task)
+                    采集结果 = RunCategoryApiAcquisition(Task)
                 Case "爆款信息JS"
                     采集结果 = RunXmlAcquisition(Task)
                 Case "商品信息JS"
                     If Task.ApiAcquisition IsNot Nothing Then
                         采集结果 = RunApiAcquisition(Task)
                     ElseIf Task.PidAcquisition IsNot Nothing Then
-                        采集结果 = RunAcquisition4(Task)
+                        采集结果 = RunPidAcquisition(Task)
                     End If
                 Case "商品信息网页"
-                    采集结果 = RunAcquisition(Task)
+                    采集结果 = RunWebPageAcquisition(Task)
             End Select
 
             '处理结果
@@ -171,7 +171,7 @@ Partial Public Module Runing
                     GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & "采集任务：" & CStr(Task.Line) & "共收集分类信息：")
                     ProcessRecords(采集结果)
                 Else
-                    ProcessAcquisitionResult(CObj(采集结果))
+                    FinishAcquisition(采集结果)
                 End If
             Else
                 GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & "采集任务：" & CStr(Task.Line) & "没有读取到数据。")
@@ -269,7 +269,7 @@ Partial Public Module Runing
             TrimWorkingSet()
             ' NewRecord is Result.Records itself, so the result passed on already lacks the
             ' removed records.
-            ProcessAcquisitionResult(CObj(Result))
+            FinishAcquisition(Result)
 
         Catch ex As Exception
             SendToForm("数据入库遇到错误，稍后重新采集：" & ex.Message)

@@ -76,7 +76,7 @@ Public Class ScrapingTests
     Public Sub AWebPageTaskWithoutKeywordCollectsAFirstPageThatHasNoPager()
         StartMainWindow()
         Dim task As Runing.AcquisitionTask = NewTask(ServeOnce(Encoding.UTF8.GetBytes("<html><body><p>没有宝贝</p></body></html>"), "text/html; charset=utf-8"), String.Empty)
-        Assert.Empty(Runing.RunAcquisition(task).Records)
+        Assert.Empty(Runing.RunWebPageAcquisition(task).Records)
     End Sub
 
     <Fact>
@@ -84,10 +84,10 @@ Public Class ScrapingTests
         StartMainWindow()
         ' A category page whose data holds no list.
         Dim url As String = ServeAlways("{""" & StringTable.GetString(305096258) & """:{}}")
-        Assert.True(Returns(Function() Runing.RunAcquisition2(NewTask(url & "?page=", "裙"))))
+        Assert.True(Returns(Function() Runing.RunCategoryJsAcquisition(NewTask(url & "?page=", "裙"))))
         _site.Close()
         ' A task address without a query part.
-        Assert.True(Returns(Function() Runing.RunAcquisition3(NewTask("http://127.0.0.1/list", String.Empty))))
+        Assert.True(Returns(Function() Runing.RunCategoryApiAcquisition(NewTask("http://127.0.0.1/list", String.Empty))))
         ' A hot-item page with an empty result block.
         url = ServeAlways("<html><body><div class=""bd""></div></body></html>")
         Assert.True(Returns(Function() Runing.RunXmlAcquisition(NewTask(url, String.Empty))))
@@ -125,7 +125,7 @@ Public Class ScrapingTests
         record.SetResult(result)
         result.Records.Add(record)
 
-        GetType(Runing).GetMethod("ProcessAcquisitionResult", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static, Nothing, {GetType(Object)}, Nothing).Invoke(Nothing, {result})
+        GetType(Runing).GetMethod("FinishAcquisition", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static, Nothing, {GetType(Object)}, Nothing).Invoke(Nothing, {result})
         Assert.Equal("只卖裙子", record.GetShopDesc())
         Assert.Equal("小店", record.GetShopTitle())
     End Sub

@@ -51,7 +51,7 @@ Public Class TextTests
             result.Records.Add(record)
         Next
 
-        ProcessRecords2(result)
+        FilterAndRewriteRecords(result)
         Assert.Empty(result.ErrRecords)
         For Each record As Record In result.Records
             Assert.Equal("这条<img alt=""夏季连衣裙"" src=""连衣裙"" />很好看", record.GetSynopsis())

@@ -8,7 +8,7 @@ Partial Public Module Runing
     ''' cleans and rewrites the records, optionally fetches images, and publishes. Every way ends at
     ''' MissionEnd, which logs and calls FinishMission.
     ''' </summary>
-    Private Sub ProcessAcquisitionResult(ByVal e As Object)
+    Private Sub FinishAcquisition(ByVal e As Object)
         ' stepNo is appended to the error message in the outer Catch, so its value tells where a
         ' failure happened. The values are checkpoints, not a sequence: 19 comes after 8, and 11
         ' is reused in every branch.
@@ -32,7 +32,7 @@ Partial Public Module Runing
                 ' lookup and no text rewriting.
                 If result.UploadRule.GetUploadWap() IsNot Nothing Then '手机规则
                     '发布到手机端
-                    ProcessRecords2(result)
+                    FilterAndRewriteRecords(result)
                     ' Log lines are posted to the main form with BeginInvoke, so this method does
                     ' not wait for the UI to write them.
                     GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100866))

@@ -7,7 +7,7 @@ Partial Public Module Runing
     ''' <summary>
     ''' 任务采集单个接口
     ''' </summary>
-    Public Function RunAcquisition(ByVal e As AcquisitionTask) As AcquisitionResult
+    Public Function RunWebPageAcquisition(ByVal e As AcquisitionTask) As AcquisitionResult
         Dim stage As Integer = 0
 
         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & e.Line & StringTable.GetString(305101816) & e.GetCaseName()})

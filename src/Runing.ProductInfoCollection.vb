@@ -9,7 +9,7 @@ Imports System.Threading
 Partial Public Module Runing
 
     '这是主体函数,多线程启动后,线程执行体
-    Public Function RunAcquisition4(ByVal e As AcquisitionTask) As AcquisitionResult
+    Public Function RunPidAcquisition(ByVal e As AcquisitionTask) As AcquisitionResult
         '添加记录日志
         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & "_" & e.Line & "_" + e.GetCaseName())
         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & "_" & e.Line & "_" + "组装完成采集列表页地址")

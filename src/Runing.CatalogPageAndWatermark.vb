@@ -9,7 +9,7 @@ Partial Module Runing
     ''' exception while parsing discards the whole catalog, and the lists are re-enabled with Reload
     ''' available.
     ''' </summary>
-    Public Sub LoadCatalog2()
+    Public Sub LoadCatalogPage()
         GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.GetString(305080616), False, -1, -1)
         Dim url As String = StringTable.GetString(305125244)
 
@@ -101,7 +101,7 @@ Partial Module Runing
             GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), False, StringTable.GetString(305092415), False, -1, -1)
             Return
         End If
-        GetMainForm().Invoke(New RefreshHandler(AddressOf RunCollectAll))
+        GetMainForm().Invoke(New RefreshHandler(AddressOf FillLoadedCategoryList))
         GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), False, StringTable.GetString(305092415), False, -1, -1)
     End Sub
 
@@ -130,10 +130,10 @@ Partial Module Runing
     End Sub
 
     ''' <summary>
-    ''' Runs on the UI thread once LoadCatalog2 has read the whole catalog: fills the category list
+    ''' Runs on the UI thread once LoadCatalogPage has read the whole catalog: fills the category list
     ''' and enables the edit controls.
     ''' </summary>
-    Private Sub RunCollectAll()
+    Private Sub FillLoadedCategoryList()
         FillCategoryList(False)
     End Sub
 
@@ -194,7 +194,7 @@ Partial Module Runing
             Dim entries As New Dictionary(Of String, String)
             For index As Int32 = 0 To itemsNode.ChildNodes.Count - 1
                 Dim entryNode As XmlNode = itemsNode.ChildNodes(index)
-                ' The href is joined to the same base URL that LoadCatalog2 fetches. A repeated
+                ' The href is joined to the same base URL that LoadCatalogPage fetches. A repeated
                 ' entry name makes Add throw.
                 entries.Add(entryNode.InnerText.Trim(), StringTable.GetString(305125244) + entryNode.ChildNodes(0).Attributes(StringTable.GetString(305124539)).Value)
             Next

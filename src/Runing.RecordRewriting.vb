@@ -13,7 +13,7 @@ Partial Public Module Runing
     ''' Log lines go through BeginInvoke, so they can show up after the loop has moved on. The
     ''' "remaining" figure is Count - I, so the first of 10 records logs 10.
     ''' </summary>
-    Public Sub ProcessRecords2(ByVal acquireresult As AcquisitionResult)
+    Public Sub FilterAndRewriteRecords(ByVal acquireresult As AcquisitionResult)
         For I As Integer = 0 To acquireresult.Records.Count - 1
             Dim id As String = String.Empty
             Dim strexist As String = String.Empty

@@ -4,14 +4,14 @@ Imports System.Security.Cryptography
 
 Partial Public Module Runing
 
-    Public Function RunAcquisition2(ByVal 任务 As AcquisitionTask) As AcquisitionResult
+    Public Function RunCategoryJsAcquisition(ByVal 任务 As AcquisitionTask) As AcquisitionResult
         Dim 层数 As Integer = 0
         Dim 临时值 As String
 
         ' The function name serves as the result, so records gathered before an exception are
         ' still returned.
-        RunAcquisition2 = New AcquisitionResult(任务)
-        With RunAcquisition2
+        RunCategoryJsAcquisition = New AcquisitionResult(任务)
+        With RunCategoryJsAcquisition
             .UploadRule = 任务.GetUploadRules()
             .CaseName = 任务.GetCaseName
             .Website = 任务.GetWebsite
@@ -38,8 +38,8 @@ Partial Public Module Runing
             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & 任务.Line & StringTable.GetString(305101598))
 
             If 任务.GetUploadRules.axf.Length > 0 Then
-                RunAcquisition2.Tags = New AcquisitionResult.TagSet
-                RunAcquisition2.Tags.TagText = 任务.GetUploadRules.axp
+                RunCategoryJsAcquisition.Tags = New AcquisitionResult.TagSet
+                RunCategoryJsAcquisition.Tags.TagText = 任务.GetUploadRules.axp
             End If
 
             Dim 临时关键字部分 As New List(Of String)
@@ -148,7 +148,7 @@ Partial Public Module Runing
                                                     ' price or the next item clears it.
                                                     If Not IsNumeric(临时值) Then
                                                         临时值 = 0
-                                                        If RunAcquisition2.Task.GetOnlyShopping Then
+                                                        If RunCategoryJsAcquisition.Task.GetOnlyShopping Then
                                                             If Not _isCollectRunning Then
                                                                 GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & 任务.Line & StringTable.GetString(305096005))
                                                             End If
@@ -189,7 +189,7 @@ Partial Public Module Runing
                                                         .SetPicUrl(CType(CType(临时标签(临时标签Index), Hashtable)(StringTable.GetString(305096525)), String))
                                                         .SetSynopsis(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringTable.GetString(305096512)), String))
                                                         .SetTitle(CType(CType(临时标签(临时标签Index), Hashtable)(StringTable.GetString(305096494)), String))
-                                                        .SetResult(RunAcquisition2)
+                                                        .SetResult(RunCategoryJsAcquisition)
                                                         .SetPrice(CType(临时值, Single))
                                                         Dim 图片 As ArrayList = CType(CType(保存的数据(保存的数据Index), Hashtable)(StringTable.GetString(305096482)), ArrayList)
                                                         .SetTag(Join(图片.ToArray, StringTable.GetString(305089496)))
@@ -198,7 +198,7 @@ Partial Public Module Runing
                                                     ' Duplicates are judged by title, not by id, so two
                                                     ' ids with the same title keep only the first.
                                                     If Not 临时采集网址.Contains(临时结果.GetTitle) Then
-                                                        RunAcquisition2.Records.Add(临时结果)
+                                                        RunCategoryJsAcquisition.Records.Add(临时结果)
                                                         临时关键字部分.Add(记录ID)
                                                         临时采集网址.Add(临时结果.GetTitle)
                                                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & 任务.Line & StringTable.GetString(305095984) & 临时结果.GetTitle)
@@ -224,7 +224,7 @@ Partial Public Module Runing
                                                 .SetPicUrl(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringTable.GetString(305096500)), String))
                                                 .SetSynopsis(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringTable.GetString(305096512)), String))
                                                 .SetTitle(.GetSynopsis())
-                                                .SetResult(RunAcquisition2)
+                                                .SetResult(RunCategoryJsAcquisition)
                                                 Dim 图片 As ArrayList = CType(CType(保存的数据(保存的数据Index), Hashtable)(StringTable.GetString(305096482)), ArrayList)
                                                 .SetTag(Join(图片.ToArray, StringTable.GetString(305089496)))
                                             End With
@@ -232,7 +232,7 @@ Partial Public Module Runing
                                             ' An untagged record takes its title from the
                                             ' synopsis, so an empty synopsis drops the record.
                                             If 临时结果.GetTitle.Length > 0 AndAlso Not 临时采集网址.Contains(临时结果.GetTitle) Then
-                                                RunAcquisition2.Records.Add(临时结果)
+                                                RunCategoryJsAcquisition.Records.Add(临时结果)
                                                 临时关键字部分.Add(记录ID)
                                                 临时采集网址.Add(临时结果.GetTitle)
                                                 GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & 任务.Line & StringTable.GetString(305095984) & 临时结果.GetTitle)
@@ -262,9 +262,9 @@ Partial Public Module Runing
             End While
 
 
-            RunAcquisition2.Task.SetAcqTimes(临时关键字部分)
+            RunCategoryJsAcquisition.Task.SetAcqTimes(临时关键字部分)
 
-            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & 任务.Line & StringTable.GetString(305095961) & RunAcquisition2.Records.Count & StringTable.GetString(305096442))
+            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & 任务.Line & StringTable.GetString(305095961) & RunCategoryJsAcquisition.Records.Count & StringTable.GetString(305096442))
             层数 = 14
         Catch ex As Exception
             ' The stage counter in the message shows how far the run got (1, 2, 3, 10 or 14)

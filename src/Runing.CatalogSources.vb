@@ -121,21 +121,21 @@ Partial Public Module Runing
                     ' this method does not re-enable them.
                     GetTaskManageGroup().采集来源.Enabled = False
                     GetTaskManageGroup().来源确认.Enabled = False
-                    Dim t As New System.Threading.Thread(AddressOf LoadXmlCategories)
+                    Dim t As New System.Threading.Thread(AddressOf LoadTaobaoBrandCatalog)
                     t.Start()
                 End If
             Case 1
                 If LoadedCatalog Is Nothing Then
                     GetTaskManageGroup().采集来源.Enabled = False
                     GetTaskManageGroup().来源确认.Enabled = False
-                    Dim t As New System.Threading.Thread(AddressOf LoadCatalog)
+                    Dim t As New System.Threading.Thread(AddressOf LoadHomePageCatalog)
                     t.Start()
                 End If
             Case 2
                 If Catalog Is Nothing Then
                     GetTaskManageGroup().采集来源.Enabled = False
                     GetTaskManageGroup().来源确认.Enabled = False
-                    Dim t As New System.Threading.Thread(AddressOf LoadCatalog2)
+                    Dim t As New System.Threading.Thread(AddressOf LoadCatalogPage)
                     t.Start()
                 End If
         End Select
@@ -246,7 +246,7 @@ Partial Public Module Runing
     ''' Builds CachedCatalogA as category name, then area name, then brand name to link. It makes
     ''' one page request per category and one per area.
     ''' </summary>
-    Private Sub LoadCategoryTree()
+    Private Sub LoadTmallBrandCatalog()
         GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, "正在创建采集器...", False, -1, -1)
         CachedCatalogA = New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))
         Dim catalogUrl As String = "http://brand.tmall.com/brandCatalog.htm"
@@ -315,7 +315,7 @@ Partial Public Module Runing
     ''' CachedCatalog is assigned before any request, so it is non-Nothing for the whole load; a
     ''' failed load sets it back to Nothing.
     ''' </summary>
-    Private Sub LoadXmlCategories()
+    Private Sub LoadTaobaoBrandCatalog()
         GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, "正在创建采集器...", False, -1, -1)
         Try
             CachedCatalog = New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String))))

@@ -97,7 +97,7 @@ Partial Public Module Runing
         GetTaskManageGroup().RichTextBox1.Text = str3
     End Sub
 
-    Public Sub LoadCatalog()
+    Public Sub LoadHomePageCatalog()
         ' This method runs off the UI thread, so every control update goes through the main form.
         ' Invoke waits for the update, while BeginInvoke only posts the progress text.
         GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, "正在分析中..", False, -1, -1})

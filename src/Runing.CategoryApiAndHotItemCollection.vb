@@ -10,7 +10,7 @@ Partial Public Module Runing
     ''' collects new records. Every exception is swallowed, so the caller always gets a result
     ''' holding whatever was gathered before a failure.
     ''' </summary>
-    Function RunAcquisition3(ByVal e As AcquisitionTask) As AcquisitionResult
+    Function RunCategoryApiAcquisition(ByVal e As AcquisitionTask) As AcquisitionResult
 
         Dim Result As New AcquisitionResult(e)
         Try
