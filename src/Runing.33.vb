@@ -312,7 +312,7 @@ Partial Public Module Runing
         ' Only num_iid and price are requested, so other fields of each returned item stay empty.
         Dim fieldsStr As String = "num_iid,price"
         ' A new client is built on every call; nothing is cached between batches.
-        Dim client As Top.Api.ITopClient = New Top.Api.DefaultTopClient(AppKey, rules.axa(), rules.axb())
+        Dim client As Top.Api.ITopClient = New Top.Api.DefaultTopClient(AppKey, rules.GetAppKey(), rules.GetAppSecret())
         Dim req As Top.Api.Request.TaobaokeItemsDetailGetRequest = New Top.Api.Request.TaobaokeItemsDetailGetRequest
         req.Fields = fieldsStr
         req.NumIids = num_iid

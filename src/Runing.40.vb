@@ -36,53 +36,26 @@ Partial Public Module Runing
         Public Property WaterPath As String
 
         ' Database
-        Public Function awz() As String
+        Public Function GetDatabase() As String
             Return Database
         End Function
-        Public Function GetDataBaseKey() As String
-            Return Database
-        End Function
-        Public Function GetDatabaseName() As String
-            Return Database
-        End Function
-        Public Function GetDataBaseId() As String
-            Return Database
-        End Function
-        Public Function GetBaseId() As String
-            Return Database
-        End Function
-        Public Function GetTemplateKey() As String
-            Return Database
-        End Function
-        Public Function PrefixName() As String
-            Return Database
-        End Function
-        Public Function SiteName() As String
-            Return Database
-        End Function
-        Public Sub SetDataBaseKey(ByVal value As String)
+        Public Sub SetDatabase(ByVal value As String)
             Database = value
         End Sub
 
         ' Caption
-        Public Sub SetSiteName(ByVal value As String)
+        Public Sub SetCaption(ByVal value As String)
             Caption = value
         End Sub
 
         ' Appkey, AppSecret
-        Public Function axa() As String
-            Return Appkey
-        End Function
-        Public Function Principal() As String
+        Public Function GetAppKey() As String
             Return Appkey
         End Function
         Public Sub SetAppKey(ByVal value As String)
             Appkey = value
         End Sub
-        Public Function axb() As String
-            Return AppSecret
-        End Function
-        Public Function Quantity() As String
+        Public Function GetAppSecret() As String
             Return AppSecret
         End Function
         Public Sub SetAppSecret(ByVal value As String)
@@ -90,13 +63,10 @@ Partial Public Module Runing
         End Sub
 
         ' Pid, IsTDJPid
-        Public Function axc() As String
+        Public Function GetPid() As String
             Return Pid
         End Function
-        Public Function GetBoardId() As String
-            Return Pid
-        End Function
-        Public Function GetExistInsert() As Boolean
+        Public Function GetIsTDJPid() As Boolean
             Return IsTDJPid
         End Function
 

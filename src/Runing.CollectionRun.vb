@@ -60,7 +60,7 @@ Partial Public Module Runing
 
                 ' A task with DemoDtb skips this check. Otherwise its upload rule must name a
                 ' database known to AppData, or the task is marked unset and not started.
-                If item.Value.DemoDtb Is Nothing AndAlso AppData.GetDataBaseInfos().ContainsKey(item.Value.GetUploadRules().GetDatabaseName()) = False Then
+                If item.Value.DemoDtb Is Nothing AndAlso AppData.GetDataBaseInfos().ContainsKey(item.Value.GetUploadRules().GetDatabase()) = False Then
                     item.Value.SetState(MissionState.数据库未设置)
                     GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & "采集任务：" & item.Value.GetCaption() & "请先完成数据设置，在进行采集操作。")
                 Else
@@ -70,7 +70,7 @@ Partial Public Module Runing
                         item.Value.SetPicLocation(Application.StartupPath & "\Host.txt")
                         item.Value.SetDataLocation(Application.StartupPath & "\Host.txt")
                     Else
-                        Dim dbinfo As ApplicationData.DataBaseInfo = AppData.GetDataBaseInfos()(item.Value.GetUploadRules().GetDatabaseName())
+                        Dim dbinfo As ApplicationData.DataBaseInfo = AppData.GetDataBaseInfos()(item.Value.GetUploadRules().GetDatabase())
                         Dim HostList As New List(Of String)
                         HostList.AddRange(AppUtilities.ApplicationTitle.Split(","c))
                         Dim txts As String = dbinfo.Address & "/" & dbinfo.DataBase

@@ -53,7 +53,7 @@ Partial Public Module Runing
                         '发布到术语部落
                         If result.Task.GetHUpRules() IsNot Nothing Then
                             result.Task.GetHur().Records2 = result.Records '给shuyuaction添加结果
-                            Dim q_action As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetTemplateKey()), Nothing)
+                            Dim q_action As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
                             If q_action.RunAll() Then
                                 GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100819) & result.ErrRecords.Count & StringTable.GetString(305101308))
                             Else
@@ -249,7 +249,7 @@ Partial Public Module Runing
                             '发布到术语部落
                             If result.Task.GetHUpRules() IsNot Nothing Then
                                 result.Task.GetHur().Records2 = result.Records '给shuyuaction添加结果
-                                Dim q_action As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetTemplateKey()), Nothing)
+                                Dim q_action As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
                                 If q_action.RunAll() Then
                                     GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100819) & result.ErrRecords.Count & StringTable.GetString(305101308))
                                 Else
@@ -373,7 +373,7 @@ Partial Public Module Runing
                     '发布到术语部落
                     If result.Task.GetHUpRules() IsNot Nothing Then
                         result.Task.GetHur().Records2 = result.Records '给shuyuaction添加结果
-                        Dim q_action As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetTemplateKey()), Nothing)
+                        Dim q_action As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
                         If q_action.RunAll() Then
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100819) & result.ErrRecords.Count & StringTable.GetString(305101308))
                         Else
@@ -430,7 +430,7 @@ Partial Public Module Runing
                     '发布到术语部落
                     If result.Task.GetHUpRules() IsNot Nothing Then
                         result.Task.GetHur().Records2 = result.Records '给shuyuaction添加结果
-                        Dim q_action As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetTemplateKey()), Nothing)
+                        Dim q_action As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
                         If q_action.RunAll() Then
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100819) & result.ErrRecords.Count & StringTable.GetString(305101308))
                         Else

@@ -54,7 +54,7 @@ Partial Module Runing
             If e.Task.DemoDtb IsNot Nothing Then
                 db = e.Task.DemoDtb
             Else
-                db = AppData.GetDataBaseInfos()(e.UploadRule.GetBaseId())
+                db = AppData.GetDataBaseInfos()(e.UploadRule.GetDatabase())
             End If
             sql = StringTable.GetString(305075982) & db.TablePrefix & StringTable.GetString(305074413)
             tempDtb = AppUtilities.QueryTable(db.ConnStr, sql, errInfo)

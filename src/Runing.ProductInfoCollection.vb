@@ -62,7 +62,7 @@ Partial Public Module Runing
             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & "_" & e.Line & "_" + "第" & alp + 1 & "页采集开始")
             ' Pages are offset by 40 items: the first page has no pageNo, and the third (alp = 2)
             ' appends "&pageNo=80".
-            Dim bfp As String = "" + e.GetUploadRules.axc + if_ & IIf(alp > 0, "&pageNo=" & alp * 40, String.Empty)
+            Dim bfp As String = "" + e.GetUploadRules.GetPid + if_ & IIf(alp > 0, "&pageNo=" & alp * 40, String.Empty)
             Dim bfq As String = GetHtml(bfp, Nothing, Nothing, Nothing, True)
             Dim bfr As MatchCollection = Regex.Matches(bfq, "<div class=""product item-pic(.+?)w5 * marketing"">", RegexOptions.Singleline)
 
@@ -126,7 +126,7 @@ Partial Public Module Runing
     
     '加工小标题描述
     Public Sub CollectShop(ByVal e As String, ByRef as_ As List(Of String), ByRef by As AcquisitionResult.Record)
-        Dim do_ As ITopClient = New DefaultTopClient(AppKey, by.GetResult.UploadRule.axa, by.GetResult.UploadRule.axb)
+        Dim do_ As ITopClient = New DefaultTopClient(AppKey, by.GetResult.UploadRule.GetAppKey, by.GetResult.UploadRule.GetAppSecret)
         Dim if_ As New ShopGetRequest
         if_.Fields = "cid,sid,title,nick,desc,bulletin,pic_path,created,modified"
         if_.Nick = by.GetShopNick
@@ -274,7 +274,7 @@ Partial Public Module Runing
             k.Tags.TagText = e.GetUploadRules.axp
         End If
         Dim seen As New List(Of String)(e.GetCompleteResultIds())
-        Dim client As New DefaultTopClient(AppKey, e.GetUploadRules.axa, e.GetUploadRules.axb)
+        Dim client As New DefaultTopClient(AppKey, e.GetUploadRules.GetAppKey, e.GetUploadRules.GetAppSecret)
         Dim firstPage As Integer = Math.Max(e.GetPage.X, 1)
         For page As Integer = firstPage To firstPage + Math.Max(e.GetPage.Y, 1) - 1
             Dim req As New TaobaokeItemsGetRequest

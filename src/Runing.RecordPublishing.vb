@@ -10,7 +10,7 @@ Partial Public Module Runing
             If Not e.Task.DemoDtb Is Nothing Then
                 dbInfo = e.Task.DemoDtb
             Else
-                dbInfo = AppData.GetDataBaseInfos()(e.UploadRule.GetDataBaseKey())
+                dbInfo = AppData.GetDataBaseInfos()(e.UploadRule.GetDatabase())
             End If
 
             Dim sql As String = String.Concat(StringTable.GetString(305075982), dbInfo.TablePrefix, StringTable.GetString(305074413))

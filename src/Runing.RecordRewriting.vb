@@ -27,7 +27,7 @@ Partial Public Module Runing
                     Continue For
                 End If
                 If acquireresult.Records(I).GetId().Length > 0 Then
-                    id = UrlEncodeText("" & acquireresult.UploadRule.GetBoardId() & "" & acquireresult.Records(I).GetTitle(), String.Empty)
+                    id = UrlEncodeText("" & acquireresult.UploadRule.GetPid() & "" & acquireresult.Records(I).GetTitle(), String.Empty)
                     If id.Length = 0 Then
                         acquireresult.Records(I).SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.不符合过滤条件)
                         acquireresult.ErrRecords.Add(acquireresult.Records(I))
@@ -37,7 +37,7 @@ Partial Public Module Runing
                         ' With this setting the record is kept only when the fetched page contains
                         ' its id. Otherwise the code found for its id on the page becomes its
                         ' link.
-                        If acquireresult.UploadRule.GetExistInsert() Then
+                        If acquireresult.UploadRule.GetIsTDJPid() Then
                             IsMatch = ContainsMatch(id, acquireresult.Records(I).GetId())
                             If IsMatch = False Then
                                 acquireresult.Records(I).SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.不符合过滤条件)

@@ -17,7 +17,7 @@ Partial Module Runing
             If e.Task.DemoDtb IsNot Nothing Then
                 dbInfo = e.Task.DemoDtb
             Else
-                dbInfo = AppData.GetDataBaseInfos()(e.UploadRule.awz())
+                dbInfo = AppData.GetDataBaseInfos()(e.UploadRule.GetDatabase())
             End If
 
             sqlstr = String.Concat(StringTable.GetString(305075982), dbInfo.TablePrefix, StringTable.GetString(305074413))

@@ -344,10 +344,10 @@ Partial Module Runing
                                     .SecondTextBox.Text = d.Value
                                 Case "Api接口.主分类"
                                     ' The shop category tree is loaded only when it is still
-                                    ' empty, using the upload rules' Principal and Quantity. Keys
+                                    ' empty, using the upload rules' app key and secret. Keys
                                     ' are looked up by node Name; a key with no node returns
                                     ' Nothing and the Checked assignment throws.
-                                    If .SecondTreeView.Nodes.Count = 0 Then LoadShopCats(CurrentTask.GetUploadRules().Principal, CurrentTask.GetUploadRules().Quantity)
+                                    If .SecondTreeView.Nodes.Count = 0 Then LoadShopCats(CurrentTask.GetUploadRules().GetAppKey, CurrentTask.GetUploadRules().GetAppSecret)
                                     Dim keys() As String = d.Value.Split(","c)
                                     For i As Integer = 0 To keys.Length - 1
                                         ' Keys are node Names in the shop category tree.
@@ -467,12 +467,12 @@ Partial Module Runing
 
 
                 FormStep = 7
-                ' Without HUpRules the task uploads to a database chosen by PrefixName; with it, a
+                ' Without HUpRules the task uploads to a database chosen by GetDatabase; with it, a
                 ' project file is loaded at step 17 instead.
                 If CurrentTask.GetHUpRules() Is Nothing Then
-                    If AppData.GetDataBaseInfos().ContainsKey(CurrentTask.GetUploadRules().PrefixName) Then
+                    If AppData.GetDataBaseInfos().ContainsKey(CurrentTask.GetUploadRules().GetDatabase) Then
                         For i As Integer = 0 To .ComboSlot7.Items.Count - 1
-                            If CurrentTask.GetUploadRules().PrefixName = CType(.ComboSlot7.Items(i), KeyValuePair(Of String, ApplicationData.DataBaseInfo)).Key Then
+                            If CurrentTask.GetUploadRules().GetDatabase = CType(.ComboSlot7.Items(i), KeyValuePair(Of String, ApplicationData.DataBaseInfo)).Key Then
                                 ' The handler is detached while the index is set in code, so
                                 ' StartBackgroundLoad does not run for this selection. It is
                                 ' attached again immediately afterwards.
@@ -492,13 +492,13 @@ Partial Module Runing
                 ' NumericSlot3. Fewer than two parts throws.
                 .NumericSlot4.Value = CInt(CurrentTask.GetUploadRules().Storage.Split("-"c)(0))
                 .NumericSlot3.Value = CInt(CurrentTask.GetUploadRules().Storage.Split("-"c)(1))
-                ' A Category of Nothing means template mode driven by Principal and Quantity;
+                ' A Category of Nothing means template mode driven by the app key and secret;
                 ' otherwise category mode is used. This runs for every acquisition type, so it
                 ' decides the final radio state.
                 If CurrentTask.GetUploadRules().Category Is Nothing Then
                     .TemplateRadio.Checked = True
-                    .TextSlot5.Text = CurrentTask.GetUploadRules().Principal
-                    .TextSlot4.Text = CurrentTask.GetUploadRules().Quantity
+                    .TextSlot5.Text = CurrentTask.GetUploadRules().GetAppKey
+                    .TextSlot4.Text = CurrentTask.GetUploadRules().GetAppSecret
                 Else
                     .CategoryRadio.Checked = True
                     .CategoryTextBox.Text = CurrentTask.GetUploadRules().Category
@@ -625,12 +625,12 @@ Partial Module Runing
                     Dim CategoryDtb As New List(Of DataTable)
                     Dim t1 As String = CurrentTask.GetUploadRules().TopClassId
                     Dim DbInfo As ApplicationData.DataBaseInfo
-                    ' A task's own DemoDtb takes precedence. Otherwise PrefixName must be a key in
+                    ' A task's own DemoDtb takes precedence. Otherwise GetDatabase must be a key in
                     ' GetDataBaseInfos or the lookup throws.
                     If Not CurrentTask.DemoDtb Is Nothing Then
                         DbInfo = CurrentTask.DemoDtb
                     Else
-                        DbInfo = AppData.GetDataBaseInfos()(CurrentTask.GetUploadRules().PrefixName)
+                        DbInfo = AppData.GetDataBaseInfos()(CurrentTask.GetUploadRules().GetDatabase)
                     End If
                     Dim er As String = String.Empty
 

@@ -433,7 +433,7 @@ Partial Public Module Runing
             If GetTaskManageGroup().atsStorageSecondaryData.Checked OrElse (Not GetTaskManageGroup().atsStorageSecondaryData.Checked AndAlso SortField <> StringTable.GetString(305082780)) Then
                 DsSkip = 9
                 With ruleGroup
-                    .SetDataBaseKey(CType(GetTaskManageGroup().atsDataBase.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)).Key)
+                    .SetDatabase(CType(GetTaskManageGroup().atsDataBase.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)).Key)
                     ' IIf evaluates both arguments, so the casts at 391, 392 and 413 run even when
                     ' their checkbox is unchecked. Only the result for an unchecked box is
                     ' discarded.
@@ -532,7 +532,7 @@ Partial Public Module Runing
                             ' indexing (0) throws and the catch reports DsSkip 13. A fixed suffix
                             ' is appended to the site root.
                             .SetSiteRoot(CStr(DataTab.Select(StringTable.GetString(305083010))(0)(StringTable.GetString(305083910)) & StringTable.GetString(305082979)))
-                            .SetSiteName(CStr(DataTab.Select(StringTable.GetString(305082997))(0)(StringTable.GetString(305083910))))
+                            .SetCaption(CStr(DataTab.Select(StringTable.GetString(305082997))(0)(StringTable.GetString(305083910))))
                         End With
                         DataTab.Dispose()
                     Else
@@ -543,7 +543,7 @@ Partial Public Module Runing
                     ' Secondary storage reads no site settings. The root stays empty and the name
                     ' is a fixed string.
                     ruleGroup.SetSiteRoot(String.Empty)
-                    ruleGroup.SetSiteName(StringTable.GetString(305082889))
+                    ruleGroup.SetCaption(StringTable.GetString(305082889))
                 End If
             Else
                 MessageBox.Show(StringTable.GetString(305082911), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -933,7 +933,7 @@ Partial Public Module Runing
 
                     ' This replaces the key set at 386 and 390, so the rules point at the
                     ' secondary database.
-                    ruleGroup.SetDataBaseKey(dbi.Key)
+                    ruleGroup.SetDatabase(dbi.Key)
                     ' atsOtherAPI.Tag must hold a SourceCatalog. Any other type makes the cast
                     ' throw.
                     Dim Wdbinfo As Runing.SourceCatalog = CType(GetTaskManageGroup().atsOtherAPI.Tag, Runing.SourceCatalog)
@@ -977,7 +977,7 @@ Partial Public Module Runing
                     .Cells.Item(StringTable.GetString(305102052)).Value = classTask.GetCaption()
                     .Cells.Item(StringTable.GetString(305102069)).Value = classTask.GetWebsite()
                     .Cells.Item(StringTable.GetString(305102022)).Value = classTask.GetCaseName()
-                    .Cells.Item(StringTable.GetString(305102039)).Value = classTask.GetUploadRules().GetDataBaseKey()
+                    .Cells.Item(StringTable.GetString(305102039)).Value = classTask.GetUploadRules().GetDatabase()
                     .Cells.Item(StringTable.GetString(305101996)).Value = classTask.GetUploadRules().GetSortOrder()
                     .Cells.Item(StringTable.GetString(305102013)).Value = classTask.GetKeyword()
                     .Cells.Item(StringTable.GetString(305102000)).Value = IIf(classTask.GetPriceRange() = PointF.Empty, StringTable.GetString(305102583), classTask.GetPriceRange().X & StringTable.GetString(305102536) & classTask.GetPriceRange().Y)

@@ -272,7 +272,7 @@ Partial Public Module Runing
                     ' If this lookup or any step below throws, the catch skips the whole element
                     ' and the file is still written without it. The element is appended only once
                     ' complete, so it is never half-written.
-                    DemoDtb = AppData.GetDataBaseInfos()(GetUploadRules().GetDataBaseId())
+                    DemoDtb = AppData.GetDataBaseInfos()(GetUploadRules().GetDatabase())
                     配置节 = GetXmlDoc().CreateElement(StringTable.GetString(305090390))
                     Dim Child As XmlElement = GetXmlDoc().CreateElement(StringTable.GetString(305090166))
                     Child.InnerText = DemoDtb.Caption

@@ -95,7 +95,7 @@ Partial Public Module Runing
                         .Cells(StringTable.GetString(305102052)).Value = task.GetCaption()
                         .Cells(StringTable.GetString(305102069)).Value = task.GetWebsite()
                         .Cells(StringTable.GetString(305102022)).Value = task.GetCaseName()
-                        .Cells(StringTable.GetString(305102039)).Value = task.GetUploadRules().SiteName
+                        .Cells(StringTable.GetString(305102039)).Value = task.GetUploadRules().GetDatabase
                         ' An empty category name falls back to the category id.
                         .Cells(StringTable.GetString(305101996)).Value = IIf(task.GetUploadRules().CategoryName.Length > 0, task.GetUploadRules().CategoryName, task.GetUploadRules().CategoryId)
                         .Cells(StringTable.GetString(305102013)).Value = task.GetKeyword()

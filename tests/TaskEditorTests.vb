@@ -234,7 +234,7 @@ Public Class TaskEditorTests
         panel.TemplateRadio.Checked = True
         ClickOnItsTab(panel.SetButton1)
         Dim rules As Runing.UpRules = Runing.Tasks("任务戊").GetUploadRules()
-        Assert.Equal({"appkey", "secret"}, {rules.Principal(), rules.Quantity()})
+        Assert.Equal({"appkey", "secret"}, {rules.GetAppKey(), rules.GetAppSecret()})
     End Sub
 
     <Fact>
