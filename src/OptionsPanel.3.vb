@@ -40,11 +40,9 @@ Partial Public NotInheritable Class OptionsPanel
     Friend WithEvents GetThirdGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents GetFirstPictureBox As System.Windows.Forms.PictureBox
     Friend WithEvents SecondPreviewPictureBox As System.Windows.Forms.PictureBox
-    Friend WithEvents GetSixthCheckBox2 As System.Windows.Forms.CheckBox
     Friend WithEvents GetFifthCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents GetFirstRadioButton As System.Windows.Forms.RadioButton
     Friend WithEvents DependentCheckBox As System.Windows.Forms.CheckBox
-    Friend WithEvents GetFirstTreeView As System.Windows.Forms.TreeView
     Friend WithEvents FreeSelectCheckBox As System.Windows.Forms.CheckBox
 
 #Region "设置窗体处理"
@@ -424,32 +422,32 @@ Partial Public NotInheritable Class OptionsPanel
         ' set beforehand.
         Dim target As PictureBox = CType(ImagePickerComboBox.Tag, PictureBox)
         target.Tag = ImagePickerComboBox.SelectedIndex
-        ' The box that was not just edited is moved to match the edited one, so PictureBoxFirst's
-        ' index never stays below PictureBoxSecond's. For example, with Second = 4 and First = 2,
-        ' picking 7 for Second sets First to 7, while picking 1 for First sets Second to 1.
+        ' The box that was not just edited is moved to match the edited one, so the upper box's
+        ' index never stays below the lower box's. For example, with lower = 4 and upper = 2,
+        ' picking 7 for the lower box sets the upper to 7, while picking 1 for the upper sets the lower to 1.
         If GroupBoxThird.Visible Then
-            Dim upperIndex As Integer = CInt(PictureBoxSecond.Tag)
-            Dim lowerIndex As Integer = CInt(PictureBoxFirst.Tag)
-            If target Is PictureBoxSecond Then
-                If lowerIndex < upperIndex Then
-                    PictureBoxFirst.Tag = PictureBoxSecond.Tag
+            Dim lowerIndex As Integer = CInt(taobaoSiteCreditLowerPictureBox.Tag)
+            Dim upperIndex As Integer = CInt(taobaoSiteCreditUpperPictureBox.Tag)
+            If target Is taobaoSiteCreditLowerPictureBox Then
+                If upperIndex < lowerIndex Then
+                    taobaoSiteCreditUpperPictureBox.Tag = taobaoSiteCreditLowerPictureBox.Tag
                 End If
             Else
-                If lowerIndex < upperIndex Then
-                    PictureBoxSecond.Tag = PictureBoxFirst.Tag
+                If upperIndex < lowerIndex Then
+                    taobaoSiteCreditLowerPictureBox.Tag = taobaoSiteCreditUpperPictureBox.Tag
                 End If
             End If
-            PictureBoxSecond.Image = CType(ImagePickerComboBox.Items(CInt(PictureBoxSecond.Tag)), Image)
-            PictureBoxFirst.Image = CType(ImagePickerComboBox.Items(CInt(PictureBoxFirst.Tag)), Image)
+            taobaoSiteCreditLowerPictureBox.Image = CType(ImagePickerComboBox.Items(CInt(taobaoSiteCreditLowerPictureBox.Tag)), Image)
+            taobaoSiteCreditUpperPictureBox.Image = CType(ImagePickerComboBox.Items(CInt(taobaoSiteCreditUpperPictureBox.Tag)), Image)
         ElseIf GetThirdGroupBox.Visible Then
-            Dim firstIndex As Integer = CInt(GetFirstPictureBox.Tag)
-            Dim secondIndex As Integer = CInt(SecondPreviewPictureBox.Tag)
+            Dim lowerIndex As Integer = CInt(GetFirstPictureBox.Tag)
+            Dim upperIndex As Integer = CInt(SecondPreviewPictureBox.Tag)
             If target Is GetFirstPictureBox Then
-                If secondIndex < firstIndex Then
+                If upperIndex < lowerIndex Then
                     SecondPreviewPictureBox.Tag = GetFirstPictureBox.Tag
                 End If
             Else
-                If secondIndex < firstIndex Then
+                If upperIndex < lowerIndex Then
                     GetFirstPictureBox.Tag = SecondPreviewPictureBox.Tag
                 End If
             End If
@@ -460,7 +458,7 @@ Partial Public NotInheritable Class OptionsPanel
     End Sub
 
     Private Sub ShowImagePicker(ByVal sender As Object, ByVal e As EventArgs)
-        If (GroupBoxThird.Visible AndAlso GetSixthCheckBox2.Checked) OrElse (GetThirdGroupBox.Visible AndAlso GetFifthCheckBox.Checked) Then
+        If (GroupBoxThird.Visible AndAlso creditRangeCheckBox.Checked) OrElse (GetThirdGroupBox.Visible AndAlso GetFifthCheckBox.Checked) Then
             If ImagePickerComboBox.Items.Count = 0 Then
                 ' The list is filled only once, on first use. Choose is 1-based, which is why it
                 ' receives index + 1, and this gives picker indexes 0 to 19.
@@ -488,8 +486,8 @@ Partial Public NotInheritable Class OptionsPanel
         ' CheckedChanged fires on both the radio being unchecked and the one being checked, so
         ' only the checked one continues.
         If Not CType(sender, RadioButton).Checked Then Exit Sub
-        GroupBoxThird.Visible = RadioButtonFirst.Checked
-        GroupBoxFourth.Visible = RadioButtonSecond.Checked
+        GroupBoxThird.Visible = taobaoSiteRadioButton.Checked
+        GroupBoxFourth.Visible = taobaoOffSiteRadioButton.Checked
         GetThirdGroupBox.Visible = GetFirstRadioButton.Checked
         GetSeventeenthCheckBox.Enabled = Not GetFirstRadioButton.Checked
         ' When GetFirstRadioButton is checked, both dependent checkboxes are forced off and
@@ -513,18 +511,18 @@ Partial Public NotInheritable Class OptionsPanel
         ' CInt requires AppUtilities.UserName to hold numeric text.
         If CInt(AppUtilities.UserName) = 0 OrElse FreeSelectCheckBox.Checked Then
             _suppressTreeEvents = True
-            Me.SetCheckedRecursive(GetFirstTreeView.Nodes, False, e.Node)
+            Me.SetCheckedRecursive(taobaoSiteCategoryTreeView.Nodes, False, e.Node)
             _suppressTreeEvents = False
         ElseIf e.Node.Name = StringTable.GetString(305102144) AndAlso e.Node.Checked Then
             _suppressTreeEvents = True
-            Me.SetCheckedRecursive(GetFirstTreeView.Nodes, False, e.Node)
+            Me.SetCheckedRecursive(taobaoSiteCategoryTreeView.Nodes, False, e.Node)
             _suppressTreeEvents = False
         ElseIf e.Node.Name <> StringTable.GetString(305102144) AndAlso e.Node.Checked Then
             ' Checking any other node unchecks the special top-level node. The string key is
             ' looked up among root nodes only, and a missing node returns Nothing.
-            If GetFirstTreeView.Nodes(StringTable.GetString(305102144)) IsNot Nothing Then
+            If taobaoSiteCategoryTreeView.Nodes(StringTable.GetString(305102144)) IsNot Nothing Then
                 _suppressTreeEvents = True
-                GetFirstTreeView.Nodes(StringTable.GetString(305102144)).Checked = False
+                taobaoSiteCategoryTreeView.Nodes(StringTable.GetString(305102144)).Checked = False
                 _suppressTreeEvents = False
             End If
             If e.Node.Nodes.Count > 0 Then

@@ -32,7 +32,7 @@ Partial Public NotInheritable Class OptionsPanel
         ' The node with this name acts as an exclusive choice. Checking it clears every other
         ' top-level node. Because events are suppressed, their children keep their marks.
         If e.Node.Name = StringTable.GetString(305094166) AndAlso e.Node.Checked = True Then '更新选中项
-            For Each node As TreeNode In Me.TreeViewSecond.Nodes
+            For Each node As TreeNode In Me.taobaoSiteRegionTreeView.Nodes
                 If node.Name <> StringTable.GetString(305094166) Then
                     _suppressCheckEvents = True
                     node.Checked = False
@@ -43,7 +43,7 @@ Partial Public NotInheritable Class OptionsPanel
             _suppressCheckEvents = True
             ' Checking any other node clears the exclusive node. The key indexer returns Nothing
             ' when no top-level node has that name, so that node must exist.
-            Me.TreeViewSecond.Nodes(StringTable.GetString(305094166)).Checked = False
+            Me.taobaoSiteRegionTreeView.Nodes(StringTable.GetString(305094166)).Checked = False
             _suppressCheckEvents = False
 
             ' Only direct children are checked. Events are suppressed, so grandchildren are left
@@ -94,90 +94,90 @@ Partial Public NotInheritable Class OptionsPanel
     ''' Minimum..Maximum, or the Value setter throws ArgumentOutOfRangeException.
     ''' </summary>
     Private Sub ClampSpinPair1Lower(ByVal sender As Object, ByVal e As System.EventArgs)
-        If Me.GetFourthCheckBox2.Checked AndAlso Me.NumericUpDownThird.Value < Me.NumericUpDownFourth.Value Then
-            Me.NumericUpDownThird.Value = Me.NumericUpDownFourth.Value
+        If Me.commissionRateCheckBox.Checked AndAlso Me.taobaoSiteCommissionUpperNumericUpDown.Value < Me.taobaoSiteCommissionLowerNumericUpDown.Value Then
+            Me.taobaoSiteCommissionUpperNumericUpDown.Value = Me.taobaoSiteCommissionLowerNumericUpDown.Value
         End If
     End Sub
 
     Private Sub ClampSpinPair1Upper(ByVal sender As Object, ByVal e As System.EventArgs)
-        If Me.GetFourthCheckBox2.Checked AndAlso Me.NumericUpDownThird.Value < Me.NumericUpDownFourth.Value Then
-            Me.NumericUpDownFourth.Value = Me.NumericUpDownThird.Value
+        If Me.commissionRateCheckBox.Checked AndAlso Me.taobaoSiteCommissionUpperNumericUpDown.Value < Me.taobaoSiteCommissionLowerNumericUpDown.Value Then
+            Me.taobaoSiteCommissionLowerNumericUpDown.Value = Me.taobaoSiteCommissionUpperNumericUpDown.Value
         End If
     End Sub
 
     Private Sub ClampSpinPair2Lower(ByVal sender As Object, ByVal e As System.EventArgs)
-        If Me.GetSecondCheckBox2.Checked AndAlso Me.NumericUpDownSecond.Value < Me.PairTwoLimitSpin.Value Then
-            Me.NumericUpDownSecond.Value = Me.PairTwoLimitSpin.Value
+        If Me.thirtyDayPromotionCheckBox.Checked AndAlso Me.taobaoSitePromotionUpperNumericUpDown.Value < Me.taobaoSitePromotionLowerNumericUpDown.Value Then
+            Me.taobaoSitePromotionUpperNumericUpDown.Value = Me.taobaoSitePromotionLowerNumericUpDown.Value
         End If
     End Sub
 
     Private Sub ClampSpinPair2Upper(ByVal sender As Object, ByVal e As System.EventArgs)
-        If Me.GetSecondCheckBox2.Checked AndAlso Me.NumericUpDownSecond.Value < Me.PairTwoLimitSpin.Value Then
-            Me.PairTwoLimitSpin.Value = Me.NumericUpDownSecond.Value
+        If Me.thirtyDayPromotionCheckBox.Checked AndAlso Me.taobaoSitePromotionUpperNumericUpDown.Value < Me.taobaoSitePromotionLowerNumericUpDown.Value Then
+            Me.taobaoSitePromotionLowerNumericUpDown.Value = Me.taobaoSitePromotionUpperNumericUpDown.Value
         End If
     End Sub
 
     Private Sub ClampSpinPair3Lower(ByVal sender As Object, ByVal e As System.EventArgs)
-        If Me.GetFirstCheckBox.Checked AndAlso Me.NumericUpDownFirst.Value < Me.NumericUpDownFifth.Value Then
-            Me.NumericUpDownFirst.Value = Me.NumericUpDownFifth.Value
+        If Me.taobaoSitePriceRangeCheckBox.Checked AndAlso Me.taobaoSitePriceUpperNumericUpDown.Value < Me.taobaoSitePriceLowerNumericUpDown.Value Then
+            Me.taobaoSitePriceUpperNumericUpDown.Value = Me.taobaoSitePriceLowerNumericUpDown.Value
         End If
     End Sub
 
     Private Sub ClampSpinPair3Upper(ByVal sender As Object, ByVal e As System.EventArgs)
-        If Me.GetFirstCheckBox.Checked AndAlso Me.NumericUpDownFirst.Value < Me.NumericUpDownFifth.Value Then
-            Me.NumericUpDownFifth.Value = Me.NumericUpDownFirst.Value
+        If Me.taobaoSitePriceRangeCheckBox.Checked AndAlso Me.taobaoSitePriceUpperNumericUpDown.Value < Me.taobaoSitePriceLowerNumericUpDown.Value Then
+            Me.taobaoSitePriceLowerNumericUpDown.Value = Me.taobaoSitePriceUpperNumericUpDown.Value
         End If
     End Sub
 
     Private Sub ClampSpinPair4Lower(ByVal sender As Object, ByVal e As System.EventArgs)
-        If Me.CheckBoxFirst.Checked AndAlso Me.NumericUpDownEighth.Value < Me.NumericUpDownNinth.Value Then
-            Me.NumericUpDownEighth.Value = Me.NumericUpDownNinth.Value
+        If Me.totalDealCheckBox.Checked AndAlso Me.taobaoSiteDealUpperNumericUpDown.Value < Me.taobaoSiteDealLowerNumericUpDown.Value Then
+            Me.taobaoSiteDealUpperNumericUpDown.Value = Me.taobaoSiteDealLowerNumericUpDown.Value
         End If
     End Sub
 
     Private Sub ClampSpinPair4Upper(ByVal sender As Object, ByVal e As System.EventArgs)
-        If Me.CheckBoxFirst.Checked AndAlso Me.NumericUpDownEighth.Value < Me.NumericUpDownNinth.Value Then
-            Me.NumericUpDownNinth.Value = Me.NumericUpDownEighth.Value
+        If Me.totalDealCheckBox.Checked AndAlso Me.taobaoSiteDealUpperNumericUpDown.Value < Me.taobaoSiteDealLowerNumericUpDown.Value Then
+            Me.taobaoSiteDealLowerNumericUpDown.Value = Me.taobaoSiteDealUpperNumericUpDown.Value
         End If
     End Sub
 
     ''' <summary>
-    ''' Tags 0 and 19 are indices into ArrowImageComboBox.Items, so a non-empty list needs at least
+    ''' Tags 0 and 19 are indices into ImagePickerComboBox.Items, so a non-empty list needs at least
     ''' 20 items. When the list is empty, the tags are still reset but the images stay unchanged.
     ''' </summary>
     Private Sub ApplyDefaultPictureImages(ByVal sender As Object, ByVal e As System.EventArgs)
-        If Not Me.GetSixthCheckBox2.Checked Then
-            Me.PictureBoxSecond.Tag = 0
-            Me.PictureBoxFirst.Tag = 19
-            If Me.ArrowImageComboBox.Items.Count > 0 Then
-                Me.PictureBoxSecond.Image = CType(Me.ArrowImageComboBox.Items(CType(Me.PictureBoxSecond.Tag, Integer)), Image)
-                Me.PictureBoxFirst.Image = CType(Me.ArrowImageComboBox.Items(CType(Me.PictureBoxFirst.Tag, Integer)), Image)
+        If Not Me.creditRangeCheckBox.Checked Then
+            Me.taobaoSiteCreditLowerPictureBox.Tag = 0
+            Me.taobaoSiteCreditUpperPictureBox.Tag = 19
+            If Me.ImagePickerComboBox.Items.Count > 0 Then
+                Me.taobaoSiteCreditLowerPictureBox.Image = CType(Me.ImagePickerComboBox.Items(CType(Me.taobaoSiteCreditLowerPictureBox.Tag, Integer)), Image)
+                Me.taobaoSiteCreditUpperPictureBox.Image = CType(Me.ImagePickerComboBox.Items(CType(Me.taobaoSiteCreditUpperPictureBox.Tag, Integer)), Image)
             End If
         End If
     End Sub
 
     Private Sub SyncSpinEnabledA(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.NumericUpDownSeventh.Enabled = Me.GetFifthCheckBox2.Checked
+        Me.taobaoSitePageCountNumericUpDown.Enabled = Me.collectPageCountCheckBox.Checked
     End Sub
 
     Private Sub SyncSpinPair1Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.NumericUpDownFourth.Enabled = Me.GetFourthCheckBox2.Checked
-        Me.NumericUpDownThird.Enabled = Me.GetFourthCheckBox2.Checked
+        Me.taobaoSiteCommissionLowerNumericUpDown.Enabled = Me.commissionRateCheckBox.Checked
+        Me.taobaoSiteCommissionUpperNumericUpDown.Enabled = Me.commissionRateCheckBox.Checked
     End Sub
 
     Private Sub SyncSpinPair2Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.PairTwoLimitSpin.Enabled = Me.GetSecondCheckBox2.Checked
-        Me.NumericUpDownSecond.Enabled = Me.GetSecondCheckBox2.Checked
+        Me.taobaoSitePromotionLowerNumericUpDown.Enabled = Me.thirtyDayPromotionCheckBox.Checked
+        Me.taobaoSitePromotionUpperNumericUpDown.Enabled = Me.thirtyDayPromotionCheckBox.Checked
     End Sub
 
     Private Sub SyncSpinPair3Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.NumericUpDownFifth.Enabled = Me.GetFirstCheckBox.Checked
-        Me.NumericUpDownFirst.Enabled = Me.GetFirstCheckBox.Checked
+        Me.taobaoSitePriceLowerNumericUpDown.Enabled = Me.taobaoSitePriceRangeCheckBox.Checked
+        Me.taobaoSitePriceUpperNumericUpDown.Enabled = Me.taobaoSitePriceRangeCheckBox.Checked
     End Sub
 
     Private Sub SyncSpinPair4Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.NumericUpDownNinth.Enabled = Me.CheckBoxFirst.Checked
-        Me.NumericUpDownEighth.Enabled = Me.CheckBoxFirst.Checked
+        Me.taobaoSiteDealLowerNumericUpDown.Enabled = Me.totalDealCheckBox.Checked
+        Me.taobaoSiteDealUpperNumericUpDown.Enabled = Me.totalDealCheckBox.Checked
     End Sub
 
     ''' <summary>
@@ -252,11 +252,11 @@ Partial Public NotInheritable Class OptionsPanel
                 CType(item, CheckBox).Checked = False
             End If
         Next
-        Me.PictureBoxSecond.Tag = 0
-        Me.PictureBoxFirst.Tag = 19
+        Me.taobaoSiteCreditLowerPictureBox.Tag = 0
+        Me.taobaoSiteCreditUpperPictureBox.Tag = 19
 
-        Me.PictureBoxSecond.Image = CType(ResourceStrings.dx(), Image)
-        Me.PictureBoxFirst.Image = CType(ResourceStrings.dw(), Image)
+        Me.taobaoSiteCreditLowerPictureBox.Image = CType(ResourceStrings.dx(), Image)
+        Me.taobaoSiteCreditUpperPictureBox.Image = CType(ResourceStrings.dw(), Image)
     End Sub
 
     Private Sub ShowFirstPanelWhenChecked(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -339,9 +339,9 @@ Partial Public NotInheritable Class OptionsPanel
         If Not Me.GetFifthCheckBox.Checked Then
             Me.GetFirstPictureBox.Tag = 0
             Me.SecondArrowPictureBox.Tag = 19
-            If Me.ArrowImageComboBox.Items.Count > 0 Then
-                Me.GetFirstPictureBox.Image = CType(Me.ArrowImageComboBox.Items(CType(Me.GetFirstPictureBox.Tag, Integer)), Image)
-                Me.SecondArrowPictureBox.Image = CType(Me.ArrowImageComboBox.Items(CType(Me.SecondArrowPictureBox.Tag, Integer)), Image)
+            If Me.ImagePickerComboBox.Items.Count > 0 Then
+                Me.GetFirstPictureBox.Image = CType(Me.ImagePickerComboBox.Items(CType(Me.GetFirstPictureBox.Tag, Integer)), Image)
+                Me.SecondArrowPictureBox.Image = CType(Me.ImagePickerComboBox.Items(CType(Me.SecondArrowPictureBox.Tag, Integer)), Image)
             End If
         End If
     End Sub

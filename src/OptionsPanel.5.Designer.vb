@@ -19,38 +19,42 @@ Partial Class OptionsPanel
     Friend WithEvents ButtonFirst As System.Windows.Forms.Button
     Friend WithEvents SplitContainerFirst As System.Windows.Forms.SplitContainer
     Friend WithEvents ComboBoxThird As System.Windows.Forms.ComboBox
-    Friend WithEvents TextBoxSecond As System.Windows.Forms.TextBox
+    Friend WithEvents taobaoSiteAppKeyTextBox As System.Windows.Forms.TextBox
     Friend WithEvents TextBoxThird As System.Windows.Forms.TextBox
     Public WithEvents LabelFourth As System.Windows.Forms.Label
     Public WithEvents LabelFifth As System.Windows.Forms.Label
     Friend WithEvents LabelSixth As System.Windows.Forms.Label
-    Friend WithEvents PictureBoxFirst As System.Windows.Forms.PictureBox
-    Friend WithEvents PictureBoxSecond As System.Windows.Forms.PictureBox
+    Friend WithEvents taobaoSiteCreditUpperPictureBox As System.Windows.Forms.PictureBox
+    Friend WithEvents taobaoSiteCreditLowerPictureBox As System.Windows.Forms.PictureBox
     Friend WithEvents TableLayoutFirst As System.Windows.Forms.TableLayoutPanel
     Friend WithEvents LabelSeventh As System.Windows.Forms.Label
     Friend WithEvents LabelEighth As System.Windows.Forms.Label
-    Friend WithEvents NumericUpDownFirst As System.Windows.Forms.NumericUpDown
-    Friend WithEvents NumericUpDownSecond As System.Windows.Forms.NumericUpDown
-    Friend WithEvents NumericUpDownThird As System.Windows.Forms.NumericUpDown
-    Friend WithEvents NumericUpDownFourth As System.Windows.Forms.NumericUpDown
-    Friend WithEvents NumericUpDownFifth As System.Windows.Forms.NumericUpDown
-    Friend WithEvents NumericUpDownSixth As System.Windows.Forms.NumericUpDown
+    ''' <summary>
+    ''' Like the other lower and upper pairs, these two NumericUpDown controls do not constrain each
+    ''' other.
+    ''' </summary>
+    Friend WithEvents taobaoSitePriceUpperNumericUpDown As System.Windows.Forms.NumericUpDown
+    Friend WithEvents taobaoSitePromotionUpperNumericUpDown As System.Windows.Forms.NumericUpDown
+    Friend WithEvents taobaoSiteCommissionUpperNumericUpDown As System.Windows.Forms.NumericUpDown
+    Friend WithEvents taobaoSiteCommissionLowerNumericUpDown As System.Windows.Forms.NumericUpDown
+    Friend WithEvents taobaoSitePriceLowerNumericUpDown As System.Windows.Forms.NumericUpDown
+    Friend WithEvents taobaoSitePromotionLowerNumericUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents LabelNinth As System.Windows.Forms.Label
-    Friend WithEvents NumericUpDownSeventh As System.Windows.Forms.NumericUpDown
+    Friend WithEvents taobaoSitePageCountNumericUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents LabelTenth As System.Windows.Forms.Label
     Friend WithEvents LabelEleventh As System.Windows.Forms.Label
     Friend WithEvents GroupBoxSecond As System.Windows.Forms.GroupBox
     Friend WithEvents ButtonSecond As System.Windows.Forms.Button
-    Friend WithEvents TreeViewSecond As System.Windows.Forms.TreeView
+    Friend WithEvents taobaoSiteRegionTreeView As System.Windows.Forms.TreeView
     Friend WithEvents LabelTwelfth As System.Windows.Forms.Label
-    Friend WithEvents ComboBoxFourth As System.Windows.Forms.ComboBox
-    Friend WithEvents NumericUpDownEighth As System.Windows.Forms.NumericUpDown
-    Friend WithEvents NumericUpDownNinth As System.Windows.Forms.NumericUpDown
+    Friend WithEvents taobaoSiteSortComboBox As System.Windows.Forms.ComboBox
+    Friend WithEvents taobaoSiteDealUpperNumericUpDown As System.Windows.Forms.NumericUpDown
+    Friend WithEvents taobaoSiteDealLowerNumericUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents LabelThirteenth As System.Windows.Forms.Label
     Friend WithEvents LabelFourteenth As System.Windows.Forms.Label
-    Friend WithEvents RadioButtonFirst As System.Windows.Forms.RadioButton
-    Friend WithEvents RadioButtonSecond As System.Windows.Forms.RadioButton
+    Friend WithEvents taobaoSiteRadioButton As System.Windows.Forms.RadioButton
+    Friend WithEvents taobaoOffSiteRadioButton As System.Windows.Forms.RadioButton
     Friend WithEvents GroupBoxThird As System.Windows.Forms.GroupBox
     Friend WithEvents GroupBoxFourth As System.Windows.Forms.GroupBox
-    Friend WithEvents CheckBoxFirst As System.Windows.Forms.CheckBox
+    Friend WithEvents totalDealCheckBox As System.Windows.Forms.CheckBox
 End Class

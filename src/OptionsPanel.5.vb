@@ -11,7 +11,7 @@ Partial Public NotInheritable Class OptionsPanel
         GetSecondNumericUpDown().Enabled = GetProductTitleCheckBox().Checked
         GetFirstLabel().Enabled = GetProductTitleCheckBox().Checked
         GetSecondGroupBox2().Enabled = GetProductTitleCheckBox().Checked
-        GetFirstGroupBox().Enabled = IIf(GetProductTitleCheckBox().Checked = True And GetPageRadio().Checked = False And RadioButtonSecond().Checked = True, True, False)
+        GetFirstGroupBox().Enabled = IIf(GetProductTitleCheckBox().Checked = True And GetPageRadio().Checked = False And taobaoOffSiteRadioButton().Checked = True, True, False)
         ' The product-id option is enabled only while the title option is off.
         GetProductIdCheckBox().Enabled = Not GetProductTitleCheckBox().Checked
     End Sub
@@ -37,13 +37,13 @@ Partial Public NotInheritable Class OptionsPanel
     End Sub
 
     Private Sub ShowFirstPanel(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        GetFirstSwitchPanel().Visible = True
-        GetSecondSwitchPanel().Visible = False
+        TaobaoSiteApiCollectionPanel.Visible = True
+        TaobaoSitePidCollectionPanel.Visible = False
     End Sub
 
     Private Sub ShowSecondPanel(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        GetFirstSwitchPanel().Visible = False
-        GetSecondSwitchPanel().Visible = True
+        TaobaoSiteApiCollectionPanel.Visible = False
+        TaobaoSitePidCollectionPanel.Visible = True
     End Sub
 
     Private Sub OpenLinkOnClick(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs)

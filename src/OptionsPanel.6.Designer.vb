@@ -1,7 +1,6 @@
 Partial NotInheritable Class OptionsPanel
     Inherits System.Windows.Forms.UserControl
 
-    Friend WithEvents totalDealCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents taobaoSitePriceRangeCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents thirtyDayPromotionCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents commissionRateCheckBox As System.Windows.Forms.CheckBox

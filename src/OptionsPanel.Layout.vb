@@ -71,10 +71,10 @@ Partial Public NotInheritable Class OptionsPanel
 
         '== 采集设置：采集方式
         CollectionSettingsTabPage.AutoScroll = True
-        RadioButtonFirst = Place(CollectionSettingsTabPage, New RadioButton, 10, 6, 120, 20, "淘宝站内采集")
-        RadioButtonSecond = Place(CollectionSettingsTabPage, New RadioButton, 140, 6, 120, 20, "自定义站点采集")
+        taobaoSiteRadioButton = Place(CollectionSettingsTabPage, New RadioButton, 10, 6, 120, 20, "淘宝站内采集")
+        taobaoOffSiteRadioButton = Place(CollectionSettingsTabPage, New RadioButton, 140, 6, 120, 20, "自定义站点采集")
         taobaoShopRadioButton = Place(CollectionSettingsTabPage, New RadioButton, 270, 6, 120, 20, "淘宝店铺采集")
-        RadioButtonSecond.Checked = True
+        taobaoOffSiteRadioButton.Checked = True
 
         '== 采集设置：淘宝站内
         GroupBoxThird = Place(CollectionSettingsTabPage, New GroupBox, 5, 30, 945, 330, "淘宝站内采集")
@@ -91,14 +91,14 @@ Partial Public NotInheritable Class OptionsPanel
         ButtonFirst = DockIn(GroupBoxFirst, New Button, DockStyle.Top, "获取类目", 25)
         FreeSelectCheckBox = DockIn(GroupBoxFirst, New CheckBox, DockStyle.Bottom, "自由选择类目", 20)
         GroupBoxSecond = DockIn(SplitContainerFirst.Panel1, New GroupBox, DockStyle.Bottom, "所在地区", 130)
-        TreeViewSecond = DockIn(GroupBoxSecond, New TreeView, DockStyle.Fill)
-        TreeViewSecond.CheckBoxes = True
-        TreeViewSecond.Nodes.Add(StringTable.GetString(305094166), "【无】").Checked = True
+        taobaoSiteRegionTreeView = DockIn(GroupBoxSecond, New TreeView, DockStyle.Fill)
+        taobaoSiteRegionTreeView.CheckBoxes = True
+        taobaoSiteRegionTreeView.Nodes.Add(StringTable.GetString(305094166), "【无】").Checked = True
         ButtonSecond = DockIn(GroupBoxSecond, New Button, DockStyle.Top, "加载地区", 25)
         Dim sitePanel As SplitterPanel = SplitContainerFirst.Panel2
         TaobaoSiteApiCollectionPanel = DockIn(sitePanel, New Panel, DockStyle.Top, Nothing, 86)
         LabelFourth = Place(TaobaoSiteApiCollectionPanel, New Label, 5, 7, 70, 18, "AppKey:")
-        TextBoxSecond = Place(TaobaoSiteApiCollectionPanel, New TextBox, 80, 4, 150, 21)
+        taobaoSiteAppKeyTextBox = Place(TaobaoSiteApiCollectionPanel, New TextBox, 80, 4, 150, 21)
         LabelFifth = Place(TaobaoSiteApiCollectionPanel, New Label, 240, 7, 80, 18, "AppSecret:")
         TextBoxThird = Place(TaobaoSiteApiCollectionPanel, New TextBox, 325, 4, 200, 21)
         LabelSixth = Place(TaobaoSiteApiCollectionPanel, New Label, 5, 34, 70, 18, "店铺等级:")
@@ -106,39 +106,39 @@ Partial Public NotInheritable Class OptionsPanel
         ComboBoxThird.DropDownStyle = ComboBoxStyle.DropDownList
         ComboBoxThird.Items.AddRange(New Object() {"不限", "1(彩色钻石店)", "2(黄金店铺)", "3(旺铺专业版)", "78(C店)", "7(三皇冠账户)", "9(四皇冠账户)", "11(五皇冠账户)", "14(一钻账户)", "16(二钻账户)", "18(三钻账户)", "20五钻账户以及以上所有月币月捷豹客户"})
         LabelTwelfth = Place(TaobaoSiteApiCollectionPanel, New Label, 240, 34, 80, 18, "排序方式:")
-        ComboBoxFourth = Place(TaobaoSiteApiCollectionPanel, New ComboBox, 325, 31, 200, 21)
-        ComboBoxFourth.DropDownStyle = ComboBoxStyle.DropDownList
-        ComboBoxFourth.Items.AddRange(New Object() {"默认排序", StringTable.GetString(305077048), StringTable.GetString(305076999), StringTable.GetString(305077015), StringTable.GetString(305071333), StringTable.GetString(305071307), StringTable.GetString(305071314), StringTable.GetString(305071289), StringTable.GetString(305071233), StringTable.GetString(305071205), StringTable.GetString(305071178), StringTable.GetString(305071188)})
+        taobaoSiteSortComboBox = Place(TaobaoSiteApiCollectionPanel, New ComboBox, 325, 31, 200, 21)
+        taobaoSiteSortComboBox.DropDownStyle = ComboBoxStyle.DropDownList
+        taobaoSiteSortComboBox.Items.AddRange(New Object() {"默认排序", StringTable.GetString(305077048), StringTable.GetString(305076999), StringTable.GetString(305077015), StringTable.GetString(305071333), StringTable.GetString(305071307), StringTable.GetString(305071314), StringTable.GetString(305071289), StringTable.GetString(305071233), StringTable.GetString(305071205), StringTable.GetString(305071178), StringTable.GetString(305071188)})
         LabelNinth = Place(TaobaoSiteApiCollectionPanel, New Label, 5, 61, 70, 18, "关键字:")
         taobaoSiteKeywordTextBox = Place(TaobaoSiteApiCollectionPanel, New TextBox, 80, 58, 300, 21)
         onSiteCollectShopCheckBox = Place(TaobaoSiteApiCollectionPanel, New CheckBox, 390, 59, 130, 20, "同时采集店铺")
-        CheckBoxFirst = Place(sitePanel, New CheckBox, 5, 92, 100, 20, "累计成交")
-        NumericUpDownNinth = Spin(sitePanel, 110, 91, 90, 0, 99999999)
+        totalDealCheckBox = Place(sitePanel, New CheckBox, 5, 92, 100, 20, "累计成交")
+        taobaoSiteDealLowerNumericUpDown = Spin(sitePanel, 110, 91, 90, 0, 99999999)
         LabelThirteenth = Place(sitePanel, New Label, 205, 94, 20, 18, "至")
-        NumericUpDownEighth = Spin(sitePanel, 225, 91, 90, 0, 99999999)
+        taobaoSiteDealUpperNumericUpDown = Spin(sitePanel, 225, 91, 90, 0, 99999999)
         taobaoSitePriceRangeCheckBox = Place(sitePanel, New CheckBox, 5, 118, 100, 20, "价格区间")
-        NumericUpDownFifth = Spin(sitePanel, 110, 117, 90, 0, 99999999, 2)
+        taobaoSitePriceLowerNumericUpDown = Spin(sitePanel, 110, 117, 90, 0, 99999999, 2)
         LabelTenth = Place(sitePanel, New Label, 205, 120, 20, 18, "至")
-        NumericUpDownFirst = Spin(sitePanel, 225, 117, 90, 0, 99999999, 2)
+        taobaoSitePriceUpperNumericUpDown = Spin(sitePanel, 225, 117, 90, 0, 99999999, 2)
         thirtyDayPromotionCheckBox = Place(sitePanel, New CheckBox, 5, 144, 100, 20, "30天推广量")
-        NumericUpDownSixth = Spin(sitePanel, 110, 143, 90, 0, 99999999)
+        taobaoSitePromotionLowerNumericUpDown = Spin(sitePanel, 110, 143, 90, 0, 99999999)
         LabelEleventh = Place(sitePanel, New Label, 205, 146, 20, 18, "至")
-        NumericUpDownSecond = Spin(sitePanel, 225, 143, 90, 0, 99999999)
+        taobaoSitePromotionUpperNumericUpDown = Spin(sitePanel, 225, 143, 90, 0, 99999999)
         commissionRateCheckBox = Place(sitePanel, New CheckBox, 5, 170, 100, 20, "佣金比率(%)")
-        NumericUpDownFourth = Spin(sitePanel, 110, 169, 90, 0, 100, 2)
+        taobaoSiteCommissionLowerNumericUpDown = Spin(sitePanel, 110, 169, 90, 0, 100, 2)
         LabelFourteenth = Place(sitePanel, New Label, 205, 172, 20, 18, "至")
-        NumericUpDownThird = Spin(sitePanel, 225, 169, 90, 0, 100, 2)
+        taobaoSiteCommissionUpperNumericUpDown = Spin(sitePanel, 225, 169, 90, 0, 100, 2)
         collectPageCountCheckBox = Place(sitePanel, New CheckBox, 5, 196, 100, 20, "采集页数")
-        NumericUpDownSeventh = Spin(sitePanel, 110, 195, 90, 1, 9999, 0, 1)
+        taobaoSitePageCountNumericUpDown = Spin(sitePanel, 110, 195, 90, 1, 9999, 0, 1)
         creditRangeCheckBox = Place(sitePanel, New CheckBox, 5, 224, 100, 20, "信用范围")
         TableLayoutFirst = Place(sitePanel, New TableLayoutPanel, 110, 220, 210, 30)
         TableLayoutFirst.ColumnCount = 4
         LabelSeventh = Cell(TableLayoutFirst, New Label, 0, 0, "从")
-        PictureBoxSecond = Cell(TableLayoutFirst, New PictureBox, 1, 0)
+        taobaoSiteCreditLowerPictureBox = Cell(TableLayoutFirst, New PictureBox, 1, 0)
         LabelEighth = Cell(TableLayoutFirst, New Label, 2, 0, "到")
-        PictureBoxFirst = Cell(TableLayoutFirst, New PictureBox, 3, 0)
-        PictureBoxSecond.Tag = 0
-        PictureBoxFirst.Tag = 19
+        taobaoSiteCreditUpperPictureBox = Cell(TableLayoutFirst, New PictureBox, 3, 0)
+        taobaoSiteCreditLowerPictureBox.Tag = 0
+        taobaoSiteCreditUpperPictureBox.Tag = 19
         Dim pointPanel As Panel = Place(sitePanel, New Panel, 5, 252, 560, 54)
         UsePointCheckBox = Place(pointPanel, UsePointCheckBox, 0, 2, 95, 20, "搭配套餐")
         toalkeCombo = Place(pointPanel, toalkeCombo, 100, 0, 150, 21)
@@ -287,7 +287,7 @@ Partial Public NotInheritable Class OptionsPanel
         For Each c As Control In New Control() {LabelSeventh, LabelEighth, captionLabel67, captionLabel68}
             c.Width = 24
         Next
-        For Each c As Control In New Control() {PictureBoxFirst, PictureBoxSecond, taobaoShopCreditLowerPictureBox, taobaoShopCreditUpperPictureBox}
+        For Each c As Control In New Control() {taobaoSiteCreditUpperPictureBox, taobaoSiteCreditLowerPictureBox, taobaoShopCreditLowerPictureBox, taobaoShopCreditUpperPictureBox}
             c.Size = New Size(60, 22)
         Next
         tmallShopCheckBox = Place(shopPanel, New CheckBox, 340, 92, 110, 20, "天猫店铺")
@@ -859,18 +859,15 @@ Partial Public NotInheritable Class OptionsPanel
         _advancedUploadDebugResultGridView = DataGridFirst : _captionLabel46 = LabelSecond : _advancedUploadOpenFileComboBox = ComboBoxFirst
         _sqlStatementTreeView = TreeViewFirst : _advancedUploadMyDatabaseComboBox = ComboBoxSecond : _groupBox2 = GroupBoxFirst
         _taobaoSiteGetCategoryButton = ButtonFirst : _splitContainer1 = SplitContainerFirst : _taobaoSiteShopLevelComboBox = ComboBoxThird
-        _taobaoSiteAppKeyTextBox = TextBoxSecond : _taobaoSiteAppSecretTextBox = TextBoxThird : _captionLabel49 = LabelFourth
-        _captionLabel50 = LabelFifth : _captionLabel51 = LabelSixth : _taobaoSiteCreditUpperPictureBox = PictureBoxFirst
-        _taobaoSiteCreditLowerPictureBox = PictureBoxSecond : _tableLayoutPanel2 = TableLayoutFirst : _captionLabel57 = LabelSeventh
-        _captionLabel55 = LabelEighth : _taobaoSitePriceUpperNumericUpDown = NumericUpDownFirst : _taobaoSitePromotionUpperNumericUpDown = NumericUpDownSecond
-        _taobaoSiteCommissionUpperNumericUpDown = NumericUpDownThird : _taobaoSiteCommissionLowerNumericUpDown = NumericUpDownFourth : _taobaoSitePriceLowerNumericUpDown = NumericUpDownFifth
-        _taobaoSitePromotionLowerNumericUpDown = NumericUpDownSixth : _captionLabel61 = LabelNinth : _taobaoSitePageLowerNumericUpDown = NumericUpDownSeventh
+        _taobaoSiteAppSecretTextBox = TextBoxThird : _captionLabel49 = LabelFourth
+        _captionLabel50 = LabelFifth : _captionLabel51 = LabelSixth
+        _tableLayoutPanel2 = TableLayoutFirst : _captionLabel57 = LabelSeventh
+        _captionLabel55 = LabelEighth
+        _captionLabel61 = LabelNinth
         _captionLabel59 = LabelTenth : _captionLabel56 = LabelEleventh : _groupBox11 = GroupBoxSecond
-        _taobaoSiteLoadRegionButton = ButtonSecond : _taobaoSiteRegionTreeView = TreeViewSecond : _captionLabel65 = LabelTwelfth
-        _taobaoSiteSortComboBox = ComboBoxFourth : _taobaoSiteDealUpperNumericUpDown = NumericUpDownEighth : _taobaoSiteDealLowerNumericUpDown = NumericUpDownNinth
-        _captionLabel64 = LabelThirteenth : _captionLabel62 = LabelFourteenth : _taobaoSiteRadioButton = RadioButtonFirst
-        _taobaoOffSiteRadioButton = RadioButtonSecond : _taobaoSiteGroupBox = GroupBoxThird : _taobaoOffSiteGroupBox = GroupBoxFourth
-        totalDealCheckBox = CheckBoxFirst
+        _taobaoSiteLoadRegionButton = ButtonSecond : _captionLabel65 = LabelTwelfth
+        _captionLabel64 = LabelThirteenth : _captionLabel62 = LabelFourteenth
+        _taobaoSiteGroupBox = GroupBoxThird : _taobaoOffSiteGroupBox = GroupBoxFourth
         授权IP = ExistingTemplateComboBox : 添加标题 = _contentTemplateNameTextBox : ButtonSlot9 = ContentSaveButton : ButtonSlot8 = DeleteContentTemplateButton
         ButtonSlot9.Enabled = False
         GetTreeView2 = loopStorageTreeView : GetTreeView3 = myDatabaseTreeView : GetNodeContextMenu = advancedUploadEditContextMenuStrip
@@ -886,8 +883,8 @@ Partial Public NotInheritable Class OptionsPanel
         MaxLimitUpDown = PriceUpperLimitNumericUpDown : GetFirstPanel2 = reviewCollectionPanel : GetSeventeenthCheckBox = reviewCollectionCheckBox
         GetFirstNumericUpDown = reviewCollectionPageCountNumericUpDown : GetFirstRadioButton2 = reviewCollectionSpecifiedPagesRadioButton
         GetThirdGroupBox = taobaoShopCollectionGroupBox : GetFirstPictureBox = taobaoShopCreditLowerPictureBox : SecondPreviewPictureBox = taobaoShopCreditUpperPictureBox
-        GetSixthCheckBox2 = creditRangeCheckBox : GetFifthCheckBox = shopCreditRangeCheckBox : GetFirstRadioButton = taobaoShopRadioButton
-        DependentCheckBox = deduplicateShuffleCheckBox : GetFirstTreeView = taobaoSiteCategoryTreeView
+        GetFifthCheckBox = shopCreditRangeCheckBox : GetFirstRadioButton = taobaoShopRadioButton
+        DependentCheckBox = deduplicateShuffleCheckBox
         LevelOneComboBox = New ComboBox : LevelTwoComboBox = New ComboBox : LevelThreeComboBox = New ComboBox : LevelFourComboBox = New ComboBox
         '== 页码区间：InitializeMainWindow 在 InitializeItemList 之前的试用设置依赖这三个处理器（勾选后启用页码框，再换上 OnLimitChanged）
         AddHandler ViewListRadio.CheckedChanged, AddressOf ToggleRangeControls
@@ -902,33 +899,33 @@ Partial Public NotInheritable Class OptionsPanel
         AddHandler GetPictureBox1.MouseEnter, AddressOf UpdateToggleIcon
         AddHandler GetPictureBox1.MouseLeave, AddressOf UpdateToggleIconReversed
         '== 采集方式与淘宝站内条件
-        AddHandler RadioButtonFirst.CheckedChanged, AddressOf ApplyRadioSelection
-        AddHandler RadioButtonSecond.CheckedChanged, AddressOf ApplyRadioSelection
+        AddHandler taobaoSiteRadioButton.CheckedChanged, AddressOf ApplyRadioSelection
+        AddHandler taobaoOffSiteRadioButton.CheckedChanged, AddressOf ApplyRadioSelection
         AddHandler GetFirstRadioButton.CheckedChanged, AddressOf ApplyRadioSelection
         AddHandler TaobaoSiteApiCollectionRadioButton.CheckedChanged, AddressOf ShowFirstPanel
         AddHandler TaobaoSitePidCollectionRadioButton.CheckedChanged, AddressOf ShowSecondPanel
-        AddHandler GetFirstTreeView.AfterCheck, AddressOf CheckTreeNodeRecursively
-        AddHandler TreeViewSecond.AfterCheck, AddressOf HandleTreeAfterCheck
-        AddHandler GetFourthCheckBox2.CheckedChanged, AddressOf SyncSpinPair1Enabled
-        AddHandler NumericUpDownFourth.ValueChanged, AddressOf ClampSpinPair1Lower
-        AddHandler NumericUpDownThird.ValueChanged, AddressOf ClampSpinPair1Upper
-        AddHandler GetSecondCheckBox2.CheckedChanged, AddressOf SyncSpinPair2Enabled
-        AddHandler PairTwoLimitSpin.ValueChanged, AddressOf ClampSpinPair2Lower
-        AddHandler NumericUpDownSecond.ValueChanged, AddressOf ClampSpinPair2Upper
-        AddHandler GetFirstCheckBox.CheckedChanged, AddressOf SyncSpinPair3Enabled
-        AddHandler NumericUpDownFifth.ValueChanged, AddressOf ClampSpinPair3Lower
-        AddHandler NumericUpDownFirst.ValueChanged, AddressOf ClampSpinPair3Upper
-        AddHandler CheckBoxFirst.CheckedChanged, AddressOf SyncSpinPair4Enabled
-        AddHandler NumericUpDownNinth.ValueChanged, AddressOf ClampSpinPair4Lower
-        AddHandler NumericUpDownEighth.ValueChanged, AddressOf ClampSpinPair4Upper
-        AddHandler GetFifthCheckBox2.CheckedChanged, AddressOf SyncSpinEnabledA
+        AddHandler taobaoSiteCategoryTreeView.AfterCheck, AddressOf CheckTreeNodeRecursively
+        AddHandler taobaoSiteRegionTreeView.AfterCheck, AddressOf HandleTreeAfterCheck
+        AddHandler commissionRateCheckBox.CheckedChanged, AddressOf SyncSpinPair1Enabled
+        AddHandler taobaoSiteCommissionLowerNumericUpDown.ValueChanged, AddressOf ClampSpinPair1Lower
+        AddHandler taobaoSiteCommissionUpperNumericUpDown.ValueChanged, AddressOf ClampSpinPair1Upper
+        AddHandler thirtyDayPromotionCheckBox.CheckedChanged, AddressOf SyncSpinPair2Enabled
+        AddHandler taobaoSitePromotionLowerNumericUpDown.ValueChanged, AddressOf ClampSpinPair2Lower
+        AddHandler taobaoSitePromotionUpperNumericUpDown.ValueChanged, AddressOf ClampSpinPair2Upper
+        AddHandler taobaoSitePriceRangeCheckBox.CheckedChanged, AddressOf SyncSpinPair3Enabled
+        AddHandler taobaoSitePriceLowerNumericUpDown.ValueChanged, AddressOf ClampSpinPair3Lower
+        AddHandler taobaoSitePriceUpperNumericUpDown.ValueChanged, AddressOf ClampSpinPair3Upper
+        AddHandler totalDealCheckBox.CheckedChanged, AddressOf SyncSpinPair4Enabled
+        AddHandler taobaoSiteDealLowerNumericUpDown.ValueChanged, AddressOf ClampSpinPair4Lower
+        AddHandler taobaoSiteDealUpperNumericUpDown.ValueChanged, AddressOf ClampSpinPair4Upper
+        AddHandler collectPageCountCheckBox.CheckedChanged, AddressOf SyncSpinEnabledA
         AddHandler UsePointCheckBox.CheckedChanged, AddressOf EnableOptionsWhenChecked
         AddHandler PointListComboBox.SelectedIndexChanged, AddressOf LoadPointIntoFields
         '== 信用图标选择（站内与店铺共用一个图片下拉框）
-        AddHandler GetSixthCheckBox2.CheckedChanged, AddressOf ApplyDefaultPictureImages
+        AddHandler creditRangeCheckBox.CheckedChanged, AddressOf ApplyDefaultPictureImages
         AddHandler GetFifthCheckBox.CheckedChanged, AddressOf ApplySecondDefaultPictureImages
-        AddHandler PictureBoxSecond.Click, AddressOf ShowImagePicker
-        AddHandler PictureBoxFirst.Click, AddressOf ShowImagePicker
+        AddHandler taobaoSiteCreditLowerPictureBox.Click, AddressOf ShowImagePicker
+        AddHandler taobaoSiteCreditUpperPictureBox.Click, AddressOf ShowImagePicker
         AddHandler GetFirstPictureBox.Click, AddressOf ShowImagePicker
         AddHandler SecondPreviewPictureBox.Click, AddressOf ShowImagePicker
         AddHandler ImagePickerComboBox.DrawItem, AddressOf DrawComboImage

@@ -88,41 +88,21 @@ Partial Public NotInheritable Class OptionsPanel
     Friend WithEvents _taobaoSiteGetCategoryButton As System.Windows.Forms.Button
     Friend WithEvents _splitContainer1 As System.Windows.Forms.SplitContainer
     Friend WithEvents _taobaoSiteShopLevelComboBox As System.Windows.Forms.ComboBox
-    Friend WithEvents _taobaoSiteAppKeyTextBox As System.Windows.Forms.TextBox
     Friend WithEvents _taobaoSiteAppSecretTextBox As System.Windows.Forms.TextBox
     Friend WithEvents _captionLabel49 As System.Windows.Forms.Label
     Friend WithEvents _captionLabel50 As System.Windows.Forms.Label
     Friend WithEvents _captionLabel51 As System.Windows.Forms.Label
-    Friend WithEvents _taobaoSiteCreditUpperPictureBox As System.Windows.Forms.PictureBox
-    Friend WithEvents _taobaoSiteCreditLowerPictureBox As System.Windows.Forms.PictureBox
     Friend WithEvents _tableLayoutPanel2 As System.Windows.Forms.TableLayoutPanel
     Friend WithEvents _captionLabel57 As System.Windows.Forms.Label
     Friend WithEvents _captionLabel55 As System.Windows.Forms.Label
-    ''' <summary>
-    ''' Like the other lower and upper pairs, these two NumericUpDown controls do not constrain each
-    ''' other.
-    ''' </summary>
-    Friend WithEvents _taobaoSitePriceUpperNumericUpDown As System.Windows.Forms.NumericUpDown
-    Friend WithEvents _taobaoSitePromotionUpperNumericUpDown As System.Windows.Forms.NumericUpDown
-    Friend WithEvents _taobaoSiteCommissionUpperNumericUpDown As System.Windows.Forms.NumericUpDown
-    Friend WithEvents _taobaoSiteCommissionLowerNumericUpDown As System.Windows.Forms.NumericUpDown
-    Friend WithEvents _taobaoSitePriceLowerNumericUpDown As System.Windows.Forms.NumericUpDown
-    Friend WithEvents _taobaoSitePromotionLowerNumericUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents _captionLabel61 As System.Windows.Forms.Label
-    Friend WithEvents _taobaoSitePageLowerNumericUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents _captionLabel59 As System.Windows.Forms.Label
     Friend WithEvents _captionLabel56 As System.Windows.Forms.Label
     Friend WithEvents _groupBox11 As System.Windows.Forms.GroupBox
     Friend WithEvents _taobaoSiteLoadRegionButton As System.Windows.Forms.Button
-    Friend WithEvents _taobaoSiteRegionTreeView As System.Windows.Forms.TreeView
     Friend WithEvents _captionLabel65 As System.Windows.Forms.Label
-    Friend WithEvents _taobaoSiteSortComboBox As System.Windows.Forms.ComboBox
-    Friend WithEvents _taobaoSiteDealUpperNumericUpDown As System.Windows.Forms.NumericUpDown
-    Friend WithEvents _taobaoSiteDealLowerNumericUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents _captionLabel64 As System.Windows.Forms.Label
     Friend WithEvents _captionLabel62 As System.Windows.Forms.Label
-    Friend WithEvents _taobaoSiteRadioButton As System.Windows.Forms.RadioButton
-    Friend WithEvents _taobaoOffSiteRadioButton As System.Windows.Forms.RadioButton
     Friend WithEvents _taobaoSiteGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents _taobaoOffSiteGroupBox As System.Windows.Forms.GroupBox
 

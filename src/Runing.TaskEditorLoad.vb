@@ -29,7 +29,7 @@ Partial Module Runing
                 ' ApiShopAcquisition, so only one of them is ever restored.
                 If CurrentTask.ApiAcquisition Is Nothing AndAlso CurrentTask.ApiShopAcquisition Is Nothing AndAlso CurrentTask.PidAcquisition Is Nothing Then
                     '自定义采集
-                    .RadioButtonSecond.Checked = True
+                    .taobaoOffSiteRadioButton.Checked = True
                     .SiteComboBox.SelectedItem = CurrentTask.GetWebsite()
                     Select Case CurrentTask.GetWebsite()
                         Case "一淘"
@@ -112,17 +112,17 @@ Partial Module Runing
                 Else
                     If Not CurrentTask.ApiAcquisition Is Nothing Then
 
-                        .RadioButtonFirst.Checked = True
-                        .ApiStyleRadio.Checked = True
+                        .taobaoSiteRadioButton.Checked = True
+                        .TaobaoSiteApiCollectionRadioButton.Checked = True
                         ' The panel is reset before the loop so any setting missing from the
                         ' dictionary keeps its default instead of the previous task's value.
                         .ResetOptionPanel()
                         For Each d As KeyValuePair(Of String, String) In CurrentTask.ApiAcquisition
                             Select Case d.Key
                                 Case "信息模板名称"
-                                    .ApiModelNameComboBox.Text = d.Value
+                                    .taobaoSiteKeywordTextBox.Text = d.Value
                                 Case "Api接口.主分类"
-                                    .FirstTreeView.Nodes.Clear()
+                                    .taobaoSiteCategoryTreeView.Nodes.Clear()
                                     ' Names come from the case name and ids from the value, both
                                     ' comma-separated and paired by position. A value with fewer
                                     ' entries than the name throws and aborts the rest of the
@@ -133,146 +133,146 @@ Partial Module Runing
                                         Dim t As New TreeNode(name(i))
                                         t.Name = v(i)
                                         t.Checked = True
-                                        .FirstTreeView.Nodes.Add(t)
+                                        .taobaoSiteCategoryTreeView.Nodes.Add(t)
                                     Next
                                 Case "Api接口.排序方式"
                                     ' Unchecking first and rechecking after the value is set
                                     ' guarantees that CheckedChanged is raised with the new value
                                     ' in place, even when the box was already checked. Assigning
                                     ' the same Checked value does not raise the event.
-                                    .FirstCheckBox.Checked = False
+                                    .taobaoSitePriceRangeCheckBox.Checked = False
                                     ' NumericUpDown.Value throws when the number is outside the
                                     ' control's Minimum and Maximum, which aborts the load at step
                                     ' 2.
-                                    .NumericUpDownFifth.Value = CDbl(d.Value)
-                                    .FirstCheckBox.Checked = True
+                                    .taobaoSitePriceLowerNumericUpDown.Value = CDbl(d.Value)
+                                    .taobaoSitePriceRangeCheckBox.Checked = True
 
                                 Case "Api接口.降序"
-                                    .FirstCheckBox.Checked = False
-                                    .NumericUpDownFirst.Value = CDbl(d.Value)
-                                    .FirstCheckBox.Checked = True
+                                    .taobaoSitePriceRangeCheckBox.Checked = False
+                                    .taobaoSitePriceUpperNumericUpDown.Value = CDbl(d.Value)
+                                    .taobaoSitePriceRangeCheckBox.Checked = True
                                 Case "Api接口.类型"
-                                    .SeventhCheckBox2.Checked = True
+                                    .autoShipCheckBox.Checked = True
                                 Case StringTable.GetString(305095216)
-                                    .TreeViewSecond.Nodes.Clear()
+                                    .taobaoSiteRegionTreeView.Nodes.Clear()
                                     Dim name() As String = d.Value.Split(","c)
                                     For i As Integer = 0 To name.Length - 1
                                         Dim t As New TreeNode(name(i))
                                         t.Checked = True
-                                        .TreeViewSecond.Nodes.Add(t)
+                                        .taobaoSiteRegionTreeView.Nodes.Add(t)
                                     Next
                                 Case "Api接口.获取邮费"
-                                    .SixthCheckBox2.Checked = True
+                                    .creditRangeCheckBox.Checked = True
                                     ' IndexOf returns -1 for an unknown value, so Tag becomes -1
                                     ' and Choose(0) returns Nothing, which clears the image. A
                                     ' value at index 3 gives Choose(4), which is _3. Only indexes
                                     ' 0 to 19 map to an image.
-                                    .PictureBoxSecond.Tag = .SharedStrings.IndexOf(d.Value)
-                                    .PictureBoxSecond.Image = Choose(CInt(.PictureBoxSecond.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
+                                    .taobaoSiteCreditLowerPictureBox.Tag = .SharedStrings.IndexOf(d.Value)
+                                    .taobaoSiteCreditLowerPictureBox.Image = Choose(CInt(.taobaoSiteCreditLowerPictureBox.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
                                     ' Both pictures are redrawn because either key may arrive
                                     ' first. CInt of a Tag that is still Nothing is 0, so the
                                     ' other picture shows _0 until its own key is read.
-                                    .PictureBoxFirst.Image = Choose(CInt(.PictureBoxFirst.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
+                                    .taobaoSiteCreditUpperPictureBox.Image = Choose(CInt(.taobaoSiteCreditUpperPictureBox.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
                                 Case StringTable.GetString(305095186)
-                                    .SixthCheckBox2.Checked = True
-                                    .PictureBoxFirst.Tag = .SharedStrings.IndexOf(d.Value)
-                                    .PictureBoxSecond.Image = Choose(CInt(.PictureBoxSecond.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
-                                    .PictureBoxFirst.Image = Choose(CInt(.PictureBoxFirst.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
+                                    .creditRangeCheckBox.Checked = True
+                                    .taobaoSiteCreditUpperPictureBox.Tag = .SharedStrings.IndexOf(d.Value)
+                                    .taobaoSiteCreditLowerPictureBox.Image = Choose(CInt(.taobaoSiteCreditLowerPictureBox.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
+                                    .taobaoSiteCreditUpperPictureBox.Image = Choose(CInt(.taobaoSiteCreditUpperPictureBox.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
 
                                 Case "Api接口.是否白名单"
                                     Select Case d.Value
                                         ' The stored text must match exactly; each label maps to a
-                                        ' fixed position in ComboBoxFourth's item list, and
+                                        ' fixed position in taobaoSiteSortComboBox's item list, and
                                         ' anything unrecognised selects index 0.
                                         Case "1(彩色钻石店)"
-                                            .ComboBoxFourth.SelectedIndex = 1
+                                            .taobaoSiteSortComboBox.SelectedIndex = 1
                                         Case "2(黄金店铺)"
-                                            .ComboBoxFourth.SelectedIndex = 2
+                                            .taobaoSiteSortComboBox.SelectedIndex = 2
                                         Case "3(旺铺专业版)"
-                                            .ComboBoxFourth.SelectedIndex = 3
+                                            .taobaoSiteSortComboBox.SelectedIndex = 3
                                         Case "78(C店)"
-                                            .ComboBoxFourth.SelectedIndex = 4
+                                            .taobaoSiteSortComboBox.SelectedIndex = 4
                                         Case "7(三皇冠账户)"
-                                            .ComboBoxFourth.SelectedIndex = 5
+                                            .taobaoSiteSortComboBox.SelectedIndex = 5
                                         Case "9(四皇冠账户)"
-                                            .ComboBoxFourth.SelectedIndex = 6
+                                            .taobaoSiteSortComboBox.SelectedIndex = 6
                                         Case "11(五皇冠账户)"
-                                            .ComboBoxFourth.SelectedIndex = 7
+                                            .taobaoSiteSortComboBox.SelectedIndex = 7
                                         Case "14(一钻账户)"
-                                            .ComboBoxFourth.SelectedIndex = 8
+                                            .taobaoSiteSortComboBox.SelectedIndex = 8
                                         Case "16(二钻账户)"
-                                            .ComboBoxFourth.SelectedIndex = 9
+                                            .taobaoSiteSortComboBox.SelectedIndex = 9
                                         Case "18(三钻账户)"
-                                            .ComboBoxFourth.SelectedIndex = 10
+                                            .taobaoSiteSortComboBox.SelectedIndex = 10
                                         Case "20五钻账户以及以上所有月币月捷豹客户"
-                                            .ComboBoxFourth.SelectedIndex = 11
+                                            .taobaoSiteSortComboBox.SelectedIndex = 11
                                         Case Else
-                                            .ComboBoxFourth.SelectedIndex = 0
+                                            .taobaoSiteSortComboBox.SelectedIndex = 0
                                     End Select
                                 Case "Api接口.是否添加人气"
-                                    .FourteenthCheckBox.Checked = True
+                                    .consumerProtectionSellerCheckBox.Checked = True
 
                                 Case "Api接口.添加人气基数最小"
-                                    .FourthCheckBox2.Checked = False
+                                    .commissionRateCheckBox.Checked = False
                                     ' Stored amounts are in hundredths, so "250" is shown as 2.5.
-                                    .NumericUpDownFourth.Value = CType(d.Value, Integer) / 100
-                                    .FourthCheckBox2.Checked = True
+                                    .taobaoSiteCommissionLowerNumericUpDown.Value = CType(d.Value, Integer) / 100
+                                    .commissionRateCheckBox.Checked = True
                                 Case "Api接口.添加人气基数最大"
-                                    .FourthCheckBox2.Checked = False
-                                    .NumericUpDownThird.Value = CType(d.Value, Integer) / 100
-                                    .FourthCheckBox2.Checked = True
+                                    .commissionRateCheckBox.Checked = False
+                                    .taobaoSiteCommissionUpperNumericUpDown.Value = CType(d.Value, Integer) / 100
+                                    .commissionRateCheckBox.Checked = True
                                 Case StringTable.GetString(305095602)
-                                    .SecondCheckBox2.Checked = False
-                                    .AddPriceUpDown.Value = CType(d.Value, Integer)
-                                    .SecondCheckBox2.Checked = True
+                                    .thirtyDayPromotionCheckBox.Checked = False
+                                    .taobaoSitePromotionLowerNumericUpDown.Value = CType(d.Value, Integer)
+                                    .thirtyDayPromotionCheckBox.Checked = True
                                 Case StringTable.GetString(305095576)
-                                    .SecondCheckBox2.Checked = False
-                                    .NumericUpDownSecond.Value = CType(d.Value, Integer)
-                                    .SecondCheckBox2.Checked = True
+                                    .thirtyDayPromotionCheckBox.Checked = False
+                                    .taobaoSitePromotionUpperNumericUpDown.Value = CType(d.Value, Integer)
+                                    .thirtyDayPromotionCheckBox.Checked = True
                                 Case StringTable.GetString(305095520)
-                                    .CheckBoxFirst.Checked = False
-                                    .NumericUpDownNinth.Value = CType(d.Value, Integer)
-                                    .CheckBoxFirst.Checked = True
+                                    .totalDealCheckBox.Checked = False
+                                    .taobaoSiteDealLowerNumericUpDown.Value = CType(d.Value, Integer)
+                                    .totalDealCheckBox.Checked = True
                                 Case StringTable.GetString(305095499)
-                                    .CheckBoxFirst.Checked = False
-                                    .NumericUpDownEighth.Value = CType(d.Value, Integer)
-                                    .CheckBoxFirst.Checked = True
+                                    .totalDealCheckBox.Checked = False
+                                    .taobaoSiteDealUpperNumericUpDown.Value = CType(d.Value, Integer)
+                                    .totalDealCheckBox.Checked = True
                                 Case StringTable.GetString(305095512)
-                                    .ThirteenthCheckBox.Checked = True
+                                    .couponCheckBox.Checked = True
                                 Case StringTable.GetString(305095462)
-                                    .EleventhCheckBox.Checked = True
+                                    .vipCardCheckBox.Checked = True
                                 Case StringTable.GetString(305095479)
-                                    .NinthCheckBox.Checked = True
+                                    .overseasProductCheckBox.Checked = True
                                 Case StringTable.GetString(305095427)
-                                    .EighthCheckBox.Checked = True
+                                    .sevenDayReturnCheckBox.Checked = True
                                 Case StringTable.GetString(305097964)
-                                    .TenthCheckBox.Checked = True
+                                    .advancePaymentCheckBox.Checked = True
                                 Case StringTable.GetString(305097976)
-                                    .TwelfthCheckBox.Checked = True
+                                    .thirtyDayRepairCheckBox.Checked = True
                                 Case StringTable.GetString(305097922)
-                                    .SixteenthCheckBox.Checked = True
+                                    .tmallProductCheckBox.Checked = True
                                 Case StringTable.GetString(305097900)
-                                    .NineteenthCheckBox.Checked = True
+                                    .cashOnDeliveryCheckBox.Checked = True
                                 Case StringTable.GetString(305097916)
                                     ' A page Y of 10 marks this option as off; any other Y enables
                                     ' it and restores X as the count.
                                     If CurrentTask.GetPage().Y = 10 Then
-                                        .FifthCheckBox2.Checked = False
+                                        .collectPageCountCheckBox.Checked = False
                                     Else
-                                        .FifthCheckBox2.Checked = True
-                                        .NumericUpDownSeventh.Value = CurrentTask.GetPage().X
+                                        .collectPageCountCheckBox.Checked = True
+                                        .taobaoSitePageCountNumericUpDown.Value = CurrentTask.GetPage().X
                                     End If
 
                             End Select
 
                         Next
                         ' These run once after the loop, whatever keys the dictionary held.
-                        .SeventhCheckBox.Checked = CurrentTask.GetAcqShop()
+                        .onSiteCollectShopCheckBox.Checked = CurrentTask.GetAcqShop()
                     ElseIf Not CurrentTask.PidAcquisition Is Nothing Then
-                        .RadioButtonFirst.Checked = True
-                        .PidStyleRadio.Checked = True
-                        .FirstTreeView.Nodes.Clear()
-                        .TreeViewSecond.Nodes.Clear()
+                        .taobaoSiteRadioButton.Checked = True
+                        .TaobaoSitePidCollectionRadioButton.Checked = True
+                        .taobaoSiteCategoryTreeView.Nodes.Clear()
+                        .taobaoSiteRegionTreeView.Nodes.Clear()
                         .BrandsCheckedListBox.Items.Clear()
                         .PriceRangeCheckBox.Checked = False
                         Dim logBrands As List(Of String) = Nothing
@@ -313,13 +313,13 @@ Partial Module Runing
                                     Dim t As New TreeNode(vall(1))
                                     t.Name = vall(0)
                                     t.Checked = True
-                                    .FirstTreeView.Nodes.Add(t)
+                                    .taobaoSiteCategoryTreeView.Nodes.Add(t)
                                 Case "类目"
                                     Dim vall() As String = d.Value.Split(","c)
                                     For i As Integer = 0 To vall.Length - 1
                                         Dim t As New TreeNode(vall(i))
                                         t.Checked = True
-                                        .TreeViewSecond.Nodes.Add(t)
+                                        .taobaoSiteRegionTreeView.Nodes.Add(t)
                                     Next
                                 Case Else
                                     ' Any key not matched above is treated as a brand entry of the

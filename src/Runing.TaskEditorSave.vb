@@ -30,7 +30,7 @@ Partial Public Module Runing
         ' in step order.
         Dim DsSkip As Integer = 0
         Try
-            If GetTaskManageGroup().atsNdlTaobaoCategory.Checked Then
+            If GetTaskManageGroup().taobaoOffSiteRadioButton.Checked Then
                 If (GetTaskManageGroup().atsNdTage.Text.Trim.Length = 0) Then
                     MessageBox.Show(StringTable.GetString(305074164), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Exit Sub
@@ -306,7 +306,7 @@ Partial Public Module Runing
 
             Dim ItemTable As String = Nothing  '将此数据保存到主数据表(自定义数据表)
             ' An API task with atsSdSelect must also use the main table.
-            If GetTaskManageGroup().atsNdlIsApi.Checked AndAlso GetTaskManageGroup().atsSdSelect.Checked Then
+            If GetTaskManageGroup().taobaoSiteRadioButton.Checked AndAlso GetTaskManageGroup().atsSdSelect.Checked Then
                 If Not GetTaskManageGroup().atsSdMainTable.Checked Then
                     MessageBox.Show(StringTable.GetString(305082876), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Exit Sub
@@ -559,27 +559,27 @@ Partial Public Module Runing
             With (classTask)
                 DsSkip = 15
                 .SetCaption(GetTaskManageGroup().atsCombinationName.Text.Trim)
-                If (GetTaskManageGroup().atsNdlIsApi.Checked) Then
+                If (GetTaskManageGroup().taobaoSiteRadioButton.Checked) Then
                     .SetWebsite(StringTable.GetString(305102705))
 
-                    If (GetTaskManageGroup().atsNedlOtherData.Checked) Then
+                    If (GetTaskManageGroup().TaobaoSiteApiCollectionRadioButton.Checked) Then
                         ' ------Api采集参数
                         .ApiAcquisition = New Dictionary(Of String, String)
                         '追加参数第一个参数是价格前缀
-                        If GetTaskManageGroup().atsOtherData.Checked Then
+                        If GetTaskManageGroup().creditRangeCheckBox.Checked Then
                             ' PriceCode is indexed by the integer in each select control's Tag.
                             ' That Tag must hold a number that CInt can convert.
-                            .ApiAcquisition.Add(StringTable.GetString(305095173), GetTaskManageGroup().PriceCode(CInt(GetTaskManageGroup().atsPriceStartSelect.Tag)))
-                            .ApiAcquisition.Add(StringTable.GetString(305095186), GetTaskManageGroup().PriceCode(CInt(GetTaskManageGroup().atsPriceEndSelect.Tag)))
+                            .ApiAcquisition.Add(StringTable.GetString(305095173), GetTaskManageGroup().PriceCode(CInt(GetTaskManageGroup().taobaoSiteCreditLowerPictureBox.Tag)))
+                            .ApiAcquisition.Add(StringTable.GetString(305095186), GetTaskManageGroup().PriceCode(CInt(GetTaskManageGroup().taobaoSiteCreditUpperPictureBox.Tag)))
                         End If
 
                         If CInt(AppUtilities.UserName) = 0 Then
                             .ApiAcquisition.Add(StringTable.GetString(305097916), CStr(1)) '第二个参数是第几页开始,第一页
                             .SetPage(New Point(1, 1))
                         Else
-                            If GetTaskManageGroup().atsAutoAcquisitionPages.Checked Then
-                                .ApiAcquisition.Add(StringTable.GetString(305097916), GetTaskManageGroup().atsNSPage.Value.ToString)
-                                .SetPage(New Point(CInt(GetTaskManageGroup().atsNSPage.Value), 1))
+                            If GetTaskManageGroup().collectPageCountCheckBox.Checked Then
+                                .ApiAcquisition.Add(StringTable.GetString(305097916), GetTaskManageGroup().taobaoSitePageCountNumericUpDown.Value.ToString)
+                                .SetPage(New Point(CInt(GetTaskManageGroup().taobaoSitePageCountNumericUpDown.Value), 1))
                             Else
                                 .ApiAcquisition.Add(StringTable.GetString(305097916), StringTable.GetString(305083368))
                                 .SetPage(New Point(10, 10))
@@ -587,91 +587,91 @@ Partial Public Module Runing
 
                         End If
 
-                        If GetTaskManageGroup().atsNPriceIntervalCheck.Checked Then
+                        If GetTaskManageGroup().commissionRateCheckBox.Checked Then
                             ' Prices are sent as whole hundredths. For example, 12.34 becomes
                             ' 1234. CInt rounds halves to even, so 12.345 becomes 1234. A product
                             ' above Int32.MaxValue throws OverflowException and ends in the catch
                             ' with DsSkip 15.
-                            .ApiAcquisition.Add(StringTable.GetString(305095622), CStr(CInt(GetTaskManageGroup().atsNStartPrice.Value * 100D)))
-                            .ApiAcquisition.Add(StringTable.GetString(305095595), CStr(CInt(GetTaskManageGroup().atsNEndPrice.Value * 100D)))
+                            .ApiAcquisition.Add(StringTable.GetString(305095622), CStr(CInt(GetTaskManageGroup().taobaoSiteCommissionLowerNumericUpDown.Value * 100D)))
+                            .ApiAcquisition.Add(StringTable.GetString(305095595), CStr(CInt(GetTaskManageGroup().taobaoSiteCommissionUpperNumericUpDown.Value * 100D)))
                         End If
 
-                        If GetTaskManageGroup().atsNPriceCheck.Checked Then
+                        If GetTaskManageGroup().thirtyDayPromotionCheckBox.Checked Then
                             ' Unlike 521, these values are sent unscaled, as Decimal.ToString
                             ' text. That text uses the current culture's decimal separator.
-                            .ApiAcquisition.Add(StringTable.GetString(305095602), GetTaskManageGroup().atsNMinPrice.Value.ToString)
-                            .ApiAcquisition.Add(StringTable.GetString(305095576), GetTaskManageGroup().atsNMaxPrice.Value.ToString)
+                            .ApiAcquisition.Add(StringTable.GetString(305095602), GetTaskManageGroup().taobaoSitePromotionLowerNumericUpDown.Value.ToString)
+                            .ApiAcquisition.Add(StringTable.GetString(305095576), GetTaskManageGroup().taobaoSitePromotionUpperNumericUpDown.Value.ToString)
                         End If
 
-                        If GetTaskManageGroup().atsNLocationCheck.Checked Then
-                            .ApiAcquisition.Add(StringTable.GetString(305095234), GetTaskManageGroup().atsNx1.Value.ToString)
-                            .ApiAcquisition.Add(StringTable.GetString(305095248), GetTaskManageGroup().atsNy1.Value.ToString)
+                        If GetTaskManageGroup().taobaoSitePriceRangeCheckBox.Checked Then
+                            .ApiAcquisition.Add(StringTable.GetString(305095234), GetTaskManageGroup().taobaoSitePriceLowerNumericUpDown.Value.ToString)
+                            .ApiAcquisition.Add(StringTable.GetString(305095248), GetTaskManageGroup().taobaoSitePriceUpperNumericUpDown.Value.ToString)
                             ' The two location values are also kept as the task's PriceRange.
                             ' PointF.Empty means unset, and the grid shows fixed text for it.
-                            .SetPriceRange(New System.Drawing.PointF(CSng(GetTaskManageGroup().atsNx1.Value), CSng(GetTaskManageGroup().atsNy1.Value)))
+                            .SetPriceRange(New System.Drawing.PointF(CSng(GetTaskManageGroup().taobaoSitePriceLowerNumericUpDown.Value), CSng(GetTaskManageGroup().taobaoSitePriceUpperNumericUpDown.Value)))
                         Else
                             .SetPriceRange(PointF.Empty)
                         End If
 
-                        If GetTaskManageGroup().atsNCreditCheck.Checked Then
-                            .ApiAcquisition.Add(StringTable.GetString(305095520), GetTaskManageGroup().atsNcredit1.Value.ToString)
-                            .ApiAcquisition.Add(StringTable.GetString(305095499), GetTaskManageGroup().atsNcredit2.Value.ToString)
+                        If GetTaskManageGroup().totalDealCheckBox.Checked Then
+                            .ApiAcquisition.Add(StringTable.GetString(305095520), GetTaskManageGroup().taobaoSiteDealLowerNumericUpDown.Value.ToString)
+                            .ApiAcquisition.Add(StringTable.GetString(305095499), GetTaskManageGroup().taobaoSiteDealUpperNumericUpDown.Value.ToString)
                         End If
 
                         ' Each checked box adds its own key with the same flag value.
                         ' Dictionary.Add throws on a repeated key, so every key may be added at
                         ' most once per task.
-                        If GetTaskManageGroup().atsNCredtTypeCheck1.Checked Then
+                        If GetTaskManageGroup().autoShipCheckBox.Checked Then
                             .ApiAcquisition.Add(StringTable.GetString(305095200), StringTable.GetString(305088186))
                         End If
-                        If GetTaskManageGroup().atsNCredtTypeCheck2.Checked Then
+                        If GetTaskManageGroup().consumerProtectionSellerCheckBox.Checked Then
                             .ApiAcquisition.Add(StringTable.GetString(305095670), StringTable.GetString(305088186))
                         End If
-                        If GetTaskManageGroup().atsNCredtTypeCheck3.Checked Then
+                        If GetTaskManageGroup().advancePaymentCheckBox.Checked Then
                             .ApiAcquisition.Add(StringTable.GetString(305097964), StringTable.GetString(305088186))
                         End If
-                        If GetTaskManageGroup().atsNCredtTypeCheck4.Checked Then
+                        If GetTaskManageGroup().cashOnDeliveryCheckBox.Checked Then
                             .ApiAcquisition.Add(StringTable.GetString(305097900), StringTable.GetString(305088186))
                         End If
-                        If GetTaskManageGroup().atsNCredtTypeCheck5.Checked Then
+                        If GetTaskManageGroup().thirtyDayRepairCheckBox.Checked Then
                             .ApiAcquisition.Add(StringTable.GetString(305097976), StringTable.GetString(305088186))
                         End If
-                        If GetTaskManageGroup().atsNCredtTypeCheck6.Checked Then
+                        If GetTaskManageGroup().overseasProductCheckBox.Checked Then
                             .ApiAcquisition.Add(StringTable.GetString(305095479), StringTable.GetString(305088186))
                         End If
-                        If GetTaskManageGroup().atsNCredtTypeCheck7.Checked Then
+                        If GetTaskManageGroup().tmallProductCheckBox.Checked Then
                             .ApiAcquisition.Add(StringTable.GetString(305097922), StringTable.GetString(305088186))
                         End If
-                        If GetTaskManageGroup().atsNCredtTypeCheck8.Checked Then
+                        If GetTaskManageGroup().sevenDayReturnCheckBox.Checked Then
                             .ApiAcquisition.Add(StringTable.GetString(305095427), StringTable.GetString(305088186))
                         End If
-                        If GetTaskManageGroup().atsNCredtTypeCheck9.Checked Then
+                        If GetTaskManageGroup().vipCardCheckBox.Checked Then
                             .ApiAcquisition.Add(StringTable.GetString(305095462), StringTable.GetString(305088186))
                         End If
-                        If GetTaskManageGroup().atsNCredtTypeCheck10.Checked Then
+                        If GetTaskManageGroup().couponCheckBox.Checked Then
                             .ApiAcquisition.Add(StringTable.GetString(305095512), StringTable.GetString(305088186))
                         End If
                         ' Index 0 means no sort. Choose is 1-based, so index 1 picks the first
                         ' string. An index above 11 makes Choose return Nothing, and the value
                         ' becomes an empty string.
-                        If GetTaskManageGroup().atsNsortTypeCombox.SelectedIndex > 0 Then
-                            .ApiAcquisition.Add(StringTable.GetString(305095649), CStr(Choose(GetTaskManageGroup().atsNsortTypeCombox.SelectedIndex, StringTable.GetString(305077048), StringTable.GetString(305076999), StringTable.GetString(305077015), StringTable.GetString(305071333), StringTable.GetString(305071307), StringTable.GetString(305071314), StringTable.GetString(305071289), StringTable.GetString(305071233), StringTable.GetString(305071205), StringTable.GetString(305071178), StringTable.GetString(305071188))))
+                        If GetTaskManageGroup().taobaoSiteSortComboBox.SelectedIndex > 0 Then
+                            .ApiAcquisition.Add(StringTable.GetString(305095649), CStr(Choose(GetTaskManageGroup().taobaoSiteSortComboBox.SelectedIndex, StringTable.GetString(305077048), StringTable.GetString(305076999), StringTable.GetString(305077015), StringTable.GetString(305071333), StringTable.GetString(305071307), StringTable.GetString(305071314), StringTable.GetString(305071289), StringTable.GetString(305071233), StringTable.GetString(305071205), StringTable.GetString(305071178), StringTable.GetString(305071188))))
                         End If
 
-                        If GetTaskManageGroup().atsNdlZhiDingHost.Text.Trim.Length > 0 Then
-                            .ApiAcquisition.Add(StringTable.GetString(305095280), GetTaskManageGroup().atsNdlZhiDingHost.Text.Trim)
-                            .SetKeyword(GetTaskManageGroup().atsNdlZhiDingHost.Text.Trim)
+                        If GetTaskManageGroup().taobaoSiteKeywordTextBox.Text.Trim.Length > 0 Then
+                            .ApiAcquisition.Add(StringTable.GetString(305095280), GetTaskManageGroup().taobaoSiteKeywordTextBox.Text.Trim)
+                            .SetKeyword(GetTaskManageGroup().taobaoSiteKeywordTextBox.Text.Trim)
                         End If
 
-                        ' Stores whether whole shops are collected, taken from the atsNyiqizhi
+                        ' Stores whether whole shops are collected, taken from the onSiteCollectShopCheckBox
                         ' box.
-                        .SetAcqShop(GetTaskManageGroup().atsNyiqizhi.Checked)
+                        .SetAcqShop(GetTaskManageGroup().onSiteCollectShopCheckBox.Checked)
 
                         '一级分类配置
                         Dim selectCat As String = String.Empty
                         ' Returns the selected ids. selectCat is read afterwards as the matching
                         ' names, in the same comma-separated order.
-                        Dim selectCid As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().TmallCategoryTree.Nodes, selectCat)
+                        Dim selectCid As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().taobaoSiteCategoryTreeView.Nodes, selectCat)
                         ' With no category selected, a UserName of 0 stops here. Other users may
                         ' confirm and continue; the API then supplies all top-level categories at
                         ' 608.
@@ -729,8 +729,8 @@ Partial Public Module Runing
                         ' The other nodes are collected only when the node under this key exists
                         ' and is unchecked. An empty result asks the user whether to continue
                         ' without it.
-                        If GetTaskManageGroup().ztidTree.Nodes(StringTable.GetString(305094166)) IsNot Nothing AndAlso Not GetTaskManageGroup().ztidTree.Nodes(StringTable.GetString(305094166)).Checked Then
-                            Dim gxstidStr As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().ztidTree.Nodes, False)
+                        If GetTaskManageGroup().taobaoSiteRegionTreeView.Nodes(StringTable.GetString(305094166)) IsNot Nothing AndAlso Not GetTaskManageGroup().taobaoSiteRegionTreeView.Nodes(StringTable.GetString(305094166)).Checked Then
+                            Dim gxstidStr As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().taobaoSiteRegionTreeView.Nodes, False)
                             If gxstidStr IsNot Nothing AndAlso gxstidStr.Length > 0 Then
 
                                 .ApiAcquisition.Add(StringTable.GetString(305095216), gxstidStr)
@@ -788,13 +788,13 @@ Partial Public Module Runing
                         End If
 
                         Dim catName As String = String.Empty
-                        Dim gxstidStr0504 As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().TmallCategoryTree.Nodes, catName)
+                        Dim gxstidStr0504 As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().taobaoSiteCategoryTreeView.Nodes, catName)
                         If gxstidStr0504 IsNot Nothing AndAlso gxstidStr0504.Length > 0 Then
                             ' Ids and names are sent as one value, joined by the separator string.
                             .PidAcquisition.Add(StringTable.GetString(305098200), gxstidStr0504 & StringTable.GetString(305089746) & catName)
                         End If
 
-                        Dim gxstidStr0506 As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().ztidTree.Nodes, False)
+                        Dim gxstidStr0506 As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().taobaoSiteRegionTreeView.Nodes, False)
                         If gxstidStr0506 IsNot Nothing AndAlso gxstidStr0506.Length > 0 Then
                             .PidAcquisition.Add(StringTable.GetString(305098146), gxstidStr0506)
                         End If
@@ -870,7 +870,7 @@ Partial Public Module Runing
                         End If
 
                     Else
-                        If GetTaskManageGroup().atsNdlTaobaoCategory.Checked Then
+                        If GetTaskManageGroup().taobaoOffSiteRadioButton.Checked Then
                             DsSkip = 16
                             '淘宝一级类目
                             Select Case GetTaskManageGroup().atsCombShopType.SelectedItem

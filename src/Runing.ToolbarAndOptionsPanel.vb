@@ -104,7 +104,7 @@ Partial Public Module Runing
             AddHandler .GetFifthTextBox.DragEnter, AddressOf AllowTextDragOver
             AddHandler .GetButton1.Click, AddressOf SaveProjectClick
             AddHandler .ButtonFirst.Click, AddressOf OnLoadItemCatsClick
-            AddHandler .GetFirstTreeView.AfterExpand, AddressOf OnTreeNodeExpanded
+            AddHandler .taobaoSiteCategoryTreeView.AfterExpand, AddressOf OnTreeNodeExpanded
             AddHandler .ButtonSecond.Click, AddressOf OnLoadAreasClick
             AddHandler .GetFirstButton.Click, AddressOf OnLoadShopCatsClick
             AddHandler .OptionCheckBox.CheckedChanged, AddressOf OnOptionChecked
@@ -151,7 +151,7 @@ Partial Public Module Runing
                 ' changed.
                 .ComboSlot2.Text = "www.baidu.com"
                 .SourceComboBox.Items.Add("通用")
-                .GetFifthCheckBox2.Enabled = False
+                .collectPageCountCheckBox.Enabled = False
                 .GetFourthCheckBox.Enabled = False
             Else
                 ' The full setup offers two sources and adds a checked "淘宝客" root node to the
@@ -160,7 +160,7 @@ Partial Public Module Runing
                 Dim aa As New TreeNode("淘宝客")
                 aa.Name = "淘宝客"
                 aa.Checked = True
-                .GetFirstTreeView.Nodes.Add(aa)
+                .taobaoSiteCategoryTreeView.Nodes.Add(aa)
             End If
             ' Index 0 exists in both setups, because each branch above adds at least "通用".
             .SourceComboBox.SelectedIndex = 0
@@ -232,11 +232,11 @@ Partial Public Module Runing
             .GetSecondComboBox.DisplayMember = "Key"
             .GetThirdComboBox.DisplayMember = "Key"
             ' These three bindings form a loop. Text typed into any of atsAppKey,
-            ' GetFirstTextBox or MirrorTextBox is carried to the other two. The same holds for the
+            ' GetFirstTextBox or taobaoSiteAppKeyTextBox is carried to the other two. The same holds for the
             ' atsAppSecret group below.
             .GetFirstTextBox.DataBindings.Add("Text", .atsAppKey, "Text")
-            .MirrorTextBox.DataBindings.Add("Text", .GetFirstTextBox, "Text")
-            .atsAppKey.DataBindings.Add("Text", .MirrorTextBox, "Text")
+            .taobaoSiteAppKeyTextBox.DataBindings.Add("Text", .GetFirstTextBox, "Text")
+            .atsAppKey.DataBindings.Add("Text", .taobaoSiteAppKeyTextBox, "Text")
             .GetSecondTextBox2.DataBindings.Add("Text", .atsAppSecret, "Text")
             .TextBoxThird.DataBindings.Add("Text", .GetSecondTextBox2, "Text")
             .atsAppSecret.DataBindings.Add("Text", .TextBoxThird, "Text")
@@ -290,7 +290,7 @@ Partial Public Module Runing
             .SetDataGridView1.ClearSelection()
             AddHandler .ShowTaskButton.Click, AddressOf ShowSelectedTask
             .InitializeItemList()
-            .ComboBoxFourth.SelectedIndex = 0
+            .taobaoSiteSortComboBox.SelectedIndex = 0
             .GetThirdComboBox2.SelectedIndex = 0
             .TemporaryControl.Dispose()
         End With

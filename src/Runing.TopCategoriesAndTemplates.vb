@@ -103,24 +103,24 @@ Partial Public Module Runing
     ''' 获取所有地区信息
     ''' </summary>
     Private Sub OnLoadAreasClick(ByVal sender As Object, ByVal e As System.EventArgs)
-        If GetTaskManageGroup.Keyuser.Text.Trim.Length = 0 OrElse GetTaskManageGroup.TextBoxThird.Text.Trim.Length = 0 Then
+        If GetTaskManageGroup.taobaoSiteAppKeyTextBox.Text.Trim.Length = 0 OrElse GetTaskManageGroup.TextBoxThird.Text.Trim.Length = 0 Then
             MessageBox.Show("请将KEY和PASS填写完整", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return
         End If
 
 
-        Dim res As AreasGetResponse = GetAreas(GetTaskManageGroup.Keyuser.Text.Trim, GetTaskManageGroup.TextBoxThird.Text.Trim)
+        Dim res As AreasGetResponse = GetAreas(GetTaskManageGroup.taobaoSiteAppKeyTextBox.Text.Trim, GetTaskManageGroup.TextBoxThird.Text.Trim)
         If res.IsError Then
             MessageBox.Show("获取子类目信息时发生错误", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return
         Else
             '删除所有节点
-            GetTaskManageGroup.TreeViewSecond.Nodes.Clear()
+            GetTaskManageGroup.taobaoSiteRegionTreeView.Nodes.Clear()
             '添加顶级节点
             Dim nodetop As New TreeNode("【无】")
             ' Name is the key TreeNodeCollection lookups use; the placeholder gets "0".
             nodetop.Name = 0
-            GetTaskManageGroup.TreeViewSecond.Nodes.Add(nodetop)
+            GetTaskManageGroup.taobaoSiteRegionTreeView.Nodes.Add(nodetop)
             '确定省、市节点信息
             For i As Integer = 0 To res.Areas.Count - 1
                 ' Type "10" nodes go in the first pass so every parent already exists when the
@@ -128,7 +128,7 @@ Partial Public Module Runing
                 If res.Areas(i).Type = "10" Then
                     Dim nodeItemCat As New TreeNode(res.Areas(i).Name)
                     nodeItemCat.Name = res.Areas(i).Id
-                    GetTaskManageGroup.TreeViewSecond.Nodes.Add(nodeItemCat)
+                    GetTaskManageGroup.taobaoSiteRegionTreeView.Nodes.Add(nodeItemCat)
                 End If
             Next
             '确定区节点信息
@@ -137,7 +137,7 @@ Partial Public Module Runing
                 If res.Areas(i).Type = "20" Then
                     ' This looks up parents by Name among top-level nodes only. A region whose
                     ' ParentId is not a top-level node is dropped.
-                    Dim fatherNode As TreeNode = GetTaskManageGroup.TreeViewSecond.Nodes(res.Areas(i).ParentId.ToString())
+                    Dim fatherNode As TreeNode = GetTaskManageGroup.taobaoSiteRegionTreeView.Nodes(res.Areas(i).ParentId.ToString())
                     If Not fatherNode Is Nothing Then
                         Dim nodeItemCat As New TreeNode(res.Areas(i).Name)
                         nodeItemCat.Name = res.Areas(i).Id
@@ -153,23 +153,23 @@ Partial Public Module Runing
     ''' 获取所有子类目
     ''' </summary>
     Private Sub OnLoadItemCatsClick(ByVal sender As Object, ByVal e As System.EventArgs)
-        If GetTaskManageGroup.Keyuser.Text.Trim.Length = 0 OrElse GetTaskManageGroup.TextBoxThird.Text.Trim.Length = 0 Then
+        If GetTaskManageGroup.taobaoSiteAppKeyTextBox.Text.Trim.Length = 0 OrElse GetTaskManageGroup.TextBoxThird.Text.Trim.Length = 0 Then
             MessageBox.Show("请将KEY和PASS填写完整", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return
         End If
 
-        GetTaskManageGroup.GetFirstTreeView.Nodes.Clear()
+        GetTaskManageGroup.taobaoSiteCategoryTreeView.Nodes.Clear()
         ' CInt throws if UserName is not numeric. The 【无】 node is added only when it is above
         ' zero.
         If CInt(AppUtilities.UserName) > 0 Then
             Dim mmnode As New TreeNode("【无】")
             mmnode.Name = "0"
-            GetTaskManageGroup.GetFirstTreeView.Nodes.Add(mmnode)
+            GetTaskManageGroup.taobaoSiteCategoryTreeView.Nodes.Add(mmnode)
         End If
         ' A parent cid of 0 asks for the root categories.
-        Dim nodes() As TreeNode = BuildItemCatNodes(GetTaskManageGroup.Keyuser.Text.Trim, GetTaskManageGroup.TextBoxThird.Text.Trim, 0)
+        Dim nodes() As TreeNode = BuildItemCatNodes(GetTaskManageGroup.taobaoSiteAppKeyTextBox.Text.Trim, GetTaskManageGroup.TextBoxThird.Text.Trim, 0)
         If Not nodes Is Nothing Then
-            GetTaskManageGroup.GetFirstTreeView.Nodes.AddRange(nodes)
+            GetTaskManageGroup.taobaoSiteCategoryTreeView.Nodes.AddRange(nodes)
         End If
     End Sub
 
@@ -177,7 +177,7 @@ Partial Public Module Runing
     ''' 获取商品的子类目
     ''' </summary>
     Private Sub OnTreeNodeExpanded(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
-        If GetTaskManageGroup.Keyuser.Text.Trim.Length = 0 OrElse GetTaskManageGroup.TextBoxThird.Text.Trim.Length = 0 Then
+        If GetTaskManageGroup.taobaoSiteAppKeyTextBox.Text.Trim.Length = 0 OrElse GetTaskManageGroup.TextBoxThird.Text.Trim.Length = 0 Then
             MessageBox.Show("请将KEY和PASS填写完整", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return
         End If
@@ -195,7 +195,7 @@ Partial Public Module Runing
         If currentNode.Nodes("Add") Is Nothing = False Then
             currentNode.Nodes("Add").Remove()
             '获取子类目
-            Dim nodes() As TreeNode = BuildItemCatNodes(GetTaskManageGroup.Keyuser.Text.Trim, GetTaskManageGroup.TextBoxThird.Text.Trim, CLng(currentNode.Name))
+            Dim nodes() As TreeNode = BuildItemCatNodes(GetTaskManageGroup.taobaoSiteAppKeyTextBox.Text.Trim, GetTaskManageGroup.TextBoxThird.Text.Trim, CLng(currentNode.Name))
             If Not nodes Is Nothing Then
                 currentNode.Nodes.AddRange(nodes)
             End If

@@ -20,7 +20,7 @@ Public Class PanelTests
     End Function
 
     Private Shared Function CategoryTree(ByVal panel As OptionsPanel) As TreeView
-        Dim tree As TreeView = panel.GetFirstTreeView
+        Dim tree As TreeView = panel.taobaoSiteCategoryTreeView
         tree.Nodes.Clear()
         Dim clothes As TreeNode = tree.Nodes.Add("16", "女装")
         clothes.Nodes.Add("1601", "连衣裙")
@@ -32,12 +32,12 @@ Public Class PanelTests
     <Fact>
     Public Sub ARangesUpperValueNeverStaysBelowItsLower()
         Dim panel As OptionsPanel = OpenPanelAtLevel("0")
-        panel.GetFourthCheckBox2.Checked = True
-        panel.NumericUpDownThird.Value = 5
-        panel.NumericUpDownFourth.Value = 10
-        Assert.Equal(10D, panel.NumericUpDownThird.Value)
-        panel.NumericUpDownThird.Value = 4
-        Assert.Equal(4D, panel.NumericUpDownFourth.Value)
+        panel.commissionRateCheckBox.Checked = True
+        panel.taobaoSiteCommissionUpperNumericUpDown.Value = 5
+        panel.taobaoSiteCommissionLowerNumericUpDown.Value = 10
+        Assert.Equal(10D, panel.taobaoSiteCommissionUpperNumericUpDown.Value)
+        panel.taobaoSiteCommissionUpperNumericUpDown.Value = 4
+        Assert.Equal(4D, panel.taobaoSiteCommissionLowerNumericUpDown.Value)
     End Sub
 
     <Fact>

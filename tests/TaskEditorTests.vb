@@ -130,7 +130,7 @@ Public Class TaskEditorTests
         panel.atsNyhm.Checked = False
         panel.atsNyhl.Items.Clear()
         panel.EveryDayCheckBox.Checked = False
-        panel.atsNdlTaobaoCategory.Checked = True
+        panel.taobaoOffSiteRadioButton.Checked = True
         ShowItsTab(panel.TaskGrid)
         panel.TaskGrid.CurrentCell = panel.TaskGrid.Rows(0).Cells(0)
         ClickOnItsTab(panel.ShowTaskButton)
