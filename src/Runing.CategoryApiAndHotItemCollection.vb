@@ -55,7 +55,7 @@ Partial Public Module Runing
                     Dim 采集页面Source As String = GetHtml(String.Format("{0}{1}{2}{3}{4}{5}", "axnp=", e.GetUrl.Split("?"c)(1), "&list=", 起始页码, "&page=", 已误计算页数), Nothing, Nothing, Encoding.UTF8, False)
                     步骤 = 4
                     Dim 采集页面SourceSax As New ValueHolder(采集页面Source)
-                    Dim 采集页面SourceData As Hashtable = 采集页面SourceSax.bz()
+                    Dim 采集页面SourceData As Hashtable = 采集页面SourceSax.ParseJsonObject()
                     Dim 商品集合 As ArrayList = 采集页面SourceData("list")
                     ' An empty list ends the whole run, even before page Y is reached.
                     If 商品集合.Count = 0 Then
@@ -71,7 +71,7 @@ Partial Public Module Runing
                             Dim 采集页面Source2Reg As Match = Regex.Match(采集页面Source2, """json_url"":""([\S]+)""")
                             Dim 采集页面Source2Url As String = 采集页面Source2Reg.Groups(1).Value
                             Dim 采集页面Source2Sax As New ValueHolder(GetHtml(采集页面Source2Url, Nothing, Nothing, Encoding.UTF8, False))
-                            Dim 采集页面Source2Data As Hashtable = 采集页面Source2Sax.bz
+                            Dim 采集页面Source2Data As Hashtable = 采集页面Source2Sax.ParseJsonObject
                             步骤 = 7
                             If 采集页面Source2Data Is Nothing OrElse 采集页面Source2Data.Count = 0 Then
                                 Continue For

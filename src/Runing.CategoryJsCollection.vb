@@ -78,7 +78,7 @@ Partial Public Module Runing
 
                 Dim 读取转换模块 As New ValueHolder(临时返回字符串)
                 Dim 返回内容 As Hashtable
-                返回内容 = 读取转换模块.bz()
+                返回内容 = 读取转换模块.ParseJsonObject()
                 Dim 采集列表 As ArrayList
                 采集列表 = CType(CType(返回内容(StringTable.GetString(305096258)), Hashtable)(StringTable.GetString(305096258)), ArrayList)
 
@@ -116,7 +116,7 @@ Partial Public Module Runing
                             Dim 返回的信息 As String = GetHtml(临时WEB网址, Nothing, Nothing, Nothing, True)
 
                             Dim 读取转换模块信息 As New ValueHolder(返回的信息)
-                            Dim 保存数据信息 As Hashtable = 读取转换模块信息.bz()
+                            Dim 保存数据信息 As Hashtable = 读取转换模块信息.ParseJsonObject()
                             Dim 保存的数据 As ArrayList = CType(CType(保存数据信息(StringTable.GetString(305096258)), Hashtable)(StringTable.GetString(305096635)), ArrayList)
 
                             If 保存的数据 Is Nothing Then Continue For

@@ -136,7 +136,7 @@ Public Class DataTests
         Dim json As String = "{ ""list"": [ {""item_id"": 123456789012, ""price"": ""9.90""}, {""item_id"": -7} ]," &
                              " ""store"": {""current_location"": ""杭州"", ""price"": 12.5e1, ""tags"": []}," &
                              " ""flag"": true, ""off"": false, ""none"": null, ""text"": ""a\""b\\c\/\n\u4e2d"", ""empty"": {} }"
-        Dim data As Hashtable = New ValueHolder(json).bz()
+        Dim data As Hashtable = New ValueHolder(json).ParseJsonObject()
         Dim list As ArrayList = data("list")
         Assert.Equal(2, list.Count)
         Assert.Equal(123456789012L, CType(CType(list(0), Hashtable)("item_id"), Long))
@@ -153,9 +153,9 @@ Public Class DataTests
         Assert.Empty(CType(data("empty"), Hashtable))
 
         ' What a failed fetch or match hands the collectors: no table.
-        Assert.Null(New ValueHolder("").bz())
-        Assert.Null(New ValueHolder("[1, 2]").bz())
-        Assert.Null(New ValueHolder("{""list"": [1, 2").bz())
+        Assert.Null(New ValueHolder("").ParseJsonObject())
+        Assert.Null(New ValueHolder("[1, 2]").ParseJsonObject())
+        Assert.Null(New ValueHolder("{""list"": [1, 2").ParseJsonObject())
     End Sub
 
     <Fact>
