@@ -2,7 +2,7 @@ Imports System.Text.RegularExpressions
 
 Partial Public Module Runing
 
-    Private Sub HandleTreeDrop2(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub HandleFieldTreeDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
         If e.Data.GetDataPresent(GetType(Object())) = False Then Exit Sub
         Dim targetTree As TreeView = GetTaskManageGroup().GetFieldTree()
         Dim clientTree As TreeView = GetTaskManageGroup().GetFieldTree()
@@ -291,7 +291,7 @@ Partial Public Module Runing
 
     ''' <summary>
     ''' The node is selected first so the user sees what is being dragged. The payload is a string,
-    ''' which HandleTreeDrop2 ignores and the text box accepts.
+    ''' which HandleFieldTreeDrop ignores and the text box accepts.
     ''' </summary>
     Private Sub BeginNodeDrag(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemDragEventArgs)
         Dim node As TreeNode = CType(e.Item, TreeNode)

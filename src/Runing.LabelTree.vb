@@ -131,7 +131,7 @@ Partial Public Module Runing
     ''' <param name="sender">控件标识</param>
     ''' <param name="e">事件参数</param>
     ''' <remarks></remarks>
-    Private Sub OnTreeNodeSelected2(ByVal sender As Object, ByVal e As TreeViewEventArgs)
+    Private Sub OnLabelNodeSelected(ByVal sender As Object, ByVal e As TreeViewEventArgs)
         If e Is Nothing Then Exit Sub
         With GetTaskManageGroup()
             '当选择子节点时

@@ -8,7 +8,7 @@ Partial Public Module Runing
     ''' place; a new entry is registered and given a tree node only at the end, after every check
     ''' has passed.
     ''' </summary>
-    Private Sub SaveRuleClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub SaveLabelClick(ByVal sender As Object, ByVal e As EventArgs)
         Dim current As OptionsPanel = GetTaskManageGroup()
         If current.GetTextBox3().TextLength = 0 Then
             MessageBox.Show("标签名不能为空...", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -163,7 +163,7 @@ Partial Public Module Runing
 #End Region
 
 #Region "添加匹配配置"
-    Private Sub AddCategoryClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub AddRowRuleClick(ByVal sender As Object, ByVal e As EventArgs)
         Dim tag As SourceCatalog = GetTaskManageGroup().GetTreeView1().Tag
         ' New record names are "记录：" plus the next number not already taken.
         Dim jilu As String = "记录：" & NextFreeIndex("记录：", tag.Nodes, 1)
@@ -183,9 +183,9 @@ Partial Public Module Runing
 #End Region
 
 #Region "添加提取配置"
-    Private Sub AddRuleClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub AddColumnRuleClick(ByVal sender As Object, ByVal e As EventArgs)
         Dim tag As SourceCatalog = GetTaskManageGroup().GetTreeView1().Tag
-        ' Same steps as AddCategoryClick, but for a column rule (提取列) named "抓取：N".
+        ' Same steps as AddRowRuleClick, but for a column rule (提取列) named "抓取：N".
         Dim jilu As String = "抓取：" & NextFreeIndex("抓取：", tag.Nodes, 1)
         Dim jilutag As New SourceCatalog.CatalogEntry2(tag, jilu)
         jilutag.Kind = SourceCatalog.CatalogEntry2.EntryKind.提取列
@@ -344,7 +344,7 @@ Partial Public Module Runing
 #End Region
 
 #Region "域名改变"
-    Private Sub SelectedItemChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnDomainChanged(ByVal sender As Object, ByVal e As EventArgs)
         ' With no template loaded there is nothing to update. Otherwise the category follows the
         ' combo box at once, in memory only, until the next save.
         Dim tag As SourceCatalog = GetTaskManageGroup().GetTreeView1().Tag

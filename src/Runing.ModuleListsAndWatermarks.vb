@@ -26,9 +26,9 @@ Partial Public Module Runing
         Dim lastRadio As RadioButton = firstRadio
         Dim level As Integer = 0
         ' The handler stays detached while the positions below are set, so the setup does not fire
-        ' OnDataSourceChanged. Removing it before the AddHandler at the end also keeps firstCombo
+        ' OnLevelSelected. Removing it before the AddHandler at the end also keeps firstCombo
         ' at one subscription across repeated calls.
-        RemoveHandler firstCombo.SelectedIndexChanged, AddressOf OnDataSourceChanged
+        RemoveHandler firstCombo.SelectedIndexChanged, AddressOf OnLevelSelected
 
         For index As Integer = 1 To names.Count - 1
             Dim radio As New RadioButton
@@ -71,7 +71,7 @@ Partial Public Module Runing
                 End If
                 rowIndex += 1
             Loop
-            AddHandler combo.SelectedIndexChanged, AddressOf OnDataSourceChanged
+            AddHandler combo.SelectedIndexChanged, AddressOf OnLevelSelected
             lastRadio = radio
         Next
 
@@ -93,7 +93,7 @@ Partial Public Module Runing
         Loop
         ' The last row starts checked. With a single name, that row is firstRadio.
         lastRadio.Checked = True
-        AddHandler firstCombo.SelectedIndexChanged, AddressOf OnDataSourceChanged
+        AddHandler firstCombo.SelectedIndexChanged, AddressOf OnLevelSelected
     End Sub
 
     ''' <summary>
@@ -180,7 +180,7 @@ Partial Public Module Runing
     ''' <summary>
     ''' Needs an update address and an account name. The password may be empty.
     ''' </summary>
-    Private Sub UploadBackupFile(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub TestFtpLogin(ByVal sender As Object, ByVal e As EventArgs)
         If GetTaskManageGroup().更新地址.Text.Trim.Length > 0 Then
             If GetTaskManageGroup().用户帐号.Text.Trim.Length > 0 Then
                 Dim client As New System.Net.WebClient
@@ -312,14 +312,14 @@ Partial Public Module Runing
         GetTaskManageGroup().授权IP.SelectedIndex = selectedIndex
     End Sub
 
-    Private Sub BrowseForFile(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub BrowseWatermarkFile(ByVal sender As Object, ByVal e As EventArgs)
         GetTaskManageGroup().添加规则.Filter = "图片文件|*.png;*.jpg;*.jpeg;*.gif;*.bmp"
         If GetTaskManageGroup().添加规则.ShowDialog = DialogResult.OK Then
             GetTaskManageGroup().添加规则名.Text = GetTaskManageGroup().添加规则.FileName
         End If
     End Sub
 
-    Private Sub SaveRule(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub SaveWatermarkScheme(ByVal sender As Object, ByVal e As EventArgs)
         If GetTaskManageGroup().添加规则名.Text.Length = 0 Then
             MessageBox.Show("请输入规则名称！", "出错提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             GetTaskManageGroup().添加规则名.Focus()
@@ -369,7 +369,7 @@ Partial Public Module Runing
         AppData.SaveApplicationData()
     End Sub
 
-    Private Sub DeleteRule(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub DeleteWatermarkScheme(ByVal sender As Object, ByVal e As EventArgs)
         If GetTaskManageGroup().规则标题.SelectedItem IsNot Nothing Then
             If MessageBox.Show("确定删除规则 " & GetTaskManageGroup().规则标题.Text & " 吗？", "请问", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = DialogResult.Yes Then
                 Dim item As KeyValuePair(Of String, ApplicationData.CollectSite) = CType(GetTaskManageGroup().规则标题.SelectedItem, KeyValuePair(Of String, ApplicationData.CollectSite))
@@ -383,7 +383,7 @@ Partial Public Module Runing
 
                 ' Refreshes the fields from whatever item is now selected. With no selection, the
                 ' fields keep the deleted rule's values.
-                LoadRule(Nothing, Nothing)
+                LoadWatermarkScheme(Nothing, Nothing)
             End If
         End If
     End Sub
@@ -391,7 +391,7 @@ Partial Public Module Runing
     ''' <summary>
     ''' Does nothing without a selection, leaving the fields as they were.
     ''' </summary>
-    Private Sub LoadRule(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub LoadWatermarkScheme(ByVal sender As Object, ByVal e As EventArgs)
         If GetTaskManageGroup().规则标题.SelectedItem IsNot Nothing Then
             Dim item As KeyValuePair(Of String, ApplicationData.CollectSite) = CType(GetTaskManageGroup().规则标题.SelectedItem, KeyValuePair(Of String, ApplicationData.CollectSite))
             Dim site As ApplicationData.CollectSite = item.Value

@@ -10,7 +10,7 @@ Imports System.Text
 Partial Public Module Runing
 
 #Region "事件 - 窗体 - 主窗体"
-    Private Sub ShowSettingsTab(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ShowWatermarkTab(ByVal sender As Object, ByVal e As EventArgs)
         GetTaskManageGroup().TabControl1.SelectedTab = GetTaskManageGroup().TabPage3
         GetTaskManageGroup()._mainTabControl.SelectedTab = GetTaskManageGroup()._tabPage4
         GetTaskManageGroup().添加标题规则.Focus()
@@ -20,7 +20,7 @@ Partial Public Module Runing
     ''' Nothing is removed unless an entry is selected and the user answers Yes. The change is
     ''' saved before the lists are rebuilt.
     ''' </summary>
-    Private Sub DeleteSelectedEntry(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub DeleteResizeScheme(ByVal sender As Object, ByVal e As EventArgs)
         If GetTaskManageGroup().cmbCollectRules.SelectedItem Is Nothing Then
             Exit Sub
         End If
@@ -28,7 +28,7 @@ Partial Public Module Runing
         If r = Windows.Forms.DialogResult.Yes Then
             If GetTaskManageGroup().rdoCheckFunc.Checked = True Then
                 ' The radio button picks which dictionary the key is removed from. The combo
-                ' must have been filled from that same dictionary, which RefreshEntryLists
+                ' must have been filled from that same dictionary, which RefreshResizeSchemeLists
                 ' does for whichever radio button is checked.
                 Dim item = CType(GetTaskManageGroup().cmbCollectRules.SelectedItem, KeyValuePair(Of String, ApplicationData.Category))
                 AppData.GetCategories().Remove(item.Key)
@@ -37,12 +37,12 @@ Partial Public Module Runing
                 AppData.GetShopCategories().Remove(item.Key)
             End If
             AppData.SaveApplicationData()
-            RefreshEntryLists(Nothing, Nothing)
+            RefreshResizeSchemeLists(Nothing, Nothing)
         End If
 
     End Sub
 
-    Private Sub SaveEntry(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub SaveResizeScheme(ByVal sender As Object, ByVal e As EventArgs)
         ' Only an empty caption is refused. A caption made of spaces passes because Text is
         ' not trimmed here.
         If GetTaskManageGroup().txtCollectRuleCaption.Text.Length = 0 Then
@@ -75,27 +75,27 @@ Partial Public Module Runing
                     AppData.GetShopCategories().Add(rule.Caption, rule)
                 End If
             End If
-            RefreshEntryLists(Nothing, Nothing)
+            RefreshResizeSchemeLists(Nothing, Nothing)
             AppData.SaveApplicationData()
         End If
 
     End Sub
 
-    Private Sub ShowAddEntryTab(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ShowThumbnailResizeTab(ByVal sender As Object, ByVal e As EventArgs)
         GetTaskManageGroup().TabControl1.SelectedTab = GetTaskManageGroup().TabPage3
         GetTaskManageGroup()._mainTabControl.SelectedTab = GetTaskManageGroup()._tabPage3
         GetTaskManageGroup().rdoCheckFunc.Checked = True
         GetTaskManageGroup().rdoCheckFunc.Focus()
     End Sub
 
-    Private Sub ShowNewPageTab(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ShowImageResizeTab(ByVal sender As Object, ByVal e As EventArgs)
         GetTaskManageGroup().TabControl1.SelectedTab = GetTaskManageGroup().TabPage3
         GetTaskManageGroup()._mainTabControl.SelectedTab = GetTaskManageGroup()._tabPage3
         GetTaskManageGroup().rdoCollectFunc.Checked = True
         GetTaskManageGroup().rdoCollectFunc.Focus()
     End Sub
 
-    Private Sub LoadEntryIntoForm(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub LoadResizeScheme(ByVal sender As Object, ByVal e As EventArgs)
         If GetTaskManageGroup().cmbCollectRules.SelectedItem IsNot Nothing Then
             Dim item = CType(GetTaskManageGroup().cmbCollectRules.SelectedItem, KeyValuePair(Of String, ApplicationData.Category))
             Dim c = item.Value
@@ -113,7 +113,7 @@ Partial Public Module Runing
         End If
     End Sub
 
-    Private Sub RefreshEntryLists(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub RefreshResizeSchemeLists(ByVal sender As Object, ByVal e As EventArgs)
         ' The shared combo is always cleared, but only the delete list of the checked group is
         ' rebuilt; the other group's list keeps its last contents. If neither radio button is
         ' checked, the combo stays empty.
@@ -148,12 +148,11 @@ Partial Public Module Runing
             GetTaskManageGroup().cmbCollectRules.DisplayMember = StringTable.GetString(305102166)
             GetTaskManageGroup().cmbCollectRules.SelectedIndex = 0
         End If
-        配置_数据库窗体_RenewUI(GetTaskManageGroup().TabPage4, Nothing)
+        RefreshDatabaseLists()
     End Sub
 
-    Private Sub RefreshPreview(ByVal sender As Object, ByVal e As EventArgs)
-
-        配置_数据库窗体_RenewUI(GetTaskManageGroup().TabPage4, Nothing)
+    Private Sub RefreshDatabaseListsOnChange(ByVal sender As Object, ByVal e As EventArgs)
+        RefreshDatabaseLists()
     End Sub
 
     Private Sub ConfirmRemoveDatabase(ByVal sender As Object, ByVal e As EventArgs)
@@ -351,7 +350,7 @@ Partial Public Module Runing
 
     End Sub
 
-    Private Sub OnOptionChecked(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnAutoLoadChecked(ByVal sender As Object, ByVal e As EventArgs)
         ' A Tag that is not Nothing blocks the load, so it runs only while the option is
         ' checked and the Tag is still unset.
         If GetTaskManageGroup().配置_数据库窗体_自动加载.Checked AndAlso GetTaskManageGroup().配置_数据库窗体_自动加载.Tag Is Nothing Then
@@ -436,10 +435,6 @@ Partial Public Module Runing
             AppData.SaveApplicationData()
             RefreshDatabaseLists()
         End If
-    End Sub
-
-    Private Sub 配置_数据库窗体_RenewUI(ByVal sender As Object, ByVal e As EventArgs)
-        RefreshDatabaseLists()
     End Sub
 
     Private Sub RefreshDatabaseLists()

@@ -298,7 +298,7 @@ restartScan:
         Else
             kk = 0
         End If
-        If kk = 1 Then UpdateStatusText(GetTaskManageGroup.RefreshDataButton, Nothing)
+        If kk = 1 Then RunBinding(GetTaskManageGroup.RefreshDataButton, Nothing)
     End Sub
 
     ''' <summary>
@@ -306,7 +306,7 @@ restartScan:
     ''' </summary>
     ''' <param name="e"></param>
     ''' <param name="as"></param>
-    Private Sub UpdateStatusText(ByVal e As Object, ByVal [as] As System.EventArgs)
+    Private Sub RunBinding(ByVal e As Object, ByVal [as] As System.EventArgs)
         Dim binding As SourceCatalog.CatalogBinding = GetTaskManageGroup.DatabaseTree.Tag
         ' If there is no binding yet, BindSelectedDatabase creates it. It stays Nothing only when
         ' no database is selected.
@@ -379,7 +379,7 @@ restartScan:
 #End Region
 
 #Region "规则目录树拖放处理"
-    Private Sub HandleTreeDrop(ByVal e As Object, ByVal e1 As System.Windows.Forms.DragEventArgs)
+    Private Sub HandleCatalogTreeDrop(ByVal e As Object, ByVal e1 As System.Windows.Forms.DragEventArgs)
         Dim dragged As TreeNode = e1.Data.GetData(GetType(TreeNode))
         Dim pos As Point = GetTaskManageGroup.CatalogTree.PointToClient(New Point(e1.X, e1.Y))
         Dim de As TreeNode = GetTaskManageGroup.CatalogTree.GetNodeAt(pos)

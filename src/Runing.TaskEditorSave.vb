@@ -13,7 +13,7 @@ Imports MySql.Data.MySqlClient
 Imports System.Management
 Partial Public Module Runing
 
-    Private Sub OnRunClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnSaveTaskClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
         ' When AppUtilities.UserName converts to 0 and three or more tasks exist, no new task is
         ' accepted. Yes opens the target named in the string table through the shell.
@@ -963,7 +963,7 @@ Partial Public Module Runing
                 '编辑旧任务
                 classTask.SetAcqTimes(Tasks.Item(classTask.GetCaption()).GetCompleteResultIds())
                 Tasks(classTask.GetCaption()) = classTask
-                RefreshTaskGrid2()
+                RebuildTaskGrids()
                 ' The argument is True only when Ctrl is held and the file at this path exists.
                 classTask.SaveTaskConfig(My.Computer.Keyboard.CtrlKeyDown AndAlso File.Exists(StringTable.GetString(305085512)))
                 MessageBox.Show(StringTable.GetString(305085529))

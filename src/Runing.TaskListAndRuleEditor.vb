@@ -10,7 +10,7 @@ Imports System.IO
 
 Partial Public Module Runing
 
-    Private Sub OnDeleteClick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnDeleteTaskClick(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             If GetTaskManageGroup().TaskGrid.CurrentRow Is Nothing Then
                 MessageBox.Show(StringTable.GetString(305085951), StringTable.GetString(305085896), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -33,7 +33,7 @@ Partial Public Module Runing
                 File.Delete(ata)
                 ' Removal uses the caption, the same key LoadTasks stores under.
                 Tasks.Remove(task.GetCaption())
-                RefreshTaskGrid2()
+                RebuildTaskGrids()
             End If
         Catch ex As Exception
             SendToForm(StringTable.GetString(305101337) & ex.Message & StringTable.GetString(305085802))
@@ -67,12 +67,12 @@ Partial Public Module Runing
                     Tasks.Add(task.GetCaption(), task)
                 End If
             Next
-            RefreshTaskGrid2()
+            RebuildTaskGrids()
         End If
     End Sub
 
     '显示任务
-    Public Sub RefreshTaskGrid2()
+    Public Sub RebuildTaskGrids()
         Try
             Dim selectedIndex As Integer
             If GetTaskListGrid().CurrentRow IsNot Nothing Then selectedIndex = GetTaskListGrid().CurrentRow.Index
@@ -125,7 +125,7 @@ Partial Public Module Runing
         End Try
     End Sub
 
-    Private Sub OnDataSourceChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnLevelSelected(ByVal sender As Object, ByVal e As System.EventArgs)
         If DirectCast(sender, ComboBox).SelectedItem Is Nothing Then Return
         Dim dbinfo As ApplicationData.DataBaseInfo = CType(GetTaskManageGroup().DatabaseComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo)).Value
         ' Every control's Tag is a level number; a control with no Tag converts to 0. Controls
@@ -164,12 +164,12 @@ Partial Public Module Runing
                 .DisplayMember = StringTable.GetString(305102130),
                 .Tag = clcount + 1
             }
-            AddHandler ncb.SelectedIndexChanged, AddressOf OnDataSourceChanged
+            AddHandler ncb.SelectedIndexChanged, AddressOf OnLevelSelected
             DirectCast(sender, Control).Parent.Controls.Add(ncb)
             rb.Checked = True
             ' Filling the new picker at once recurses level by level until a query returns no
             ' rows, so the whole chain is built from one selection.
-            OnDataSourceChanged(ncb, Nothing)
+            OnLevelSelected(ncb, Nothing)
         Else
             Dim coll As New List(Of Control)
             ' Controls are collected first because disposing a control removes it from the

@@ -3,7 +3,7 @@ Imports System.IO
 Partial Module Runing
 
     '  编辑关联词
-    Private Sub ShowSearchTab(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ShowWordGroupTab(ByVal sender As Object, ByVal e As System.EventArgs)
 
         GetTaskManageGroup().TabControl2.SelectedTab = GetTaskManageGroup().TabPage10
         GetTaskManageGroup().TabControl4.SelectedTab = GetTaskManageGroup().TabPage31
@@ -100,7 +100,7 @@ Partial Module Runing
     End Sub
 
     '  打开关联词文件
-    Private Sub OpenExportFile(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OpenWordGroupsFile(ByVal sender As Object, ByVal e As System.EventArgs)
         If (File.Exists(StringTable.GetString(305076325))) Then
             System.Diagnostics.Process.Start(StringTable.GetString(305076325))
         Else
@@ -108,7 +108,7 @@ Partial Module Runing
         End If
     End Sub
 
-    Private Sub ValidateDataFile(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub LoadWordGroups(ByVal sender As Object, ByVal e As System.EventArgs)
         ' LoadKeywords reports success as a Boolean, and that result alone picks which message is
         ' shown.
         If AppData.LoadKeywords(System.Windows.Forms.Application.StartupPath & StringTable.GetString(305089970)) Then
@@ -119,7 +119,7 @@ Partial Module Runing
     End Sub
 
     '  添加
-    Private Sub ShowEditorTab(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ShowTagLibraryTab(ByVal sender As Object, ByVal e As System.EventArgs)
         GetTaskManageGroup().TabControl2.SelectedTab = GetTaskManageGroup().TabPage10
         GetTaskManageGroup().TabControl4.SelectedTab = GetTaskManageGroup().TabPage32
         GetTaskManageGroup().TextBox29.Focus()
@@ -127,7 +127,7 @@ Partial Module Runing
 
     '  导入采集文件
 
-    Private Sub OpenTextFile(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OpenTagFile(ByVal sender As Object, ByVal e As System.EventArgs)
         GetTaskManageGroup().OpenFileDialog1.Filter = StringTable.GetString(305076568)
         ' The file name is cleared so the dialog does not offer the last chosen file.
         GetTaskManageGroup().OpenFileDialog1.FileName = String.Empty
@@ -139,7 +139,7 @@ Partial Module Runing
     End Sub
 
     '  添加采集完成
-    Private Sub SaveTextFile(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub SaveTagFile(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If GetTaskManageGroup().TextBox29.Text.Length > 0 Then
             If GetTaskManageGroup().TextBox47.Text.Trim.Length > 0 Then
@@ -195,7 +195,7 @@ Partial Module Runing
     End Sub
 
     '  添加采集列表数据
-    Private Sub ShowListTab(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ShowInternalLinkTab(ByVal sender As Object, ByVal e As System.EventArgs)
 
         GetTaskManageGroup().TabControl2.SelectedTab = GetTaskManageGroup().TabPage10
         GetTaskManageGroup().TabControl4.SelectedTab = GetTaskManageGroup().TabPage32
@@ -203,7 +203,7 @@ Partial Module Runing
     End Sub
 
     '  导入采集列表
-    Private Sub LoadListFromFile(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OpenInternalLinkFile(ByVal sender As Object, ByVal e As System.EventArgs)
         GetTaskManageGroup().OpenFileDialog1.Filter = StringTable.GetString(305076568)
         If GetTaskManageGroup().OpenFileDialog1.ShowDialog = DialogResult.OK Then
             Dim Sline As String = File.ReadAllText(GetTaskManageGroup().OpenFileDialog1.FileName)
@@ -238,7 +238,7 @@ Partial Module Runing
         End If
     End Sub
     '  创建采集列表数据
-    Private Sub ExportListToFile(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub SaveInternalLinkFile(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If GetTaskManageGroup().ListView1.Items.Count > 0 Then
             If GetTaskManageGroup().TextBox25.Text.Trim.Length > 0 Then
@@ -273,7 +273,7 @@ Partial Module Runing
     End Sub
 
     '  添加采集列表数据
-    Private Sub AddListItem(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub AddInternalLink(ByVal sender As Object, ByVal e As System.EventArgs)
         If GetTaskManageGroup().TextBox16.Text.Trim.Length > 0 Then
             If GetTaskManageGroup().TextBox13.Text.Trim.Length > 0 Then
                 Dim itemL As ListViewItem
@@ -294,9 +294,9 @@ Partial Module Runing
             System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076790))
         End If
     End Sub
-    Private Sub AddListItemOnEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
-        ' AddListItem does not use its arguments, so Nothing is passed for both.
-        If e.KeyCode = Keys.Enter Then : AddListItem(Nothing, Nothing) : End If
+    Private Sub AddInternalLinkOnEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+        ' AddInternalLink does not use its arguments, so Nothing is passed for both.
+        If e.KeyCode = Keys.Enter Then : AddInternalLink(Nothing, Nothing) : End If
     End Sub
 
 End Module

@@ -25,15 +25,15 @@ Partial Public Module Runing
             ' stop that.
             AddHandler .SourceComboBox.SelectedIndexChanged, AddressOf OnSourceIndexChanged
             AddHandler .LoadButton.Click, AddressOf StartSelectedLoad
-            AddHandler .rdoCheckFunc.CheckedChanged, AddressOf RefreshEntryLists
-            AddHandler .rdoCollectFunc.CheckedChanged, AddressOf RefreshEntryLists
-            AddHandler .SetComboBox2.SelectedIndexChanged, AddressOf LoadEntryIntoForm
-            AddHandler .SetButton4.Click, AddressOf SaveEntry
-            AddHandler .ButtonSlot2.Click, AddressOf ShowNewPageTab
-            AddHandler .EleventhButton.Click, AddressOf DeleteSelectedEntry
-            AddHandler .SaveRuleButton.Click, AddressOf SaveRule
-            AddHandler .DeleteRuleButton.Click, AddressOf DeleteRule
-            AddHandler .ButtonSlot3.Click, AddressOf ShowSettingsTab
+            AddHandler .rdoCheckFunc.CheckedChanged, AddressOf RefreshResizeSchemeLists
+            AddHandler .rdoCollectFunc.CheckedChanged, AddressOf RefreshResizeSchemeLists
+            AddHandler .SetComboBox2.SelectedIndexChanged, AddressOf LoadResizeScheme
+            AddHandler .SetButton4.Click, AddressOf SaveResizeScheme
+            AddHandler .ButtonSlot2.Click, AddressOf ShowImageResizeTab
+            AddHandler .EleventhButton.Click, AddressOf DeleteResizeScheme
+            AddHandler .SaveRuleButton.Click, AddressOf SaveWatermarkScheme
+            AddHandler .DeleteRuleButton.Click, AddressOf DeleteWatermarkScheme
+            AddHandler .ButtonSlot3.Click, AddressOf ShowWatermarkTab
             AddHandler .ButtonSlot9.Click, AddressOf SaveConnection
             AddHandler .SubmitButton.Click, AddressOf SubmitConfiguration
             AddHandler .SaveButton.Click, AddressOf OnSaveSettingsClick
@@ -41,31 +41,31 @@ Partial Public Module Runing
             AddHandler .FirstComboBox.SelectedIndexChanged, AddressOf FillConnectionFields
             AddHandler .BrowseButton.Click, AddressOf GenerateTimeSlots
             AddHandler .ComboSlot8.SelectedIndexChanged, AddressOf ShowSelectedConnection
-            AddHandler .ButtonSlot7.Click, AddressOf UploadBackupFile
+            AddHandler .ButtonSlot7.Click, AddressOf TestFtpLogin
             AddHandler .ButtonSlot8.Click, AddressOf RemoveSelectedConnection
-            AddHandler .SetComboBox1.SelectedIndexChanged, AddressOf OnDataSourceChanged
-            AddHandler .RuleComboBox.SelectedIndexChanged, AddressOf OnDataSourceChanged
-            AddHandler .SetFirstComboBox2.SelectedIndexChanged, AddressOf OnDataSourceChanged
+            AddHandler .SetComboBox1.SelectedIndexChanged, AddressOf OnLevelSelected
+            AddHandler .RuleComboBox.SelectedIndexChanged, AddressOf OnLevelSelected
+            AddHandler .SetFirstComboBox2.SelectedIndexChanged, AddressOf OnLevelSelected
             AddHandler .ComboSlot7.SelectedIndexChanged, AddressOf StartBackgroundLoad
-            AddHandler .FirstButton.Click, AddressOf AddListItem
-            AddHandler .ThirdTextBox.KeyDown, AddressOf AddListItemOnEnter
-            AddHandler .TextBox16.KeyDown, AddressOf AddListItemOnEnter
-            AddHandler .SetButton7.Click, AddressOf ExportListToFile
-            AddHandler .SecondButton.Click, AddressOf LoadListFromFile
+            AddHandler .FirstButton.Click, AddressOf AddInternalLink
+            AddHandler .ThirdTextBox.KeyDown, AddressOf AddInternalLinkOnEnter
+            AddHandler .TextBox16.KeyDown, AddressOf AddInternalLinkOnEnter
+            AddHandler .SetButton7.Click, AddressOf SaveInternalLinkFile
+            AddHandler .SecondButton.Click, AddressOf OpenInternalLinkFile
             AddHandler .ListView1.KeyDown, AddressOf DeleteSelectedItemsOnKey
-            AddHandler .AddInternalLinkSettingsButton.Click, AddressOf ShowListTab
-            AddHandler .SetButton3.Click, AddressOf SaveTextFile
-            AddHandler .SetButton22.Click, AddressOf OpenTextFile
-            AddHandler .AddTagSettingsButton.Click, AddressOf ShowEditorTab
-            AddHandler .SetButton1.Click, AddressOf OnRunClick
-            AddHandler .FourthButton.Click, AddressOf OnDeleteClick
-            AddHandler .SetButton52.Click, AddressOf BrowseForFile
-            AddHandler .CheckSlot7.CheckedChanged, AddressOf RefreshPreview
-            AddHandler .CheckSlot6.CheckedChanged, AddressOf RefreshPreview
-            AddHandler .SetNumericUpDown12.ValueChanged, AddressOf RefreshPreview
-            AddHandler .ButtonSlot6.Click, AddressOf ShowAddEntryTab
+            AddHandler .AddInternalLinkSettingsButton.Click, AddressOf ShowInternalLinkTab
+            AddHandler .SetButton3.Click, AddressOf SaveTagFile
+            AddHandler .SetButton22.Click, AddressOf OpenTagFile
+            AddHandler .AddTagSettingsButton.Click, AddressOf ShowTagLibraryTab
+            AddHandler .SetButton1.Click, AddressOf OnSaveTaskClick
+            AddHandler .FourthButton.Click, AddressOf OnDeleteTaskClick
+            AddHandler .SetButton52.Click, AddressOf BrowseWatermarkFile
+            AddHandler .CheckSlot7.CheckedChanged, AddressOf RefreshDatabaseListsOnChange
+            AddHandler .CheckSlot6.CheckedChanged, AddressOf RefreshDatabaseListsOnChange
+            AddHandler .SetNumericUpDown12.ValueChanged, AddressOf RefreshDatabaseListsOnChange
+            AddHandler .ButtonSlot6.Click, AddressOf ShowThumbnailResizeTab
             AddHandler .SetTextBox7.TextChanged, AddressOf OnPreviewClick
-            AddHandler .SetComboBox3.SelectedIndexChanged, AddressOf LoadRule
+            AddHandler .SetComboBox3.SelectedIndexChanged, AddressOf LoadWatermarkScheme
             AddHandler .SetNumericUpDown32.ValueChanged, AddressOf OnPreviewClick
             AddHandler .SetNumericUpDown2.ValueChanged, AddressOf OnPreviewClick
             AddHandler .RuleCheckBox.CheckedChanged, AddressOf OnPreviewClick
@@ -77,25 +77,25 @@ Partial Public Module Runing
             AddHandler .SetFifthCheckBox.CheckedChanged, AddressOf OnPreviewClick
             AddHandler .SetCheckBox2.CheckedChanged, AddressOf OnPreviewClick
             AddHandler .SetSecondCheckBox2.CheckedChanged, AddressOf OnPreviewClick
-            AddHandler .SeventhButton.Click, AddressOf ValidateDataFile
-            AddHandler .EighthButton.Click, AddressOf OpenExportFile
+            AddHandler .SeventhButton.Click, AddressOf LoadWordGroups
+            AddHandler .EighthButton.Click, AddressOf OpenWordGroupsFile
             AddHandler .EighthTextBox.TextChanged, AddressOf FilterWordList
             AddHandler .TenthButton.Click, AddressOf AddWordPair
             AddHandler .NinthButton.Click, AddressOf ExportWordGroups
-            AddHandler .ButtonSlot1.Click, AddressOf ShowSearchTab
+            AddHandler .ButtonSlot1.Click, AddressOf ShowWordGroupTab
             AddHandler .UseRules.CheckedChanged, AddressOf OnUseRulesCheckedChanged
             AddHandler .LoadTablesButton.Click, AddressOf OnLoadTablesClick
             AddHandler .LoadTablesMenuItem.Click, AddressOf OnLoadTablesClick
             AddHandler .LoadColumnsButton.Click, AddressOf OnLoadColumnsClick
             AddHandler .LoadColumnsMenuItem.Click, AddressOf OnLoadColumnsClick
             AddHandler .ShowTreeCheckBox.CheckedChanged, AddressOf PopulateTree
-            AddHandler .GetTreeView1.AfterSelect, AddressOf OnTreeNodeSelected2
+            AddHandler .GetTreeView1.AfterSelect, AddressOf OnLabelNodeSelected
             AddHandler .GetButton2.Click, AddressOf OnTestSqlClick
             AddHandler .GetButton4.Click, AddressOf OnSelectDataNodeClick
             AddHandler .SelectDataNodeMenuItem.Click, AddressOf OnSelectDataNodeClick
-            AddHandler .GetButton3.Click, AddressOf SaveRuleClick
+            AddHandler .GetButton3.Click, AddressOf SaveLabelClick
             AddHandler .GetTreeView1.ItemDrag, AddressOf StartNodeDrag
-            AddHandler .TargetTreeView.DragDrop, AddressOf HandleTreeDrop2
+            AddHandler .TargetTreeView.DragDrop, AddressOf HandleFieldTreeDrop
             AddHandler .TargetTreeView.DragEnter, AddressOf AllowTreeDragOver
             AddHandler .GetToolStripMenuItem1.Click, AddressOf OnOpenFileClick
             AddHandler .ComboBoxFirst.SelectedIndexChanged, AddressOf OnRecordSelected
@@ -107,17 +107,17 @@ Partial Public Module Runing
             AddHandler .taobaoSiteCategoryTreeView.AfterExpand, AddressOf OnTreeNodeExpanded
             AddHandler .ButtonSecond.Click, AddressOf OnLoadAreasClick
             AddHandler .GetFirstButton.Click, AddressOf OnLoadShopCatsClick
-            AddHandler .OptionCheckBox.CheckedChanged, AddressOf OnOptionChecked
-            AddHandler .CatalogTree.DragDrop, AddressOf HandleTreeDrop
-            AddHandler .GetMenuItemEight.Click, AddressOf AddCategoryClick
-            AddHandler .GetMenuItemNine.Click, AddressOf AddRuleClick
+            AddHandler .OptionCheckBox.CheckedChanged, AddressOf OnAutoLoadChecked
+            AddHandler .CatalogTree.DragDrop, AddressOf HandleCatalogTreeDrop
+            AddHandler .GetMenuItemEight.Click, AddressOf AddRowRuleClick
+            AddHandler .GetMenuItemNine.Click, AddressOf AddColumnRuleClick
             AddHandler .GetButton5.Click, AddressOf OpenProjectClick
-            AddHandler .StatusSplitButton.ButtonClick, AddressOf UpdateStatusText
+            AddHandler .StatusSplitButton.ButtonClick, AddressOf RunBinding
             AddHandler .GetFirstToolStripButton.Click, AddressOf BindSelectedDatabase
             AddHandler .TreeViewFirst.KeyDown, AddressOf OnF8KeyDown
             AddHandler .GetSecondMenuItem.Click, AddressOf DeleteNodeClick
             AddHandler .DeleteSelectionMenuItem.Click, AddressOf DeleteTreeSelection
-            AddHandler .ComboBoxSecond.SelectedIndexChanged, AddressOf SelectedItemChanged
+            AddHandler .ComboBoxSecond.SelectedIndexChanged, AddressOf OnDomainChanged
             AddHandler .FetchPointsButton.Click, AddressOf OnFetchPointsClick
             AddHandler .DetailSearchButton.Click, AddressOf RunDetailSearch
             AddHandler .SearchButton.Click, AddressOf RunSearch
