@@ -1,47 +1,46 @@
 Imports System.IO
 Imports System.Net
 Partial Public Module Runing
-    Public Sub UploadPictures(ByVal Result As AcquisitionResult, ByVal IsUseLink As Boolean)
-        If IsUseLink = True Then
+    Public Sub UploadPictures(ByVal Result As AcquisitionResult, ByVal synchronous As Boolean)
+        If synchronous = True Then
             Dim ftp As New DownloadClient
             ftp.SetTimeoutSeconds(10)
             ftp.Credentials = New NetworkCredential(Result.UploadRule.GetFtpUser(), Result.UploadRule.GetFtpPassword())
             ' The date folder is fixed once from DateTime.Now, so a run that crosses midnight
             ' still uploads into a single folder.
-            Dim datepath As String = StringTable.GetString(305088049) & ConvertDateTokens(Result.UploadRule.GetDateFormat(), DateTime.Now) & StringTable.GetString(305088049)
+            Dim dateFolder As String = StringTable.GetString(305088049) & ConvertDateTokens(Result.UploadRule.GetDateFormat(), DateTime.Now) & StringTable.GetString(305088049)
             ' The host must be at least six characters long, or Substring throws before any upload
             ' starts. The prefix is added only when the host does not already begin with it.
-            Dim webpath As String = IIf(Result.UploadRule.GetFtpHost().Substring(0, 6) <> StringTable.GetString(305075334), StringTable.GetString(305075334), String.Empty) _
-                                    & Result.UploadRule.GetFtpHost() & StringTable.GetString(305075353) & Result.UploadRule.GetFtpPort() & IIf(Result.UploadRule.GetFtpDirectory().Length > 0, (IIf(Result.UploadRule.GetFtpDirectory().Substring(0, 1) <> StringTable.GetString(305088049), StringTable.GetString(305088049), String.Empty) & Result.UploadRule.GetFtpDirectory()), String.Empty) & datepath
+            Dim folderUrl As String = IIf(Result.UploadRule.GetFtpHost().Substring(0, 6) <> StringTable.GetString(305075334), StringTable.GetString(305075334), String.Empty) _
+                                    & Result.UploadRule.GetFtpHost() & StringTable.GetString(305075353) & Result.UploadRule.GetFtpPort() & IIf(Result.UploadRule.GetFtpDirectory().Length > 0, (IIf(Result.UploadRule.GetFtpDirectory().Substring(0, 1) <> StringTable.GetString(305088049), StringTable.GetString(305088049), String.Empty) & Result.UploadRule.GetFtpDirectory()), String.Empty) & dateFolder
             ' The target folder has to exist before any file goes into it. The Boolean result is
             ' ignored, so a failure here only shows up later as per-file upload errors.
-            CheckFtpPath(webpath, Result.UploadRule.GetFtpUser(), Result.UploadRule.GetFtpPassword())
-            ' i counts the records still left after the current one. With 3 records, the first log
-            ' reads 2 and the last reads 0.
-            Dim i As New Integer
-            i = Result.Records.Count
+            CheckFtpPath(folderUrl, Result.UploadRule.GetFtpUser(), Result.UploadRule.GetFtpPassword())
+            ' remaining counts the records still left after the current one. With 3 records, the
+            ' first log reads 2 and the last reads 0.
+            Dim remaining As Integer = Result.Records.Count
             For Each record As AcquisitionResult.Record In Result.Records
                 ' Decremented before the skip, so the remaining count stays right even when
                 ' earlier records are skipped.
-                i = i - 1
+                remaining = remaining - 1
                 ' Records that already failed in an earlier stage are not uploaded. GoTo jumps
                 ' straight to Next.
-                If Result.ErrRecords.Contains(record) Then GoTo a
+                If Result.ErrRecords.Contains(record) Then GoTo NextRecord
                 Try
                     GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringTable.GetString(305089584) & Result.Task.Line & StringTable.GetString(305075345) & Path.GetFileName(record.GetPicAddress())})
-                    ftp.UploadFile(webpath & Path.GetFileName(record.GetPicAddress()), record.GetPicAddress())
-                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringTable.GetString(305089584) & Result.Task.Line & StringTable.GetString(305075322) & Path.GetFileName(record.GetPicAddress()) & StringTable.GetString(305075267) & i & StringTable.GetString(305075282)})
+                    ftp.UploadFile(folderUrl & Path.GetFileName(record.GetPicAddress()), record.GetPicAddress())
+                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringTable.GetString(305089584) & Result.Task.Line & StringTable.GetString(305075322) & Path.GetFileName(record.GetPicAddress()) & StringTable.GetString(305075267) & remaining & StringTable.GetString(305075282)})
                 Catch ex As Exception
                     ' A failed main picture marks the record as failed, but its thumbnail is still
                     ' attempted below.
                     record.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.DownFileError)
                     Result.ErrRecords.Add(record)
-                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringTable.GetString(305089584) & Result.Task.Line & StringTable.GetString(305075239) & Path.GetFileName(record.GetPicAddress()) & StringTable.GetString(305075267) & i & StringTable.GetString(305075282)})
+                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringTable.GetString(305089584) & Result.Task.Line & StringTable.GetString(305075239) & Path.GetFileName(record.GetPicAddress()) & StringTable.GetString(305075267) & remaining & StringTable.GetString(305075282)})
                 End Try
                 If record.GetLitPicAddress() IsNot Nothing AndAlso record.GetLitPicAddress().Length > 0 Then
                     Try
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringTable.GetString(305089584) & Result.Task.Line & StringTable.GetString(305075248) & Path.GetFileName(record.GetLitPicAddress())})
-                        ftp.UploadFile(webpath & Path.GetFileName(record.GetLitPicAddress()), record.GetLitPicAddress())
+                        ftp.UploadFile(folderUrl & Path.GetFileName(record.GetLitPicAddress()), record.GetLitPicAddress())
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringTable.GetString(305089584) & Result.Task.Line & StringTable.GetString(305075219) & Path.GetFileName(record.GetLitPicAddress())})
                     Catch ex As Exception
                         record.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.DownPicError)
@@ -49,15 +48,15 @@ Partial Public Module Runing
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringTable.GetString(305089584) & Result.Task.Line & StringTable.GetString(305075219) & Path.GetFileName(record.GetLitPicAddress())})
                     End Try
                 End If
-a:
+NextRecord:
             Next
             ' This total is read after every synchronous upload has returned.
             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringTable.GetString(305089584) & Result.Task.Line & StringTable.GetString(305075706) & Result.ErrRecords.Count & StringTable.GetString(305075649)})
         Else
             ' Unlike the branch above, no scheme prefix or leading separator is added here, so the
             ' host and picture directory must already supply them.
-            Dim webpath As String = Result.UploadRule.GetFtpHost() & StringTable.GetString(305075353) & Result.UploadRule.GetFtpPort() & Result.UploadRule.GetPicDirectory() & ConvertDateTokens(Result.UploadRule.GetDateFormat(), DateTime.Now) & StringTable.GetString(305088049)
-            CheckFtpPath(webpath, Result.UploadRule.GetFtpUser(), Result.UploadRule.GetFtpPassword())
+            Dim folderUrl As String = Result.UploadRule.GetFtpHost() & StringTable.GetString(305075353) & Result.UploadRule.GetFtpPort() & Result.UploadRule.GetPicDirectory() & ConvertDateTokens(Result.UploadRule.GetDateFormat(), DateTime.Now) & StringTable.GetString(305088049)
+            CheckFtpPath(folderUrl, Result.UploadRule.GetFtpUser(), Result.UploadRule.GetFtpPassword())
             For Each record As AcquisitionResult.Record In Result.Records
                 ' Each record gets its own client because its uploads run at the same time. The
                 ' completion handler disposes it.
@@ -68,7 +67,7 @@ a:
                 AddHandler ftp.UploadFileCompleted, AddressOf OnUploadFileCompleted
                 Try
                     GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringTable.GetString(305089584) & Result.Task.Line & StringTable.GetString(305075345) & Path.GetFileName(record.GetPicAddress())})
-                    ftp.UploadFileAsync(New Uri(webpath & Path.GetFileName(record.GetPicAddress())), record.GetPicAddress())
+                    ftp.UploadFileAsync(New Uri(folderUrl & Path.GetFileName(record.GetPicAddress())), record.GetPicAddress())
                 Catch ex As Exception
                     GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & StringTable.GetString(305089584) & Result.Task.Line & StringTable.GetString(305075239) & Path.GetFileName(record.GetPicAddress())})
                 End Try
@@ -121,10 +120,10 @@ a:
         ' Also reached when the listing is empty, so callers must handle Nothing.
         Return Nothing
     End Function
-    Public Function CheckFtpPath(ByVal LocalFile As String, ByVal UserName As String, ByVal Pwd As String) As Boolean
+    Public Function CheckFtpPath(ByVal FtpPath As String, ByVal UserName As String, ByVal Pwd As String) As Boolean
         Dim request As FtpWebRequest
         Try
-            request = CType(WebRequest.Create(New Uri(LocalFile)), FtpWebRequest)
+            request = CType(WebRequest.Create(New Uri(FtpPath)), FtpWebRequest)
             With request
                 .UseBinary = True
                 .Credentials = New NetworkCredential(UserName, Pwd)
