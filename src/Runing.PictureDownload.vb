@@ -10,39 +10,39 @@ Partial Public Module Runing
     ''' memory and processed. Otherwise the file is downloaded directly, one by one when synchronous
     ''' is True, or all started at once with results arriving in OnDownloadFileCompleted.
     ''' </summary>
-    Public Sub FetchPictures(ByVal e As AcquisitionResult, ByVal synchronous As Boolean)
-        If e.UploadRule.GetThumbnailKey().Length > 0 OrElse e.UploadRule.GetWatermarkKey().Length > 0 OrElse e.UploadRule.GetSmallPicKey().Length > 0 Then
+    Public Sub FetchPictures(ByVal result As AcquisitionResult, ByVal synchronous As Boolean)
+        If result.UploadRule.GetThumbnailKey().Length > 0 OrElse result.UploadRule.GetWatermarkKey().Length > 0 OrElse result.UploadRule.GetSmallPicKey().Length > 0 Then
             ' Built once per call, so every record in this batch shares the date folder of the
             ' moment processing started.
-            Dim ftpDir As String = e.UploadRule.GetFtpPath() & "/" & ConvertDateTokens(e.UploadRule.GetDateFolderFormat(), DateTime.Now) & "/"
+            Dim ftpDir As String = result.UploadRule.GetFtpPath() & "/" & ConvertDateTokens(result.UploadRule.GetDateFolderFormat(), DateTime.Now) & "/"
             ' Counted down before the skip check, so records already marked failed still reduce
             ' the "remaining" figure in the log.
-            Dim remaining As Integer = e.Records.Count
+            Dim remaining As Integer = result.Records.Count
             Dim watermarkSite As ApplicationData.CollectSite = Nothing
             Dim watermark As Bitmap = Nothing
-            If e.UploadRule.GetWatermarkKey().Length > 0 Then
-                watermarkSite = AppData.GetSites()(e.UploadRule.GetWatermarkKey())
+            If result.UploadRule.GetWatermarkKey().Length > 0 Then
+                watermarkSite = AppData.GetSites()(result.UploadRule.GetWatermarkKey())
                 Try
                     ' The stream is not closed because an image loaded with FromStream needs its
                     ' stream for as long as the image is in use.
                     watermark = Image.FromStream(New FileStream(watermarkSite.GetImagePath(), FileMode.Open, FileAccess.Read, FileShare.ReadWrite), False, False)
                 Catch ex As Exception
-                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & e.Task.Line & "	加载水印：" & watermarkSite.GetImagePath() & " 失败！"})
+                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & result.Task.Line & "	加载水印：" & watermarkSite.GetImagePath() & " 失败！"})
                     ' Without a watermark nothing in the batch is processed. The records are
                     ' removed instead of being marked as failed.
-                    e.Records.Clear()
+                    result.Records.Clear()
                     Exit Sub
                 End Try
             End If
 
-            For Each record As AcquisitionResult.Record In e.Records
+            For Each record As AcquisitionResult.Record In result.Records
                 remaining -= 1
-                If e.ErrRecords.Contains(record) Then Continue For
+                If result.ErrRecords.Contains(record) Then Continue For
 
                 Dim source As Bitmap = Nothing
                 Dim thumb As Bitmap = Nothing
                 Try
-                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & e.Task.Line & "	下载图片：" & Path.GetFileName(record.GetPicAddress())})
+                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & result.Task.Line & "	下载图片：" & Path.GetFileName(record.GetPicAddress())})
                     ' The picture is copied out of the response, which is closed at once; the
                     ' bitmap keeps its copy for as long as it is in use.
                     Using response As Net.WebResponse = Net.WebRequest.Create(record.GetPicUrl()).GetResponse()
@@ -53,8 +53,8 @@ Partial Public Module Runing
                 Catch ex As Exception
                     If thumb Is Nothing = False Then source.Dispose()
                     record.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.上传失败)
-                    e.ErrRecords.Add(record)
-                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & e.Task.Line & "	下载图片失败：" & Path.GetFileName(record.GetPicAddress()) & "  队列剩余：" & remaining & " 条。"})
+                    result.ErrRecords.Add(record)
+                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & result.Task.Line & "	下载图片失败：" & Path.GetFileName(record.GetPicAddress()) & "  队列剩余：" & remaining & " 条。"})
                     Continue For
                 End Try
 
@@ -66,9 +66,9 @@ Partial Public Module Runing
                 record.SetPicAddress(record.GetPicAddress() & stamp)
                 record.SetPicFtpUrl(ftpDir & stamp & ext)
                 '_____________________缩略图
-                If e.UploadRule.GetThumbnailKey().Length > 0 Then
+                If result.UploadRule.GetThumbnailKey().Length > 0 Then
                     Try
-                        Dim category As ApplicationData.Category = AppData.GetCategories()(e.UploadRule.GetThumbnailKey())
+                        Dim category As ApplicationData.Category = AppData.GetCategories()(result.UploadRule.GetThumbnailKey())
                         ' Size rules: both sides above zero stretches to exactly that size. A zero
                         ' width fixes the height and keeps the aspect ratio, but only when
                         ' shrinking. For example, height 300 and a 600x800 source gives 300 / 800
@@ -89,13 +89,13 @@ Partial Public Module Runing
                     Catch ex As Exception
                         If thumb Is Nothing = False Then source.Dispose()
                         record.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.上传失败)
-                        e.ErrRecords.Add(record)
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & e.Task.Line & "	生成缩略图失败：" & Path.GetFileName(record.GetPicAddress() & ext) & "  队列剩余：" & remaining & " 条。"})
+                        result.ErrRecords.Add(record)
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & result.Task.Line & "	生成缩略图失败：" & Path.GetFileName(record.GetPicAddress() & ext) & "  队列剩余：" & remaining & " 条。"})
                         Continue For
                     End Try
                 End If
                 '_______________________________加水印
-                If e.UploadRule.GetWatermarkKey().Length > 0 Then
+                If result.UploadRule.GetWatermarkKey().Length > 0 Then
                     Try
                         ' The watermark goes on a copy, so source stays unmarked. The small
                         ' picture below is scaled from source, so it carries neither the thumbnail
@@ -134,8 +134,8 @@ Partial Public Module Runing
                     Catch ex As Exception
                         If thumb Is Nothing = False Then source.Dispose()
                         record.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.上传失败)
-                        e.ErrRecords.Add(record)
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & e.Task.Line & "	添加水印失败：" & Path.GetFileName(record.GetPicAddress() & ext) & "  队列剩余：" & remaining & " 条。"})
+                        result.ErrRecords.Add(record)
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & result.Task.Line & "	添加水印失败：" & Path.GetFileName(record.GetPicAddress() & ext) & "  队列剩余：" & remaining & " 条。"})
                         Continue For
                     End Try
                 End If
@@ -166,14 +166,14 @@ Partial Public Module Runing
                 Catch ex As Exception
                     If thumb Is Nothing = False Then source.Dispose()
                     record.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.上传失败)
-                    e.ErrRecords.Add(record)
-                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & e.Task.Line & "	生成缩略图失败：" & Path.GetFileName(record.GetPicAddress() & ext) & "  队列剩余：" & remaining & " 条。"})
+                    result.ErrRecords.Add(record)
+                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & result.Task.Line & "	生成缩略图失败：" & Path.GetFileName(record.GetPicAddress() & ext) & "  队列剩余：" & remaining & " 条。"})
                     Continue For
                 End Try
                 '__________________________生成小图
-                If e.UploadRule.GetSmallPicKey().Length > 0 Then
+                If result.UploadRule.GetSmallPicKey().Length > 0 Then
                     Try
-                        Dim smallCategory As ApplicationData.Category = AppData.GetShopCategories()(e.UploadRule.GetSmallPicKey())
+                        Dim smallCategory As ApplicationData.Category = AppData.GetShopCategories()(result.UploadRule.GetSmallPicKey())
                         If smallCategory.GetSize().X > 0 AndAlso smallCategory.GetSize().Y > 0 Then
                             thumb = New Bitmap(source, smallCategory.GetSize().X, smallCategory.GetSize().Y)
                         ElseIf smallCategory.GetSize().X = 0 AndAlso source.Width > smallCategory.GetSize().X Then
@@ -192,52 +192,51 @@ Partial Public Module Runing
                     Catch ex As Exception
                         If thumb Is Nothing = False Then source.Dispose()
                         record.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.上传失败)
-                        e.ErrRecords.Add(record)
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & e.Task.Line & "	生成小图失败：" & Path.GetFileName(record.GetPicAddress() & ext) & "  队列剩余：" & remaining & " 条。"})
+                        result.ErrRecords.Add(record)
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & result.Task.Line & "	生成小图失败：" & Path.GetFileName(record.GetPicAddress() & ext) & "  队列剩余：" & remaining & " 条。"})
                         Continue For
                     End Try
                 End If
                 ' The extension is added only when every step succeeded. A failed record keeps the
                 ' stamped path without an extension.
                 record.SetPicAddress(record.GetPicAddress() & ext)
-                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & e.Task.Line & "	上传图片成功：" & Path.GetFileName(record.GetPicAddress()) & "  队列剩余：" & remaining & " 条。"})
+                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & result.Task.Line & "	上传图片成功：" & Path.GetFileName(record.GetPicAddress()) & "  队列剩余：" & remaining & " 条。"})
                 If source Is Nothing = False Then source.Dispose()
             Next
             If watermark Is Nothing = False Then watermark.Dispose()
-            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & e.Task.Line & "	上传图片完成。有" & e.ErrRecords.Count & "条失败。"})
-            Dim currentProcess As Process = System.Diagnostics.Process.GetCurrentProcess()
+            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & result.Task.Line & "	上传图片完成。有" & result.ErrRecords.Count & "条失败。"})
             ' Run once after the whole batch to have the process's working set trimmed.
             TrimWorkingSet()
 
         Else
             Dim client As DownloadClient = Nothing
             If synchronous Then
-                Dim ftpDir As String = e.UploadRule.GetFtpPath() & "/" & ConvertDateTokens(e.UploadRule.GetDateFolderFormat(), DateTime.Now) & "/"
-                Dim remaining As Integer = e.Records.Count
+                Dim ftpDir As String = result.UploadRule.GetFtpPath() & "/" & ConvertDateTokens(result.UploadRule.GetDateFolderFormat(), DateTime.Now) & "/"
+                Dim remaining As Integer = result.Records.Count
 
-                For Each record As AcquisitionResult.Record In e.Records
+                For Each record As AcquisitionResult.Record In result.Records
                     remaining -= 1
-                    If e.ErrRecords.Contains(record) Then Continue For
+                    If result.ErrRecords.Contains(record) Then Continue For
                     Try
                         ' Here the extension is part of the stamp, so PicAddress is final as soon
                         ' as it is set.
                         Dim stamp As String = Format(DateTime.Now, "yyyyMMddHHmmssffff") & Path.GetExtension(record.GetPicUrl())
                         record.SetPicAddress(record.GetPicAddress() & stamp)
                         record.SetPicFtpUrl(ftpDir & stamp)
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & e.Task.Line & "	下载图片：" & Path.GetFileName(record.GetPicAddress())})
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & result.Task.Line & "	下载图片：" & Path.GetFileName(record.GetPicAddress())})
                         client = New DownloadClient
                         client.SetTimeoutSeconds(10)
                         client.DownloadFile(New Uri(record.GetPicUrl()), record.GetPicAddress())
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & e.Task.Line & "	上传图片成功：" & Path.GetFileName(record.GetPicAddress()) & "  队列剩余：" & remaining & " 条。"})
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & result.Task.Line & "	上传图片成功：" & Path.GetFileName(record.GetPicAddress()) & "  队列剩余：" & remaining & " 条。"})
                     Catch ex As Exception
                         record.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.上传失败)
-                        e.ErrRecords.Add(record)
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & e.Task.Line & "	下载图片失败：" & Path.GetFileName(record.GetPicAddress()) & "  队列剩余：" & remaining & " 条。"})
+                        result.ErrRecords.Add(record)
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & result.Task.Line & "	下载图片失败：" & Path.GetFileName(record.GetPicAddress()) & "  队列剩余：" & remaining & " 条。"})
                     End Try
                 Next
-                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & e.Task.Line & "	上传图片完成。有" & e.ErrRecords.Count & "条失败。"})
+                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & result.Task.Line & "	上传图片完成。有" & result.ErrRecords.Count & "条失败。"})
             Else
-                For Each record As AcquisitionResult.Record In e.Records
+                For Each record As AcquisitionResult.Record In result.Records
                     Try
                         client = New DownloadClient
                         ' The record travels with the client so the completion handler can find
@@ -248,14 +247,14 @@ Partial Public Module Runing
                         ' PicFtpUrl.
                         Dim fileName As String = Format(DateTime.Now, "yyyyMMddHHmmssffff") & Path.GetExtension(record.GetPicUrl())
                         record.SetPicAddress(record.GetPicAddress() & fileName)
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & e.Task.Line & "	下载图片：" & Path.GetFileName(record.GetPicAddress())})
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & result.Task.Line & "	下载图片：" & Path.GetFileName(record.GetPicAddress())})
                         client.DownloadFileAsync(New Uri(record.GetPicUrl()), record.GetPicAddress())
                     Catch ex As Exception
                         If client Is Nothing = False Then
                             client.Dispose()
                         End If
                         record.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.上传失败)
-                        e.ErrRecords.Add(record)
+                        result.ErrRecords.Add(record)
                     End Try
                 Next
 
@@ -263,7 +262,6 @@ Partial Public Module Runing
             End If
             ' In the asynchronous branch this runs right after the downloads are started, not
             ' after they finish.
-            Dim currentProcess As Process = System.Diagnostics.Process.GetCurrentProcess()
             TrimWorkingSet()
         End If
     End Sub
