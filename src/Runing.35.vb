@@ -556,12 +556,12 @@ Partial Public Module Runing
         Public Event MissionStart As MissionStartHandler
 
         ''' <summary>
-        ''' The shared queue All_MainTask is created on the first construction, so it exists before any
+        ''' The shared queue TaskQueue is created on the first construction, so it exists before any
         ''' timer tick can add to it.
         ''' </summary>
         Public Sub New()
-            If All_MainTask Is Nothing Then
-                All_MainTask = New List(Of AcquisitionTask)
+            If TaskQueue Is Nothing Then
+                TaskQueue = New List(Of AcquisitionTask)
             End If
 
             SetCompleteResultIds(New List(Of String))
@@ -698,11 +698,11 @@ Partial Public Module Runing
             _Execute = value
             If Not _Execute Then
                 TimeRun.Stop()
-                ' A task in 执行中 keeps its state and its place in All_MainTask. Only 排队中 and 定时执行 tasks
+                ' A task in 执行中 keeps its state and its place in TaskQueue. Only 排队中 and 定时执行 tasks
                 ' become 停止 and are removed.
                 If GetState() = MissionState.排队中 OrElse GetState() = MissionState.定时执行 Then
                     SetState(MissionState.停止)
-                    All_MainTask.Remove(Me)
+                    TaskQueue.Remove(Me)
                     RefreshTaskGrid()
                 End If
             End If
@@ -774,7 +774,7 @@ Partial Public Module Runing
         ''' </summary>
         Private Sub OnTimerTick(ByVal sender As Object, ByVal e As EventArgs) Handles TimeRun.Tick
             Try
-                ' The task is marked as queued before it joins All_MainTask. It stays that way unless
+                ' The task is marked as queued before it joins TaskQueue. It stays that way unless
                 ' this tick starts the worker, which marks it as collecting.
                 SetState(MissionState.排队中)
                 If GetAcqTimes().Count > 0 Then
@@ -782,17 +782,17 @@ Partial Public Module Runing
                     ' Catch below reports that and skips queuing for this tick.
                     ExecuteMission(CShort(Line))
                 End If
-                ' Nothing here checks whether this task is already in All_MainTask. A second tick before
+                ' Nothing here checks whether this task is already in TaskQueue. A second tick before
                 ' it is removed adds a second entry.
-                All_MainTask.Add(Me)
+                TaskQueue.Add(Me)
 
                 ' A worker starts only when this add made the queue length 1. Otherwise the task
-                ' just waits in All_MainTask, and no thread is started here.
-                If All_MainTask.Count = 1 Then
+                ' just waits in TaskQueue, and no thread is started here.
+                If TaskQueue.Count = 1 Then
                     SetState(MissionState.采集中)
                     RunThread = New Thread(AddressOf ExecuteTask)
-                    ' All_MainTask(0) is this task, because it is the only entry.
-                    RunThread.Start(All_MainTask(0))
+                    ' TaskQueue(0) is this task, because it is the only entry.
+                    RunThread.Start(TaskQueue(0))
                     RaiseEvent MissionStart()
                 End If
 

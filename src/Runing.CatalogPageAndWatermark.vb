@@ -214,13 +214,13 @@ Partial Module Runing
     Private Sub OnLimitChanged(sender As Object, e As EventArgs)
         ' Setting Value below raises the change event again. The flag stops that nested call from
         ' showing the dialog a second time.
-        If _isPaused Then Return
+        If _resettingLimit Then Return
         If MessageBox.Show(StringTable.GetString(305123809), StringTable.GetString(305087969), MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = DialogResult.Yes Then
             System.Diagnostics.Process.Start(StringTable.GetString(305092902))
         End If
-        _isPaused = True
+        _resettingLimit = True
         CType(sender, NumericUpDown).Value = 1
-        _isPaused = False
+        _resettingLimit = False
     End Sub
 
     Private Sub OnPreviewClick(sender As Object, e As EventArgs)

@@ -97,16 +97,16 @@ Class过虑:
                             If Not IsNumeric(已删减商品价格) Then
                                 已删减商品价格 = 0
                                 If Result.Task.GetOnlyShopping Then
-                                    If Not _isTaskDirty Then
+                                    If Not _reducedModeNoticeShown Then
                                         Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & e.Line & "|已删减淘宝在线采集模式，详细设置及下载大师完整版请访问http://www.collector.example"})
                                     End If
-                                    _isTaskDirty = True
+                                    _reducedModeNoticeShown = True
                                     Continue For
                                 End If
                             End If
 
 
-                            _isTaskDirty = False
+                            _reducedModeNoticeShown = False
                             步骤 = 9
                             Dim 已删减商品Pager As String = 采集页面Source2Data("item_id")
                             Dim 已删减商品title As String = CType(采集页面Source2Data("itemInfoModel"), Hashtable)("title")
@@ -170,7 +170,7 @@ Class过虑:
                     ' A list that cannot be requested or read ends the run, as an empty one does.
                     Exit Do
                 End Try
-                _isTaskDirty = False
+                _reducedModeNoticeShown = False
                 ' Eight sub-page requests (0 to 7) are made for each list index before it
                 ' advances.
                 If 已误计算页数 = 7 Then

@@ -149,17 +149,17 @@ Partial Public Module Runing
                                                     If Not IsNumeric(临时值) Then
                                                         临时值 = 0
                                                         If RunCategoryJsAcquisition.Task.GetOnlyShopping Then
-                                                            If Not _isCollectRunning Then
+                                                            If Not _tagPriceNoticeShown Then
                                                                 GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & 任务.Line & StringTable.GetString(305096005))
                                                             End If
-                                                            _isCollectRunning = True
+                                                            _tagPriceNoticeShown = True
                                                             Continue For
                                                         End If
                                                     End If
 
                                                     层数 = 10
                                                     ' Clearing here lets the next bad price log again.
-                                                    _isCollectRunning = False
+                                                    _tagPriceNoticeShown = False
 
                                                     If 任务.GetPriceRange <> System.Drawing.PointF.Empty Then
                                                         ' X is the lower bound and Y the upper, both
@@ -244,7 +244,7 @@ Partial Public Module Runing
                                 End Try
                                 ' Reset after every item so the bad-price notice can appear again
                                 ' for the next one.
-                                _isCollectRunning = False
+                                _tagPriceNoticeShown = False
                             Next
                         Catch ex As Exception
 

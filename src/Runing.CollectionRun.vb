@@ -5,7 +5,7 @@ Imports System.Text.RegularExpressions
 Partial Public Module Runing
 
     Private _stateHandler As FlagHandler
-    Public All_MainTask As List(Of AcquisitionTask)
+    Public TaskQueue As List(Of AcquisitionTask)
 
     Private Sub OnStartStopClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StartCollectButton.Click
         ' The button caption doubles as the run state, so the button and the menu item must always
@@ -39,11 +39,11 @@ Partial Public Module Runing
         For Each item As KeyValuePair(Of String, AcquisitionTask) In Tasks
             item.Value.GetTimeRun().Stop()
             ' Ignored tasks only have their timer stopped. They keep their state and their place
-            ' in All_MainTask.
+            ' in TaskQueue.
             If item.Value.GetState() <> MissionState.忽略 Then
                 item.Value.SetState(MissionState.停止采集)
                 item.Value.AbortRun()
-                All_MainTask.Remove(item.Value)
+                TaskQueue.Remove(item.Value)
             End If
         Next
         RefreshTaskGrid()

@@ -259,14 +259,14 @@ Partial Public Module Runing
                     unmatchedUrls.Add(e(m))
                 End If
             Next
-            ' The fields are filled by position: _failedUrls holds the click urls, and _doneUrls
-            ' and _ignoredUrls hold the unmatched urls and ids. ShowResults lists _logLines beside
-            ' _failedUrls, so both must keep the same order.
-            _logLines = matchedUrls
+            ' The fields are filled by position: _convertedUrls holds the click urls, and _unmatchedUrls
+            ' and _unmatchedIds hold the unmatched urls and ids. ShowResults lists _matchedUrls beside
+            ' _convertedUrls, so both must keep the same order.
+            _matchedUrls = matchedUrls
             _matchedIds = matchedIds
-            _failedUrls = clickUrls
-            _doneUrls = unmatchedUrls
-            _ignoredUrls = unmatchedIds
+            _convertedUrls = clickUrls
+            _unmatchedUrls = unmatchedUrls
+            _unmatchedIds = unmatchedIds
             GetMainForm().Invoke(New RefreshHandler(AddressOf ShowResults))
         Catch ex As Exception
             MessageBox.Show(StringTable.GetString(305080497), StringTable.GetString(305082240), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -402,11 +402,11 @@ Partial Public Module Runing
             GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.GetString(305080795) & CStr(e.Length) & StringTable.GetString(305080356), True, n, -1)
         Next
 
-        _logLines = matchedUrls
+        _matchedUrls = matchedUrls
         _matchedIds = matchedIds
-        _failedUrls = converted
-        _doneUrls = unmatchedUrls
-        _ignoredUrls = unmatchedIds
+        _convertedUrls = converted
+        _unmatchedUrls = unmatchedUrls
+        _unmatchedIds = unmatchedIds
         GetMainForm().Invoke(New RefreshHandler(AddressOf ShowResults))
     End Sub
 
@@ -417,8 +417,8 @@ Partial Public Module Runing
     Private Sub ShowResults()
         GetTaskManageGroup().TextBoxUrls.Visible = False
         GetTaskManageGroup().PanelResult.Visible = True
-        GetTaskManageGroup().ListBoxSource.Items.AddRange(_logLines.ToArray())
-        GetTaskManageGroup().ListBoxResult.Items.AddRange(_failedUrls.ToArray())
+        GetTaskManageGroup().ListBoxSource.Items.AddRange(_matchedUrls.ToArray())
+        GetTaskManageGroup().ListBoxResult.Items.AddRange(_convertedUrls.ToArray())
         GetTaskManageGroup().ButtonShowMatched.Visible = True
         GetTaskManageGroup().ButtonShowUnmatched.Visible = True
         GetTaskManageGroup().ButtonShowUrls.Visible = True
@@ -431,11 +431,11 @@ Partial Public Module Runing
     ''' runs again.
     ''' </summary>
     Private Sub ResetView(ByVal sender As Object, ByVal e As EventArgs)
-        _logLines = Nothing
+        _matchedUrls = Nothing
         _matchedIds = Nothing
-        _failedUrls = Nothing
-        _doneUrls = Nothing
-        _ignoredUrls = Nothing
+        _convertedUrls = Nothing
+        _unmatchedUrls = Nothing
+        _unmatchedIds = Nothing
         GetTaskManageGroup().TextBoxUrls.Text = StringTable.GetString(305082150)
         GetTaskManageGroup().TextBoxUrls.ForeColor = Color.DarkGray
         GetTaskManageGroup().TextBoxUrls.Visible = True
@@ -454,27 +454,27 @@ Partial Public Module Runing
         GetTaskManageGroup().ListBoxResult.Items.Clear()
         ' IIf evaluates both arguments, so both lists must be set. After ResetView sets them to
         ' Nothing, this throws until a new run finishes.
-        GetTaskManageGroup().ListBoxSource.Items.AddRange(IIf(GetTaskManageGroup().RadioButtonShowUrls.Checked, _logLines.ToArray(), _matchedIds.ToArray()))
-        GetTaskManageGroup().ListBoxResult.Items.AddRange(_failedUrls.ToArray())
+        GetTaskManageGroup().ListBoxSource.Items.AddRange(IIf(GetTaskManageGroup().RadioButtonShowUrls.Checked, _matchedUrls.ToArray(), _matchedIds.ToArray()))
+        GetTaskManageGroup().ListBoxResult.Items.AddRange(_convertedUrls.ToArray())
     End Sub
 
     Private Sub ShowUnmatchedList(ByVal sender As Object, ByVal e As EventArgs)
         GetTaskManageGroup().ListBoxSource.Items.Clear()
         GetTaskManageGroup().ListBoxResult.Items.Clear()
         ' Both lists are evaluated by IIf, so this needs a completed run.
-        GetTaskManageGroup().ListBoxSource.Items.AddRange(IIf(GetTaskManageGroup().RadioButtonShowUrls.Checked, _doneUrls.ToArray(), _ignoredUrls.ToArray()))
+        GetTaskManageGroup().ListBoxSource.Items.AddRange(IIf(GetTaskManageGroup().RadioButtonShowUrls.Checked, _unmatchedUrls.ToArray(), _unmatchedIds.ToArray()))
     End Sub
 
     Private Sub ShowItemsList(ByVal sender As Object, ByVal e As EventArgs)
         GetTaskManageGroup().ListBoxSource.Items.Clear()
         ' Both lists are evaluated by IIf, so this needs a completed run.
-        GetTaskManageGroup().ListBoxSource.Items.AddRange(IIf(GetTaskManageGroup().RadioButtonShowMatched.Checked, _logLines.ToArray(), _doneUrls.ToArray()))
+        GetTaskManageGroup().ListBoxSource.Items.AddRange(IIf(GetTaskManageGroup().RadioButtonShowMatched.Checked, _matchedUrls.ToArray(), _unmatchedUrls.ToArray()))
     End Sub
 
     Private Sub ShowIdsList(ByVal sender As Object, ByVal e As EventArgs)
         GetTaskManageGroup().ListBoxSource.Items.Clear()
         ' Both lists are evaluated by IIf, so this needs a completed run.
-        GetTaskManageGroup().ListBoxSource.Items.AddRange(IIf(GetTaskManageGroup().RadioButtonShowMatched.Checked, _matchedIds.ToArray(), _ignoredUrls.ToArray()))
+        GetTaskManageGroup().ListBoxSource.Items.AddRange(IIf(GetTaskManageGroup().RadioButtonShowMatched.Checked, _matchedIds.ToArray(), _unmatchedIds.ToArray()))
     End Sub
 
     Private Sub HandleCommand(ByVal e As String) Handles MainForm.ServerCommand

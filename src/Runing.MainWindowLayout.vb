@@ -182,14 +182,14 @@ Partial Public Module Runing
             .RowTemplate.Height = 23
             .Dock = DockStyle.Fill
         End With
-        SetColumn0(New DataGridViewCheckBoxColumn)
-        With GetColumn0()
+        SetExecuteColumn(New DataGridViewCheckBoxColumn)
+        With GetExecuteColumn()
             .FillWeight = 5.0!
             .HeaderText = "选择"
             .Name = StringTable.GetString(305102063)
             .Resizable = DataGridViewTriState.True
         End With
-        GetTaskListGrid().Columns.Add(GetColumn0())
+        GetTaskListGrid().Columns.Add(GetExecuteColumn())
 
         Dim DataGridViewTextBoxColumn2 As DataGridViewTextBoxColumn
 

@@ -40,11 +40,11 @@ Partial Public Module Runing
             Dim rows As DataRow() = dt.Select("category=' '")
             If rows.Length > 0 Then
 
-                _lastQueryResult = rows(0)("categoryid").ToString
+                _blankCategoryId = rows(0)("categoryid").ToString
 
-                GetTaskManageGroup().filterValue.Tag = _lastQueryResult
+                GetTaskManageGroup().filterValue.Tag = _blankCategoryId
 
-                GetTaskManageGroup().filterValue.Text = _lastQueryResult
+                GetTaskManageGroup().filterValue.Text = _blankCategoryId
 
             End If
 

@@ -328,8 +328,8 @@ Partial Public Module Runing
 
             ' The module fields get the key and secret before the later checks. They keep these
             ' values even when the handler exits afterwards.
-            _versionUrl = GetTaskManageGroup().atsAppKey.Text.Trim
-            _configUrl = GetTaskManageGroup().atsAppSecret.Text.Trim
+            _userAppKey = GetTaskManageGroup().atsAppKey.Text.Trim
+            _userAppSecret = GetTaskManageGroup().atsAppSecret.Text.Trim
 
             DsSkip = 6
 

@@ -145,11 +145,11 @@ Partial Public Module Runing
             RaiseEvent MissionOver()
             ' The finished task leaves the queue before the next one starts. Index 0 is the next
             ' to run: it is marked as running and started on a new thread.
-            All_MainTask.Remove(Me)
-            If (All_MainTask.Count) > 0 Then
-                All_MainTask.Item(0).SetState(MissionState.采集中)
+            TaskQueue.Remove(Me)
+            If (TaskQueue.Count) > 0 Then
+                TaskQueue.Item(0).SetState(MissionState.采集中)
                 Dim NewTask As New Thread(AddressOf ExecuteTask)
-                NewTask.Start(All_MainTask.Item(0))
+                NewTask.Start(TaskQueue.Item(0))
                 RaiseEvent MissionStart()
             End If
         End Sub

@@ -299,7 +299,7 @@ Partial Public Module Runing
                 ' through SendToForm and returns Nothing.
                 Dim index3 As String = bussinessParmRows(0)(0)
                 ' This is set before the second query, so it changes even when that query fails.
-                LastResolvedName = index3.Replace("get_template_", String.Empty)
+                LastTemplateName = index3.Replace("get_template_", String.Empty)
 
                 Dim fn4 As String = StringTable.GetString(305078995) & index3 & StringTable.GetString(305078931)
                 Dim template4 As DataTable = AppUtilities.QueryTable(sessionKey, fn4, msg)

@@ -28,7 +28,7 @@ Partial Public Module Runing
     Private WithEvents TaskCustomGroup As System.Windows.Forms.GroupBox
     Private WithEvents TaskLogGroup As System.Windows.Forms.GroupBox
     Private WithEvents TaskListGrid As System.Windows.Forms.DataGridView
-    Private WithEvents Column0 As System.Windows.Forms.DataGridViewCheckBoxColumn
+    Private WithEvents ExecuteColumn As System.Windows.Forms.DataGridViewCheckBoxColumn
     Private WithEvents Column1 As System.Windows.Forms.DataGridViewTextBoxColumn
     Private WithEvents Column2 As System.Windows.Forms.DataGridViewTextBoxColumn
     Private WithEvents Column3 As System.Windows.Forms.DataGridViewTextBoxColumn
@@ -138,11 +138,11 @@ Partial Public Module Runing
     Public Sub SetTaskListGrid(ByVal value As DataGridView)
         TaskListGrid = value
     End Sub
-    Public Function GetColumn0() As DataGridViewCheckBoxColumn
-        Return Column0
+    Public Function GetExecuteColumn() As DataGridViewCheckBoxColumn
+        Return ExecuteColumn
     End Function
-    Public Sub SetColumn0(ByVal value As DataGridViewCheckBoxColumn)
-        Column0 = value
+    Public Sub SetExecuteColumn(ByVal value As DataGridViewCheckBoxColumn)
+        ExecuteColumn = value
     End Sub
     Public Function GetTaskLogListBox() As ListBox
         Return TaskLogListBox
@@ -240,7 +240,7 @@ Partial Public Module Runing
     Public LoadedCatalog As Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String))))
     Public Catalog As Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String))))
 
-    Public LastResolvedName As String
+    Public LastTemplateName As String
 
     '抓取的任务集合
     Public Tasks As Dictionary(Of String, Runing.AcquisitionTask)
@@ -259,14 +259,14 @@ Partial Public Module Runing
     Public _entryModule As System.Reflection.Module
     Public _entryMethod As MethodInfo
 
-    Private _lastQueryResult As String
+    Private _blankCategoryId As String
 
     Private _allRowsChecked As Boolean
-    Private _isPaused As Boolean
+    Private _resettingLimit As Boolean
     Private _allChecked As Boolean
     Private _alertShown As Boolean
-    Private _isCollectRunning As Boolean
-    Private _isTaskDirty As Boolean
+    Private _tagPriceNoticeShown As Boolean
+    Private _reducedModeNoticeShown As Boolean
     Private _isInitialized As Boolean
 
     Public OptionEnabled As Boolean = True
@@ -275,19 +275,19 @@ Partial Public Module Runing
     ''' These lists are created when the module starts, so they are never Nothing unless a field is
     ''' reassigned.
     ''' </summary>
-    Private _logLines As New List(Of String)
+    Private _matchedUrls As New List(Of String)
     Private _matchedIds As New List(Of String)
-    Private _failedUrls As New List(Of String)
-    Private _doneUrls As New List(Of String)
-    Private _ignoredUrls As New List(Of String)
+    Private _convertedUrls As New List(Of String)
+    Private _unmatchedUrls As New List(Of String)
+    Private _unmatchedIds As New List(Of String)
 
     ''' <summary>
     ''' These three values are looked up once, in declaration order, when the module is first
     ''' touched. Changing them later affects only reads made after the change.
     ''' </summary>
     Public AppKey As String = StringTable.GetString(305099334)
-    Public _versionUrl As String = StringTable.GetString(305099323)
-    Public _configUrl As String = StringTable.GetString(305099276)
+    Public _userAppKey As String = StringTable.GetString(305099323)
+    Public _userAppSecret As String = StringTable.GetString(305099276)
 
     Public Function ComputeMd5Hex(ByVal text As String) As String
         Dim hashBytes As Byte()

@@ -247,7 +247,7 @@ Public Class TaskRunTests
     Implements IDisposable
 
     Private ReadOnly _tasks As Dictionary(Of String, AcquisitionTask) = Runing.Tasks
-    Private ReadOnly _queue As List(Of AcquisitionTask) = Runing.All_MainTask
+    Private ReadOnly _queue As List(Of AcquisitionTask) = Runing.TaskQueue
     Private ReadOnly _title As String = AppUtilities.ApplicationTitle
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -257,7 +257,7 @@ Public Class TaskRunTests
             Next
         End If
         Runing.Tasks = _tasks
-        Runing.All_MainTask = _queue
+        Runing.TaskQueue = _queue
         AppUtilities.ApplicationTitle = _title
         CloseWindows()
     End Sub
@@ -266,7 +266,7 @@ Public Class TaskRunTests
     Private Shared Sub OpenMainWindow()
         StartMainWindow()
         Runing.Tasks = New Dictionary(Of String, AcquisitionTask)
-        Runing.All_MainTask = New List(Of AcquisitionTask)
+        Runing.TaskQueue = New List(Of AcquisitionTask)
     End Sub
 
     Private Shared Function NewTask(ByVal caption As String, ByVal database As String, ByVal ParamArray times() As Date) As AcquisitionTask
@@ -321,24 +321,24 @@ Public Class TaskRunTests
         Dim queued As AcquisitionTask = NewTask("乙", "主站")
         running.SetState(MissionState.采集中)
         queued.SetState(MissionState.排队中)
-        Runing.All_MainTask.AddRange({running, queued})
+        Runing.TaskQueue.AddRange({running, queued})
         GetStartCollectButton().Text = "停止采集"
 
         running.FinishMission()
         Assert.Equal(MissionState.休眠中, running.GetState())
-        Assert.DoesNotContain(running, Runing.All_MainTask)
+        Assert.DoesNotContain(running, Runing.TaskQueue)
         ' The next task runs on its own thread; with no site to collect it logs so and finishes.
-        Assert.True(PumpUntil(Function() Runing.All_MainTask.Count = 0 AndAlso GetStartCollectButton().Text = "开始采集"))
+        Assert.True(PumpUntil(Function() Runing.TaskQueue.Count = 0 AndAlso GetStartCollectButton().Text = "开始采集"))
         Assert.Equal(MissionState.休眠中, queued.GetState())
         Assert.Contains(GetTaskLogListBox().Items.Cast(Of String)(), Function(line) line.EndsWith("采集任务：0没有读取到数据。"))
 
         ' A scheduled task goes back to wait for its next time, and the run goes on.
         Dim scheduled As AcquisitionTask = NewTask("定时", "主站", Date.Now.AddMinutes(10))
-        Runing.All_MainTask.Add(scheduled)
+        Runing.TaskQueue.Add(scheduled)
         GetStartCollectButton().Text = "停止采集"
         scheduled.FinishMission()
         Assert.Equal(MissionState.排队中, scheduled.GetState())
-        Assert.Empty(Runing.All_MainTask)
+        Assert.Empty(Runing.TaskQueue)
         Assert.Equal("停止采集", GetStartCollectButton().Text)
     End Sub
 End Class

@@ -186,12 +186,12 @@ Public Class TaskStateTests
     Implements IDisposable
 
     Private ReadOnly _tasks As Dictionary(Of String, AcquisitionTask) = Runing.Tasks
-    Private ReadOnly _queue As List(Of AcquisitionTask) = Runing.All_MainTask
+    Private ReadOnly _queue As List(Of AcquisitionTask) = Runing.TaskQueue
 
     Public Sub New()
         StartMainWindow()
         Runing.Tasks = New Dictionary(Of String, AcquisitionTask)
-        Runing.All_MainTask = New List(Of AcquisitionTask)
+        Runing.TaskQueue = New List(Of AcquisitionTask)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -199,7 +199,7 @@ Public Class TaskStateTests
             task.GetTimeRun().Stop()
         Next
         Runing.Tasks = _tasks
-        Runing.All_MainTask = _queue
+        Runing.TaskQueue = _queue
         CloseWindows()
     End Sub
 
@@ -217,14 +217,14 @@ Public Class TaskStateTests
     Public Sub ATaskStartedWhileAnotherRunsWaitsQueuedAndStoppingItTakesItOffTheQueue()
         Dim running As AcquisitionTask = NewTask("甲")
         running.SetState(MissionState.采集中)
-        Runing.All_MainTask.Add(running)
+        Runing.TaskQueue.Add(running)
         Dim waiting As AcquisitionTask = NewTask("乙")
         waiting.ExecuteMission(2)
         Assert.Equal(MissionState.排队中, waiting.GetState())
-        Assert.Equal({running, waiting}, Runing.All_MainTask)
+        Assert.Equal({running, waiting}, Runing.TaskQueue)
         waiting.SetExecute(False)
         Assert.Equal(MissionState.停止, waiting.GetState())
-        Assert.Equal({running}, Runing.All_MainTask)
+        Assert.Equal({running}, Runing.TaskQueue)
     End Sub
 
     <Fact>
