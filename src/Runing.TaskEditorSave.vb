@@ -25,7 +25,7 @@ Partial Public Module Runing
             Exit Sub
         End If
 
-        ' DsSkip records how far the handler got. The catch at 864 puts it in the error text, so
+        ' DsSkip records how far the handler got. The Catch at the end puts it in the error text, so
         ' an exception can be traced to a stage. Raise it as steps are added, and keep its values
         ' in step order.
         Dim DsSkip As Integer = 0
@@ -38,8 +38,8 @@ Partial Public Module Runing
                 Dim TopUrl As String = GetTaskManageGroup().atsNdTage.Text
                 Dim tUri As Uri
                 Try
-                    ' The Uri constructor throws on text that is not an absolute URI, and 62
-                    ' reports that. Authority includes a non-default port, so a URL with an
+                    ' The Uri constructor throws on text that is not an absolute URI, and the
+                    ' Catch below reports that. Authority includes a non-default port, so a URL with an
                     ' explicit port fails the host comparison.
                     tUri = New Uri(TopUrl)
                     Select Case GetTaskManageGroup().atsCombShopType.SelectedItem
@@ -92,7 +92,7 @@ Partial Public Module Runing
                 Exit Sub
             End If
             ' The combo items are key/value pairs of name and DataBaseInfo. The Value may be
-            ' Nothing; that is checked at 93 only when it is used without secondary storage.
+            ' Nothing; that is checked below only when it is used without secondary storage.
             Dim oldDateInfo As Runing.ApplicationData.DataBaseInfo = CType(GetTaskManageGroup().atsDataBase.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)).Value
 
             '判断公共类表中是否已存在同样的库
@@ -200,8 +200,8 @@ Partial Public Module Runing
             Dim StrSql As String
             Dim DataTab As DataTable
 
-            ' Database writes start here, before later checks such as 276, 315, 481 and 590. If
-            ' one of those checks exits, the key, secret or table name stays stored in the site
+            ' Database writes start here, before several later checks (sort field, API categories
+            ' and others). If one of those checks exits, the key, secret or table name stays stored in the site
             ' database.
             If Not GetTaskManageGroup().atsStorageSecondaryData.Checked AndAlso GetTaskManageGroup().atsSecondaryData.Checked Then
                 StrSql = StringTable.GetString(305083403) & oldDateInfo.TablePrefix & StringTable.GetString(305083878)
@@ -273,8 +273,8 @@ Partial Public Module Runing
                         End If
                         DsSkip = 3
                         Dim NewId2 As Integer = If(DataTab.Rows.Count = 0, 1, CInt(DataTab.Rows(0)(0)) + 1)
-                        ' The table name goes in under a new id, computed as at 203. If the query
-                        ' returns 7, the row gets 8.
+                        ' The table name goes in under a new id, computed as for the key and secret
+                        ' above. If the query returns 7, the row gets 8.
                         StrSql = StringTable.GetString(305074339) & oldDateInfo.TablePrefix & StringTable.GetString(305083714) & CStr(NewId2) & StringTable.GetString(305082613) & MySqlHelper.EscapeString(GetTaskManageGroup().atsATable.Text.Trim) & StringTable.GetString(305074528)
                         DsSkip = 4
                         If Not AppUtilities.ExecuteScript(oldDateInfo.ConnStr, StrSql, ErrStr) Then
@@ -285,8 +285,8 @@ Partial Public Module Runing
                         DsSkip = 5
                         Dim TableRows() As DataRow = DataTab.Select(StringTable.GetString(305082500))
                         If TableRows.Length > 0 Then
-                            ' Same rule as 214, for the main table name: a different stored name
-                            ' needs the user's consent to overwrite, and a refusal stops the task.
+                            ' Same rule as for the app key above, for the main table name: a
+                            ' different stored name needs the user's consent to overwrite, and a refusal stops the task.
                             If TableRows(0)(StringTable.GetString(305083910)) <> GetTaskManageGroup().atsATable.Text.Trim Then
                                 If MessageBox.Show(StringTable.GetString(305082476), StringTable.GetString(305074141), MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.Yes Then
                                     StrSql = StringTable.GetString(305077459) & oldDateInfo.TablePrefix & StringTable.GetString(305084349) & MySqlHelper.EscapeString(GetTaskManageGroup().atsATable.Text.Trim) & StringTable.GetString(305082425)
@@ -429,13 +429,13 @@ Partial Public Module Runing
             DsSkip = 7
             Dim ruleGroup As Runing.UpRules = New Runing.UpRules(CType(GetTaskManageGroup().atsDataBase.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)).Key)
             ' This reduces to: the target is secondary storage, or a primary sort field was
-            ' chosen. Otherwise the task is rejected at 481.
+            ' chosen. Otherwise the task is rejected in the Else below.
             If GetTaskManageGroup().atsStorageSecondaryData.Checked OrElse (Not GetTaskManageGroup().atsStorageSecondaryData.Checked AndAlso SortField <> StringTable.GetString(305082780)) Then
                 DsSkip = 9
                 With ruleGroup
                     .SetDatabase(CType(GetTaskManageGroup().atsDataBase.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)).Key)
-                    ' IIf evaluates both arguments, so the casts at 391, 392 and 413 run even when
-                    ' their checkbox is unchecked. Only the result for an unchecked box is
+                    ' IIf evaluates both arguments, so the casts in SetBusiness, SetCredit and
+                    ' SetSortType run even when their checkbox is unchecked. Only the result for an unchecked box is
                     ' discarded.
                     .SetBusiness(CStr(IIf(GetTaskManageGroup().atsCheckB2C.Checked, CType(GetTaskManageGroup().atsB2CSel.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.Category)).Key, String.Empty)))
                     .SetCredit(CStr(IIf(GetTaskManageGroup().atsCheckCredit.Checked, CType(GetTaskManageGroup().atsCreditSel.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.CollectSite)).Key, String.Empty)))
@@ -454,8 +454,8 @@ Partial Public Module Runing
                         .SetClickUriValue(String.Empty)
                     End If
                     .SetBusinessSel(CType(GetTaskManageGroup().atsBusiness.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.ConnectionEntry)).Key)
-                    ' Two numeric values are joined by the separator string that is also used at
-                    ' 410, 663, 685 and 764. Readers of this value split on that same string.
+                    ' Two numeric values are joined by the separator string that the other value
+                    ' pairs in this handler use too. Readers of this value split on that same string.
                     .SetClickIntervalTime(CStr(GetTaskManageGroup().atsNumSlateDr.Value) & StringTable.GetString(305089746) & CStr(GetTaskManageGroup().atsNumSdHt.Value))
                     .SetOemSearchUri(GetTaskManageGroup().atsOemSearch.Text)
                     .SetOemReplaceValue(CStr(GetTaskManageGroup().atsNudTagName.Value) & StringTable.GetString(305089746) & CStr(GetTaskManageGroup().atsNusHeadReplace.Value))
@@ -597,7 +597,7 @@ Partial Public Module Runing
                         End If
 
                         If GetTaskManageGroup().thirtyDayPromotionCheckBox.Checked Then
-                            ' Unlike 521, these values are sent unscaled, as Decimal.ToString
+                            ' Unlike the price interval, these values are sent unscaled, as Decimal.ToString
                             ' text. That text uses the current culture's decimal separator.
                             .ApiAcquisition.Add(StringTable.GetString(305095602), GetTaskManageGroup().taobaoSitePromotionLowerNumericUpDown.Value.ToString)
                             .ApiAcquisition.Add(StringTable.GetString(305095576), GetTaskManageGroup().taobaoSitePromotionUpperNumericUpDown.Value.ToString)
@@ -673,8 +673,8 @@ Partial Public Module Runing
                         ' names, in the same comma-separated order.
                         Dim selectCid As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().taobaoSiteCategoryTreeView.Nodes, selectCat)
                         ' With no category selected, a UserName of 0 stops here. Other users may
-                        ' confirm and continue; the API then supplies all top-level categories at
-                        ' 608.
+                        ' confirm and continue; the API then supplies all top-level categories
+                        ' below.
                         If selectCid Is Nothing OrElse selectCid.Length = 0 Then
                             If CInt(AppUtilities.UserName) = 0 Then
                                 MessageBox.Show(StringTable.GetString(305083391), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -807,7 +807,7 @@ Partial Public Module Runing
                         .ApiShopAcquisition = New Dictionary(Of String, String)
 
                         ' The same tree is read twice. The True result is the parameter value, and
-                        ' the False result at 704 is the case name.
+                        ' the False result below is the case name.
                         Dim ctree As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().tvShopTypeSelect.Nodes, True)
 
                         If ctree IsNot Nothing AndAlso ctree.Length > 0 Then
@@ -840,7 +840,7 @@ Partial Public Module Runing
                         End If
 
                         If GetTaskManageGroup().checkBoxCommission.Checked Then
-                            ' Commission limits are scaled to hundredths, as at 521.
+                            ' Commission limits are scaled to hundredths, as the API price interval is.
                             .ApiShopAcquisition.Add(StringTable.GetString(305071426), CStr(CInt(GetTaskManageGroup().numericUpDownMinCommission.Value * 100D)))
                             .ApiShopAcquisition.Add(StringTable.GetString(305071399), CStr(CInt(GetTaskManageGroup().numericUpDownMaxCommission.Value * 100D)))
                         End If
@@ -914,8 +914,8 @@ Partial Public Module Runing
                     .SetRateRandom(GetTaskManageGroup().checkBoxAutoOdd.Checked)
                 End If
 
-                ' Secondary storage must pass the same allow-list check as the main database at
-                ' 98.
+                ' Secondary storage must pass the same allow-list check as the main database
+                ' above.
                 If GetTaskManageGroup().atsStorageSecondaryData.Checked Then
                     If GetTaskManageGroup().atsSecondaryDataBase.SelectedItem Is Nothing Then
                         MessageBox.Show(StringTable.GetString(305072559), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -931,7 +931,7 @@ Partial Public Module Runing
                         Exit Sub
                     End If
 
-                    ' This replaces the key set at 386 and 390, so the rules point at the
+                    ' This replaces the key set when ruleGroup was made, so the rules point at the
                     ' secondary database.
                     ruleGroup.SetDatabase(dbi.Key)
                     ' atsOtherAPI.Tag must hold a SourceCatalog. Any other type makes the cast
