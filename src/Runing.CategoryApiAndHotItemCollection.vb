@@ -10,53 +10,53 @@ Partial Public Module Runing
     ''' collects new records. Every exception is swallowed, so the caller always gets a result
     ''' holding whatever was gathered before a failure.
     ''' </summary>
-    Function RunCategoryApiAcquisition(ByVal e As AcquisitionTask) As AcquisitionResult
+    Function RunCategoryApiAcquisition(ByVal task As AcquisitionTask) As AcquisitionResult
 
-        Dim Result As New AcquisitionResult(e)
+        Dim Result As New AcquisitionResult(task)
         Try
             ' BeginInvoke queues the log line on the form's thread and returns at once, so logging
             ' never blocks collection. Queued lines keep their posting order.
-            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & "|任务Line:" & e.Line & "|开始创建任务结果集_任务信息：" & e.GetCaseName()})
-            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & e.Line & "|开始预处理地址规则..."})
-            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & e.Line & "|开始采集..."})
+            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & "|任务Line:" & task.Line & "|开始创建任务结果集_任务信息：" & task.GetCaseName()})
+            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & task.Line & "|开始预处理地址规则..."})
+            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & task.Line & "|开始采集..."})
 
             Dim 步骤 As Integer = 1
 
             With Result
-                .UploadRule = e.GetUploadRules
-                .CaseName = e.GetCaseName
-                .Website = e.GetWebsite
+                .UploadRule = task.GetUploadRules
+                .CaseName = task.GetCaseName
+                .Website = task.GetWebsite
             End With
 
             ' Tags is created only when axf is non-empty; otherwise it keeps what the constructor
             ' gave it.
-            If e.GetUploadRules.axf.Length > 0 Then
+            If task.GetUploadRules.axf.Length > 0 Then
                 Result.Tags = New AcquisitionResult.TagSet
-                Result.Tags.TagText = e.GetUploadRules.axp
+                Result.Tags.TagText = task.GetUploadRules.axp
             End If
             步骤 = 2
             ' Zero-based list index. X of 0 or 1 gives 0 and X=5 gives 4; the log adds 1 back.
-            Dim 起始页码 As Integer = IIf(e.GetPage.X = 0, 0, e.GetPage.X - 1)
-            Dim 已误计算页数 As Integer = 0
-            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & e.Line & "|开始采集，起始页码：" & (起始页码 + 1) & StringTable.GetString(305095744)})
+            Dim 起始页码 As Integer = IIf(task.GetPage.X = 0, 0, task.GetPage.X - 1)
+            Dim 子页码 As Integer = 0
+            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & task.Line & "|开始采集，起始页码：" & (起始页码 + 1) & StringTable.GetString(305095744)})
 
-            Dim List As New List(Of String)
-            ' With no earlier ids this declares Arr(-1), an empty array, so the copy adds nothing.
-            Dim Arr(e.GetCompleteResultIds().Count - 1) As String
-            e.GetCompleteResultIds().CopyTo(Arr)
-            List.AddRange(Arr)
+            Dim collectedIds As New List(Of String)
+            ' With no earlier ids this declares completedIds(-1), an empty array, so the copy adds nothing.
+            Dim completedIds(task.GetCompleteResultIds().Count - 1) As String
+            task.GetCompleteResultIds().CopyTo(completedIds)
+            collectedIds.AddRange(completedIds)
 
-            Dim 获取前记录结合 As New List(Of String)  '获取前的记录集
+            Dim 已采集标题 As New List(Of String)  '获取前的记录集
             Do While True
                 Try
                     步骤 = 3
                     ' Only the query part after "?" of the task URL is used. "list" is the page
                     ' index and "page" is a sub-page counter from 0 to 7.
-                    Dim 采集页面Source As String = GetHtml(String.Format("{0}{1}{2}{3}{4}{5}", "axnp=", e.GetUrl.Split("?"c)(1), "&list=", 起始页码, "&page=", 已误计算页数), Nothing, Nothing, Encoding.UTF8, False)
+                    Dim 列表页面 As String = GetHtml(String.Format("{0}{1}{2}{3}{4}{5}", "axnp=", task.GetUrl.Split("?"c)(1), "&list=", 起始页码, "&page=", 子页码), Nothing, Nothing, Encoding.UTF8, False)
                     步骤 = 4
-                    Dim 采集页面SourceSax As New ValueHolder(采集页面Source)
-                    Dim 采集页面SourceData As Hashtable = 采集页面SourceSax.ParseJsonObject()
-                    Dim 商品集合 As ArrayList = 采集页面SourceData("list")
+                    Dim 列表数据读取器 As New ValueHolder(列表页面)
+                    Dim 列表数据 As Hashtable = 列表数据读取器.ParseJsonObject()
+                    Dim 商品集合 As ArrayList = 列表数据("list")
                     ' An empty list ends the whole run, even before page Y is reached.
                     If 商品集合.Count = 0 Then
                         Exit Do
@@ -65,40 +65,40 @@ Partial Public Module Runing
                     For i As Integer = 0 To 商品集合.Count - 1
                         Try
                             步骤 = 6
-                            Dim 采集页面Source2 As String = GetHtml("http://item.taobao.com/item.htm?id=" & CallByName(CType(商品集合(i), Hashtable)("item_id"), StringTable.GetString(305094781), CallType.Get, StringTable.GetString(305093644), String.Empty), Nothing, Nothing, Encoding.UTF8, False)
+                            Dim 商品页面 As String = GetHtml("http://item.taobao.com/item.htm?id=" & CallByName(CType(商品集合(i), Hashtable)("item_id"), StringTable.GetString(305094781), CallType.Get, StringTable.GetString(305093644), String.Empty), Nothing, Nothing, Encoding.UTF8, False)
                             ' With no match the group value is an empty string; the check below
                             ' skips items whose detail data comes back empty.
-                            Dim 采集页面Source2Reg As Match = Regex.Match(采集页面Source2, """json_url"":""([\S]+)""")
-                            Dim 采集页面Source2Url As String = 采集页面Source2Reg.Groups(1).Value
-                            Dim 采集页面Source2Sax As New ValueHolder(GetHtml(采集页面Source2Url, Nothing, Nothing, Encoding.UTF8, False))
-                            Dim 采集页面Source2Data As Hashtable = 采集页面Source2Sax.ParseJsonObject
+                            Dim 数据链接匹配 As Match = Regex.Match(商品页面, """json_url"":""([\S]+)""")
+                            Dim 数据链接 As String = 数据链接匹配.Groups(1).Value
+                            Dim 商品数据读取器 As New ValueHolder(GetHtml(数据链接, Nothing, Nothing, Encoding.UTF8, False))
+                            Dim 商品数据 As Hashtable = 商品数据读取器.ParseJsonObject
                             步骤 = 7
-                            If 采集页面Source2Data Is Nothing OrElse 采集页面Source2Data.Count = 0 Then
+                            If 商品数据 Is Nothing OrElse 商品数据.Count = 0 Then
                                 Continue For
                             End If
-                            Dim 采集页面Source2Data_result_from_shop As String = CType(采集页面Source2Data("store"), Hashtable)("current_location")
+                            Dim 店铺所在地 As String = CType(商品数据("store"), Hashtable)("current_location")
 
-                            If e.GetKeyword.Trim.Length > 0 Then
+                            If task.GetKeyword.Trim.Length > 0 Then
                                 ' Entries are not trimmed. An empty entry, as from a trailing
                                 ' comma, matches every item, because Contains("") is true.
-                                For Each str As String In e.GetKeyword.Split(","c)
-                                    If 采集页面Source2Data_result_from_shop.Contains(str) Then
+                                For Each keyword As String In task.GetKeyword.Split(","c)
+                                    If 店铺所在地.Contains(keyword) Then
 
-                                        GoTo Class过虑
+                                        GoTo 关键字匹配
                                     End If
                                 Next
                                 Continue For
                             End If
                             步骤 = 8
-Class过虑:
-                            Dim 已删减商品价格 As String = CallByName(CType(采集页面Source2Data("store"), Hashtable)(StringTable.GetString(305096607)), StringTable.GetString(305094781), CallType.Get, StringTable.GetString(305094713), String.Empty)
+关键字匹配:
+                            Dim 商品价格 As String = CallByName(CType(商品数据("store"), Hashtable)(StringTable.GetString(305096607)), StringTable.GetString(305094781), CallType.Get, StringTable.GetString(305094713), String.Empty)
                             ' A non-numeric price becomes 0. In shopping-only mode the item is
                             ' skipped and the notice is logged once until the flag is reset.
-                            If Not IsNumeric(已删减商品价格) Then
-                                已删减商品价格 = 0
+                            If Not IsNumeric(商品价格) Then
+                                商品价格 = 0
                                 If Result.Task.GetOnlyShopping Then
                                     If Not _reducedModeNoticeShown Then
-                                        Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & e.Line & "|已删减淘宝在线采集模式，详细设置及下载大师完整版请访问http://www.collector.example"})
+                                        Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & task.Line & "|已删减淘宝在线采集模式，详细设置及下载大师完整版请访问http://www.collector.example"})
                                     End If
                                     _reducedModeNoticeShown = True
                                     Continue For
@@ -108,58 +108,58 @@ Class过虑:
 
                             _reducedModeNoticeShown = False
                             步骤 = 9
-                            Dim 已删减商品Pager As String = 采集页面Source2Data("item_id")
-                            Dim 已删减商品title As String = CType(采集页面Source2Data("itemInfoModel"), Hashtable)("title")
-                            Dim 已删减商品EMS费用 As String = 采集页面Source2Data(StringTable.GetString(305094678))
-                            Dim 已删减商品priceRange As String = 采集页面Source2Data(StringTable.GetString(305095136))
-                            Dim 已删减商品起名称 As String = 采集页面Source2Data(StringTable.GetString(305095153))
+                            Dim 商品链接 As String = 商品数据("item_id")
+                            Dim 商品标题 As String = CType(商品数据("itemInfoModel"), Hashtable)("title")
+                            Dim 商品简介 As String = 商品数据(StringTable.GetString(305094678))
+                            Dim 商品图片地址 As String = 商品数据(StringTable.GetString(305095136))
+                            Dim 商品发布时间 As String = 商品数据(StringTable.GetString(305095153))
 
-                            Dim 已删减商品List As String '捕获地址
+                            Dim 商品ID As String '捕获地址
                             步骤 = 10
-                            Dim 已删减商品Price As String = GetHtml(已删减商品Pager, Nothing, Nothing, Nothing, True)
+                            Dim 链接页面 As String = GetHtml(商品链接, Nothing, Nothing, Nothing, True)
 
-                            已删减商品List = Regex.Match(已删减商品Price, """apiBeans"":""//([\S]+)""").Groups(1).Value
+                            商品ID = Regex.Match(链接页面, """apiBeans"":""//([\S]+)""").Groups(1).Value
 
 
-                            ' List starts with ids from earlier runs, so items already collected
-                            ' are skipped across runs.
-                            If List.Contains(已删减商品List) Then
+                            ' collectedIds starts with ids from earlier runs, so items already
+                            ' collected are skipped across runs.
+                            If collectedIds.Contains(商品ID) Then
                                 Continue For
                             Else
-                                已删减商品Pager = "http://" & 已删减商品List
+                                商品链接 = "http://" & 商品ID
                             End If
-                            Dim 已删减商品Path As String = ""
+                            Dim 图片目录 As String = ""
                             步骤 = 11
                             ' Adds a separator only if the location lacks one, e.g. "D:\pics"
                             ' becomes "D:\pics\<date folder>\".
-                            If e.GetPicLocation.Length > 0 Then
-                                已删减商品Path = e.GetPicLocation & IIf(e.GetPicLocation.Substring(e.GetPicLocation.Length - 1, 1) = IO.Path.DirectorySeparatorChar, "", IO.Path.DirectorySeparatorChar) & ConvertDateTokens(e.GetUploadRules.axo, Date.Now) & IO.Path.DirectorySeparatorChar
-                                If Not Directory.Exists(已删减商品Path) Then Directory.CreateDirectory(已删减商品Path)
+                            If task.GetPicLocation.Length > 0 Then
+                                图片目录 = task.GetPicLocation & IIf(task.GetPicLocation.Substring(task.GetPicLocation.Length - 1, 1) = IO.Path.DirectorySeparatorChar, "", IO.Path.DirectorySeparatorChar) & ConvertDateTokens(task.GetUploadRules.axo, Date.Now) & IO.Path.DirectorySeparatorChar
+                                If Not Directory.Exists(图片目录) Then Directory.CreateDirectory(图片目录)
                             End If
                             步骤 = 12
                             Dim 采集当前页面得到的数据 As New AcquisitionResult.Record
                             With 采集当前页面得到的数据
-                                .SetNick(已删减商品title)
-                                .SetSendDate(已删减商品起名称)
-                                .SetLink(已删减商品Pager)
-                                .SetPicAddress(已删减商品Path)
-                                .SetPicFtpUrl(e.GetUploadRules.axn)
-                                .SetPicUrl(已删减商品priceRange)
-                                .SetSynopsis(已删减商品EMS费用)
-                                .SetTitle(已删减商品title)
+                                .SetNick(商品标题)
+                                .SetSendDate(商品发布时间)
+                                .SetLink(商品链接)
+                                .SetPicAddress(图片目录)
+                                .SetPicFtpUrl(task.GetUploadRules.axn)
+                                .SetPicUrl(商品图片地址)
+                                .SetSynopsis(商品简介)
+                                .SetTitle(商品标题)
                                 .SetResult(Result)
-                                .SetPrice(CSng(已删减商品价格))
-                                .SetId(已删减商品List)
+                                .SetPrice(CSng(商品价格))
+                                .SetId(商品ID)
                             End With
                             步骤 = 13
 
                             ' A second de-duplication, by title, within this run only. A
                             ' same-title item is dropped and its id is not remembered.
-                            If Not 获取前记录结合.Contains(采集当前页面得到的数据.GetTitle) Then
-                                List.Add(已删减商品List)
+                            If Not 已采集标题.Contains(采集当前页面得到的数据.GetTitle) Then
+                                collectedIds.Add(商品ID)
                                 Result.Records.Add(采集当前页面得到的数据)
-                                获取前记录结合.Add(采集当前页面得到的数据.GetTitle)
-                                Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & e.Line & "|采集单个商品完毕|商品名称：" & 采集当前页面得到的数据.GetTitle})
+                                已采集标题.Add(采集当前页面得到的数据.GetTitle)
+                                Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & task.Line & "|采集单个商品完毕|商品名称：" & 采集当前页面得到的数据.GetTitle})
                             End If
                         Catch ex As Exception
                         End Try
@@ -173,25 +173,25 @@ Class过虑:
                 _reducedModeNoticeShown = False
                 ' Eight sub-page requests (0 to 7) are made for each list index before it
                 ' advances.
-                If 已误计算页数 = 7 Then
+                If 子页码 = 7 Then
                     步骤 = 15
-                    已误计算页数 = 0
+                    子页码 = 0
                     起始页码 += 1
                     ' Y is compared with the zero-based index. For example, X=2 and Y=5 fetch
                     ' indices 1 to 4, shown as pages 2 to 5. A Y of 0 means no page limit.
-                    If e.GetPage.Y > 0 AndAlso 起始页码 >= e.GetPage.Y Then
+                    If task.GetPage.Y > 0 AndAlso 起始页码 >= task.GetPage.Y Then
                         Exit Do
                     End If
-                Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & e.Line & "|开始采集，起始页码：" & (起始页码 + 1) & StringTable.GetString(305095744)})
+                Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & task.Line & "|开始采集，起始页码：" & (起始页码 + 1) & StringTable.GetString(305095744)})
                 Else
                     步骤 = 16
-                    已误计算页数 += 1
+                    子页码 += 1
                 End If
             Loop
             步骤 = 17
             ' Hands back the old and new ids together, so the next run skips all of them.
-            e.SetAcqTimes(List)
-            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & e.Line & "|创建任务结果集完毕，共" & Result.Records.Count & "条数据"})
+            task.SetAcqTimes(collectedIds)
+            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & task.Line & "|创建任务结果集完毕，共" & Result.Records.Count & "条数据"})
         Catch ex As Exception
         End Try
 
@@ -204,90 +204,90 @@ Class过虑:
     ''' Only uppercase U is recognised. Text shorter than 6 characters, including a short tail such
     ''' as "\U41", is returned unchanged.
     ''' </summary>
-    Function UnescapeText(ByVal e As String) As String
+    Function UnescapeText(ByVal text As String) As String
         Dim Result As String
-        If e.Length >= 6 Then
+        If text.Length >= 6 Then
             Result = String.Empty
 
-            If e.Substring(0, 2) = "\U" Then
+            If text.Substring(0, 2) = "\U" Then
                 Try
-                    Result = ChrW(CInt("&H" & e.Substring(2, 4)))
+                    Result = ChrW(CInt("&H" & text.Substring(2, 4)))
                 Catch ex As Exception
 
                 End Try
                 If Result.Length > 0 Then
-                    If e.Length > 6 Then
-                        e = e.Substring(6)
-                    ElseIf e.Length = 6 Then
+                    If text.Length > 6 Then
+                        text = text.Substring(6)
+                    ElseIf text.Length = 6 Then
                         Return Result
                     Else
-                        Result += e.Substring(6)
+                        Result += text.Substring(6)
                     End If
                 Else
                     ' If the hex digits fail to parse, the "\U" is kept as literal text and
                     ' scanning resumes after it.
-                    Result = e.Substring(0, 2)
-                    e = e.Substring(2)
+                    Result = text.Substring(0, 2)
+                    text = text.Substring(2)
                 End If
             Else
-                Dim n As Integer = e.IndexOf("\U")
+                Dim n As Integer = text.IndexOf("\U")
                 ' n is never 0 here, because a leading "\U" is handled above. A value of -1 means
                 ' no escape remains.
                 If n > 0 Then
-                    Result = e.Substring(0, n)
-                    e = e.Substring(n)
+                    Result = text.Substring(0, n)
+                    text = text.Substring(n)
                 Else
-                    Result += e
+                    Result += text
                     Return Result
                 End If
             End If
 
-            If e.Length > 0 Then
-                Result += UnescapeText(e)
+            If text.Length > 0 Then
+                Result += UnescapeText(text)
             End If
         Else
-            Result = e
+            Result = text
         End If
         Return Result
 
     End Function
-    Function RunXmlAcquisition(ByVal e As AcquisitionTask) As AcquisitionResult
-        Dim Result As New AcquisitionResult(e)
+    Function RunXmlAcquisition(ByVal task As AcquisitionTask) As AcquisitionResult
+        Dim Result As New AcquisitionResult(task)
         Dim 步骤 As Integer
         Try
-            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & "|任务Line:" & e.Line & "|开始创建任务结果集_任务信息：" & e.GetCaseName()})
-            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & e.Line & "|开始预处理地址规则..."})
-            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & e.Line & "|开始采集..."})
+            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & "|任务Line:" & task.Line & "|开始创建任务结果集_任务信息：" & task.GetCaseName()})
+            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & task.Line & "|开始预处理地址规则..."})
+            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & task.Line & "|开始采集..."})
 
             步骤 = 1
 
             With Result
-                .UploadRule = e.GetUploadRules
-                .CaseName = e.GetCaseName
-                .Website = e.GetWebsite
+                .UploadRule = task.GetUploadRules
+                .CaseName = task.GetCaseName
+                .Website = task.GetWebsite
             End With
 
-            If e.GetUploadRules.axf.Length > 0 Then
+            If task.GetUploadRules.axf.Length > 0 Then
                 Result.Tags = New AcquisitionResult.TagSet
-                Result.Tags.TagText = e.GetUploadRules.axp
+                Result.Tags.TagText = task.GetUploadRules.axp
             End If
             步骤 = 2
             ' Unlike the other mode, this page number is one-based; X of 0 is treated as 1.
-            Dim 页码 As Integer = IIf(e.GetPage.X = 0, 1, e.GetPage.X)
-            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & e.Line & "|开始采集，起始页码：" & 页码 & StringTable.GetString(305095744)})
+            Dim 页码 As Integer = IIf(task.GetPage.X = 0, 1, task.GetPage.X)
+            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & task.Line & "|开始采集，起始页码：" & 页码 & StringTable.GetString(305095744)})
 
-            Dim List As New List(Of String)
-            Dim Arr(e.GetCompleteResultIds().Count - 1) As String
-            e.GetCompleteResultIds().CopyTo(Arr)
-            List.AddRange(Arr)
+            Dim collectedIds As New List(Of String)
+            Dim completedIds(task.GetCompleteResultIds().Count - 1) As String
+            task.GetCompleteResultIds().CopyTo(completedIds)
+            collectedIds.AddRange(completedIds)
 
-            Dim 获取前记录结合 As New List(Of String)  '获取前的记录集
+            Dim 已采集标题 As New List(Of String)  '获取前的记录集
             Do While True
                 Try
                     步骤 = 3
                     ' The placeholder token in the task URL is replaced with the page number.
-                    Dim 采集页面 As String = e.GetUrl.Replace(StringTable.GetString(305095020), CStr(页码))
-                    Dim 网页HTML As XmlDocument = AppUtilities.FetchWebPageAsXml(采集页面, Encoding.UTF8, Nothing, Nothing)
+                    Dim 页面地址 As String = task.GetUrl.Replace(StringTable.GetString(305095020), CStr(页码))
+                    Dim 网页HTML As XmlDocument = AppUtilities.FetchWebPageAsXml(页面地址, Encoding.UTF8, Nothing, Nothing)
                     Dim 结果列表 As XmlNodeList = 网页HTML.SelectNodes("//*[@class=""bd""]/div")
                     ' A page with no result list ends the run, even before page Y is reached.
                     If 结果列表.Count = 0 Then Exit Do
@@ -302,15 +302,15 @@ Class过虑:
                 步骤 = 15
                 页码 += 1
                 ' Here Y is exclusive. X=2 and Y=5 fetch pages 2, 3 and 4.
-                If e.GetPage.Y > 0 AndAlso 页码 >= e.GetPage.Y Then
+                If task.GetPage.Y > 0 AndAlso 页码 >= task.GetPage.Y Then
                     Exit Do
                 Else
-                    Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & e.Line & "|开始采集，起始页码：" & 页码 & StringTable.GetString(305095744)})
+                    Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & task.Line & "|开始采集，起始页码：" & 页码 & StringTable.GetString(305095744)})
                 End If
             Loop
             步骤 = 17
-            e.SetAcqTimes(List)
-            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & e.Line & "|创建任务结果集完毕，共" & Result.Records.Count & "条数据"})
+            task.SetAcqTimes(collectedIds)
+            Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & task.Line & "|创建任务结果集完毕，共" & Result.Records.Count & "条数据"})
         Catch ex As Exception
         End Try
         Return Result

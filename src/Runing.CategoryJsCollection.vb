@@ -5,8 +5,8 @@ Imports System.Security.Cryptography
 Partial Public Module Runing
 
     Public Function RunCategoryJsAcquisition(ByVal 任务 As AcquisitionTask) As AcquisitionResult
-        Dim 层数 As Integer = 0
-        Dim 临时值 As String
+        Dim 步骤 As Integer = 0
+        Dim 价格 As String
 
         ' The function name serves as the result, so records gathered before an exception are
         ' still returned.
@@ -29,11 +29,11 @@ Partial Public Module Runing
             Dim 页码 As Integer = IIf(任务.GetPage.X <= 1, 1, 任务.GetPage.X * 4)
             ' Only an empty, non-Nothing keyword takes the built-URL branch. Nothing or any text
             ' fetches the task URL with the page counter appended.
-            Dim 是否网址编码 As Boolean = 任务.GetKeyword Is Nothing OrElse 任务.GetKeyword.Length > 0
+            Dim 使用任务网址 As Boolean = 任务.GetKeyword Is Nothing OrElse 任务.GetKeyword.Length > 0
 
-            层数 = 1
+            步骤 = 1
             Dim 临时共享部分POST前部分 As String = StringTable.GetString(305096395)
-            层数 = 2
+            步骤 = 2
 
             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & 任务.Line & StringTable.GetString(305101598))
 
@@ -42,20 +42,20 @@ Partial Public Module Runing
                 RunCategoryJsAcquisition.Tags.TagText = 任务.GetUploadRules.axp
             End If
 
-            Dim 临时关键字部分 As New List(Of String)
+            Dim 已采集ID As New List(Of String)
             ' Ids finished in earlier runs seed the skip list. New ids are appended below and the
             ' whole list is written back to the task at the end.
-            Dim 临时WebTags(任务.GetCompleteResultIds.Count - 1) As String
-            任务.GetCompleteResultIds.CopyTo(临时WebTags)
-            临时关键字部分.AddRange(临时WebTags)
+            Dim 已完成ID(任务.GetCompleteResultIds.Count - 1) As String
+            任务.GetCompleteResultIds.CopyTo(已完成ID)
+            已采集ID.AddRange(已完成ID)
 
-            Dim 临时采集网址 As New List(Of String)
+            Dim 已采集标题 As New List(Of String)
 
-            层数 = 3
+            步骤 = 3
             While True
 
                 Dim 临时返回字符串 As String
-                If 是否网址编码 Then
+                If 使用任务网址 Then
                     临时返回字符串 = GetHtml(任务.GetUrl & 页码, Nothing, Nothing, Nothing, True)
                 Else
                     Dim 临时网址 As String = 临时共享部分POST前部分 & 任务.GetUrl.Substring(任务.GetUrl.IndexOf(StringTable.GetString(305096330)) + 1) & 页码
@@ -70,10 +70,10 @@ Partial Public Module Runing
                     临时返回字符串 = GetHtml(临时网址, Nothing, Nothing, Nothing, True)
                 End If
 
-                Dim 临时地址 As String = String.Empty
+                Dim 图片目录 As String = String.Empty
                 If 任务.GetPicLocation.Length > 0 Then
-                    临时地址 = 任务.GetPicLocation() & IIf(任务.GetPicLocation.Substring(任务.GetPicLocation.Length - 1, 1) = System.IO.Path.DirectorySeparatorChar, String.Empty, System.IO.Path.DirectorySeparatorChar) & ConvertDateTokens(任务.GetUploadRules.axo, Date.Now) & System.IO.Path.DirectorySeparatorChar
-                    If Not Directory.Exists(临时地址) Then Directory.CreateDirectory(临时地址)
+                    图片目录 = 任务.GetPicLocation() & IIf(任务.GetPicLocation.Substring(任务.GetPicLocation.Length - 1, 1) = System.IO.Path.DirectorySeparatorChar, String.Empty, System.IO.Path.DirectorySeparatorChar) & ConvertDateTokens(任务.GetUploadRules.axo, Date.Now) & System.IO.Path.DirectorySeparatorChar
+                    If Not Directory.Exists(图片目录) Then Directory.CreateDirectory(图片目录)
                 End If
 
                 Dim 读取转换模块 As New ValueHolder(临时返回字符串)
@@ -109,7 +109,7 @@ Partial Public Module Runing
                             Dim 记录ID As String = CType(CType(采集列表(采集列表Index), Hashtable)(StringTable.GetString(305096206)), Long)
                             ' A known record id is skipped only in shopping-only mode. Otherwise
                             ' it is fetched again and the title check below catches repeats.
-                            If 临时关键字部分.Contains(记录ID) AndAlso 任务.GetOnlyShopping Then Continue For
+                            If 已采集ID.Contains(记录ID) AndAlso 任务.GetOnlyShopping Then Continue For
 
                             Dim 临时WEB网址 As String = StringTable.GetString(305096193) & 结束ID & StringTable.GetString(305096647) & 采集网址 & StringTable.GetString(305096667) & 开始ID & StringTable.GetString(305096623)
 
@@ -141,13 +141,13 @@ Partial Public Module Runing
                                                 ' own tags.
                                                 If CType(临时标签(临时标签Index), Hashtable)(StringTable.GetString(305096206)).ToString = 记录ID Then
 
-                                                    临时值 = CType(临时标签(临时标签Index), Hashtable)(StringTable.GetString(305096607))
+                                                    价格 = CType(临时标签(临时标签Index), Hashtable)(StringTable.GetString(305096607))
                                                     ' A non-numeric price becomes 0. In shopping-only
                                                     ' mode the tag is skipped, and the flag keeps the
                                                     ' log line to one per run of bad prices until a good
                                                     ' price or the next item clears it.
-                                                    If Not IsNumeric(临时值) Then
-                                                        临时值 = 0
+                                                    If Not IsNumeric(价格) Then
+                                                        价格 = 0
                                                         If RunCategoryJsAcquisition.Task.GetOnlyShopping Then
                                                             If Not _tagPriceNoticeShown Then
                                                                 GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & 任务.Line & StringTable.GetString(305096005))
@@ -157,7 +157,7 @@ Partial Public Module Runing
                                                         End If
                                                     End If
 
-                                                    层数 = 10
+                                                    步骤 = 10
                                                     ' Clearing here lets the next bad price log again.
                                                     _tagPriceNoticeShown = False
 
@@ -165,7 +165,7 @@ Partial Public Module Runing
                                                         ' X is the lower bound and Y the upper, both
                                                         ' inclusive. The filter string built for the request
                                                         ' puts Y before X.
-                                                        If CType(临时值, Double) < 任务.GetPriceRange.X OrElse CType(临时值, Double) > 任务.GetPriceRange.Y Then
+                                                        If CType(价格, Double) < 任务.GetPriceRange.X OrElse CType(价格, Double) > 任务.GetPriceRange.Y Then
                                                             Continue For
                                                         End If
                                                     End If
@@ -184,23 +184,23 @@ Partial Public Module Runing
                                                         End If
                                                         .SetLink(CType(CType(临时标签(临时标签Index), Hashtable)(StringTable.GetString(305096567)), String))
                                                         .SetLink(UnescapeText(临时结果.GetLink()))
-                                                        .SetPicAddress(临时地址)
+                                                        .SetPicAddress(图片目录)
                                                         .SetPicFtpUrl(任务.GetUploadRules.axn)
                                                         .SetPicUrl(CType(CType(临时标签(临时标签Index), Hashtable)(StringTable.GetString(305096525)), String))
                                                         .SetSynopsis(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringTable.GetString(305096512)), String))
                                                         .SetTitle(CType(CType(临时标签(临时标签Index), Hashtable)(StringTable.GetString(305096494)), String))
                                                         .SetResult(RunCategoryJsAcquisition)
-                                                        .SetPrice(CType(临时值, Single))
+                                                        .SetPrice(CType(价格, Single))
                                                         Dim 图片 As ArrayList = CType(CType(保存的数据(保存的数据Index), Hashtable)(StringTable.GetString(305096482)), ArrayList)
                                                         .SetTag(Join(图片.ToArray, StringTable.GetString(305089496)))
                                                     End With
 
                                                     ' Duplicates are judged by title, not by id, so two
                                                     ' ids with the same title keep only the first.
-                                                    If Not 临时采集网址.Contains(临时结果.GetTitle) Then
+                                                    If Not 已采集标题.Contains(临时结果.GetTitle) Then
                                                         RunCategoryJsAcquisition.Records.Add(临时结果)
-                                                        临时关键字部分.Add(记录ID)
-                                                        临时采集网址.Add(临时结果.GetTitle)
+                                                        已采集ID.Add(记录ID)
+                                                        已采集标题.Add(临时结果.GetTitle)
                                                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & 任务.Line & StringTable.GetString(305095984) & 临时结果.GetTitle)
                                                     End If
                                                 End If
@@ -219,7 +219,7 @@ Partial Public Module Runing
                                                 Else
                                                     .SetSendDate(Now.ToShortDateString)
                                                 End If
-                                                .SetPicAddress(临时地址)
+                                                .SetPicAddress(图片目录)
                                                 .SetPicFtpUrl(任务.GetUploadRules.axn)
                                                 .SetPicUrl(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringTable.GetString(305096500)), String))
                                                 .SetSynopsis(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringTable.GetString(305096512)), String))
@@ -231,10 +231,10 @@ Partial Public Module Runing
 
                                             ' An untagged record takes its title from the
                                             ' synopsis, so an empty synopsis drops the record.
-                                            If 临时结果.GetTitle.Length > 0 AndAlso Not 临时采集网址.Contains(临时结果.GetTitle) Then
+                                            If 临时结果.GetTitle.Length > 0 AndAlso Not 已采集标题.Contains(临时结果.GetTitle) Then
                                                 RunCategoryJsAcquisition.Records.Add(临时结果)
-                                                临时关键字部分.Add(记录ID)
-                                                临时采集网址.Add(临时结果.GetTitle)
+                                                已采集ID.Add(记录ID)
+                                                已采集标题.Add(临时结果.GetTitle)
                                                 GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & 任务.Line & StringTable.GetString(305095984) & 临时结果.GetTitle)
                                             End If
                                         End If
@@ -262,14 +262,14 @@ Partial Public Module Runing
             End While
 
 
-            RunCategoryJsAcquisition.Task.SetAcqTimes(临时关键字部分)
+            RunCategoryJsAcquisition.Task.SetAcqTimes(已采集ID)
 
             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & 任务.Line & StringTable.GetString(305095961) & RunCategoryJsAcquisition.Records.Count & StringTable.GetString(305096442))
-            层数 = 14
+            步骤 = 14
         Catch ex As Exception
             ' The stage counter in the message shows how far the run got (1, 2, 3, 10 or 14)
             ' before the failure. The partly filled result is still returned.
-            SendToForm(StringTable.GetString(305101337) & ex.Message & StringTable.GetString(305096453) & 层数)
+            SendToForm(StringTable.GetString(305101337) & ex.Message & StringTable.GetString(305096453) & 步骤)
         End Try
     End Function
 
@@ -278,24 +278,24 @@ Partial Public Module Runing
     ''' before its '&amp;', and the number after the marker becomes a character through ChrW.
     ''' </summary>
     Public Function DecodeEntityList(ByVal 文本 As String) As String
-        Dim 临时数组 As String()
+        Dim 片段 As String()
 
-        临时数组 = 文本.Split(";"c)
+        片段 = 文本.Split(";"c)
         DecodeEntityList = String.Empty
 
         Try
 
-            For 临时数组Index As Integer = 0 To UBound(临时数组)
-                If 临时数组(临时数组Index).Contains(StringTable.GetString(305096466)) Then
-                    Dim 临时数组2 As String()
-                    临时数组2 = 临时数组(临时数组Index).Split("&"c)
-                    If 临时数组(0).Length > 0 Then DecodeEntityList &= 临时数组2(0)
-                    临时数组(临时数组Index) = 临时数组(临时数组Index).Substring(临时数组(临时数组Index).IndexOf(StringTable.GetString(305094889)) + 1)
+            For 片段Index As Integer = 0 To UBound(片段)
+                If 片段(片段Index).Contains(StringTable.GetString(305096466)) Then
+                    Dim 片段拆分 As String()
+                    片段拆分 = 片段(片段Index).Split("&"c)
+                    If 片段(0).Length > 0 Then DecodeEntityList &= 片段拆分(0)
+                    片段(片段Index) = 片段(片段Index).Substring(片段(片段Index).IndexOf(StringTable.GetString(305094889)) + 1)
                     ' A non-numeric code is dropped silently. A code ChrW cannot take throws and
                     ' empties the whole result.
-                    If IsNumeric(临时数组(临时数组Index)) Then DecodeEntityList &= ChrW(CType(临时数组(临时数组Index), Integer))
+                    If IsNumeric(片段(片段Index)) Then DecodeEntityList &= ChrW(CType(片段(片段Index), Integer))
                 Else
-                    DecodeEntityList &= 临时数组(临时数组Index)
+                    DecodeEntityList &= 片段(片段Index)
                 End If
             Next
         Catch ex As Exception

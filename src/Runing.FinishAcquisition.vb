@@ -13,11 +13,10 @@ Partial Public Module Runing
         ' failure happened. The values are checkpoints, not a sequence: 19 comes after 8, and 11
         ' is reused in every branch.
         Dim stepNo As Integer = 0
-        Dim username As String
         Dim result As AcquisitionResult
         Dim records As List(Of AcquisitionResult.Record)
-        Dim Goods As Top.Api.Response.TaobaokeItemsDetailGetResponse()
-        Dim success_records As List(Of AcquisitionResult.Record), error_records As List(Of AcquisitionResult.Record)
+        Dim detailResponses As Top.Api.Response.TaobaokeItemsDetailGetResponse()
+        Dim matchedRecords As List(Of AcquisitionResult.Record), rejectedRecords As List(Of AcquisitionResult.Record)
         Try
             ' If e is not an AcquisitionResult, the cast throws and the outer Catch reports it
             ' with stepNo 0. MissionEnd is not reached in that case.
@@ -53,8 +52,8 @@ Partial Public Module Runing
                         '发布到术语部落
                         If result.Task.GetHUpRules() IsNot Nothing Then
                             result.Task.GetHur().Records2 = result.Records '给shuyuaction添加结果
-                            Dim q_action As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
-                            If q_action.RunAll() Then
+                            Dim binding As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
+                            If binding.RunAll() Then
                                 GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100819) & result.ErrRecords.Count & StringTable.GetString(305101308))
                             Else
                                 GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101261))
@@ -75,7 +74,7 @@ Partial Public Module Runing
                     '---------计划任务入库结束,开始API处理
                 Else '通用规则
                     '对所有的记录进行过滤分割，把逗号分割的去掉一个商品，但是，仍然提交原始采集的记录到数据库
-                    Dim keywords As New List(Of String)
+                    Dim ids As New List(Of String)
                     ' The regex pass runs inside the _unsafeChars loop, so when _unsafeChars is
                     ' empty neither the regex nor the character removal touches any title or
                     ' synopsis.
@@ -89,7 +88,7 @@ Partial Public Module Runing
                         ' Only non-empty ids are sent to the batch lookup. A record with an empty
                         ' id can never be matched below.
                         If records(i).GetId().Length > 0 Then
-                            keywords.Add(records(i).GetId())
+                            ids.Add(records(i).GetId())
                         End If
                     Next
                     stepNo = 1
@@ -97,38 +96,38 @@ Partial Public Module Runing
                     Try
                         ' If the lookup throws, the job logs the failure and jumps to MissionEnd,
                         ' so nothing is published or exported.
-                        Goods = GetItemDetailsBatch(keywords.ToArray, result.UploadRule)
+                        detailResponses = GetItemDetailsBatch(ids.ToArray, result.UploadRule)
                     Catch ex As Exception
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101109))
                         GoTo MissionEnd
                     End Try
                     stepNo = 2
                     ' An empty response array also ends the job without publishing or exporting.
-                    If Goods.Length = 0 Then '如果操作失败，而跳出
+                    If detailResponses.Length = 0 Then '如果操作失败，而跳出
                         GoTo MissionEnd
                     Else
-                        success_records = New List(Of AcquisitionResult.Record)
-                        error_records = New List(Of AcquisitionResult.Record)
-                        For i As Integer = 0 To UBound(Goods)
+                        matchedRecords = New List(Of AcquisitionResult.Record)
+                        rejectedRecords = New List(Of AcquisitionResult.Record)
+                        For i As Integer = 0 To UBound(detailResponses)
                             ' An error response is skipped whole, so every record it covered stays
                             ' unmatched.
-                            If Goods(i).IsError Then
+                            If detailResponses(i).IsError Then
                                 Continue For
                             Else
-                                For j As Integer = 0 To Goods(i).TaobaokeItemDetails.Count - 1
+                                For j As Integer = 0 To detailResponses(i).TaobaokeItemDetails.Count - 1
                                     For k As Integer = 0 To records.Count - 1
                                         ' Ids are compared as strings, so a NumIid of 123 matches
                                         ' only the id "123". Exit For stops at the first record
                                         ' with that id, so a duplicate id leaves the later copies
                                         ' unmatched.
-                                        If records(k).GetId() = Goods(i).TaobaokeItemDetails(j).Item.NumIid.ToString Then
-                                            records(k).SetLink(Goods(i).TaobaokeItemDetails(j).ClickUrl)
-                                            records(k).SetShopLink(Goods(i).TaobaokeItemDetails(j).ShopClickUrl)
-                                            records(k).SetShopNick(Goods(i).TaobaokeItemDetails(j).Item.Nick)
+                                        If records(k).GetId() = detailResponses(i).TaobaokeItemDetails(j).Item.NumIid.ToString Then
+                                            records(k).SetLink(detailResponses(i).TaobaokeItemDetails(j).ClickUrl)
+                                            records(k).SetShopLink(detailResponses(i).TaobaokeItemDetails(j).ShopClickUrl)
+                                            records(k).SetShopNick(detailResponses(i).TaobaokeItemDetails(j).Item.Nick)
                                             ' OnSale is True only when ApproveStatus equals the
                                             ' looked-up status string exactly.
-                                            records(k).SetOnSale(Goods(i).TaobaokeItemDetails(j).Item.ApproveStatus = StringTable.GetString(305087351))
-                                            success_records.Add(records(k)) : Exit For
+                                            records(k).SetOnSale(detailResponses(i).TaobaokeItemDetails(j).Item.ApproveStatus = StringTable.GetString(305087351))
+                                            matchedRecords.Add(records(k)) : Exit For
                                         End If
                                     Next
                                 Next
@@ -139,15 +138,15 @@ Partial Public Module Runing
                     ' This reduces to "a delay is set, or at least one record matched". With no
                     ' delay and no matches, every record is skipped, the message at the Else is
                     ' logged, and the records are still exported.
-                    If (result.UploadRule.GetTimeDelay() = 0 AndAlso success_records.Count > 0) OrElse result.UploadRule.GetTimeDelay() > 0 Then
+                    If (result.UploadRule.GetTimeDelay() = 0 AndAlso matchedRecords.Count > 0) OrElse result.UploadRule.GetTimeDelay() > 0 Then
                         For i As Integer = 0 To records.Count - 1
                             ' A record is rejected if any of these hold: the task is shopping-only
                             ' and the record was not matched; its title and synopsis are both
                             ' empty; or a delay is set and its synopsis is under 10 characters, so
                             ' a 9-character synopsis is rejected.
-                            If (result.Task.GetOnlyShopping() AndAlso Not success_records.Contains(records(i))) OrElse (records(i).GetTitle().Length = 0 AndAlso records(i).GetSynopsis().Length = 0) OrElse (result.UploadRule.GetTimeDelay() > 0 AndAlso records(i).GetSynopsis().Length < 10) Then '如果时间差入库不成功，即已到达时间差，而没有关键词的。
+                            If (result.Task.GetOnlyShopping() AndAlso Not matchedRecords.Contains(records(i))) OrElse (records(i).GetTitle().Length = 0 AndAlso records(i).GetSynopsis().Length = 0) OrElse (result.UploadRule.GetTimeDelay() > 0 AndAlso records(i).GetSynopsis().Length < 10) Then '如果时间差入库不成功，即已到达时间差，而没有关键词的。
                                 stepNo = 4
-                                error_records.Add(records(i))
+                                rejectedRecords.Add(records(i))
                             Else
                                 stepNo = 5
                                 '处理关键字
@@ -180,14 +179,14 @@ Partial Public Module Runing
                                         ' all segments are joined with no separator. For example,
                                         ' ["a","b"] with "b" mapped to "c" gives "ac". A Nothing
                                         ' result leaves the title unchanged.
-                                        Dim data As String() = AppData.Segment(records(i).GetTitle())
-                                        If data IsNot Nothing Then
-                                            For c As Integer = 0 To UBound(data)
-                                                If AppData.GetReportItems().ContainsKey(data(c)) Then
-                                                    data(c) = AppData.GetReportItems()(data(c)).GetReplacement()
+                                        Dim words As String() = AppData.Segment(records(i).GetTitle())
+                                        If words IsNot Nothing Then
+                                            For c As Integer = 0 To UBound(words)
+                                                If AppData.GetReportItems().ContainsKey(words(c)) Then
+                                                    words(c) = AppData.GetReportItems()(words(c)).GetReplacement()
                                                 End If
                                             Next
-                                            records(i).SetTitle(Join(data, String.Empty))
+                                            records(i).SetTitle(Join(words, String.Empty))
                                         End If
                                     Catch
                                     End Try
@@ -196,14 +195,14 @@ Partial Public Module Runing
                                 If records(i).GetResult().UploadRule.GetSegmentSynopsis() Then
                                     Randomize()
                                     Try
-                                        Dim data As String() = AppData.Segment(records(i).GetSynopsis())
-                                        If data IsNot Nothing Then
-                                            For c As Integer = 0 To UBound(data)
-                                                If AppData.GetReportItems().ContainsKey(data(c)) Then
-                                                    data(c) = AppData.GetReportItems()(data(c)).GetReplacement()
+                                        Dim words As String() = AppData.Segment(records(i).GetSynopsis())
+                                        If words IsNot Nothing Then
+                                            For c As Integer = 0 To UBound(words)
+                                                If AppData.GetReportItems().ContainsKey(words(c)) Then
+                                                    words(c) = AppData.GetReportItems()(words(c)).GetReplacement()
                                                 End If
                                             Next
-                                            records(i).SetSynopsis(Join(data, String.Empty))
+                                            records(i).SetSynopsis(Join(words, String.Empty))
                                         End If
                                     Catch
                                     End Try
@@ -228,13 +227,13 @@ Partial Public Module Runing
                         Next
                         stepNo = 9
                         '执行删除的操作，要把不成功的记录和 已成功的分离开来，并提出，成功的，添加到数据库的记录中,不成功的，发布到不保存采集记录的文件中
-                        For i As Integer = 0 To error_records.Count - 1
+                        For i As Integer = 0 To rejectedRecords.Count - 1
                             ' Removal waits until the loop has finished, because removing from
                             ' records while indexing it would shift later entries and skip some.
-                            records.Remove(error_records(i))
+                            records.Remove(rejectedRecords(i))
                         Next
                         stepNo = 10
-                        If error_records.Count > 0 Then GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101458) & error_records.Count & StringTable.GetString(305101411))
+                        If rejectedRecords.Count > 0 Then GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101458) & rejectedRecords.Count & StringTable.GetString(305101411))
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100866))
                         If result.Task.GetPicLocation().Length > 0 Then
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100843))
@@ -249,8 +248,8 @@ Partial Public Module Runing
                             '发布到术语部落
                             If result.Task.GetHUpRules() IsNot Nothing Then
                                 result.Task.GetHur().Records2 = result.Records '给shuyuaction添加结果
-                                Dim q_action As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
-                                If q_action.RunAll() Then
+                                Dim binding As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
+                                If binding.RunAll() Then
                                     GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100819) & result.ErrRecords.Count & StringTable.GetString(305101308))
                                 Else
                                     GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101261))
@@ -303,14 +302,14 @@ Partial Public Module Runing
                     If records(i).GetResult().UploadRule.GetSegmentTitle() Then
                         Randomize()
                         Try
-                            Dim data As String() = AppData.Segment(records(i).GetTitle())
-                            If data IsNot Nothing Then
-                                For c As Integer = 0 To UBound(data)
-                                    If AppData.GetReportItems().ContainsKey(data(c)) Then
-                                        data(c) = AppData.GetReportItems()(data(c)).GetReplacement()
+                            Dim words As String() = AppData.Segment(records(i).GetTitle())
+                            If words IsNot Nothing Then
+                                For c As Integer = 0 To UBound(words)
+                                    If AppData.GetReportItems().ContainsKey(words(c)) Then
+                                        words(c) = AppData.GetReportItems()(words(c)).GetReplacement()
                                     End If
                                 Next
-                                records(i).SetTitle(Join(data, String.Empty))
+                                records(i).SetTitle(Join(words, String.Empty))
                             End If
                         Catch
                         End Try
@@ -319,14 +318,14 @@ Partial Public Module Runing
                     If records(i).GetResult().UploadRule.GetSegmentSynopsis() Then
                         Randomize()
                         Try
-                            Dim data As String() = AppData.Segment(records(i).GetSynopsis())
-                            If data IsNot Nothing Then
-                                For c As Integer = 0 To UBound(data)
-                                    If AppData.GetReportItems().ContainsKey(data(c)) Then
-                                        data(c) = AppData.GetReportItems()(data(c)).GetReplacement()
+                            Dim words As String() = AppData.Segment(records(i).GetSynopsis())
+                            If words IsNot Nothing Then
+                                For c As Integer = 0 To UBound(words)
+                                    If AppData.GetReportItems().ContainsKey(words(c)) Then
+                                        words(c) = AppData.GetReportItems()(words(c)).GetReplacement()
                                     End If
                                 Next
-                                records(i).SetSynopsis(Join(data, String.Empty))
+                                records(i).SetSynopsis(Join(words, String.Empty))
                             End If
                         Catch
                         End Try
@@ -373,8 +372,8 @@ Partial Public Module Runing
                     '发布到术语部落
                     If result.Task.GetHUpRules() IsNot Nothing Then
                         result.Task.GetHur().Records2 = result.Records '给shuyuaction添加结果
-                        Dim q_action As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
-                        If q_action.RunAll() Then
+                        Dim binding As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
+                        If binding.RunAll() Then
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100819) & result.ErrRecords.Count & StringTable.GetString(305101308))
                         Else
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101261))
@@ -430,8 +429,8 @@ Partial Public Module Runing
                     '发布到术语部落
                     If result.Task.GetHUpRules() IsNot Nothing Then
                         result.Task.GetHur().Records2 = result.Records '给shuyuaction添加结果
-                        Dim q_action As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
-                        If q_action.RunAll() Then
+                        Dim binding As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
+                        If binding.RunAll() Then
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100819) & result.ErrRecords.Count & StringTable.GetString(305101308))
                         Else
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101261))
@@ -453,7 +452,6 @@ MissionEnd:
             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101322))
             '更新任务.
             result.Task.FinishMission()
-            username = String.Empty
         Catch ex As Exception
             ' The message includes stepNo, so the log shows the last checkpoint reached before the
             ' exception.

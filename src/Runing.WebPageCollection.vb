@@ -7,23 +7,23 @@ Partial Public Module Runing
     ''' <summary>
     ''' 任务采集单个接口
     ''' </summary>
-    Public Function RunWebPageAcquisition(ByVal e As AcquisitionTask) As AcquisitionResult
+    Public Function RunWebPageAcquisition(ByVal task As AcquisitionTask) As AcquisitionResult
         Dim stage As Integer = 0
 
-        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & e.Line & StringTable.GetString(305101816) & e.GetCaseName()})
-        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & e.Line & StringTable.GetString(305101777)})
+        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & task.Line & StringTable.GetString(305101816) & task.GetCaseName()})
+        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & task.Line & StringTable.GetString(305101777)})
         Dim pageUrlPrefix As String = String.Empty
         ' A start page of 0 means the first page.
-        Dim pageIndex As Integer = CType(IIf(e.GetPage().X = 0, 1, e.GetPage().X), Integer)
+        Dim pageIndex As Integer = CType(IIf(task.GetPage().X = 0, 1, task.GetPage().X), Integer)
         ' This is false only for an empty keyword string. Then the page number goes straight onto
         ' the task URL; otherwise the paging prefix is read from the first page's pager.
-        Dim useKeywordUrl As Boolean = If(e.GetKeyword() IsNot Nothing AndAlso e.GetKeyword().Length <= 0, False, True)
+        Dim useKeywordUrl As Boolean = If(task.GetKeyword() IsNot Nothing AndAlso task.GetKeyword().Length <= 0, False, True)
         stage = 1
         Dim pageHtml As String
         If useKeywordUrl Then
-            pageHtml = GetHtml(e.GetUrl() & pageIndex, Nothing, Nothing, Nothing, True)
+            pageHtml = GetHtml(task.GetUrl() & pageIndex, Nothing, Nothing, Nothing, True)
         Else
-            pageHtml = GetHtml(e.GetUrl(), Nothing, Nothing, Nothing, True)
+            pageHtml = GetHtml(task.GetUrl(), Nothing, Nothing, Nothing, True)
             Dim firstPagerHtml As String = Regex.Match(pageHtml, StringTable.GetString(305101750)).Value
             pageUrlPrefix = Regex.Match(Regex.Match(firstPagerHtml, StringTable.GetString(305101651)).Value, StringTable.GetString(305101628)).Groups(1).Value.Replace(StringTable.GetString(305101577), String.Empty)
 
@@ -32,26 +32,26 @@ Partial Public Module Runing
             If pageUrlPrefix.Length > 0 Then pageUrlPrefix = pageUrlPrefix.Substring(0, pageUrlPrefix.Length - 1)
         End If
         stage = 2
-        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & e.Line & StringTable.GetString(305101598)})
-        Dim result As New AcquisitionResult(e)
+        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & task.Line & StringTable.GetString(305101598)})
+        Dim result As New AcquisitionResult(task)
         With result
-            .UploadRule = e.GetUploadRules()
-            .CaseName = e.GetCaseName()
-            .Website = e.GetWebsite()
+            .UploadRule = task.GetUploadRules()
+            .CaseName = task.GetCaseName()
+            .Website = task.GetWebsite()
 
             '新建任务标识 2013-3-8
-            If e.GetUploadRules().axf().Length > 0 Then
+            If task.GetUploadRules().axf().Length > 0 Then
                 '商品标识, 2013-3-8 
                 .Tags = New AcquisitionResult.TagSet
-                .Tags.TagText = e.GetUploadRules().axp()
+                .Tags.TagText = task.GetUploadRules().axp()
             End If
         End With
 
         Dim collectedIds As New List(Of String)
         Dim completedIds As String()
         ' An empty completed set gives a zero-length array, so nothing is preloaded.
-        ReDim completedIds(e.GetCompleteResultIds().Count - 1)
-        e.GetCompleteResultIds().CopyTo(completedIds)
+        ReDim completedIds(task.GetCompleteResultIds().Count - 1)
+        task.GetCompleteResultIds().CopyTo(completedIds)
         collectedIds.AddRange(completedIds)
 
         Dim collectedTitles As New List(Of String)
@@ -61,7 +61,7 @@ Partial Public Module Runing
             ' here.
             If pageIndex > 1 Then
                 If useKeywordUrl Then
-                    pageHtml = GetHtml(e.GetUrl() & pageIndex, Nothing, Nothing, Nothing, True)
+                    pageHtml = GetHtml(task.GetUrl() & pageIndex, Nothing, Nothing, Nothing, True)
                 Else
                     pageHtml = GetHtml(pageUrlPrefix & pageIndex, Nothing, Nothing, Nothing, True)
                 End If
@@ -80,16 +80,16 @@ Partial Public Module Runing
             Dim nickMatches As MatchCollection = Regex.Matches(pageHtml, StringTable.GetString(305095786))
             stage = 5
             Dim picFolder As String = String.Empty
-            If e.GetPicLocation().Length > 0 Then
+            If task.GetPicLocation().Length > 0 Then
                 ' Adds a separator only when the location lacks one, then a dated subfolder built
                 ' from the upload rule.
-                picFolder = e.GetPicLocation() & IIf(e.GetPicLocation().Substring(e.GetPicLocation().Length - 1, 1) <> Path.DirectorySeparatorChar, Path.DirectorySeparatorChar, String.Empty) & ConvertDateTokens(e.GetUploadRules().axo(), Date.Now) & Path.DirectorySeparatorChar
+                picFolder = task.GetPicLocation() & IIf(task.GetPicLocation().Substring(task.GetPicLocation().Length - 1, 1) <> Path.DirectorySeparatorChar, Path.DirectorySeparatorChar, String.Empty) & ConvertDateTokens(task.GetUploadRules().axo(), Date.Now) & Path.DirectorySeparatorChar
                 If Directory.Exists(picFolder) = False Then
                     Directory.CreateDirectory(picFolder)
                 End If
 
             End If
-            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & e.Line & StringTable.GetString(305095797) & pageIndex & StringTable.GetString(305095744)})
+            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & task.Line & StringTable.GetString(305095797) & pageIndex & StringTable.GetString(305095744)})
             stage = 6
             Dim picUrlMatches As MatchCollection = Regex.Matches(pageHtml, StringTable.GetString(305095761))
             Dim sendDateMatches As MatchCollection = Regex.Matches(pageHtml, StringTable.GetString(305095732))
@@ -111,8 +111,8 @@ Partial Public Module Runing
                 stage = 8
                 ' The title must contain at least one comma-separated keyword. A match jumps past
                 ' the skip below.
-                If e.GetKeyword().Trim().Length > 0 Then
-                    Dim keywords As String() = e.GetKeyword().Split(","c)
+                If task.GetKeyword().Trim().Length > 0 Then
+                    Dim keywords As String() = task.GetKeyword().Split(","c)
 
                     Dim j As Integer
                     For j = 0 To UBound(keywords)
@@ -129,7 +129,7 @@ KeywordMatched:
                 If Not IsNumeric(priceText) Then
                     priceText = 0
                     If result.Task.GetOnlyShopping() Then
-                        If Not _alertShown Then GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & e.Line & StringTable.GetString(305096005)})
+                        If Not _alertShown Then GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & task.Line & StringTable.GetString(305096005)})
                         _alertShown = True
 
                         Continue For
@@ -139,8 +139,8 @@ KeywordMatched:
                 _alertShown = False
                 ' The range is inclusive, with X as the minimum and Y as the maximum. An empty
                 ' range turns the filter off. For example, with (10, 50) a price of 0 is skipped.
-                If e.GetPriceRange() <> PointF.Empty Then
-                    If CType(priceText, Double) < e.GetPriceRange().X OrElse CType(priceText, Double) > e.GetPriceRange().Y Then Continue For
+                If task.GetPriceRange() <> PointF.Empty Then
+                    If CType(priceText, Double) < task.GetPriceRange().X OrElse CType(priceText, Double) > task.GetPriceRange().Y Then Continue For
                 End If
 
                 Dim record As New AcquisitionResult.Record
@@ -152,7 +152,7 @@ KeywordMatched:
                     .SetSendDate(sendDateMatches(i).Groups(1).Value)
                     .SetLink(Regex.Match(detailHtml, StringTable.GetString(305095978)).Groups(1).Value)
                     .SetPicAddress(picFolder)
-                    .SetPicFtpUrl(e.GetUploadRules().axn())
+                    .SetPicFtpUrl(task.GetUploadRules().axn())
                     .SetPicUrl(picUrlMatches(i).Groups(1).Value)
                     .SetSynopsis(DecodeEntityList(synopsisMatches(i).Groups(1).Value))
                     .SetTitle(title)
@@ -165,7 +165,7 @@ KeywordMatched:
                     result.Records.Add(record)
                     collectedIds.Add(idMatches(i).Groups(1).Value)
                     collectedTitles.Add(record.GetTitle())
-                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & e.Line & StringTable.GetString(305095984) & record.GetTitle()})
+                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & task.Line & StringTable.GetString(305095984) & record.GetTitle()})
 
                 End If
             Next
@@ -175,12 +175,12 @@ KeywordMatched:
             pageIndex += 1
             ' A last page of 0 means no limit. Otherwise it is inclusive, e.g. pages 3 to 5 fetch
             ' 3, 4 and 5.
-            If e.GetPage().Y > 0 Then If pageIndex > e.GetPage().Y Then Exit While
+            If task.GetPage().Y > 0 Then If pageIndex > task.GetPage().Y Then Exit While
 
             If stopPaging Then Exit While
         End While
         result.Task.SetAcqTimes(collectedIds)
-        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & e.Line & StringTable.GetString(305095961) & result.Records.Count & StringTable.GetString(305096442)})
+        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & task.Line & StringTable.GetString(305095961) & result.Records.Count & StringTable.GetString(305096442)})
         stage = 14
         Return result
     End Function
