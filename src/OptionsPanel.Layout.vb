@@ -886,7 +886,7 @@ Partial Public NotInheritable Class OptionsPanel
         GetFifthCheckBox = shopCreditRangeCheckBox : GetFirstRadioButton = taobaoShopRadioButton
         DependentCheckBox = deduplicateShuffleCheckBox
         LevelOneComboBox = New ComboBox : LevelTwoComboBox = New ComboBox : LevelThreeComboBox = New ComboBox : LevelFourComboBox = New ComboBox
-        '== 页码区间：InitializeMainWindow 在 InitializeItemList 之前的试用设置依赖这三个处理器（勾选后启用页码框，再换上 OnLimitChanged）
+        '== 页码区间：BuildTaskManageGroup 在 InitializeItemList 之前的试用设置依赖这三个处理器（勾选后启用页码框，再换上 OnLimitChanged）
         AddHandler ViewListRadio.CheckedChanged, AddressOf ToggleRangeControls
         AddHandler PriorityUpDown.ValueChanged, AddressOf RaiseUpperToLower
         AddHandler RetryUpDown.ValueChanged, AddressOf LowerLowerToUpper

@@ -91,14 +91,14 @@ Partial Public Module Runing
 
     Sub TrimLogItems()
         Dim 最小时间 As Date = Date.Parse(StringTable.GetString(305102701))
-        Dim vals As Integer
+        Dim index As Integer
         For Each item As KeyValuePair(Of String, AcquisitionTask) In Tasks
             If item.Value.GetExecute() AndAlso item.Value.GetState() = MissionState.忽略 Then
-                For vals = 0 To item.Value.GetAcqTimes().Count - 1
+                For index = 0 To item.Value.GetAcqTimes().Count - 1
                     ' Only times later than now and earlier than the running minimum count. The
                     ' comparison uses TimeOfDay, so dates are ignored.
-                    If item.Value.GetAcqTimes()(vals).TimeOfDay > Now.TimeOfDay AndAlso item.Value.GetAcqTimes()(vals).TimeOfDay < 最小时间.TimeOfDay Then
-                        最小时间 = item.Value.GetAcqTimes()(vals)
+                    If item.Value.GetAcqTimes()(index).TimeOfDay > Now.TimeOfDay AndAlso item.Value.GetAcqTimes()(index).TimeOfDay < 最小时间.TimeOfDay Then
+                        最小时间 = item.Value.GetAcqTimes()(index)
                         ' The log list is emptied once it holds more than 10000 lines.
                         If GetTaskLogListBox().Items.Count > 10000 Then
                             GetTaskLogListBox().Items.Clear()
@@ -116,16 +116,16 @@ Partial Public Module Runing
             GetMainForm().BeginInvoke(New RefreshHandler(AddressOf RefreshTaskGrid))
             Exit Sub
         End If
-        Dim ks As AcquisitionTask
-        Dim vals As Integer
-        For vals = 0 To GetTaskListGrid().Rows.Count - 1
+        Dim task As AcquisitionTask
+        Dim row As Integer
+        For row = 0 To GetTaskListGrid().Rows.Count - 1
             ' Every row's Tag must hold an AcquisitionTask.
-            ks = GetTaskListGrid().Rows(vals).Tag
-            GetTaskListGrid().Rows(vals).Cells("任务状态").Value = ks.GetState().ToString
-            If ks.GetExecute() AndAlso ks.GetState() <> MissionState.忽略 AndAlso ks.GetAcqTimes().Count > 0 Then
-                GetTaskListGrid().Rows(vals).Cells("下次启动").Value = ks.NexRunTime.TimeOfDay.ToString
+            task = GetTaskListGrid().Rows(row).Tag
+            GetTaskListGrid().Rows(row).Cells("任务状态").Value = task.GetState().ToString
+            If task.GetExecute() AndAlso task.GetState() <> MissionState.忽略 AndAlso task.GetAcqTimes().Count > 0 Then
+                GetTaskListGrid().Rows(row).Cells("下次启动").Value = task.NexRunTime.TimeOfDay.ToString
             Else
-                GetTaskListGrid().Rows(vals).Cells("下次启动").Value = String.Empty
+                GetTaskListGrid().Rows(row).Cells("下次启动").Value = String.Empty
             End If
 
         Next
@@ -217,57 +217,57 @@ Partial Public Module Runing
     ''' <remarks></remarks>
     Private Sub ProcessRecords(ByVal Result As AcquisitionResult)
         Try
-            Dim NewRecord As List(Of AcquisitionResult.Record) = Result.Records
-            Dim ItemRecord As List(Of AcquisitionResult.Record) = New List(Of AcquisitionResult.Record)
+            Dim records As List(Of AcquisitionResult.Record) = Result.Records
+            Dim failedRecords As List(Of AcquisitionResult.Record) = New List(Of AcquisitionResult.Record)
 
-            For vals As Integer = 0 To NewRecord.Count - 1
+            For index As Integer = 0 To records.Count - 1
                 ' Records with an empty link are skipped but stay in the result.
-                If NewRecord(vals).GetLink().Length = 0 Then
+                If records(index).GetLink().Length = 0 Then
                     Continue For
                 End If
                 ' The count is the records from this index to the end. For example, 10 records at
                 ' index 3 log 7.
-                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & "采集任务：" & Result.Task.Line & "获取到新的数据" & NewRecord.Count - vals & "条。")
-                Dim 临时值 As String = NewRecord(vals).GetLink()
+                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & "采集任务：" & Result.Task.Line & "获取到新的数据" & records.Count - index & "条。")
+                Dim 临时值 As String = records(index).GetLink()
                 Dim 新值 As String
                 ' After a successful resolve, the link is cut at the first "&" and the ID is read
                 ' from the resolved link. A 300 ms pause follows each resolve.
                 If 临时值.Contains("__invokeArg_placeholder__:") Then
-                    新值 = GetRealUrl(NewRecord(vals).GetLink())
+                    新值 = GetRealUrl(records(index).GetLink())
                     If 新值.Length > 0 Then
                         临时值 = 新值
-                        NewRecord(vals).SetLink(临时值.Split("&"c)(0))
-                        NewRecord(vals).SetId(Regex.Match(临时值, "[?&]id=(\d{6,})").Groups.Item(1).Value)  '地址中的ID 获取数字的ID
+                        records(index).SetLink(临时值.Split("&"c)(0))
+                        records(index).SetId(Regex.Match(临时值, "[?&]id=(\d{6,})").Groups.Item(1).Value)  '地址中的ID 获取数字的ID
                         Threading.Thread.Sleep(300)
                     Else
                         ' A failed record is dropped only when the task collects shopping items
                         ' only. Otherwise it passes through unchanged.
                         If Result.Task.GetOnlyShopping() Then
-                            ItemRecord.Add(NewRecord(vals))
+                            failedRecords.Add(records(index))
                             '动态回调链接
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & "采集任务：" & Result.Task.Line & "获取动态回调数据失败，将该商品添加到操作失败商品项内。")
                         End If
 
                     End If
                 ElseIf 临时值.Contains("http://item.taobao.com/item.htm?spm=a21bo.7722867.7778861.1.xP9dHO&disp=&id=") Then
-                    NewRecord(vals).SetId(Regex.Match(NewRecord(vals).GetLink(), "[?&]id=(\d{6,})").Groups.Item(1).Value)  '地址中的ID 获取数字的ID
+                    records(index).SetId(Regex.Match(records(index).GetLink(), "[?&]id=(\d{6,})").Groups.Item(1).Value)  '地址中的ID 获取数字的ID
                 Else
                     If Result.Task.GetOnlyShopping() Then
-                        ItemRecord.Add(NewRecord(vals))
+                        failedRecords.Add(records(index))
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & "采集任务：" & Result.Task.Line & "获取动态回调数据失败，将该商品添加到操作失败商品项内。")
 
                     End If
                 End If
             Next
 
-            ' Failed records are removed after the loop so the index loop over NewRecord stays
+            ' Failed records are removed after the loop so the index loop over records stays
             ' valid.
-            For val As Integer = 0 To ItemRecord.Count - 1
-                NewRecord.Remove(ItemRecord(val))
+            For index As Integer = 0 To failedRecords.Count - 1
+                records.Remove(failedRecords(index))
             Next
 
             TrimWorkingSet()
-            ' NewRecord is Result.Records itself, so the result passed on already lacks the
+            ' records is Result.Records itself, so the result passed on already lacks the
             ' removed records.
             FinishAcquisition(Result)
 

@@ -5,7 +5,7 @@ Partial Public Module Runing
     ''' 初始化UI
     ''' </summary>
     ''' <remarks></remarks>
-    Public Sub InitializeMainWindow()
+    Public Sub BuildTaskManageGroup()
 
         ' A new panel is built on every call. OnToolClick only calls this while the group is
         ' Nothing, so each handler below is attached once.
@@ -13,7 +13,7 @@ Partial Public Module Runing
 
         With GetTaskManageGroup()
             .Dock = DockStyle.Fill
-            GetMainForm().Controls.Add(CType(GetTaskManageGroup(), Control))
+            GetMainForm().Controls.Add(GetTaskManageGroup())
             .BringToFront()
 
             ' Makes sure the "默认" filter exists before ComboSlot8 is filled, so that list always
@@ -157,18 +157,18 @@ Partial Public Module Runing
                 ' The full setup offers two sources and adds a checked "淘宝客" root node to the
                 ' category tree.
                 .SourceComboBox.Items.AddRange(New Object() {"通用", "公用"})
-                Dim aa As New TreeNode("淘宝客")
-                aa.Name = "淘宝客"
-                aa.Checked = True
-                .taobaoSiteCategoryTreeView.Nodes.Add(aa)
+                Dim rootNode As New TreeNode("淘宝客")
+                rootNode.Name = "淘宝客"
+                rootNode.Checked = True
+                .taobaoSiteCategoryTreeView.Nodes.Add(rootNode)
             End If
             ' Index 0 exists in both setups, because each branch above adds at least "通用".
             .SourceComboBox.SelectedIndex = 0
             .ModeComboBox.SelectedIndex = 0
             .TypeComboBox.SelectedIndex = 0
             ' The combo boxes hold the whole key/value pairs, not only the keys.
-            For Each aa As KeyValuePair(Of String, ApplicationData.ConnectionEntry) In AppData.GetFilters()
-                .ComboSlot8.Items.Add(aa)
+            For Each filter As KeyValuePair(Of String, ApplicationData.ConnectionEntry) In AppData.GetFilters()
+                .ComboSlot8.Items.Add(filter)
             Next
             .ComboSlot8.DisplayMember = "Key"
             If AppData.GetFilters.Count > 0 Then
@@ -245,44 +245,44 @@ Partial Public Module Runing
             ' extension appear as repeated entries. If the folder is missing, the list stays
             ' empty.
             If System.IO.Directory.Exists(Application.StartupPath & "\config\") Then
-                Dim ConfigFile() As String = System.IO.Directory.GetFiles(Application.StartupPath & "\config\", "*.*")
+                Dim files() As String = System.IO.Directory.GetFiles(Application.StartupPath & "\config\", "*.*")
                 ' For an empty folder UBound returns -1, so the loop body never runs.
-                For i As Integer = 0 To UBound(ConfigFile)
-                    .ComboSlot2.Items.Add(Path.GetFileNameWithoutExtension(ConfigFile(i)))
+                For i As Integer = 0 To UBound(files)
+                    .ComboSlot2.Items.Add(Path.GetFileNameWithoutExtension(files(i)))
                 Next
-                If ConfigFile.Length > 0 Then
+                If files.Length > 0 Then
                     .ComboSlot2.SelectedIndex = 0
                 End If
             End If
             If System.IO.Directory.Exists(Application.StartupPath & "\Dic\") Then
-                Dim ConfigFile() As String = System.IO.Directory.GetFiles(Application.StartupPath & "\Dic\", "*.*")
-                For i As Integer = 0 To UBound(ConfigFile)
-                    .ComboSlot1.Items.Add(Path.GetFileNameWithoutExtension(ConfigFile(i)))
+                Dim files() As String = System.IO.Directory.GetFiles(Application.StartupPath & "\Dic\", "*.*")
+                For i As Integer = 0 To UBound(files)
+                    .ComboSlot1.Items.Add(Path.GetFileNameWithoutExtension(files(i)))
                 Next
-                If ConfigFile.Length > 0 Then
+                If files.Length > 0 Then
                     .ComboSlot1.SelectedIndex = 0
                 End If
             End If
             If System.IO.File.Exists(Application.StartupPath & "\config\辅助词库.ini") Then
-                Dim configstr As String = System.IO.File.ReadAllText(Application.StartupPath & "\config\辅助词库.ini")
-                .GetSeventhTextBox.Text = configstr
+                Dim wordList As String = System.IO.File.ReadAllText(Application.StartupPath & "\config\辅助词库.ini")
+                .GetSeventhTextBox.Text = wordList
             End If
 
             ' Tasks can be Nothing here. In that case the grid starts empty.
             If Not Tasks Is Nothing Then
-                Dim ra As Integer
+                Dim row As Integer
                 For Each kvp As KeyValuePair(Of String, AcquisitionTask) In Tasks
-                    Dim m As AcquisitionTask = kvp.Value
+                    Dim task As AcquisitionTask = kvp.Value
                     ' IIf evaluates every argument whatever the condition, so all of these
                     ' expressions run for each task. The price column shows "未定位" when the range
                     ' equals Nothing, otherwise "X,Y"; a range of 10 and 50 shows "10,50". For API
                     ' tasks the page column shows "翻页" when Y is 10, otherwise X. For other tasks
                     ' it shows "翻页" when the page equals Nothing, otherwise "X,Y"; a page of 1 and
                     ' 5 shows "1,5".
-                    ra = .SetDataGridView1.Rows.Add(m.GetCaption, m.GetCaseName, m.GetKeyword, IIf(m.GetPriceRange = Nothing, "未定位", m.GetPriceRange.X & "," & m.GetPriceRange.Y), m.GetUrl, IIf(Not m.ApiAcquisition Is Nothing, IIf(m.GetPage.Y = 10, "翻页", m.GetPage.X), IIf(m.GetPage = Nothing, "翻页", m.GetPage.X & "," & m.GetPage.Y)))
+                    row = .SetDataGridView1.Rows.Add(task.GetCaption, task.GetCaseName, task.GetKeyword, IIf(task.GetPriceRange = Nothing, "未定位", task.GetPriceRange.X & "," & task.GetPriceRange.Y), task.GetUrl, IIf(Not task.ApiAcquisition Is Nothing, IIf(task.GetPage.Y = 10, "翻页", task.GetPage.X), IIf(task.GetPage = Nothing, "翻页", task.GetPage.X & "," & task.GetPage.Y)))
                     ' The row keeps the task object itself, so it can be reached again from the
                     ' row.
-                    .SetDataGridView1.Rows(ra).Tag = m
+                    .SetDataGridView1.Rows(row).Tag = task
                 Next
             End If
 
@@ -300,22 +300,22 @@ Partial Public Module Runing
     '//////////////////////////////////////////////////////////////////////////////////
     '上面工具栏切换按钮
 
-    Private Sub OnNewsButtonClick(ByVal e As Object, ByVal s As EventArgs) Handles CollectTaskButton.Click
+    Private Sub OnNewsButtonClick(ByVal sender As Object, ByVal e As EventArgs) Handles CollectTaskButton.Click
 
-        ShowOnlyPanel(CType(GetCollectTaskGroup(), Control))
-        GetCollectTaskButton().Image = CType(GetMainForm().bg_cj, Image)
+        ShowOnlyPanel(GetCollectTaskGroup())
+        GetCollectTaskButton().Image = GetMainForm().bg_cj
 
 
     End Sub
-    Private Sub OnAccountClick(ByVal e As Object, ByVal s As EventArgs) Handles ViewCollectButton.Click
+    Private Sub OnAccountClick(ByVal sender As Object, ByVal e As EventArgs) Handles ViewCollectButton.Click
         ' A value above zero unlocks the browser panels. They are built on first use only.
         If CInt(AppUtilities.UserName) > 0 Then
             If GetViewCollectGroup() Is Nothing Then
                 BuildBrowserPanels()
             End If
-            ShowOnlyPanel(CType(GetViewCollectGroup(), Control))
+            ShowOnlyPanel(GetViewCollectGroup())
 
-            GetViewCollectButton().Image = CType(GetMainForm().bg_ck, Image)
+            GetViewCollectButton().Image = GetMainForm().bg_ck
 
         Else
             If MessageBox.Show("你的授权不支持本服务，是否立即开通授权？", "温馨提示", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = Windows.Forms.DialogResult.Yes Then
@@ -325,21 +325,21 @@ Partial Public Module Runing
 
 
     End Sub
-    Private Sub OnLinkClick(ByVal e As Object, ByVal s As EventArgs) Handles OfficialSiteButton.Click, VideoTutorialButton.Click
-        ' Here e carries the sender, so the button is identified by reference.
-        If e Is GetOfficialSiteButton() Then
+    Private Sub OnLinkClick(ByVal sender As Object, ByVal e As EventArgs) Handles OfficialSiteButton.Click, VideoTutorialButton.Click
+        ' The clicked button is identified by reference.
+        If sender Is GetOfficialSiteButton() Then
             Process.Start("http://www.software-site.example/software")
-        ElseIf (e Is GetVideoTutorialButton()) Then
+        ElseIf (sender Is GetVideoTutorialButton()) Then
             Process.Start("http://blog.tutorial.example")
         End If
     End Sub
 
-    Private Sub OnAboutClick(ByVal e As Object, ByVal s As EventArgs) Handles OnlineUpdateMenuItem.Click
+    Private Sub OnAboutClick(ByVal sender As Object, ByVal e As EventArgs) Handles OnlineUpdateMenuItem.Click
 
         GetMainForm().ShowAbout()
 
     End Sub
-    Private Sub OnHelpFileClick(ByVal e As Object, ByVal s As EventArgs) Handles AboutUsButton.ButtonClick
+    Private Sub OnHelpFileClick(ByVal sender As Object, ByVal e As EventArgs) Handles AboutUsButton.ButtonClick
 
         ' A separator is added only when StartupPath does not already end with one. "C:\App"
         ' becomes "C:\App\taobao.chm", and "C:\App\" gives the same result.
@@ -353,16 +353,16 @@ Partial Public Module Runing
 
 
     End Sub
-    Private Sub OnToolClick(ByVal e As Object, ByVal s As EventArgs) Handles TaskManageButton.Click
+    Private Sub OnToolClick(ByVal sender As Object, ByVal e As EventArgs) Handles TaskManageButton.Click
 
         ' This guard keeps a second panel from being added, and every handler from being attached
         ' twice.
         If GetTaskManageGroup() Is Nothing Then
-            InitializeMainWindow()
+            BuildTaskManageGroup()
         End If
 
-        ShowOnlyPanel(CType(GetTaskManageGroup(), Control))
-        GetTaskManageButton().Image = CType(GetMainForm().bg_rw, Image)
+        ShowOnlyPanel(GetTaskManageGroup())
+        GetTaskManageButton().Image = GetMainForm().bg_rw
 
 
     End Sub
@@ -372,46 +372,46 @@ Partial Public Module Runing
     ''' Callers therefore set the active button image after this call; setting it before would be
     ''' overwritten.
     ''' </summary>
-    Public Sub ShowOnlyPanel(ByVal e As Control)
+    Public Sub ShowOnlyPanel(ByVal panel As Control)
         If Not GetCollectTaskGroup() Is Nothing Then
             GetCollectTaskGroup().Hide()
-            GetCollectTaskButton().Image = CType(GetMainForm().News, Image)
+            GetCollectTaskButton().Image = GetMainForm().News
         End If
         If Not GetViewCollectGroup() Is Nothing Then
             GetViewCollectGroup().Hide()
-            GetViewCollectButton().Image = CType(GetMainForm().library, Image)
+            GetViewCollectButton().Image = GetMainForm().library
         End If
         If Not GetTaskManageGroup() Is Nothing Then
             GetTaskManageGroup().Hide()
-            GetTaskManageButton().Image = CType(GetMainForm().Cog, Image)
+            GetTaskManageButton().Image = GetMainForm().Cog
         End If
-        e.Show()
+        panel.Show()
     End Sub
 
 #Region "右下角"
-    Private Sub OnChangePasswordClick(ByVal e As Object, ByVal s As EventArgs) Handles ChangePasswordMenuItem.Click
+    Private Sub OnChangePasswordClick(ByVal sender As Object, ByVal e As EventArgs) Handles ChangePasswordMenuItem.Click
         Try
-            Dim jm = New 修改密码
+            Dim dialog = New 修改密码
 
 
             ' ServerName is the account record "account<TAB>password<TAB>server" that Loading sets
             ' and 修改密码.ResetOk rewrites; the password is its second field.
-            jm.CurrentPassword = Split(AppUtilities.ServerName, vbTab)(1)
-            jm.Client = GetMainForm().Client
+            dialog.CurrentPassword = Split(AppUtilities.ServerName, vbTab)(1)
+            dialog.Client = GetMainForm().Client
             ' Each opening subscribes this dialog's handlers to the form's result events, until it closes.
-            AddHandler GetMainForm().ResetPasswordOk, AddressOf jm.ResetOk
-            AddHandler GetMainForm().ResetPasswordErr, AddressOf jm.ResetErr
-            AddHandler jm.FormClosed, Sub()
-                                          RemoveHandler GetMainForm().ResetPasswordOk, AddressOf jm.ResetOk
-                                          RemoveHandler GetMainForm().ResetPasswordErr, AddressOf jm.ResetErr
-                                      End Sub
-            jm.Show()
+            AddHandler GetMainForm().ResetPasswordOk, AddressOf dialog.ResetOk
+            AddHandler GetMainForm().ResetPasswordErr, AddressOf dialog.ResetErr
+            AddHandler dialog.FormClosed, Sub()
+                                              RemoveHandler GetMainForm().ResetPasswordOk, AddressOf dialog.ResetOk
+                                              RemoveHandler GetMainForm().ResetPasswordErr, AddressOf dialog.ResetErr
+                                          End Sub
+            dialog.Show()
         Catch ex As Exception
 
 
         End Try
     End Sub
-    Private Sub OnWebsiteClick(ByVal e As Object, ByVal s As EventArgs) Handles UserManageButton.ButtonClick
+    Private Sub OnWebsiteClick(ByVal sender As Object, ByVal e As EventArgs) Handles UserManageButton.ButtonClick
 
         Process.Start("http://www.vendor.example")
 
