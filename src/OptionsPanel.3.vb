@@ -33,16 +33,8 @@ Partial Public NotInheritable Class OptionsPanel
     Friend WithEvents FolderDialog As System.Windows.Forms.FolderBrowserDialog
     Friend WithEvents MaxLimitUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents GetFirstPanel2 As System.Windows.Forms.Panel
-    Friend WithEvents GetSeventeenthCheckBox As System.Windows.Forms.CheckBox
-    Friend WithEvents GetFirstNumericUpDown As System.Windows.Forms.NumericUpDown
-    Friend WithEvents GetFirstRadioButton2 As System.Windows.Forms.RadioButton
     Friend WithEvents ImagePickerComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents GetThirdGroupBox As System.Windows.Forms.GroupBox
-    Friend WithEvents GetFirstPictureBox As System.Windows.Forms.PictureBox
-    Friend WithEvents SecondPreviewPictureBox As System.Windows.Forms.PictureBox
-    Friend WithEvents GetFifthCheckBox As System.Windows.Forms.CheckBox
-    Friend WithEvents GetFirstRadioButton As System.Windows.Forms.RadioButton
-    Friend WithEvents DependentCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents FreeSelectCheckBox As System.Windows.Forms.CheckBox
 
 #Region "设置窗体处理"
@@ -395,11 +387,11 @@ Partial Public NotInheritable Class OptionsPanel
     End Sub
 
     Private Sub EnableFirstOption(ByVal sender As Object, ByVal e As EventArgs)
-        GetFirstPanel2.Enabled = GetSeventeenthCheckBox.Checked
+        GetFirstPanel2.Enabled = reviewCollectionCheckBox.Checked
     End Sub
 
     Private Sub EnableSecondOption(ByVal sender As Object, ByVal e As EventArgs)
-        GetFirstNumericUpDown.Enabled = GetFirstRadioButton2.Checked
+        reviewCollectionPageCountNumericUpDown.Enabled = reviewCollectionSpecifiedPagesRadioButton.Checked
     End Sub
 
     Private Sub DrawComboImage(ByVal sender As Object, ByVal e As DrawItemEventArgs)
@@ -440,25 +432,25 @@ Partial Public NotInheritable Class OptionsPanel
             taobaoSiteCreditLowerPictureBox.Image = CType(ImagePickerComboBox.Items(CInt(taobaoSiteCreditLowerPictureBox.Tag)), Image)
             taobaoSiteCreditUpperPictureBox.Image = CType(ImagePickerComboBox.Items(CInt(taobaoSiteCreditUpperPictureBox.Tag)), Image)
         ElseIf GetThirdGroupBox.Visible Then
-            Dim lowerIndex As Integer = CInt(GetFirstPictureBox.Tag)
-            Dim upperIndex As Integer = CInt(SecondPreviewPictureBox.Tag)
-            If target Is GetFirstPictureBox Then
+            Dim lowerIndex As Integer = CInt(taobaoShopCreditLowerPictureBox.Tag)
+            Dim upperIndex As Integer = CInt(taobaoShopCreditUpperPictureBox.Tag)
+            If target Is taobaoShopCreditLowerPictureBox Then
                 If upperIndex < lowerIndex Then
-                    SecondPreviewPictureBox.Tag = GetFirstPictureBox.Tag
+                    taobaoShopCreditUpperPictureBox.Tag = taobaoShopCreditLowerPictureBox.Tag
                 End If
             Else
                 If upperIndex < lowerIndex Then
-                    GetFirstPictureBox.Tag = SecondPreviewPictureBox.Tag
+                    taobaoShopCreditLowerPictureBox.Tag = taobaoShopCreditUpperPictureBox.Tag
                 End If
             End If
-            GetFirstPictureBox.Image = CType(ImagePickerComboBox.Items(CInt(GetFirstPictureBox.Tag)), Image)
-            SecondPreviewPictureBox.Image = CType(ImagePickerComboBox.Items(CInt(SecondPreviewPictureBox.Tag)), Image)
+            taobaoShopCreditLowerPictureBox.Image = CType(ImagePickerComboBox.Items(CInt(taobaoShopCreditLowerPictureBox.Tag)), Image)
+            taobaoShopCreditUpperPictureBox.Image = CType(ImagePickerComboBox.Items(CInt(taobaoShopCreditUpperPictureBox.Tag)), Image)
         End If
         ImagePickerComboBox.Hide()
     End Sub
 
     Private Sub ShowImagePicker(ByVal sender As Object, ByVal e As EventArgs)
-        If (GroupBoxThird.Visible AndAlso creditRangeCheckBox.Checked) OrElse (GetThirdGroupBox.Visible AndAlso GetFifthCheckBox.Checked) Then
+        If (GroupBoxThird.Visible AndAlso creditRangeCheckBox.Checked) OrElse (GetThirdGroupBox.Visible AndAlso shopCreditRangeCheckBox.Checked) Then
             If ImagePickerComboBox.Items.Count = 0 Then
                 ' The list is filled only once, on first use. Choose is 1-based, which is why it
                 ' receives index + 1, and this gives picker indexes 0 to 19.
@@ -488,16 +480,16 @@ Partial Public NotInheritable Class OptionsPanel
         If Not CType(sender, RadioButton).Checked Then Exit Sub
         GroupBoxThird.Visible = taobaoSiteRadioButton.Checked
         GroupBoxFourth.Visible = taobaoOffSiteRadioButton.Checked
-        GetThirdGroupBox.Visible = GetFirstRadioButton.Checked
-        GetSeventeenthCheckBox.Enabled = Not GetFirstRadioButton.Checked
-        ' When GetFirstRadioButton is checked, both dependent checkboxes are forced off and
+        GetThirdGroupBox.Visible = taobaoShopRadioButton.Checked
+        reviewCollectionCheckBox.Enabled = Not taobaoShopRadioButton.Checked
+        ' When taobaoShopRadioButton is checked, both dependent checkboxes are forced off and
         ' disabled.
-        If GetFirstRadioButton.Checked Then
-            GetSeventeenthCheckBox.Checked = False
-            DependentCheckBox.Checked = False
-            DependentCheckBox.Enabled = False
+        If taobaoShopRadioButton.Checked Then
+            reviewCollectionCheckBox.Checked = False
+            deduplicateShuffleCheckBox.Checked = False
+            deduplicateShuffleCheckBox.Enabled = False
         Else
-            DependentCheckBox.Enabled = True
+            deduplicateShuffleCheckBox.Enabled = True
         End If
         ' This is called with Nothing for both arguments.
         UpdateDependentControlsEnabled(Nothing, Nothing)

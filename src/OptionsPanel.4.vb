@@ -300,82 +300,82 @@ Partial Public NotInheritable Class OptionsPanel
     End Sub
 
     Private Sub ClampSpinPair5Lower(ByVal sender As Object, ByVal e As System.EventArgs)
-        If Me.GetThirdCheckBox.Checked AndAlso Me.GetSecondSpinner.Value < Me.PairFiveLimitSpin.Value Then
-            Me.GetSecondSpinner.Value = Me.PairFiveLimitSpin.Value
+        If Me.shopCommissionRateCheckBox.Checked AndAlso Me.shopCommissionUpperNumericUpDown.Value < Me.shopCommissionLowerNumericUpDown.Value Then
+            Me.shopCommissionUpperNumericUpDown.Value = Me.shopCommissionLowerNumericUpDown.Value
         End If
     End Sub
 
     Private Sub ClampSpinPair5Upper(ByVal sender As Object, ByVal e As System.EventArgs)
-        If Me.GetThirdCheckBox.Checked AndAlso Me.GetSecondSpinner.Value < Me.PairFiveLimitSpin.Value Then
-            Me.PairFiveLimitSpin.Value = Me.GetSecondSpinner.Value
+        If Me.shopCommissionRateCheckBox.Checked AndAlso Me.shopCommissionUpperNumericUpDown.Value < Me.shopCommissionLowerNumericUpDown.Value Then
+            Me.shopCommissionLowerNumericUpDown.Value = Me.shopCommissionUpperNumericUpDown.Value
         End If
     End Sub
 
     Private Sub ClampSpinPair6Lower(ByVal sender As Object, ByVal e As System.EventArgs)
-        If Me.GetSecondCheckBox.Checked AndAlso Me.GetFourthNumericUpDown.Value < Me.GetFifthSpinner.Value Then
-            Me.GetFourthNumericUpDown.Value = Me.GetFifthSpinner.Value
+        If Me.shopProductCountCheckBox.Checked AndAlso Me.shopProductCountUpperNumericUpDown.Value < Me.shopProductCountLowerNumericUpDown.Value Then
+            Me.shopProductCountUpperNumericUpDown.Value = Me.shopProductCountLowerNumericUpDown.Value
         End If
     End Sub
 
     Private Sub ClampSpinPair6Upper(ByVal sender As Object, ByVal e As System.EventArgs)
-        If Me.GetSecondCheckBox.Checked AndAlso Me.GetFourthNumericUpDown.Value < Me.GetFifthSpinner.Value Then
-            Me.GetFifthSpinner.Value = Me.GetFourthNumericUpDown.Value
+        If Me.shopProductCountCheckBox.Checked AndAlso Me.shopProductCountUpperNumericUpDown.Value < Me.shopProductCountLowerNumericUpDown.Value Then
+            Me.shopProductCountLowerNumericUpDown.Value = Me.shopProductCountUpperNumericUpDown.Value
         End If
     End Sub
 
     Private Sub ClampSpinPair7Lower(ByVal sender As Object, ByVal e As System.EventArgs)
-        If Me.PairSevenCheckBox.Checked AndAlso Me.GetThirdNumericUpDown.Value < Me.PairSevenLimitSpin.Value Then
-            Me.GetThirdNumericUpDown.Value = Me.PairSevenLimitSpin.Value
+        If Me.shopCumulativePromotionCheckBox.Checked AndAlso Me.shopCumulativePromotionUpperNumericUpDown.Value < Me.shopCumulativePromotionLowerNumericUpDown.Value Then
+            Me.shopCumulativePromotionUpperNumericUpDown.Value = Me.shopCumulativePromotionLowerNumericUpDown.Value
         End If
     End Sub
 
     Private Sub ClampSpinPair7Upper(ByVal sender As Object, ByVal e As System.EventArgs)
-        If Me.PairSevenCheckBox.Checked AndAlso Me.GetThirdNumericUpDown.Value < Me.PairSevenLimitSpin.Value Then
-            Me.PairSevenLimitSpin.Value = Me.GetThirdNumericUpDown.Value
+        If Me.shopCumulativePromotionCheckBox.Checked AndAlso Me.shopCumulativePromotionUpperNumericUpDown.Value < Me.shopCumulativePromotionLowerNumericUpDown.Value Then
+            Me.shopCumulativePromotionLowerNumericUpDown.Value = Me.shopCumulativePromotionUpperNumericUpDown.Value
         End If
     End Sub
 
     Private Sub ApplySecondDefaultPictureImages(ByVal sender As Object, ByVal e As System.EventArgs)
-        If Not Me.GetFifthCheckBox.Checked Then
-            Me.GetFirstPictureBox.Tag = 0
-            Me.SecondArrowPictureBox.Tag = 19
+        If Not Me.shopCreditRangeCheckBox.Checked Then
+            Me.taobaoShopCreditLowerPictureBox.Tag = 0
+            Me.taobaoShopCreditUpperPictureBox.Tag = 19
             If Me.ImagePickerComboBox.Items.Count > 0 Then
-                Me.GetFirstPictureBox.Image = CType(Me.ImagePickerComboBox.Items(CType(Me.GetFirstPictureBox.Tag, Integer)), Image)
-                Me.SecondArrowPictureBox.Image = CType(Me.ImagePickerComboBox.Items(CType(Me.SecondArrowPictureBox.Tag, Integer)), Image)
+                Me.taobaoShopCreditLowerPictureBox.Image = CType(Me.ImagePickerComboBox.Items(CType(Me.taobaoShopCreditLowerPictureBox.Tag, Integer)), Image)
+                Me.taobaoShopCreditUpperPictureBox.Image = CType(Me.ImagePickerComboBox.Items(CType(Me.taobaoShopCreditUpperPictureBox.Tag, Integer)), Image)
             End If
         End If
     End Sub
 
     Private Sub SyncSpinEnabledB(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.GetSixthSpinner.Enabled = Me.GetFourthCheckBox.Checked
+        Me.shopPageCountNumericUpDown.Enabled = Me.shopPageCountCheckBox.Checked
     End Sub
 
     Private Sub SyncSpinPair5Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.PairFiveLimitSpin.Enabled = Me.GetThirdCheckBox.Checked
-        Me.GetSecondSpinner.Enabled = Me.GetThirdCheckBox.Checked
+        Me.shopCommissionLowerNumericUpDown.Enabled = Me.shopCommissionRateCheckBox.Checked
+        Me.shopCommissionUpperNumericUpDown.Enabled = Me.shopCommissionRateCheckBox.Checked
     End Sub
 
     Private Sub SyncSpinPair6Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.GetFifthSpinner.Enabled = Me.GetSecondCheckBox.Checked
-        Me.GetFourthNumericUpDown.Enabled = Me.GetSecondCheckBox.Checked
+        Me.shopProductCountLowerNumericUpDown.Enabled = Me.shopProductCountCheckBox.Checked
+        Me.shopProductCountUpperNumericUpDown.Enabled = Me.shopProductCountCheckBox.Checked
     End Sub
 
     Private Sub SyncSpinPair7Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.PairSevenLimitSpin.Enabled = Me.PairSevenCheckBox.Checked
-        Me.GetThirdNumericUpDown.Enabled = Me.PairSevenCheckBox.Checked
+        Me.shopCumulativePromotionLowerNumericUpDown.Enabled = Me.shopCumulativePromotionCheckBox.Checked
+        Me.shopCumulativePromotionUpperNumericUpDown.Enabled = Me.shopCumulativePromotionCheckBox.Checked
     End Sub
 
     Public Sub ResetSecondOptionPanel()
-        For Each item As Control In Me.GetFourthSplitContainer.Panel2.Controls
+        For Each item As Control In Me.splitContainer5.Panel2.Controls
             If TypeOf item Is CheckBox Then
                 CType(item, CheckBox).Checked = False
             End If
         Next
-        Me.GetFirstPictureBox.Tag = 0
-        Me.SecondArrowPictureBox.Tag = 19
+        Me.taobaoShopCreditLowerPictureBox.Tag = 0
+        Me.taobaoShopCreditUpperPictureBox.Tag = 19
 
-        Me.GetFirstPictureBox.Image = CType(ResourceStrings.dx(), Image)
-        Me.SecondArrowPictureBox.Image = CType(ResourceStrings.dw(), Image)
+        Me.taobaoShopCreditLowerPictureBox.Image = CType(ResourceStrings.dx(), Image)
+        Me.taobaoShopCreditUpperPictureBox.Image = CType(ResourceStrings.dw(), Image)
     End Sub
 
     Private Sub SyncSpinPair8Enabled(ByVal sender As Object, ByVal e As System.EventArgs)

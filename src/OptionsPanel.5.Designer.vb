@@ -18,7 +18,7 @@ Partial Class OptionsPanel
     Friend WithEvents GroupBoxFirst As System.Windows.Forms.GroupBox
     Friend WithEvents ButtonFirst As System.Windows.Forms.Button
     Friend WithEvents SplitContainerFirst As System.Windows.Forms.SplitContainer
-    Friend WithEvents ComboBoxThird As System.Windows.Forms.ComboBox
+    Friend WithEvents taobaoSiteShopLevelComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents taobaoSiteAppKeyTextBox As System.Windows.Forms.TextBox
     Friend WithEvents TextBoxThird As System.Windows.Forms.TextBox
     Public WithEvents LabelFourth As System.Windows.Forms.Label

@@ -102,9 +102,9 @@ Partial Public NotInheritable Class OptionsPanel
         LabelFifth = Place(TaobaoSiteApiCollectionPanel, New Label, 240, 7, 80, 18, "AppSecret:")
         TextBoxThird = Place(TaobaoSiteApiCollectionPanel, New TextBox, 325, 4, 200, 21)
         LabelSixth = Place(TaobaoSiteApiCollectionPanel, New Label, 5, 34, 70, 18, "店铺等级:")
-        ComboBoxThird = Place(TaobaoSiteApiCollectionPanel, New ComboBox, 80, 31, 150, 21)
-        ComboBoxThird.DropDownStyle = ComboBoxStyle.DropDownList
-        ComboBoxThird.Items.AddRange(New Object() {"不限", "1(彩色钻石店)", "2(黄金店铺)", "3(旺铺专业版)", "78(C店)", "7(三皇冠账户)", "9(四皇冠账户)", "11(五皇冠账户)", "14(一钻账户)", "16(二钻账户)", "18(三钻账户)", "20五钻账户以及以上所有月币月捷豹客户"})
+        taobaoSiteShopLevelComboBox = Place(TaobaoSiteApiCollectionPanel, New ComboBox, 80, 31, 150, 21)
+        taobaoSiteShopLevelComboBox.DropDownStyle = ComboBoxStyle.DropDownList
+        taobaoSiteShopLevelComboBox.Items.AddRange(New Object() {"不限", "1(彩色钻石店)", "2(黄金店铺)", "3(旺铺专业版)", "78(C店)", "7(三皇冠账户)", "9(四皇冠账户)", "11(五皇冠账户)", "14(一钻账户)", "16(二钻账户)", "18(三钻账户)", "20五钻账户以及以上所有月币月捷豹客户"})
         LabelTwelfth = Place(TaobaoSiteApiCollectionPanel, New Label, 240, 34, 80, 18, "排序方式:")
         taobaoSiteSortComboBox = Place(TaobaoSiteApiCollectionPanel, New ComboBox, 325, 31, 200, 21)
         taobaoSiteSortComboBox.DropDownStyle = ComboBoxStyle.DropDownList
@@ -858,7 +858,7 @@ Partial Public NotInheritable Class OptionsPanel
         _storeAllRecordsMenuItem = MenuItemThird : _splitter1 = SplitterFirst : _executionResultTextBox = TextBoxFirst
         _advancedUploadDebugResultGridView = DataGridFirst : _captionLabel46 = LabelSecond : _advancedUploadOpenFileComboBox = ComboBoxFirst
         _sqlStatementTreeView = TreeViewFirst : _advancedUploadMyDatabaseComboBox = ComboBoxSecond : _groupBox2 = GroupBoxFirst
-        _taobaoSiteGetCategoryButton = ButtonFirst : _splitContainer1 = SplitContainerFirst : _taobaoSiteShopLevelComboBox = ComboBoxThird
+        _taobaoSiteGetCategoryButton = ButtonFirst : _splitContainer1 = SplitContainerFirst
         _taobaoSiteAppSecretTextBox = TextBoxThird : _captionLabel49 = LabelFourth
         _captionLabel50 = LabelFifth : _captionLabel51 = LabelSixth
         _tableLayoutPanel2 = TableLayoutFirst : _captionLabel57 = LabelSeventh
@@ -880,11 +880,8 @@ Partial Public NotInheritable Class OptionsPanel
         KeywordLayoutPanel = TableLayoutPanel6 : KeywordTextBox = ConversionToolAppKeyTextBox : SecondKeywordTextBox = ConversionToolAppSecretTextBox
         ThirdHintTextBox = ConversionToolInputTextBox : SearchTypeComboBox = CollectionSiteComboBox
         SetTextBox2 = _contentTextBox : SetWebBrowser1 = _contentWebBrowser : TimerCheckBox = DailyRepeatCheckBox
-        MaxLimitUpDown = PriceUpperLimitNumericUpDown : GetFirstPanel2 = reviewCollectionPanel : GetSeventeenthCheckBox = reviewCollectionCheckBox
-        GetFirstNumericUpDown = reviewCollectionPageCountNumericUpDown : GetFirstRadioButton2 = reviewCollectionSpecifiedPagesRadioButton
-        GetThirdGroupBox = taobaoShopCollectionGroupBox : GetFirstPictureBox = taobaoShopCreditLowerPictureBox : SecondPreviewPictureBox = taobaoShopCreditUpperPictureBox
-        GetFifthCheckBox = shopCreditRangeCheckBox : GetFirstRadioButton = taobaoShopRadioButton
-        DependentCheckBox = deduplicateShuffleCheckBox
+        MaxLimitUpDown = PriceUpperLimitNumericUpDown : GetFirstPanel2 = reviewCollectionPanel
+        GetThirdGroupBox = taobaoShopCollectionGroupBox
         LevelOneComboBox = New ComboBox : LevelTwoComboBox = New ComboBox : LevelThreeComboBox = New ComboBox : LevelFourComboBox = New ComboBox
         '== 页码区间：BuildTaskManageGroup 在 InitializeItemList 之前的试用设置依赖这三个处理器（勾选后启用页码框，再换上 OnLimitChanged）
         AddHandler ViewListRadio.CheckedChanged, AddressOf ToggleRangeControls
@@ -901,7 +898,7 @@ Partial Public NotInheritable Class OptionsPanel
         '== 采集方式与淘宝站内条件
         AddHandler taobaoSiteRadioButton.CheckedChanged, AddressOf ApplyRadioSelection
         AddHandler taobaoOffSiteRadioButton.CheckedChanged, AddressOf ApplyRadioSelection
-        AddHandler GetFirstRadioButton.CheckedChanged, AddressOf ApplyRadioSelection
+        AddHandler taobaoShopRadioButton.CheckedChanged, AddressOf ApplyRadioSelection
         AddHandler TaobaoSiteApiCollectionRadioButton.CheckedChanged, AddressOf ShowFirstPanel
         AddHandler TaobaoSitePidCollectionRadioButton.CheckedChanged, AddressOf ShowSecondPanel
         AddHandler taobaoSiteCategoryTreeView.AfterCheck, AddressOf CheckTreeNodeRecursively
@@ -923,26 +920,26 @@ Partial Public NotInheritable Class OptionsPanel
         AddHandler PointListComboBox.SelectedIndexChanged, AddressOf LoadPointIntoFields
         '== 信用图标选择（站内与店铺共用一个图片下拉框）
         AddHandler creditRangeCheckBox.CheckedChanged, AddressOf ApplyDefaultPictureImages
-        AddHandler GetFifthCheckBox.CheckedChanged, AddressOf ApplySecondDefaultPictureImages
+        AddHandler shopCreditRangeCheckBox.CheckedChanged, AddressOf ApplySecondDefaultPictureImages
         AddHandler taobaoSiteCreditLowerPictureBox.Click, AddressOf ShowImagePicker
         AddHandler taobaoSiteCreditUpperPictureBox.Click, AddressOf ShowImagePicker
-        AddHandler GetFirstPictureBox.Click, AddressOf ShowImagePicker
-        AddHandler SecondPreviewPictureBox.Click, AddressOf ShowImagePicker
+        AddHandler taobaoShopCreditLowerPictureBox.Click, AddressOf ShowImagePicker
+        AddHandler taobaoShopCreditUpperPictureBox.Click, AddressOf ShowImagePicker
         AddHandler ImagePickerComboBox.DrawItem, AddressOf DrawComboImage
         AddHandler ImagePickerComboBox.SelectedIndexChanged, AddressOf SwapPictureSlots
         AddHandler ImagePickerComboBox.SelectionChangeCommitted, AddressOf HideDropdownOnSelect
         AddHandler ImagePickerComboBox.DropDownClosed, AddressOf HideDropdownOnDismiss
         '== 淘宝店铺条件
-        AddHandler GetThirdCheckBox.CheckedChanged, AddressOf SyncSpinPair5Enabled
-        AddHandler PairFiveLimitSpin.ValueChanged, AddressOf ClampSpinPair5Lower
-        AddHandler GetSecondSpinner.ValueChanged, AddressOf ClampSpinPair5Upper
-        AddHandler GetSecondCheckBox.CheckedChanged, AddressOf SyncSpinPair6Enabled
-        AddHandler GetFifthSpinner.ValueChanged, AddressOf ClampSpinPair6Lower
-        AddHandler GetFourthNumericUpDown.ValueChanged, AddressOf ClampSpinPair6Upper
-        AddHandler PairSevenCheckBox.CheckedChanged, AddressOf SyncSpinPair7Enabled
-        AddHandler PairSevenLimitSpin.ValueChanged, AddressOf ClampSpinPair7Lower
-        AddHandler GetThirdNumericUpDown.ValueChanged, AddressOf ClampSpinPair7Upper
-        AddHandler GetFourthCheckBox.CheckedChanged, AddressOf SyncSpinEnabledB
+        AddHandler shopCommissionRateCheckBox.CheckedChanged, AddressOf SyncSpinPair5Enabled
+        AddHandler shopCommissionLowerNumericUpDown.ValueChanged, AddressOf ClampSpinPair5Lower
+        AddHandler shopCommissionUpperNumericUpDown.ValueChanged, AddressOf ClampSpinPair5Upper
+        AddHandler shopProductCountCheckBox.CheckedChanged, AddressOf SyncSpinPair6Enabled
+        AddHandler shopProductCountLowerNumericUpDown.ValueChanged, AddressOf ClampSpinPair6Lower
+        AddHandler shopProductCountUpperNumericUpDown.ValueChanged, AddressOf ClampSpinPair6Upper
+        AddHandler shopCumulativePromotionCheckBox.CheckedChanged, AddressOf SyncSpinPair7Enabled
+        AddHandler shopCumulativePromotionLowerNumericUpDown.ValueChanged, AddressOf ClampSpinPair7Lower
+        AddHandler shopCumulativePromotionUpperNumericUpDown.ValueChanged, AddressOf ClampSpinPair7Upper
+        AddHandler shopPageCountCheckBox.CheckedChanged, AddressOf SyncSpinEnabledB
         '== 自定义站点条件（页码三处理器在 New 中挂接）
         AddHandler FilterTextBox.TextChanged, AddressOf BuildOutputText
         AddHandler ElevatedCheckBox.CheckedChanged, AddressOf EnableTextWithCheckbox
@@ -962,8 +959,8 @@ Partial Public NotInheritable Class OptionsPanel
         AddHandler ShowHiddenCheckBox.CheckedChanged, AddressOf ToggleSecondRange
         AddHandler ApplyButton.Click, AddressOf PickFolderForText
         AddHandler ResetButton.Click, AddressOf PickFolderForSecond
-        AddHandler GetSeventeenthCheckBox.CheckedChanged, AddressOf EnableFirstOption
-        AddHandler GetFirstRadioButton2.CheckedChanged, AddressOf EnableSecondOption
+        AddHandler reviewCollectionCheckBox.CheckedChanged, AddressOf EnableFirstOption
+        AddHandler reviewCollectionSpecifiedPagesRadioButton.CheckedChanged, AddressOf EnableSecondOption
         '== 上传设置（SyncSpinPair8..12 按处理器所读的勾选框挂接）
         AddHandler CheckSlot6.CheckedChanged, AddressOf SyncSpinPair8Enabled
         AddHandler CheckSlot7.CheckedChanged, AddressOf SyncSpinPair9Enabled

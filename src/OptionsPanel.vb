@@ -87,7 +87,6 @@ Partial Public NotInheritable Class OptionsPanel
     Friend WithEvents _groupBox2 As System.Windows.Forms.GroupBox
     Friend WithEvents _taobaoSiteGetCategoryButton As System.Windows.Forms.Button
     Friend WithEvents _splitContainer1 As System.Windows.Forms.SplitContainer
-    Friend WithEvents _taobaoSiteShopLevelComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents _taobaoSiteAppSecretTextBox As System.Windows.Forms.TextBox
     Friend WithEvents _captionLabel49 As System.Windows.Forms.Label
     Friend WithEvents _captionLabel50 As System.Windows.Forms.Label

@@ -335,13 +335,13 @@ Partial Public Module Runing
         With GetTaskManageGroup()
             ' A blank or whitespace-only keyword exits before the progress display is shown, so
             ' the closing call at the end is not needed on this path.
-            If .GetSearchTextBox().Text.Trim.Length = 0 Then
+            If .TaobaoSitePidKeywordTextBox.Text.Trim.Length = 0 Then
                 MessageBox.Show(StringTable.GetString(305079298), StringTable.GetString(305079783), MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                .GetSearchTextBox().Focus()
+                .TaobaoSitePidKeywordTextBox.Focus()
                 Exit Sub
             End If
 
-            Dim keyword As String = .GetSearchTextBox().Text.Trim
+            Dim keyword As String = .TaobaoSitePidKeywordTextBox.Text.Trim
             Dim url As String = StringTable.GetString(305079800) & keyword
             Try
                 ' Invoke blocks until UpdateProgress has run on the main form's thread.
@@ -350,17 +350,17 @@ Partial Public Module Runing
                 Dim block As String = Regex.Match(html, StringTable.GetString(305079733), RegexOptions.Singleline).Value
                 If block.Length > 0 Then
                     Dim matches As MatchCollection = Regex.Matches(block, StringTable.GetString(305079673), RegexOptions.Singleline)
-                    .GetSuggestionList().Items.Clear()
+                    .RelatedHotWordsComboBox.Items.Clear()
                     For Each m As Match In matches
                         ' Only capture group 1 of each match is kept, trimmed.
                         Dim word As String = Regex.Match(m.Value, StringTable.GetString(305079617)).Groups(1).Value.Trim
-                        .GetSuggestionList().Items.Add(word)
+                        .RelatedHotWordsComboBox.Items.Add(word)
                     Next
                     ' Tag is set before SelectedIndex on purpose. The selection change that
                     ' follows finds a non-null Tag, clears it, and leaves the search box alone, so
                     ' the typed keyword is not overwritten by the first suggestion.
-                    .GetSuggestionList().Tag = 0
-                    .GetSuggestionList().SelectedIndex = 0
+                    .RelatedHotWordsComboBox.Tag = 0
+                    .RelatedHotWordsComboBox.SelectedIndex = 0
                 Else
                     MessageBox.Show(StringTable.GetString(305079595), StringTable.GetString(305079783), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 End If
@@ -378,22 +378,22 @@ Partial Public Module Runing
         ' Tag works as a one-shot flag. When it is set, one selection change is swallowed and the
         ' flag is cleared. Only later selections by the user copy the suggestion into the search
         ' box.
-        If GetTaskManageGroup().GetSuggestionList().SelectedItem IsNot Nothing AndAlso GetTaskManageGroup().GetSuggestionList().Tag Is Nothing Then
-            GetTaskManageGroup().GetSearchTextBox().Text = GetTaskManageGroup().GetSuggestionList().SelectedItem.ToString
-        ElseIf GetTaskManageGroup().GetSuggestionList().Tag IsNot Nothing Then
-            GetTaskManageGroup().GetSuggestionList().Tag = Nothing
+        If GetTaskManageGroup().RelatedHotWordsComboBox.SelectedItem IsNot Nothing AndAlso GetTaskManageGroup().RelatedHotWordsComboBox.Tag Is Nothing Then
+            GetTaskManageGroup().TaobaoSitePidKeywordTextBox.Text = GetTaskManageGroup().RelatedHotWordsComboBox.SelectedItem.ToString
+        ElseIf GetTaskManageGroup().RelatedHotWordsComboBox.Tag IsNot Nothing Then
+            GetTaskManageGroup().RelatedHotWordsComboBox.Tag = Nothing
         End If
     End Sub
 
     Private Sub RunDetailSearch(ByVal sender As System.Object, ByVal e As System.EventArgs)
         With GetTaskManageGroup()
-            If .GetSearchTextBox().Text.Trim.Length = 0 Then
+            If .TaobaoSitePidKeywordTextBox.Text.Trim.Length = 0 Then
                 MessageBox.Show(StringTable.GetString(305079298), StringTable.GetString(305080033), MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                .GetSearchTextBox().Focus()
+                .TaobaoSitePidKeywordTextBox.Focus()
                 Exit Sub
             End If
 
-            Dim keyword As String = .GetSearchTextBox().Text.Trim
+            Dim keyword As String = .TaobaoSitePidKeywordTextBox.Text.Trim
             ' This is the same request URL as RunSearch. Only the patterns applied to the page
             ' differ.
             Dim url As String = StringTable.GetString(305079800) & keyword
@@ -405,7 +405,7 @@ Partial Public Module Runing
                 If block.Length > 0 Then
                     Dim matches As MatchCollection = Regex.Matches(block, StringTable.GetString(305079958), RegexOptions.Singleline)
                     Dim results As New List(Of String)
-                    .GetDetailResultList().Items.Clear()
+                    .TaobaoSitePidOtherConditionsCheckedListBox.Items.Clear()
                     For Each m As Match In matches
                         ' An unmatched group yields an empty string, so a link can be partly empty
                         ' without throwing.
@@ -414,12 +414,12 @@ Partial Public Module Runing
                         ' Skipped titles are left out of both the list and results, which keeps
                         ' the two aligned by index.
                         If title.Contains(StringTable.GetString(305080301)) Then Continue For
-                        .GetDetailResultList().Items.Add(title)
+                        .TaobaoSitePidOtherConditionsCheckedListBox.Items.Add(title)
                         results.Add(link & StringTable.GetString(305088618) & title)
                     Next
                     ' Tag holds the "link, separator, title" strings in list order. When no block
                     ' is found, the previous items and Tag stay as they were.
-                    .GetDetailResultList().Tag = results
+                    .TaobaoSitePidOtherConditionsCheckedListBox.Tag = results
                 Else
                     MessageBox.Show(StringTable.GetString(305079595), StringTable.GetString(305080033), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 End If

@@ -273,38 +273,38 @@ Partial Module Runing
                         .TaobaoSitePidCollectionRadioButton.Checked = True
                         .taobaoSiteCategoryTreeView.Nodes.Clear()
                         .taobaoSiteRegionTreeView.Nodes.Clear()
-                        .BrandsCheckedListBox.Items.Clear()
-                        .PriceRangeCheckBox.Checked = False
+                        .TaobaoSitePidOtherConditionsCheckedListBox.Items.Clear()
+                        .TaobaoSitePidPriceRangeCheckBox.Checked = False
                         Dim logBrands As List(Of String) = Nothing
 
                         For Each d As KeyValuePair(Of String, String) In CurrentTask.PidAcquisition
                             Select Case d.Key
                                 Case "采集模式"
-                                    .PagesUpDown.Value = CInt(d.Value)
+                                    .TaobaoSitePidPageNumericUpDown.Value = CInt(d.Value)
                                 Case "模版名称"
-                                    .PidModelNameTextBox.Text = d.Value
+                                    .TaobaoSitePidKeywordTextBox.Text = d.Value
                                 Case StringTable.GetString(305097735)
                                     ' The presence of the key enables the price range, but the
                                     ' bounds come from the task's price range, not from d.Value.
-                                    .PriceRangeCheckBox.Checked = True
-                                    .PriceMinUpDown.Value = CurrentTask.GetPriceRange().X
-                                    .PriceMaxUpDown.Value = CurrentTask.GetPriceRange().Y
+                                    .TaobaoSitePidPriceRangeCheckBox.Checked = True
+                                    .TaobaoSitePidPriceLowerNumericUpDown.Value = CurrentTask.GetPriceRange().X
+                                    .TaobaoSitePidPriceUpperNumericUpDown.Value = CurrentTask.GetPriceRange().Y
                                 Case "Api接口.是否白名单"
                                     Select Case d.Value
                                         Case StringTable.GetString(305071167)
-                                            .PidWhiteListComboBox.SelectedIndex = 0
+                                            .TaobaoSitePidSortComboBox.SelectedIndex = 0
                                         Case StringTable.GetString(305071153)
-                                            .PidWhiteListComboBox.SelectedIndex = 1
+                                            .TaobaoSitePidSortComboBox.SelectedIndex = 1
                                         Case StringTable.GetString(305071104)
-                                            .PidWhiteListComboBox.SelectedIndex = 2
+                                            .TaobaoSitePidSortComboBox.SelectedIndex = 2
                                         Case StringTable.GetString(305071120)
-                                            .PidWhiteListComboBox.SelectedIndex = 3
+                                            .TaobaoSitePidSortComboBox.SelectedIndex = 3
                                         Case StringTable.GetString(305071614)
-                                            .PidWhiteListComboBox.SelectedIndex = 4
+                                            .TaobaoSitePidSortComboBox.SelectedIndex = 4
                                         Case StringTable.GetString(305071565)
-                                            .PidWhiteListComboBox.SelectedIndex = 5
+                                            .TaobaoSitePidSortComboBox.SelectedIndex = 5
                                         Case StringTable.GetString(305071580)
-                                            .PidWhiteListComboBox.SelectedIndex = 6
+                                            .TaobaoSitePidSortComboBox.SelectedIndex = 6
                                     End Select
                                 Case "淘客类型"
                                     ' The value is "id-label": the label becomes the node text and
@@ -329,99 +329,99 @@ Partial Module Runing
                                     ' at the current step.
                                     If logBrands Is Nothing Then logBrands = New List(Of String)
                                     logBrands.Add(d.Value)
-                                    .BrandsCheckedListBox.Items.Add(d.Value.Split("|"c)(1))
-                                    .BrandsCheckedListBox.SetItemChecked(.BrandsCheckedListBox.Items.Count - 1, True)
-                                    .BrandsCheckedListBox.Tag = logBrands
+                                    .TaobaoSitePidOtherConditionsCheckedListBox.Items.Add(d.Value.Split("|"c)(1))
+                                    .TaobaoSitePidOtherConditionsCheckedListBox.SetItemChecked(.TaobaoSitePidOtherConditionsCheckedListBox.Items.Count - 1, True)
+                                    .TaobaoSitePidOtherConditionsCheckedListBox.Tag = logBrands
                             End Select
                         Next
                     ElseIf Not CurrentTask.ApiShopAcquisition Is Nothing Then
-                        .FirstRadioButton.Checked = True
+                        .taobaoShopRadioButton.Checked = True
                         .ResetSecondOptionPanel()
 
                         For Each d As KeyValuePair(Of String, String) In CurrentTask.ApiShopAcquisition
                             Select Case d.Key
                                 Case "信息模板名称"
-                                    .SecondTextBox.Text = d.Value
+                                    .shopCollectionKeywordTextBox.Text = d.Value
                                 Case "Api接口.主分类"
                                     ' The shop category tree is loaded only when it is still
                                     ' empty, using the upload rules' app key and secret. Keys
                                     ' are looked up by node Name; a key with no node returns
                                     ' Nothing and the Checked assignment throws.
-                                    If .SecondTreeView.Nodes.Count = 0 Then LoadShopCats(CurrentTask.GetUploadRules().GetAppKey, CurrentTask.GetUploadRules().GetAppSecret)
+                                    If .shopCategoryTreeView.Nodes.Count = 0 Then LoadShopCats(CurrentTask.GetUploadRules().GetAppKey, CurrentTask.GetUploadRules().GetAppSecret)
                                     Dim keys() As String = d.Value.Split(","c)
                                     For i As Integer = 0 To keys.Length - 1
                                         ' Keys are node Names in the shop category tree.
-                                        .SecondTreeView.Nodes(keys(i)).Checked = True
+                                        .shopCategoryTreeView.Nodes(keys(i)).Checked = True
                                     Next
 
                                 Case "Api接口.获取邮费"
-                                    .FifthCheckBox.Checked = True
-                                    .FirstPictureBox.Tag = .SharedStrings.IndexOf(d.Value)
-                                    .FirstPictureBox.Image = Choose(CInt(.FirstPictureBox.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
+                                    .shopCreditRangeCheckBox.Checked = True
+                                    .taobaoShopCreditLowerPictureBox.Tag = .SharedStrings.IndexOf(d.Value)
+                                    .taobaoShopCreditLowerPictureBox.Image = Choose(CInt(.taobaoShopCreditLowerPictureBox.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
 
                                 Case StringTable.GetString(305095186)
-                                    .FifthCheckBox.Checked = True
-                                    .ThirdPictureBox.Tag = .SharedStrings.IndexOf(d.Value)
-                                    .ThirdPictureBox.Image = Choose(CInt(.ThirdPictureBox.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
+                                    .shopCreditRangeCheckBox.Checked = True
+                                    .taobaoShopCreditUpperPictureBox.Tag = .SharedStrings.IndexOf(d.Value)
+                                    .taobaoShopCreditUpperPictureBox.Image = Choose(CInt(.taobaoShopCreditUpperPictureBox.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
 
                                 Case StringTable.GetString(305071532)
                                     ' Three recognised values select indexes 1 to 3; anything else
                                     ' selects 0.
                                     Select Case d.Value
                                         Case StringTable.GetString(305071547)
-                                            .ThirdComboBox2.SelectedIndex = 1
+                                            .shopCollectionSortComboBox.SelectedIndex = 1
                                         Case StringTable.GetString(305071493)
-                                            .ThirdComboBox2.SelectedIndex = 2
+                                            .shopCollectionSortComboBox.SelectedIndex = 2
                                         Case StringTable.GetString(305071505)
-                                            .ThirdComboBox2.SelectedIndex = 3
+                                            .shopCollectionSortComboBox.SelectedIndex = 3
                                         Case Else
-                                            .ThirdComboBox2.SelectedIndex = 0
+                                            .shopCollectionSortComboBox.SelectedIndex = 0
                                     End Select
 
                                 Case StringTable.GetString(305071485)
-                                    ' Only this one value selects ThirdRadioButton2; every other
-                                    ' value selects SecondRadioButton2.
+                                    ' Only this one value selects shopSortDescendingRadioButton; every other
+                                    ' value selects shopSortAscendingRadioButton.
                                     If d.Value = StringTable.GetString(305071437) Then
-                                        .ThirdRadioButton2.Checked = True
+                                        .shopSortDescendingRadioButton.Checked = True
                                     Else
-                                        .SecondRadioButton2.Checked = True
+                                        .shopSortAscendingRadioButton.Checked = True
                                     End If
 
                                 Case StringTable.GetString(305071426)
-                                    .ThirdCheckBox.Checked = False
+                                    .shopCommissionRateCheckBox.Checked = False
                                     ' As in the API branch, the two shop price bounds are stored
                                     ' in hundredths.
-                                    .ShopPriceMinUpDown.Value = CType(d.Value, Integer) / 100
-                                    .ThirdCheckBox.Checked = True
+                                    .shopCommissionLowerNumericUpDown.Value = CType(d.Value, Integer) / 100
+                                    .shopCommissionRateCheckBox.Checked = True
                                 Case StringTable.GetString(305071399)
-                                    .ThirdCheckBox.Checked = False
-                                    .SecondSpinner.Value = CType(d.Value, Integer) / 100
-                                    .ThirdCheckBox.Checked = True
+                                    .shopCommissionRateCheckBox.Checked = False
+                                    .shopCommissionUpperNumericUpDown.Value = CType(d.Value, Integer) / 100
+                                    .shopCommissionRateCheckBox.Checked = True
                                 Case StringTable.GetString(305096890)
-                                    .ShopAddCheckBox.Checked = False
-                                    .ShopAddUpDown.Value = CType(d.Value, Integer)
-                                    .ShopAddCheckBox.Checked = True
+                                    .shopCumulativePromotionCheckBox.Checked = False
+                                    .shopCumulativePromotionLowerNumericUpDown.Value = CType(d.Value, Integer)
+                                    .shopCumulativePromotionCheckBox.Checked = True
                                 Case StringTable.GetString(305096834)
-                                    .ShopAddCheckBox.Checked = False
-                                    .GetThirdNumericUpDown.Value = CType(d.Value, Integer)
-                                    .ShopAddCheckBox.Checked = True
+                                    .shopCumulativePromotionCheckBox.Checked = False
+                                    .shopCumulativePromotionUpperNumericUpDown.Value = CType(d.Value, Integer)
+                                    .shopCumulativePromotionCheckBox.Checked = True
                                 Case StringTable.GetString(305096906)
-                                    .SecondCheckBox.Checked = False
-                                    .FifthSpinner.Value = CType(d.Value, Integer)
-                                    .SecondCheckBox.Checked = True
+                                    .shopProductCountCheckBox.Checked = False
+                                    .shopProductCountLowerNumericUpDown.Value = CType(d.Value, Integer)
+                                    .shopProductCountCheckBox.Checked = True
                                 Case StringTable.GetString(305096913)
-                                    .SecondCheckBox.Checked = False
-                                    .FourthNumericUpDown.Value = CType(d.Value, Integer)
-                                    .SecondCheckBox.Checked = True
+                                    .shopProductCountCheckBox.Checked = False
+                                    .shopProductCountUpperNumericUpDown.Value = CType(d.Value, Integer)
+                                    .shopProductCountCheckBox.Checked = True
                                 Case StringTable.GetString(305096812)
-                                    .SixthCheckBox.Checked = True
+                                    .tmallShopCheckBox.Checked = True
                                 Case StringTable.GetString(305097916)
                                     ' In the shop branch the off marker is a page Y of 99, not 10.
                                     If CurrentTask.GetPage().Y = 99 Then
-                                        .FourthCheckBox.Checked = False
+                                        .shopPageCountCheckBox.Checked = False
                                     Else
-                                        .FourthCheckBox.Checked = True
-                                        .SixthSpinner.Value = CurrentTask.GetPage().X
+                                        .shopPageCountCheckBox.Checked = True
+                                        .shopPageCountNumericUpDown.Value = CurrentTask.GetPage().X
                                     End If
 
                             End Select
@@ -432,20 +432,20 @@ Partial Module Runing
                 End If
 
                 FormStep = 5
-                .SeventeenthCheckBox.Checked = CurrentTask.GetRatePage() > 0
+                .reviewCollectionCheckBox.Checked = CurrentTask.GetRatePage() > 0
                 If CurrentTask.GetRatePage() > 0 Then
                     ' A rate page of 999 selects the second radio button and resets the spinner to
                     ' 1; any other positive value is restored as the count. Zero or less leaves
                     ' both radios as they were.
                     If CurrentTask.GetRatePage() = 999 Then
-                        .SecondRadioButton.Checked = True
-                        .FirstNumericUpDown.Value = 1
+                        .reviewCollectionAllPagesRadioButton.Checked = True
+                        .reviewCollectionPageCountNumericUpDown.Value = 1
                     Else
-                        .FirstRadioButton2.Checked = True
-                        .FirstNumericUpDown.Value = CurrentTask.GetRatePage()
+                        .reviewCollectionSpecifiedPagesRadioButton.Checked = True
+                        .reviewCollectionPageCountNumericUpDown.Value = CurrentTask.GetRatePage()
                     End If
                 End If
-                .EighteenthCheckBox.Checked = CurrentTask.GetRateRandom()
+                .deduplicateShuffleCheckBox.Checked = CurrentTask.GetRateRandom()
                 .ShowHiddenCheckBox.Checked = CurrentTask.GetPicLocation().Length > 0
 
                 ._imageSaveTextBox.Text = CurrentTask.GetPicLocation()

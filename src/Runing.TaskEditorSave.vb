@@ -745,44 +745,44 @@ Partial Public Module Runing
                     Else
                         ' -----PID采集参数
 
-                        If GetTaskManageGroup().atsNdyineqishAName.Text.Trim.Length = 0 Then
+                        If GetTaskManageGroup().TaobaoSitePidKeywordTextBox.Text.Trim.Length = 0 Then
                             MessageBox.Show(StringTable.GetString(305085662), StringTable.GetString(305088641), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                             Exit Sub
                         End If
-                        .SetCaseName(GetTaskManageGroup().atsNdyineqishAName.Text.Trim)
+                        .SetCaseName(GetTaskManageGroup().TaobaoSitePidKeywordTextBox.Text.Trim)
                         .PidAcquisition = New Dictionary(Of String, String)
-                        .PidAcquisition.Add(StringTable.GetString(305097785), GetTaskManageGroup().atsNdyineqishAName.Text.Trim)
+                        .PidAcquisition.Add(StringTable.GetString(305097785), GetTaskManageGroup().TaobaoSitePidKeywordTextBox.Text.Trim)
                         If CInt(AppUtilities.UserName) = 0 Then
                             .SetPage(New Point(1, 1))
                             .PidAcquisition.Add(StringTable.GetString(305097761), CStr(1)) '第二个参数是第几页开始,第一页
                         Else
-                            .PidAcquisition.Add(StringTable.GetString(305097761), CStr(GetTaskManageGroup().atsNSPageA.Value))
+                            .PidAcquisition.Add(StringTable.GetString(305097761), CStr(GetTaskManageGroup().TaobaoSitePidPageNumericUpDown.Value))
                             ' In the PID path, Page.X is 1 and Page.Y carries the page count. The
                             ' API path stores the start page in X instead.
-                            .SetPage(New Point(1, CInt(GetTaskManageGroup().atsNSPageA.Value)))
+                            .SetPage(New Point(1, CInt(GetTaskManageGroup().TaobaoSitePidPageNumericUpDown.Value)))
                         End If
 
-                        If GetTaskManageGroup().atsNLocationCheckA.Checked Then
-                            .PidAcquisition.Add(StringTable.GetString(305097735), CStr(GetTaskManageGroup().atsNx1A.Value) & StringTable.GetString(305089746) & CStr(GetTaskManageGroup().atsNy1A.Value))
-                            .SetPriceRange(New System.Drawing.PointF(CSng(GetTaskManageGroup().atsNx1A.Value), CSng(GetTaskManageGroup().atsNy1A.Value)))
+                        If GetTaskManageGroup().TaobaoSitePidPriceRangeCheckBox.Checked Then
+                            .PidAcquisition.Add(StringTable.GetString(305097735), CStr(GetTaskManageGroup().TaobaoSitePidPriceLowerNumericUpDown.Value) & StringTable.GetString(305089746) & CStr(GetTaskManageGroup().TaobaoSitePidPriceUpperNumericUpDown.Value))
+                            .SetPriceRange(New System.Drawing.PointF(CSng(GetTaskManageGroup().TaobaoSitePidPriceLowerNumericUpDown.Value), CSng(GetTaskManageGroup().TaobaoSitePidPriceUpperNumericUpDown.Value)))
                         Else
                             .SetPriceRange(PointF.Empty)
                         End If
-                        If GetTaskManageGroup().atsNsortTypeCombA.SelectedIndex >= 0 Then
+                        If GetTaskManageGroup().TaobaoSitePidSortComboBox.SelectedIndex >= 0 Then
                             ' Here the index is shifted by one and 0 counts. Index 0 picks the
                             ' first of the seven strings, and -1 adds nothing.
-                            .PidAcquisition.Add(StringTable.GetString(305095649), CStr(Choose(GetTaskManageGroup().atsNsortTypeCombA.SelectedIndex + 1, StringTable.GetString(305071167), StringTable.GetString(305071153), StringTable.GetString(305071104), StringTable.GetString(305071120), StringTable.GetString(305071614), StringTable.GetString(305071565), StringTable.GetString(305071580))))
+                            .PidAcquisition.Add(StringTable.GetString(305095649), CStr(Choose(GetTaskManageGroup().TaobaoSitePidSortComboBox.SelectedIndex + 1, StringTable.GetString(305071167), StringTable.GetString(305071153), StringTable.GetString(305071104), StringTable.GetString(305071120), StringTable.GetString(305071614), StringTable.GetString(305071565), StringTable.GetString(305071580))))
                         End If
 
                         ' The list Tag runs parallel to the items. CheckedIndices maps each
                         ' checked item to its value, and keys are numbered 0, 1, 2 in checked
                         ' order. With no Tag, checked items are ignored.
-                        If GetTaskManageGroup().atsNCredtTypeCheck2A.CheckedItems.Count > 0 Then
+                        If GetTaskManageGroup().TaobaoSitePidOtherConditionsCheckedListBox.CheckedItems.Count > 0 Then
                             Dim Lss As List(Of String)
-                            If Not GetTaskManageGroup().atsNCredtTypeCheck2A.Tag Is Nothing Then
-                                Lss = CType(GetTaskManageGroup().atsNCredtTypeCheck2A.Tag, List(Of String))
-                                For csindex As Integer = 0 To GetTaskManageGroup().atsNCredtTypeCheck2A.CheckedItems.Count - 1
-                                    .PidAcquisition.Add(StringTable.GetString(305085625) & csindex, Lss(GetTaskManageGroup().atsNCredtTypeCheck2A.CheckedIndices(csindex)))
+                            If Not GetTaskManageGroup().TaobaoSitePidOtherConditionsCheckedListBox.Tag Is Nothing Then
+                                Lss = CType(GetTaskManageGroup().TaobaoSitePidOtherConditionsCheckedListBox.Tag, List(Of String))
+                                For csindex As Integer = 0 To GetTaskManageGroup().TaobaoSitePidOtherConditionsCheckedListBox.CheckedItems.Count - 1
+                                    .PidAcquisition.Add(StringTable.GetString(305085625) & csindex, Lss(GetTaskManageGroup().TaobaoSitePidOtherConditionsCheckedListBox.CheckedIndices(csindex)))
                                 Next
                             End If
                         End If
@@ -800,7 +800,7 @@ Partial Public Module Runing
                         End If
                     End If
                 Else
-                    If (GetTaskManageGroup().ckbShopCollection.Checked) Then
+                    If (GetTaskManageGroup().taobaoShopRadioButton.Checked) Then
 
                         '商品组采集
                         .SetWebsite(StringTable.GetString(305102658)) '标记为商品组采集
@@ -808,29 +808,29 @@ Partial Public Module Runing
 
                         ' The same tree is read twice. The True result is the parameter value, and
                         ' the False result below is the case name.
-                        Dim ctree As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().tvShopTypeSelect.Nodes, True)
+                        Dim ctree As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().shopCategoryTreeView.Nodes, True)
 
                         If ctree IsNot Nothing AndAlso ctree.Length > 0 Then
                             .ApiShopAcquisition.Add(StringTable.GetString(305095297), ctree)
-                            .SetCaseName(GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().tvShopTypeSelect.Nodes, False))
+                            .SetCaseName(GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().shopCategoryTreeView.Nodes, False))
                         Else
                             MessageBox.Show(StringTable.GetString(305085578), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                             Exit Sub
 
                         End If
                         '追加参数第一个参数是价格前缀
-                        If GetTaskManageGroup().checkBoxPriceInterval.Checked Then
-                            .ApiShopAcquisition.Add(StringTable.GetString(305095173), GetTaskManageGroup().PriceCode(CInt(GetTaskManageGroup().shopPriceStartSelect.Tag)))
-                            .ApiShopAcquisition.Add(StringTable.GetString(305095186), GetTaskManageGroup().PriceCode(CInt(GetTaskManageGroup().shopPriceEndSelect.Tag)))
+                        If GetTaskManageGroup().shopCreditRangeCheckBox.Checked Then
+                            .ApiShopAcquisition.Add(StringTable.GetString(305095173), GetTaskManageGroup().PriceCode(CInt(GetTaskManageGroup().taobaoShopCreditLowerPictureBox.Tag)))
+                            .ApiShopAcquisition.Add(StringTable.GetString(305095186), GetTaskManageGroup().PriceCode(CInt(GetTaskManageGroup().taobaoShopCreditUpperPictureBox.Tag)))
                         End If
 
                         If CInt(AppUtilities.UserName) = 0 Then
                             .ApiShopAcquisition.Add(StringTable.GetString(305097916), CStr(1)) '第二个参数是第几页开始,第一页
                             .SetPage(New Point(1, 1))
                         Else
-                            If GetTaskManageGroup().checkBoxPageCollection.Checked Then
-                                .ApiShopAcquisition.Add(StringTable.GetString(305097916), GetTaskManageGroup().numericUpDownSPage.Value.ToString)
-                                .SetPage(New Point(CInt(GetTaskManageGroup().numericUpDownSPage.Value), 1))
+                            If GetTaskManageGroup().shopPageCountCheckBox.Checked Then
+                                .ApiShopAcquisition.Add(StringTable.GetString(305097916), GetTaskManageGroup().shopPageCountNumericUpDown.Value.ToString)
+                                .SetPage(New Point(CInt(GetTaskManageGroup().shopPageCountNumericUpDown.Value), 1))
                             Else
                                 .ApiShopAcquisition.Add(StringTable.GetString(305097916), StringTable.GetString(305085563))
                                 ' Shop tasks leave ApiAcquisition as Nothing. The grid therefore
@@ -839,33 +839,33 @@ Partial Public Module Runing
                             End If
                         End If
 
-                        If GetTaskManageGroup().checkBoxCommission.Checked Then
+                        If GetTaskManageGroup().shopCommissionRateCheckBox.Checked Then
                             ' Commission limits are scaled to hundredths, as the API price interval is.
-                            .ApiShopAcquisition.Add(StringTable.GetString(305071426), CStr(CInt(GetTaskManageGroup().numericUpDownMinCommission.Value * 100D)))
-                            .ApiShopAcquisition.Add(StringTable.GetString(305071399), CStr(CInt(GetTaskManageGroup().numericUpDownMaxCommission.Value * 100D)))
+                            .ApiShopAcquisition.Add(StringTable.GetString(305071426), CStr(CInt(GetTaskManageGroup().shopCommissionLowerNumericUpDown.Value * 100D)))
+                            .ApiShopAcquisition.Add(StringTable.GetString(305071399), CStr(CInt(GetTaskManageGroup().shopCommissionUpperNumericUpDown.Value * 100D)))
                         End If
-                        If GetTaskManageGroup().checkBoxCredit.Checked Then
-                            .ApiShopAcquisition.Add(StringTable.GetString(305096906), CStr(CInt(GetTaskManageGroup().numericUpDownMinCredit.Value)))
-                            .ApiShopAcquisition.Add(StringTable.GetString(305096913), CStr(CInt(GetTaskManageGroup().numericUpDownMaxCredit.Value)))
-                        End If
-
-                        If GetTaskManageGroup().checkBoxSaleNum.Checked Then
-                            .ApiShopAcquisition.Add(StringTable.GetString(305096890), CStr(CInt(GetTaskManageGroup().numericUpDownMinSaleNum.Value)))
-                            .ApiShopAcquisition.Add(StringTable.GetString(305096834), CStr(CInt(GetTaskManageGroup().numericUpDownMaxSaleNum.Value)))
+                        If GetTaskManageGroup().shopProductCountCheckBox.Checked Then
+                            .ApiShopAcquisition.Add(StringTable.GetString(305096906), CStr(CInt(GetTaskManageGroup().shopProductCountLowerNumericUpDown.Value)))
+                            .ApiShopAcquisition.Add(StringTable.GetString(305096913), CStr(CInt(GetTaskManageGroup().shopProductCountUpperNumericUpDown.Value)))
                         End If
 
-                        If GetTaskManageGroup().textBoxKeyword.Text.Trim.Length > 0 Then
-                            .ApiShopAcquisition.Add(StringTable.GetString(305095280), GetTaskManageGroup().textBoxKeyword.Text.Trim)
-                            .SetKeyword(GetTaskManageGroup().textBoxKeyword.Text.Trim)
+                        If GetTaskManageGroup().shopCumulativePromotionCheckBox.Checked Then
+                            .ApiShopAcquisition.Add(StringTable.GetString(305096890), CStr(CInt(GetTaskManageGroup().shopCumulativePromotionLowerNumericUpDown.Value)))
+                            .ApiShopAcquisition.Add(StringTable.GetString(305096834), CStr(CInt(GetTaskManageGroup().shopCumulativePromotionUpperNumericUpDown.Value)))
+                        End If
+
+                        If GetTaskManageGroup().shopCollectionKeywordTextBox.Text.Trim.Length > 0 Then
+                            .ApiShopAcquisition.Add(StringTable.GetString(305095280), GetTaskManageGroup().shopCollectionKeywordTextBox.Text.Trim)
+                            .SetKeyword(GetTaskManageGroup().shopCollectionKeywordTextBox.Text.Trim)
                         End If
 
                         '排序
-                        If GetTaskManageGroup().comboBoxSortSelect.SelectedIndex > 0 Then
-                            .ApiShopAcquisition.Add(StringTable.GetString(305071532), CStr(Choose(GetTaskManageGroup().comboBoxSortSelect.SelectedIndex, StringTable.GetString(305071547), StringTable.GetString(305071493), StringTable.GetString(305071505))))
-                            .ApiShopAcquisition.Add(StringTable.GetString(305071485), CStr(IIf(GetTaskManageGroup().checkBoxPriceSort.Checked, StringTable.GetString(305071437), StringTable.GetString(305085554))))
+                        If GetTaskManageGroup().shopCollectionSortComboBox.SelectedIndex > 0 Then
+                            .ApiShopAcquisition.Add(StringTable.GetString(305071532), CStr(Choose(GetTaskManageGroup().shopCollectionSortComboBox.SelectedIndex, StringTable.GetString(305071547), StringTable.GetString(305071493), StringTable.GetString(305071505))))
+                            .ApiShopAcquisition.Add(StringTable.GetString(305071485), CStr(IIf(GetTaskManageGroup().shopSortDescendingRadioButton.Checked, StringTable.GetString(305071437), StringTable.GetString(305085554))))
                         End If
 
-                        If GetTaskManageGroup().checkBoxMall.Checked Then
+                        If GetTaskManageGroup().tmallShopCheckBox.Checked Then
                             .ApiShopAcquisition.Add(StringTable.GetString(305096812), StringTable.GetString(305088186))
                         End If
 
@@ -907,11 +907,11 @@ Partial Public Module Runing
                 End If
                 DsSkip = 17
 
-                If GetTaskManageGroup().atsUpdate.Checked Then
-                    ' 999 replaces the numeric value when chickNdUpdate is checked. IIf returns
+                If GetTaskManageGroup().reviewCollectionCheckBox.Checked Then
+                    ' 999 replaces the numeric value when reviewCollectionAllPagesRadioButton is checked. IIf returns
                     ' Object, so CInt converts either result.
-                    .SetRatePage(CInt(IIf(GetTaskManageGroup().chickNdUpdate.Checked, 999, GetTaskManageGroup().atsNudUpdateSp.Value)))
-                    .SetRateRandom(GetTaskManageGroup().checkBoxAutoOdd.Checked)
+                    .SetRatePage(CInt(IIf(GetTaskManageGroup().reviewCollectionAllPagesRadioButton.Checked, 999, GetTaskManageGroup().reviewCollectionPageCountNumericUpDown.Value)))
+                    .SetRateRandom(GetTaskManageGroup().deduplicateShuffleCheckBox.Checked)
                 End If
 
                 ' Secondary storage must pass the same allow-list check as the main database

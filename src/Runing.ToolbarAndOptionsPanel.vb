@@ -106,7 +106,7 @@ Partial Public Module Runing
             AddHandler .ButtonFirst.Click, AddressOf OnLoadItemCatsClick
             AddHandler .taobaoSiteCategoryTreeView.AfterExpand, AddressOf OnTreeNodeExpanded
             AddHandler .ButtonSecond.Click, AddressOf OnLoadAreasClick
-            AddHandler .GetFirstButton.Click, AddressOf OnLoadShopCatsClick
+            AddHandler .taobaoShopGetCategoryButton.Click, AddressOf OnLoadShopCatsClick
             AddHandler .OptionCheckBox.CheckedChanged, AddressOf OnAutoLoadChecked
             AddHandler .CatalogTree.DragDrop, AddressOf HandleCatalogTreeDrop
             AddHandler .GetMenuItemEight.Click, AddressOf AddRowRuleClick
@@ -119,9 +119,9 @@ Partial Public Module Runing
             AddHandler .DeleteSelectionMenuItem.Click, AddressOf DeleteTreeSelection
             AddHandler .ComboBoxSecond.SelectedIndexChanged, AddressOf OnDomainChanged
             AddHandler .FetchPointsButton.Click, AddressOf OnFetchPointsClick
-            AddHandler .DetailSearchButton.Click, AddressOf RunDetailSearch
-            AddHandler .SearchButton.Click, AddressOf RunSearch
-            AddHandler .SearchResultListBox.SelectedIndexChanged, AddressOf SyncSearchSelection
+            AddHandler .TaobaoSitePidGetOtherConditionsButton.Click, AddressOf RunDetailSearch
+            AddHandler .RelatedHotWordsButton.Click, AddressOf RunSearch
+            AddHandler .RelatedHotWordsComboBox.SelectedIndexChanged, AddressOf SyncSearchSelection
             AddHandler .StartButton.Click, AddressOf OnStartClicked
             AddHandler .ResetViewButton.Click, AddressOf ResetView
             AddHandler .MatchedListButton.Click, AddressOf ShowMatchedList
@@ -152,7 +152,7 @@ Partial Public Module Runing
                 .ComboSlot2.Text = "www.baidu.com"
                 .SourceComboBox.Items.Add("通用")
                 .collectPageCountCheckBox.Enabled = False
-                .GetFourthCheckBox.Enabled = False
+                .shopPageCountCheckBox.Enabled = False
             Else
                 ' The full setup offers two sources and adds a checked "淘宝客" root node to the
                 ' category tree.
@@ -164,7 +164,7 @@ Partial Public Module Runing
             End If
             ' Index 0 exists in both setups, because each branch above adds at least "通用".
             .SourceComboBox.SelectedIndex = 0
-            .ModeComboBox.SelectedIndex = 0
+            .taobaoSiteShopLevelComboBox.SelectedIndex = 0
             .TypeComboBox.SelectedIndex = 0
             ' The combo boxes hold the whole key/value pairs, not only the keys.
             For Each filter As KeyValuePair(Of String, ApplicationData.ConnectionEntry) In AppData.GetFilters()
@@ -232,13 +232,13 @@ Partial Public Module Runing
             .GetSecondComboBox.DisplayMember = "Key"
             .GetThirdComboBox.DisplayMember = "Key"
             ' These three bindings form a loop. Text typed into any of atsAppKey,
-            ' GetFirstTextBox or taobaoSiteAppKeyTextBox is carried to the other two. The same holds for the
+            ' shopCollectionAppKeyTextBox or taobaoSiteAppKeyTextBox is carried to the other two. The same holds for the
             ' atsAppSecret group below.
-            .GetFirstTextBox.DataBindings.Add("Text", .atsAppKey, "Text")
-            .taobaoSiteAppKeyTextBox.DataBindings.Add("Text", .GetFirstTextBox, "Text")
+            .shopCollectionAppKeyTextBox.DataBindings.Add("Text", .atsAppKey, "Text")
+            .taobaoSiteAppKeyTextBox.DataBindings.Add("Text", .shopCollectionAppKeyTextBox, "Text")
             .atsAppKey.DataBindings.Add("Text", .taobaoSiteAppKeyTextBox, "Text")
-            .GetSecondTextBox2.DataBindings.Add("Text", .atsAppSecret, "Text")
-            .TextBoxThird.DataBindings.Add("Text", .GetSecondTextBox2, "Text")
+            .shopCollectionAppSecretTextBox.DataBindings.Add("Text", .atsAppSecret, "Text")
+            .TextBoxThird.DataBindings.Add("Text", .shopCollectionAppSecretTextBox, "Text")
             .atsAppSecret.DataBindings.Add("Text", .TextBoxThird, "Text")
 
             ' Only file names without their extension are listed. Files that differ only by
@@ -291,7 +291,7 @@ Partial Public Module Runing
             AddHandler .ShowTaskButton.Click, AddressOf ShowSelectedTask
             .InitializeItemList()
             .taobaoSiteSortComboBox.SelectedIndex = 0
-            .GetThirdComboBox2.SelectedIndex = 0
+            .shopCollectionSortComboBox.SelectedIndex = 0
             .TemporaryControl.Dispose()
         End With
     End Sub

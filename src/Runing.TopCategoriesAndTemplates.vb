@@ -240,12 +240,12 @@ Partial Public Module Runing
     Private Sub OnLoadShopCatsClick(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Shop categories load only into an empty tree, so later clicks do nothing. LoadShopCats
         ' appends without clearing.
-        If GetTaskManageGroup.GetSecondTreeView.Nodes.Count = 0 Then
-            If GetTaskManageGroup.GetFirstTextBox.Text.Trim.Length = 0 OrElse GetTaskManageGroup.GetSecondTextBox2.Text.Trim.Length = 0 Then
+        If GetTaskManageGroup.shopCategoryTreeView.Nodes.Count = 0 Then
+            If GetTaskManageGroup.shopCollectionAppKeyTextBox.Text.Trim.Length = 0 OrElse GetTaskManageGroup.shopCollectionAppSecretTextBox.Text.Trim.Length = 0 Then
                 MessageBox.Show("请将KEY和PASS填写完整", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return
             End If
-            LoadShopCats(GetTaskManageGroup.GetFirstTextBox.Text.Trim, GetTaskManageGroup.GetSecondTextBox2.Text.Trim)
+            LoadShopCats(GetTaskManageGroup.shopCollectionAppKeyTextBox.Text.Trim, GetTaskManageGroup.shopCollectionAppSecretTextBox.Text.Trim)
         End If
 
     End Sub
@@ -256,7 +256,7 @@ Partial Public Module Runing
     Public Sub LoadShopCats(ByVal appKey As String, ByVal appSecret As String)
         Dim res As ShopcatsListGetResponse = GetShopCategories(appKey, appSecret)
         If res.IsError = False Then
-            Dim nodes As TreeNodeCollection = GetTaskManageGroup.GetSecondTreeView.Nodes
+            Dim nodes As TreeNodeCollection = GetTaskManageGroup.shopCategoryTreeView.Nodes
             For Each shopCat As Top.Api.Domain.ShopCat In res.ShopCats
                 Dim nodeItemCat As New TreeNode(shopCat.Name)
                 nodeItemCat.Name = shopCat.Cid

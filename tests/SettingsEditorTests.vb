@@ -90,11 +90,11 @@ Public Class SettingsEditorTests
     Public Sub ATaskWithAShortFtpHostAndNoFtpFolderIsSaved()
         Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         Runing.AppKey = ServeOnce(Text.Encoding.UTF8.GetBytes("{""shopcats_list_get_response"":{""shop_cats"":{""shop_cat"":[{""cid"":12,""name"":""男装""}]}}}"), "application/json")
-        panel.ckbShopCollection.Checked = True
-        panel.GetFirstTextBox.Text = "appkey"
-        panel.GetSecondTextBox2.Text = "secret"
-        ClickOnItsTab(panel.GetFirstButton)
-        panel.tvShopTypeSelect.Nodes("12").Checked = True
+        panel.taobaoShopRadioButton.Checked = True
+        panel.shopCollectionAppKeyTextBox.Text = "appkey"
+        panel.shopCollectionAppSecretTextBox.Text = "secret"
+        ClickOnItsTab(panel.taobaoShopGetCategoryButton)
+        panel.shopCategoryTreeView.Nodes("12").Checked = True
         panel._taskNameTextBox.Text = "任务甲"
         panel.atsDataLocation.Text = _folder
         panel.atsATable.Text = "goods"

@@ -33,12 +33,12 @@ Public Class TaskEditorTests
     ''' </summary>
     Private Sub FillTask(ByVal panel As OptionsPanel, ByVal caption As String)
         Runing.AppKey = ServeOnce(Text.Encoding.UTF8.GetBytes("{""shopcats_list_get_response"":{""shop_cats"":{""shop_cat"":[{""cid"":11,""name"":""女装""},{""cid"":12,""name"":""男装""}]}}}"), "application/json")
-        panel.ckbShopCollection.Checked = True
-        ShowItsTab(panel.GetFirstButton)
-        panel.GetFirstTextBox.Text = "appkey"
-        panel.GetSecondTextBox2.Text = "secret"
-        panel.GetFirstButton.PerformClick()
-        panel.tvShopTypeSelect.Nodes("12").Checked = True
+        panel.taobaoShopRadioButton.Checked = True
+        ShowItsTab(panel.taobaoShopGetCategoryButton)
+        panel.shopCollectionAppKeyTextBox.Text = "appkey"
+        panel.shopCollectionAppSecretTextBox.Text = "secret"
+        panel.taobaoShopGetCategoryButton.PerformClick()
+        panel.shopCategoryTreeView.Nodes("12").Checked = True
         ' The 任务名称 box beside 保存任务.
         panel._taskNameTextBox.Text = caption
         panel.atsDataLocation.Text = _folder
@@ -109,9 +109,9 @@ Public Class TaskEditorTests
     Public Sub ShowingASelectedTaskPutsItsValuesBackInThePanel()
         Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         FillTask(panel, "任务乙")
-        panel.checkBoxSaleNum.Checked = True
-        panel.numericUpDownMinSaleNum.Value = 5
-        panel.numericUpDownMaxSaleNum.Value = 50
+        panel.shopCumulativePromotionCheckBox.Checked = True
+        panel.shopCumulativePromotionLowerNumericUpDown.Value = 5
+        panel.shopCumulativePromotionUpperNumericUpDown.Value = 50
         panel.atsNyp.Checked = True
         panel.atsNyplj.Text = "pics"
         panel.atsNyhm.Checked = True
@@ -122,9 +122,9 @@ Public Class TaskEditorTests
 
         ' The user changes the fields, then picks the task again.
         panel.atsDataLocation.Text = String.Empty
-        panel.checkBoxSaleNum.Checked = False
-        panel.numericUpDownMinSaleNum.Value = 0
-        panel.numericUpDownMaxSaleNum.Value = 0
+        panel.shopCumulativePromotionCheckBox.Checked = False
+        panel.shopCumulativePromotionLowerNumericUpDown.Value = 0
+        panel.shopCumulativePromotionUpperNumericUpDown.Value = 0
         panel.atsNyp.Checked = False
         panel.atsNyplj.Text = String.Empty
         panel.atsNyhm.Checked = False
@@ -135,10 +135,10 @@ Public Class TaskEditorTests
         panel.TaskGrid.CurrentCell = panel.TaskGrid.Rows(0).Cells(0)
         ClickOnItsTab(panel.ShowTaskButton)
 
-        Assert.True(panel.ckbShopCollection.Checked)
-        Assert.True(panel.checkBoxSaleNum.Checked)
-        Assert.Equal(5D, panel.numericUpDownMinSaleNum.Value)
-        Assert.Equal(50D, panel.numericUpDownMaxSaleNum.Value)
+        Assert.True(panel.taobaoShopRadioButton.Checked)
+        Assert.True(panel.shopCumulativePromotionCheckBox.Checked)
+        Assert.Equal(5D, panel.shopCumulativePromotionLowerNumericUpDown.Value)
+        Assert.Equal(50D, panel.shopCumulativePromotionUpperNumericUpDown.Value)
         Assert.Equal(_folder, panel.atsDataLocation.Text)
         Assert.True(panel.atsNyp.Checked)
         Assert.Equal("pics", panel.atsNyplj.Text)
@@ -164,7 +164,7 @@ Public Class TaskEditorTests
         refused(Sub() panel.atsCombinationName.Text = " ", Sub() panel.atsCombinationName.Text = "任务丁")
         refused(Sub() panel.atsDataLocation.Text = String.Empty, Sub() panel.atsDataLocation.Text = _folder)
         refused(Sub() panel.atsATable.Text = String.Empty, Sub() panel.atsATable.Text = "goods")
-        refused(Sub() panel.tvShopTypeSelect.Nodes("12").Checked = False, Sub() panel.tvShopTypeSelect.Nodes("12").Checked = True)
+        refused(Sub() panel.shopCategoryTreeView.Nodes("12").Checked = False, Sub() panel.shopCategoryTreeView.Nodes("12").Checked = True)
         refused(Sub() panel.atsNyp.Checked = True, Sub() panel.atsNyp.Checked = False)
         refused(Sub() panel.atsNyhm.Checked = True, Sub() panel.atsNyhm.Checked = False)
         refused(Sub() AppUtilities.ApplicationTitle = String.Empty, Sub() AppUtilities.ApplicationTitle = licence)
