@@ -3,210 +3,207 @@ Imports System.IO
 Partial Module Runing
 
     '向数据库中提交分析结果数据
-    Public Sub UploadShopRecords(ByVal e As AcquisitionResult)
-        Dim cbse As Integer = 0
+    Public Sub UploadShopRecords(ByVal result As AcquisitionResult)
+        Dim stage As Integer = 0
 
         Try
-            Dim mbsb As String = String.Empty
-            Dim kds As DataTable
-            Dim sqlstr As String
+            Dim errMsg As String = String.Empty
+            Dim dtb As DataTable
+            Dim sql As String
             Dim dbInfo As ApplicationData.DataBaseInfo
-            Dim rulePrefix As String
+            Dim addonTable As String
             Dim tablePrefix As String
 
-            If e.Task.DemoDtb IsNot Nothing Then
-                dbInfo = e.Task.DemoDtb
+            If result.Task.DemoDtb IsNot Nothing Then
+                dbInfo = result.Task.DemoDtb
             Else
-                dbInfo = AppData.GetDataBaseInfos()(e.UploadRule.GetDatabase())
+                dbInfo = AppData.GetDataBaseInfos()(result.UploadRule.GetDatabase())
             End If
 
-            sqlstr = String.Concat(StringTable.GetString(305075982), dbInfo.TablePrefix, StringTable.GetString(305074413))
-            kds = AppUtilities.QueryTable(dbInfo.ConnStr, sqlstr, mbsb)
+            sql = String.Concat(StringTable.GetString(305075982), dbInfo.TablePrefix, StringTable.GetString(305074413))
+            dtb = AppUtilities.QueryTable(dbInfo.ConnStr, sql, errMsg)
 
-            If kds Is Nothing OrElse kds.Rows.Count = 0 Then
+            If dtb Is Nothing OrElse dtb.Rows.Count = 0 Then
                 MessageBox.Show(StringTable.GetString(305074430), StringTable.GetString(305074391), MessageBoxButtons.OK, MessageBoxIcon.Hand)
                 Return
             End If
 
-            Dim index As Integer
+            Dim recordId As Integer
 
-            If IsDBNull(kds.Rows(0)(StringTable.GetString(305074348))) Then
-                index = 0
+            If IsDBNull(dtb.Rows(0)(StringTable.GetString(305074348))) Then
+                recordId = 0
             Else
-                index = CInt(kds.Rows(0)(StringTable.GetString(305074348)))
+                recordId = CInt(dtb.Rows(0)(StringTable.GetString(305074348)))
             End If
 
-            kds.Dispose()
+            dtb.Dispose()
 
             tablePrefix = dbInfo.TablePrefix
-            rulePrefix = e.UploadRule.axu()
+            addonTable = result.UploadRule.axu()
 
-            cbse = 1
+            stage = 1
 
-            Dim kz, rkz, zrkz, z As String
-            rkz = CStr(0)
-            zrkz = CStr(0)
-            kz = CStr(0)
-            z = CStr(0)
+            Dim publishDate, sendDate, hasImage As String
+            sendDate = CStr(0)
+            publishDate = CStr(0)
+            hasImage = CStr(0)
 
-            Dim zr As String = String.Empty
-            Dim dni%
+            Dim nextTagId%
 
-            Dim hn As Boolean = e.UploadRule.axf().Length > 0
+            Dim hasTags As Boolean = result.UploadRule.axf().Length > 0
 
-            cbse = 2
+            stage = 2
 
             Randomize()
-            Dim rd As New Random()
 
-            Dim xs As Boolean
+            Dim saved As Boolean
 
-            Dim kvz As New List(Of TextPair)
-            Dim kvzRecords As New List(Of AcquisitionResult.Record)
-            Dim kvzValues As New List(Of List(Of String))
+            Dim batches As New List(Of TextPair)
+            Dim batchRecords As New List(Of AcquisitionResult.Record)
+            Dim batchValues As New List(Of List(Of String))
 
-            Dim ResultRecord As AcquisitionResult.Record
+            Dim record As AcquisitionResult.Record
 
-            Dim photo As Bitmap
+            Dim picture As Bitmap
 
             '向数据库中添加数据
-            For Each ResultRecord In e.Records
+            For Each record In result.Records
 
-                If e.ErrRecords.Contains(ResultRecord) Then '如果本次采集已经出现错误，则新的记录不再登记
+                If result.ErrRecords.Contains(record) Then '如果本次采集已经出现错误，则新的记录不再登记
                     Continue For
                 End If
 
                 '获得下一个ID
-                index = index + 1
+                recordId = recordId + 1
 
-                cbse = 3
+                stage = 3
 
-                Dim ciarr As New List(Of String)
-                Dim liarr As New List(Of String)
-                Dim pv As New List(Of String)
-                cbse = 4
-                ciarr.Add(StringTable.GetString(305074339) & dbInfo.TablePrefix & StringTable.GetString(305074413) & StringTable.GetString(305074352) & index & StringTable.GetString(305074649) & e.UploadRule.axp() & StringTable.GetString(305074649) & kz & StringTable.GetString(305074649) & StringTable.GetString(305074607) & z & StringTable.GetString(305074649) & e.UploadRule.axt() & StringTable.GetString(305074649) & e.UploadRule.axm() & StringTable.GetString(305074649) & StringTable.GetString(305077669) & SqlValue(pv, ResultRecord.GetShopTitle()) & StringTable.GetString(305074649) & StringTable.GetString(305074649) & IIf(e.UploadRule.axl().Trim().Length = 0, StringTable.GetString(305074614), e.UploadRule.axl().Trim()) & StringTable.GetString(305074649) & SqlValue(pv, IIf(e.UploadRule.axd().Length > 0, ResultRecord.GetPicFtpUrl().Substring(0, ResultRecord.GetPicFtpUrl().LastIndexOf(StringTable.GetString(305088049)) + 1) & IO.Path.GetFileName(ResultRecord.GetLitPicAddress()), IIf(ResultRecord.GetPicAddress().Length > 0, ResultRecord.GetPicFtpUrl(), ResultRecord.GetPicUrl()))) & StringTable.GetString(305074649) & rkz & StringTable.GetString(305074649) & zrkz & StringTable.GetString(305074571) & StringTable.GetString(305074649) & SqlValue(pv, ResultRecord.GetTag()) & StringTable.GetString(305077686))
-                cbse = 5
-                liarr.Add(StringTable.GetString(305074551) & dbInfo.TablePrefix & StringTable.GetString(305074500) & index & StringTable.GetString(305089244))
-                ciarr.Add(StringTable.GetString(305074339) & rulePrefix & StringTable.GetString(305077654) & index & StringTable.GetString(305074649) & e.UploadRule.axp() & StringTable.GetString(305074649) & SqlValue(pv, ResultRecord.GetShopLink()) & StringTable.GetString(305074649) & SqlValue(pv, ResultRecord.GetShopDesc()) & StringTable.GetString(305074528))
-                liarr.Add(StringTable.GetString(305074551) & rulePrefix & StringTable.GetString(305074895) & index & StringTable.GetString(305089244))
+                Dim sqls As New List(Of String)
+                Dim undoSqls As New List(Of String)
+                Dim paramValues As New List(Of String)
+                stage = 4
+                sqls.Add(StringTable.GetString(305074339) & dbInfo.TablePrefix & StringTable.GetString(305074413) & StringTable.GetString(305074352) & recordId & StringTable.GetString(305074649) & result.UploadRule.axp() & StringTable.GetString(305074649) & publishDate & StringTable.GetString(305074649) & StringTable.GetString(305074607) & hasImage & StringTable.GetString(305074649) & result.UploadRule.axt() & StringTable.GetString(305074649) & result.UploadRule.axm() & StringTable.GetString(305074649) & StringTable.GetString(305077669) & SqlValue(paramValues, record.GetShopTitle()) & StringTable.GetString(305074649) & StringTable.GetString(305074649) & IIf(result.UploadRule.axl().Trim().Length = 0, StringTable.GetString(305074614), result.UploadRule.axl().Trim()) & StringTable.GetString(305074649) & SqlValue(paramValues, IIf(result.UploadRule.axd().Length > 0, record.GetPicFtpUrl().Substring(0, record.GetPicFtpUrl().LastIndexOf(StringTable.GetString(305088049)) + 1) & IO.Path.GetFileName(record.GetLitPicAddress()), IIf(record.GetPicAddress().Length > 0, record.GetPicFtpUrl(), record.GetPicUrl()))) & StringTable.GetString(305074649) & sendDate & StringTable.GetString(305074649) & sendDate & StringTable.GetString(305074571) & StringTable.GetString(305074649) & SqlValue(paramValues, record.GetTag()) & StringTable.GetString(305077686))
+                stage = 5
+                undoSqls.Add(StringTable.GetString(305074551) & dbInfo.TablePrefix & StringTable.GetString(305074500) & recordId & StringTable.GetString(305089244))
+                sqls.Add(StringTable.GetString(305074339) & addonTable & StringTable.GetString(305077654) & recordId & StringTable.GetString(305074649) & result.UploadRule.axp() & StringTable.GetString(305074649) & SqlValue(paramValues, record.GetShopLink()) & StringTable.GetString(305074649) & SqlValue(paramValues, record.GetShopDesc()) & StringTable.GetString(305074528))
+                undoSqls.Add(StringTable.GetString(305074551) & addonTable & StringTable.GetString(305074895) & recordId & StringTable.GetString(305089244))
 
-                cbse = 6
+                stage = 6
 
-                If ResultRecord.GetPicAddress().Length > 0 Then '如果有图片信息
+                If record.GetPicAddress().Length > 0 Then '如果有图片信息
 
-                    Using picStream As New FileStream(ResultRecord.GetPicAddress(), FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
-                        photo = Image.FromStream(picStream, False, False)
+                    Using picStream As New FileStream(record.GetPicAddress(), FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+                        picture = Image.FromStream(picStream, False, False)
                     End Using
 
-                    ciarr.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305074908) & index & StringTable.GetString(305074649) & ResultRecord.GetTitle().Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129)) & StringTable.GetString(305074649) & SqlValue(pv, IIf(e.Task.GetPicLocation().Length > 0, ResultRecord.GetPicFtpUrl(), ResultRecord.GetPicUrl())) & StringTable.GetString(305074784) & photo.Width & StringTable.GetString(305074649) & photo.Height & StringTable.GetString(305074596) & (New FileInfo(ResultRecord.GetPicAddress())).Length & StringTable.GetString(305074649) & rkz & StringTable.GetString(305074802))
-                    liarr.Add(StringTable.GetString(305074551) & tablePrefix & StringTable.GetString(305074757) & index & StringTable.GetString(305089244))
-                    photo.Dispose()
+                    sqls.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305074908) & recordId & StringTable.GetString(305074649) & record.GetTitle().Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129)) & StringTable.GetString(305074649) & SqlValue(paramValues, IIf(result.Task.GetPicLocation().Length > 0, record.GetPicFtpUrl(), record.GetPicUrl())) & StringTable.GetString(305074784) & picture.Width & StringTable.GetString(305074649) & picture.Height & StringTable.GetString(305074596) & (New FileInfo(record.GetPicAddress())).Length & StringTable.GetString(305074649) & sendDate & StringTable.GetString(305074802))
+                    undoSqls.Add(StringTable.GetString(305074551) & tablePrefix & StringTable.GetString(305074757) & recordId & StringTable.GetString(305089244))
+                    picture.Dispose()
 
                 End If
 
-                cbse = 7
-                ciarr.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305074729) & index & StringTable.GetString(305074649) & e.UploadRule.axp() & StringTable.GetString(305074649) & e.UploadRule.axm() & StringTable.GetString(305074649) & e.UploadRule.axt() & StringTable.GetString(305074649) & rkz & StringTable.GetString(305074649) & kz & StringTable.GetString(305074802))
-                liarr.Add(StringTable.GetString(305074551) & tablePrefix & StringTable.GetString(305075168) & index & StringTable.GetString(305089244))
+                stage = 7
+                sqls.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305074729) & recordId & StringTable.GetString(305074649) & result.UploadRule.axp() & StringTable.GetString(305074649) & result.UploadRule.axm() & StringTable.GetString(305074649) & result.UploadRule.axt() & StringTable.GetString(305074649) & sendDate & StringTable.GetString(305074649) & publishDate & StringTable.GetString(305074802))
+                undoSqls.Add(StringTable.GetString(305074551) & tablePrefix & StringTable.GetString(305075168) & recordId & StringTable.GetString(305089244))
 
-                cbse = 8
-                kvz.Add(New TextPair(Join(ciarr.ToArray(), StringTable.GetString(305089400)), Join(liarr.ToArray(), StringTable.GetString(305089400))))
-                kvzRecords.Add(ResultRecord)
-                kvzValues.Add(pv)
+                stage = 8
+                batches.Add(New TextPair(Join(sqls.ToArray(), StringTable.GetString(305089400)), Join(undoSqls.ToArray(), StringTable.GetString(305089400))))
+                batchRecords.Add(record)
+                batchValues.Add(paramValues)
 
-                ResultRecord.SetTotalId(index)
+                record.SetTotalId(recordId)
 
-                If hn Then
+                If hasTags Then
 
-                    e.Tags.aua(ResultRecord.GetTag(), index)
+                    result.Tags.aua(record.GetTag(), recordId)
 
                 End If
 
             Next
 
-            xs = ExecuteSqlBatch(dbInfo.ConnStr, kvz, kvzRecords, mbsb, kvzValues)
+            saved = ExecuteSqlBatch(dbInfo.ConnStr, batches, batchRecords, errMsg, batchValues)
 
-            If xs Then
+            If saved Then
 
-                If hn Then
+                If hasTags Then
 
-                    sqlstr = String.Concat(StringTable.GetString(305074982), tablePrefix, StringTable.GetString(305074950))
-                    kds = AppUtilities.QueryTable(dbInfo.ConnStr, sqlstr, mbsb)
-                    If mbsb.Length = 0 Then
+                    sql = String.Concat(StringTable.GetString(305074982), tablePrefix, StringTable.GetString(305074950))
+                    dtb = AppUtilities.QueryTable(dbInfo.ConnStr, sql, errMsg)
+                    If errMsg.Length = 0 Then
 
-                        If IsDBNull(kds.Rows(0)(StringTable.GetString(305076178))) Then
+                        If IsDBNull(dtb.Rows(0)(StringTable.GetString(305076178))) Then
 
-                            dni = 0
+                            nextTagId = 0
                         Else
 
-                            dni = CInt(kds.Rows(0)(StringTable.GetString(305076178)))
+                            nextTagId = CInt(dtb.Rows(0)(StringTable.GetString(305076178)))
                         End If
 
-                        kds.Dispose()
+                        dtb.Dispose()
 
-                        cbse = 9
+                        stage = 9
                         Dim tagValues As New List(Of String)
-                        sqlstr = String.Concat(StringTable.GetString(305074967), tablePrefix, StringTable.GetString(305077501), SqlValue(tagValues, e.Tags.TagText), StringTable.GetString(305089244))
-                        kds = AppUtilities.QueryTable(dbInfo.ConnStr, sqlstr, mbsb, tagValues)
+                        sql = String.Concat(StringTable.GetString(305074967), tablePrefix, StringTable.GetString(305077501), SqlValue(tagValues, result.Tags.TagText), StringTable.GetString(305089244))
+                        dtb = AppUtilities.QueryTable(dbInfo.ConnStr, sql, errMsg, tagValues)
 
-                        If mbsb.Length = 0 Then
-                            Dim dmlarr As New List(Of String)
-                            Dim tousername As String = e.Tags.TagText
+                        If errMsg.Length = 0 Then
+                            Dim tagSqls As New List(Of String)
+                            Dim tagText As String = result.Tags.TagText
                             '遍歷所有的標籤名稱
-                            For Each Tag As KeyValuePair(Of String, AcquisitionResult.AcquisitionTag) In e.Tags.TagMap
+                            For Each tagPair As KeyValuePair(Of String, AcquisitionResult.AcquisitionTag) In result.Tags.TagMap
 
-                                Dim res() As DataRow = kds.Select(String.Concat(StringTable.GetString(305077471), Tag.Value.Label.Replace(StringTable.GetString(305089244), StringTable.GetString(305089244) & StringTable.GetString(305089244)), StringTable.GetString(305089244)))
+                                Dim rows() As DataRow = dtb.Select(String.Concat(StringTable.GetString(305077471), tagPair.Value.Label.Replace(StringTable.GetString(305089244), StringTable.GetString(305089244) & StringTable.GetString(305089244)), StringTable.GetString(305089244)))
 
-                                cbse = 10
-                                If res.Length > 0 Then
+                                stage = 10
+                                If rows.Length > 0 Then
 
-                                    dmlarr.Add(StringTable.GetString(305077459) & tablePrefix & StringTable.GetString(305077413) & Tag.Value.Count & StringTable.GetString(305077381) & SqlValue(tagValues, Tag.Value.Label) & StringTable.GetString(305089244))
+                                    tagSqls.Add(StringTable.GetString(305077459) & tablePrefix & StringTable.GetString(305077413) & tagPair.Value.Count & StringTable.GetString(305077381) & SqlValue(tagValues, tagPair.Value.Label) & StringTable.GetString(305089244))
 
-                                    Tag.Value.Total = CInt(res(0)(StringTable.GetString(305077394)))
+                                    tagPair.Value.Total = CInt(rows(0)(StringTable.GetString(305077394)))
 
                                 Else
 
-                                    Dim today As String = ToUnixTime(Now)
-                                    cbse = 11
-                                    dmlarr.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305077353) & dni & StringTable.GetString(305074649) & SqlValue(tagValues, Tag.Value.Label) & StringTable.GetString(305074649) & SqlValue(tagValues, tousername) & StringTable.GetString(305074649) & Tag.Value.Count & StringTable.GetString(305074649) & today & StringTable.GetString(305074649) & today & StringTable.GetString(305074649) & today & StringTable.GetString(305074528))
+                                    Dim nowStamp As String = ToUnixTime(Now)
+                                    stage = 11
+                                    tagSqls.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305077353) & nextTagId & StringTable.GetString(305074649) & SqlValue(tagValues, tagPair.Value.Label) & StringTable.GetString(305074649) & SqlValue(tagValues, tagText) & StringTable.GetString(305074649) & tagPair.Value.Count & StringTable.GetString(305074649) & nowStamp & StringTable.GetString(305074649) & nowStamp & StringTable.GetString(305074649) & nowStamp & StringTable.GetString(305074528))
 
-                                    Tag.Value.Total = dni
+                                    tagPair.Value.Total = nextTagId
 
-                                    dni += 1
+                                    nextTagId += 1
 
                                 End If
 
-                                cbse = 12
-                                For i As Integer = 0 To Tag.Value.aug().Count - 1
+                                stage = 12
+                                For i As Integer = 0 To tagPair.Value.aug().Count - 1
 
-                                    dmlarr.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305077284) & Tag.Value.Total & StringTable.GetString(305074649) & SqlValue(tagValues, Tag.Value.aug()(i)) & StringTable.GetString(305074649) & SqlValue(tagValues, tousername) & StringTable.GetString(305074649) & SqlValue(tagValues, Tag.Value.Label) & StringTable.GetString(305074528))
+                                    tagSqls.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305077284) & tagPair.Value.Total & StringTable.GetString(305074649) & SqlValue(tagValues, tagPair.Value.aug()(i)) & StringTable.GetString(305074649) & SqlValue(tagValues, tagText) & StringTable.GetString(305074649) & SqlValue(tagValues, tagPair.Value.Label) & StringTable.GetString(305074528))
 
                                 Next
 
                             Next
 
-                            kds.Dispose()
+                            dtb.Dispose()
 
-                            AppUtilities.ExecuteScript(dbInfo.ConnStr, Join(dmlarr.ToArray(), StringTable.GetString(305089400)), mbsb, tagValues)
+                            AppUtilities.ExecuteScript(dbInfo.ConnStr, Join(tagSqls.ToArray(), StringTable.GetString(305089400)), errMsg, tagValues)
 
                         Else
-                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & StringTable.GetString(305089584) & e.Task.Line & StringTable.GetString(305077272))
+                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305077272))
 
                         End If
                     Else
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & StringTable.GetString(305089584) & e.Task.Line & StringTable.GetString(305077272))
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305077272))
                     End If
 
                 End If
 
-                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & StringTable.GetString(305089584) & e.Task.Line & StringTable.GetString(305077753) & e.ErrRecords.Count & StringTable.GetString(305075649))
+                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305077753) & result.ErrRecords.Count & StringTable.GetString(305075649))
             Else
-                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & StringTable.GetString(305089584) & e.Task.Line & StringTable.GetString(305077726))
+                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305077726))
             End If
 
         Catch ex As Exception
 
-            SendToForm(StringTable.GetString(305101337) & ex.Message & StringTable.GetString(305077617) & cbse)
+            SendToForm(StringTable.GetString(305101337) & ex.Message & StringTable.GetString(305077617) & stage)
 
         End Try
     End Sub
@@ -223,33 +220,32 @@ Partial Module Runing
     End Function
 
     ''' <summary>
-    ''' Runs the statements of each pair on one connection. records(kj) is the record of the pair
-    ''' at kj, so callers pass the records of their pairs in the same order; values(kj), when
+    ''' Runs the statements of each pair on one connection. records(i) is the record of the pair
+    ''' at i, so callers pass the records of their pairs in the same order; values(i), when
     ''' given, are the values SqlValue kept for that pair.
     ''' </summary>
     Public Function ExecuteSqlBatch(connString As String, sqlPairs As List(Of TextPair), records As List(Of AcquisitionResult.Record), ByRef errMsg As String, Optional ByVal values As List(Of List(Of String)) = Nothing) As Boolean
 
         errMsg = String.Empty
 
-        Dim cm As MySql.Data.MySqlClient.MySqlCommand
-        Dim ep() As String
-        Dim ci As Integer
+        Dim command As MySql.Data.MySqlClient.MySqlCommand
+        Dim statements() As String
+        Dim j As Integer
         Dim conn As MySql.Data.MySqlClient.MySqlConnection
-        Dim rs As MySql.Data.MySqlClient.MySqlDataReader
-        Dim sToConnString As String = connString
+        Dim reader As MySql.Data.MySqlClient.MySqlDataReader
 
-        conn = New MySql.Data.MySqlClient.MySqlConnection(sToConnString)
-        rs = Nothing
-        cm = Nothing
+        conn = New MySql.Data.MySqlClient.MySqlConnection(connString)
+        reader = Nothing
+        command = Nothing
 
         Try
 
             conn.Open()
 
-            cm = New MySql.Data.MySqlClient.MySqlCommand(StringTable.GetString(305077594), conn)
-            rs = cm.ExecuteReader
-            rs.Close()
-            cm.Dispose()
+            command = New MySql.Data.MySqlClient.MySqlCommand(StringTable.GetString(305077594), conn)
+            reader = command.ExecuteReader
+            reader.Close()
+            command.Dispose()
 
         Catch ex As Exception
 
@@ -260,61 +256,61 @@ Partial Module Runing
 
         End Try
 
-        For kj As Integer = 0 To sqlPairs.Count - 1
+        For i As Integer = 0 To sqlPairs.Count - 1
 
-            ep = Split(sqlPairs(kj).Text, StringTable.GetString(305089400))
+            statements = Split(sqlPairs(i).Text, StringTable.GetString(305089400))
 
             Try
 
-                For ci = 0 To ep.Length - 1
+                For j = 0 To statements.Length - 1
 
-                    If ep(ci) = String.Empty Then
+                    If statements(j) = String.Empty Then
                         Continue For
 
                     End If
 
-                    cm = New MySql.Data.MySqlClient.MySqlCommand(ep(ci), conn)
-                    If values IsNot Nothing Then AppUtilities.BindValues(cm, values(kj))
-                    rs = cm.ExecuteReader
-                    rs.Close()
-                    cm.Dispose()
+                    command = New MySql.Data.MySqlClient.MySqlCommand(statements(j), conn)
+                    If values IsNot Nothing Then AppUtilities.BindValues(command, values(i))
+                    reader = command.ExecuteReader
+                    reader.Close()
+                    command.Dispose()
 
-                    records(kj).SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.TransRecord)
+                    records(i).SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.TransRecord)
 
                 Next
 
             Catch ex As Exception
 
-                records(kj).SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.TransFailed)
+                records(i).SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.TransFailed)
 
-                If records(kj).GetResult() IsNot Nothing Then
+                If records(i).GetResult() IsNot Nothing Then
 
-                    records(kj).GetResult().ErrRecords.Add(records(kj))
+                    records(i).GetResult().ErrRecords.Add(records(i))
 
-                    If records(kj).GetResult().Tags IsNot Nothing Then
+                    If records(i).GetResult().Tags IsNot Nothing Then
 
-                        records(kj).GetResult().Tags.atz(records(kj).GetTag(), 1)
+                        records(i).GetResult().Tags.atz(records(i).GetTag(), 1)
 
-                        records(kj).GetResult().Tags.aub(records(kj).GetTag(), records(kj).GetTotalId())
+                        records(i).GetResult().Tags.aub(records(i).GetTag(), records(i).GetTotalId())
 
                     End If
 
                 End If
 
-                ep = Split(sqlPairs(kj).Tag, StringTable.GetString(305089400))
+                statements = Split(sqlPairs(i).Tag, StringTable.GetString(305089400))
 
-                For ci = 0 To ep.Length - 1
+                For j = 0 To statements.Length - 1
 
-                    If ep(ci) = String.Empty Then
+                    If statements(j) = String.Empty Then
                         Continue For
 
                     End If
 
                     Try
-                        cm = New MySql.Data.MySqlClient.MySqlCommand(ep(ci), conn)
-                        rs = cm.ExecuteReader
-                        rs.Close()
-                        cm.Dispose()
+                        command = New MySql.Data.MySqlClient.MySqlCommand(statements(j), conn)
+                        reader = command.ExecuteReader
+                        reader.Close()
+                        command.Dispose()
 
                     Catch
 
