@@ -41,7 +41,8 @@ Partial Public Module Runing
             Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & task.Line & "|开始采集，起始页码：" & (起始页码 + 1) & StringTable.GetString(305095744)})
 
             Dim collectedIds As New List(Of String)
-            ' With no earlier ids this declares completedIds(-1), an empty array, so the copy adds nothing.
+            ' With no earlier ids this declares completedIds(-1), an empty array, so the copy adds
+            ' nothing.
             Dim completedIds(task.GetCompleteResultIds().Count - 1) As String
             task.GetCompleteResultIds().CopyTo(completedIds)
             collectedIds.AddRange(completedIds)

@@ -213,11 +213,11 @@ Partial Public Module Runing
                                 ' records and i = 3 it shows 7.
                                 If result.Task.GetRatePage() > 0 Then
                                     GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101550) & records(i).GetId() & StringTable.GetString(305101559))
-                                    ' An empty URL only logs a message, and Rates is left unset
+                                    ' An empty user id only logs a message, and Rates is left unset
                                     ' for that record.
-                                    Dim url As String = GetRegexValueFromUrl(records(i).GetId())
-                                    If url.Length > 0 Then
-                                        records(i).Rates = ParseRates(url, records(i).GetId(), result.Task, result.Task.GetRatePage())
+                                    Dim userId As String = GetRegexValueFromUrl(records(i).GetId())
+                                    If userId.Length > 0 Then
+                                        records(i).Rates = ParseRates(userId, records(i).GetId(), result.Task, result.Task.GetRatePage())
                                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101512) & records(i).Rates.Count & StringTable.GetString(305101527) & (records.Count - i) & StringTable.GetString(305100995))
                                     Else
                                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101472) & records(i).GetId() & StringTable.GetString(305101453) & (records.Count - i) & StringTable.GetString(305100995))
@@ -336,9 +336,9 @@ Partial Public Module Runing
                     If result.Task.GetRatePage() > 0 AndAlso records(i).GetId().Length > 0 Then
                         '一个个的请求页面，效率实在太慢
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101550) & records(i).GetId() & StringTable.GetString(305101559))
-                        Dim url As String = GetRegexValueFromUrl(records(i).GetId())
-                        If url.Length > 0 Then
-                            records(i).Rates = ParseRates(url, records(i).GetId(), result.Task, result.Task.GetRatePage())
+                        Dim userId As String = GetRegexValueFromUrl(records(i).GetId())
+                        If userId.Length > 0 Then
+                            records(i).Rates = ParseRates(userId, records(i).GetId(), result.Task, result.Task.GetRatePage())
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101512) & records(i).Rates.Count & StringTable.GetString(305101527) & (records.Count - i) & StringTable.GetString(305100995))
                         Else
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101472) & records(i).GetId() & StringTable.GetString(305101453) & (records.Count - i) & StringTable.GetString(305100995))

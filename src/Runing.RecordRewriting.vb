@@ -13,59 +13,59 @@ Partial Public Module Runing
     ''' Log lines go through BeginInvoke, so they can show up after the loop has moved on. The
     ''' "remaining" figure is Count - I, so the first of 10 records logs 10.
     ''' </summary>
-    Public Sub FilterAndRewriteRecords(ByVal acquireresult As AcquisitionResult)
-        For I As Integer = 0 To acquireresult.Records.Count - 1
-            Dim id As String = String.Empty
-            Dim strexist As String = String.Empty
-            Dim IsMatch As Boolean = True
+    Public Sub FilterAndRewriteRecords(ByVal result As AcquisitionResult)
+        For I As Integer = 0 To result.Records.Count - 1
+            Dim checkUrl As String = String.Empty
+            Dim link As String = String.Empty
+            Dim exists As Boolean = True
             Try
                 ' A record with no id is rejected only for shopping-only tasks. Otherwise it skips
                 ' the existence checks and is still rewritten and tagged.
-                If acquireresult.Records(I).GetId().Length = 0 AndAlso acquireresult.Task.GetOnlyShopping() Then
-                    acquireresult.Records(I).SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.不符合过滤条件)
-                    acquireresult.ErrRecords.Add(acquireresult.Records(I))
+                If result.Records(I).GetId().Length = 0 AndAlso result.Task.GetOnlyShopping() Then
+                    result.Records(I).SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.不符合过滤条件)
+                    result.ErrRecords.Add(result.Records(I))
                     Continue For
                 End If
-                If acquireresult.Records(I).GetId().Length > 0 Then
-                    id = UrlEncodeText("" & acquireresult.UploadRule.GetPid() & "" & acquireresult.Records(I).GetTitle(), String.Empty)
-                    If id.Length = 0 Then
-                        acquireresult.Records(I).SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.不符合过滤条件)
-                        acquireresult.ErrRecords.Add(acquireresult.Records(I))
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & " 解析爬虫" & acquireresult.Task.Line & " 失败,详细：当前产品的ID：" & acquireresult.Records(I).GetId() & " 剩余" & acquireresult.Records.Count - I & "个解析"})
+                If result.Records(I).GetId().Length > 0 Then
+                    checkUrl = UrlEncodeText("" & result.UploadRule.GetPid() & "" & result.Records(I).GetTitle(), String.Empty)
+                    If checkUrl.Length = 0 Then
+                        result.Records(I).SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.不符合过滤条件)
+                        result.ErrRecords.Add(result.Records(I))
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & " 解析爬虫" & result.Task.Line & " 失败,详细：当前产品的ID：" & result.Records(I).GetId() & " 剩余" & result.Records.Count - I & "个解析"})
                         GoTo EndFor
                     Else
                         ' With this setting the record is kept only when the fetched page contains
                         ' its id. Otherwise the code found for its id on the page becomes its
                         ' link.
-                        If acquireresult.UploadRule.GetIsTDJPid() Then
-                            IsMatch = ContainsMatch(id, acquireresult.Records(I).GetId())
-                            If IsMatch = False Then
-                                acquireresult.Records(I).SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.不符合过滤条件)
-                                acquireresult.ErrRecords.Add(acquireresult.Records(I))
-                                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & " 解析爬虫" & acquireresult.Task.Line & " 失败,详细：数据有重复，标题：" & acquireresult.Records(I).GetId() & " 剩余" & acquireresult.Records.Count - I & "个解析"})
+                        If result.UploadRule.GetIsTDJPid() Then
+                            exists = ContainsMatch(checkUrl, result.Records(I).GetId())
+                            If exists = False Then
+                                result.Records(I).SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.不符合过滤条件)
+                                result.ErrRecords.Add(result.Records(I))
+                                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & " 解析爬虫" & result.Task.Line & " 失败,详细：数据有重复，标题：" & result.Records(I).GetId() & " 剩余" & result.Records.Count - I & "个解析"})
                                 GoTo EndFor
                             End If
                         Else
-                            strexist = FetchFirstMatch(id, acquireresult.Records(I).GetId())
-                            If strexist.Length = 0 Then
-                                acquireresult.Records(I).SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.不符合过滤条件)
-                                acquireresult.ErrRecords.Add(acquireresult.Records(I))
-                                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & " 解析爬虫" & acquireresult.Task.Line & " 失败,详细：当前产品的ID：" & acquireresult.Records(I).GetId() & " 剩余" & acquireresult.Records.Count - I & "个解析"})
+                            link = FetchFirstMatch(checkUrl, result.Records(I).GetId())
+                            If link.Length = 0 Then
+                                result.Records(I).SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.不符合过滤条件)
+                                result.ErrRecords.Add(result.Records(I))
+                                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & " 解析爬虫" & result.Task.Line & " 失败,详细：当前产品的ID：" & result.Records(I).GetId() & " 剩余" & result.Records.Count - I & "个解析"})
                                 GoTo EndFor
                             Else
-                                acquireresult.Records(I).SetLink(strexist)
-                                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & " 解析爬虫" & acquireresult.Task.Line & " 成功,详细：标题:" & acquireresult.Records(I).GetId() & " 剩余" & acquireresult.Records.Count - I & "个解析"})
+                                result.Records(I).SetLink(link)
+                                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & " 解析爬虫" & result.Task.Line & " 成功,详细：标题:" & result.Records(I).GetId() & " 剩余" & result.Records.Count - I & "个解析"})
                             End If
                         End If
                     End If
                 End If
-                If acquireresult.UploadRule.GetCodes().Length > 0 Then
+                If result.UploadRule.GetCodes().Length > 0 Then
                     ' Any failure, such as an unknown rule id, leaves the synopsis unchanged,
                     ' because SetSynopsis runs only after every replacement has succeeded.
                     Try
-                        Dim record As AcquisitionResult.Record = acquireresult.Records(I)
+                        Dim record As AcquisitionResult.Record = result.Records(I)
                         Dim synopsis As String = record.GetSynopsis()
-                        ReplaceSpinTokens(acquireresult.UploadRule.GetCodes(), synopsis)
+                        ReplaceSpinTokens(result.UploadRule.GetCodes(), synopsis)
                         record.SetSynopsis(synopsis)
                     Catch ex As Exception
 
@@ -76,86 +76,86 @@ Partial Public Module Runing
                 ' The Is Nothing test comes first, so the Length check never runs on a Nothing
                 ' tag. Tags are assigned only when the rule has a tag list and the record has none
                 ' yet.
-                If (acquireresult.UploadRule.GetTags().Length > 0 AndAlso acquireresult.Records(I).GetTag() Is Nothing) OrElse (acquireresult.UploadRule.GetTags().Length > 0 AndAlso acquireresult.Records(I).GetTag().Length = 0) Then
+                If (result.UploadRule.GetTags().Length > 0 AndAlso result.Records(I).GetTag() Is Nothing) OrElse (result.UploadRule.GetTags().Length > 0 AndAlso result.Records(I).GetTag().Length = 0) Then
                     Try
-                        acquireresult.Records(I).SetTag(PickRandomTags(acquireresult.Records(I)))
+                        result.Records(I).SetTag(PickRandomTags(result.Records(I)))
                     Catch ex As Exception
 
                     End Try
 
 
                 End If
-                If acquireresult.UploadRule.GetTitleKey() Then
+                If result.UploadRule.GetTitleKey() Then
                     Randomize()
                     Try
                         ' If Segment returns Nothing, the title is left as it was. The pieces are
                         ' joined back without a separator, so only the replaced words change.
-                        Dim ss() As String = AppData.Segment(acquireresult.Records(I).GetTitle())
-                        If Not ss Is Nothing Then
-                            For j As Integer = 0 To UBound(ss)
-                                If AppData.GetReportItems().ContainsKey(ss(j)) Then
-                                    ss(j) = AppData.GetReportItems()(ss(j)).GetNewWord()
+                        Dim words() As String = AppData.Segment(result.Records(I).GetTitle())
+                        If Not words Is Nothing Then
+                            For j As Integer = 0 To UBound(words)
+                                If AppData.GetReportItems().ContainsKey(words(j)) Then
+                                    words(j) = AppData.GetReportItems()(words(j)).GetNewWord()
                                 End If
                             Next
-                            acquireresult.Records(I).SetTitle(Join(ss, String.Empty))
+                            result.Records(I).SetTitle(Join(words, String.Empty))
                         End If
                     Catch ex As Exception
                     End Try
                 End If
-                If acquireresult.UploadRule.GetContentKey() Then
+                If result.UploadRule.GetContentKey() Then
                     Randomize()
                     Try
-                        Dim ss() As String = AppData.Segment(acquireresult.Records(I).GetSynopsis())
-                        If Not ss Is Nothing Then
-                            For j As Integer = 0 To UBound(ss)
-                                If AppData.GetReportItems().ContainsKey(ss(j)) Then
-                                    ss(j) = AppData.GetReportItems()(ss(j)).GetNewWord()
+                        Dim words() As String = AppData.Segment(result.Records(I).GetSynopsis())
+                        If Not words Is Nothing Then
+                            For j As Integer = 0 To UBound(words)
+                                If AppData.GetReportItems().ContainsKey(words(j)) Then
+                                    words(j) = AppData.GetReportItems()(words(j)).GetNewWord()
                                 End If
                             Next
-                            acquireresult.Records(I).SetSynopsis(Join(ss, String.Empty))
+                            result.Records(I).SetSynopsis(Join(words, String.Empty))
                         End If
                     Catch ex As Exception
                     End Try
                 End If
                 ' This step runs after the title and synopsis have been rewritten. A record
                 ' without an id never gets rates.
-                If acquireresult.Task.GetRatePage() > 0 AndAlso acquireresult.Records(I).GetId().Length > 0 Then
-                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & " 解析爬虫" & acquireresult.Task.Line & " 爬虫开始分析内容「" & acquireresult.Records(I).GetId() & "」相似度"})
-                    Dim Productxml As String = GetRegexValueFromUrl(acquireresult.Records(I).GetId())
+                If result.Task.GetRatePage() > 0 AndAlso result.Records(I).GetId().Length > 0 Then
+                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & " 解析爬虫" & result.Task.Line & " 爬虫开始分析内容「" & result.Records(I).GetId() & "」相似度"})
+                    Dim userId As String = GetRegexValueFromUrl(result.Records(I).GetId())
 
-                    If Productxml.Length > 0 Then
-                        acquireresult.Records(I).Rates = ParseRates(Productxml, acquireresult.Records(I).GetId(), acquireresult.Task, acquireresult.Task.GetRatePage())
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & " 解析爬虫" & acquireresult.Task.Line & " 爬虫分析完毕！整理出重复数据" & acquireresult.Records(I).Rates.Count & "条"})
+                    If userId.Length > 0 Then
+                        result.Records(I).Rates = ParseRates(userId, result.Records(I).GetId(), result.Task, result.Task.GetRatePage())
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & " 解析爬虫" & result.Task.Line & " 爬虫分析完毕！整理出重复数据" & result.Records(I).Rates.Count & "条"})
                     Else
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & " 解析爬虫" & acquireresult.Task.Line & " 爬虫没有从目标数据源中拿到数据:「" & acquireresult.Records(I).GetId() & "」相似度分析没有进行"})
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & " 解析爬虫" & result.Task.Line & " 爬虫没有从目标数据源中拿到数据:「" & result.Records(I).GetId() & "」相似度分析没有进行"})
                     End If
                 End If
             Catch ex As Exception
                 ' Any other failure rejects the record, even if its link or text was already
                 ' changed above.
-                acquireresult.Records(I).SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.不符合过滤条件)
-                acquireresult.ErrRecords.Add(acquireresult.Records(I))
+                result.Records(I).SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.不符合过滤条件)
+                result.ErrRecords.Add(result.Records(I))
             End Try
 EndFor:
         Next
     End Sub
 #End Region
 
-    Public Function FetchFirstMatch(ByVal url As String, ByVal acqid As String) As String
-        Dim strhtml As String = GetHtml(url, CreateCookies(), Nothing, Nothing, True)
+    Public Function FetchFirstMatch(ByVal url As String, ByVal id As String) As String
+        Dim html As String = GetHtml(url, CreateCookies(), Nothing, Nothing, True)
         ' Group 1 is optional, so a bare "<id>…</id> <body>" match yields an empty string. The
         ' space before <body> is required. Singleline lets the greedy groups run across lines.
-        Dim sExists As String = Regex.Match(strhtml, "<id>" & acqid & "</id>(<code>(.*)</code><pubDate>(.*)</pubDate>)? <body>", RegexOptions.Singleline).Groups(1).Value
-        If sExists.Length = 0 Then
+        Dim entry As String = Regex.Match(html, "<id>" & id & "</id>(<code>(.*)</code><pubDate>(.*)</pubDate>)? <body>", RegexOptions.Singleline).Groups(1).Value
+        If entry.Length = 0 Then
             Return String.Empty
         Else
             ' This match has no Singleline, so the code is taken only when it sits on one line.
             ' For example, "<code>abc</code><pubDate>x</pubDate>" gives "abc".
-            Dim used_codes As String = Regex.Match(sExists, "<code>(.*)</code>").Groups(1).Value
-            If used_codes.Length = 0 Then
+            Dim code As String = Regex.Match(entry, "<code>(.*)</code>").Groups(1).Value
+            If code.Length = 0 Then
                 Return String.Empty
             Else
-                Return used_codes
+                Return code
             End If
 
         End If
@@ -163,11 +163,11 @@ EndFor:
     ''' <summary>
     ''' 判定信息是否存在
     ''' </summary>
-    Public Function ContainsMatch(ByVal url As String, ByVal acqid As String) As Boolean
-        Dim strhtml As String = GetHtml(url, CreateCookies(), Nothing, Nothing, True)
+    Public Function ContainsMatch(ByVal url As String, ByVal id As String) As Boolean
+        Dim html As String = GetHtml(url, CreateCookies(), Nothing, Nothing, True)
         ' Without Singleline, the id and "</body>" must be on the same line to count as present.
-        Dim sExists As String = Regex.Match(strhtml, "<id>" & acqid & "</id>.*</body>").Value
-        If sExists.Length > 0 Then
+        Dim found As String = Regex.Match(html, "<id>" & id & "</id>.*</body>").Value
+        If found.Length > 0 Then
             Return True
         Else
             Return False
@@ -178,40 +178,40 @@ EndFor:
     ''' A new container is built for every request, so cookies never carry over between calls.
     ''' </summary>
     Public Function CreateCookies() As CookieContainer
-        Dim myCookie As System.Net.Cookie
-        Dim c As New CookieContainer
-        myCookie = New System.Net.Cookie("rtime", "")
-        myCookie.Domain = "shop.example"
-        c.Add(myCookie)
-        myCookie = New System.Net.Cookie("ltime", "")
-        myCookie.Domain = "shop.example"
-        c.Add(myCookie)
-        myCookie = New System.Net.Cookie("cnzz_eid", "")
-        myCookie.Domain = "shop.example"
-        c.Add(myCookie)
-        myCookie = New System.Net.Cookie("ASPSESSIONIDQQSRCACQ", "")
-        myCookie.Domain = "shop.example"
-        c.Add(myCookie)
-        myCookie = New System.Net.Cookie("ASPSESSIONIDSQQSTDSQ", "")
-        myCookie.Domain = "shop.example"
-        c.Add(myCookie)
-        myCookie = New System.Net.Cookie("ASPSESSIONIDQQRSRCBQ", "")
-        myCookie.Domain = "shop.example"
-        c.Add(myCookie)
-        myCookie = New System.Net.Cookie("ASPSESSIONIDQSTSTAAQ", "")
-        myCookie.Domain = "shop.example"
-        c.Add(myCookie)
-        myCookie = New System.Net.Cookie("PHPSESSID", "YOUR_SESSION_ID")
-        myCookie.Domain = "shop.example"
-        c.Add(myCookie)
-        Return c
+        Dim cookie As System.Net.Cookie
+        Dim cookies As New CookieContainer
+        cookie = New System.Net.Cookie("rtime", "")
+        cookie.Domain = "shop.example"
+        cookies.Add(cookie)
+        cookie = New System.Net.Cookie("ltime", "")
+        cookie.Domain = "shop.example"
+        cookies.Add(cookie)
+        cookie = New System.Net.Cookie("cnzz_eid", "")
+        cookie.Domain = "shop.example"
+        cookies.Add(cookie)
+        cookie = New System.Net.Cookie("ASPSESSIONIDQQSRCACQ", "")
+        cookie.Domain = "shop.example"
+        cookies.Add(cookie)
+        cookie = New System.Net.Cookie("ASPSESSIONIDSQQSTDSQ", "")
+        cookie.Domain = "shop.example"
+        cookies.Add(cookie)
+        cookie = New System.Net.Cookie("ASPSESSIONIDQQRSRCBQ", "")
+        cookie.Domain = "shop.example"
+        cookies.Add(cookie)
+        cookie = New System.Net.Cookie("ASPSESSIONIDQSTSTAAQ", "")
+        cookie.Domain = "shop.example"
+        cookies.Add(cookie)
+        cookie = New System.Net.Cookie("PHPSESSID", "YOUR_SESSION_ID")
+        cookie.Domain = "shop.example"
+        cookies.Add(cookie)
+        Return cookies
     End Function
     Public Sub AppendLog(ByVal msg As String)
         ' Once the list holds more than 10000 entries, it is emptied completely before the new
         ' message is added.
         If GetTaskLogListBox().Items.Count > 10000 Then GetTaskLogListBox().Items.Clear()
 
-        GetTaskLogListBox().Items.Add(msg.ToString)
+        GetTaskLogListBox().Items.Add(msg)
         If GetLogAutoScrollCheckBox().Checked Then ' 滚屏
             GetTaskLogListBox().TopIndex = GetTaskLogListBox().Items.Count - 1
         End If
@@ -265,13 +265,13 @@ EndFor:
         Return result
     End Function
 
-    Private Sub ReplaceSpinTokens(ByVal ruleid As String, ByRef code As String)
-        Dim dic As Dictionary(Of String, String) = AppData.GetConfigTables()(ruleid)
-        For Each kvpt As KeyValuePair(Of String, String) In dic
-            If code.Contains(kvpt.Key) Then
+    Private Sub ReplaceSpinTokens(ByVal ruleid As String, ByRef text As String)
+        Dim table As Dictionary(Of String, String) = AppData.GetConfigTables()(ruleid)
+        For Each pair As KeyValuePair(Of String, String) In table
+            If text.Contains(pair.Key) Then
                 ' Each replacement works on the text left by the previous ones, so the key order
                 ' of the table matters.
-                code = code.Replace(kvpt.Key, "<img alt=""" & kvpt.Value & """ src=""" & kvpt.Key & """ />")
+                text = text.Replace(pair.Key, "<img alt=""" & pair.Value & """ src=""" & pair.Key & """ />")
             End If
 
         Next
