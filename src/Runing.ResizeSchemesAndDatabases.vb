@@ -49,7 +49,7 @@ Partial Public Module Runing
             MessageBox.Show(StringTable.GetString(305070731), StringTable.GetString(305100479), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             GetTaskManageGroup().txtCollectRuleCaption.Focus()
         Else
-            Dim ruleCapation As String = GetTaskManageGroup().txtCollectRuleCaption.Text '标题文本
+            Dim ruleCaption As String = GetTaskManageGroup().txtCollectRuleCaption.Text '标题文本
             Dim ruleType As Boolean = GetTaskManageGroup().rdoCheckFunc.Checked '类型标识:True为入库，False为采集
             Dim ruleWidth = New Point(CInt(GetTaskManageGroup().nudWSwap.Value), 0)
             Dim ruleHeight = New Point(0, CInt(GetTaskManageGroup().nudHSwap.Value))
@@ -57,7 +57,7 @@ Partial Public Module Runing
             ' in X with Y = 0, and a collect rule stores the height in Y with X = 0. A width
             ' of 30 gives Point(30, 0); a height of 40 gives Point(0, 40).
             Dim ruleSize = CType(IIf(ruleType, ruleWidth, ruleHeight), Point)
-            Dim rule = New ApplicationData.Category(ruleCapation, ruleSize)
+            Dim rule = New ApplicationData.Category(ruleCaption, ruleSize)
             If GetTaskManageGroup().rdoCheckFunc.Checked = True Then '如果是入库规则
                 ' Saving under an existing caption replaces that rule instead of adding a
                 ' second one with the same key.
@@ -170,7 +170,7 @@ Partial Public Module Runing
     Private Sub SubmitConfiguration(ByVal sender As Object, ByVal e As EventArgs)
         ' All six flags start False and are passed to TryLoadSettings. Any flag it leaves
         ' unset counts as not ready.
-        Dim flag1, flag2, flag3, flag4, flag5, flag6 As Boolean
+        Dim baoyouOk, youheiOk, huodaoOk, xiaoliangOk, maizhangOk, paimaiOk As Boolean
         ' Fields are checked in the order server, connection address, password, type, name,
         ' each one trimmed. The first empty field gets the message and the focus.
         If GetTaskManageGroup().配置_数据库窗体_服务器地址.Text.Trim.Length > 0 Then
@@ -193,10 +193,10 @@ Partial Public Module Runing
                         If CInt(AppUtilities.UserName) <> 0 OrElse GetTaskManageGroup().配置_数据库窗体_服务器地址.Text.Trim = StringTable.GetString(305102231) Then
                             ' Convert.ToInt32 rounds a fractional Value to the nearest even
                             ' whole number, so 2.5 gives 2 and 3.5 gives 4.
-                            Dim issueBox = StringTable.GetString(305088626) & GetTaskManageGroup().配置_数据库窗体_服务器地址.Text.Trim & StringTable.GetString(305088595) &
+                            Dim connStr = StringTable.GetString(305088626) & GetTaskManageGroup().配置_数据库窗体_服务器地址.Text.Trim & StringTable.GetString(305088595) &
                                            CStr(Convert.ToInt32(GetTaskManageGroup().配置_数据库窗体_间隔器.Value)) & StringTable.GetString(305088580)
-                            issueBox = issueBox & GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim & StringTable.GetString(305088550)
-                            issueBox = issueBox & GetTaskManageGroup().配置_数据库窗体_查询密码.Text.Trim & StringTable.GetString(305088570) & GetTaskManageGroup().数据库密码.Text &
+                            connStr = connStr & GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim & StringTable.GetString(305088550)
+                            connStr = connStr & GetTaskManageGroup().配置_数据库窗体_查询密码.Text.Trim & StringTable.GetString(305088570) & GetTaskManageGroup().数据库密码.Text &
                                        StringTable.GetString(305088526)
                             Dim sqlString = String.Empty
                             ' Only the type that matches this table string runs
@@ -204,7 +204,7 @@ Partial Public Module Runing
                             ' TryConnect, which gives no flags, so its known key is saved
                             ' without a readiness check.
                             If GetTaskManageGroup().配置_数据库窗体_类型选择.SelectedItem = StringTable.GetString(305073327) Then
-                                If TryLoadSettings(GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim, issueBox, sqlString, flag1, flag2, flag3, flag4, flag5, flag6) Then
+                                If TryLoadSettings(GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim, connStr, sqlString, baoyouOk, youheiOk, huodaoOk, xiaoliangOk, maizhangOk, paimaiOk) Then
                                     Dim fullSqlString = GetTaskManageGroup().配置_数据库窗体_服务器地址.Text.Trim & StringTable.GetString(305088618) &
                                                         GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim
                                     Dim bases = New List(Of String)
@@ -229,15 +229,15 @@ Partial Public Module Runing
                                             ' true, and elements 1 to 6 are the flags in order.
                                             ' ApplyPendingChanges reads element 0 as the ready
                                             ' state, so this layout must stay in step with it.
-                                            Dim bi As Boolean() = New Boolean() _
+                                            Dim readiness As Boolean() = New Boolean() _
                                                                   {
-                                                                      flag1 AndAlso flag2 AndAlso flag3 AndAlso flag4 AndAlso flag5 AndAlso flag6,
-                                                                      flag1, flag2, flag3, flag4, flag5, flag6
+                                                                      baoyouOk AndAlso youheiOk AndAlso huodaoOk AndAlso xiaoliangOk AndAlso maizhangOk AndAlso paimaiOk,
+                                                                      baoyouOk, youheiOk, huodaoOk, xiaoliangOk, maizhangOk, paimaiOk
                                                                   }
                                             ' These Tags hand the test result and the SQL string
                                             ' to ApplyPendingChanges, which casts the 选项框 Tag to
                                             ' Boolean() without checking it.
-                                            GetTaskManageGroup().配置_数据库窗体_选项框.Tag = bi
+                                            GetTaskManageGroup().配置_数据库窗体_选项框.Tag = readiness
                                             GetTaskManageGroup().配置_数据库窗体_类型选择.Tag = sqlString
 
                                             If SendToForm(StringTable.GetString(305073313) & fullSqlString) = False Then
@@ -246,12 +246,12 @@ Partial Public Module Runing
                                             End If
                                         End If
                                     Else
-                                        If flag1 AndAlso
-                                           flag2 AndAlso
-                                           flag3 AndAlso
-                                           flag4 AndAlso
-                                           flag5 AndAlso
-                                           flag6 Then
+                                        If baoyouOk AndAlso
+                                           youheiOk AndAlso
+                                           huodaoOk AndAlso
+                                           xiaoliangOk AndAlso
+                                           maizhangOk AndAlso
+                                           paimaiOk Then
                                             MessageBox.Show(StringTable.GetString(305073180), StringTable.GetString(305070901), MessageBoxButtons.OK,
                                                             MessageBoxIcon.Information)
                                             SaveDatabaseInfo(sqlString)
@@ -259,27 +259,27 @@ Partial Public Module Runing
                                             GetTaskManageGroup().配置_数据库窗体_类型选择.Enabled = True
                                             ' sqlString appears twice in this message, placed
                                             ' between the three table strings.
-                                            Dim bi = {
+                                            Dim messageParts = {
                                                         StringTable.GetString(305073643), sqlString, StringTable.GetString(305073606), sqlString, StringTable.GetString(305073599)
                                                     }
-                                            If MessageBox.Show(String.Concat(bi), StringTable.GetString(305070901), MessageBoxButtons.YesNo,
+                                            If MessageBox.Show(String.Concat(messageParts), StringTable.GetString(305070901), MessageBoxButtons.YesNo,
                                                                MessageBoxIcon.Exclamation) = DialogResult.Yes Then
-                                                Dim bj As Boolean() = New Boolean() _
+                                                Dim readiness As Boolean() = New Boolean() _
                                                                       {
-                                                                          flag1 AndAlso flag2 AndAlso flag3 AndAlso flag4 AndAlso flag5 AndAlso flag6,
-                                                                          flag1, flag2, flag3, flag4, flag5, flag6
+                                                                          baoyouOk AndAlso youheiOk AndAlso huodaoOk AndAlso xiaoliangOk AndAlso maizhangOk AndAlso paimaiOk,
+                                                                          baoyouOk, youheiOk, huodaoOk, xiaoliangOk, maizhangOk, paimaiOk
                                                                       }
-                                                GetTaskManageGroup().配置_数据库窗体_选项框.Tag = bj
+                                                GetTaskManageGroup().配置_数据库窗体_选项框.Tag = readiness
 
                                                 GetTaskManageGroup().配置_数据库窗体_类型选择.Tag = sqlString
                                                 OnSaveSettingsClick(Nothing, Nothing)
                                             Else
-                                                Dim bj As Boolean() = New Boolean() _
+                                                Dim readiness As Boolean() = New Boolean() _
                                                                       {
-                                                                          flag1 AndAlso flag2 AndAlso flag3 AndAlso flag4 AndAlso flag5 AndAlso flag6,
-                                                                          flag1, flag2, flag3, flag4, flag5, flag6
+                                                                          baoyouOk AndAlso youheiOk AndAlso huodaoOk AndAlso xiaoliangOk AndAlso maizhangOk AndAlso paimaiOk,
+                                                                          baoyouOk, youheiOk, huodaoOk, xiaoliangOk, maizhangOk, paimaiOk
                                                                       }
-                                                GetTaskManageGroup().配置_数据库窗体_选项框.Tag = bj
+                                                GetTaskManageGroup().配置_数据库窗体_选项框.Tag = readiness
 
                                                 GetTaskManageGroup().配置_数据库窗体_类型选择.Tag = sqlString
                                                 MessageBox.Show(StringTable.GetString(305073528), StringTable.GetString(305070901), MessageBoxButtons.OK,
@@ -293,7 +293,7 @@ Partial Public Module Runing
                                 End If
                             Else
                                 Dim fullSqlString = String.Empty
-                                If TryConnect(GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim, issueBox, fullSqlString) = True Then
+                                If TryConnect(GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim, connStr, fullSqlString) = True Then
                                     Dim bi = GetTaskManageGroup().配置_数据库窗体_服务器地址.Text.Trim & StringTable.GetString(305088618) & GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim
                                     Dim bases = New List(Of String)
                                     bases.AddRange(AppUtilities.ApplicationTitle.Split(","c))

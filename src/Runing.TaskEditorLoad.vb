@@ -309,15 +309,15 @@ Partial Module Runing
                                 Case "淘客类型"
                                     ' The value is "id-label": the label becomes the node text and
                                     ' the id becomes its Name. A value without "-" throws.
-                                    Dim vall() As String = d.Value.Split("-"c)
-                                    Dim t As New TreeNode(vall(1))
-                                    t.Name = vall(0)
+                                    Dim parts() As String = d.Value.Split("-"c)
+                                    Dim t As New TreeNode(parts(1))
+                                    t.Name = parts(0)
                                     t.Checked = True
                                     .taobaoSiteCategoryTreeView.Nodes.Add(t)
                                 Case "类目"
-                                    Dim vall() As String = d.Value.Split(","c)
-                                    For i As Integer = 0 To vall.Length - 1
-                                        Dim t As New TreeNode(vall(i))
+                                    Dim parts() As String = d.Value.Split(","c)
+                                    For i As Integer = 0 To parts.Length - 1
+                                        Dim t As New TreeNode(parts(i))
                                         t.Checked = True
                                         .taobaoSiteRegionTreeView.Nodes.Add(t)
                                     Next
@@ -623,7 +623,7 @@ Partial Module Runing
                 If CurrentTask.GetHUpRules() Is Nothing Then
                     Dim topcategory As New List(Of String)
                     Dim CategoryDtb As New List(Of DataTable)
-                    Dim t1 As String = CurrentTask.GetUploadRules().TopClassId
+                    Dim classId As String = CurrentTask.GetUploadRules().TopClassId
                     Dim DbInfo As ApplicationData.DataBaseInfo
                     ' A task's own DemoDtb takes precedence. Otherwise GetDatabase must be a key in
                     ' GetDataBaseInfos or the lookup throws.
@@ -647,7 +647,7 @@ Partial Module Runing
                             ' column of the first row becomes the next id. The walk stops at the
                             ' first error or empty result, so an id with no rows yields an empty
                             ' chain.
-                            Dim Readsql As String = StringTable.GetString(305071374) & DbInfo.TablePrefix & StringTable.GetString(305071817) & DbInfo.TablePrefix & StringTable.GetString(305071805) & t1 & StringTable.GetString(305071748)
+                            Dim Readsql As String = StringTable.GetString(305071374) & DbInfo.TablePrefix & StringTable.GetString(305071817) & DbInfo.TablePrefix & StringTable.GetString(305071805) & classId & StringTable.GetString(305071748)
 
                             Dim sDtb As DataTable = AppUtilities.QueryTable(DbInfo.ConnStr, Readsql, er)
                             FormStep = 19
@@ -656,9 +656,9 @@ Partial Module Runing
                             ' error never has its table read.
                             If er.Length = 0 AndAlso sDtb.Rows.Count > 0 Then
                                 FormStep = 20
-                                topcategory.Add(t1)
+                                topcategory.Add(classId)
                                 CategoryDtb.Add(sDtb)
-                                t1 = CType(sDtb.Rows(0).Item(1), String)
+                                classId = CType(sDtb.Rows(0).Item(1), String)
                             Else
                                 Exit Do
                             End If
@@ -700,23 +700,23 @@ Partial Module Runing
                         ' A negative SubClassId skips the second chain. A non-numeric value throws
                         ' on CInt.
                         If CInt(CurrentTask.GetUploadRules().SubClassId) >= 0 Then
-                            t1 = CurrentTask.GetUploadRules().SubClassId
+                            classId = CurrentTask.GetUploadRules().SubClassId
                             ' The lists are cleared so the second chain does not carry entries
                             ' from the first.
                             topcategory.Clear()
                             CategoryDtb.Clear()
                             Do
 
-                                Dim Readsql As String = StringTable.GetString(305071374) & DbInfo.TablePrefix & StringTable.GetString(305071817) & DbInfo.TablePrefix & StringTable.GetString(305071805) & t1 & StringTable.GetString(305071748)
+                                Dim Readsql As String = StringTable.GetString(305071374) & DbInfo.TablePrefix & StringTable.GetString(305071817) & DbInfo.TablePrefix & StringTable.GetString(305071805) & classId & StringTable.GetString(305071748)
 
                                 Dim sDtb As DataTable = AppUtilities.QueryTable(DbInfo.ConnStr, Readsql, er)
                                 FormStep = 19
 
                                 If er.Length = 0 AndAlso sDtb.Rows.Count > 0 Then
                                     FormStep = 20
-                                    topcategory.Add(t1)
+                                    topcategory.Add(classId)
                                     CategoryDtb.Add(sDtb)
-                                    t1 = CType(sDtb.Rows(0).Item(1), String)
+                                    classId = CType(sDtb.Rows(0).Item(1), String)
                                 Else
                                     Exit Do
                                 End If
@@ -754,15 +754,15 @@ Partial Module Runing
 
                         Do
 
-                            Dim Readsql As String = StringTable.GetString(305071374) & DbInfo.TablePrefix & StringTable.GetString(305071817) & DbInfo.TablePrefix & StringTable.GetString(305071805) & t1 & StringTable.GetString(305071748)
+                            Dim Readsql As String = StringTable.GetString(305071374) & DbInfo.TablePrefix & StringTable.GetString(305071817) & DbInfo.TablePrefix & StringTable.GetString(305071805) & classId & StringTable.GetString(305071748)
 
                             Dim sDtb As DataTable = AppUtilities.QueryTable(DbInfo.ConnStr, Readsql, er)
                             FormStep = 19
 
                             If er.Length = 0 AndAlso sDtb.Rows.Count > 0 Then
-                                topcategory.Add(t1)
+                                topcategory.Add(classId)
                                 CategoryDtb.Add(sDtb)
-                                t1 = CType(sDtb.Rows(0).Item(1), String)
+                                classId = CType(sDtb.Rows(0).Item(1), String)
                             Else
                                 Exit Do
                             End If

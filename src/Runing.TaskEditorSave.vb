@@ -25,10 +25,10 @@ Partial Public Module Runing
             Exit Sub
         End If
 
-        ' DsSkip records how far the handler got. The Catch at the end puts it in the error text, so
+        ' FormStep records how far the handler got. The Catch at the end puts it in the error text, so
         ' an exception can be traced to a stage. Raise it as steps are added, and keep its values
         ' in step order.
-        Dim DsSkip As Integer = 0
+        Dim FormStep As Integer = 0
         Try
             If GetTaskManageGroup().taobaoOffSiteRadioButton.Checked Then
                 If (GetTaskManageGroup().atsNdTage.Text.Trim.Length = 0) Then
@@ -195,7 +195,7 @@ Partial Public Module Runing
                 Exit Sub
             End If
 
-            DsSkip = 1
+            FormStep = 1
             Dim ErrStr As String = String.Empty
             Dim StrSql As String
             Dim DataTab As DataTable
@@ -206,7 +206,7 @@ Partial Public Module Runing
             If Not GetTaskManageGroup().atsStorageSecondaryData.Checked AndAlso GetTaskManageGroup().atsSecondaryData.Checked Then
                 StrSql = StringTable.GetString(305083403) & oldDateInfo.TablePrefix & StringTable.GetString(305083878)
                 DataTab = AppUtilities.QueryTable(oldDateInfo.ConnStr, StrSql, ErrStr)
-                DsSkip = 2
+                FormStep = 2
                 If ErrStr.Length > 0 Then
                     MessageBox.Show(StringTable.GetString(305083808), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Exit Sub
@@ -218,7 +218,7 @@ Partial Public Module Runing
                         MessageBox.Show(StringTable.GetString(305083808), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         Exit Sub
                     End If
-                    DsSkip = 3
+                    FormStep = 3
                     ' With no row, NewId is 1; otherwise it is the first column of the first row
                     ' plus 1. If that column is 41, the key row gets 42 and the secret row 43.
                     ' Both ids come from one read, so the two inserts must stay in the same
@@ -228,13 +228,13 @@ Partial Public Module Runing
                     ' joined into the SQL text. Any new user value in this statement needs the
                     ' same treatment.
                     StrSql = StringTable.GetString(305074339) & oldDateInfo.TablePrefix & StringTable.GetString(305083714) & CStr(NewId) & StringTable.GetString(305083651) & MySqlHelper.EscapeString(GetTaskManageGroup().atsAppKey.Text.Trim) & StringTable.GetString(305084068) & oldDateInfo.TablePrefix & StringTable.GetString(305083714) & CStr(NewId + 1) & StringTable.GetString(305084044) & MySqlHelper.EscapeString(GetTaskManageGroup().atsAppSecret.Text.Trim) & StringTable.GetString(305074528)
-                    DsSkip = 4
+                    FormStep = 4
                     If Not AppUtilities.ExecuteScript(oldDateInfo.ConnStr, StrSql, ErrStr) Then
                         MessageBox.Show(StringTable.GetString(305083808), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         Exit Sub
                     End If
                 Else
-                    DsSkip = 5
+                    FormStep = 5
                     ' Only the stored key is compared with the typed key. The update runs only
                     ' when they differ, and it writes the secret together with the new key. With
                     ' no matching row, nothing is written and the task goes ahead.
@@ -259,7 +259,7 @@ Partial Public Module Runing
                 If Not GetTaskManageGroup().atsStorageSecondaryData.Checked AndAlso GetTaskManageGroup().atsSdMainTable.Checked Then
                     StrSql = StringTable.GetString(305083403) & oldDateInfo.TablePrefix & StringTable.GetString(305084189)
                     DataTab = AppUtilities.QueryTable(oldDateInfo.ConnStr, StrSql, ErrStr)
-                    DsSkip = 2
+                    FormStep = 2
                     If ErrStr.Length > 0 Then
                         MessageBox.Show(StringTable.GetString(305083808), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         Exit Sub
@@ -271,18 +271,18 @@ Partial Public Module Runing
                             MessageBox.Show(StringTable.GetString(305083808), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                             Exit Sub
                         End If
-                        DsSkip = 3
-                        Dim NewId2 As Integer = If(DataTab.Rows.Count = 0, 1, CInt(DataTab.Rows(0)(0)) + 1)
+                        FormStep = 3
+                        Dim NewId As Integer = If(DataTab.Rows.Count = 0, 1, CInt(DataTab.Rows(0)(0)) + 1)
                         ' The table name goes in under a new id, computed as for the key and secret
                         ' above. If the query returns 7, the row gets 8.
-                        StrSql = StringTable.GetString(305074339) & oldDateInfo.TablePrefix & StringTable.GetString(305083714) & CStr(NewId2) & StringTable.GetString(305082613) & MySqlHelper.EscapeString(GetTaskManageGroup().atsATable.Text.Trim) & StringTable.GetString(305074528)
-                        DsSkip = 4
+                        StrSql = StringTable.GetString(305074339) & oldDateInfo.TablePrefix & StringTable.GetString(305083714) & CStr(NewId) & StringTable.GetString(305082613) & MySqlHelper.EscapeString(GetTaskManageGroup().atsATable.Text.Trim) & StringTable.GetString(305074528)
+                        FormStep = 4
                         If Not AppUtilities.ExecuteScript(oldDateInfo.ConnStr, StrSql, ErrStr) Then
                             MessageBox.Show(StringTable.GetString(305083808), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                             Exit Sub
                         End If
                     Else
-                        DsSkip = 5
+                        FormStep = 5
                         Dim TableRows() As DataRow = DataTab.Select(StringTable.GetString(305082500))
                         If TableRows.Length > 0 Then
                             ' Same rule as for the app key above, for the main table name: a
@@ -331,7 +331,7 @@ Partial Public Module Runing
             _userAppKey = GetTaskManageGroup().atsAppKey.Text.Trim
             _userAppSecret = GetTaskManageGroup().atsAppSecret.Text.Trim
 
-            DsSkip = 6
+            FormStep = 6
 
             Dim SortField As String = StringTable.GetString(305082780)  '排序字段
             Dim SortType As String = String.Empty  '排序顺序
@@ -344,17 +344,17 @@ Partial Public Module Runing
             If Not GetTaskManageGroup().atsStorageSecondaryData.Checked Then
                 If GetTaskManageGroup().atsNudCategorySelect.Checked Then
 
-                    For Each co As Control In GetTaskManageGroup().atsNdSortSelectApi_1.Controls
-                        If TypeOf co Is RadioButton AndAlso DirectCast(co, RadioButton).Checked Then
-                            For Each co2 As Control In GetTaskManageGroup().atsNdSortSelectApi_1.Controls
+                    For Each radio As Control In GetTaskManageGroup().atsNdSortSelectApi_1.Controls
+                        If TypeOf radio Is RadioButton AndAlso DirectCast(radio, RadioButton).Checked Then
+                            For Each combo As Control In GetTaskManageGroup().atsNdSortSelectApi_1.Controls
                                 ' Either an empty combo box or a combo box with nothing selected
                                 ' stops the task. The checked radio button must lead to a real
                                 ' choice.
-                                If TypeOf co2 Is ComboBox AndAlso co2.Tag = co.Tag Then
-                                    If DirectCast(co2, ComboBox).Items.Count > 0 Then
-                                        If Not DirectCast(co2, ComboBox).SelectedItem Is Nothing Then
-                                            SortField = CStr(CType(DirectCast(co2, ComboBox).SelectedItem, DataRowView)(StringTable.GetString(305077394)))
-                                            SortType = CStr(CType(DirectCast(co2, ComboBox).SelectedItem, DataRowView)(StringTable.GetString(305102130)))
+                                If TypeOf combo Is ComboBox AndAlso combo.Tag = radio.Tag Then
+                                    If DirectCast(combo, ComboBox).Items.Count > 0 Then
+                                        If Not DirectCast(combo, ComboBox).SelectedItem Is Nothing Then
+                                            SortField = CStr(CType(DirectCast(combo, ComboBox).SelectedItem, DataRowView)(StringTable.GetString(305077394)))
+                                            SortType = CStr(CType(DirectCast(combo, ComboBox).SelectedItem, DataRowView)(StringTable.GetString(305102130)))
                                         Else
                                             MessageBox.Show(StringTable.GetString(305082771), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                                             Exit Sub
@@ -372,14 +372,14 @@ Partial Public Module Runing
                     Next
 
                     If Not GetTaskManageGroup().atsChickCod.Checked Then
-                        For Each co As Control In GetTaskManageGroup().atsNdSortSelectApi_2.Controls
-                            If TypeOf co Is RadioButton AndAlso DirectCast(co, RadioButton).Checked Then
-                                For Each co2 As Control In GetTaskManageGroup().atsNdSortSelectApi_2.Controls
-                                    If TypeOf co2 Is ComboBox AndAlso co2.Tag = co.Tag Then
-                                        If DirectCast(co2, ComboBox).Items.Count > 0 Then
-                                            If Not DirectCast(co2, ComboBox).SelectedItem Is Nothing Then
-                                                SonSortField = CStr(CType(DirectCast(co2, ComboBox).SelectedItem, DataRowView)(StringTable.GetString(305077394)))
-                                                SonSortType = CStr(CType(DirectCast(co2, ComboBox).SelectedItem, DataRowView)(StringTable.GetString(305102130)))
+                        For Each radio As Control In GetTaskManageGroup().atsNdSortSelectApi_2.Controls
+                            If TypeOf radio Is RadioButton AndAlso DirectCast(radio, RadioButton).Checked Then
+                                For Each combo As Control In GetTaskManageGroup().atsNdSortSelectApi_2.Controls
+                                    If TypeOf combo Is ComboBox AndAlso combo.Tag = radio.Tag Then
+                                        If DirectCast(combo, ComboBox).Items.Count > 0 Then
+                                            If Not DirectCast(combo, ComboBox).SelectedItem Is Nothing Then
+                                                SonSortField = CStr(CType(DirectCast(combo, ComboBox).SelectedItem, DataRowView)(StringTable.GetString(305077394)))
+                                                SonSortType = CStr(CType(DirectCast(combo, ComboBox).SelectedItem, DataRowView)(StringTable.GetString(305102130)))
                                             Else
                                                 MessageBox.Show(StringTable.GetString(305082771), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                                                 Exit Sub
@@ -399,14 +399,14 @@ Partial Public Module Runing
 
                 Else
 
-                    For Each co As Control In GetTaskManageGroup().atsSortSelectChannel.Controls
-                        If TypeOf co Is RadioButton AndAlso DirectCast(co, RadioButton).Checked Then
-                            For Each co2 As Control In GetTaskManageGroup().atsSortSelectChannel.Controls
-                                If TypeOf co2 Is ComboBox AndAlso co2.Tag = co.Tag Then
-                                    If DirectCast(co2, ComboBox).Items.Count > 0 Then
-                                        If Not DirectCast(co2, ComboBox).SelectedItem Is Nothing Then
-                                            SortField = CStr(CType(DirectCast(co2, ComboBox).SelectedItem, DataRowView)(StringTable.GetString(305077394)))
-                                            SortType = CStr(CType(DirectCast(co2, ComboBox).SelectedItem, DataRowView)(StringTable.GetString(305102130)))
+                    For Each radio As Control In GetTaskManageGroup().atsSortSelectChannel.Controls
+                        If TypeOf radio Is RadioButton AndAlso DirectCast(radio, RadioButton).Checked Then
+                            For Each combo As Control In GetTaskManageGroup().atsSortSelectChannel.Controls
+                                If TypeOf combo Is ComboBox AndAlso combo.Tag = radio.Tag Then
+                                    If DirectCast(combo, ComboBox).Items.Count > 0 Then
+                                        If Not DirectCast(combo, ComboBox).SelectedItem Is Nothing Then
+                                            SortField = CStr(CType(DirectCast(combo, ComboBox).SelectedItem, DataRowView)(StringTable.GetString(305077394)))
+                                            SortType = CStr(CType(DirectCast(combo, ComboBox).SelectedItem, DataRowView)(StringTable.GetString(305102130)))
                                         Else
                                             MessageBox.Show(StringTable.GetString(305082771), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                                             Exit Sub
@@ -426,12 +426,12 @@ Partial Public Module Runing
                 End If
             End If
 
-            DsSkip = 7
+            FormStep = 7
             Dim ruleGroup As Runing.UpRules = New Runing.UpRules(CType(GetTaskManageGroup().atsDataBase.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)).Key)
             ' This reduces to: the target is secondary storage, or a primary sort field was
             ' chosen. Otherwise the task is rejected in the Else below.
             If GetTaskManageGroup().atsStorageSecondaryData.Checked OrElse (Not GetTaskManageGroup().atsStorageSecondaryData.Checked AndAlso SortField <> StringTable.GetString(305082780)) Then
-                DsSkip = 9
+                FormStep = 9
                 With ruleGroup
                     .SetDatabase(CType(GetTaskManageGroup().atsDataBase.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)).Key)
                     ' IIf evaluates both arguments, so the casts in SetBusiness, SetCredit and
@@ -440,7 +440,7 @@ Partial Public Module Runing
                     .SetBusiness(CStr(IIf(GetTaskManageGroup().atsCheckB2C.Checked, CType(GetTaskManageGroup().atsB2CSel.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.Category)).Key, String.Empty)))
                     .SetCredit(CStr(IIf(GetTaskManageGroup().atsCheckCredit.Checked, CType(GetTaskManageGroup().atsCreditSel.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.CollectSite)).Key, String.Empty)))
 
-                    DsSkip = 10
+                    FormStep = 10
                     .SetIsCoupon(GetTaskManageGroup().checkBoxCoupon.Checked)
                     .SetIsCod(GetTaskManageGroup().checkBoxCod.Checked)
                     If GetTaskManageGroup().atsCheckClickPrefix.Checked Then
@@ -460,7 +460,7 @@ Partial Public Module Runing
                     .SetOemSearchUri(GetTaskManageGroup().atsOemSearch.Text)
                     .SetOemReplaceValue(CStr(GetTaskManageGroup().atsNudTagName.Value) & StringTable.GetString(305089746) & CStr(GetTaskManageGroup().atsNusHeadReplace.Value))
 
-                    DsSkip = 11
+                    FormStep = 11
                     .SetSortType(CStr(IIf(GetTaskManageGroup().atsCheckSortType.Checked, CType(GetTaskManageGroup().atsNudSortType.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.Category)).Key, String.Empty)))
                     ' The sort parity is the negated combo index. Index 0 gives "0", index 2 gives
                     ' "-2", and no selection (-1) gives "1".
@@ -503,7 +503,7 @@ Partial Public Module Runing
                         End If
                     End If
 
-                    DsSkip = 12
+                    FormStep = 12
                     If GetTaskManageGroup().atsCheckOem.Checked Then
                         ' The prefix string is prepended unless the host already starts with it.
                         .SetOemHost(CStr(IIf(Not GetTaskManageGroup().atsOemHost.Text.StartsWith(StringTable.GetString(305075334)), StringTable.GetString(305075334), String.Empty) & GetTaskManageGroup().atsOemHost.Text))
@@ -522,14 +522,14 @@ Partial Public Module Runing
                     End If
                 End With
 
-                DsSkip = 13
+                FormStep = 13
                 If Not GetTaskManageGroup().atsStorageSecondaryData.Checked Then
                     StrSql = StringTable.GetString(305082642) & oldDateInfo.TablePrefix & StringTable.GetString(305083121)
                     DataTab = AppUtilities.QueryTable(oldDateInfo.ConnStr, StrSql, ErrStr)
                     If ErrStr.Length = 0 Then
                         With ruleGroup
                             ' Each DataTab.Select filter must match at least one row; otherwise
-                            ' indexing (0) throws and the catch reports DsSkip 13. A fixed suffix
+                            ' indexing (0) throws and the catch reports FormStep 13. A fixed suffix
                             ' is appended to the site root.
                             .SetSiteRoot(CStr(DataTab.Select(StringTable.GetString(305083010))(0)(StringTable.GetString(305083910)) & StringTable.GetString(305082979)))
                             .SetCaption(CStr(DataTab.Select(StringTable.GetString(305082997))(0)(StringTable.GetString(305083910))))
@@ -550,14 +550,14 @@ Partial Public Module Runing
                 Exit Sub
             End If
 
-            DsSkip = 14
+            FormStep = 14
             '将进入数组
             If (Tasks Is Nothing) Then
                 Tasks = New Dictionary(Of String, AcquisitionTask)
             End If
             Dim classTask As AcquisitionTask = New AcquisitionTask
             With (classTask)
-                DsSkip = 15
+                FormStep = 15
                 .SetCaption(GetTaskManageGroup().atsCombinationName.Text.Trim)
                 If (GetTaskManageGroup().taobaoSiteRadioButton.Checked) Then
                     .SetWebsite(StringTable.GetString(305102705))
@@ -591,7 +591,7 @@ Partial Public Module Runing
                             ' Prices are sent as whole hundredths. For example, 12.34 becomes
                             ' 1234. CInt rounds halves to even, so 12.345 becomes 1234. A product
                             ' above Int32.MaxValue throws OverflowException and ends in the catch
-                            ' with DsSkip 15.
+                            ' with FormStep 15.
                             .ApiAcquisition.Add(StringTable.GetString(305095622), CStr(CInt(GetTaskManageGroup().taobaoSiteCommissionLowerNumericUpDown.Value * 100D)))
                             .ApiAcquisition.Add(StringTable.GetString(305095595), CStr(CInt(GetTaskManageGroup().taobaoSiteCommissionUpperNumericUpDown.Value * 100D)))
                         End If
@@ -697,13 +697,13 @@ Partial Public Module Runing
                             End If
                         Else
                             '获取后台类目
-                            Dim sRet2 As Top.Api.Response.ItemcatsGetResponse
+                            Dim categoriesResponse As Top.Api.Response.ItemcatsGetResponse
                             Try
                                 ' Parent id 0L asks for the top-level categories. Both an API
                                 ' error response and a thrown exception stop the task.
-                                sRet2 = GetItemCategories(GetTaskManageGroup().atsAppKey.Text.Trim, GetTaskManageGroup().atsAppSecret.Text.Trim, 0L)
+                                categoriesResponse = GetItemCategories(GetTaskManageGroup().atsAppKey.Text.Trim, GetTaskManageGroup().atsAppSecret.Text.Trim, 0L)
 
-                                If sRet2.IsError Then
+                                If categoriesResponse.IsError Then
                                     MessageBox.Show(StringTable.GetString(305083287), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Error)
                                     Exit Sub
                                 End If
@@ -713,11 +713,11 @@ Partial Public Module Runing
                             End Try
                             Dim CatList As List(Of String) = New List(Of String)
                             If CInt(AppUtilities.UserName) = 0 Then
-                                .ApiAcquisition.Add(StringTable.GetString(305095297), CStr(sRet2.ItemCats(0).Cid))
-                                .SetCaseName(sRet2.ItemCats(0).Name)
+                                .ApiAcquisition.Add(StringTable.GetString(305095297), CStr(categoriesResponse.ItemCats(0).Cid))
+                                .SetCaseName(categoriesResponse.ItemCats(0).Name)
                             Else
-                                For cv As Integer = 0 To sRet2.ItemCats.Count - 1
-                                    CatList.Add(CStr(sRet2.ItemCats(cv).Cid))
+                                For cv As Integer = 0 To categoriesResponse.ItemCats.Count - 1
+                                    CatList.Add(CStr(categoriesResponse.ItemCats(cv).Cid))
                                 Next
                                 ' Every top-level cid is joined with this separator into a single
                                 ' parameter value.
@@ -730,10 +730,10 @@ Partial Public Module Runing
                         ' and is unchecked. An empty result asks the user whether to continue
                         ' without it.
                         If GetTaskManageGroup().taobaoSiteRegionTreeView.Nodes(StringTable.GetString(305094166)) IsNot Nothing AndAlso Not GetTaskManageGroup().taobaoSiteRegionTreeView.Nodes(StringTable.GetString(305094166)).Checked Then
-                            Dim gxstidStr As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().taobaoSiteRegionTreeView.Nodes, False)
-                            If gxstidStr IsNot Nothing AndAlso gxstidStr.Length > 0 Then
+                            Dim regionIds As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().taobaoSiteRegionTreeView.Nodes, False)
+                            If regionIds IsNot Nothing AndAlso regionIds.Length > 0 Then
 
-                                .ApiAcquisition.Add(StringTable.GetString(305095216), gxstidStr)
+                                .ApiAcquisition.Add(StringTable.GetString(305095216), regionIds)
 
                             Else
                                 If MessageBox.Show(StringTable.GetString(305083167), StringTable.GetString(305074141), MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.No Then
@@ -778,25 +778,25 @@ Partial Public Module Runing
                         ' checked item to its value, and keys are numbered 0, 1, 2 in checked
                         ' order. With no Tag, checked items are ignored.
                         If GetTaskManageGroup().TaobaoSitePidOtherConditionsCheckedListBox.CheckedItems.Count > 0 Then
-                            Dim Lss As List(Of String)
+                            Dim brandValues As List(Of String)
                             If Not GetTaskManageGroup().TaobaoSitePidOtherConditionsCheckedListBox.Tag Is Nothing Then
-                                Lss = CType(GetTaskManageGroup().TaobaoSitePidOtherConditionsCheckedListBox.Tag, List(Of String))
-                                For csindex As Integer = 0 To GetTaskManageGroup().TaobaoSitePidOtherConditionsCheckedListBox.CheckedItems.Count - 1
-                                    .PidAcquisition.Add(StringTable.GetString(305085625) & csindex, Lss(GetTaskManageGroup().TaobaoSitePidOtherConditionsCheckedListBox.CheckedIndices(csindex)))
+                                brandValues = CType(GetTaskManageGroup().TaobaoSitePidOtherConditionsCheckedListBox.Tag, List(Of String))
+                                For checkedIndex As Integer = 0 To GetTaskManageGroup().TaobaoSitePidOtherConditionsCheckedListBox.CheckedItems.Count - 1
+                                    .PidAcquisition.Add(StringTable.GetString(305085625) & checkedIndex, brandValues(GetTaskManageGroup().TaobaoSitePidOtherConditionsCheckedListBox.CheckedIndices(checkedIndex)))
                                 Next
                             End If
                         End If
 
                         Dim catName As String = String.Empty
-                        Dim gxstidStr0504 As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().taobaoSiteCategoryTreeView.Nodes, catName)
-                        If gxstidStr0504 IsNot Nothing AndAlso gxstidStr0504.Length > 0 Then
+                        Dim categoryIds As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().taobaoSiteCategoryTreeView.Nodes, catName)
+                        If categoryIds IsNot Nothing AndAlso categoryIds.Length > 0 Then
                             ' Ids and names are sent as one value, joined by the separator string.
-                            .PidAcquisition.Add(StringTable.GetString(305098200), gxstidStr0504 & StringTable.GetString(305089746) & catName)
+                            .PidAcquisition.Add(StringTable.GetString(305098200), categoryIds & StringTable.GetString(305089746) & catName)
                         End If
 
-                        Dim gxstidStr0506 As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().taobaoSiteRegionTreeView.Nodes, False)
-                        If gxstidStr0506 IsNot Nothing AndAlso gxstidStr0506.Length > 0 Then
-                            .PidAcquisition.Add(StringTable.GetString(305098146), gxstidStr0506)
+                        Dim regionIds As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().taobaoSiteRegionTreeView.Nodes, False)
+                        If regionIds IsNot Nothing AndAlso regionIds.Length > 0 Then
+                            .PidAcquisition.Add(StringTable.GetString(305098146), regionIds)
                         End If
                     End If
                 Else
@@ -808,10 +808,10 @@ Partial Public Module Runing
 
                         ' The same tree is read twice. The True result is the parameter value, and
                         ' the False result below is the case name.
-                        Dim ctree As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().shopCategoryTreeView.Nodes, True)
+                        Dim shopCategoryIds As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().shopCategoryTreeView.Nodes, True)
 
-                        If ctree IsNot Nothing AndAlso ctree.Length > 0 Then
-                            .ApiShopAcquisition.Add(StringTable.GetString(305095297), ctree)
+                        If shopCategoryIds IsNot Nothing AndAlso shopCategoryIds.Length > 0 Then
+                            .ApiShopAcquisition.Add(StringTable.GetString(305095297), shopCategoryIds)
                             .SetCaseName(GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().shopCategoryTreeView.Nodes, False))
                         Else
                             MessageBox.Show(StringTable.GetString(305085578), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -871,12 +871,12 @@ Partial Public Module Runing
 
                     Else
                         If GetTaskManageGroup().taobaoOffSiteRadioButton.Checked Then
-                            DsSkip = 16
+                            FormStep = 16
                             '淘宝一级类目
                             Select Case GetTaskManageGroup().atsCombShopType.SelectedItem
                                 Case Is = StringTable.GetString(305102183)
                                     ' All four shop combo boxes need a selection. An empty one
-                                    ' throws in ToString and ends in the catch with DsSkip 16.
+                                    ' throws in ToString and ends in the catch with FormStep 16.
                                     .SetCaseName(GetTaskManageGroup().atsCombShop1.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().atsCombShop2.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().atsCombShop3.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().atsCombShop4.SelectedItem.ToString)
 
                                 Case Is = StringTable.GetString(305102204)
@@ -905,7 +905,7 @@ Partial Public Module Runing
                         End If
                     End If
                 End If
-                DsSkip = 17
+                FormStep = 17
 
                 If GetTaskManageGroup().reviewCollectionCheckBox.Checked Then
                     ' 999 replaces the numeric value when reviewCollectionAllPagesRadioButton is checked. IIf returns
@@ -936,8 +936,8 @@ Partial Public Module Runing
                     ruleGroup.SetDatabase(dbi.Key)
                     ' atsOtherAPI.Tag must hold a SourceCatalog. Any other type makes the cast
                     ' throw.
-                    Dim Wdbinfo As Runing.SourceCatalog = CType(GetTaskManageGroup().atsOtherAPI.Tag, Runing.SourceCatalog)
-                    .SetHUpRules(Wdbinfo.TemplateName)
+                    Dim project As Runing.SourceCatalog = CType(GetTaskManageGroup().atsOtherAPI.Tag, Runing.SourceCatalog)
+                    .SetHUpRules(project.TemplateName)
                 End If
 
                 ' The picture location is set only when atsNyp is checked, and is an empty string
@@ -948,15 +948,15 @@ Partial Public Module Runing
                 .SetPicLocation(CStr(IIf(GetTaskManageGroup().atsNyp.Checked, GetTaskManageGroup().atsNyplj.Text, String.Empty)))
                 .SetUploadRules(ruleGroup)
             End With
-            DsSkip = 18
+            FormStep = 18
             If GetTaskManageGroup().atsNyhm.Checked Then
                 For idx As Integer = 0 To GetTaskManageGroup().atsNyhl.Items.Count - 1
                     ' Each list entry must parse as a date in the current culture. A
-                    ' FormatException ends in the catch with DsSkip 18.
+                    ' FormatException ends in the catch with FormStep 18.
                     classTask.GetAcqTimes().Add(DateTime.Parse(GetTaskManageGroup().atsNyhl.Items.Item(idx).ToString()))
                 Next
             End If
-            DsSkip = 19
+            FormStep = 19
             ' The caption is the task's identity. An existing caption replaces that task and
             ' redraws the grid; it does not add a second entry.
             If (Tasks.ContainsKey(classTask.GetCaption())) Then
@@ -968,7 +968,7 @@ Partial Public Module Runing
                 classTask.SaveTaskConfig(My.Computer.Keyboard.CtrlKeyDown AndAlso File.Exists(StringTable.GetString(305085512)))
                 MessageBox.Show(StringTable.GetString(305085529))
             Else
-                DsSkip = 20
+                FormStep = 20
                 Tasks.Add(classTask.GetCaption(), classTask)
                 ' The row index is kept as text and converted back with CInt for each lookup.
                 Dim rowIndex As String = CStr(GetTaskListGrid().Rows.Add())
@@ -990,17 +990,17 @@ Partial Public Module Runing
                 ' object show through both grids.
                 GetTaskListGrid().Rows.Item(CInt(rowIndex)).Tag = classTask
 
-                DsSkip = 21
+                FormStep = 21
                 '显示到定时器里面
                 rowIndex = CStr(GetTaskManageGroup().atsCombinationList.Rows.Add(classTask.GetCaption(), classTask.GetCaseName(), classTask.GetKeyword(), IIf(classTask.GetPriceRange() = PointF.Empty, StringTable.GetString(305102583), classTask.GetPriceRange().X & StringTable.GetString(305102536) & classTask.GetPriceRange().Y), classTask.GetUrl(), IIf(classTask.ApiAcquisition IsNot Nothing, IIf(classTask.GetPage().Y = 10, StringTable.GetString(305102558), classTask.GetPage().X), IIf(classTask.GetPage() = Point.Empty, StringTable.GetString(305102558), classTask.GetPage().X & StringTable.GetString(305102536) & classTask.GetPage().Y))))
                 GetTaskManageGroup().atsCombinationList.Rows.Item(CInt(rowIndex)).Tag = classTask
                 classTask.SaveTaskConfig(My.Computer.Keyboard.CtrlKeyDown AndAlso File.Exists(StringTable.GetString(305085512)))
                 MessageBox.Show(StringTable.GetString(305085480))
             End If
-            DsSkip = 22
+            FormStep = 22
             SendToForm(StringTable.GetString(305085495) & classTask.GetCaseName())
-        Catch ex0 As Exception
-            SendToForm(StringTable.GetString(305101337) & ex0.Message & StringTable.GetString(305085450) & DsSkip.ToString)
+        Catch ex As Exception
+            SendToForm(StringTable.GetString(305101337) & ex.Message & StringTable.GetString(305085450) & FormStep.ToString)
         End Try
     End Sub
 
