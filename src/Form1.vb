@@ -5,13 +5,13 @@
 Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Public WithEvents ToolStrip1 As New ToolStrip With {.Dock = DockStyle.Top, .GripStyle = ToolStripGripStyle.Hidden}
+    Public WithEvents MainToolStrip As New ToolStrip With {.Dock = DockStyle.Top, .GripStyle = ToolStripGripStyle.Hidden}
     Public LogoToolStripLabel As New ToolStripLabel With {.Alignment = ToolStripItemAlignment.Right}
-    Public StatusStrip1 As New StatusStrip
-    Public loading As New ToolStripStatusLabel With {.Visible = False}
+    Public MainStatusStrip As New StatusStrip
+    Public LoadingLabel As New ToolStripStatusLabel With {.Visible = False}
     Public StateText As New ToolStripStatusLabel
     Public Progress As New ToolStripProgressBar With {.Visible = False}
-    Public ContextMenu1 As New ContextMenuStrip
+    Public MainContextMenu As New ContextMenuStrip
     Public StartCollectMenuItem As New ToolStripMenuItem("开始采集")
 
     ' The toolbar's art is missing: each image is a blank placeholder.
@@ -31,12 +31,12 @@ Public Class Form1
         Text = "淘客采集大师"
         ClientSize = New Size(960, 640)
         StartPosition = FormStartPosition.CenterScreen
-        ToolStrip1.Items.Add(LogoToolStripLabel)
-        StatusStrip1.Items.AddRange(New ToolStripItem() {loading, StateText, Progress})
-        ContextMenu1.Items.Add(StartCollectMenuItem)
-        ContextMenuStrip = ContextMenu1
-        Controls.Add(ToolStrip1)
-        Controls.Add(StatusStrip1)
+        MainToolStrip.Items.Add(LogoToolStripLabel)
+        MainStatusStrip.Items.AddRange(New ToolStripItem() {LoadingLabel, StateText, Progress})
+        MainContextMenu.Items.Add(StartCollectMenuItem)
+        ContextMenuStrip = MainContextMenu
+        Controls.Add(MainToolStrip)
+        Controls.Add(MainStatusStrip)
     End Sub
 
     ''' <summary>Sends a message to the server; callable from worker threads.</summary>

@@ -91,7 +91,7 @@ Partial Public Module Runing
     ''' ProgressCallback.
     ''' </summary>
     Private Sub UpdateProgress(ByVal visible As Boolean, ByVal text As String, ByVal showProgress As Boolean, ByVal value As Integer, ByVal maximum As Integer)
-        GetMainForm().loading.Visible = visible
+        GetMainForm().LoadingLabel.Visible = visible
         GetMainForm().Progress.Visible = showProgress
         GetMainForm().StateText.Text = text
         ' A negative value or a non-positive maximum leaves that property unchanged; callers pass

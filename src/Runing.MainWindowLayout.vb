@@ -18,7 +18,7 @@ Partial Public Module Runing
             .TextImageRelation = TextImageRelation.ImageAboveText
         End With
         ' Buttons appear left to right in the order they are added here.
-        GetMainForm().ToolStrip1.Items.Add(GetCollectTaskButton())
+        GetMainForm().MainToolStrip.Items.Add(GetCollectTaskButton())
 
         SetTaskManageButton(New ToolStripButton)
         With GetTaskManageButton()
@@ -31,7 +31,7 @@ Partial Public Module Runing
             .DisplayStyle = ToolStripItemDisplayStyle.ImageAndText
             .TextImageRelation = TextImageRelation.ImageAboveText
         End With
-        GetMainForm().ToolStrip1.Items.Add(GetTaskManageButton())
+        GetMainForm().MainToolStrip.Items.Add(GetTaskManageButton())
 
 
         SetViewCollectButton(New ToolStripButton)
@@ -45,7 +45,7 @@ Partial Public Module Runing
             .DisplayStyle = ToolStripItemDisplayStyle.ImageAndText
             .TextImageRelation = TextImageRelation.ImageAboveText
         End With
-        GetMainForm().ToolStrip1.Items.Add(GetViewCollectButton())
+        GetMainForm().MainToolStrip.Items.Add(GetViewCollectButton())
 
         SetOfficialSiteButton(New ToolStripButton)
         With GetOfficialSiteButton()
@@ -58,7 +58,7 @@ Partial Public Module Runing
             .DisplayStyle = ToolStripItemDisplayStyle.ImageAndText
             .TextImageRelation = TextImageRelation.ImageAboveText
         End With
-        GetMainForm().ToolStrip1.Items.Add(GetOfficialSiteButton())
+        GetMainForm().MainToolStrip.Items.Add(GetOfficialSiteButton())
 
         SetVideoTutorialButton(New ToolStripButton)
         With GetVideoTutorialButton()
@@ -71,7 +71,7 @@ Partial Public Module Runing
             .DisplayStyle = ToolStripItemDisplayStyle.ImageAndText
             .TextImageRelation = TextImageRelation.ImageAboveText
         End With
-        GetMainForm().ToolStrip1.Items.Add(GetVideoTutorialButton())
+        GetMainForm().MainToolStrip.Items.Add(GetVideoTutorialButton())
 
 
         SetUserManageButton(New ToolStripSplitButton)
@@ -90,7 +90,7 @@ Partial Public Module Runing
             .DropDownItems.AddRange(New ToolStripItem() {GetChangePasswordMenuItem()})
 
         End With
-        GetMainForm().ToolStrip1.Items.Add(GetUserManageButton())
+        GetMainForm().MainToolStrip.Items.Add(GetUserManageButton())
 
 
         SetAboutUsButton(New ToolStripSplitButton)
@@ -108,7 +108,7 @@ Partial Public Module Runing
             GetOnlineUpdateMenuItem().Text = "关于我们"
             .DropDownItems.AddRange(New ToolStripItem() {GetOnlineUpdateMenuItem()})
         End With
-        GetMainForm().ToolStrip1.Items.Add(GetAboutUsButton())
+        GetMainForm().MainToolStrip.Items.Add(GetAboutUsButton())
         GetMainForm().LogoToolStripLabel.Image = GetMainForm().logo
 
     End Sub
@@ -148,12 +148,12 @@ Partial Public Module Runing
         ' the front docks it last, so it only takes the space left by the other docked controls.
         GetCollectTaskGroup().BringToFront()
 
-        Dim SplitContainer1 As New SplitContainer
-        With SplitContainer1
+        Dim splitter As New SplitContainer
+        With splitter
             .Orientation = Orientation.Horizontal
             .Dock = DockStyle.Fill
         End With
-        GetCollectTaskGroup().Controls.Add(SplitContainer1)
+        GetCollectTaskGroup().Controls.Add(splitter)
 
         SetTaskListGroup(New GroupBox)
         With GetTaskListGroup()
@@ -191,11 +191,11 @@ Partial Public Module Runing
         End With
         GetTaskListGrid().Columns.Add(GetExecuteColumn())
 
-        Dim DataGridViewTextBoxColumn2 As DataGridViewTextBoxColumn
+        Dim textColumn As DataGridViewTextBoxColumn
 
         For i As Integer = 1 To 10
-            DataGridViewTextBoxColumn2 = New DataGridViewTextBoxColumn
-            With DataGridViewTextBoxColumn2
+            textColumn = New DataGridViewTextBoxColumn
+            With textColumn
                 ' Choose is 1-based, so i from 1 to 10 picks each list in order. The fill weights
                 ' add up to 95, plus 5 for the checkbox column, which makes 100, so each weight
                 ' reads as a percent of the grid width. Keep all three lists the same length and
@@ -207,7 +207,7 @@ Partial Public Module Runing
                 .ReadOnly = True
                 .SortMode = DataGridViewColumnSortMode.NotSortable
             End With
-            GetTaskListGrid().Columns.Add(DataGridViewTextBoxColumn2)
+            GetTaskListGrid().Columns.Add(textColumn)
         Next
         GetTaskListGroup().Controls.Add(GetTaskListGrid())
 
@@ -269,12 +269,12 @@ Partial Public Module Runing
         End With
         GetTaskLogGroup().Controls.Add(GetTaskLogListBox())
 
-        SplitContainer1.Panel1.Controls.Add(GetTaskListGroup())
-        SplitContainer1.Panel2.Controls.Add(GetTaskCustomGroup())
-        SplitContainer1.Panel2.Controls.Add(GetTaskLogGroup())
+        splitter.Panel1.Controls.Add(GetTaskListGroup())
+        splitter.Panel2.Controls.Add(GetTaskCustomGroup())
+        splitter.Panel2.Controls.Add(GetTaskLogGroup())
         ' With Horizontal orientation this is the top panel height in pixels. It is set after both
         ' panels are filled.
-        SplitContainer1.SplitterDistance = 238
+        splitter.SplitterDistance = 238
 
         ' The log group was added after the right-docked group, so it sat behind it and would be
         ' docked first, filling all of Panel2. Bringing it to the front docks it last, so it fills
