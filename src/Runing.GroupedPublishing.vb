@@ -3,274 +3,275 @@ Imports System.Web
 Imports System.IO
 
 Partial Module Runing
-    Sub UploadRecordsInGroups(ByVal e As AcquisitionResult)
-        Dim db As ApplicationData.DataBaseInfo
-        Dim errInfo As String = String.Empty
-        Dim tempDtb As DataTable
+    ''' <summary>
+    ''' Publishes the records in two passes. The first takes the priced records in groups of the
+    ''' upload rule's view span: the first record of a group becomes an article and the others are
+    ''' written into its text. The second pass publishes each unpriced record as an article of its own.
+    ''' </summary>
+    Sub UploadRecordsInGroups(ByVal result As AcquisitionResult)
+        Dim dbInfo As ApplicationData.DataBaseInfo
+        Dim errMsg As String = String.Empty
+        Dim dtb As DataTable
         Dim sql As String
-        Dim addonPrefix As String
-        Dim extraPrefix As String
-        Dim p_rule_id As String
-        Dim users As String
-        Dim templet_id As String
-        Dim record_id As Integer
-        Dim dtce As String
-        Dim battenSets As Boolean
-        Dim sa As Integer = 0
-        Dim r As Random
-        Dim b As Boolean
-        Dim hasGone As Boolean
-        Dim sintsha As Integer
-        Dim indexIndex As Integer
-        Dim timerTicks As String
-        Dim timerTicksNew As String
-        Dim catalogType As List(Of TextPair)
-        Dim catalogRecords As New List(Of AcquisitionResult.Record)
-        Dim catalogValues As New List(Of List(Of String))
-        Dim pv As List(Of String)
-        Dim item As AcquisitionResult.Record
-        Dim values() As String
-        Dim tdBanner() As String
-        Dim banner As String
-        Dim minPrice As String
-        Dim picDisplace As String
-        Dim imgAttachMents As List(Of String)
-        Dim sheetData As List(Of String)
+        Dim addonTable As String
+        Dim extraTable As String
+        Dim tablePrefix As String
+        Dim hasImage As String
+        Dim recordId As Integer
+        Dim publishDate As String
+        Dim hasTags As Boolean
+        Dim stage As Integer = 0
+        Dim rnd As Random
+        Dim saved As Boolean
+        Dim unpricedPass As Boolean
+        Dim groupPosition As Integer
+        Dim groupPairIndex As Integer
+        Dim sendDate As String
+        Dim batches As List(Of TextPair)
+        Dim batchRecords As New List(Of AcquisitionResult.Record)
+        Dim batchValues As New List(Of List(Of String))
+        Dim paramValues As List(Of String)
+        Dim record As AcquisitionResult.Record
+        Dim clickRange() As String
+        Dim dayRange() As String
+        Dim dayCount As String
+        Dim synopsis As String
+        Dim title As String
+        Dim sqls As List(Of String)
+        Dim undoSqls As List(Of String)
         Dim picSize As Size
-        Dim eo As Exception
-        Dim n As Integer
-        Dim selectedBanner As String
-        Dim imgSize As Size
-        Dim eError As Exception
-        Dim rateItem As String
-        Dim recordPlus As Integer
-        Dim tempSql As List(Of String)
-        Dim tagsSql As String
-        Dim Rate As KeyValuePair(Of String, AcquisitionResult.AcquisitionTag)
-        Dim tempRows() As DataRow
-        Dim cache As String
-        Dim recordIndex As Integer
+        Dim pictureError As Exception
+        Dim rateIndex As Integer
+        Dim groupTitle As String
+        Dim groupPicSize As Size
+        Dim groupPictureError As Exception
+        Dim groupItemHtml As String
+        Dim nextTagId As Integer
+        Dim tagSqls As List(Of String)
+        Dim tagText As String
+        Dim tagPair As KeyValuePair(Of String, AcquisitionResult.AcquisitionTag)
+        Dim rows() As DataRow
+        Dim nowStamp As String
+        Dim idIndex As Integer
         Try
-            If e.Task.DemoDtb IsNot Nothing Then
-                db = e.Task.DemoDtb
+            If result.Task.DemoDtb IsNot Nothing Then
+                dbInfo = result.Task.DemoDtb
             Else
-                db = AppData.GetDataBaseInfos()(e.UploadRule.GetDatabase())
+                dbInfo = AppData.GetDataBaseInfos()(result.UploadRule.GetDatabase())
             End If
-            sql = StringTable.GetString(305075982) & db.TablePrefix & StringTable.GetString(305074413)
-            tempDtb = AppUtilities.QueryTable(db.ConnStr, sql, errInfo)
-            If tempDtb Is Nothing OrElse tempDtb.Rows.Count = 0 Then
+            sql = StringTable.GetString(305075982) & dbInfo.TablePrefix & StringTable.GetString(305074413)
+            dtb = AppUtilities.QueryTable(dbInfo.ConnStr, sql, errMsg)
+            If dtb Is Nothing OrElse dtb.Rows.Count = 0 Then
                 MessageBox.Show(StringTable.GetString(305074430), StringTable.GetString(305074391), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             Else
-                If IsDBNull(tempDtb.Rows(0).Item(StringTable.GetString(305074348))) Then
-                    record_id = 0
+                If IsDBNull(dtb.Rows(0).Item(StringTable.GetString(305074348))) Then
+                    recordId = 0
                 Else
-                    record_id = tempDtb.Rows(0).Item(StringTable.GetString(305074348))
+                    recordId = dtb.Rows(0).Item(StringTable.GetString(305074348))
                 End If
-                tempDtb.Dispose()
+                dtb.Dispose()
             End If
-            p_rule_id = db.TablePrefix
-            addonPrefix = e.UploadRule.GetAddonTable()
-            extraPrefix = e.UploadRule.GetExtraTable()
-            sa = 1
-            dtce = ToUnixTime(Date.Now)
-            templet_id = 0
-            battenSets = e.UploadRule.GetTagSetting().Length > 0
-            sa = 2
+            tablePrefix = dbInfo.TablePrefix
+            addonTable = result.UploadRule.GetAddonTable()
+            extraTable = result.UploadRule.GetExtraTable()
+            stage = 1
+            publishDate = ToUnixTime(Date.Now)
+            hasImage = 0
+            hasTags = result.UploadRule.GetTagSetting().Length > 0
+            stage = 2
             Randomize()
-            r = New Random
-            catalogType = New List(Of TextPair)
+            rnd = New Random
+            batches = New List(Of TextPair)
             Do
-                For Each item In e.Records
-                    If hasGone OrElse sintsha = 0 Then
-                        If e.ErrRecords.Contains(item) Then Continue For
-                        If Not hasGone AndAlso item.GetPrice() = 0 Then Continue For
-                        If hasGone AndAlso item.GetPrice() > 0 Then Continue For
-                        record_id += 1
-                        dtce = ToUnixTime(DateAdd(DateInterval.Day, -1, Date.Now))
-                        values = e.UploadRule.GetPubSpan().Split("-"c)
-                        tdBanner = e.UploadRule.GetViewCount().Split("-"c)
-                        banner = r.Next(tdBanner(0), tdBanner(1))
-                        users = banner
-                        minPrice = String.Empty
-                        timerTicks = ToUnixTime(Date.Parse(item.GetSendDate()))
-                        timerTicksNew = timerTicks
-                        sa = 3
-                        picDisplace = String.Empty
-                        If Not item.GetSynopsis() Is Nothing Then
-                            If item.GetSynopsis().Length > 100 Then
-                                minPrice = item.GetSynopsis().Substring(0, 100).Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129))
+                For Each record In result.Records
+                    If unpricedPass OrElse groupPosition = 0 Then
+                        If result.ErrRecords.Contains(record) Then Continue For
+                        If Not unpricedPass AndAlso record.GetPrice() = 0 Then Continue For
+                        If unpricedPass AndAlso record.GetPrice() > 0 Then Continue For
+                        recordId += 1
+                        publishDate = ToUnixTime(DateAdd(DateInterval.Day, -1, Date.Now))
+                        clickRange = result.UploadRule.GetPubSpan().Split("-"c)
+                        dayRange = result.UploadRule.GetViewCount().Split("-"c)
+                        dayCount = rnd.Next(dayRange(0), dayRange(1))
+                        synopsis = String.Empty
+                        sendDate = ToUnixTime(Date.Parse(record.GetSendDate()))
+                        stage = 3
+                        title = String.Empty
+                        If Not record.GetSynopsis() Is Nothing Then
+                            If record.GetSynopsis().Length > 100 Then
+                                synopsis = record.GetSynopsis().Substring(0, 100).Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129))
                             Else
-                                minPrice = item.GetSynopsis().Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129))
+                                synopsis = record.GetSynopsis().Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129))
                             End If
                         Else
-                            minPrice = String.Empty
+                            synopsis = String.Empty
                         End If
-                        If Not item.GetTitle() Is Nothing Then
-                            picDisplace = item.GetTitle().Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129))
+                        If Not record.GetTitle() Is Nothing Then
+                            title = record.GetTitle().Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129))
                         End If
-                        If picDisplace.Length = 0 Then picDisplace = minPrice
-                        If picDisplace.Length > 30 Then picDisplace = picDisplace.Substring(0, 30)
-                        imgAttachMents = New List(Of String)
-                        sheetData = New List(Of String)
-                        pv = New List(Of String)
-                        sa = 4
-                        imgAttachMents.Add(StringTable.GetString(305074339) & db.TablePrefix & StringTable.GetString(305074413) & StringTable.GetString(305077542) & record_id & StringTable.GetString(305074649) &
-                            IIf(hasGone, e.UploadRule.GetSecondTypeId(), e.UploadRule.GetTypeId()) & StringTable.GetString(305074649) & dtce & StringTable.GetString(305074649) & StringTable.GetString(305074607) & templet_id & StringTable.GetString(305074649) &
-                            IIf(hasGone, e.UploadRule.GetSecondChannelId(), e.UploadRule.GetChannelId()) & StringTable.GetString(305074649) & e.UploadRule.GetWriter() & StringTable.GetString(305074649) &
-                            r.Next(values(0), values(1)) & StringTable.GetString(305074596) & picDisplace & StringTable.GetString(305074649) &
-                            item.GetNick().Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129)) & StringTable.GetString(305074649) &
-                            IIf(e.UploadRule.GetFlag().Trim().Length = 0, StringTable.GetString(305074614), e.UploadRule.GetFlag().Trim()) & StringTable.GetString(305074649) &
-                            SqlValue(pv, IIf(e.UploadRule.GetPicPathRule().Length > 0, item.GetPicFtpUrl().Substring(0, item.GetPicFtpUrl().LastIndexOf(StringTable.GetString(305088049)) + 1) & Path.GetFileName(item.GetLitPicAddress()), IIf(item.GetPicAddress().Length > 0, item.GetPicFtpUrl(), item.GetPicUrl()))) & StringTable.GetString(305074649) &
-                            timerTicks & StringTable.GetString(305074649) & timerTicksNew & StringTable.GetString(305074571) & minPrice & StringTable.GetString(305074649) & SqlValue(pv, item.GetTag()) & StringTable.GetString(305074581) &
-                            IIf(banner <> StringTable.GetString(305094166), dtce, StringTable.GetString(305094166)) & StringTable.GetString(305074649) & banner & StringTable.GetString(305074649) & users & StringTable.GetString(305074528))
-                        sa = 5
-                        sheetData.Add(StringTable.GetString(305074551) & db.TablePrefix & StringTable.GetString(305074500) & record_id & StringTable.GetString(305089244))
-                        If hasGone Then
-                            imgAttachMents.Add(StringTable.GetString(305074339) & addonPrefix & StringTable.GetString(305074474) & record_id & StringTable.GetString(305074649) &
-                                IIf(hasGone, e.UploadRule.GetSecondTypeId(), e.UploadRule.GetTypeId()) & StringTable.GetString(305074649) &
-                                AppData.GetFilters()(e.UploadRule.GetFilterKey()).GetTemplate().Replace(StringTable.GetString(305074925), CStr(IIf(e.Task.GetPicLocation().Length > 0, item.GetPicFtpUrl(), item.GetPicUrl()))).Replace(StringTable.GetString(305074942), item.GetSynopsis()).Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129)) & StringTable.GetString(305074649) &
-                                SqlValue(pv, item.GetLink()) & StringTable.GetString(305074649) & item.GetPrice() & StringTable.GetString(305074649) & SqlValue(pv, item.GetId()) & StringTable.GetString(305074528))
-                            sheetData.Add(StringTable.GetString(305074551) & addonPrefix & StringTable.GetString(305074895) & record_id & StringTable.GetString(305089244))
+                        If title.Length = 0 Then title = synopsis
+                        If title.Length > 30 Then title = title.Substring(0, 30)
+                        sqls = New List(Of String)
+                        undoSqls = New List(Of String)
+                        paramValues = New List(Of String)
+                        stage = 4
+                        sqls.Add(StringTable.GetString(305074339) & dbInfo.TablePrefix & StringTable.GetString(305074413) & StringTable.GetString(305077542) & recordId & StringTable.GetString(305074649) &
+                            IIf(unpricedPass, result.UploadRule.GetSecondTypeId(), result.UploadRule.GetTypeId()) & StringTable.GetString(305074649) & publishDate & StringTable.GetString(305074649) & StringTable.GetString(305074607) & hasImage & StringTable.GetString(305074649) &
+                            IIf(unpricedPass, result.UploadRule.GetSecondChannelId(), result.UploadRule.GetChannelId()) & StringTable.GetString(305074649) & result.UploadRule.GetWriter() & StringTable.GetString(305074649) &
+                            rnd.Next(clickRange(0), clickRange(1)) & StringTable.GetString(305074596) & title & StringTable.GetString(305074649) &
+                            record.GetNick().Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129)) & StringTable.GetString(305074649) &
+                            IIf(result.UploadRule.GetFlag().Trim().Length = 0, StringTable.GetString(305074614), result.UploadRule.GetFlag().Trim()) & StringTable.GetString(305074649) &
+                            SqlValue(paramValues, IIf(result.UploadRule.GetPicPathRule().Length > 0, record.GetPicFtpUrl().Substring(0, record.GetPicFtpUrl().LastIndexOf(StringTable.GetString(305088049)) + 1) & Path.GetFileName(record.GetLitPicAddress()), IIf(record.GetPicAddress().Length > 0, record.GetPicFtpUrl(), record.GetPicUrl()))) & StringTable.GetString(305074649) &
+                            sendDate & StringTable.GetString(305074649) & sendDate & StringTable.GetString(305074571) & synopsis & StringTable.GetString(305074649) & SqlValue(paramValues, record.GetTag()) & StringTable.GetString(305074581) &
+                            IIf(dayCount <> StringTable.GetString(305094166), publishDate, StringTable.GetString(305094166)) & StringTable.GetString(305074649) & dayCount & StringTable.GetString(305074649) & dayCount & StringTable.GetString(305074528))
+                        stage = 5
+                        undoSqls.Add(StringTable.GetString(305074551) & dbInfo.TablePrefix & StringTable.GetString(305074500) & recordId & StringTable.GetString(305089244))
+                        If unpricedPass Then
+                            sqls.Add(StringTable.GetString(305074339) & addonTable & StringTable.GetString(305074474) & recordId & StringTable.GetString(305074649) &
+                                IIf(unpricedPass, result.UploadRule.GetSecondTypeId(), result.UploadRule.GetTypeId()) & StringTable.GetString(305074649) &
+                                AppData.GetFilters()(result.UploadRule.GetFilterKey()).GetTemplate().Replace(StringTable.GetString(305074925), CStr(IIf(result.Task.GetPicLocation().Length > 0, record.GetPicFtpUrl(), record.GetPicUrl()))).Replace(StringTable.GetString(305074942), record.GetSynopsis()).Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129)) & StringTable.GetString(305074649) &
+                                SqlValue(paramValues, record.GetLink()) & StringTable.GetString(305074649) & record.GetPrice() & StringTable.GetString(305074649) & SqlValue(paramValues, record.GetId()) & StringTable.GetString(305074528))
+                            undoSqls.Add(StringTable.GetString(305074551) & addonTable & StringTable.GetString(305074895) & recordId & StringTable.GetString(305089244))
                         End If
-                        sa = 6
-                        If item.GetPicAddress().Length > 0 Then
+                        stage = 6
+                        If record.GetPicAddress().Length > 0 Then
                             Try
-                                Using picStream As New FileStream(item.GetPicAddress(), FileMode.Open, FileAccess.Read, FileShare.ReadWrite), picture As Image = Bitmap.FromStream(picStream, False, False)
+                                Using picStream As New FileStream(record.GetPicAddress(), FileMode.Open, FileAccess.Read, FileShare.ReadWrite), picture As Image = Bitmap.FromStream(picStream, False, False)
                                     picSize = picture.Size
                                 End Using
-                            Catch eo
+                            Catch pictureError
                                 picSize = Size.Empty
                             End Try
                             If picSize.IsEmpty Then
-                                item.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.图片别不完整)
-                                item.GetResult().ErrRecords.Add(item)
+                                record.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.图片别不完整)
+                                record.GetResult().ErrRecords.Add(record)
                                 Continue For
                             End If
-                            imgAttachMents.Add(StringTable.GetString(305074339) & p_rule_id & StringTable.GetString(305074908) & record_id & StringTable.GetString(305074649) & picDisplace & StringTable.GetString(305074649) &
-                                SqlValue(pv, IIf(e.Task.GetPicLocation().Length > 0, item.GetPicFtpUrl(), item.GetPicUrl())) & StringTable.GetString(305074596) & picSize.Width & StringTable.GetString(305074649) & picSize.Height & StringTable.GetString(305074596) &
-                                New FileInfo(item.GetPicAddress()).Length & StringTable.GetString(305074649) & timerTicks & StringTable.GetString(305074802))
-                            sheetData.Add(StringTable.GetString(305074551) & p_rule_id & StringTable.GetString(305074757) & record_id & StringTable.GetString(305089244))
+                            sqls.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305074908) & recordId & StringTable.GetString(305074649) & title & StringTable.GetString(305074649) &
+                                SqlValue(paramValues, IIf(result.Task.GetPicLocation().Length > 0, record.GetPicFtpUrl(), record.GetPicUrl())) & StringTable.GetString(305074596) & picSize.Width & StringTable.GetString(305074649) & picSize.Height & StringTable.GetString(305074596) &
+                                New FileInfo(record.GetPicAddress()).Length & StringTable.GetString(305074649) & sendDate & StringTable.GetString(305074802))
+                            undoSqls.Add(StringTable.GetString(305074551) & tablePrefix & StringTable.GetString(305074757) & recordId & StringTable.GetString(305089244))
                         End If
-                        sa = 7
-                        imgAttachMents.Add(StringTable.GetString(305074339) & p_rule_id & StringTable.GetString(305074729) & record_id & StringTable.GetString(305074649) &
-                            IIf(hasGone, e.UploadRule.GetSecondTypeId(), e.UploadRule.GetTypeId()) & StringTable.GetString(305074649) & e.UploadRule.GetWriter() & StringTable.GetString(305074649) &
-                            IIf(hasGone, e.UploadRule.GetSecondChannelId(), e.UploadRule.GetChannelId()) & StringTable.GetString(305074649) & timerTicks & StringTable.GetString(305074649) & dtce & StringTable.GetString(305074802))
-                        sheetData.Add(StringTable.GetString(305074551) & p_rule_id & StringTable.GetString(305075168) & record_id & StringTable.GetString(305089244))
-                        If Not hasGone Then
-                            imgAttachMents.Add(StringTable.GetString(305074339) & extraPrefix & StringTable.GetString(305077874) & record_id & StringTable.GetString(305074649) &
-                                IIf(hasGone, e.UploadRule.GetSecondTypeId(), e.UploadRule.GetTypeId()) & StringTable.GetString(305077773) & StringTable.GetString(305077791) & record_id & StringTable.GetString(305078199) &
-                                IIf(e.Task.GetPicLocation().Length > 0, item.GetPicFtpUrl(), item.GetPicUrl()) & StringTable.GetString(305078168) & picDisplace & StringTable.GetString(305078119) &
-                                minPrice.Replace("{"c, "("c).Replace("}"c, ")"c) & StringTable.GetString(305078134) & item.GetLink() & StringTable.GetString(305078084) & item.GetPrice() & StringTable.GetString(305089236) &
-                                IIf(e.Task.GetPicLocation().Length > 0, StringTable.GetString(305078063) & picSize.Width & StringTable.GetString(305078079) & picSize.Height & StringTable.GetString(305089236), String.Empty) &
-                                StringTable.GetString(305078028) & item.GetId() & StringTable.GetString(305078043) & IIf(e.Task.GetPicLocation().Length > 0, item.GetPicFtpUrl(), item.GetPicUrl()) & StringTable.GetString(305078033) &
-                                StringTable.GetString(305076472) & minPrice.Replace("{"c, "("c).Replace("}"c, ")"c) & StringTable.GetString(305074528))
-                            sheetData.Add(StringTable.GetString(305074551) & extraPrefix & StringTable.GetString(305074895) & record_id & StringTable.GetString(305089244))
+                        stage = 7
+                        sqls.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305074729) & recordId & StringTable.GetString(305074649) &
+                            IIf(unpricedPass, result.UploadRule.GetSecondTypeId(), result.UploadRule.GetTypeId()) & StringTable.GetString(305074649) & result.UploadRule.GetWriter() & StringTable.GetString(305074649) &
+                            IIf(unpricedPass, result.UploadRule.GetSecondChannelId(), result.UploadRule.GetChannelId()) & StringTable.GetString(305074649) & sendDate & StringTable.GetString(305074649) & publishDate & StringTable.GetString(305074802))
+                        undoSqls.Add(StringTable.GetString(305074551) & tablePrefix & StringTable.GetString(305075168) & recordId & StringTable.GetString(305089244))
+                        If Not unpricedPass Then
+                            sqls.Add(StringTable.GetString(305074339) & extraTable & StringTable.GetString(305077874) & recordId & StringTable.GetString(305074649) &
+                                IIf(unpricedPass, result.UploadRule.GetSecondTypeId(), result.UploadRule.GetTypeId()) & StringTable.GetString(305077773) & StringTable.GetString(305077791) & recordId & StringTable.GetString(305078199) &
+                                IIf(result.Task.GetPicLocation().Length > 0, record.GetPicFtpUrl(), record.GetPicUrl()) & StringTable.GetString(305078168) & title & StringTable.GetString(305078119) &
+                                synopsis.Replace("{"c, "("c).Replace("}"c, ")"c) & StringTable.GetString(305078134) & record.GetLink() & StringTable.GetString(305078084) & record.GetPrice() & StringTable.GetString(305089236) &
+                                IIf(result.Task.GetPicLocation().Length > 0, StringTable.GetString(305078063) & picSize.Width & StringTable.GetString(305078079) & picSize.Height & StringTable.GetString(305089236), String.Empty) &
+                                StringTable.GetString(305078028) & record.GetId() & StringTable.GetString(305078043) & IIf(result.Task.GetPicLocation().Length > 0, record.GetPicFtpUrl(), record.GetPicUrl()) & StringTable.GetString(305078033) &
+                                StringTable.GetString(305076472) & synopsis.Replace("{"c, "("c).Replace("}"c, ")"c) & StringTable.GetString(305074528))
+                            undoSqls.Add(StringTable.GetString(305074551) & extraTable & StringTable.GetString(305074895) & recordId & StringTable.GetString(305089244))
                         End If
-                        sa = 8
-                        If Not item.Rates Is Nothing Then
-                            For n = 0 To item.Rates.Count - 1
-                                imgAttachMents.Add(StringTable.GetString(305074339) & p_rule_id & StringTable.GetString(305075143) & record_id & StringTable.GetString(305074649) &
-                                    IIf(hasGone, e.UploadRule.GetSecondTypeId(), e.UploadRule.GetTypeId()) & StringTable.GetString(305074649) & SqlValue(pv, item.Rates(n).Nick) & StringTable.GetString(305074649) & picDisplace & StringTable.GetString(305076424) & StringTable.GetString(305076445) &
-                                    Date.Parse(item.Rates(n).Date) & StringTable.GetString(305075020) & SqlValue(pv, item.Rates(n).Reply) & StringTable.GetString(305074649) & SqlValue(pv, item.Rates(n).Score) & StringTable.GetString(305074649) &
-                                    SqlValue(pv, item.Rates(n).Content) & StringTable.GetString(305074649) & SqlValue(pv, item.Rates(n).ReplyDate) & StringTable.GetString(305074528))
+                        stage = 8
+                        If Not record.Rates Is Nothing Then
+                            For rateIndex = 0 To record.Rates.Count - 1
+                                sqls.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305075143) & recordId & StringTable.GetString(305074649) &
+                                    IIf(unpricedPass, result.UploadRule.GetSecondTypeId(), result.UploadRule.GetTypeId()) & StringTable.GetString(305074649) & SqlValue(paramValues, record.Rates(rateIndex).Nick) & StringTable.GetString(305074649) & title & StringTable.GetString(305076424) & StringTable.GetString(305076445) &
+                                    Date.Parse(record.Rates(rateIndex).Date) & StringTable.GetString(305075020) & SqlValue(paramValues, record.Rates(rateIndex).Reply) & StringTable.GetString(305074649) & SqlValue(paramValues, record.Rates(rateIndex).Score) & StringTable.GetString(305074649) &
+                                    SqlValue(paramValues, record.Rates(rateIndex).Content) & StringTable.GetString(305074649) & SqlValue(paramValues, record.Rates(rateIndex).ReplyDate) & StringTable.GetString(305074528))
                             Next
-                            sheetData.Add(StringTable.GetString(305074551) & p_rule_id & StringTable.GetString(305075009) & record_id & StringTable.GetString(305089244))
+                            undoSqls.Add(StringTable.GetString(305074551) & tablePrefix & StringTable.GetString(305075009) & recordId & StringTable.GetString(305089244))
                         End If
-                        catalogType.Add(New TextPair(Join(imgAttachMents.ToArray(), StringTable.GetString(305089400)), Join(sheetData.ToArray(), StringTable.GetString(305089400))))
-                        catalogRecords.Add(item)
-                        catalogValues.Add(pv)
-                        indexIndex = catalogType.Count - 1
-                        item.SetTotalId(record_id)
-                        If battenSets Then e.Tags.AddTag(item.GetTag(), record_id)
-                    ElseIf Not hasGone AndAlso sintsha > 0 AndAlso item.GetPrice() > 0 Then
-                        selectedBanner = item.GetTitle().Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129))
-                        sa = 6
-                        If item.GetPicAddress().Length > 0 Then
+                        batches.Add(New TextPair(Join(sqls.ToArray(), StringTable.GetString(305089400)), Join(undoSqls.ToArray(), StringTable.GetString(305089400))))
+                        batchRecords.Add(record)
+                        batchValues.Add(paramValues)
+                        groupPairIndex = batches.Count - 1
+                        record.SetTotalId(recordId)
+                        If hasTags Then result.Tags.AddTag(record.GetTag(), recordId)
+                    ElseIf Not unpricedPass AndAlso groupPosition > 0 AndAlso record.GetPrice() > 0 Then
+                        groupTitle = record.GetTitle().Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129))
+                        stage = 6
+                        If record.GetPicAddress().Length > 0 Then
                             Try
-                                Using picStream As New FileStream(item.GetPicAddress(), FileMode.Open, FileAccess.Read, FileShare.ReadWrite), picture As Image = Bitmap.FromStream(picStream, False, False)
-                                    imgSize = picture.Size
+                                Using picStream As New FileStream(record.GetPicAddress(), FileMode.Open, FileAccess.Read, FileShare.ReadWrite), picture As Image = Bitmap.FromStream(picStream, False, False)
+                                    groupPicSize = picture.Size
                                 End Using
-                            Catch eError
-                                imgSize = Size.Empty
+                            Catch groupPictureError
+                                groupPicSize = Size.Empty
                             End Try
-                            If imgSize.IsEmpty Then
-                                item.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.图片别不完整)
-                                item.GetResult().ErrRecords.Add(item)
+                            If groupPicSize.IsEmpty Then
+                                record.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.图片别不完整)
+                                record.GetResult().ErrRecords.Add(record)
                                 Continue For
                             End If
                         End If
-                        rateItem = StringTable.GetString(305076390) & IIf(e.Task.GetPicLocation().Length > 0, item.GetPicFtpUrl(), item.GetPicUrl()) & StringTable.GetString(305078168) & selectedBanner & StringTable.GetString(305078119) &
-                            item.GetSynopsis().Replace("{"c, "("c).Replace("}"c, ")"c) & StringTable.GetString(305078134) & item.GetLink() & StringTable.GetString(305078084) & item.GetPrice() & StringTable.GetString(305089236) &
-                            IIf(e.Task.GetPicLocation().Length > 0, StringTable.GetString(305078063) & imgSize.Width & StringTable.GetString(305078079) & imgSize.Height & StringTable.GetString(305089236), String.Empty) &
-                            StringTable.GetString(305078028) & item.GetId() & StringTable.GetString(305078043) & IIf(e.Task.GetPicLocation().Length > 0, item.GetPicFtpUrl(), item.GetPicUrl()) & StringTable.GetString(305078033)
-                        catalogType(indexIndex) = New TextPair(catalogType(indexIndex).Text.Replace(StringTable.GetString(305076365), rateItem), catalogType(indexIndex).Tag)
+                        groupItemHtml = StringTable.GetString(305076390) & IIf(result.Task.GetPicLocation().Length > 0, record.GetPicFtpUrl(), record.GetPicUrl()) & StringTable.GetString(305078168) & groupTitle & StringTable.GetString(305078119) &
+                            record.GetSynopsis().Replace("{"c, "("c).Replace("}"c, ")"c) & StringTable.GetString(305078134) & record.GetLink() & StringTable.GetString(305078084) & record.GetPrice() & StringTable.GetString(305089236) &
+                            IIf(result.Task.GetPicLocation().Length > 0, StringTable.GetString(305078063) & groupPicSize.Width & StringTable.GetString(305078079) & groupPicSize.Height & StringTable.GetString(305089236), String.Empty) &
+                            StringTable.GetString(305078028) & record.GetId() & StringTable.GetString(305078043) & IIf(result.Task.GetPicLocation().Length > 0, record.GetPicFtpUrl(), record.GetPicUrl()) & StringTable.GetString(305078033)
+                        batches(groupPairIndex) = New TextPair(batches(groupPairIndex).Text.Replace(StringTable.GetString(305076365), groupItemHtml), batches(groupPairIndex).Tag)
                     End If
-                    If Not hasGone AndAlso item.GetPrice() > 0 Then
-                        sintsha += 1
-                        If sintsha > e.UploadRule.GetViewSpan() - 1 Then
-                            sintsha = 0
+                    If Not unpricedPass AndAlso record.GetPrice() > 0 Then
+                        groupPosition += 1
+                        If groupPosition > result.UploadRule.GetViewSpan() - 1 Then
+                            groupPosition = 0
                         End If
                     End If
                 Next
-                If Not hasGone Then
-                    hasGone = True
+                If Not unpricedPass Then
+                    unpricedPass = True
                 Else
                     Exit Do
                 End If
             Loop
-            b = ExecuteSqlBatch(db.ConnStr, catalogType, catalogRecords, errInfo, catalogValues)
-            If b Then
-                If battenSets Then
-                    sql = StringTable.GetString(305074982) & p_rule_id & StringTable.GetString(305074950)
-                    tempDtb = AppUtilities.QueryTable(db.ConnStr, sql, errInfo)
-                    If errInfo.Length = 0 Then
-                        If IsDBNull(tempDtb.Rows(0).Item(StringTable.GetString(305076178))) Then
-                            recordPlus = 0
+            saved = ExecuteSqlBatch(dbInfo.ConnStr, batches, batchRecords, errMsg, batchValues)
+            If saved Then
+                If hasTags Then
+                    sql = StringTable.GetString(305074982) & tablePrefix & StringTable.GetString(305074950)
+                    dtb = AppUtilities.QueryTable(dbInfo.ConnStr, sql, errMsg)
+                    If errMsg.Length = 0 Then
+                        If IsDBNull(dtb.Rows(0).Item(StringTable.GetString(305076178))) Then
+                            nextTagId = 0
                         Else
-                            recordPlus = tempDtb.Rows(0).Item(StringTable.GetString(305076178))
+                            nextTagId = dtb.Rows(0).Item(StringTable.GetString(305076178))
                         End If
-                        tempDtb.Dispose()
-                        sa = 9
+                        dtb.Dispose()
+                        stage = 9
                         Dim tagValues As New List(Of String)
-                        sql = StringTable.GetString(305074967) & p_rule_id & StringTable.GetString(305077501) & SqlValue(tagValues, e.Tags.TagText) & StringTable.GetString(305089244)
-                        tempDtb = AppUtilities.QueryTable(db.ConnStr, sql, errInfo, tagValues)
-                        If errInfo.Length = 0 Then
-                            tempSql = New List(Of String)
-                            tagsSql = e.Tags.TagText
-                            For Each Rate In e.Tags.TagMap
-                                tempRows = tempDtb.Select(StringTable.GetString(305077471) & Rate.Value.Label.Replace(StringTable.GetString(305089244), StringTable.GetString(305089244) & StringTable.GetString(305089244)) & StringTable.GetString(305089244))
-                                sa = 10
-                                If tempRows.Length > 0 Then
-                                    tempSql.Add(StringTable.GetString(305077459) & p_rule_id & StringTable.GetString(305077413) & Rate.Value.Count & StringTable.GetString(305077381) & SqlValue(tagValues, Rate.Value.Label) & StringTable.GetString(305089244))
-                                    Rate.Value.Total = CInt(tempRows(0).Item(StringTable.GetString(305077394)))
+                        sql = StringTable.GetString(305074967) & tablePrefix & StringTable.GetString(305077501) & SqlValue(tagValues, result.Tags.TagText) & StringTable.GetString(305089244)
+                        dtb = AppUtilities.QueryTable(dbInfo.ConnStr, sql, errMsg, tagValues)
+                        If errMsg.Length = 0 Then
+                            tagSqls = New List(Of String)
+                            tagText = result.Tags.TagText
+                            For Each tagPair In result.Tags.TagMap
+                                rows = dtb.Select(StringTable.GetString(305077471) & tagPair.Value.Label.Replace(StringTable.GetString(305089244), StringTable.GetString(305089244) & StringTable.GetString(305089244)) & StringTable.GetString(305089244))
+                                stage = 10
+                                If rows.Length > 0 Then
+                                    tagSqls.Add(StringTable.GetString(305077459) & tablePrefix & StringTable.GetString(305077413) & tagPair.Value.Count & StringTable.GetString(305077381) & SqlValue(tagValues, tagPair.Value.Label) & StringTable.GetString(305089244))
+                                    tagPair.Value.Total = CInt(rows(0).Item(StringTable.GetString(305077394)))
                                 Else
-                                    cache = ToUnixTime(Now)
-                                    sa = 11
-                                    tempSql.Add(StringTable.GetString(305074339) & p_rule_id & StringTable.GetString(305077353) & recordPlus & StringTable.GetString(305074649) & SqlValue(tagValues, Rate.Value.Label) & StringTable.GetString(305074649) & SqlValue(tagValues, tagsSql) & StringTable.GetString(305074649) & Rate.Value.Count & StringTable.GetString(305074649) & cache & StringTable.GetString(305074649) & cache & StringTable.GetString(305074649) & cache & StringTable.GetString(305074528))
-                                    Rate.Value.Total = recordPlus
-                                    recordPlus += 1
+                                    nowStamp = ToUnixTime(Now)
+                                    stage = 11
+                                    tagSqls.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305077353) & nextTagId & StringTable.GetString(305074649) & SqlValue(tagValues, tagPair.Value.Label) & StringTable.GetString(305074649) & SqlValue(tagValues, tagText) & StringTable.GetString(305074649) & tagPair.Value.Count & StringTable.GetString(305074649) & nowStamp & StringTable.GetString(305074649) & nowStamp & StringTable.GetString(305074649) & nowStamp & StringTable.GetString(305074528))
+                                    tagPair.Value.Total = nextTagId
+                                    nextTagId += 1
                                 End If
-                                sa = 12
-                                For recordIndex = 0 To Rate.Value.GetIds().Count - 1
-                                    tempSql.Add(StringTable.GetString(305074339) & p_rule_id & StringTable.GetString(305077284) & Rate.Value.Total & StringTable.GetString(305074649) & SqlValue(tagValues, Rate.Value.GetIds()(recordIndex)) & StringTable.GetString(305074649) & SqlValue(tagValues, tagsSql) & StringTable.GetString(305074649) & SqlValue(tagValues, Rate.Value.Label) & StringTable.GetString(305074528))
+                                stage = 12
+                                For idIndex = 0 To tagPair.Value.GetIds().Count - 1
+                                    tagSqls.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305077284) & tagPair.Value.Total & StringTable.GetString(305074649) & SqlValue(tagValues, tagPair.Value.GetIds()(idIndex)) & StringTable.GetString(305074649) & SqlValue(tagValues, tagText) & StringTable.GetString(305074649) & SqlValue(tagValues, tagPair.Value.Label) & StringTable.GetString(305074528))
                                 Next
                             Next
-                            tempDtb.Dispose()
-                            AppUtilities.ExecuteScript(db.ConnStr, Join(tempSql.ToArray(), StringTable.GetString(305089400)), errInfo, tagValues)
+                            dtb.Dispose()
+                            AppUtilities.ExecuteScript(dbInfo.ConnStr, Join(tagSqls.ToArray(), StringTable.GetString(305089400)), errMsg, tagValues)
                         Else
-                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & e.Task.Line & StringTable.GetString(305077272)})
+                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305077272)})
                         End If
                     Else
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & e.Task.Line & StringTable.GetString(305077272)})
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305077272)})
                     End If
                 End If
-                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & e.Task.Line & StringTable.GetString(305077753) & e.ErrRecords.Count & StringTable.GetString(305075649)})
+                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305077753) & result.ErrRecords.Count & StringTable.GetString(305075649)})
             Else
-                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & e.Task.Line & StringTable.GetString(305077726)})
+                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305077726)})
             End If
         Catch ex As Exception
-            SendToForm(StringTable.GetString(305101337) & ex.Message & StringTable.GetString(305076383) & sa)
+            SendToForm(StringTable.GetString(305101337) & ex.Message & StringTable.GetString(305076383) & stage)
         End Try
     End Sub
 
