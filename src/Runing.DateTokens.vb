@@ -2,7 +2,7 @@ Imports System.web
 Partial Public Module Runing
 
     Public Function ConvertDateTokens(ByVal 时间格式 As String, ByVal 当前时间 As Date) As String
-        Dim 时间() As Char
+        Dim 字符() As Char
         Dim 格式化后时间 As String = String.Empty
         ' Keys must stay distinct, since Dictionary.Add throws on a repeated key.
         Dim 时间字典 As New Dictionary(Of String, String)
@@ -46,28 +46,26 @@ Partial Public Module Runing
 
 
 
-        时间 = 时间格式.ToCharArray
+        字符 = 时间格式.ToCharArray
         Dim 开始 As Integer = 0
         ' An empty pattern gives UBound -1, so the loop body never runs.
-        For 格式 As Integer = 开始 To UBound(时间)
+        For 位置 As Integer = 开始 To UBound(字符)
             ' The longest key that starts here is replaced whole, and the loop goes on after it.
-            Dim 长度 As Integer = 时间.Length - 格式
-            Do While 长度 > 1 AndAlso Not 时间字典.ContainsKey(时间格式.Substring(格式, 长度))
+            Dim 长度 As Integer = 字符.Length - 位置
+            Do While 长度 > 1 AndAlso Not 时间字典.ContainsKey(时间格式.Substring(位置, 长度))
                 长度 -= 1
             Loop
-            Dim value As Boolean = 时间字典.ContainsKey(时间格式.Substring(格式, 长度))
-            If value = True Then
-                格式化后时间 += 时间字典(时间格式.Substring(格式, 长度))
-                格式 += 长度 - 1
+            Dim 已匹配 As Boolean = 时间字典.ContainsKey(时间格式.Substring(位置, 长度))
+            If 已匹配 = True Then
+                格式化后时间 += 时间字典(时间格式.Substring(位置, 长度))
+                位置 += 长度 - 1
             Else
-                格式化后时间 += 时间(格式)
+                格式化后时间 += 字符(位置)
             End If
 
         Next
-        Dim transit_ci As String '转化后的时间
         ' The built string is itself a format pattern, so substituted texts are parsed again by
         ' Format against the same date.
-        transit_ci = Format(当前时间, 格式化后时间)
-        Return transit_ci
+        Return Format(当前时间, 格式化后时间)
     End Function
 End Module

@@ -23,67 +23,67 @@ Partial Public Module Runing
                 .toalkeCombo.Focus()
             Else
                 Dim sellerNick As String = .toalkeCombo.Text.Trim
-                Dim DPgouItemUrl As String = "http://gw.alimama.com/tkapi/queryTaoCanPage.htm?type=taocanpage&sellerNickName=" & sellerNick
+                Dim comboUrl As String = "http://gw.alimama.com/tkapi/queryTaoCanPage.htm?type=taocanpage&sellerNickName=" & sellerNick
 
                 Try
                     ' Invoke is synchronous and runs UpdateProgress on the main form's thread, so
                     ' the status bar shows the busy text before the request starts.
                     GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, "获取搭配信息中", False, -1, -1) '调用修改状态栏的执行状况的代理
-                    Dim content As String = GetHtml(DPgouItemUrl, CreateCookies(), Nothing, Nothing, True)
+                    Dim content As String = GetHtml(comboUrl, CreateCookies(), Nothing, Nothing, True)
                     ' Takes only the first match of either marker, up to the next '>'. Singleline
                     ' lets '.' cross line breaks. An empty result means neither marker was found.
-                    Dim Combo_Single As String = Regex.Match(content, "total_results.+?>|FEED_DATAS.+?>", RegexOptions.Singleline).Value
-                    If Combo_Single.Length > 0 Then
-                        Dim talkeIDList As New List(Of Integer)
-                        Dim def As New List(Of Point)
-                        Dim comboitem_list As MatchCollection = Regex.Matches(Combo_Single, """详细\\u641c\\u7d22\\u4e86\\u7528\\u6237.+?itemnum.+item_id.+?(\d+).+?nid.+?(\d+).+?\}", RegexOptions.Singleline)
+                    Dim feedData As String = Regex.Match(content, "total_results.+?>|FEED_DATAS.+?>", RegexOptions.Singleline).Value
+                    If feedData.Length > 0 Then
+                        Dim pids As New List(Of Integer)
+                        Dim itemPoints As New List(Of Point)
+                        Dim comboMatches As MatchCollection = Regex.Matches(feedData, """详细\\u641c\\u7d22\\u4e86\\u7528\\u6237.+?itemnum.+item_id.+?(\d+).+?nid.+?(\d+).+?\}", RegexOptions.Singleline)
 
-                        Dim temptalke As Integer
-                        For Each itemcombo As Match In comboitem_list
+                        Dim swap As Integer
+                        For Each comboMatch As Match In comboMatches
                             ' The string is converted to Integer here. An empty capture or a value
                             ' beyond Integer range throws, and the Catch below shows only the
                             ' generic network message.
-                            Dim tempkan As Integer = Regex.Match(itemcombo.Value, """pid.+?(\d+)").Groups(1).Value
-                            Dim tempitem As Integer = Regex.Match(itemcombo.Value, """item_id.+?(\d+)").Groups(1).Value 'itemId
-                            Dim templian As Integer = Regex.Match(itemcombo.Value, """nid.+?(\d+)").Groups(1).Value 'sellerId
-                            ' talkeIDList and def are filled in step, so index i in one list
+                            Dim pid As Integer = Regex.Match(comboMatch.Value, """pid.+?(\d+)").Groups(1).Value
+                            Dim itemId As Integer = Regex.Match(comboMatch.Value, """item_id.+?(\d+)").Groups(1).Value 'itemId
+                            Dim sellerId As Integer = Regex.Match(comboMatch.Value, """nid.+?(\d+)").Groups(1).Value 'sellerId
+                            ' pids and itemPoints are filled in step, so index i in one list
                             ' always belongs to index i in the other.
-                            talkeIDList.Add(tempkan)
-                            def.Add(New Point(tempitem, templian))
+                            pids.Add(pid)
+                            itemPoints.Add(New Point(itemId, sellerId))
                         Next
                         ' This is one pass of adjacent swaps, moving pid and Point together. For
                         ' example, pids 1,2,3 become 2,3,1, and 3,1,2 become 3,2,1.
-                        For i = 1 To talkeIDList.Count - 1
-                            If talkeIDList(i - 1) < talkeIDList(i) Then
-                                temptalke = talkeIDList(i - 1)
-                                talkeIDList(i - 1) = talkeIDList(i)
-                                talkeIDList(i) = temptalke
-                                Dim tempItem As Point = def(i - 1)
-                                def(i - 1) = def(i)
-                                def(i) = tempItem
+                        For i = 1 To pids.Count - 1
+                            If pids(i - 1) < pids(i) Then
+                                swap = pids(i - 1)
+                                pids(i - 1) = pids(i)
+                                pids(i) = swap
+                                Dim swapPoint As Point = itemPoints(i - 1)
+                                itemPoints(i - 1) = itemPoints(i)
+                                itemPoints(i) = swapPoint
                             End If
                         Next
                         .combos.Items.Clear()
-                        For LL = 0 To talkeIDList.Count - 1
+                        For i = 0 To pids.Count - 1
                             ' X is item_id and Y is nid. A zero X shows pid-nid marked 未授权, a zero
                             ' Y shows pid-itemId marked 未添加, and otherwise the item reads
                             ' pid-itemId-nid.
-                            If def(LL).X = 0 Then
-                                .combos.Items.Add(talkeIDList(LL) & "-" & def(LL).Y & "(未授权)")
+                            If itemPoints(i).X = 0 Then
+                                .combos.Items.Add(pids(i) & "-" & itemPoints(i).Y & "(未授权)")
                             Else
-                                If def(LL).Y = 0 Then
-                                    .combos.Items.Add(talkeIDList(LL) & "-" & def(LL).X & "(未添加)")
+                                If itemPoints(i).Y = 0 Then
+                                    .combos.Items.Add(pids(i) & "-" & itemPoints(i).X & "(未添加)")
                                 Else
-                                    .combos.Items.Add(talkeIDList(LL) & "-" & def(LL).X & "-" & def(LL).Y)
+                                    .combos.Items.Add(pids(i) & "-" & itemPoints(i).X & "-" & itemPoints(i).Y)
                                 End If
                             End If
                         Next
                         ' If nothing matched, the combo is now empty and index 0 throws. Control
                         ' then jumps to the Catch, so Tag below keeps its earlier list.
                         .combos.SelectedIndex = 0
-                        ' Tag holds def in the same order as the combo items, so SelectedIndex can
+                        ' Tag holds itemPoints in the same order as the combo items, so SelectedIndex can
                         ' be used directly as an index into it.
-                        .combos.Tag = def
+                        .combos.Tag = itemPoints
                     Else
                         MessageBox.Show(StringTable.GetString(305078502), "提示", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     End If
@@ -117,18 +117,18 @@ Partial Public Module Runing
             '删除所有节点
             GetTaskManageGroup.taobaoSiteRegionTreeView.Nodes.Clear()
             '添加顶级节点
-            Dim nodetop As New TreeNode("【无】")
+            Dim noneNode As New TreeNode("【无】")
             ' Name is the key TreeNodeCollection lookups use; the placeholder gets "0".
-            nodetop.Name = 0
-            GetTaskManageGroup.taobaoSiteRegionTreeView.Nodes.Add(nodetop)
+            noneNode.Name = 0
+            GetTaskManageGroup.taobaoSiteRegionTreeView.Nodes.Add(noneNode)
             '确定省、市节点信息
             For i As Integer = 0 To res.Areas.Count - 1
                 ' Type "10" nodes go in the first pass so every parent already exists when the
                 ' "20" pass looks it up, whatever order the response has.
                 If res.Areas(i).Type = "10" Then
-                    Dim nodeItemCat As New TreeNode(res.Areas(i).Name)
-                    nodeItemCat.Name = res.Areas(i).Id
-                    GetTaskManageGroup.taobaoSiteRegionTreeView.Nodes.Add(nodeItemCat)
+                    Dim areaNode As New TreeNode(res.Areas(i).Name)
+                    areaNode.Name = res.Areas(i).Id
+                    GetTaskManageGroup.taobaoSiteRegionTreeView.Nodes.Add(areaNode)
                 End If
             Next
             '确定区节点信息
@@ -137,11 +137,11 @@ Partial Public Module Runing
                 If res.Areas(i).Type = "20" Then
                     ' This looks up parents by Name among top-level nodes only. A region whose
                     ' ParentId is not a top-level node is dropped.
-                    Dim fatherNode As TreeNode = GetTaskManageGroup.taobaoSiteRegionTreeView.Nodes(res.Areas(i).ParentId.ToString())
-                    If Not fatherNode Is Nothing Then
-                        Dim nodeItemCat As New TreeNode(res.Areas(i).Name)
-                        nodeItemCat.Name = res.Areas(i).Id
-                        fatherNode.Nodes.Add(nodeItemCat)
+                    Dim parentNode As TreeNode = GetTaskManageGroup.taobaoSiteRegionTreeView.Nodes(res.Areas(i).ParentId.ToString())
+                    If Not parentNode Is Nothing Then
+                        Dim areaNode As New TreeNode(res.Areas(i).Name)
+                        areaNode.Name = res.Areas(i).Id
+                        parentNode.Nodes.Add(areaNode)
                     End If
                 End If
             Next
@@ -162,9 +162,9 @@ Partial Public Module Runing
         ' CInt throws if UserName is not numeric. The 【无】 node is added only when it is above
         ' zero.
         If CInt(AppUtilities.UserName) > 0 Then
-            Dim mmnode As New TreeNode("【无】")
-            mmnode.Name = "0"
-            GetTaskManageGroup.taobaoSiteCategoryTreeView.Nodes.Add(mmnode)
+            Dim noneNode As New TreeNode("【无】")
+            noneNode.Name = "0"
+            GetTaskManageGroup.taobaoSiteCategoryTreeView.Nodes.Add(noneNode)
         End If
         ' A parent cid of 0 asks for the root categories.
         Dim nodes() As TreeNode = BuildItemCatNodes(GetTaskManageGroup.taobaoSiteAppKeyTextBox.Text.Trim, GetTaskManageGroup.TextBoxThird.Text.Trim, 0)
@@ -215,19 +215,19 @@ Partial Public Module Runing
         Else
             Dim nodes As New List(Of TreeNode)
             For i As Integer = 0 To res.ItemCats.Count - 1
-                Dim nodeItemCat As New TreeNode(res.ItemCats(i).Name)
-                nodeItemCat.Name = res.ItemCats(i).Cid
-                nodeItemCat.Tag = res.ItemCats(i)
+                Dim catNode As New TreeNode(res.ItemCats(i).Name)
+                catNode.Name = res.ItemCats(i).Cid
+                catNode.Tag = res.ItemCats(i)
                 ' The empty child exists only so the tree draws an expand glyph.
                 ' OnTreeNodeExpanded replaces it on the first expand.
                 If GetTaskManageGroup.allCatCheckbox.Checked = False AndAlso res.ItemCats(i).IsParent Then
                     '只需要下一级时，判断当前节点是否有子节点
                     '添加一个空节点，只用于展开
-                    Dim nodeFake As New TreeNode(String.Empty)
-                    nodeFake.Name = "Add"
-                    nodeItemCat.Nodes.Add(nodeFake)
+                    Dim expandMarker As New TreeNode(String.Empty)
+                    expandMarker.Name = "Add"
+                    catNode.Nodes.Add(expandMarker)
                 End If
-                nodes.Add(nodeItemCat)
+                nodes.Add(catNode)
             Next
 
             Return nodes.ToArray()
@@ -258,10 +258,10 @@ Partial Public Module Runing
         If res.IsError = False Then
             Dim nodes As TreeNodeCollection = GetTaskManageGroup.shopCategoryTreeView.Nodes
             For Each shopCat As Top.Api.Domain.ShopCat In res.ShopCats
-                Dim nodeItemCat As New TreeNode(shopCat.Name)
-                nodeItemCat.Name = shopCat.Cid
-                nodeItemCat.Tag = shopCat
-                nodes.Add(nodeItemCat)
+                Dim catNode As New TreeNode(shopCat.Name)
+                catNode.Name = shopCat.Cid
+                catNode.Tag = shopCat
+                nodes.Add(catNode)
             Next
         Else
             MessageBox.Show("获取卖家自定义类目时发生错误", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -271,18 +271,18 @@ Partial Public Module Runing
     ''' <summary>
     ''' 获取可用的样例数据
     ''' </summary>
-    Public Function QueryTable(ByVal field As String, ByVal sessionKey As String, ByVal appKey As String, ByVal index As String) As DataTable
+    Public Function QueryTable(ByVal database As String, ByVal connectionString As String, ByVal keyValue As String, ByVal tableName As String) As DataTable
         Try
             Dim msg As String = String.Empty
-            ' When an index is given, the function returns inside this block either way, and the
+            ' When a table name is given, the function returns inside this block either way, and the
             ' template lookup below is skipped.
-            If index IsNot Nothing Then
+            If tableName IsNot Nothing Then
 
-                Dim fniii As String = StringTable.GetString(305071374) & index & StringTable.GetString(305078650) & appKey & StringTable.GetString(305078598)
-                Dim tempTable As DataTable = AppUtilities.QueryTable(sessionKey, fniii, msg)
-                If Not tempTable Is Nothing Then
-                    tempTable.TableName = index
-                    Return tempTable
+                Dim tableSql As String = StringTable.GetString(305071374) & tableName & StringTable.GetString(305078650) & keyValue & StringTable.GetString(305078598)
+                Dim table As DataTable = AppUtilities.QueryTable(connectionString, tableSql, msg)
+                If Not table Is Nothing Then
+                    table.TableName = tableName
+                    Return table
                 Else
                     MessageBox.Show("未能获取业务参数数据,请检查应用授权情况!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Return Nothing
@@ -290,22 +290,22 @@ Partial Public Module Runing
 
             End If
 
-            Dim fn3 As String = StringTable.GetString(305079022)
-            Dim template3 As DataTable = AppUtilities.QueryTable(sessionKey, fn3, msg)
+            Dim templatesSql As String = StringTable.GetString(305079022)
+            Dim templates As DataTable = AppUtilities.QueryTable(connectionString, templatesSql, msg)
             ' Success is judged by msg staying empty, not by the table being non-null.
             If msg.Length = 0 Then
-                Dim bussinessParmRows As DataRow() = template3.Select("tb_id='" & field & "'")
+                Dim templateRows As DataRow() = templates.Select("tb_id='" & database & "'")
                 ' If no row has this tb_id, indexing throws. The outer Catch then reports it
                 ' through SendToForm and returns Nothing.
-                Dim index3 As String = bussinessParmRows(0)(0)
+                Dim templateName As String = templateRows(0)(0)
                 ' This is set before the second query, so it changes even when that query fails.
-                LastTemplateName = index3.Replace("get_template_", String.Empty)
+                LastTemplateName = templateName.Replace("get_template_", String.Empty)
 
-                Dim fn4 As String = StringTable.GetString(305078995) & index3 & StringTable.GetString(305078931)
-                Dim template4 As DataTable = AppUtilities.QueryTable(sessionKey, fn4, msg)
-                If Not template4 Is Nothing Then
-                    template4.TableName = index3
-                    Return template4
+                Dim templateSql As String = StringTable.GetString(305078995) & templateName & StringTable.GetString(305078931)
+                Dim templateTable As DataTable = AppUtilities.QueryTable(connectionString, templateSql, msg)
+                If Not templateTable Is Nothing Then
+                    templateTable.TableName = templateName
+                    Return templateTable
                 Else
                     MessageBox.Show("未能获取业务参数数据,请检查应用授权情况!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Return Nothing
@@ -324,70 +324,70 @@ Partial Public Module Runing
     ''' <summary>
     ''' 获取模板所需参数，已采集的数据
     ''' </summary>
-    Public Function TryLoadSettings(ByVal appKey As String, ByVal appSecret As String, ByRef errmsg As String, _
+    Public Function TryLoadSettings(ByVal database As String, ByVal connectionString As String, ByRef errmsg As String, _
                                  ByRef bBaoyou As Boolean, ByRef bYouhei As Boolean, ByRef bHuodao As Boolean, ByRef bXiaoliang As Boolean, ByRef bMaizhang As Boolean, ByRef bPaimai As Boolean) As Boolean
         Try
             Dim msg As String = String.Empty
-            Dim fn3 As String = StringTable.GetString(305079022)
-            ' appSecret goes in the position where QueryTable above passes sessionKey, and appKey
+            Dim sql As String = StringTable.GetString(305079022)
+            ' connectionString is used as in QueryTable above, and database
             ' is used only as the tb_id prefix.
-            Dim template3 As DataTable = AppUtilities.QueryTable(appSecret, fn3, msg)
+            Dim table As DataTable = AppUtilities.QueryTable(connectionString, sql, msg)
             If msg.Length = 0 Then
-                Dim firstRows As DataRow() = template3.Select("tb_id='" & appKey & StringTable.GetString(305078874))
-                Dim secondRows As DataRow() = template3.Select("tb_id='" & appKey & StringTable.GetString(305078845))
-                Dim index3 As String
+                Dim firstRows As DataRow() = table.Select("tb_id='" & database & StringTable.GetString(305078874))
+                Dim secondRows As DataRow() = table.Select("tb_id='" & database & StringTable.GetString(305078845))
+                Dim templateName As String
                 Try
                     ' The first three flags use the template from firstRows and the last three use
                     ' the one from secondRows.
-                    index3 = firstRows(0)(0)
+                    templateName = firstRows(0)(0)
                 Catch ex As Exception
                     errmsg = StringTable.GetString(305078788)
                     Return False
                 End Try
                 ' On success errmsg holds the template name, not an error text.
-                errmsg = index3.Replace("get_template_", String.Empty)
+                errmsg = templateName.Replace("get_template_", String.Empty)
 
-                fn3 = StringTable.GetString(305079240) & index3 & StringTable.GetString(305084526)
-                template3 = AppUtilities.QueryTable(appSecret, fn3, msg)
+                sql = StringTable.GetString(305079240) & templateName & StringTable.GetString(305084526)
+                table = AppUtilities.QueryTable(connectionString, sql, msg)
                 If msg.Length = 0 Then
                     ' Flags are only ever set to True here, so the caller must pass them in as
-                    ' False. A False return at 332 can still leave the first three set.
+                    ' False. A missing second template returns False with the first three set.
                     bBaoyou = True
                 End If
 
-                fn3 = StringTable.GetString(305079210) & index3 & StringTable.GetString(305084526)
-                template3 = AppUtilities.QueryTable(appSecret, fn3, msg)
+                sql = StringTable.GetString(305079210) & templateName & StringTable.GetString(305084526)
+                table = AppUtilities.QueryTable(connectionString, sql, msg)
                 If msg.Length = 0 Then
                     bYouhei = True
                 End If
 
-                fn3 = StringTable.GetString(305079182) & index3 & StringTable.GetString(305084526)
-                template3 = AppUtilities.QueryTable(appSecret, fn3, msg)
+                sql = StringTable.GetString(305079182) & templateName & StringTable.GetString(305084526)
+                table = AppUtilities.QueryTable(connectionString, sql, msg)
                 If msg.Length = 0 Then
                     bHuodao = True
                 End If
 
                 Try
-                    index3 = secondRows(0)(0)
+                    templateName = secondRows(0)(0)
                 Catch ex As Exception
                     errmsg = StringTable.GetString(305078788)
                     Return False
                 End Try
 
-                fn3 = StringTable.GetString(305079187) & index3 & StringTable.GetString(305084526)
-                template3 = AppUtilities.QueryTable(appSecret, fn3, msg)
+                sql = StringTable.GetString(305079187) & templateName & StringTable.GetString(305084526)
+                table = AppUtilities.QueryTable(connectionString, sql, msg)
                 If msg.Length = 0 Then
                     bXiaoliang = True
                 End If
 
-                fn3 = StringTable.GetString(305079160) & index3 & StringTable.GetString(305084526)
-                template3 = AppUtilities.QueryTable(appSecret, fn3, msg)
+                sql = StringTable.GetString(305079160) & templateName & StringTable.GetString(305084526)
+                table = AppUtilities.QueryTable(connectionString, sql, msg)
                 If msg.Length = 0 Then
                     bMaizhang = True
                 End If
 
-                fn3 = StringTable.GetString(305079134) & index3 & StringTable.GetString(305084526)
-                template3 = AppUtilities.QueryTable(appSecret, fn3, msg)
+                sql = StringTable.GetString(305079134) & templateName & StringTable.GetString(305084526)
+                table = AppUtilities.QueryTable(connectionString, sql, msg)
                 If msg.Length = 0 Then
                     bPaimai = True
                 End If
@@ -408,15 +408,15 @@ Partial Public Module Runing
     Private Sub OnSaveSettingsClick(ByVal sender As Object, ByVal e As System.EventArgs)
         ' widget.Tag must be a Boolean array with at least 7 elements, or the cast or the indexing
         ' below throws. Element 0 is not used.
-        Dim fhs As Boolean() = CType(GetTaskManageGroup.widget.Tag, Boolean())
+        Dim flags As Boolean() = CType(GetTaskManageGroup.widget.Tag, Boolean())
         ' In VB, CInt(True) is -1, so each flag is sent as "-1" or "0". The flags fill positions 5
         ' to 10, and desshow.Text is the only text value not trimmed.
-        Dim infos() As String = {GetTaskManageGroup.配置_数据库窗体_服务器地址.Text.Trim, GetTaskManageGroup.配置_数据库窗体_连接地址.Text.Trim, GetTaskManageGroup.widget.Text.Trim, GetTaskManageGroup.数据库密码.Text, CStr(GetTaskManageGroup.desshow.Tag), CStr(CInt(fhs(1))), CStr(CInt(fhs(2))), CStr(CInt(fhs(3))), CStr(CInt(fhs(4))), CStr(CInt(fhs(5))), CStr(CInt(fhs(6)))}
+        Dim infos() As String = {GetTaskManageGroup.配置_数据库窗体_服务器地址.Text.Trim, GetTaskManageGroup.配置_数据库窗体_连接地址.Text.Trim, GetTaskManageGroup.widget.Text.Trim, GetTaskManageGroup.数据库密码.Text, CStr(GetTaskManageGroup.desshow.Tag), CStr(CInt(flags(1))), CStr(CInt(flags(2))), CStr(CInt(flags(3))), CStr(CInt(flags(4))), CStr(CInt(flags(5))), CStr(CInt(flags(6)))}
 
         ' This is a foreground thread by default, so the process stays alive until RunExportJob
         ' returns.
-        Dim th As New Threading.Thread(New Threading.ParameterizedThreadStart(AddressOf RunExportJob))
+        Dim worker As New Threading.Thread(New Threading.ParameterizedThreadStart(AddressOf RunExportJob))
 
-        th.Start(infos)
+        worker.Start(infos)
     End Sub
 End Module
