@@ -10,7 +10,6 @@ Partial Public NotInheritable Class OptionsPanel
     Friend WithEvents GetSeventhTextBox As System.Windows.Forms.TextBox
     Friend WithEvents SecondKeywordCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents KeywordLayoutPanel As System.Windows.Forms.TableLayoutPanel
-    Friend WithEvents KeywordTextBox As System.Windows.Forms.TextBox
     Friend WithEvents SecondKeywordTextBox As System.Windows.Forms.TextBox
     Friend WithEvents ThirdHintTextBox As System.Windows.Forms.TextBox
     Friend WithEvents ModeDropDownButton As System.Windows.Forms.ToolStripDropDownButton
@@ -21,17 +20,14 @@ Partial Public NotInheritable Class OptionsPanel
     Friend WithEvents GetMenuItemTwo As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents KeyListBox As System.Windows.Forms.ListBox
     Friend WithEvents LinkListBox As System.Windows.Forms.ListBox
-    Friend WithEvents SearchTypeComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents LevelOneComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents LevelTwoComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents LevelThreeComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents LevelFourComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents SetTextBox2 As System.Windows.Forms.TextBox
     Friend WithEvents SetWebBrowser1 As System.Windows.Forms.WebBrowser
-    Friend WithEvents TimerCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents MenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents FolderDialog As System.Windows.Forms.FolderBrowserDialog
-    Friend WithEvents MaxLimitUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents GetFirstPanel2 As System.Windows.Forms.Panel
     Friend WithEvents ImagePickerComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents GetThirdGroupBox As System.Windows.Forms.GroupBox
@@ -112,19 +108,19 @@ Partial Public NotInheritable Class OptionsPanel
         If SecondKeywordCheckBox.Checked Then
             ' A span of 1 frees the second column for SecondKeywordTextBox, and a span of 2 fills
             ' the row when that box is hidden.
-            KeywordLayoutPanel.SetColumnSpan(KeywordTextBox, 1)
+            KeywordLayoutPanel.SetColumnSpan(ConversionToolAppKeyTextBox, 1)
             ' Only an empty box or the other mode's placeholder is replaced, so text the user
             ' typed survives a mode switch.
-            If KeywordTextBox.Text.Trim.Length = 0 OrElse KeywordTextBox.Text = StringTable.GetString(305082224) Then
-                KeywordTextBox.Text = StringTable.GetString(305082280)
-                KeywordTextBox.ForeColor = Color.DarkGray
+            If ConversionToolAppKeyTextBox.Text.Trim.Length = 0 OrElse ConversionToolAppKeyTextBox.Text = StringTable.GetString(305082224) Then
+                ConversionToolAppKeyTextBox.Text = StringTable.GetString(305082280)
+                ConversionToolAppKeyTextBox.ForeColor = Color.DarkGray
             End If
             SecondKeywordTextBox.Visible = True
         Else
-            KeywordLayoutPanel.SetColumnSpan(KeywordTextBox, 2)
-            If KeywordTextBox.Text.Trim.Length = 0 OrElse KeywordTextBox.Text = StringTable.GetString(305082280) Then
-                KeywordTextBox.Text = StringTable.GetString(305082224)
-                KeywordTextBox.ForeColor = Color.DarkGray
+            KeywordLayoutPanel.SetColumnSpan(ConversionToolAppKeyTextBox, 2)
+            If ConversionToolAppKeyTextBox.Text.Trim.Length = 0 OrElse ConversionToolAppKeyTextBox.Text = StringTable.GetString(305082280) Then
+                ConversionToolAppKeyTextBox.Text = StringTable.GetString(305082224)
+                ConversionToolAppKeyTextBox.ForeColor = Color.DarkGray
             End If
             SecondKeywordTextBox.Visible = False
         End If
@@ -133,17 +129,17 @@ Partial Public NotInheritable Class OptionsPanel
     Private Sub ClearPlaceholderOnEnter(ByVal sender As Object, ByVal e As EventArgs)
         ' Either placeholder clears the box, so text the user typed that equals a placeholder is
         ' also treated as empty.
-        If KeywordTextBox.Text.Trim = StringTable.GetString(305082280) OrElse KeywordTextBox.Text.Trim = StringTable.GetString(305082224) Then
-            KeywordTextBox.Text = String.Empty
-            KeywordTextBox.ForeColor = SystemColors.WindowText
+        If ConversionToolAppKeyTextBox.Text.Trim = StringTable.GetString(305082280) OrElse ConversionToolAppKeyTextBox.Text.Trim = StringTable.GetString(305082224) Then
+            ConversionToolAppKeyTextBox.Text = String.Empty
+            ConversionToolAppKeyTextBox.ForeColor = SystemColors.WindowText
         End If
     End Sub
 
     Private Sub RestorePlaceholderOnLeave(ByVal sender As Object, ByVal e As EventArgs)
-        If KeywordTextBox.Text.Trim.Length = 0 Then
+        If ConversionToolAppKeyTextBox.Text.Trim.Length = 0 Then
             ' This picks the same placeholder that ToggleWatermarkRow uses for the current mode.
-            KeywordTextBox.Text = CStr(IIf(SecondKeywordCheckBox.Checked, StringTable.GetString(305082280), StringTable.GetString(305082224)))
-            KeywordTextBox.ForeColor = Color.DarkGray
+            ConversionToolAppKeyTextBox.Text = CStr(IIf(SecondKeywordCheckBox.Checked, StringTable.GetString(305082280), StringTable.GetString(305082224)))
+            ConversionToolAppKeyTextBox.ForeColor = Color.DarkGray
         End If
     End Sub
 
@@ -251,9 +247,9 @@ Partial Public NotInheritable Class OptionsPanel
     End Sub
 
     Private Sub BuildOutputText(ByVal sender As Object, ByVal e As EventArgs)
-        If SearchTypeComboBox.Text = StringTable.GetString(305102183) AndAlso FilterTextBox.Text.Trim.Length > 0 Then
+        If CollectionSiteComboBox.Text = StringTable.GetString(305102183) AndAlso keywordTextBox.Text.Trim.Length > 0 Then
             ' A link is built only when all four category levels are chosen, the search type
-            ' matches, and the filter is not blank. Otherwise NoteTextBox keeps its previous text.
+            ' matches, and the filter is not blank. Otherwise collectionLinkTextBox keeps its previous text.
             If LevelOneComboBox.SelectedItem IsNot Nothing AndAlso LevelTwoComboBox.SelectedItem IsNot Nothing AndAlso LevelThreeComboBox.SelectedItem IsNot Nothing AndAlso LevelFourComboBox.SelectedItem IsNot Nothing Then
                 Dim prefix As String = StringTable.GetString(305124462)
                 Dim link As String = 淘客采集大师.Runing.CachedCatalog(LevelOneComboBox.SelectedItem.ToString)(LevelTwoComboBox.SelectedItem.ToString)(LevelThreeComboBox.SelectedItem.ToString)(LevelFourComboBox.SelectedItem.ToString)
@@ -261,9 +257,9 @@ Partial Public NotInheritable Class OptionsPanel
                 ' If the marker is not found, IndexOf returns -1 and the +1 makes it 0, so the
                 ' whole stripped link is kept. The result is prefix + tail + middle text + trimmed
                 ' filter + suffix.
-                link = prefix & link.Substring(link.IndexOf(StringTable.GetString(305096330)) + 1) & StringTable.GetString(305097777) & FilterTextBox.Text.Trim & StringTable.GetString(305124355)
+                link = prefix & link.Substring(link.IndexOf(StringTable.GetString(305096330)) + 1) & StringTable.GetString(305097777) & keywordTextBox.Text.Trim & StringTable.GetString(305124355)
                 link = 淘客采集大师.Runing.UrlEncodeText(link, 25)
-                NoteTextBox.Text = link
+                collectionLinkTextBox.Text = link
             End If
         End If
     End Sub
@@ -284,106 +280,106 @@ Partial Public NotInheritable Class OptionsPanel
     End Sub
 
     Private Sub EnableWithCheckbox(ByVal sender As Object, ByVal e As EventArgs)
-        TimerCheckBox.Enabled = EnableCheckBox.Checked
+        DailyRepeatCheckBox.Enabled = scheduledCollectionCheckBox.Checked
     End Sub
 
     Private Sub UpdatePickerEnabled(ByVal sender As Object, ByVal e As EventArgs)
-        ' StartDatePicker and CountUpDown are always in opposite enabled states.
-        StartDatePicker.Enabled = TimerCheckBox.Checked OrElse EnableCheckBox.Checked
-        CountUpDown.Enabled = Not (TimerCheckBox.Checked OrElse EnableCheckBox.Checked)
+        ' specifiedTimePicker and scheduledCollectionNumericUpDown are always in opposite enabled states.
+        specifiedTimePicker.Enabled = DailyRepeatCheckBox.Checked OrElse scheduledCollectionCheckBox.Checked
+        scheduledCollectionNumericUpDown.Enabled = Not (DailyRepeatCheckBox.Checked OrElse scheduledCollectionCheckBox.Checked)
     End Sub
 
     Private Sub UpdateRangeLimits(ByVal sender As Object, ByVal e As EventArgs)
-        If ModeFourthRadio.Checked Then
+        If minuteRadioButton.Checked Then
             ' Maximum is set before Minimum. Lowering Maximum clamps Value, so switching from
             ' 1..1440 to 1..24 turns 300 into 24. When neither radio is checked, the range is
             ' unchanged.
-            CountUpDown.Maximum = 1440
-            CountUpDown.Minimum = 1
-        ElseIf ModeThirdRadio.Checked Then
-            CountUpDown.Maximum = 24
-            CountUpDown.Minimum = 1
+            scheduledCollectionNumericUpDown.Maximum = 1440
+            scheduledCollectionNumericUpDown.Minimum = 1
+        ElseIf hourRadioButton.Checked Then
+            scheduledCollectionNumericUpDown.Maximum = 24
+            scheduledCollectionNumericUpDown.Minimum = 1
         End If
     End Sub
 
     Private Sub EnableOnRightClick(ByVal sender As Object, ByVal e As MouseEventArgs)
         If e.Button = MouseButtons.Right Then
-            MenuItem.Enabled = ItemsListBox.SelectedIndex >= 0
+            MenuItem.Enabled = specifiedTimesListBox.SelectedIndex >= 0
         End If
     End Sub
 
     Private Sub RemoveSelectedItems(ByVal sender As Object, ByVal e As EventArgs)
-        If ItemsListBox.SelectedItems.Count > 0 Then
+        If specifiedTimesListBox.SelectedItems.Count > 0 Then
             ' Each pass removes the current first selected item, and the loop repeats until no
             ' selection remains.
-            Do While ItemsListBox.SelectedItems.Count <> 0
-                ItemsListBox.Items.Remove(ItemsListBox.SelectedItem)
+            Do While specifiedTimesListBox.SelectedItems.Count <> 0
+                specifiedTimesListBox.Items.Remove(specifiedTimesListBox.SelectedItem)
             Loop
         End If
     End Sub
 
     Private Sub PickFolderForText(ByVal sender As Object, ByVal e As EventArgs)
         If FolderDialog.ShowDialog = DialogResult.OK Then
-            _imageSaveTextBox.Text = FolderDialog.SelectedPath
+            imageSaveTextBox.Text = FolderDialog.SelectedPath
         End If
     End Sub
 
     Private Sub PickFolderForSecond(ByVal sender As Object, ByVal e As EventArgs)
         If FolderDialog.ShowDialog = DialogResult.OK Then
-            TitleTextBox.Text = FolderDialog.SelectedPath
+            dataSaveTextBox.Text = FolderDialog.SelectedPath
         End If
     End Sub
 
     Public Sub RaiseUpperToLower(ByVal sender As Object, ByVal e As EventArgs)
-        ' PriorityUpDown must not exceed RetryUpDown. For example, raising Priority to 5 while
-        ' Retry is 3 lifts Retry to 5. The second ValueChanged finds no violation, so the pair
+        ' The start page must not exceed the end page. For example, raising the start page to 5
+        ' while the end page is 3 lifts the end page to 5. The second ValueChanged finds no violation, so the pair
         ' does not loop.
-        If PriorityUpDown.Value > RetryUpDown.Value Then
-            RetryUpDown.Value = PriorityUpDown.Value
+        If startPageNumericUpDown.Value > endPageNumericUpDown.Value Then
+            endPageNumericUpDown.Value = startPageNumericUpDown.Value
         End If
     End Sub
 
     Public Sub LowerLowerToUpper(ByVal sender As Object, ByVal e As EventArgs)
-        ' Lowering Retry below Priority pulls Priority down to match. For example, with Retry at 2
-        ' and Priority at 4, Priority becomes 2.
-        If RetryUpDown.Value < PriorityUpDown.Value Then
-            PriorityUpDown.Value = RetryUpDown.Value
+        ' Lowering the end page below the start page pulls the start page down to match. For
+        ' example, with the end page at 2 and the start page at 4, the start page becomes 2.
+        If endPageNumericUpDown.Value < startPageNumericUpDown.Value Then
+            startPageNumericUpDown.Value = endPageNumericUpDown.Value
         End If
     End Sub
 
     Private Sub ToggleRangeControls(ByVal sender As Object, ByVal e As EventArgs)
-        PriorityUpDown.Enabled = ViewListRadio.Checked
-        RetryUpDown.Enabled = ViewListRadio.Checked
+        startPageNumericUpDown.Enabled = pageRangeRadioButton.Checked
+        endPageNumericUpDown.Enabled = pageRangeRadioButton.Checked
     End Sub
 
     Private Sub RaiseLowerToUpper(ByVal sender As Object, ByVal e As EventArgs)
-        ' LimitUpDown must not exceed MaxLimitUpDown. For example, Limit at 10 and Max at 6 lifts
-        ' Max to 10.
-        If MaxLimitUpDown.Value < LimitUpDown.Value Then
-            MaxLimitUpDown.Value = LimitUpDown.Value
+        ' The lower price must not exceed the upper price. For example, a lower price of 10 and an
+        ' upper price of 6 lifts the upper price to 10.
+        If PriceUpperLimitNumericUpDown.Value < priceLowerLimitNumericUpDown.Value Then
+            PriceUpperLimitNumericUpDown.Value = priceLowerLimitNumericUpDown.Value
         End If
     End Sub
 
     Private Sub LowerUpperToLower(ByVal sender As Object, ByVal e As EventArgs)
-        ' Here the lower bound follows the upper instead. For example, Max at 6 and Limit at 10
-        ' brings Limit down to 6.
-        If MaxLimitUpDown.Value < LimitUpDown.Value Then
-            LimitUpDown.Value = MaxLimitUpDown.Value
+        ' Here the lower bound follows the upper instead. For example, an upper price of 6 and a
+        ' lower price of 10 brings the lower price down to 6.
+        If PriceUpperLimitNumericUpDown.Value < priceLowerLimitNumericUpDown.Value Then
+            priceLowerLimitNumericUpDown.Value = PriceUpperLimitNumericUpDown.Value
         End If
     End Sub
 
     Private Sub ToggleRangeInputs(ByVal sender As Object, ByVal e As EventArgs)
-        MaxLimitUpDown.Enabled = CompressCheckBox.Checked
-        LimitUpDown.Enabled = CompressCheckBox.Checked
+        PriceUpperLimitNumericUpDown.Enabled = priceRangeCheckBox.Checked
+        priceLowerLimitNumericUpDown.Enabled = priceRangeCheckBox.Checked
     End Sub
 
     Private Sub EnableTextWithCheckbox(ByVal sender As Object, ByVal e As EventArgs)
-        FilterTextBox.Enabled = ElevatedCheckBox.Checked
+        keywordTextBox.Enabled = keywordCheckBox.Checked
     End Sub
 
     Private Sub ToggleSecondRange(ByVal sender As Object, ByVal e As EventArgs)
-        _imageSaveTextBox.Enabled = ShowHiddenCheckBox.Checked
-        TitleTextBox.Enabled = ShowHiddenCheckBox.Checked
+        imageSaveTextBox.Enabled = downloadImagesCheckBox.Checked
+        dataSaveTextBox.Enabled = downloadImagesCheckBox.Checked
     End Sub
 
     Private Sub EnableFirstOption(ByVal sender As Object, ByVal e As EventArgs)

@@ -379,17 +379,17 @@ Partial Public NotInheritable Class OptionsPanel
     End Sub
 
     Private Sub SyncSpinPair8Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.LimitUpDown.Enabled = Me.CheckSlot6.Checked
+        Me.priceLowerLimitNumericUpDown.Enabled = Me.CheckSlot6.Checked
         Me.NumericSlot3.Enabled = Me.CheckSlot6.Checked
     End Sub
 
     Private Sub SyncSpinPair9Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.RetryUpDown.Enabled = Me.CheckSlot7.Checked
+        Me.endPageNumericUpDown.Enabled = Me.CheckSlot7.Checked
         Me.NumericSlot4.Enabled = Me.CheckSlot7.Checked
     End Sub
 
     Private Sub SyncSpinPair10Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.PriorityUpDown.Enabled = Me.CheckSlot5.Checked
+        Me.startPageNumericUpDown.Enabled = Me.CheckSlot5.Checked
         Me.SetNumericUpDown12.Enabled = Me.CheckSlot5.Checked
     End Sub
 

@@ -11,28 +11,28 @@ Partial Public NotInheritable Class OptionsPanel
         GetSecondNumericUpDown().Enabled = GetProductTitleCheckBox().Checked
         GetFirstLabel().Enabled = GetProductTitleCheckBox().Checked
         GetSecondGroupBox2().Enabled = GetProductTitleCheckBox().Checked
-        GetFirstGroupBox().Enabled = IIf(GetProductTitleCheckBox().Checked = True And GetPageRadio().Checked = False And taobaoOffSiteRadioButton().Checked = True, True, False)
-        ' The product-id option is enabled only while the title option is off.
-        GetProductIdCheckBox().Enabled = Not GetProductTitleCheckBox().Checked
+        GetFirstGroupBox().Enabled = IIf(GetProductTitleCheckBox().Checked = True And onlyGuideProductsCheckBox.Checked = False And taobaoOffSiteRadioButton.Checked = True, True, False)
+        ' offSiteCollectShopCheckBox is enabled only while the title option is off.
+        offSiteCollectShopCheckBox.Enabled = Not GetProductTitleCheckBox().Checked
     End Sub
 
     Private Sub HandleFirstOptionToggled(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        GetFirstGroupBox().Enabled = IIf(GetProductTitleCheckBox().Checked = True And GetPageRadio().Checked = False, True, False)
-        If GetPageRadio().Checked = True Then
-            GetCheckBoxOne().Checked = False
-            GetProductIdCheckBox().Enabled = True
+        GetFirstGroupBox().Enabled = IIf(GetProductTitleCheckBox().Checked = True And onlyGuideProductsCheckBox.Checked = False, True, False)
+        If onlyGuideProductsCheckBox.Checked = True Then
+            articlesOnlyCheckBox.Checked = False
+            offSiteCollectShopCheckBox.Enabled = True
         End If
     End Sub
 
     Private Sub HandleSecondOptionToggled(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        ' CheckBoxOne and PageRadio exclude each other, and checking CheckBoxOne also clears and
-        ' locks the product-id option.
-        If GetCheckBoxOne().Checked = True Then
-            GetPageRadio().Checked = False
-            GetProductIdCheckBox().Enabled = False
-            GetProductIdCheckBox().Checked = False
+        ' articlesOnlyCheckBox and onlyGuideProductsCheckBox exclude each other, and checking
+        ' articlesOnlyCheckBox also clears and locks offSiteCollectShopCheckBox.
+        If articlesOnlyCheckBox.Checked = True Then
+            onlyGuideProductsCheckBox.Checked = False
+            offSiteCollectShopCheckBox.Enabled = False
+            offSiteCollectShopCheckBox.Checked = False
         Else
-            GetProductIdCheckBox().Enabled = True
+            offSiteCollectShopCheckBox.Enabled = True
         End If
     End Sub
 

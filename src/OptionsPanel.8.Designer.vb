@@ -5,7 +5,7 @@ Partial Class OptionsPanel
     Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents GetTableMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents GetFieldMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents CollectionLevel4CategoryListBox As System.Windows.Forms.ListBox
+    Friend WithEvents collectionLevel4CategoryListBox As System.Windows.Forms.ListBox
     Friend WithEvents UploadPidConversionPanel As System.Windows.Forms.Panel
     Friend WithEvents PidTextBox As System.Windows.Forms.TextBox
     Friend WithEvents CaptionLabel71 As System.Windows.Forms.Label

@@ -33,45 +33,58 @@ Partial Public NotInheritable Class OptionsPanel
 
     Public WithEvents CollectionSettingsTabPage As System.Windows.Forms.TabPage
 
-    Public WithEvents EnableCheckBox As System.Windows.Forms.CheckBox
+    Public WithEvents scheduledCollectionCheckBox As System.Windows.Forms.CheckBox
 
     Public WithEvents ScheduledCollectionGroupBox As System.Windows.Forms.GroupBox
 
-    Public WithEvents ItemsListBox As System.Windows.Forms.ListBox
+    ''' <summary>
+    ''' ListBox.Items accepts duplicates and keeps the order in which items were added, not time
+    ''' order. Adding the same time twice gives two entries unless the adding code checks first.
+    ''' </summary>
+    Public WithEvents specifiedTimesListBox As System.Windows.Forms.ListBox
 
-    Public WithEvents BrowseButton As System.Windows.Forms.Button
+    Public WithEvents addSpecifiedTimeButton As System.Windows.Forms.Button
 
     Public WithEvents DailyRepeatCheckBox As System.Windows.Forms.CheckBox
 
-    Public WithEvents StartDatePicker As System.Windows.Forms.DateTimePicker
+    ''' <summary>
+    ''' Value always carries a date as well as a time, whatever Format displays. Comparing two whole
+    ''' Values therefore compares their dates too.
+    ''' </summary>
+    Public WithEvents specifiedTimePicker As System.Windows.Forms.DateTimePicker
 
-    Public WithEvents ModeFirstRadio As System.Windows.Forms.RadioButton
+    Public WithEvents addTimeToSelectedRadioButton As System.Windows.Forms.RadioButton
 
     Public WithEvents SpecifiedTimeRadioButton As System.Windows.Forms.RadioButton
 
-    Public WithEvents ModeThirdRadio As System.Windows.Forms.RadioButton
+    Public WithEvents hourRadioButton As System.Windows.Forms.RadioButton
 
-    Public WithEvents ModeFourthRadio As System.Windows.Forms.RadioButton
+    Public WithEvents minuteRadioButton As System.Windows.Forms.RadioButton
 
-    Public WithEvents CountUpDown As System.Windows.Forms.NumericUpDown
+    ''' <summary>
+    ''' Value is a Decimal and must lie between Minimum and Maximum. Assigning a value outside that
+    ''' range in code throws ArgumentOutOfRangeException, while out-of-range text typed by the user
+    ''' is clamped to the nearer bound when validated.
+    ''' </summary>
+    Public WithEvents scheduledCollectionNumericUpDown As System.Windows.Forms.NumericUpDown
 
-    Public WithEvents ResetButton As System.Windows.Forms.Button
+    Public WithEvents dataSaveButton As System.Windows.Forms.Button
 
-    Public WithEvents ApplyButton As System.Windows.Forms.Button
+    Public WithEvents imageSaveButton As System.Windows.Forms.Button
 
-    Public WithEvents TitleTextBox As System.Windows.Forms.TextBox
+    Public WithEvents dataSaveTextBox As System.Windows.Forms.TextBox
 
     Public WithEvents TagTextBox As System.Windows.Forms.TextBox
 
-    Public WithEvents FilterTextBox As System.Windows.Forms.TextBox
+    Public WithEvents keywordTextBox As System.Windows.Forms.TextBox
 
-    Public WithEvents ShowHiddenCheckBox As System.Windows.Forms.CheckBox
+    Public WithEvents downloadImagesCheckBox As System.Windows.Forms.CheckBox
 
-    Public WithEvents ReadOnlyCheckBox As System.Windows.Forms.CheckBox
+    Public WithEvents onlyGuideProductsCheckBox As System.Windows.Forms.CheckBox
 
-    Public WithEvents CompressCheckBox As System.Windows.Forms.CheckBox
+    Public WithEvents priceRangeCheckBox As System.Windows.Forms.CheckBox
 
-    Public WithEvents ElevatedCheckBox As System.Windows.Forms.CheckBox
+    Public WithEvents keywordCheckBox As System.Windows.Forms.CheckBox
 
     ''' <summary>
     ''' The lower and upper limits are two independent controls. Each is held only to its own
@@ -80,17 +93,21 @@ Partial Public NotInheritable Class OptionsPanel
     ''' </summary>
     Public WithEvents PriceUpperLimitNumericUpDown As System.Windows.Forms.NumericUpDown
 
-    Public WithEvents RetryUpDown As System.Windows.Forms.NumericUpDown
+    ''' <summary>
+    ''' The start and end pages are independent controls, so an end page below the start page is
+    ''' accepted by both.
+    ''' </summary>
+    Public WithEvents endPageNumericUpDown As System.Windows.Forms.NumericUpDown
 
-    Public WithEvents LimitUpDown As System.Windows.Forms.NumericUpDown
+    Public WithEvents priceLowerLimitNumericUpDown As System.Windows.Forms.NumericUpDown
 
-    Public WithEvents PriorityUpDown As System.Windows.Forms.NumericUpDown
+    Public WithEvents startPageNumericUpDown As System.Windows.Forms.NumericUpDown
 
-    Public WithEvents ViewListRadio As System.Windows.Forms.RadioButton
+    Public WithEvents pageRangeRadioButton As System.Windows.Forms.RadioButton
 
-    Public WithEvents ViewGridRadio As System.Windows.Forms.RadioButton
+    Public WithEvents allPagesRadioButton As System.Windows.Forms.RadioButton
 
-    Public WithEvents NoteTextBox As System.Windows.Forms.TextBox
+    Public WithEvents collectionLinkTextBox As System.Windows.Forms.TextBox
 
     Public WithEvents NoteLabel As System.Windows.Forms.Label
 

@@ -211,29 +211,29 @@ Partial Public NotInheritable Class OptionsPanel
         collectionLevel1CategoryListBox = Place(groupBox1, New ListBox, 6, 18, 102, 254)
         collectionLevel2CategoryListBox = Place(groupBox1, New ListBox, 112, 18, 102, 254)
         collectionLevel3CategoryListBox = Place(groupBox1, New ListBox, 218, 18, 102, 254)
-        CollectionLevel4CategoryListBox = Place(groupBox1, New ListBox, 324, 18, 102, 254)
+        collectionLevel4CategoryListBox = Place(groupBox1, New ListBox, 324, 18, 102, 254)
         Dim customPanel As SplitterPanel = splitContainer4.Panel2
         NoteLabel = Place(customPanel, New Label, 5, 8, 70, 18, "采集链接:")
-        NoteTextBox = Place(customPanel, New TextBox, 80, 5, 400, 21)
-        ElevatedCheckBox = Place(customPanel, New CheckBox, 5, 36, 80, 20, "关键字")
-        FilterTextBox = Place(customPanel, New TextBox, 90, 35, 200, 21)
-        FilterTextBox.Enabled = False
-        CompressCheckBox = Place(customPanel, New CheckBox, 5, 64, 80, 20, "价格区间")
-        LimitUpDown = Spin(customPanel, 90, 63, 90, 0, 99999999, 2)
+        collectionLinkTextBox = Place(customPanel, New TextBox, 80, 5, 400, 21)
+        keywordCheckBox = Place(customPanel, New CheckBox, 5, 36, 80, 20, "关键字")
+        keywordTextBox = Place(customPanel, New TextBox, 90, 35, 200, 21)
+        keywordTextBox.Enabled = False
+        priceRangeCheckBox = Place(customPanel, New CheckBox, 5, 64, 80, 20, "价格区间")
+        priceLowerLimitNumericUpDown = Spin(customPanel, 90, 63, 90, 0, 99999999, 2)
         TitleLabel = Place(customPanel, New Label, 185, 66, 20, 18, "至")
         PriceUpperLimitNumericUpDown = Spin(customPanel, 205, 63, 90, 0, 99999999, 2)
-        LimitUpDown.Enabled = False
+        priceLowerLimitNumericUpDown.Enabled = False
         PriceUpperLimitNumericUpDown.Enabled = False
-        ViewGridRadio = Place(customPanel, New RadioButton, 5, 92, 80, 20, "全部页")
-        ViewListRadio = Place(customPanel, New RadioButton, 90, 92, 80, 20, "指定页")
-        ViewGridRadio.Checked = True
-        PriorityUpDown = Spin(customPanel, 175, 91, 70, 0, 9999)
+        allPagesRadioButton = Place(customPanel, New RadioButton, 5, 92, 80, 20, "全部页")
+        pageRangeRadioButton = Place(customPanel, New RadioButton, 90, 92, 80, 20, "指定页")
+        allPagesRadioButton.Checked = True
+        startPageNumericUpDown = Spin(customPanel, 175, 91, 70, 0, 9999)
         StatusLabel = Place(customPanel, New Label, 250, 94, 20, 18, "至")
-        RetryUpDown = Spin(customPanel, 270, 91, 70, 0, 9999)
+        endPageNumericUpDown = Spin(customPanel, 270, 91, 70, 0, 9999)
         HintLabel = Place(customPanel, New Label, 345, 94, 20, 18, "页")
-        PriorityUpDown.Enabled = False
-        RetryUpDown.Enabled = False
-        ReadOnlyCheckBox = Place(customPanel, New CheckBox, 5, 120, 150, 20, "只采集导购商品")
+        startPageNumericUpDown.Enabled = False
+        endPageNumericUpDown.Enabled = False
+        onlyGuideProductsCheckBox = Place(customPanel, New CheckBox, 5, 120, 150, 20, "只采集导购商品")
         articlesOnlyCheckBox = Place(customPanel, New CheckBox, 160, 120, 150, 20, "只采集资讯")
         offSiteCollectShopCheckBox = Place(customPanel, New CheckBox, 5, 146, 150, 20, "同时采集店铺")
 
@@ -293,28 +293,28 @@ Partial Public NotInheritable Class OptionsPanel
         tmallShopCheckBox = Place(shopPanel, New CheckBox, 340, 92, 110, 20, "天猫店铺")
 
         '== 采集设置：通用（定时、保存、评价）
-        EnableCheckBox = Place(CollectionSettingsTabPage, New CheckBox, 10, 366, 100, 20, "定时采集")
+        scheduledCollectionCheckBox = Place(CollectionSettingsTabPage, New CheckBox, 10, 366, 100, 20, "定时采集")
         ScheduledCollectionGroupBox = Place(CollectionSettingsTabPage, New GroupBox, 5, 388, 470, 170, "采集时间")
-        ItemsListBox = Place(ScheduledCollectionGroupBox, New ListBox, 8, 18, 150, 144)
-        ItemsListBox.SelectionMode = SelectionMode.MultiExtended
-        ModeFirstRadio = Place(ScheduledCollectionGroupBox, New RadioButton, 170, 18, 130, 20, "选中项加时间")
+        specifiedTimesListBox = Place(ScheduledCollectionGroupBox, New ListBox, 8, 18, 150, 144)
+        specifiedTimesListBox.SelectionMode = SelectionMode.MultiExtended
+        addTimeToSelectedRadioButton = Place(ScheduledCollectionGroupBox, New RadioButton, 170, 18, 130, 20, "选中项加时间")
         SpecifiedTimeRadioButton = Place(ScheduledCollectionGroupBox, New RadioButton, 170, 42, 130, 20, "指定时间")
-        ModeThirdRadio = Place(ScheduledCollectionGroupBox, New RadioButton, 170, 66, 130, 20, "每隔(小时)")
-        ModeFourthRadio = Place(ScheduledCollectionGroupBox, New RadioButton, 170, 90, 130, 20, "每隔(分钟)")
-        ModeFourthRadio.Checked = True
-        StartDatePicker = Place(ScheduledCollectionGroupBox, New DateTimePicker, 310, 40, 100, 21)
-        StartDatePicker.Format = DateTimePickerFormat.Time
-        StartDatePicker.ShowUpDown = True
-        CountUpDown = Spin(ScheduledCollectionGroupBox, 310, 88, 100, 1, 1440, 0, 30)
+        hourRadioButton = Place(ScheduledCollectionGroupBox, New RadioButton, 170, 66, 130, 20, "每隔(小时)")
+        minuteRadioButton = Place(ScheduledCollectionGroupBox, New RadioButton, 170, 90, 130, 20, "每隔(分钟)")
+        minuteRadioButton.Checked = True
+        specifiedTimePicker = Place(ScheduledCollectionGroupBox, New DateTimePicker, 310, 40, 100, 21)
+        specifiedTimePicker.Format = DateTimePickerFormat.Time
+        specifiedTimePicker.ShowUpDown = True
+        scheduledCollectionNumericUpDown = Spin(ScheduledCollectionGroupBox, 310, 88, 100, 1, 1440, 0, 30)
         DailyRepeatCheckBox = Place(ScheduledCollectionGroupBox, New CheckBox, 170, 118, 100, 20, "每天重复")
-        BrowseButton = Place(ScheduledCollectionGroupBox, New Button, 310, 134, 100, 25, "生成/添加")
-        ShowHiddenCheckBox = Place(CollectionSettingsTabPage, New CheckBox, 490, 366, 150, 20, "下载图片并保存到本地")
-        ApplyButton = Place(CollectionSettingsTabPage, New Button, 850, 392, 75, 23, "图片目录")
-        _imageSaveTextBox = Place(CollectionSettingsTabPage, New TextBox, 490, 393, 350, 21)
-        ResetButton = Place(CollectionSettingsTabPage, New Button, 850, 420, 75, 23, "数据目录")
-        TitleTextBox = Place(CollectionSettingsTabPage, New TextBox, 490, 421, 350, 21)
-        _imageSaveTextBox.Enabled = False
-        TitleTextBox.Enabled = False
+        addSpecifiedTimeButton = Place(ScheduledCollectionGroupBox, New Button, 310, 134, 100, 25, "生成/添加")
+        downloadImagesCheckBox = Place(CollectionSettingsTabPage, New CheckBox, 490, 366, 150, 20, "下载图片并保存到本地")
+        imageSaveButton = Place(CollectionSettingsTabPage, New Button, 850, 392, 75, 23, "图片目录")
+        imageSaveTextBox = Place(CollectionSettingsTabPage, New TextBox, 490, 393, 350, 21)
+        dataSaveButton = Place(CollectionSettingsTabPage, New Button, 850, 420, 75, 23, "数据目录")
+        dataSaveTextBox = Place(CollectionSettingsTabPage, New TextBox, 490, 421, 350, 21)
+        imageSaveTextBox.Enabled = False
+        dataSaveTextBox.Enabled = False
         reviewCollectionCheckBox = Place(CollectionSettingsTabPage, New CheckBox, 490, 452, 100, 20, "采集评价")
         reviewCollectionPanel = Place(CollectionSettingsTabPage, New Panel, 590, 448, 340, 28)
         reviewCollectionPanel.Enabled = False
@@ -786,7 +786,7 @@ Partial Public NotInheritable Class OptionsPanel
         clearContextMenuStrip = New ContextMenuStrip(_components)
         clearMenuItem = New ToolStripMenuItem("删除选中时间")
         clearContextMenuStrip.Items.Add(clearMenuItem)
-        ItemsListBox.ContextMenuStrip = clearContextMenuStrip
+        specifiedTimesListBox.ContextMenuStrip = clearContextMenuStrip
 
         '== 链接转换
         TableLayoutPanel7 = DockIn(TabPage9, New TableLayoutPanel, DockStyle.Fill)
@@ -844,14 +844,8 @@ Partial Public NotInheritable Class OptionsPanel
         _completeDatabaseButton = SaveButton : _databasePasswordTextBox = NameTextBox : _websiteProgramComboBox = TypeComboBox
         _captionLabel1 = NameLabel : _databaseNameTextBox = PathTextBox : _databaseAddressTextBox = SizeTextBox
         _captionLabel3 = SizeLabel : _captionLabel5 = DateLabel : _captionLabel4 = OwnerLabel
-        _scheduledCollectionCheckBox = EnableCheckBox : _specifiedTimesListBox = ItemsListBox : _addSpecifiedTimeButton = BrowseButton
-        _specifiedTimePicker = StartDatePicker : _addIntervalRadioButton = ModeFirstRadio : _hourRadioButton = ModeThirdRadio
-        _minuteRadioButton = ModeFourthRadio : _scheduledCollectionNumericUpDown = CountUpDown : _dataSaveButton = ResetButton
-        _imageSaveButton = ApplyButton : _dataSaveTextBox = TitleTextBox : TagTextBox = advancedUploadFieldTextBox
-        _downloadImagesCheckBox = ShowHiddenCheckBox : _onlyGuideImagesCheckBox = ReadOnlyCheckBox : _priceRangeCheckBox = CompressCheckBox
-        _keywordCheckBox = ElevatedCheckBox : _endPageNumericUpDown = RetryUpDown : _priceLowerLimitNumericUpDown = LimitUpDown
-        _startPageNumericUpDown = PriorityUpDown : _pageRangeRadioButton = ViewListRadio : _allPagesRadioButton = ViewGridRadio
-        _collectionLinkTextBox = NoteTextBox : _captionLabel11 = NoteLabel : _captionLabel33 = TitleLabel
+        TagTextBox = advancedUploadFieldTextBox
+        _captionLabel11 = NoteLabel : _captionLabel33 = TitleLabel
         _captionLabel13 = StatusLabel : _captionLabel12 = HintLabel : _captionLabel8 = WarningLabel
         _uploadSettingsTabPage = ThirdTab : _favoriteCountLowerNumericUpDown = DelayUpDown : CaptionLabel18 = LabelSlot1
         MenuItemFirst = continuousExecuteMenuItem : _toolStripSeparator1 = SeparatorFirst : _storeOneRecordMenuItem = MenuItemSecond
@@ -877,16 +871,16 @@ Partial Public NotInheritable Class OptionsPanel
         GetSeventhTextBox = specialCharacterFilterTextBox : KeyListBox = ConversionToolSourceListBox : LinkListBox = ConversionToolResultListBox
         GetDropDownButtonOne = displayDropDownButton : GetMenuItemThree = showRawDataMenuItem : GetMenuItemTwo = showItemIdMenuItem
         ModeDropDownButton = ConversionOptionsDropDownButton : FirstModeMenuItem = SuccessfulConversionMenuItem : SecondModeMenuItem = FailedConversionMenuItem
-        KeywordLayoutPanel = TableLayoutPanel6 : KeywordTextBox = ConversionToolAppKeyTextBox : SecondKeywordTextBox = ConversionToolAppSecretTextBox
-        ThirdHintTextBox = ConversionToolInputTextBox : SearchTypeComboBox = CollectionSiteComboBox
-        SetTextBox2 = _contentTextBox : SetWebBrowser1 = _contentWebBrowser : TimerCheckBox = DailyRepeatCheckBox
-        MaxLimitUpDown = PriceUpperLimitNumericUpDown : GetFirstPanel2 = reviewCollectionPanel
+        KeywordLayoutPanel = TableLayoutPanel6 : SecondKeywordTextBox = ConversionToolAppSecretTextBox
+        ThirdHintTextBox = ConversionToolInputTextBox
+        SetTextBox2 = _contentTextBox : SetWebBrowser1 = _contentWebBrowser
+        GetFirstPanel2 = reviewCollectionPanel
         GetThirdGroupBox = taobaoShopCollectionGroupBox
         LevelOneComboBox = New ComboBox : LevelTwoComboBox = New ComboBox : LevelThreeComboBox = New ComboBox : LevelFourComboBox = New ComboBox
         '== 页码区间：BuildTaskManageGroup 在 InitializeItemList 之前的试用设置依赖这三个处理器（勾选后启用页码框，再换上 OnLimitChanged）
-        AddHandler ViewListRadio.CheckedChanged, AddressOf ToggleRangeControls
-        AddHandler PriorityUpDown.ValueChanged, AddressOf RaiseUpperToLower
-        AddHandler RetryUpDown.ValueChanged, AddressOf LowerLowerToUpper
+        AddHandler pageRangeRadioButton.CheckedChanged, AddressOf ToggleRangeControls
+        AddHandler startPageNumericUpDown.ValueChanged, AddressOf RaiseUpperToLower
+        AddHandler endPageNumericUpDown.ValueChanged, AddressOf LowerLowerToUpper
     End Sub
 
     ''' <summary> 处理器挂接之后的一次性设置 </summary>
@@ -941,24 +935,24 @@ Partial Public NotInheritable Class OptionsPanel
         AddHandler shopCumulativePromotionUpperNumericUpDown.ValueChanged, AddressOf ClampSpinPair7Upper
         AddHandler shopPageCountCheckBox.CheckedChanged, AddressOf SyncSpinEnabledB
         '== 自定义站点条件（页码三处理器在 New 中挂接）
-        AddHandler FilterTextBox.TextChanged, AddressOf BuildOutputText
-        AddHandler ElevatedCheckBox.CheckedChanged, AddressOf EnableTextWithCheckbox
-        AddHandler LimitUpDown.ValueChanged, AddressOf RaiseLowerToUpper
-        AddHandler MaxLimitUpDown.ValueChanged, AddressOf LowerUpperToLower
-        AddHandler CompressCheckBox.CheckedChanged, AddressOf ToggleRangeInputs
-        AddHandler GetPageRadio.CheckedChanged, AddressOf HandleFirstOptionToggled
-        AddHandler GetCheckBoxOne.CheckedChanged, AddressOf HandleSecondOptionToggled
+        AddHandler keywordTextBox.TextChanged, AddressOf BuildOutputText
+        AddHandler keywordCheckBox.CheckedChanged, AddressOf EnableTextWithCheckbox
+        AddHandler priceLowerLimitNumericUpDown.ValueChanged, AddressOf RaiseLowerToUpper
+        AddHandler PriceUpperLimitNumericUpDown.ValueChanged, AddressOf LowerUpperToLower
+        AddHandler priceRangeCheckBox.CheckedChanged, AddressOf ToggleRangeInputs
+        AddHandler onlyGuideProductsCheckBox.CheckedChanged, AddressOf HandleFirstOptionToggled
+        AddHandler articlesOnlyCheckBox.CheckedChanged, AddressOf HandleSecondOptionToggled
         '== 定时采集、保存目录、评价
-        AddHandler EnableCheckBox.CheckedChanged, AddressOf EnableWithCheckbox
-        AddHandler EnableCheckBox.CheckedChanged, AddressOf UpdatePickerEnabled
-        AddHandler TimerCheckBox.CheckedChanged, AddressOf UpdatePickerEnabled
-        AddHandler ModeFourthRadio.CheckedChanged, AddressOf UpdateRangeLimits
-        AddHandler ModeThirdRadio.CheckedChanged, AddressOf UpdateRangeLimits
-        AddHandler ItemsListBox.MouseDown, AddressOf EnableOnRightClick
+        AddHandler scheduledCollectionCheckBox.CheckedChanged, AddressOf EnableWithCheckbox
+        AddHandler scheduledCollectionCheckBox.CheckedChanged, AddressOf UpdatePickerEnabled
+        AddHandler DailyRepeatCheckBox.CheckedChanged, AddressOf UpdatePickerEnabled
+        AddHandler minuteRadioButton.CheckedChanged, AddressOf UpdateRangeLimits
+        AddHandler hourRadioButton.CheckedChanged, AddressOf UpdateRangeLimits
+        AddHandler specifiedTimesListBox.MouseDown, AddressOf EnableOnRightClick
         AddHandler MenuItem.Click, AddressOf RemoveSelectedItems
-        AddHandler ShowHiddenCheckBox.CheckedChanged, AddressOf ToggleSecondRange
-        AddHandler ApplyButton.Click, AddressOf PickFolderForText
-        AddHandler ResetButton.Click, AddressOf PickFolderForSecond
+        AddHandler downloadImagesCheckBox.CheckedChanged, AddressOf ToggleSecondRange
+        AddHandler imageSaveButton.Click, AddressOf PickFolderForText
+        AddHandler dataSaveButton.Click, AddressOf PickFolderForSecond
         AddHandler reviewCollectionCheckBox.CheckedChanged, AddressOf EnableFirstOption
         AddHandler reviewCollectionSpecifiedPagesRadioButton.CheckedChanged, AddressOf EnableSecondOption
         '== 上传设置（SyncSpinPair8..12 按处理器所读的勾选框挂接）
@@ -1016,8 +1010,8 @@ Partial Public NotInheritable Class OptionsPanel
         AddHandler GetLabel8().Click, AddressOf ToggleThirdPanelVisibility
         '== 链接转换
         AddHandler SecondKeywordCheckBox.CheckedChanged, AddressOf ToggleWatermarkRow
-        AddHandler KeywordTextBox.Enter, AddressOf ClearPlaceholderOnEnter
-        AddHandler KeywordTextBox.Leave, AddressOf RestorePlaceholderOnLeave
+        AddHandler ConversionToolAppKeyTextBox.Enter, AddressOf ClearPlaceholderOnEnter
+        AddHandler ConversionToolAppKeyTextBox.Leave, AddressOf RestorePlaceholderOnLeave
         AddHandler SecondKeywordTextBox.Enter, AddressOf ClearSecondaryHintOnEnter
         AddHandler SecondKeywordTextBox.Leave, AddressOf RestoreSecondaryHintOnLeave
         AddHandler ThirdHintTextBox.Enter, AddressOf ClearThirdHintOnEnter

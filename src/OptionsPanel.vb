@@ -24,45 +24,7 @@ Partial Public NotInheritable Class OptionsPanel
     Friend WithEvents _captionLabel3 As System.Windows.Forms.Label
     Friend WithEvents _captionLabel5 As System.Windows.Forms.Label
     Friend WithEvents _captionLabel4 As System.Windows.Forms.Label
-    Friend WithEvents _scheduledCollectionCheckBox As System.Windows.Forms.CheckBox
-    ''' <summary>
-    ''' ListBox.Items accepts duplicates and keeps the order in which items were added, not time
-    ''' order. Adding the same time twice gives two entries unless the adding code checks first.
-    ''' </summary>
-    Friend WithEvents _specifiedTimesListBox As System.Windows.Forms.ListBox
-    Friend WithEvents _addSpecifiedTimeButton As System.Windows.Forms.Button
-    ''' <summary>
-    ''' Value always carries a date as well as a time, whatever Format displays. Comparing two whole
-    ''' Values therefore compares their dates too.
-    ''' </summary>
-    Friend WithEvents _specifiedTimePicker As System.Windows.Forms.DateTimePicker
-    Friend WithEvents _addIntervalRadioButton As System.Windows.Forms.RadioButton
-    Friend WithEvents _hourRadioButton As System.Windows.Forms.RadioButton
-    Friend WithEvents _minuteRadioButton As System.Windows.Forms.RadioButton
-    ''' <summary>
-    ''' Value is a Decimal and must lie between Minimum and Maximum. Assigning a value outside that
-    ''' range in code throws ArgumentOutOfRangeException, while out-of-range text typed by the user
-    ''' is clamped to the nearer bound when validated.
-    ''' </summary>
-    Friend WithEvents _scheduledCollectionNumericUpDown As System.Windows.Forms.NumericUpDown
-    Friend WithEvents _dataSaveButton As System.Windows.Forms.Button
-    Friend WithEvents _imageSaveButton As System.Windows.Forms.Button
-    Friend WithEvents _dataSaveTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents _imageSaveTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents _downloadImagesCheckBox As System.Windows.Forms.CheckBox
-    Friend WithEvents _onlyGuideImagesCheckBox As System.Windows.Forms.CheckBox
-    Friend WithEvents _priceRangeCheckBox As System.Windows.Forms.CheckBox
-    Friend WithEvents _keywordCheckBox As System.Windows.Forms.CheckBox
-    ''' <summary>
-    ''' The start and end pages are independent controls, so an end page below the start page is
-    ''' accepted by both.
-    ''' </summary>
-    Friend WithEvents _endPageNumericUpDown As System.Windows.Forms.NumericUpDown
-    Friend WithEvents _priceLowerLimitNumericUpDown As System.Windows.Forms.NumericUpDown
-    Friend WithEvents _startPageNumericUpDown As System.Windows.Forms.NumericUpDown
-    Friend WithEvents _pageRangeRadioButton As System.Windows.Forms.RadioButton
-    Friend WithEvents _allPagesRadioButton As System.Windows.Forms.RadioButton
-    Friend WithEvents _collectionLinkTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents imageSaveTextBox As System.Windows.Forms.TextBox
     Friend WithEvents _captionLabel11 As System.Windows.Forms.Label
     Friend WithEvents _captionLabel33 As System.Windows.Forms.Label
     Friend WithEvents _captionLabel13 As System.Windows.Forms.Label

@@ -4,97 +4,97 @@ Imports System.Text
 Partial Public Module Runing
 
     Private Sub PopulateRootCategories()
-        GetTaskManageGroup().ComboBox3.Items.Clear()
+        GetTaskManageGroup().collectionLevel1CategoryListBox.Items.Clear()
         For Each d As KeyValuePair(Of String, Dictionary(Of String, Dictionary(Of String, String))) In CachedCatalogA
-            GetTaskManageGroup().ComboBox3.Items.Add(d.Key)
+            GetTaskManageGroup().collectionLevel1CategoryListBox.Items.Add(d.Key)
         Next
-        GetTaskManageGroup().ComboBox4.Enabled = True
-        GetTaskManageGroup().ComboBox5.Enabled = True
+        GetTaskManageGroup().collectionLevel2CategoryListBox.Enabled = True
+        GetTaskManageGroup().collectionLevel3CategoryListBox.Enabled = True
         ' Items.Clear resets the selection to -1, so this always runs here. It throws
         ' ArgumentOutOfRangeException if the catalog is empty.
-        If GetTaskManageGroup().ComboBox3.SelectedIndex < 0 Then
-            GetTaskManageGroup().ComboBox3.SelectedIndex = 0
+        If GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedIndex < 0 Then
+            GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedIndex = 0
         End If
-        GetTaskManageGroup().ComboBox3.Enabled = True
-        GetTaskManageGroup().ComboBox4.Enabled = True
-        GetTaskManageGroup().ComboBox5.Enabled = True
+        GetTaskManageGroup().collectionLevel1CategoryListBox.Enabled = True
+        GetTaskManageGroup().collectionLevel2CategoryListBox.Enabled = True
+        GetTaskManageGroup().collectionLevel3CategoryListBox.Enabled = True
     End Sub
 
     Private Sub PopulateCachedRoots()
-        GetTaskManageGroup().ComboBox3.Items.Clear()
+        GetTaskManageGroup().collectionLevel1CategoryListBox.Items.Clear()
         For Each d As KeyValuePair(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))) In CachedCatalog
-            GetTaskManageGroup().ComboBox3.Items.Add(d.Key)
+            GetTaskManageGroup().collectionLevel1CategoryListBox.Items.Add(d.Key)
         Next
-        GetTaskManageGroup().ComboBox4.Enabled = True
-        GetTaskManageGroup().ComboBox5.Enabled = True
-        If GetTaskManageGroup().ComboBox3.SelectedIndex < 0 Then
-            GetTaskManageGroup().ComboBox3.SelectedIndex = 0
+        GetTaskManageGroup().collectionLevel2CategoryListBox.Enabled = True
+        GetTaskManageGroup().collectionLevel3CategoryListBox.Enabled = True
+        If GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedIndex < 0 Then
+            GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedIndex = 0
         End If
-        GetTaskManageGroup().ComboBox3.Enabled = True
-        GetTaskManageGroup().ComboBox4.Enabled = True
-        GetTaskManageGroup().ComboBox5.Enabled = True
-        GetTaskManageGroup().ComboBox6.Enabled = True
+        GetTaskManageGroup().collectionLevel1CategoryListBox.Enabled = True
+        GetTaskManageGroup().collectionLevel2CategoryListBox.Enabled = True
+        GetTaskManageGroup().collectionLevel3CategoryListBox.Enabled = True
+        GetTaskManageGroup().collectionLevel4CategoryListBox.Enabled = True
     End Sub
 
     Private Sub OnCachedFirstChanged(ByVal e As Object, ByVal ev As System.EventArgs)
-        If GetTaskManageGroup().ComboBox4 Is Nothing Then
+        If GetTaskManageGroup().collectionLevel2CategoryListBox Is Nothing Then
             Exit Sub
         End If
-        GetTaskManageGroup().ComboBox4.Items.Clear()
-        For Each d As KeyValuePair(Of String, Dictionary(Of String, Dictionary(Of String, String))) In CachedCatalog(GetTaskManageGroup().ComboBox3.SelectedItem.ToString())
-            GetTaskManageGroup().ComboBox4.Items.Add(d.Key)
+        GetTaskManageGroup().collectionLevel2CategoryListBox.Items.Clear()
+        For Each d As KeyValuePair(Of String, Dictionary(Of String, Dictionary(Of String, String))) In CachedCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())
+            GetTaskManageGroup().collectionLevel2CategoryListBox.Items.Add(d.Key)
         Next
         ' Index 0 throws ArgumentOutOfRangeException when the chosen branch has no children. After
         ' Clear the index is -1, so this is always a change of selection.
-        GetTaskManageGroup().ComboBox4.SelectedIndex = 0
+        GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedIndex = 0
     End Sub
 
     Private Sub OnCachedSecondChanged(ByVal e As Object, ByVal ev As System.EventArgs)
-        If GetTaskManageGroup().ComboBox5 Is Nothing Then
+        If GetTaskManageGroup().collectionLevel3CategoryListBox Is Nothing Then
             Exit Sub
         End If
-        GetTaskManageGroup().ComboBox5.Items.Clear()
+        GetTaskManageGroup().collectionLevel3CategoryListBox.Items.Clear()
         For Each d As KeyValuePair(Of String, Dictionary(Of String, String) _
-            ) In CachedCatalog(GetTaskManageGroup().ComboBox3.SelectedItem.ToString())(GetTaskManageGroup().ComboBox4.SelectedItem.ToString())
-            GetTaskManageGroup().ComboBox5.Items.Add(d.Key)
+            ) In CachedCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())
+            GetTaskManageGroup().collectionLevel3CategoryListBox.Items.Add(d.Key)
         Next
-        GetTaskManageGroup().ComboBox5.SelectedIndex = 0
+        GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedIndex = 0
     End Sub
 
     Private Sub OnCachedThirdChanged(ByVal e As Object, ByVal ev As System.EventArgs)
-        If GetTaskManageGroup().ComboBox6 Is Nothing Then
+        If GetTaskManageGroup().collectionLevel4CategoryListBox Is Nothing Then
             Exit Sub
         End If
-        GetTaskManageGroup().ComboBox6.Items.Clear()
-        For Each d As KeyValuePair(Of String, String) In CachedCatalog(GetTaskManageGroup().ComboBox3.SelectedItem.ToString())(GetTaskManageGroup().ComboBox4.SelectedItem.ToString())(GetTaskManageGroup().ComboBox5.SelectedItem.ToString())
-            GetTaskManageGroup().ComboBox6.Items.Add(d.Key)
+        GetTaskManageGroup().collectionLevel4CategoryListBox.Items.Clear()
+        For Each d As KeyValuePair(Of String, String) In CachedCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())
+            GetTaskManageGroup().collectionLevel4CategoryListBox.Items.Add(d.Key)
         Next
-        GetTaskManageGroup().ComboBox6.SelectedIndex = 0
+        GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedIndex = 0
     End Sub
 
     Private Sub BuildCachedLeafText(ByVal e As Object, ByVal ev As System.EventArgs)
         ' Only the third list is checked. The first, second and fourth lists must also have a
         ' selection, or SelectedItem is Nothing and ToString fails.
-        If GetTaskManageGroup().ComboBox5.SelectedIndex < 0 Then
+        If GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedIndex < 0 Then
             Exit Sub
         End If
         ' With no filter text the stored leaf value is shown unchanged and no search link is
         ' built.
-        If Not GetTaskManageGroup().TextBox2.Text.Trim.Length > 0 Then
-            GetTaskManageGroup().RichTextBox1.Text = CachedCatalog(GetTaskManageGroup().ComboBox3.SelectedItem.ToString())(GetTaskManageGroup().ComboBox4.SelectedItem.ToString())(GetTaskManageGroup().ComboBox5.SelectedItem.ToString())(GetTaskManageGroup().ComboBox6.SelectedItem.ToString())
+        If Not GetTaskManageGroup().keywordTextBox.Text.Trim.Length > 0 Then
+            GetTaskManageGroup().collectionLinkTextBox.Text = CachedCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedItem.ToString())
             Exit Sub
         End If
         Dim str1 As String = "http://search.taobao.com/search?sort=coefp&q="
-        Dim str2 As String = CachedCatalog(GetTaskManageGroup().ComboBox3.SelectedItem.ToString())(GetTaskManageGroup().ComboBox4.SelectedItem.ToString())(GetTaskManageGroup().ComboBox5.SelectedItem.ToString())(GetTaskManageGroup().ComboBox6.SelectedItem.ToString())
+        Dim str2 As String = CachedCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedItem.ToString())
         ' Drops the last "&name=value" pair through the end, then keeps only what follows the
         ' first "=". Example: "list?cat=50&x=1" becomes "list?cat=50", then "50". With no "=",
         ' IndexOf gives -1, so the whole string is kept.
         str2 = Regex.Replace(str2, "(&[^&]+$)", String.Empty)
         ' The filter text goes in trimmed and as typed, after the fixed parameters and their
         ' trailing "&".
-        Dim str3 As String = str1 & str2.Substring(str2.IndexOf("=") + 1) & "&seller_type=taobao&viewFlag=C&app=list&js=1&ssid=s5-e&search_type=mall&sourceId=tb.index&" & GetTaskManageGroup().TextBox2.Text.Trim
+        Dim str3 As String = str1 & str2.Substring(str2.IndexOf("=") + 1) & "&seller_type=taobao&viewFlag=C&app=list&js=1&ssid=s5-e&search_type=mall&sourceId=tb.index&" & GetTaskManageGroup().keywordTextBox.Text.Trim
         str3 = UrlEncodeText(str3, 25)
-        GetTaskManageGroup().RichTextBox1.Text = str3
+        GetTaskManageGroup().collectionLinkTextBox.Text = str3
     End Sub
 
     Public Sub LoadHomePageCatalog()
@@ -192,7 +192,7 @@ Partial Public Module Runing
                 If dic_p1.Count = 0 Then
                     MessageBox.Show("[TMALL000]分析太猛烈,服务器已将我拒之门外.", "友情提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     LoadedCatalog = Nothing
-                    ' True makes RefreshList leave ComboBox3 empty, because LoadedCatalog is now
+                    ' True makes RefreshList leave collectionLevel1CategoryListBox empty, because LoadedCatalog is now
                     ' Nothing.
                     GetMainForm().Invoke(New BusyStateCallback(AddressOf RefreshList), New Object() {True})
                     GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {False, "提取天猫分类", False, -1, -1})
@@ -213,66 +213,66 @@ Partial Public Module Runing
     End Sub
 
     Private Sub RefreshList(ByVal val As Boolean)
-        GetTaskManageGroup().ComboBox3.Items.Clear()
+        GetTaskManageGroup().collectionLevel1CategoryListBox.Items.Clear()
         ' False means a successful load: the root list is refilled from LoadedCatalog. True is the
-        ' failure path and only re-enables ComboBox11.
+        ' failure path and only re-enables CollectionSiteComboBox.
         If Not val Then
             For Each d As KeyValuePair(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))) In LoadedCatalog
-                GetTaskManageGroup().ComboBox3.Items.Add(d.Key)
+                GetTaskManageGroup().collectionLevel1CategoryListBox.Items.Add(d.Key)
             Next
-            If GetTaskManageGroup().ComboBox3.SelectedIndex < 0 Then
-                GetTaskManageGroup().ComboBox3.SelectedIndex = 0
+            If GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedIndex < 0 Then
+                GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedIndex = 0
             End If
         Else
-            GetTaskManageGroup().ComboBox11.Enabled = True
+            GetTaskManageGroup().CollectionSiteComboBox.Enabled = True
         End If
-        GetTaskManageGroup().ComboBox4.Enabled = True
-        GetTaskManageGroup().ComboBox5.Enabled = True
-        GetTaskManageGroup().ComboBox3.Enabled = True
-        GetTaskManageGroup().ComboBox4.Enabled = True
-        GetTaskManageGroup().ComboBox5.Enabled = True
-        GetTaskManageGroup().ComboBox6.Enabled = True
+        GetTaskManageGroup().collectionLevel2CategoryListBox.Enabled = True
+        GetTaskManageGroup().collectionLevel3CategoryListBox.Enabled = True
+        GetTaskManageGroup().collectionLevel1CategoryListBox.Enabled = True
+        GetTaskManageGroup().collectionLevel2CategoryListBox.Enabled = True
+        GetTaskManageGroup().collectionLevel3CategoryListBox.Enabled = True
+        GetTaskManageGroup().collectionLevel4CategoryListBox.Enabled = True
     End Sub
 
     Private Sub OnLoadedFirstChanged(ByVal e As Object, ByVal ev As System.EventArgs)
-        If GetTaskManageGroup().ComboBox4 Is Nothing Then
+        If GetTaskManageGroup().collectionLevel2CategoryListBox Is Nothing Then
             Exit Sub
         End If
-        GetTaskManageGroup().ComboBox4.Items.Clear()
-        For Each d As KeyValuePair(Of String, Dictionary(Of String, Dictionary(Of String, String))) In LoadedCatalog(GetTaskManageGroup().ComboBox3.SelectedItem.ToString())
-            GetTaskManageGroup().ComboBox4.Items.Add(d.Key)
+        GetTaskManageGroup().collectionLevel2CategoryListBox.Items.Clear()
+        For Each d As KeyValuePair(Of String, Dictionary(Of String, Dictionary(Of String, String))) In LoadedCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())
+            GetTaskManageGroup().collectionLevel2CategoryListBox.Items.Add(d.Key)
         Next
-        GetTaskManageGroup().ComboBox4.SelectedIndex = 0
+        GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedIndex = 0
     End Sub
 
     Private Sub OnLoadedSecondChanged(ByVal e As Object, ByVal ev As System.EventArgs)
-        If GetTaskManageGroup().ComboBox5 Is Nothing Then
+        If GetTaskManageGroup().collectionLevel3CategoryListBox Is Nothing Then
             Exit Sub
         End If
-        GetTaskManageGroup().ComboBox5.Items.Clear()
+        GetTaskManageGroup().collectionLevel3CategoryListBox.Items.Clear()
         For Each d As KeyValuePair(Of String, Dictionary(Of String, String) _
-            ) In LoadedCatalog(GetTaskManageGroup().ComboBox3.SelectedItem.ToString())(GetTaskManageGroup().ComboBox4.SelectedItem.ToString())
-            GetTaskManageGroup().ComboBox5.Items.Add(d.Key)
+            ) In LoadedCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())
+            GetTaskManageGroup().collectionLevel3CategoryListBox.Items.Add(d.Key)
         Next
-        GetTaskManageGroup().ComboBox5.SelectedIndex = 0
+        GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedIndex = 0
     End Sub
 
     Private Sub OnLoadedThirdChanged(ByVal e As Object, ByVal ev As System.EventArgs)
-        If GetTaskManageGroup().ComboBox6 Is Nothing Then
+        If GetTaskManageGroup().collectionLevel4CategoryListBox Is Nothing Then
             Exit Sub
         End If
-        GetTaskManageGroup().ComboBox6.Items.Clear()
-        For Each d As KeyValuePair(Of String, String) In LoadedCatalog(GetTaskManageGroup().ComboBox3.SelectedItem.ToString())(GetTaskManageGroup().ComboBox4.SelectedItem.ToString())(GetTaskManageGroup().ComboBox5.SelectedItem.ToString())
-            GetTaskManageGroup().ComboBox6.Items.Add(d.Key)
+        GetTaskManageGroup().collectionLevel4CategoryListBox.Items.Clear()
+        For Each d As KeyValuePair(Of String, String) In LoadedCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())
+            GetTaskManageGroup().collectionLevel4CategoryListBox.Items.Add(d.Key)
         Next
-        GetTaskManageGroup().ComboBox6.SelectedIndex = 0
+        GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedIndex = 0
     End Sub
 
     Private Sub ShowLoadedLeafText(ByVal e As Object, ByVal ev As System.EventArgs)
         ' Only the third list is checked, and unlike the cached path the filter text is not used
         ' here.
-        If GetTaskManageGroup().ComboBox5.SelectedIndex >= 0 Then
-            GetTaskManageGroup().RichTextBox1.Text = LoadedCatalog(GetTaskManageGroup().ComboBox3.SelectedItem.ToString())(GetTaskManageGroup().ComboBox4.SelectedItem.ToString())(GetTaskManageGroup().ComboBox5.SelectedItem.ToString())(GetTaskManageGroup().ComboBox6.SelectedItem.ToString())
+        If GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedIndex >= 0 Then
+            GetTaskManageGroup().collectionLinkTextBox.Text = LoadedCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedItem.ToString())
         End If
     End Sub
 

@@ -110,22 +110,22 @@ Partial Module Runing
     ''' catalog. The edit controls are enabled in both cases.
     ''' </summary>
     Private Sub FillCategoryList(loadFailed As Boolean)
-        GetTaskManageGroup().CategoryComboBox.Items.Clear()
+        GetTaskManageGroup().collectionLevel1CategoryListBox.Items.Clear()
         If Not loadFailed Then
             For Each item In Catalog
-                GetTaskManageGroup().CategoryComboBox.Items.Add(item.Key)
+                GetTaskManageGroup().collectionLevel1CategoryListBox.Items.Add(item.Key)
             Next
             ' Setting SelectedIndex raises SelectedIndexChanged.
-            If GetTaskManageGroup().CategoryComboBox.SelectedIndex < 0 Then GetTaskManageGroup().CategoryComboBox.SelectedIndex = 0
+            If GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedIndex < 0 Then GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedIndex = 0
         Else
-            GetTaskManageGroup().ReloadButton.Enabled = True
+            GetTaskManageGroup().添加采集列表.Enabled = True
         End If
-        GetTaskManageGroup().采集来源.Enabled = True
-        GetTaskManageGroup().ConfirmButton.Enabled = True
-        GetTaskManageGroup().CategoryComboBox.Enabled = True
-        GetTaskManageGroup().SubcategoryComboBox.Enabled = True
-        GetTaskManageGroup().GroupComboBox.Enabled = True
-        GetTaskManageGroup().EntryComboBox.Enabled = True
+        GetTaskManageGroup().CollectionSiteComboBox.Enabled = True
+        GetTaskManageGroup().来源确认.Enabled = True
+        GetTaskManageGroup().collectionLevel1CategoryListBox.Enabled = True
+        GetTaskManageGroup().collectionLevel2CategoryListBox.Enabled = True
+        GetTaskManageGroup().collectionLevel3CategoryListBox.Enabled = True
+        GetTaskManageGroup().collectionLevel4CategoryListBox.Enabled = True
 
     End Sub
 
@@ -142,43 +142,43 @@ Partial Module Runing
     ''' until an entry is chosen.
     ''' </summary>
     Private Sub OnCategorySelected(sender As Object, e As EventArgs)
-        If GetTaskManageGroup().SubcategoryComboBox Is Nothing Then Return
-        GetTaskManageGroup().SubcategoryComboBox.Items.Clear()
-        For Each item In Catalog(GetTaskManageGroup().CategoryComboBox.SelectedItem.ToString())
-            GetTaskManageGroup().SubcategoryComboBox.Items.Add(item.Key)
+        If GetTaskManageGroup().collectionLevel2CategoryListBox Is Nothing Then Return
+        GetTaskManageGroup().collectionLevel2CategoryListBox.Items.Clear()
+        For Each item In Catalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())
+            GetTaskManageGroup().collectionLevel2CategoryListBox.Items.Add(item.Key)
         Next
-        GetTaskManageGroup().SubcategoryComboBox.SelectedIndex = 0
+        GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedIndex = 0
     End Sub
 
     Private Sub OnSubcategorySelected(sender As Object, e As EventArgs)
-        If GetTaskManageGroup().GroupComboBox Is Nothing Then Return
-        GetTaskManageGroup().GroupComboBox.Items.Clear()
-        For Each item In Catalog(GetTaskManageGroup().CategoryComboBox.SelectedItem.ToString())(GetTaskManageGroup().SubcategoryComboBox.SelectedItem.ToString())
-            GetTaskManageGroup().GroupComboBox.Items.Add(item.Key)
+        If GetTaskManageGroup().collectionLevel3CategoryListBox Is Nothing Then Return
+        GetTaskManageGroup().collectionLevel3CategoryListBox.Items.Clear()
+        For Each item In Catalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())
+            GetTaskManageGroup().collectionLevel3CategoryListBox.Items.Add(item.Key)
         Next
-        GetTaskManageGroup().GroupComboBox.SelectedIndex = 0
+        GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedIndex = 0
     End Sub
 
     Private Sub OnGroupSelected(sender As Object, e As EventArgs)
-        If GetTaskManageGroup().EntryComboBox Is Nothing Then Return
-        GetTaskManageGroup().EntryComboBox.Items.Clear()
-        For Each item In Catalog(GetTaskManageGroup().CategoryComboBox.SelectedItem.ToString())(GetTaskManageGroup().SubcategoryComboBox.SelectedItem.ToString())(GetTaskManageGroup().GroupComboBox.SelectedItem.ToString())
-            GetTaskManageGroup().EntryComboBox.Items.Add(item.Key)
+        If GetTaskManageGroup().collectionLevel4CategoryListBox Is Nothing Then Return
+        GetTaskManageGroup().collectionLevel4CategoryListBox.Items.Clear()
+        For Each item In Catalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())
+            GetTaskManageGroup().collectionLevel4CategoryListBox.Items.Add(item.Key)
         Next
-        GetTaskManageGroup().EntryComboBox.SelectedIndex = 0
+        GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedIndex = 0
     End Sub
 
     Private Sub OnEntrySelected(sender As Object, e As EventArgs)
         ' The lists are cleared and refilled while the cascade runs, so this event can fire with
         ' no group selected.
-        If GetTaskManageGroup().GroupComboBox.SelectedIndex < 0 Then Return
-        Dim keys(Catalog(GetTaskManageGroup().CategoryComboBox.SelectedItem.ToString())(GetTaskManageGroup().SubcategoryComboBox.SelectedItem.ToString())(GetTaskManageGroup().GroupComboBox.SelectedItem.ToString()).Keys.Count - 1) As String
-        Catalog(GetTaskManageGroup().CategoryComboBox.SelectedItem.ToString())(GetTaskManageGroup().SubcategoryComboBox.SelectedItem.ToString())(GetTaskManageGroup().GroupComboBox.SelectedItem.ToString()).Keys.CopyTo(keys, 0)
+        If GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedIndex < 0 Then Return
+        Dim keys(Catalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString()).Keys.Count - 1) As String
+        Catalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString()).Keys.CopyTo(keys, 0)
         ' A group whose first key is this marker holds only a page URL. Its entries are fetched on
         ' first selection instead of while the catalog loads.
         If keys(0) = StringTable.GetString(305123384) Then
-            GetTaskManageGroup().EntryComboBox.Items.Clear()
-            Dim pageUrl As String = Catalog(GetTaskManageGroup().CategoryComboBox.SelectedItem.ToString())(GetTaskManageGroup().SubcategoryComboBox.SelectedItem.ToString())(GetTaskManageGroup().GroupComboBox.SelectedItem.ToString())(StringTable.GetString(305123384))
+            GetTaskManageGroup().collectionLevel4CategoryListBox.Items.Clear()
+            Dim pageUrl As String = Catalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())(StringTable.GetString(305123384))
             Dim page As XmlDocument = AppUtilities.FetchWebPageAsXml(pageUrl, System.Text.Encoding.UTF8, Nothing, Nothing)
             ' A fetch that fails keeps the marker, so the next selection fetches again.
             If page Is Nothing Then Return
@@ -186,7 +186,7 @@ Partial Module Runing
             ' A page without the expected list drops the group. The group list is then rebuilt, so
             ' the dead entry cannot be picked again.
             If listNode Is Nothing Then
-                Catalog(GetTaskManageGroup().CategoryComboBox.SelectedItem.ToString())(GetTaskManageGroup().SubcategoryComboBox.SelectedItem.ToString()).Remove(GetTaskManageGroup().GroupComboBox.SelectedItem.ToString())
+                Catalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString()).Remove(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())
                 OnSubcategorySelected(Nothing, Nothing)
                 Return
             End If
@@ -200,13 +200,13 @@ Partial Module Runing
             Next
             ' Replacing the marker dictionary with real entries means later selections of this
             ' group read URLs directly without fetching again.
-            Catalog(GetTaskManageGroup().CategoryComboBox.SelectedItem.ToString())(GetTaskManageGroup().SubcategoryComboBox.SelectedItem.ToString())(GetTaskManageGroup().GroupComboBox.SelectedItem.ToString()) = entries
+            Catalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString()) = entries
             For Each item In entries
-                GetTaskManageGroup().EntryComboBox.Items.Add(item.Key)
+                GetTaskManageGroup().collectionLevel4CategoryListBox.Items.Add(item.Key)
             Next
-            GetTaskManageGroup().EntryComboBox.SelectedIndex = 0
+            GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedIndex = 0
         Else
-            GetTaskManageGroup().UrlTextBox.Text = Catalog(GetTaskManageGroup().CategoryComboBox.SelectedItem.ToString())(GetTaskManageGroup().SubcategoryComboBox.SelectedItem.ToString())(GetTaskManageGroup().GroupComboBox.SelectedItem.ToString())(GetTaskManageGroup().EntryComboBox.SelectedItem.ToString())
+            GetTaskManageGroup().collectionLinkTextBox.Text = Catalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedItem.ToString())
         End If
 
     End Sub

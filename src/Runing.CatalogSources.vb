@@ -5,48 +5,48 @@ Partial Public Module Runing
 
     Private Sub GenerateTimeSlots(ByVal e As Object, ByVal s As System.EventArgs)
         Try
-            If GetTaskManageGroup().ModeFourthRadio.Checked Then
-                Dim minutes As Integer = CInt(GetTaskManageGroup().CountUpDown.Value)
+            If GetTaskManageGroup().minuteRadioButton.Checked Then
+                Dim minutes As Integer = CInt(GetTaskManageGroup().scheduledCollectionNumericUpDown.Value)
                 ' The loop runs from 0 to slotCount, so a day gets 1440 / minutes entries; for
                 ' example, 30 minutes gives 47 and 48 entries. "/" yields a Double, so zero
                 ' minutes gives Infinity, CInt throws, and the Catch reports it.
                 Dim slotCount As Integer = CInt(1440 / minutes - 1)
                 Dim slotTime As DateTime = DateTime.Parse(StringTable.GetString(305080733))
-                GetTaskManageGroup().ItemsListBox.Items.Clear()
+                GetTaskManageGroup().specifiedTimesListBox.Items.Clear()
                 For index As Integer = 0 To slotCount
-                    GetTaskManageGroup().ItemsListBox.Items.Add(Format(slotTime, StringTable.GetString(305088732)))
+                    GetTaskManageGroup().specifiedTimesListBox.Items.Add(Format(slotTime, StringTable.GetString(305088732)))
                     slotTime = slotTime.AddMinutes(minutes)
                 Next
-            ElseIf GetTaskManageGroup().ModeThirdRadio.Checked Then
-                Dim hours As Integer = CInt(GetTaskManageGroup().CountUpDown.Value)
+            ElseIf GetTaskManageGroup().hourRadioButton.Checked Then
+                Dim hours As Integer = CInt(GetTaskManageGroup().scheduledCollectionNumericUpDown.Value)
                 ' The same rule applies in hours: 6 hours gives 3, so four entries. A non-divisor
                 ' is rounded by CInt; for example, 5 hours gives CInt(3.8) = 4, so five entries.
                 Dim slotCount As Integer = CInt(24 / hours - 1)
                 Dim slotTime As DateTime = DateTime.Parse(StringTable.GetString(305080733))
-                GetTaskManageGroup().ItemsListBox.Items.Clear()
+                GetTaskManageGroup().specifiedTimesListBox.Items.Clear()
                 For index As Integer = 0 To slotCount
-                    GetTaskManageGroup().ItemsListBox.Items.Add(Format(slotTime, StringTable.GetString(305088732)))
+                    GetTaskManageGroup().specifiedTimesListBox.Items.Add(Format(slotTime, StringTable.GetString(305088732)))
                     slotTime = slotTime.AddHours(hours)
                 Next
-            ElseIf GetTaskManageGroup().ModeSecondRadio.Checked Then
+            ElseIf GetTaskManageGroup().SpecifiedTimeRadioButton.Checked Then
                 ' This mode appends one entry and keeps what the list already holds, unlike the
                 ' interval modes, which clear it.
-                GetTaskManageGroup().ItemsListBox.Items.Add(Format(GetTaskManageGroup().StartDatePicker.Value, StringTable.GetString(305088732)))
-            ElseIf GetTaskManageGroup().ModeFirstRadio.Checked Then
+                GetTaskManageGroup().specifiedTimesListBox.Items.Add(Format(GetTaskManageGroup().specifiedTimePicker.Value, StringTable.GetString(305088732)))
+            ElseIf GetTaskManageGroup().addTimeToSelectedRadioButton.Checked Then
                 ' With nothing selected, a message is shown and the list is left as is.
-                If GetTaskManageGroup().ItemsListBox.SelectedIndices.Count > 0 Then
+                If GetTaskManageGroup().specifiedTimesListBox.SelectedIndices.Count > 0 Then
                     ' The indices are copied into an array first, so the loop walks a fixed set of
                     ' positions while the items at those positions are replaced.
-                    Dim selected(GetTaskManageGroup().ItemsListBox.SelectedIndices.Count - 1) As Integer
-                    For i As Integer = 0 To GetTaskManageGroup().ItemsListBox.SelectedIndices.Count - 1
-                        selected(i) = GetTaskManageGroup().ItemsListBox.SelectedIndices(i)
+                    Dim selected(GetTaskManageGroup().specifiedTimesListBox.SelectedIndices.Count - 1) As Integer
+                    For i As Integer = 0 To GetTaskManageGroup().specifiedTimesListBox.SelectedIndices.Count - 1
+                        selected(i) = GetTaskManageGroup().specifiedTimesListBox.SelectedIndices(i)
                     Next
                     For j As Integer = 0 To UBound(selected)
                         ' Each selected item's text must parse as a DateTime, and the picker's
                         ' time of day is added to it. Text that does not parse throws into the
                         ' Catch.
-                        Dim itemTime As DateTime = DateTime.Parse(GetTaskManageGroup().ItemsListBox.Items(selected(j)).ToString())
-                        GetTaskManageGroup().ItemsListBox.Items(selected(j)) = Format(itemTime.Add(GetTaskManageGroup().StartDatePicker.Value.TimeOfDay), StringTable.GetString(305088732))
+                        Dim itemTime As DateTime = DateTime.Parse(GetTaskManageGroup().specifiedTimesListBox.Items(selected(j)).ToString())
+                        GetTaskManageGroup().specifiedTimesListBox.Items(selected(j)) = Format(itemTime.Add(GetTaskManageGroup().specifiedTimePicker.Value.TimeOfDay), StringTable.GetString(305088732))
                     Next
                 Else
                     MessageBox.Show(StringTable.GetString(305080684))
@@ -114,26 +114,26 @@ Partial Public Module Runing
     Private Sub StartSelectedLoad(ByVal e As Object, ByVal s As System.EventArgs)
         ' Each source is loaded at most once. When its dictionary is already set, no thread starts
         ' and only the add button is disabled.
-        Select Case GetTaskManageGroup().采集来源.SelectedIndex
+        Select Case GetTaskManageGroup().CollectionSiteComboBox.SelectedIndex
             Case 0
                 If CachedCatalog Is Nothing Then
                     ' The source box and confirm button stay disabled while the load thread runs;
                     ' this method does not re-enable them.
-                    GetTaskManageGroup().采集来源.Enabled = False
+                    GetTaskManageGroup().CollectionSiteComboBox.Enabled = False
                     GetTaskManageGroup().来源确认.Enabled = False
                     Dim t As New System.Threading.Thread(AddressOf LoadTaobaoBrandCatalog)
                     t.Start()
                 End If
             Case 1
                 If LoadedCatalog Is Nothing Then
-                    GetTaskManageGroup().采集来源.Enabled = False
+                    GetTaskManageGroup().CollectionSiteComboBox.Enabled = False
                     GetTaskManageGroup().来源确认.Enabled = False
                     Dim t As New System.Threading.Thread(AddressOf LoadHomePageCatalog)
                     t.Start()
                 End If
             Case 2
                 If Catalog Is Nothing Then
-                    GetTaskManageGroup().采集来源.Enabled = False
+                    GetTaskManageGroup().CollectionSiteComboBox.Enabled = False
                     GetTaskManageGroup().来源确认.Enabled = False
                     Dim t As New System.Threading.Thread(AddressOf LoadCatalogPage)
                     t.Start()
@@ -157,10 +157,10 @@ Partial Public Module Runing
             Select Case val
                 Case 0
                     If CachedCatalog Is Nothing Then
-                        GetTaskManageGroup().结果栏_分类一.Enabled = False
-                        GetTaskManageGroup().结果栏_分类二.Enabled = False
-                        GetTaskManageGroup().结果栏_分类三.Enabled = False
-                        GetTaskManageGroup().结果栏_品牌.Enabled = False
+                        GetTaskManageGroup().collectionLevel1CategoryListBox.Enabled = False
+                        GetTaskManageGroup().collectionLevel2CategoryListBox.Enabled = False
+                        GetTaskManageGroup().collectionLevel3CategoryListBox.Enabled = False
+                        GetTaskManageGroup().collectionLevel4CategoryListBox.Enabled = False
                         ' With no catalog yet, the level lists are disabled and the add button is
                         ' enabled so the load can be started.
                         GetTaskManageGroup().添加采集列表.Enabled = True
@@ -170,10 +170,10 @@ Partial Public Module Runing
                     End If
                 Case 1
                     If LoadedCatalog Is Nothing Then
-                        GetTaskManageGroup().结果栏_分类一.Enabled = False
-                        GetTaskManageGroup().结果栏_分类二.Enabled = False
-                        GetTaskManageGroup().结果栏_分类三.Enabled = False
-                        GetTaskManageGroup().结果栏_品牌.Enabled = False
+                        GetTaskManageGroup().collectionLevel1CategoryListBox.Enabled = False
+                        GetTaskManageGroup().collectionLevel2CategoryListBox.Enabled = False
+                        GetTaskManageGroup().collectionLevel3CategoryListBox.Enabled = False
+                        GetTaskManageGroup().collectionLevel4CategoryListBox.Enabled = False
                         GetTaskManageGroup().添加采集列表.Enabled = True
                     Else
                         GetTaskManageGroup().添加采集列表.Enabled = False
@@ -181,10 +181,10 @@ Partial Public Module Runing
                     End If
                 Case 2
                     If Catalog Is Nothing Then
-                        GetTaskManageGroup().结果栏_分类一.Enabled = False
-                        GetTaskManageGroup().结果栏_分类二.Enabled = False
-                        GetTaskManageGroup().结果栏_分类三.Enabled = False
-                        GetTaskManageGroup().结果栏_品牌.Enabled = False
+                        GetTaskManageGroup().collectionLevel1CategoryListBox.Enabled = False
+                        GetTaskManageGroup().collectionLevel2CategoryListBox.Enabled = False
+                        GetTaskManageGroup().collectionLevel3CategoryListBox.Enabled = False
+                        GetTaskManageGroup().collectionLevel4CategoryListBox.Enabled = False
                         GetTaskManageGroup().添加采集列表.Enabled = True
                     Else
                         GetTaskManageGroup().添加采集列表.Enabled = False
@@ -206,34 +206,34 @@ Partial Public Module Runing
     ''' </summary>
     Private Sub RebindSelectionHandlers(ByVal index As Integer)
         With GetTaskManageGroup()
-            RemoveHandler .结果栏_分类一.SelectedIndexChanged, AddressOf OnCachedFirstChanged
-            RemoveHandler .结果栏_分类二.SelectedIndexChanged, AddressOf OnCachedSecondChanged
-            RemoveHandler .结果栏_分类三.SelectedIndexChanged, AddressOf OnCachedThirdChanged
-            RemoveHandler .结果栏_品牌.SelectedIndexChanged, AddressOf BuildCachedLeafText
-            RemoveHandler .结果栏_分类一.SelectedIndexChanged, AddressOf OnLoadedFirstChanged
-            RemoveHandler .结果栏_分类二.SelectedIndexChanged, AddressOf OnLoadedSecondChanged
-            RemoveHandler .结果栏_分类三.SelectedIndexChanged, AddressOf OnLoadedThirdChanged
-            RemoveHandler .结果栏_品牌.SelectedIndexChanged, AddressOf ShowLoadedLeafText
-            RemoveHandler .结果栏_分类一.SelectedIndexChanged, AddressOf OnCategorySelected
-            RemoveHandler .结果栏_分类二.SelectedIndexChanged, AddressOf OnSubcategorySelected
-            RemoveHandler .结果栏_分类三.SelectedIndexChanged, AddressOf OnGroupSelected
-            RemoveHandler .结果栏_品牌.SelectedIndexChanged, AddressOf OnEntrySelected
+            RemoveHandler .collectionLevel1CategoryListBox.SelectedIndexChanged, AddressOf OnCachedFirstChanged
+            RemoveHandler .collectionLevel2CategoryListBox.SelectedIndexChanged, AddressOf OnCachedSecondChanged
+            RemoveHandler .collectionLevel3CategoryListBox.SelectedIndexChanged, AddressOf OnCachedThirdChanged
+            RemoveHandler .collectionLevel4CategoryListBox.SelectedIndexChanged, AddressOf BuildCachedLeafText
+            RemoveHandler .collectionLevel1CategoryListBox.SelectedIndexChanged, AddressOf OnLoadedFirstChanged
+            RemoveHandler .collectionLevel2CategoryListBox.SelectedIndexChanged, AddressOf OnLoadedSecondChanged
+            RemoveHandler .collectionLevel3CategoryListBox.SelectedIndexChanged, AddressOf OnLoadedThirdChanged
+            RemoveHandler .collectionLevel4CategoryListBox.SelectedIndexChanged, AddressOf ShowLoadedLeafText
+            RemoveHandler .collectionLevel1CategoryListBox.SelectedIndexChanged, AddressOf OnCategorySelected
+            RemoveHandler .collectionLevel2CategoryListBox.SelectedIndexChanged, AddressOf OnSubcategorySelected
+            RemoveHandler .collectionLevel3CategoryListBox.SelectedIndexChanged, AddressOf OnGroupSelected
+            RemoveHandler .collectionLevel4CategoryListBox.SelectedIndexChanged, AddressOf OnEntrySelected
             Select Case index
                 Case 0
-                    AddHandler .结果栏_分类一.SelectedIndexChanged, AddressOf OnCachedFirstChanged
-                    AddHandler .结果栏_分类二.SelectedIndexChanged, AddressOf OnCachedSecondChanged
-                    AddHandler .结果栏_分类三.SelectedIndexChanged, AddressOf OnCachedThirdChanged
-                    AddHandler .结果栏_品牌.SelectedIndexChanged, AddressOf BuildCachedLeafText
+                    AddHandler .collectionLevel1CategoryListBox.SelectedIndexChanged, AddressOf OnCachedFirstChanged
+                    AddHandler .collectionLevel2CategoryListBox.SelectedIndexChanged, AddressOf OnCachedSecondChanged
+                    AddHandler .collectionLevel3CategoryListBox.SelectedIndexChanged, AddressOf OnCachedThirdChanged
+                    AddHandler .collectionLevel4CategoryListBox.SelectedIndexChanged, AddressOf BuildCachedLeafText
                 Case 1
-                    AddHandler .结果栏_分类一.SelectedIndexChanged, AddressOf OnLoadedFirstChanged
-                    AddHandler .结果栏_分类二.SelectedIndexChanged, AddressOf OnLoadedSecondChanged
-                    AddHandler .结果栏_分类三.SelectedIndexChanged, AddressOf OnLoadedThirdChanged
-                    AddHandler .结果栏_品牌.SelectedIndexChanged, AddressOf ShowLoadedLeafText
+                    AddHandler .collectionLevel1CategoryListBox.SelectedIndexChanged, AddressOf OnLoadedFirstChanged
+                    AddHandler .collectionLevel2CategoryListBox.SelectedIndexChanged, AddressOf OnLoadedSecondChanged
+                    AddHandler .collectionLevel3CategoryListBox.SelectedIndexChanged, AddressOf OnLoadedThirdChanged
+                    AddHandler .collectionLevel4CategoryListBox.SelectedIndexChanged, AddressOf ShowLoadedLeafText
                 Case 2
-                    AddHandler .结果栏_分类一.SelectedIndexChanged, AddressOf OnCategorySelected
-                    AddHandler .结果栏_分类二.SelectedIndexChanged, AddressOf OnSubcategorySelected
-                    AddHandler .结果栏_分类三.SelectedIndexChanged, AddressOf OnGroupSelected
-                    AddHandler .结果栏_品牌.SelectedIndexChanged, AddressOf OnEntrySelected
+                    AddHandler .collectionLevel1CategoryListBox.SelectedIndexChanged, AddressOf OnCategorySelected
+                    AddHandler .collectionLevel2CategoryListBox.SelectedIndexChanged, AddressOf OnSubcategorySelected
+                    AddHandler .collectionLevel3CategoryListBox.SelectedIndexChanged, AddressOf OnGroupSelected
+                    AddHandler .collectionLevel4CategoryListBox.SelectedIndexChanged, AddressOf OnEntrySelected
             End Select
         End With
     End Sub

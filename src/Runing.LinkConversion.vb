@@ -136,7 +136,7 @@ Partial Public Module Runing
         Dim encodeThread As Thread
         If GetTaskManageGroup().CheckBoxUseApi.Checked Then
             ' Text equal to the prompt string counts as no key.
-            If GetTaskManageGroup().TextBoxKey.Text.Trim().Length = 0 OrElse GetTaskManageGroup().TextBoxKey.Text.Trim() = StringTable.GetString(305082280) Then
+            If GetTaskManageGroup().ConversionToolAppKeyTextBox.Text.Trim().Length = 0 OrElse GetTaskManageGroup().ConversionToolAppKeyTextBox.Text.Trim() = StringTable.GetString(305082280) Then
                 MessageBox.Show(StringTable.GetString(305082299), StringTable.GetString(305082240), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
@@ -145,7 +145,7 @@ Partial Public Module Runing
                 Exit Sub
             End If
         Else
-            If GetTaskManageGroup().TextBoxKey.Text.Trim().Length = 0 OrElse GetTaskManageGroup().TextBoxKey.Text.Trim() = StringTable.GetString(305082224) Then
+            If GetTaskManageGroup().ConversionToolAppKeyTextBox.Text.Trim().Length = 0 OrElse GetTaskManageGroup().ConversionToolAppKeyTextBox.Text.Trim() = StringTable.GetString(305082224) Then
                 MessageBox.Show(StringTable.GetString(305082207), StringTable.GetString(305082240), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
@@ -162,7 +162,7 @@ Partial Public Module Runing
                 ' array holds 5 entries: the key at index 3 and the secret at 4.
                 ' FetchAndMatchItems reads them back from the end in that order.
                 ReDim Preserve lines(lines.Length + 1)
-                lines(UBound(lines) - 1) = GetTaskManageGroup().TextBoxKey.Text.Trim()
+                lines(UBound(lines) - 1) = GetTaskManageGroup().ConversionToolAppKeyTextBox.Text.Trim()
                 lines(UBound(lines)) = GetTaskManageGroup().TextBoxSecret.Text.Trim()
                 detailThread = New Thread(Sub(o) FetchAndMatchItems(o))
                 detailThread.Start(lines)
@@ -170,7 +170,7 @@ Partial Public Module Runing
                 ' This adds one slot for the promoter id, which ResolveItemIds takes from the last
                 ' entry.
                 ReDim Preserve lines(lines.Length)
-                lines(UBound(lines)) = GetTaskManageGroup().TextBoxKey.Text.Trim()
+                lines(UBound(lines)) = GetTaskManageGroup().ConversionToolAppKeyTextBox.Text.Trim()
                 encodeThread = New Thread(Sub(o) ResolveItemIds(o))
                 encodeThread.Start(lines)
             End If

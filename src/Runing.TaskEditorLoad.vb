@@ -30,7 +30,7 @@ Partial Module Runing
                 If CurrentTask.ApiAcquisition Is Nothing AndAlso CurrentTask.ApiShopAcquisition Is Nothing AndAlso CurrentTask.PidAcquisition Is Nothing Then
                     '自定义采集
                     .taobaoOffSiteRadioButton.Checked = True
-                    .SiteComboBox.SelectedItem = CurrentTask.GetWebsite()
+                    .CollectionSiteComboBox.SelectedItem = CurrentTask.GetWebsite()
                     Select Case CurrentTask.GetWebsite()
                         Case "一淘"
                             ' Without the cached catalog nothing further can be restored, so the
@@ -57,57 +57,57 @@ Partial Module Runing
                     ' example, "A-B" sets the first two lists, and the missing third and fourth
                     ' segments throw and are ignored.
                     Try
-                        .TypeListBox1.SelectedItem = CurrentTask.GetCaseName().Split("-"c)(0)
+                        .collectionLevel1CategoryListBox.SelectedItem = CurrentTask.GetCaseName().Split("-"c)(0)
                     Catch ex As Exception
                     End Try
                     Try
-                        .TypeListBox2.SelectedItem = CurrentTask.GetCaseName().Split("-"c)(1)
-                    Catch ex As Exception
-
-                    End Try
-
-                    Try
-                        .TypeListBox3.SelectedItem = CurrentTask.GetCaseName().Split("-"c)(2)
+                        .collectionLevel2CategoryListBox.SelectedItem = CurrentTask.GetCaseName().Split("-"c)(1)
                     Catch ex As Exception
 
                     End Try
 
                     Try
-                        .TypeListBox4.SelectedItem = CurrentTask.GetCaseName().Split("-"c)(3)
+                        .collectionLevel3CategoryListBox.SelectedItem = CurrentTask.GetCaseName().Split("-"c)(2)
+                    Catch ex As Exception
+
+                    End Try
+
+                    Try
+                        .collectionLevel4CategoryListBox.SelectedItem = CurrentTask.GetCaseName().Split("-"c)(3)
                     Catch ex As Exception
 
                     End Try
                     FormStep = 3
-                    .NoteTextBox.Text = CurrentTask.GetUrl()
+                    .collectionLinkTextBox.Text = CurrentTask.GetUrl()
 
                     ' Point.Empty is (0, 0) and means no page range; any other point supplies the
                     ' two spinner values from X and Y.
                     If CurrentTask.GetPage() = Point.Empty Then
-                        .ViewGridRadio.Checked = True
-                        .PriorityUpDown.Value = 0
-                        .RetryUpDown.Value = 0
+                        .allPagesRadioButton.Checked = True
+                        .startPageNumericUpDown.Value = 0
+                        .endPageNumericUpDown.Value = 0
                     Else
-                        .ViewListRadio.Checked = True
-                        .PriorityUpDown.Value = CurrentTask.GetPage().X
-                        .RetryUpDown.Value = CurrentTask.GetPage().Y
+                        .pageRangeRadioButton.Checked = True
+                        .startPageNumericUpDown.Value = CurrentTask.GetPage().X
+                        .endPageNumericUpDown.Value = CurrentTask.GetPage().Y
                     End If
 
                     FormStep = 4
-                    .ReadOnlyCheckBox.Checked = CurrentTask.GetOnlyShopping()
-                    .CheckBoxOne.Checked = CurrentTask.GetOnlyInfomation()
+                    .onlyGuideProductsCheckBox.Checked = CurrentTask.GetOnlyShopping()
+                    .articlesOnlyCheckBox.Checked = CurrentTask.GetOnlyInfomation()
 
                     ' An empty keyword turns the keyword filter off. GetKeyword must not return
                     ' Nothing, or Length throws.
-                    .ElevatedCheckBox.Checked = CurrentTask.GetKeyword().Length > 0
-                    .FilterTextBox.Text = CurrentTask.GetKeyword()
+                    .keywordCheckBox.Checked = CurrentTask.GetKeyword().Length > 0
+                    .keywordTextBox.Text = CurrentTask.GetKeyword()
 
                     ' PriceRange of PointF.Empty is (0, 0) and leaves the filter unchecked, but
                     ' both spinners are still set from X and Y.
-                    .CompressCheckBox.Checked = CurrentTask.GetPriceRange() <> PointF.Empty
-                    .LimitUpDown.Value = CurrentTask.GetPriceRange().X
-                    .RangeEndUpDown.Value = CurrentTask.GetPriceRange().Y
+                    .priceRangeCheckBox.Checked = CurrentTask.GetPriceRange() <> PointF.Empty
+                    .priceLowerLimitNumericUpDown.Value = CurrentTask.GetPriceRange().X
+                    .PriceUpperLimitNumericUpDown.Value = CurrentTask.GetPriceRange().Y
 
-                    .AcqShopCheckBox.Checked = CurrentTask.GetAcqShop()
+                    .offSiteCollectShopCheckBox.Checked = CurrentTask.GetAcqShop()
 
                 Else
                     If Not CurrentTask.ApiAcquisition Is Nothing Then
@@ -446,22 +446,22 @@ Partial Module Runing
                     End If
                 End If
                 .deduplicateShuffleCheckBox.Checked = CurrentTask.GetRateRandom()
-                .ShowHiddenCheckBox.Checked = CurrentTask.GetPicLocation().Length > 0
+                .downloadImagesCheckBox.Checked = CurrentTask.GetPicLocation().Length > 0
 
-                ._imageSaveTextBox.Text = CurrentTask.GetPicLocation()
-                .TitleTextBox.Text = CurrentTask.GetDataLocation()
+                .imageSaveTextBox.Text = CurrentTask.GetPicLocation()
+                .dataSaveTextBox.Text = CurrentTask.GetDataLocation()
                 ' Scheduling is enabled whenever at least one acquisition time is stored.
-                .EnableCheckBox.Checked = CurrentTask.GetAcqTimes().Count > 0
-                .EveryDayCheckBox.Checked = CurrentTask.GetEveryDay()
+                .scheduledCollectionCheckBox.Checked = CurrentTask.GetAcqTimes().Count > 0
+                .DailyRepeatCheckBox.Checked = CurrentTask.GetEveryDay()
 
 
                 FormStep = 6
-                .ItemsListBox.Items.Clear()
+                .specifiedTimesListBox.Items.Clear()
                 If CurrentTask.GetAcqTimes().Count > 0 Then
                     For i As Integer = 0 To CurrentTask.GetAcqTimes().Count - 1
                         ' Only the time of day is listed, so the date part of each stored time is
                         ' dropped.
-                        .ItemsListBox.Items.Add(CurrentTask.GetAcqTimes()(i).TimeOfDay)
+                        .specifiedTimesListBox.Items.Add(CurrentTask.GetAcqTimes()(i).TimeOfDay)
                     Next
                 End If
 

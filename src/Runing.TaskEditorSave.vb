@@ -31,18 +31,18 @@ Partial Public Module Runing
         Dim FormStep As Integer = 0
         Try
             If GetTaskManageGroup().taobaoOffSiteRadioButton.Checked Then
-                If (GetTaskManageGroup().atsNdTage.Text.Trim.Length = 0) Then
+                If (GetTaskManageGroup().collectionLinkTextBox.Text.Trim.Length = 0) Then
                     MessageBox.Show(StringTable.GetString(305074164), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Exit Sub
                 End If
-                Dim TopUrl As String = GetTaskManageGroup().atsNdTage.Text
+                Dim TopUrl As String = GetTaskManageGroup().collectionLinkTextBox.Text
                 Dim tUri As Uri
                 Try
                     ' The Uri constructor throws on text that is not an absolute URI, and the
                     ' Catch below reports that. Authority includes a non-default port, so a URL with an
                     ' explicit port fails the host comparison.
                     tUri = New Uri(TopUrl)
-                    Select Case GetTaskManageGroup().atsCombShopType.SelectedItem
+                    Select Case GetTaskManageGroup().CollectionSiteComboBox.SelectedItem
                         Case Is = StringTable.GetString(305102183)
                             If (tUri.Authority <> StringTable.GetString(305074094)) Then
                                 MessageBox.Show(StringTable.GetString(305074103), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -70,20 +70,20 @@ Partial Public Module Runing
                 End Try
             End If
 
-            If GetTaskManageGroup().atsNyp.Checked AndAlso GetTaskManageGroup().atsNyplj.Text.Trim.Length = 0 Then
+            If GetTaskManageGroup().downloadImagesCheckBox.Checked AndAlso GetTaskManageGroup().imageSaveTextBox.Text.Trim.Length = 0 Then
                 MessageBox.Show(StringTable.GetString(305072170), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Exit Sub
             End If
 
-            If GetTaskManageGroup().atsNyhm.Checked AndAlso GetTaskManageGroup().atsNyhl.Items.Count = 0 Then
+            If GetTaskManageGroup().scheduledCollectionCheckBox.Checked AndAlso GetTaskManageGroup().specifiedTimesListBox.Items.Count = 0 Then
                 MessageBox.Show(StringTable.GetString(305072141), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                GetTaskManageGroup().atsNyplj.Focus()
+                GetTaskManageGroup().imageSaveTextBox.Focus()
                 Exit Sub
             End If
 
-            If GetTaskManageGroup().atsDataLocation.Text.Trim.Length = 0 Then
+            If GetTaskManageGroup().dataSaveTextBox.Text.Trim.Length = 0 Then
                 MessageBox.Show(StringTable.GetString(305072588), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                GetTaskManageGroup().atsDataLocation.Focus()
+                GetTaskManageGroup().dataSaveTextBox.Focus()
                 Exit Sub
             End If
 
@@ -155,19 +155,19 @@ Partial Public Module Runing
                 Exit Sub
             End If
 
-            ' B2C, sort type and credit filters all require atsNyp. For sort type and credit, this
+            ' B2C, sort type and credit filters all require downloadImagesCheckBox. For sort type and credit, this
             ' dependency is checked before their selection.
-            If GetTaskManageGroup().atsCheckB2C.Checked AndAlso Not GetTaskManageGroup().atsNyp.Checked Then
+            If GetTaskManageGroup().atsCheckB2C.Checked AndAlso Not GetTaskManageGroup().downloadImagesCheckBox.Checked Then
                 MessageBox.Show(StringTable.GetString(305073138), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Exit Sub
             End If
 
-            If GetTaskManageGroup().atsCheckSortType.Checked AndAlso Not GetTaskManageGroup().atsNyp.Checked Then
+            If GetTaskManageGroup().atsCheckSortType.Checked AndAlso Not GetTaskManageGroup().downloadImagesCheckBox.Checked Then
                 MessageBox.Show(StringTable.GetString(305073035), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Exit Sub
             End If
 
-            If GetTaskManageGroup().atsCheckCredit.Checked AndAlso Not GetTaskManageGroup().atsNyp.Checked Then
+            If GetTaskManageGroup().atsCheckCredit.Checked AndAlso Not GetTaskManageGroup().downloadImagesCheckBox.Checked Then
                 MessageBox.Show(StringTable.GetString(305072966), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Exit Sub
             End If
@@ -371,7 +371,7 @@ Partial Public Module Runing
                         End If
                     Next
 
-                    If Not GetTaskManageGroup().atsChickCod.Checked Then
+                    If Not GetTaskManageGroup().onlyGuideProductsCheckBox.Checked Then
                         For Each radio As Control In GetTaskManageGroup().atsNdSortSelectApi_2.Controls
                             If TypeOf radio Is RadioButton AndAlso DirectCast(radio, RadioButton).Checked Then
                                 For Each combo As Control In GetTaskManageGroup().atsNdSortSelectApi_2.Controls
@@ -493,7 +493,7 @@ Partial Public Module Runing
                             .SetCategoryId(CInt(GetTaskManageGroup().atsNdApiCateId.Value))
                             .SetCateSortField(CStr(CType(GetTaskManageGroup().atsNudApiSortSelect.SelectedItem, DataRowView)(StringTable.GetString(305077394))))
                             .SetCateSortOrder(CStr(CType(GetTaskManageGroup().atsNudApiSortSelect.SelectedItem, DataRowView)(StringTable.GetString(305082625))))
-                            If Not GetTaskManageGroup().atsChickCod.Checked Then
+                            If Not GetTaskManageGroup().onlyGuideProductsCheckBox.Checked Then
                                 .SetCateSonSortField(CStr(CType(GetTaskManageGroup().atsNdApiCodSelect.SelectedItem, DataRowView)(StringTable.GetString(305077394))))
                                 .SetCateSonSortOrder(CStr(CType(GetTaskManageGroup().atsNdApiCodSelect.SelectedItem, DataRowView)(StringTable.GetString(305082625))))
                             End If
@@ -873,34 +873,34 @@ Partial Public Module Runing
                         If GetTaskManageGroup().taobaoOffSiteRadioButton.Checked Then
                             FormStep = 16
                             '淘宝一级类目
-                            Select Case GetTaskManageGroup().atsCombShopType.SelectedItem
+                            Select Case GetTaskManageGroup().CollectionSiteComboBox.SelectedItem
                                 Case Is = StringTable.GetString(305102183)
                                     ' All four shop combo boxes need a selection. An empty one
                                     ' throws in ToString and ends in the catch with FormStep 16.
-                                    .SetCaseName(GetTaskManageGroup().atsCombShop1.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().atsCombShop2.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().atsCombShop3.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().atsCombShop4.SelectedItem.ToString)
+                                    .SetCaseName(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedItem.ToString)
 
                                 Case Is = StringTable.GetString(305102204)
-                                    .SetCaseName(GetTaskManageGroup().atsCombShop1.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().atsCombShop2.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().atsCombShop3.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().atsCombShop4.SelectedItem.ToString)
+                                    .SetCaseName(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedItem.ToString)
 
                                 Case Is = StringTable.GetString(305102718)
-                                    .SetCaseName(GetTaskManageGroup().atsCombShop1.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().atsCombShop2.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().atsCombShop3.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().atsCombShop4.SelectedItem.ToString)
+                                    .SetCaseName(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString & StringTable.GetString(305089746) & GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedItem.ToString)
 
                             End Select
-                            .SetUrl(GetTaskManageGroup().atsNdTage.Text)
-                            .SetKeyword(CStr(IIf(GetTaskManageGroup().atsNycSdTagCheck.Checked, GetTaskManageGroup().atsNycCzdbSdTagName.Text, String.Empty)))
-                            .SetOnlyShopping(GetTaskManageGroup().atsChickCod.Checked)
-                            .SetOnlyInfomation(GetTaskManageGroup().atsNyds.Checked)
+                            .SetUrl(GetTaskManageGroup().collectionLinkTextBox.Text)
+                            .SetKeyword(CStr(IIf(GetTaskManageGroup().keywordCheckBox.Checked, GetTaskManageGroup().keywordTextBox.Text, String.Empty)))
+                            .SetOnlyShopping(GetTaskManageGroup().onlyGuideProductsCheckBox.Checked)
+                            .SetOnlyInfomation(GetTaskManageGroup().articlesOnlyCheckBox.Checked)
                             If CInt(AppUtilities.UserName) = 0 Then
                                 .SetPage(New Point(1, 1))
                             Else
                                 ' Point.Empty means no page range, and the grid shows fixed text
                                 ' for it. IIf builds the Point even when the box is unchecked.
-                                .SetPage(CType(IIf(GetTaskManageGroup().atsCheckLocation.Checked, New Point(CInt(GetTaskManageGroup().atsLocationX.Value), CInt(GetTaskManageGroup().atsLocationY.Value)), Point.Empty), Point))
+                                .SetPage(CType(IIf(GetTaskManageGroup().pageRangeRadioButton.Checked, New Point(CInt(GetTaskManageGroup().startPageNumericUpDown.Value), CInt(GetTaskManageGroup().endPageNumericUpDown.Value)), Point.Empty), Point))
                             End If
 
-                            .SetPriceRange(CType(IIf(GetTaskManageGroup().CompressCheckBox.Checked, New PointF(CSng(GetTaskManageGroup().atsSdOddX.Value), CSng(GetTaskManageGroup().atsSdOddY.Value)), PointF.Empty), PointF))
-                            .SetWebsite(CStr(GetTaskManageGroup().atsCombShopType.SelectedItem))
-                            .SetAcqShop(GetTaskManageGroup().atsNIsCm.Checked)
+                            .SetPriceRange(CType(IIf(GetTaskManageGroup().priceRangeCheckBox.Checked, New PointF(CSng(GetTaskManageGroup().priceLowerLimitNumericUpDown.Value), CSng(GetTaskManageGroup().PriceUpperLimitNumericUpDown.Value)), PointF.Empty), PointF))
+                            .SetWebsite(CStr(GetTaskManageGroup().CollectionSiteComboBox.SelectedItem))
+                            .SetAcqShop(GetTaskManageGroup().offSiteCollectShopCheckBox.Checked)
 
                         End If
                     End If
@@ -940,20 +940,20 @@ Partial Public Module Runing
                     .SetHUpRules(project.TemplateName)
                 End If
 
-                ' The picture location is set only when atsNyp is checked, and is an empty string
+                ' The picture location is set only when downloadImagesCheckBox is checked, and is an empty string
                 ' otherwise.
-                .SetDataLocation(GetTaskManageGroup().atsDataLocation.Text)
+                .SetDataLocation(GetTaskManageGroup().dataSaveTextBox.Text)
                 .SetExecute(True)
-                .SetEveryDay(GetTaskManageGroup().EveryDayCheckBox.Checked)
-                .SetPicLocation(CStr(IIf(GetTaskManageGroup().atsNyp.Checked, GetTaskManageGroup().atsNyplj.Text, String.Empty)))
+                .SetEveryDay(GetTaskManageGroup().DailyRepeatCheckBox.Checked)
+                .SetPicLocation(CStr(IIf(GetTaskManageGroup().downloadImagesCheckBox.Checked, GetTaskManageGroup().imageSaveTextBox.Text, String.Empty)))
                 .SetUploadRules(ruleGroup)
             End With
             FormStep = 18
-            If GetTaskManageGroup().atsNyhm.Checked Then
-                For idx As Integer = 0 To GetTaskManageGroup().atsNyhl.Items.Count - 1
+            If GetTaskManageGroup().scheduledCollectionCheckBox.Checked Then
+                For idx As Integer = 0 To GetTaskManageGroup().specifiedTimesListBox.Items.Count - 1
                     ' Each list entry must parse as a date in the current culture. A
                     ' FormatException ends in the catch with FormStep 18.
-                    classTask.GetAcqTimes().Add(DateTime.Parse(GetTaskManageGroup().atsNyhl.Items.Item(idx).ToString()))
+                    classTask.GetAcqTimes().Add(DateTime.Parse(GetTaskManageGroup().specifiedTimesListBox.Items.Item(idx).ToString()))
                 Next
             End If
             FormStep = 19

@@ -23,8 +23,8 @@ Partial Public Module Runing
             ' assignments therefore already run the handlers during startup, for example
             ' StartBackgroundLoad when ComboSlot7 gets index 0. Moving this block below them would
             ' stop that.
-            AddHandler .SourceComboBox.SelectedIndexChanged, AddressOf OnSourceIndexChanged
-            AddHandler .LoadButton.Click, AddressOf StartSelectedLoad
+            AddHandler .CollectionSiteComboBox.SelectedIndexChanged, AddressOf OnSourceIndexChanged
+            AddHandler .添加采集列表.Click, AddressOf StartSelectedLoad
             AddHandler .rdoCheckFunc.CheckedChanged, AddressOf RefreshResizeSchemeLists
             AddHandler .rdoCollectFunc.CheckedChanged, AddressOf RefreshResizeSchemeLists
             AddHandler .SetComboBox2.SelectedIndexChanged, AddressOf LoadResizeScheme
@@ -39,7 +39,7 @@ Partial Public Module Runing
             AddHandler .SaveButton.Click, AddressOf OnSaveSettingsClick
             AddHandler .RemoveDatabaseButton.Click, AddressOf ConfirmRemoveDatabase
             AddHandler .FirstComboBox.SelectedIndexChanged, AddressOf FillConnectionFields
-            AddHandler .BrowseButton.Click, AddressOf GenerateTimeSlots
+            AddHandler .addSpecifiedTimeButton.Click, AddressOf GenerateTimeSlots
             AddHandler .ComboSlot8.SelectedIndexChanged, AddressOf ShowSelectedConnection
             AddHandler .ButtonSlot7.Click, AddressOf TestFtpLogin
             AddHandler .ButtonSlot8.Click, AddressOf RemoveSelectedConnection
@@ -134,36 +134,36 @@ Partial Public Module Runing
             ' AppUtilities.UserName must convert to an integer, or CInt throws here. Zero selects
             ' the restricted setup, and any other value selects the full one.
             If CInt(AppUtilities.UserName) = 0 Then
-                .SourceComboBox.Enabled = False
+                .CollectionSiteComboBox.Enabled = False
                 .TenthLabel.Visible = True
                 .ComboSlot4.Enabled = False
-                .ViewListRadio.Checked = True
-                .PriorityUpDown.Value = 1
-                .RetryUpDown.Value = 1
+                .pageRangeRadioButton.Checked = True
+                .startPageNumericUpDown.Value = 1
+                .endPageNumericUpDown.Value = 1
                 ' RemoveHandler must name the same methods the form attached. Otherwise nothing is
                 ' detached, and the form's handlers run alongside OnLimitChanged.
-                RemoveHandler .PriorityUpDown.ValueChanged, AddressOf .RaiseUpperToLower
-                RemoveHandler .RetryUpDown.ValueChanged, AddressOf .LowerLowerToUpper
-                AddHandler .PriorityUpDown.ValueChanged, AddressOf OnLimitChanged
-                AddHandler .RetryUpDown.ValueChanged, AddressOf OnLimitChanged
+                RemoveHandler .startPageNumericUpDown.ValueChanged, AddressOf .RaiseUpperToLower
+                RemoveHandler .endPageNumericUpDown.ValueChanged, AddressOf .LowerLowerToUpper
+                AddHandler .startPageNumericUpDown.ValueChanged, AddressOf OnLimitChanged
+                AddHandler .endPageNumericUpDown.ValueChanged, AddressOf OnLimitChanged
                 .ComboSlot2.Enabled = False
                 ' In this mode the address is fixed, and the combo box is disabled so it cannot be
                 ' changed.
                 .ComboSlot2.Text = "www.baidu.com"
-                .SourceComboBox.Items.Add("通用")
+                .CollectionSiteComboBox.Items.Add("通用")
                 .collectPageCountCheckBox.Enabled = False
                 .shopPageCountCheckBox.Enabled = False
             Else
                 ' The full setup offers two sources and adds a checked "淘宝客" root node to the
                 ' category tree.
-                .SourceComboBox.Items.AddRange(New Object() {"通用", "公用"})
+                .CollectionSiteComboBox.Items.AddRange(New Object() {"通用", "公用"})
                 Dim rootNode As New TreeNode("淘宝客")
                 rootNode.Name = "淘宝客"
                 rootNode.Checked = True
                 .taobaoSiteCategoryTreeView.Nodes.Add(rootNode)
             End If
             ' Index 0 exists in both setups, because each branch above adds at least "通用".
-            .SourceComboBox.SelectedIndex = 0
+            .CollectionSiteComboBox.SelectedIndex = 0
             .taobaoSiteShopLevelComboBox.SelectedIndex = 0
             .TypeComboBox.SelectedIndex = 0
             ' The combo boxes hold the whole key/value pairs, not only the keys.

@@ -28,11 +28,11 @@ Public Class CatalogAndDateTests
             {"女装", New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String))) From {{"连衣裙", New Dictionary(Of String, Dictionary(Of String, String)) From {{"长裙", group}}}}}}
 
         ' Choosing the source selects the first category, subcategory, group and entry in turn.
-        panel.SourceComboBox.SelectedIndex = -1
-        panel.SourceComboBox.SelectedIndex = 2
+        panel.CollectionSiteComboBox.SelectedIndex = -1
+        panel.CollectionSiteComboBox.SelectedIndex = 2
 
-        Assert.Equal("长裙", panel.GroupComboBox.SelectedItem)
-        Assert.Empty(panel.EntryComboBox.Items)
+        Assert.Equal("长裙", panel.collectionLevel3CategoryListBox.SelectedItem)
+        Assert.Empty(panel.collectionLevel4CategoryListBox.Items)
         Assert.Same(group, Runing.Catalog("女装")("连衣裙")("长裙"))
         Assert.Equal({StringTable.GetString(305123384)}, group.Keys)
     End Sub

@@ -18,7 +18,7 @@ Public Class LinkConversionTests
         Runing.GetTaskManageButton().PerformClick()
         With Runing.GetTaskManageGroup()
             .CheckBoxUseApi.Checked = True
-            .TextBoxKey.Text = "appkey"
+            .ConversionToolAppKeyTextBox.Text = "appkey"
             .TextBoxSecret.Text = "secret"
             .TextBoxUrls.Text = "123456" & vbCrLf & "654321"
             ClickOnItsTab(.StartButton)

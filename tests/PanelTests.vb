@@ -89,11 +89,11 @@ Public Class PanelTests
     <Fact>
     Public Sub 价格区间EnablesThePriceSpinnersAnd指定页ThePageSpinners()
         Dim panel As OptionsPanel = OpenPanelAtLevel("1")
-        panel.CompressCheckBox.Checked = True
-        Assert.Equal({True, True, False, False}, {panel.LimitUpDown.Enabled, panel.MaxLimitUpDown.Enabled, panel.PriorityUpDown.Enabled, panel.RetryUpDown.Enabled})
-        panel.CompressCheckBox.Checked = False
-        panel.ViewListRadio.Checked = True
-        Assert.Equal({False, False, True, True}, {panel.LimitUpDown.Enabled, panel.MaxLimitUpDown.Enabled, panel.PriorityUpDown.Enabled, panel.RetryUpDown.Enabled})
+        panel.priceRangeCheckBox.Checked = True
+        Assert.Equal({True, True, False, False}, {panel.priceLowerLimitNumericUpDown.Enabled, panel.PriceUpperLimitNumericUpDown.Enabled, panel.startPageNumericUpDown.Enabled, panel.endPageNumericUpDown.Enabled})
+        panel.priceRangeCheckBox.Checked = False
+        panel.pageRangeRadioButton.Checked = True
+        Assert.Equal({False, False, True, True}, {panel.priceLowerLimitNumericUpDown.Enabled, panel.PriceUpperLimitNumericUpDown.Enabled, panel.startPageNumericUpDown.Enabled, panel.endPageNumericUpDown.Enabled})
     End Sub
 
     <Fact>

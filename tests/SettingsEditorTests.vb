@@ -96,7 +96,7 @@ Public Class SettingsEditorTests
         ClickOnItsTab(panel.taobaoShopGetCategoryButton)
         panel.shopCategoryTreeView.Nodes("12").Checked = True
         panel._taskNameTextBox.Text = "任务甲"
-        panel.atsDataLocation.Text = _folder
+        panel.dataSaveTextBox.Text = _folder
         panel.atsATable.Text = "goods"
         ' An advanced-upload project; its tree hangs the list fields under 列表及颜色, a name the stand-in hides.
         Dim project As New Runing.SourceCatalog("方案甲")

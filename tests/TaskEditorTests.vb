@@ -41,7 +41,7 @@ Public Class TaskEditorTests
         panel.shopCategoryTreeView.Nodes("12").Checked = True
         ' The 任务名称 box beside 保存任务.
         panel._taskNameTextBox.Text = caption
-        panel.atsDataLocation.Text = _folder
+        panel.dataSaveTextBox.Text = _folder
         panel.atsATable.Text = "goods"
         panel.atsOtherAPI.Tag = NewProject()
         panel.atsStorageSecondaryData.Checked = True
@@ -91,7 +91,7 @@ Public Class TaskEditorTests
 
         ' A run has finished some items; the task is saved again with another folder.
         task.GetCompleteResultIds().Add("101")
-        panel.atsDataLocation.Text = Path.Combine(_folder, "新")
+        panel.dataSaveTextBox.Text = Path.Combine(_folder, "新")
         ClickOnItsTab(panel.SetButton1)
         Dim replaced As Runing.AcquisitionTask = Runing.Tasks("任务甲")
         Assert.Equal(1, Runing.Tasks.Count)
@@ -112,24 +112,24 @@ Public Class TaskEditorTests
         panel.shopCumulativePromotionCheckBox.Checked = True
         panel.shopCumulativePromotionLowerNumericUpDown.Value = 5
         panel.shopCumulativePromotionUpperNumericUpDown.Value = 50
-        panel.atsNyp.Checked = True
-        panel.atsNyplj.Text = "pics"
-        panel.atsNyhm.Checked = True
-        panel.atsNyhl.Items.Add("08:30")
-        panel.EveryDayCheckBox.Checked = True
+        panel.downloadImagesCheckBox.Checked = True
+        panel.imageSaveTextBox.Text = "pics"
+        panel.scheduledCollectionCheckBox.Checked = True
+        panel.specifiedTimesListBox.Items.Add("08:30")
+        panel.DailyRepeatCheckBox.Checked = True
         ClickOnItsTab(panel.SetButton1)
         Assert.True(Runing.Tasks.ContainsKey("任务乙"))
 
         ' The user changes the fields, then picks the task again.
-        panel.atsDataLocation.Text = String.Empty
+        panel.dataSaveTextBox.Text = String.Empty
         panel.shopCumulativePromotionCheckBox.Checked = False
         panel.shopCumulativePromotionLowerNumericUpDown.Value = 0
         panel.shopCumulativePromotionUpperNumericUpDown.Value = 0
-        panel.atsNyp.Checked = False
-        panel.atsNyplj.Text = String.Empty
-        panel.atsNyhm.Checked = False
-        panel.atsNyhl.Items.Clear()
-        panel.EveryDayCheckBox.Checked = False
+        panel.downloadImagesCheckBox.Checked = False
+        panel.imageSaveTextBox.Text = String.Empty
+        panel.scheduledCollectionCheckBox.Checked = False
+        panel.specifiedTimesListBox.Items.Clear()
+        panel.DailyRepeatCheckBox.Checked = False
         panel.taobaoOffSiteRadioButton.Checked = True
         ShowItsTab(panel.TaskGrid)
         panel.TaskGrid.CurrentCell = panel.TaskGrid.Rows(0).Cells(0)
@@ -139,12 +139,12 @@ Public Class TaskEditorTests
         Assert.True(panel.shopCumulativePromotionCheckBox.Checked)
         Assert.Equal(5D, panel.shopCumulativePromotionLowerNumericUpDown.Value)
         Assert.Equal(50D, panel.shopCumulativePromotionUpperNumericUpDown.Value)
-        Assert.Equal(_folder, panel.atsDataLocation.Text)
-        Assert.True(panel.atsNyp.Checked)
-        Assert.Equal("pics", panel.atsNyplj.Text)
-        Assert.True(panel.atsNyhm.Checked)
-        Assert.Equal({"08:30:00"}, panel.atsNyhl.Items.Cast(Of Object)().Select(Function(i) i.ToString()))
-        Assert.True(panel.EveryDayCheckBox.Checked)
+        Assert.Equal(_folder, panel.dataSaveTextBox.Text)
+        Assert.True(panel.downloadImagesCheckBox.Checked)
+        Assert.Equal("pics", panel.imageSaveTextBox.Text)
+        Assert.True(panel.scheduledCollectionCheckBox.Checked)
+        Assert.Equal({"08:30:00"}, panel.specifiedTimesListBox.Items.Cast(Of Object)().Select(Function(i) i.ToString()))
+        Assert.True(panel.DailyRepeatCheckBox.Checked)
         Assert.Equal("goods", panel.atsATable.Text)
     End Sub
 
@@ -162,11 +162,11 @@ Public Class TaskEditorTests
                           mendIt()
                       End Sub
         refused(Sub() panel.atsCombinationName.Text = " ", Sub() panel.atsCombinationName.Text = "任务丁")
-        refused(Sub() panel.atsDataLocation.Text = String.Empty, Sub() panel.atsDataLocation.Text = _folder)
+        refused(Sub() panel.dataSaveTextBox.Text = String.Empty, Sub() panel.dataSaveTextBox.Text = _folder)
         refused(Sub() panel.atsATable.Text = String.Empty, Sub() panel.atsATable.Text = "goods")
         refused(Sub() panel.shopCategoryTreeView.Nodes("12").Checked = False, Sub() panel.shopCategoryTreeView.Nodes("12").Checked = True)
-        refused(Sub() panel.atsNyp.Checked = True, Sub() panel.atsNyp.Checked = False)
-        refused(Sub() panel.atsNyhm.Checked = True, Sub() panel.atsNyhm.Checked = False)
+        refused(Sub() panel.downloadImagesCheckBox.Checked = True, Sub() panel.downloadImagesCheckBox.Checked = False)
+        refused(Sub() panel.scheduledCollectionCheckBox.Checked = True, Sub() panel.scheduledCollectionCheckBox.Checked = False)
         refused(Sub() AppUtilities.ApplicationTitle = String.Empty, Sub() AppUtilities.ApplicationTitle = licence)
 
         ClickOnItsTab(panel.SetButton1)
@@ -242,8 +242,8 @@ Public Class TaskEditorTests
         Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         FillTask(panel, "任务庚")
         Dim pictures As String = Path.Combine(_folder, "pics")
-        panel.atsNyp.Checked = True
-        panel.atsNyplj.Text = pictures
+        panel.downloadImagesCheckBox.Checked = True
+        panel.imageSaveTextBox.Text = pictures
         ClickOnItsTab(panel.SetButton1)
         ' The site and search that the stand-in hides, as an API task of the open platform has them.
         Dim task As Runing.AcquisitionTask = Runing.Tasks("任务庚")
