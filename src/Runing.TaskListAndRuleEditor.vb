@@ -28,9 +28,9 @@ Partial Public Module Runing
                 ' The task's run object is disposed before its files are removed.
                 task.GetTimeRun().Dispose()
                 ' The companion file keeps the task file's path with its extension text swapped.
-                Dim ata As String = task.GetTaskFileName().Replace(Path.GetExtension(task.GetTaskFileName()), StringTable.GetString(305093687))
+                Dim companionFile As String = task.GetTaskFileName().Replace(Path.GetExtension(task.GetTaskFileName()), StringTable.GetString(305093687))
                 File.Delete(task.GetTaskFileName())
-                File.Delete(ata)
+                File.Delete(companionFile)
                 ' Removal uses the caption, the same key LoadTasks stores under.
                 Tasks.Remove(task.GetCaption())
                 RebuildTaskGrids()
@@ -79,9 +79,9 @@ Partial Public Module Runing
             GetTaskListGrid().Rows.Clear()
             ' The manage grid's row index is kept before clearing and reselected by position, so
             ' after a deletion the same index picks the next task.
-            Dim selectedIndex2 As Integer
+            Dim manageGridIndex As Integer
             If GetTaskManageGroup() IsNot Nothing Then
-                If GetTaskManageGroup().TaskGrid.CurrentRow IsNot Nothing Then selectedIndex2 = GetTaskManageGroup().TaskGrid.CurrentRow.Index
+                If GetTaskManageGroup().TaskGrid.CurrentRow IsNot Nothing Then manageGridIndex = GetTaskManageGroup().TaskGrid.CurrentRow.Index
                 GetTaskManageGroup().TaskGrid.Rows.Clear()
             End If
             ' Tasks stays Nothing if the task folder was missing. The exception this raises is
@@ -110,14 +110,14 @@ Partial Public Module Runing
                     GetTaskListGrid().Rows(index).Tag = task
                     If GetTaskManageGroup() IsNot Nothing Then
                         ' Values are passed by position and must follow the TaskGrid column order.
-                        Dim index2 As Integer = GetTaskManageGroup().TaskGrid.Rows.Add(task.GetCaption(), task.GetCaseName(), task.GetKeyword(), IIf(task.GetPriceRange() = PointF.Empty, StringTable.GetString(305102583), task.GetPriceRange().X & StringTable.GetString(305102536) & task.GetPriceRange().Y), task.GetUrl(), IIf(task.ApiAcquisition IsNot Nothing, IIf(task.GetPage().Y = 10, StringTable.GetString(305102558), task.GetPage().X), IIf(task.GetPage() = Point.Empty, StringTable.GetString(305102558), task.GetPage().X & StringTable.GetString(305102536) & task.GetPage().Y)))
-                        GetTaskManageGroup().TaskGrid.Rows(index2).Tag = task
+                        Dim manageRowIndex As Integer = GetTaskManageGroup().TaskGrid.Rows.Add(task.GetCaption(), task.GetCaseName(), task.GetKeyword(), IIf(task.GetPriceRange() = PointF.Empty, StringTable.GetString(305102583), task.GetPriceRange().X & StringTable.GetString(305102536) & task.GetPriceRange().Y), task.GetUrl(), IIf(task.ApiAcquisition IsNot Nothing, IIf(task.GetPage().Y = 10, StringTable.GetString(305102558), task.GetPage().X), IIf(task.GetPage() = Point.Empty, StringTable.GetString(305102558), task.GetPage().X & StringTable.GetString(305102536) & task.GetPage().Y)))
+                        GetTaskManageGroup().TaskGrid.Rows(manageRowIndex).Tag = task
                     End If
                 Next
 
                 ' If the grid now has fewer rows than the stored index, nothing is selected.
-                If GetTaskManageGroup() IsNot Nothing AndAlso GetTaskManageGroup().TaskGrid.Rows.Count > selectedIndex2 Then
-                    GetTaskManageGroup().TaskGrid.Rows(selectedIndex2).Selected = True
+                If GetTaskManageGroup() IsNot Nothing AndAlso GetTaskManageGroup().TaskGrid.Rows.Count > manageGridIndex Then
+                    GetTaskManageGroup().TaskGrid.Rows(manageGridIndex).Selected = True
                 End If
             End If
         Catch ex As Exception
@@ -130,64 +130,64 @@ Partial Public Module Runing
         Dim dbinfo As ApplicationData.DataBaseInfo = CType(GetTaskManageGroup().DatabaseComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo)).Value
         ' Every control's Tag is a level number; a control with no Tag converts to 0. Controls
         ' deeper than the sender's level are removed and rebuilt.
-        Dim clcount As Integer = CInt(DirectCast(sender, ComboBox).Tag)
+        Dim level As Integer = CInt(DirectCast(sender, ComboBox).Tag)
         Dim tableRow As DataRowView = CType(DirectCast(sender, ComboBox).SelectedItem, DataRowView)
         Dim primary As String = CStr(tableRow(StringTable.GetString(305077394)))
         Dim dt As DataTable = QueryTable(dbinfo.DataBase, dbinfo.ConnStr, primary, CType(CallByName(sender, StringTable.GetString(305085747), CallType.Get), DataTable).TableName)
         If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
-            Dim rb As RadioButton = Nothing
-            Dim cb As ComboBox = Nothing
+            Dim radio As RadioButton = Nothing
+            Dim combo As ComboBox = Nothing
             ' A copy is enumerated, because disposing a control removes it from Parent.Controls.
             For Each c As Control In DirectCast(sender, Control).Parent.Controls.Cast(Of Control)().ToList()
-                If CInt(c.Tag) > clcount Then c.Dispose()
-                If TypeOf c Is RadioButton AndAlso CInt(c.Tag) = clcount Then
-                    rb = CType(c, RadioButton)
-                ElseIf TypeOf c Is ComboBox AndAlso CInt(c.Tag) = clcount Then
-                    cb = CType(c, ComboBox)
+                If CInt(c.Tag) > level Then c.Dispose()
+                If TypeOf c Is RadioButton AndAlso CInt(c.Tag) = level Then
+                    radio = CType(c, RadioButton)
+                ElseIf TypeOf c Is ComboBox AndAlso CInt(c.Tag) = level Then
+                    combo = CType(c, ComboBox)
                 End If
             Next
-            If rb Is Nothing OrElse cb Is Nothing Then Exit Sub
+            If radio Is Nothing OrElse combo Is Nothing Then Exit Sub
             ' The new level sits 23 pixels below the current radio button, with its picker to the
             ' right of it.
-            Dim nrb As New RadioButton With {
+            Dim newRadio As New RadioButton With {
                 .AutoSize = True,
-                .Location = New Point(rb.Left, rb.Top + 23),
+                .Location = New Point(radio.Left, radio.Top + 23),
                 .Text = String.Empty,
-                .Tag = clcount + 1
+                .Tag = level + 1
             }
-            DirectCast(sender, Control).Parent.Controls.Add(nrb)
-            Dim ncb As New ComboBox With {
-                .Location = New Point(nrb.Right + 3, nrb.Top - 3),
-                .Size = New Size(cb.Width, 244),
+            DirectCast(sender, Control).Parent.Controls.Add(newRadio)
+            Dim newCombo As New ComboBox With {
+                .Location = New Point(newRadio.Right + 3, newRadio.Top - 3),
+                .Size = New Size(combo.Width, 244),
                 .DropDownStyle = ComboBoxStyle.DropDownList,
                 .DataSource = dt,
                 .DisplayMember = StringTable.GetString(305102130),
-                .Tag = clcount + 1
+                .Tag = level + 1
             }
-            AddHandler ncb.SelectedIndexChanged, AddressOf OnLevelSelected
-            DirectCast(sender, Control).Parent.Controls.Add(ncb)
-            rb.Checked = True
+            AddHandler newCombo.SelectedIndexChanged, AddressOf OnLevelSelected
+            DirectCast(sender, Control).Parent.Controls.Add(newCombo)
+            radio.Checked = True
             ' Filling the new picker at once recurses level by level until a query returns no
             ' rows, so the whole chain is built from one selection.
-            OnLevelSelected(ncb, Nothing)
+            OnLevelSelected(newCombo, Nothing)
         Else
-            Dim coll As New List(Of Control)
+            Dim deeper As New List(Of Control)
             ' Controls are collected first because disposing a control removes it from the
             ' collection being enumerated.
             For Each c As Control In DirectCast(sender, Control).Parent.Controls
-                If CInt(c.Tag) > clcount Then coll.Add(c)
+                If CInt(c.Tag) > level Then deeper.Add(c)
             Next
-            If coll.Count > 0 Then
-                Do While coll.Count > 0
-                    coll(0).Dispose()
-                    coll.RemoveAt(0)
+            If deeper.Count > 0 Then
+                Do While deeper.Count > 0
+                    deeper(0).Dispose()
+                    deeper.RemoveAt(0)
                 Loop
             End If
         End If
         ' Re-checks the radio button at the sender's level, since building deeper levels may have
         ' changed the checked one.
         For Each c As Control In DirectCast(sender, Control).Parent.Controls
-            If TypeOf c Is RadioButton AndAlso CInt(c.Tag) = clcount Then
+            If TypeOf c Is RadioButton AndAlso CInt(c.Tag) = level Then
                 DirectCast(c, RadioButton).Checked = True
                 Exit For
             End If

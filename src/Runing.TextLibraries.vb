@@ -16,14 +16,14 @@ Partial Module Runing
 
         Try
             Dim list As New List(Of String)
-            For Each item1 As KeyValuePair(Of String, ApplicationData.KeywordGroup) In AppData.GetReportItems()
-                Dim qList As List(Of String) = item1.Value.Variants
+            For Each pair As KeyValuePair(Of String, ApplicationData.KeywordGroup) In AppData.GetReportItems()
+                Dim words As List(Of String) = pair.Value.Variants
                 ' Sorting makes the joined text the same for every key of one group. For example,
                 ' keys A and B that both hold A and B give one identical line, and Contains below
                 ' keeps it once.
-                qList.Sort()
-                Dim itemS As String = Join(qList.ToArray, StringTable.GetString(305089496))
-                If Not list.Contains(itemS) Then list.Add(itemS)
+                words.Sort()
+                Dim line As String = Join(words.ToArray, StringTable.GetString(305089496))
+                If Not list.Contains(line) Then list.Add(line)
             Next
             ' Lines are written in sorted order, and each export replaces the whole file.
             list.Sort()
@@ -37,50 +37,50 @@ Partial Module Runing
 
     Private Sub AddWordPair(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
-            Dim Smain As String = GetTaskManageGroup().TextBox26.Text.Trim()
-            Dim Sother As String = GetTaskManageGroup().TextBox27.Text.Trim()
+            Dim mainWord As String = GetTaskManageGroup().TextBox26.Text.Trim()
+            Dim otherWord As String = GetTaskManageGroup().TextBox27.Text.Trim()
             ' Both words must be non-empty after trimming. Otherwise nothing changes and a warning
             ' is shown.
-            If Smain.Length > 0 AndAlso Sother.Length > 0 Then
+            If mainWord.Length > 0 AndAlso otherWord.Length > 0 Then
                 ' Every failure in the branches below, including an Add the collection refuses,
                 ' ends in the generic warning in the Catch.
-                If AppData.GetReportItems().ContainsKey(Smain) Then
-                    If Not AppData.GetReportItems()(Smain).Variants.Contains(Sother) AndAlso Not AppData.GetReportItems().ContainsKey(Sother) Then
+                If AppData.GetReportItems().ContainsKey(mainWord) Then
+                    If Not AppData.GetReportItems()(mainWord).Variants.Contains(otherWord) AndAlso Not AppData.GetReportItems().ContainsKey(otherWord) Then
                         ' The second word joins the first word's group. Then it gets its own entry
                         ' built from that same variant list, so either word looks up the group. A
                         ' second word that already heads another group gets the warning instead.
-                        AppData.GetReportItems()(Smain).Variants.Add(Sother)
-                        Dim listTemp As List(Of String) = AppData.GetReportItems()(Smain).Variants
-                        Dim pateTmp As ApplicationData.KeywordGroup = New ApplicationData.KeywordGroup(Sother, listTemp)
-                        AppData.GetReportItems().Add(Sother, pateTmp)
+                        AppData.GetReportItems()(mainWord).Variants.Add(otherWord)
+                        Dim words As List(Of String) = AppData.GetReportItems()(mainWord).Variants
+                        Dim wordGroup As ApplicationData.KeywordGroup = New ApplicationData.KeywordGroup(otherWord, words)
+                        AppData.GetReportItems().Add(otherWord, wordGroup)
                     Else
                         System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076280), StringTable.GetString(305076249), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     End If
                 Else
                     ' Here only the second word is already known, so the first word joins its
                     ' group the same way.
-                    If AppData.GetReportItems().ContainsKey(Sother) Then
-                        AppData.GetReportItems()(Sother).Variants.Add(Smain)
-                        Dim listTemp As List(Of String) = AppData.GetReportItems()(Sother).Variants
-                        Dim pateTmp As ApplicationData.KeywordGroup = New ApplicationData.KeywordGroup(Smain, listTemp)
-                        AppData.GetReportItems().Add(Smain, pateTmp)
+                    If AppData.GetReportItems().ContainsKey(otherWord) Then
+                        AppData.GetReportItems()(otherWord).Variants.Add(mainWord)
+                        Dim words As List(Of String) = AppData.GetReportItems()(otherWord).Variants
+                        Dim wordGroup As ApplicationData.KeywordGroup = New ApplicationData.KeywordGroup(mainWord, words)
+                        AppData.GetReportItems().Add(mainWord, wordGroup)
                     Else
                         ' Neither word is known, so a new two-word group is registered under both
                         ' keys.
-                        Dim listTemp As New List(Of String)
-                        listTemp.Add(Smain)
-                        listTemp.Add(Sother)
-                        Dim pateTmp As ApplicationData.KeywordGroup = New ApplicationData.KeywordGroup(Smain, listTemp)
-                        AppData.GetReportItems().Add(Smain, pateTmp)
-                        pateTmp = New ApplicationData.KeywordGroup(Sother, listTemp)
-                        AppData.GetReportItems().Add(Sother, pateTmp)
+                        Dim words As New List(Of String)
+                        words.Add(mainWord)
+                        words.Add(otherWord)
+                        Dim wordGroup As ApplicationData.KeywordGroup = New ApplicationData.KeywordGroup(mainWord, words)
+                        AppData.GetReportItems().Add(mainWord, wordGroup)
+                        wordGroup = New ApplicationData.KeywordGroup(otherWord, words)
+                        AppData.GetReportItems().Add(otherWord, wordGroup)
                     End If
                 End If
                 GetTaskManageGroup().TextBox27.Text = String.Empty
                 GetTaskManageGroup().ListBox4.Items.Clear()
-                ' Smain always has an entry by this point in each branch, so the list shows its
+                ' mainWord always has an entry by this point in each branch, so the list shows its
                 ' whole group.
-                GetTaskManageGroup().ListBox4.Items.AddRange(AppData.GetReportItems()(Smain).Variants.ToArray)
+                GetTaskManageGroup().ListBox4.Items.AddRange(AppData.GetReportItems()(mainWord).Variants.ToArray)
             Else
                 System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076714), StringTable.GetString(305076249), MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End If
@@ -132,8 +132,8 @@ Partial Module Runing
         ' The file name is cleared so the dialog does not offer the last chosen file.
         GetTaskManageGroup().OpenFileDialog1.FileName = String.Empty
         If GetTaskManageGroup().OpenFileDialog1.ShowDialog = DialogResult.OK Then
-            Dim Sline As String = File.ReadAllText(GetTaskManageGroup().OpenFileDialog1.FileName)
-            GetTaskManageGroup().TextBox29.Text = Sline
+            Dim content As String = File.ReadAllText(GetTaskManageGroup().OpenFileDialog1.FileName)
+            GetTaskManageGroup().TextBox29.Text = content
             GetTaskManageGroup().TextBox47.Text = Path.GetFileNameWithoutExtension(GetTaskManageGroup().OpenFileDialog1.FileName)
         End If
     End Sub
@@ -150,21 +150,21 @@ Partial Module Runing
                         Exit Sub
                     End If
                 End If
-                Dim Spath As String = System.Windows.Forms.Application.StartupPath
+                Dim folder As String = System.Windows.Forms.Application.StartupPath
                 ' The separator is added only when the startup path does not already end with one,
                 ' so it is never doubled.
-                If Not Spath.Substring(Spath.Length - 1, 1) = Path.DirectorySeparatorChar Then
-                    Spath = Spath & Path.DirectorySeparatorChar
+                If Not folder.Substring(folder.Length - 1, 1) = Path.DirectorySeparatorChar Then
+                    folder = folder & Path.DirectorySeparatorChar
                 End If
-                Spath = Spath & StringTable.GetString(305088997)
+                folder = folder & StringTable.GetString(305088997)
                 ' The target folder is created on first save. An existing file with the same name
                 ' is overwritten.
-                If Not Directory.Exists(Spath) Then
-                    Directory.CreateDirectory(Spath)
+                If Not Directory.Exists(folder) Then
+                    Directory.CreateDirectory(folder)
                 End If
-                Dim Strin As String = GetTaskManageGroup().TextBox29.Text
+                Dim content As String = GetTaskManageGroup().TextBox29.Text
                 ' The file name is the trimmed name box text plus a fixed suffix.
-                File.WriteAllText(Spath & GetTaskManageGroup().TextBox47.Text.Trim & StringTable.GetString(305093687), Strin)
+                File.WriteAllText(folder & GetTaskManageGroup().TextBox47.Text.Trim & StringTable.GetString(305093687), content)
                 ' Each name is listed in the combo box only once, so repeated saves don't add
                 ' duplicates.
                 If Not GetTaskManageGroup().cb_ImportExistingP.Items.Contains(GetTaskManageGroup().TextBox47.Text) Then
@@ -206,23 +206,23 @@ Partial Module Runing
     Private Sub OpenInternalLinkFile(ByVal sender As Object, ByVal e As System.EventArgs)
         GetTaskManageGroup().OpenFileDialog1.Filter = StringTable.GetString(305076568)
         If GetTaskManageGroup().OpenFileDialog1.ShowDialog = DialogResult.OK Then
-            Dim Sline As String = File.ReadAllText(GetTaskManageGroup().OpenFileDialog1.FileName)
+            Dim content As String = File.ReadAllText(GetTaskManageGroup().OpenFileDialog1.FileName)
             ' With a String argument this Split uses only the first character of vbCrLf, the
             ' carriage return. So each piece after the first still starts with a line feed, which
             ' TrimStart below removes.
-            Dim arr() As String = Sline.Split(vbCrLf)
-            Dim arr1() As String
-            Dim lstitem As ListViewItem
+            Dim lines() As String = content.Split(vbCrLf)
+            Dim fields() As String
+            Dim item As ListViewItem
             GetTaskManageGroup().ListView1.Items.Clear()
 
-            For i As Integer = 0 To UBound(arr)
+            For i As Integer = 0 To UBound(lines)
                 ' A line needs at least one "|" to become a row: the text before it is the name
                 ' and the next field the link. Any later fields and lines without "|" are dropped.
-                arr1 = arr(i).TrimStart(ControlChars.Lf).Split("|"c)
-                If arr1.Length > 1 Then
-                    lstitem = New ListViewItem(arr1(0))
-                    lstitem.SubItems.Add(arr1(1))
-                    GetTaskManageGroup().ListView1.Items.Add(lstitem)
+                fields = lines(i).TrimStart(ControlChars.Lf).Split("|"c)
+                If fields.Length > 1 Then
+                    item = New ListViewItem(fields(0))
+                    item.SubItems.Add(fields(1))
+                    GetTaskManageGroup().ListView1.Items.Add(item)
                 End If
             Next
             ' The name box takes the imported file's name, so saving again writes back under that
@@ -242,22 +242,22 @@ Partial Module Runing
 
         If GetTaskManageGroup().ListView1.Items.Count > 0 Then
             If GetTaskManageGroup().TextBox25.Text.Trim.Length > 0 Then
-                Dim Spath As String = System.Windows.Forms.Application.StartupPath
-                If Not Spath.Substring(Spath.Length - 1, 1) = Path.DirectorySeparatorChar Then
-                    Spath = Spath & Path.DirectorySeparatorChar
+                Dim folder As String = System.Windows.Forms.Application.StartupPath
+                If Not folder.Substring(folder.Length - 1, 1) = Path.DirectorySeparatorChar Then
+                    folder = folder & Path.DirectorySeparatorChar
                 End If
-                Spath = Spath & StringTable.GetString(305088535)
-                If Not Directory.Exists(Spath) Then
-                    Directory.CreateDirectory(Spath)
+                folder = folder & StringTable.GetString(305088535)
+                If Not Directory.Exists(folder) Then
+                    Directory.CreateDirectory(folder)
                 End If
-                Dim Strin As String = String.Empty
+                Dim content As String = String.Empty
                 For i As Integer = 0 To GetTaskManageGroup().ListView1.Items.Count - 1
                     ' The separator goes before every item except the first, so the text never
                     ' starts with it. Each item is its name, a fixed separator and the second
                     ' column.
-                    Strin = Strin & IIf(i > 0, StringTable.GetString(305088171), String.Empty) & GetTaskManageGroup().ListView1.Items(i).Text & StringTable.GetString(305088618) & GetTaskManageGroup().ListView1.Items(i).SubItems(1).Text
+                    content = content & IIf(i > 0, StringTable.GetString(305088171), String.Empty) & GetTaskManageGroup().ListView1.Items(i).Text & StringTable.GetString(305088618) & GetTaskManageGroup().ListView1.Items(i).SubItems(1).Text
                 Next
-                File.WriteAllText(Spath & GetTaskManageGroup().TextBox25.Text.Trim & StringTable.GetString(305093687), Strin)
+                File.WriteAllText(folder & GetTaskManageGroup().TextBox25.Text.Trim & StringTable.GetString(305093687), content)
                 If Not GetTaskManageGroup().cb_ImportExistingCL.Items.Contains(GetTaskManageGroup().TextBox25.Text) Then
                     GetTaskManageGroup().cb_ImportExistingCL.Items.Add(GetTaskManageGroup().TextBox25.Text)
                 End If
@@ -276,14 +276,14 @@ Partial Module Runing
     Private Sub AddInternalLink(ByVal sender As Object, ByVal e As System.EventArgs)
         If GetTaskManageGroup().TextBox16.Text.Trim.Length > 0 Then
             If GetTaskManageGroup().TextBox13.Text.Trim.Length > 0 Then
-                Dim itemL As ListViewItem
-                itemL = New ListViewItem(GetTaskManageGroup().TextBox16.Text.Trim)
-                Dim Strin As String = GetTaskManageGroup().TextBox13.Text.Trim
-                If Not (Strin.Contains(StringTable.GetString(305076804)) AndAlso Strin.Contains(StringTable.GetString(305076822))) Then
-                    Strin = StringTable.GetString(305076804) & Strin
+                Dim item As ListViewItem
+                item = New ListViewItem(GetTaskManageGroup().TextBox16.Text.Trim)
+                Dim link As String = GetTaskManageGroup().TextBox13.Text.Trim
+                If Not (link.Contains(StringTable.GetString(305076804)) AndAlso link.Contains(StringTable.GetString(305076822))) Then
+                    link = StringTable.GetString(305076804) & link
                 End If
-                itemL.SubItems.Add(Strin)
-                GetTaskManageGroup().ListView1.Items.Add(itemL)
+                item.SubItems.Add(link)
+                GetTaskManageGroup().ListView1.Items.Add(item)
                 GetTaskManageGroup().TextBox16.Text = String.Empty
                 GetTaskManageGroup().TextBox13.Text = String.Empty
                 GetTaskManageGroup().TextBox16.Focus()
