@@ -65,114 +65,109 @@ Partial Public Module Runing
 
         If GetOpenFileDialog().ShowDialog = DialogResult.OK Then
 
-            Dim tmp As New AcquisitionResult(Nothing)
-            If tmp.LoadFromXml(GetOpenFileDialog().FileName) Then
+            Dim loaded As New AcquisitionResult(Nothing)
+            If loaded.LoadFromXml(GetOpenFileDialog().FileName) Then
 
                 Dim HtmlWrap As String = ""
                 Dim HtmlLi As String = ""
                 Dim HtmlRateTip As String = ""
                 Dim RateTip As String = "data-kf=""{%Rate%}"" data-kourl=""{%DefaultUrl%}"" data-ConfigDom=""{%ConfigDom%}""  ><br/>推广网站<br/>"
-                Dim HtmlThree As String = ""
+                Dim HtmlRateEnd As String = ""
                 Dim HtmlLiEnd As String = ""
-                Dim ObjectString As String = "onclick=""javascript:void(0)"" data-kg=""""" & _
-                                             " data-kd=""{%TimeStamp%}"" data-index=""{%Index%}" & _
-                                             """ data-dsrid=""""" & _
-                                             " data-type=""{%DataType%}"" data-key=""{%NID%}""" & _
-                                             " data-catid=""{%CatID%}"" data-state=""{%Mark%}"""
-                Dim sTipHtml() As String = New String() {"", ""}
+                Dim statusHtml() As String = New String() {"", ""}
                 Dim ContentString = String.Empty
 
-                ' k runs on across both loops, so error records continue the numbering after the
-                ' successful ones. With 5 records and 2 error records the indexes are 0 to 6,
+                ' itemIndex runs on across both loops, so error records continue the numbering after
+                ' the successful ones. With 5 records and 2 error records the indexes are 0 to 6,
                 ' which matches the item order in FillRecordList.
-                Dim k As Integer = 0 '循环圈数
+                Dim itemIndex As Integer = 0 '循环圈数
 
-                For index As Integer = 0 To tmp.Records.Count - 1
+                For index As Integer = 0 To loaded.Records.Count - 1
 
                     ' The first Replace uses up every {%Index%} in the template, so the later
-                    ' Replace with k only reaches placeholders that sTipHtml(0) itself contains.
+                    ' Replace with itemIndex only reaches placeholders that statusHtml(0) itself
+                    ' contains.
                     ' The picture address is preferred over the picture URL, and the shop link is
                     ' used when the item link is empty.
-                    ContentString &= HtmlLi.Replace("{%Index%}", sTipHtml(0)) _
-                        .Replace("{%DefaultUrl%}", EncodeHtml(IIf(tmp.Records(index).GetPicAddress().Length > 0, tmp.Records(index).GetPicAddress(), tmp.Records(index).GetPicUrl()))) _
-                        .Replace("{%Iids%}", EncodeHtml(tmp.Records(index).GetTitle())) _
-                        .Replace("{%TimeStamp%}", EncodeHtml(tmp.Records(index).GetTag())) _
-                        .Replace("{%NID%}", EncodeHtml(tmp.Records(index).GetPrice())) _
-                        .Replace("{%DataType%}", EncodeHtml(tmp.Records(index).GetSynopsis())) _
-                        .Replace("{%CatID%}", EncodeHtml(IIf(tmp.Records(index).GetLink().Length = 0, tmp.Records(index).GetShopLink(), tmp.Records(index).GetLink()))) _
-                        .Replace("{%Mark%}", tmp.Records(index).GetAcquisitionInfo().ToString) _
-                        .Replace("{%Index%}", k)
+                    ContentString &= HtmlLi.Replace("{%Index%}", statusHtml(0)) _
+                        .Replace("{%DefaultUrl%}", EncodeHtml(IIf(loaded.Records(index).GetPicAddress().Length > 0, loaded.Records(index).GetPicAddress(), loaded.Records(index).GetPicUrl()))) _
+                        .Replace("{%Iids%}", EncodeHtml(loaded.Records(index).GetTitle())) _
+                        .Replace("{%TimeStamp%}", EncodeHtml(loaded.Records(index).GetTag())) _
+                        .Replace("{%NID%}", EncodeHtml(loaded.Records(index).GetPrice())) _
+                        .Replace("{%DataType%}", EncodeHtml(loaded.Records(index).GetSynopsis())) _
+                        .Replace("{%CatID%}", EncodeHtml(IIf(loaded.Records(index).GetLink().Length = 0, loaded.Records(index).GetShopLink(), loaded.Records(index).GetLink()))) _
+                        .Replace("{%Mark%}", loaded.Records(index).GetAcquisitionInfo().ToString) _
+                        .Replace("{%Index%}", itemIndex)
 
-                    ' Records without Rates get no rate block and no HtmlThree closing part.
-                    If tmp.Records(index).Rates IsNot Nothing Then
+                    ' Records without Rates get no rate block and no HtmlRateEnd closing part.
+                    If loaded.Records(index).Rates IsNot Nothing Then
 
                         ' {%length%} receives the full Rates count, not the number of rates
                         ' actually written.
-                        ContentString &= HtmlRateTip.Replace("{%Index%}", k).Replace("{%length%}", tmp.Records(index).Rates.Count)
+                        ContentString &= HtmlRateTip.Replace("{%Index%}", itemIndex).Replace("{%length%}", loaded.Records(index).Rates.Count)
 
-                        For rateIndex As Integer = 0 To tmp.Records(index).Rates.Count - 1
+                        For rateIndex As Integer = 0 To loaded.Records(index).Rates.Count - 1
 
-                            ContentString &= RateTip.Replace("{%Rate%}", EncodeHtml(tmp.Records(index).Rates(rateIndex).Score)) _
-                                .Replace("{%ConfigDom%}", EncodeHtml(tmp.Records(index).Rates(rateIndex).Nick)) _
-                                .Replace("{%DefaultUrl%}", EncodeHtml(tmp.Records(index).Rates(rateIndex).Content)) _
-                                .Replace("{%PromoTag%}", EncodeHtml(tmp.Records(index).Rates(rateIndex).Date)) _
-                                .Replace("{%ReplaceTag%}", EncodeHtml(tmp.Records(index).Rates(rateIndex).Reply)) _
-                                .Replace("{%RegexSign%}", EncodeHtml(tmp.Records(index).Rates(rateIndex).ReplyDate))
+                            ContentString &= RateTip.Replace("{%Rate%}", EncodeHtml(loaded.Records(index).Rates(rateIndex).Score)) _
+                                .Replace("{%ConfigDom%}", EncodeHtml(loaded.Records(index).Rates(rateIndex).Nick)) _
+                                .Replace("{%DefaultUrl%}", EncodeHtml(loaded.Records(index).Rates(rateIndex).Content)) _
+                                .Replace("{%PromoTag%}", EncodeHtml(loaded.Records(index).Rates(rateIndex).Date)) _
+                                .Replace("{%ReplaceTag%}", EncodeHtml(loaded.Records(index).Rates(rateIndex).Reply)) _
+                                .Replace("{%RegexSign%}", EncodeHtml(loaded.Records(index).Rates(rateIndex).ReplyDate))
 
                             ' Stops once index 9 has been appended, so at most ten rates are
                             ' written. A record with 25 rates writes 10.
                             If rateIndex = 9 Then Exit For
                         Next
-                        ContentString &= HtmlThree
+                        ContentString &= HtmlRateEnd
 
                     End If
 
                     ContentString &= HtmlLiEnd
-                    k += 1
+                    itemIndex += 1
                 Next
 
-                ' Error records use sTipHtml(1) and have no shop link fallback.
-                For index As Integer = 0 To tmp.ErrRecords.Count - 1
+                ' Error records use statusHtml(1) and have no shop link fallback.
+                For index As Integer = 0 To loaded.ErrRecords.Count - 1
 
-                    ContentString &= HtmlLi.Replace("{%Index%}", sTipHtml(1)) _
-                        .Replace("{%DefaultUrl%}", EncodeHtml(IIf(tmp.ErrRecords(index).GetPicAddress().Length > 0, tmp.ErrRecords(index).GetPicAddress(), tmp.ErrRecords(index).GetPicUrl()))) _
-                        .Replace("{%Iids%}", EncodeHtml(tmp.ErrRecords(index).GetTitle())) _
-                        .Replace("{%TimeStamp%}", EncodeHtml(tmp.ErrRecords(index).GetTag())) _
-                        .Replace("{%NID%}", EncodeHtml(tmp.ErrRecords(index).GetPrice())) _
-                        .Replace("{%DataType%}", EncodeHtml(tmp.ErrRecords(index).GetSynopsis())) _
-                        .Replace("{%CatID%}", EncodeHtml(tmp.ErrRecords(index).GetLink())) _
-                        .Replace("{%Mark%}", tmp.ErrRecords(index).GetAcquisitionInfo().ToString) _
-                        .Replace("{%Index%}", k)
+                    ContentString &= HtmlLi.Replace("{%Index%}", statusHtml(1)) _
+                        .Replace("{%DefaultUrl%}", EncodeHtml(IIf(loaded.ErrRecords(index).GetPicAddress().Length > 0, loaded.ErrRecords(index).GetPicAddress(), loaded.ErrRecords(index).GetPicUrl()))) _
+                        .Replace("{%Iids%}", EncodeHtml(loaded.ErrRecords(index).GetTitle())) _
+                        .Replace("{%TimeStamp%}", EncodeHtml(loaded.ErrRecords(index).GetTag())) _
+                        .Replace("{%NID%}", EncodeHtml(loaded.ErrRecords(index).GetPrice())) _
+                        .Replace("{%DataType%}", EncodeHtml(loaded.ErrRecords(index).GetSynopsis())) _
+                        .Replace("{%CatID%}", EncodeHtml(loaded.ErrRecords(index).GetLink())) _
+                        .Replace("{%Mark%}", loaded.ErrRecords(index).GetAcquisitionInfo().ToString) _
+                        .Replace("{%Index%}", itemIndex)
 
-                    If tmp.ErrRecords(index).Rates IsNot Nothing Then
-                        ContentString &= HtmlRateTip.Replace("{%Index%}", k).Replace("{%length%}", tmp.ErrRecords(index).Rates.Count)
-                        For rateIndex As Integer = 0 To tmp.ErrRecords(index).Rates.Count - 1
-                            ContentString &= RateTip.Replace("{%Rate%}", EncodeHtml(tmp.ErrRecords(index).Rates(rateIndex).Score)) _
-                                .Replace("{%ConfigDom%}", EncodeHtml(tmp.ErrRecords(index).Rates(rateIndex).Nick)) _
-                                .Replace("{%DefaultUrl%}", EncodeHtml(tmp.ErrRecords(index).Rates(rateIndex).Content)) _
-                                .Replace("{%PromoTag%}", EncodeHtml(tmp.ErrRecords(index).Rates(rateIndex).Date)) _
-                                .Replace("{%ReplaceTag%}", EncodeHtml(tmp.ErrRecords(index).Rates(rateIndex).Reply)) _
-                                .Replace("{%RegexSign%}", EncodeHtml(tmp.ErrRecords(index).Rates(rateIndex).ReplyDate))
+                    If loaded.ErrRecords(index).Rates IsNot Nothing Then
+                        ContentString &= HtmlRateTip.Replace("{%Index%}", itemIndex).Replace("{%length%}", loaded.ErrRecords(index).Rates.Count)
+                        For rateIndex As Integer = 0 To loaded.ErrRecords(index).Rates.Count - 1
+                            ContentString &= RateTip.Replace("{%Rate%}", EncodeHtml(loaded.ErrRecords(index).Rates(rateIndex).Score)) _
+                                .Replace("{%ConfigDom%}", EncodeHtml(loaded.ErrRecords(index).Rates(rateIndex).Nick)) _
+                                .Replace("{%DefaultUrl%}", EncodeHtml(loaded.ErrRecords(index).Rates(rateIndex).Content)) _
+                                .Replace("{%PromoTag%}", EncodeHtml(loaded.ErrRecords(index).Rates(rateIndex).Date)) _
+                                .Replace("{%ReplaceTag%}", EncodeHtml(loaded.ErrRecords(index).Rates(rateIndex).Reply)) _
+                                .Replace("{%RegexSign%}", EncodeHtml(loaded.ErrRecords(index).Rates(rateIndex).ReplyDate))
                             If rateIndex > 9 Then Exit For
                         Next
-                        ContentString &= HtmlThree
+                        ContentString &= HtmlRateEnd
 
                     End If
 
                     ContentString &= HtmlLiEnd
-                    k += 1
+                    itemIndex += 1
 
                 Next
 
                 ' HtmlWrap is placed both before and after the content.
-                Dim strtmp As String = HtmlWrap & ContentString & HtmlWrap
-                GetViewCollectBrowser().DocumentText = strtmp
+                GetViewCollectBrowser().DocumentText = HtmlWrap & ContentString & HtmlWrap
                 GetCloseButton().Enabled = True
 
                 ' Repair is offered only when error records exist.
-                GetRepairButton().Enabled = tmp.ErrRecords.Count > 0
+                GetRepairButton().Enabled = loaded.ErrRecords.Count > 0
 
-                ShowResultSummary(tmp)
+                ShowResultSummary(loaded)
 
             End If
 
@@ -210,94 +205,94 @@ Partial Public Module Runing
     ''' Stores the result in the panel's Tag, then rebuilds five 20-pixel summary rows plus the
     ''' record list and filter combo.
     ''' </summary>
-    Private Sub ShowResultSummary(ByVal e As AcquisitionResult)
+    Private Sub ShowResultSummary(ByVal result As AcquisitionResult)
 
-        GetViewCollectInfoPanel().Tag = e
+        GetViewCollectInfoPanel().Tag = result
 
         ' Old controls are disposed before the new ones are added.
         ClearControls(GetViewCollectInfoPanel())
 
-        Dim lblws As New Label With {.AutoSize = False, _
+        Dim summaryLabel As New Label With {.AutoSize = False, _
                                      .Size = New Size(GetViewCollectInfoPanel().Width, 20), _
-                                     .Text = "    采集网址：" & e.Website, _
+                                     .Text = "    采集网址：" & result.Website, _
                                      .Margin = New Padding(0), _
                                      .TextAlign = ContentAlignment.MiddleLeft}
 
-        GetViewCollectInfoPanel().Controls.Add(lblws)
+        GetViewCollectInfoPanel().Controls.Add(summaryLabel)
 
-        lblws = New Label With {.AutoSize = False, _
+        summaryLabel = New Label With {.AutoSize = False, _
                                      .Size = New Size(GetViewCollectInfoPanel().Width, 20), _
-                                     .Text = "    采集名称：" & e.CaseName, _
+                                     .Text = "    采集名称：" & result.CaseName, _
                                      .Margin = New Padding(0), _
                                      .TextAlign = ContentAlignment.MiddleLeft}
 
-        GetViewCollectInfoPanel().Controls.Add(lblws)
+        GetViewCollectInfoPanel().Controls.Add(summaryLabel)
 
-        lblws = New Label With {.AutoSize = False, _
+        summaryLabel = New Label With {.AutoSize = False, _
                                      .Size = New Size(GetViewCollectInfoPanel().Width, 20), _
-                                     .Text = "    采集时间：" & Format(e.AcqTime, "yyyy-MM-dd HH时mm分ss秒"), _
+                                     .Text = "    采集时间：" & Format(result.AcqTime, "yyyy-MM-dd HH时mm分ss秒"), _
                                      .Margin = New Padding(0), _
                                      .TextAlign = ContentAlignment.MiddleLeft}
 
-        GetViewCollectInfoPanel().Controls.Add(lblws)
+        GetViewCollectInfoPanel().Controls.Add(summaryLabel)
 
-        lblws = New Label With {.AutoSize = False, _
+        summaryLabel = New Label With {.AutoSize = False, _
                                      .Size = New Size(GetViewCollectInfoPanel().Width, 20), _
-                                     .Text = "    成功记录：" & e.Records.Count & "条", _
+                                     .Text = "    成功记录：" & result.Records.Count & "条", _
                                      .Margin = New Padding(0), _
                                      .TextAlign = ContentAlignment.MiddleLeft}
 
-        GetViewCollectInfoPanel().Controls.Add(lblws)
+        GetViewCollectInfoPanel().Controls.Add(summaryLabel)
 
-        lblws = New Label With {.AutoSize = False, _
+        summaryLabel = New Label With {.AutoSize = False, _
                                      .Size = New Size(GetViewCollectInfoPanel().Width, 20), _
-                                     .Text = "    异常提示：" & e.ErrRecords.Count & "条", _
+                                     .Text = "    异常提示：" & result.ErrRecords.Count & "条", _
                                      .Margin = New Padding(0), _
                                      .TextAlign = ContentAlignment.MiddleLeft}
 
-        GetViewCollectInfoPanel().Controls.Add(lblws)
+        GetViewCollectInfoPanel().Controls.Add(summaryLabel)
 
-        Dim lblzj As New GroupBox With {.Size = New Size(GetViewCollectInfoPanel().Width - 3, 352), _
+        Dim listGroup As New GroupBox With {.Size = New Size(GetViewCollectInfoPanel().Width - 3, 352), _
                                         .Margin = New Padding(0)}
-        GetViewCollectInfoPanel().Controls.Add(lblzj)
+        GetViewCollectInfoPanel().Controls.Add(listGroup)
 
-        Dim chklist As New CheckedListBox With {.Dock = DockStyle.Fill}
+        Dim recordList As New CheckedListBox With {.Dock = DockStyle.Fill}
 
-        lblzj.Controls.Add(chklist)
+        listGroup.Controls.Add(recordList)
 
-        FillRecordList(e, chklist)
+        FillRecordList(result, recordList)
 
-        AddHandler chklist.SelectedIndexChanged, AddressOf OnRecordListSelectionChanged
+        AddHandler recordList.SelectedIndexChanged, AddressOf OnRecordListSelectionChanged
 
         ' This panel is added after the filled list, and docking handles the higher index first.
         ' That lets the panel claim the top 22 pixels before the list fills the rest.
-        Dim lblss As New Panel With {.Dock = DockStyle.Top, _
+        Dim filterPanel As New Panel With {.Dock = DockStyle.Top, _
                                      .Height = 22}
 
-        lblzj.Controls.Add(lblss)
+        listGroup.Controls.Add(filterPanel)
 
-        Dim lblcomboBox As New ComboBox With {.Width = 74, _
+        Dim filterCombo As New ComboBox With {.Width = 74, _
                                               .DropDownStyle = ComboBoxStyle.DropDownList}
         ' "全部" is always the first entry. Each status option is added at most once, and only when
         ' at least one record has that status.
-        lblcomboBox.Items.Add("全部")
+        filterCombo.Items.Add("全部")
 
-        For i As Integer = 0 To e.Records.Count - 1
+        For i As Integer = 0 To result.Records.Count - 1
 
-            If e.Records(i).GetAcquisitionInfo() = AcquisitionResult.AcquisitionErrInfo.已上传 Then
+            If result.Records(i).GetAcquisitionInfo() = AcquisitionResult.AcquisitionErrInfo.已上传 Then
 
-                lblcomboBox.Items.Add("已上传")
+                filterCombo.Items.Add("已上传")
 
                 Exit For
 
             End If
         Next
 
-        For i As Integer = 0 To e.Records.Count - 1
+        For i As Integer = 0 To result.Records.Count - 1
 
-            If e.Records(i).GetAcquisitionInfo() = AcquisitionResult.AcquisitionErrInfo.采集完成 Then
+            If result.Records(i).GetAcquisitionInfo() = AcquisitionResult.AcquisitionErrInfo.采集完成 Then
 
-                lblcomboBox.Items.Add("未上传")
+                filterCombo.Items.Add("未上传")
 
                 Exit For
 
@@ -305,20 +300,20 @@ Partial Public Module Runing
         Next
 
         ' The error option appears only when error records exist.
-        If e.ErrRecords.Count > 0 Then
-            lblcomboBox.Items.Add("错误信息")
+        If result.ErrRecords.Count > 0 Then
+            filterCombo.Items.Add("错误信息")
         End If
 
-        lblss.Controls.Add(lblcomboBox)
+        filterPanel.Controls.Add(filterCombo)
 
         ' The combo's Tag carries the list it filters.
-        lblcomboBox.Tag = chklist
+        filterCombo.Tag = recordList
 
         ' The selection is set before the handler is attached, so the initial "全部" choice does not
         ' fire FilterComboSelected.
-        lblcomboBox.SelectedIndex = 0
+        filterCombo.SelectedIndex = 0
 
-        AddHandler lblcomboBox.SelectedIndexChanged, AddressOf FilterComboSelected
+        AddHandler filterCombo.SelectedIndexChanged, AddressOf FilterComboSelected
 
     End Sub
 
@@ -327,34 +322,34 @@ Partial Public Module Runing
     ''' the loop ends once the collection is empty. Children are cleared depth first, before their
     ''' parent is disposed.
     ''' </summary>
-    Private Sub ClearControls(ByVal e As Control)
+    Private Sub ClearControls(ByVal parent As Control)
 
-        Do While e.Controls.Count <> 0
-            If e.Controls(0).Controls.Count > 0 Then
-                ClearControls(e.Controls(0))
+        Do While parent.Controls.Count <> 0
+            If parent.Controls(0).Controls.Count > 0 Then
+                ClearControls(parent.Controls(0))
             End If
-            e.Controls(0).Dispose()
+            parent.Controls(0).Dispose()
         Loop
 
     End Sub
 
     ''' <summary>
-    ''' Records are added before error records so that a list index equals the k index written into
-    ''' the HTML.
+    ''' Records are added before error records so that a list index equals the itemIndex written
+    ''' into the HTML.
     ''' </summary>
-    Private Sub FillRecordList(ByVal e As AcquisitionResult, ByVal chklist As CheckedListBox)
+    Private Sub FillRecordList(ByVal result As AcquisitionResult, ByVal recordList As CheckedListBox)
 
-        chklist.Items.Clear()
+        recordList.Items.Clear()
 
-        For i As Integer = 0 To e.Records.Count - 1
+        For i As Integer = 0 To result.Records.Count - 1
 
-            chklist.Items.Add(e.Records(i).GetTitle())
+            recordList.Items.Add(result.Records(i).GetTitle())
 
         Next
 
-        For i As Integer = 0 To e.ErrRecords.Count - 1
+        For i As Integer = 0 To result.ErrRecords.Count - 1
 
-            chklist.Items.Add(e.ErrRecords(i).GetTitle())
+            recordList.Items.Add(result.ErrRecords(i).GetTitle())
 
         Next
 
@@ -366,236 +361,236 @@ Partial Public Module Runing
     ''' further "=". For "a=1;b=2;c=3;d=4" the boxes get 1, 2, 3 and 4. Labels and boxes alternate,
     ''' so the label or box above a new one is the control added two before it.
     ''' </summary>
-    Private Sub BuildUpRuleEditors(ByVal e As Control, ByVal upin As UpRules)
+    Private Sub BuildUpRuleEditors(ByVal host As Control, ByVal rules As UpRules)
 
-        Dim DataTypeLabel As New Label
-        With DataTypeLabel
+        Dim fieldLabel As New Label
+        With fieldLabel
             .AutoSize = True
             .Text = "数据类型："
             .Location = New Point(6, 3)
         End With
-        e.Controls.Add(DataTypeLabel)
+        host.Controls.Add(fieldLabel)
 
-        Dim str As String = upin.DataType  '获取数据类型
+        Dim dataType As String = rules.DataType  '获取数据类型
 
-        Dim DataTypeText As New TextBox
-        With DataTypeText
+        Dim fieldBox As New TextBox
+        With fieldBox
             .Width = 75
             .Location = New Point(53, 0)
-            .Text = str.Split(";"c)(0).Split("="c)(1)
+            .Text = dataType.Split(";"c)(0).Split("="c)(1)
         End With
-        e.Controls.Add(DataTypeText)
+        host.Controls.Add(fieldBox)
 
-        DataTypeLabel = New Label
-        With DataTypeLabel
+        fieldLabel = New Label
+        With fieldLabel
             .AutoSize = True
             .Text = "分隔符："
-            .Location = New Point(6, e.Controls(e.Controls.Count - 2).Bottom + 11)
+            .Location = New Point(6, host.Controls(host.Controls.Count - 2).Bottom + 11)
         End With
-        e.Controls.Add(DataTypeLabel)
+        host.Controls.Add(fieldLabel)
 
-        DataTypeText = New TextBox
-        With DataTypeText
+        fieldBox = New TextBox
+        With fieldBox
             .Width = 75
-            .Location = New Point(53, e.Controls(e.Controls.Count - 2).Bottom + 2)
-            .Text = str.Split(";"c)(1).Split("="c)(1)
+            .Location = New Point(53, host.Controls(host.Controls.Count - 2).Bottom + 2)
+            .Text = dataType.Split(";"c)(1).Split("="c)(1)
         End With
-        e.Controls.Add(DataTypeText)
+        host.Controls.Add(fieldBox)
 
-        DataTypeLabel = New Label
-        With DataTypeLabel
+        fieldLabel = New Label
+        With fieldLabel
             .AutoSize = True
             .Text = "后缀："
-            .Location = New Point(6, e.Controls(e.Controls.Count - 2).Bottom + 11)
+            .Location = New Point(6, host.Controls(host.Controls.Count - 2).Bottom + 11)
         End With
-        e.Controls.Add(DataTypeLabel)
+        host.Controls.Add(fieldLabel)
 
-        DataTypeText = New TextBox
-        With DataTypeText
+        fieldBox = New TextBox
+        With fieldBox
             .Width = 75
-            .Location = New Point(53, e.Controls(e.Controls.Count - 2).Bottom + 2)
-            .Text = str.Split(";"c)(2).Split("="c)(1)
+            .Location = New Point(53, host.Controls(host.Controls.Count - 2).Bottom + 2)
+            .Text = dataType.Split(";"c)(2).Split("="c)(1)
         End With
-        e.Controls.Add(DataTypeText)
+        host.Controls.Add(fieldBox)
 
-        DataTypeLabel = New Label
-        With DataTypeLabel
+        fieldLabel = New Label
+        With fieldLabel
             .AutoSize = True
             .Text = "密码："
-            .Location = New Point(6, e.Controls(e.Controls.Count - 2).Bottom + 11)
+            .Location = New Point(6, host.Controls(host.Controls.Count - 2).Bottom + 11)
         End With
-        e.Controls.Add(DataTypeLabel)
+        host.Controls.Add(fieldLabel)
 
-        DataTypeText = New TextBox
-        With DataTypeText
+        fieldBox = New TextBox
+        With fieldBox
             .Width = 75
-            .Location = New Point(53, e.Controls(e.Controls.Count - 2).Bottom + 2)
-            .Text = str.Split(";"c)(3).Split("="c)(1)
+            .Location = New Point(53, host.Controls(host.Controls.Count - 2).Bottom + 2)
+            .Text = dataType.Split(";"c)(3).Split("="c)(1)
             .PasswordChar = "-"c
         End With
-        e.Controls.Add(DataTypeText)
+        host.Controls.Add(fieldBox)
 
-        DataTypeLabel = New Label
-        With DataTypeLabel
+        fieldLabel = New Label
+        With fieldLabel
             .AutoSize = True
             .Text = "图片路径："
-            .Location = New Point(6, e.Controls(e.Controls.Count - 2).Bottom + 11)
+            .Location = New Point(6, host.Controls(host.Controls.Count - 2).Bottom + 11)
         End With
-        e.Controls.Add(DataTypeLabel)
+        host.Controls.Add(fieldLabel)
 
-        DataTypeText = New TextBox
-        With DataTypeText
+        fieldBox = New TextBox
+        With fieldBox
             .Width = 75
-            .Location = New Point(53, e.Controls(e.Controls.Count - 2).Bottom + 2)
-            .Text = upin.UploadUrl.Split("="c)(1)
+            .Location = New Point(53, host.Controls(host.Controls.Count - 2).Bottom + 2)
+            .Text = rules.UploadUrl.Split("="c)(1)
         End With
-        e.Controls.Add(DataTypeText)
+        host.Controls.Add(fieldBox)
 
-        DataTypeLabel = New Label
-        With DataTypeLabel
+        fieldLabel = New Label
+        With fieldLabel
             .AutoSize = True
             .Text = "文件名："
-            .Location = New Point(6, e.Controls(e.Controls.Count - 2).Bottom + 11)
+            .Location = New Point(6, host.Controls(host.Controls.Count - 2).Bottom + 11)
         End With
-        e.Controls.Add(DataTypeLabel)
+        host.Controls.Add(fieldLabel)
 
-        DataTypeText = New TextBox
-        With DataTypeText
+        fieldBox = New TextBox
+        With fieldBox
             .Width = 75
-            .Location = New Point(53, e.Controls(e.Controls.Count - 2).Bottom + 2)
-            .Text = upin.SaveName.Split("="c)(1)
+            .Location = New Point(53, host.Controls(host.Controls.Count - 2).Bottom + 2)
+            .Text = rules.SaveName.Split("="c)(1)
         End With
-        e.Controls.Add(DataTypeText)
+        host.Controls.Add(fieldBox)
 
-        DataTypeLabel = New Label
-        With DataTypeLabel
+        fieldLabel = New Label
+        With fieldLabel
             .AutoSize = True
             .Text = "文件类型："
-            .Location = New Point(6, e.Controls(e.Controls.Count - 2).Bottom + 11)
+            .Location = New Point(6, host.Controls(host.Controls.Count - 2).Bottom + 11)
         End With
-        e.Controls.Add(DataTypeLabel)
+        host.Controls.Add(fieldLabel)
 
-        Dim combobox As New ComboBox
-        With combobox
+        Dim imageTypeCombo As New ComboBox
+        With imageTypeCombo
             .DropDownStyle = ComboBoxStyle.DropDownList
-            .Location = New Point(53, DataTypeText.Bottom + 2)
+            .Location = New Point(53, fieldBox.Bottom + 2)
             .Width = 75
         End With
 
-        combobox.Items.AddRange(New String() {"JPEG", "BMP"})
+        imageTypeCombo.Items.AddRange(New String() {"JPEG", "BMP"})
         ' The text after "=" is used as an index into the list just added. 0 selects JPEG and 1
         ' selects BMP, so "x=1" selects BMP.
-        combobox.SelectedIndex = upin.ImageType.Split("="c)(1)
+        imageTypeCombo.SelectedIndex = rules.ImageType.Split("="c)(1)
 
-        e.Controls.Add(combobox)
+        host.Controls.Add(imageTypeCombo)
 
         ' The watermark fields below start enabled only when WaterMarket is set.
-        Dim cbx As New CheckBox() With {.AutoSize = True, .Text = "水印", .Location = New Point(6, DataTypeLabel.Bottom + 11), .Checked = upin.WaterMarket}
+        Dim watermarkCheck As New CheckBox() With {.AutoSize = True, .Text = "水印", .Location = New Point(6, fieldLabel.Bottom + 11), .Checked = rules.WaterMarket}
 
-        e.Controls.Add(cbx)
+        host.Controls.Add(watermarkCheck)
 
         ' Collects the four watermark text boxes. The check box's Tag carries them for
         ' ToggleControlsEnabled.
-        Dim pnitems As New List(Of Control)
+        Dim watermarkBoxes As New List(Of Control)
 
-        DataTypeLabel = New Label
-        With DataTypeLabel
+        fieldLabel = New Label
+        With fieldLabel
             .AutoSize = True
             .Text = "文本："
-            .Location = New Point(6, cbx.Bottom + 9)
+            .Location = New Point(6, watermarkCheck.Bottom + 9)
         End With
-        e.Controls.Add(DataTypeLabel)
+        host.Controls.Add(fieldLabel)
 
-        DataTypeText = New TextBox
-        With DataTypeText
+        fieldBox = New TextBox
+        With fieldBox
             .Width = 75
-            .Location = New Point(53, cbx.Bottom + 4)
-            .Text = upin.WaterText
-            .Enabled = cbx.Checked
+            .Location = New Point(53, watermarkCheck.Bottom + 4)
+            .Text = rules.WaterText
+            .Enabled = watermarkCheck.Checked
         End With
 
-        e.Controls.Add(DataTypeText)
+        host.Controls.Add(fieldBox)
 
-        pnitems.Add(DataTypeText)
+        watermarkBoxes.Add(fieldBox)
 
-        DataTypeLabel = New Label
-        With DataTypeLabel
+        fieldLabel = New Label
+        With fieldLabel
             .AutoSize = True
             .Text = "后缀："
-            .Location = New Point(6, e.Controls(e.Controls.Count - 2).Bottom + 11)
+            .Location = New Point(6, host.Controls(host.Controls.Count - 2).Bottom + 11)
         End With
-        e.Controls.Add(DataTypeLabel)
+        host.Controls.Add(fieldLabel)
 
-        DataTypeText = New TextBox
-        With DataTypeText
+        fieldBox = New TextBox
+        With fieldBox
             .Width = 75
-            .Location = New Point(53, e.Controls(e.Controls.Count - 2).Bottom + 2)
-            .Text = upin.WaterFileName
-            .Enabled = cbx.Checked
+            .Location = New Point(53, host.Controls(host.Controls.Count - 2).Bottom + 2)
+            .Text = rules.WaterFileName
+            .Enabled = watermarkCheck.Checked
         End With
-        e.Controls.Add(DataTypeText)
+        host.Controls.Add(fieldBox)
 
-        pnitems.Add(DataTypeText)
+        watermarkBoxes.Add(fieldBox)
 
-        DataTypeLabel = New Label
-        With DataTypeLabel
+        fieldLabel = New Label
+        With fieldLabel
             .AutoSize = True
             .Text = "密码："
-            .Location = New Point(6, e.Controls(e.Controls.Count - 2).Bottom + 11)
+            .Location = New Point(6, host.Controls(host.Controls.Count - 2).Bottom + 11)
         End With
-        e.Controls.Add(DataTypeLabel)
+        host.Controls.Add(fieldLabel)
 
-        DataTypeText = New TextBox
-        With DataTypeText
+        fieldBox = New TextBox
+        With fieldBox
             .Width = 75
-            .Location = New Point(53, e.Controls(e.Controls.Count - 2).Bottom + 2)
-            .Text = upin.WaterPass
+            .Location = New Point(53, host.Controls(host.Controls.Count - 2).Bottom + 2)
+            .Text = rules.WaterPass
             .PasswordChar = "-"c
-            .Enabled = cbx.Checked
+            .Enabled = watermarkCheck.Checked
         End With
 
-        e.Controls.Add(DataTypeText)
+        host.Controls.Add(fieldBox)
 
-        pnitems.Add(DataTypeText)
+        watermarkBoxes.Add(fieldBox)
 
-        DataTypeLabel = New Label
-        With DataTypeLabel
+        fieldLabel = New Label
+        With fieldLabel
             .AutoSize = True
             .Text = "透明度："
-            .Location = New Point(6, e.Controls(e.Controls.Count - 2).Bottom + 11)
+            .Location = New Point(6, host.Controls(host.Controls.Count - 2).Bottom + 11)
         End With
-        e.Controls.Add(DataTypeLabel)
+        host.Controls.Add(fieldLabel)
 
-        DataTypeText = New TextBox
-        With DataTypeText
+        fieldBox = New TextBox
+        With fieldBox
             .Width = 75
-            .Location = New Point(53, e.Controls(e.Controls.Count - 2).Bottom + 2)
-            .Text = upin.WaterPath
-            .Enabled = cbx.Checked
+            .Location = New Point(53, host.Controls(host.Controls.Count - 2).Bottom + 2)
+            .Text = rules.WaterPath
+            .Enabled = watermarkCheck.Checked
         End With
 
-        e.Controls.Add(DataTypeText)
+        host.Controls.Add(fieldBox)
 
-        pnitems.Add(DataTypeText)
+        watermarkBoxes.Add(fieldBox)
 
-        cbx.Tag = pnitems
+        watermarkCheck.Tag = watermarkBoxes
 
         ' Attached after Checked and Enabled are set, so building the editors does not trigger a
         ' toggle.
-        AddHandler cbx.CheckedChanged, AddressOf ToggleControlsEnabled
+        AddHandler watermarkCheck.CheckedChanged, AddressOf ToggleControlsEnabled
 
     End Sub
 
     ''' <summary>
     ''' Scrolls the browser to the element whose id is the selected list index. This relies on the
-    ''' list order (records, then error records) matching the k numbering used in the HTML.
+    ''' list order (records, then error records) matching the itemIndex numbering used in the HTML.
     ''' </summary>
     Private Sub OnRecordListSelectionChanged(ByVal sender As Object, ByVal e As EventArgs)
 
-        Dim cbx As CheckedListBox = CType(sender, CheckedListBox)
+        Dim recordList As CheckedListBox = CType(sender, CheckedListBox)
         ' Without a loaded page, or an element of that id in it, the page stays as it is.
         Dim page As HtmlDocument = GetViewCollectBrowser().Document
-        Dim element As HtmlElement = If(page Is Nothing, Nothing, page.GetElementById(cbx.SelectedIndex))
+        Dim element As HtmlElement = If(page Is Nothing, Nothing, page.GetElementById(recordList.SelectedIndex))
         If element IsNot Nothing Then page.Window.ScrollTo(0, element.OffsetRectangle.Top)
 
     End Sub
