@@ -40,8 +40,7 @@ Module AppUtilities
 
     Public Function ExecuteScript(ByVal connectionString As String, ByVal script As String, ByRef errorMessage As String, Optional ByVal values As List(Of String) = Nothing) As Boolean
         errorMessage = String.Empty
-        Dim connString As String = connectionString
-        Dim connection As MySqlConnection = New MySqlConnection(connString)
+        Dim connection As MySqlConnection = New MySqlConnection(connectionString)
         Dim reader As MySqlDataReader = Nothing
         Dim command As MySqlCommand = Nothing
 
@@ -88,8 +87,7 @@ Module AppUtilities
     '描述：连接数据库，返回DataTable。
     Public Function QueryTable(ByVal connectionString As String, ByVal sql As String, ByRef errorMessage As String, Optional ByVal values As List(Of String) = Nothing) As DataTable
         errorMessage = String.Empty
-        Dim connString As String = connectionString
-        Dim connection As MySqlConnection = New MySqlConnection(connString)
+        Dim connection As MySqlConnection = New MySqlConnection(connectionString)
         Dim adapter As MySqlDataAdapter = Nothing
         Dim builder As MySqlCommandBuilder = Nothing
         Dim table As DataTable = Nothing
@@ -105,8 +103,7 @@ Module AppUtilities
         Finally
             connection.Close() : connection.Dispose() : If adapter Is Nothing = False Then : adapter.Dispose() : End If : If builder Is Nothing = False Then : builder.Dispose() : End If
         End Try
-        Dim result As DataTable = table
-        Return result
+        Return table
     End Function
 
 
@@ -131,9 +128,8 @@ Module AppUtilities
         End If
         Dim buffer(CInt(stream.Length) - 1) As Byte
         stream.Read(buffer, 0, CInt(stream.Length))
-        Dim fileEncoding As Text.Encoding = detectedEncoding : stream.Close() : stream = Nothing
-        Dim content As String = New StreamReader(New MemoryStream(buffer), fileEncoding).ReadToEnd()
-        Return content
+        stream.Close() : stream = Nothing
+        Return New StreamReader(New MemoryStream(buffer), detectedEncoding).ReadToEnd()
     End Function
 
 
@@ -282,8 +278,7 @@ Module AppUtilities
                 End If
             End While
             If expression Is Nothing Then
-                Dim result As String = writer.ToString()
-                Return result
+                Return writer.ToString()
             Else
                 Dim builder As New Text.StringBuilder
                 Dim settings As New System.Xml.XmlReaderSettings()
@@ -296,8 +291,7 @@ Module AppUtilities
                 While iterator.MoveNext
                     builder.Append(iterator.Current.Value & StringTable.GetString(305097010))
                 End While
-                Dim result As String = builder.ToString
-                Return result
+                Return builder.ToString
             End If
         Catch ex As Exception
             Return ex.Message

@@ -104,9 +104,9 @@ Partial Public Module Runing
             .DisplayStyle = ToolStripItemDisplayStyle.ImageAndText
             .TextImageRelation = TextImageRelation.ImageAboveText
 
-            SetOnlineUpdateMenuItem(New ToolStripMenuItem)
-            GetOnlineUpdateMenuItem().Text = "关于我们"
-            .DropDownItems.AddRange(New ToolStripItem() {GetOnlineUpdateMenuItem()})
+            SetAboutMenuItem(New ToolStripMenuItem)
+            GetAboutMenuItem().Text = "关于我们"
+            .DropDownItems.AddRange(New ToolStripItem() {GetAboutMenuItem()})
         End With
         GetMainForm().MainToolStrip.Items.Add(GetAboutUsButton())
         GetMainForm().LogoToolStripLabel.Image = GetMainForm().logo

@@ -334,7 +334,7 @@ Partial Public Module Runing
         End If
     End Sub
 
-    Private Sub OnAboutClick(ByVal sender As Object, ByVal e As EventArgs) Handles OnlineUpdateMenuItem.Click
+    Private Sub OnAboutClick(ByVal sender As Object, ByVal e As EventArgs) Handles AboutMenuItem.Click
 
         GetMainForm().ShowAbout()
 

@@ -18,7 +18,7 @@ Partial Public Module Runing
     Private WithEvents OfficialSiteButton As System.Windows.Forms.ToolStripButton
     Private WithEvents VideoTutorialButton As System.Windows.Forms.ToolStripButton
     Private WithEvents AboutUsButton As System.Windows.Forms.ToolStripSplitButton
-    Private WithEvents OnlineUpdateMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents AboutMenuItem As System.Windows.Forms.ToolStripMenuItem
     Private WithEvents ChangePasswordMenuItem As System.Windows.Forms.ToolStripMenuItem
     Private WithEvents UserManageButton As System.Windows.Forms.ToolStripSplitButton
     Private WithEvents CollectTaskGroup As System.Windows.Forms.GroupBox
@@ -90,11 +90,11 @@ Partial Public Module Runing
     Public Sub SetAboutUsButton(ByVal value As ToolStripSplitButton)
         AboutUsButton = value
     End Sub
-    Public Function GetOnlineUpdateMenuItem() As ToolStripMenuItem
-        Return OnlineUpdateMenuItem
+    Public Function GetAboutMenuItem() As ToolStripMenuItem
+        Return AboutMenuItem
     End Function
-    Public Sub SetOnlineUpdateMenuItem(ByVal value As ToolStripMenuItem)
-        OnlineUpdateMenuItem = value
+    Public Sub SetAboutMenuItem(ByVal value As ToolStripMenuItem)
+        AboutMenuItem = value
     End Sub
     Public Function GetChangePasswordMenuItem() As ToolStripMenuItem
         Return ChangePasswordMenuItem
@@ -291,7 +291,6 @@ Partial Public Module Runing
 
     Public Function ComputeMd5Hex(ByVal text As String) As String
         Dim hashBytes As Byte()
-        Dim result As String
         Dim index As Integer
         Dim md5Hash As MD5 = MD5.Create()
         ' Encoding.UTF8.GetBytes throws ArgumentNullException when text is Nothing, but an empty
@@ -303,8 +302,7 @@ Partial Public Module Runing
             ' only if that format always gives the same width per byte.
             builder.Append(hashBytes(index).ToString(StringTable.GetString(305099749)))
         Next
-        result = builder.ToString()
-        Return result
+        Return builder.ToString()
     End Function
 
 End Module
