@@ -1,7 +1,6 @@
 Partial Class OptionsPanel
     Inherits System.Windows.Forms.UserControl
 
-    Public WithEvents CaptionLabel18 As System.Windows.Forms.Label
     Public WithEvents PseudoOriginalSettingsButton As System.Windows.Forms.Button
     Public WithEvents CaptionLabel19 As System.Windows.Forms.Label
     Public WithEvents ThumbnailSettingsButton As System.Windows.Forms.Button

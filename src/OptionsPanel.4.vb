@@ -261,12 +261,12 @@ Partial Public NotInheritable Class OptionsPanel
 
     Private Sub ShowFirstPanelWhenChecked(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Exactly one of the two panels is visible at any time.
-        If Me.ToggleViewCheckBox.Checked Then
-            Me.CheckedViewPanel.Visible = True
-            Me.UncheckedViewPanel.Visible = False
+        If Me.taoDianJinUserPidCheckBox.Checked Then
+            Me.pidInputPanel.Visible = True
+            Me.pidHelpPanel.Visible = False
         Else
-            Me.CheckedViewPanel.Visible = False
-            Me.UncheckedViewPanel.Visible = True
+            Me.pidInputPanel.Visible = False
+            Me.pidHelpPanel.Visible = True
         End If
     End Sub
 
@@ -379,28 +379,28 @@ Partial Public NotInheritable Class OptionsPanel
     End Sub
 
     Private Sub SyncSpinPair8Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.priceLowerLimitNumericUpDown.Enabled = Me.CheckSlot6.Checked
-        Me.NumericSlot3.Enabled = Me.CheckSlot6.Checked
+        Me.priceLowerLimitNumericUpDown.Enabled = Me.AddInternalLinkCheckBox.Checked
+        Me.ClickCountUpperNumericUpDown.Enabled = Me.AddInternalLinkCheckBox.Checked
     End Sub
 
     Private Sub SyncSpinPair9Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.endPageNumericUpDown.Enabled = Me.CheckSlot7.Checked
-        Me.NumericSlot4.Enabled = Me.CheckSlot7.Checked
+        Me.endPageNumericUpDown.Enabled = Me.AddTagCheckBox.Checked
+        Me.ClickCountLowerNumericUpDown.Enabled = Me.AddTagCheckBox.Checked
     End Sub
 
     Private Sub SyncSpinPair10Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.startPageNumericUpDown.Enabled = Me.CheckSlot5.Checked
-        Me.SetNumericUpDown12.Enabled = Me.CheckSlot5.Checked
+        Me.startPageNumericUpDown.Enabled = Me.ThumbnailCheckBox.Checked
+        Me.watermarkOpacityNumericUpDown.Enabled = Me.ThumbnailCheckBox.Checked
     End Sub
 
     Private Sub SyncSpinPair11Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.NumericSlot1.Enabled = Me.CheckSlot4.Checked
-        Me.NumericSlot2.Enabled = Me.CheckSlot4.Checked
+        Me.FavoriteCountUpperNumericUpDown.Enabled = Me.ImageWatermarkCheckBox.Checked
+        Me.FtpPortNumericUpDown.Enabled = Me.ImageWatermarkCheckBox.Checked
     End Sub
 
     Private Sub SyncSpinPair12Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.DelayUpDown.Enabled = Me.CheckSlot3.Checked
-        Me.NumericSlot1.Enabled = Me.CheckSlot3.Checked
+        Me.favoriteCountLowerNumericUpDown.Enabled = Me.ResizeImageCheckBox.Checked
+        Me.FavoriteCountUpperNumericUpDown.Enabled = Me.ResizeImageCheckBox.Checked
     End Sub
 
     Private Sub SyncEnabledWithText(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -410,22 +410,22 @@ Partial Public NotInheritable Class OptionsPanel
     End Sub
 
     ''' <summary>
-    ''' The sender decides which side moves. With NumericSlot3=10, raising NumericSlot4 to 12 pushes
-    ''' NumericSlot3 to 12. Lowering NumericSlot3 to 8 with NumericSlot4=10 pulls NumericSlot4 to 8.
+    ''' The sender decides which side moves. With the upper click count at 10, raising the lower
+    ''' to 12 pushes the upper to 12. Lowering the upper to 8 with the lower at 10 pulls the lower to 8.
     ''' </summary>
     Private Sub ClampSpinPairMutualFirst(ByVal sender As Object, ByVal e As System.EventArgs)
-        If Object.Equals(sender, Me.NumericSlot4) AndAlso Me.NumericSlot4.Value > Me.NumericSlot3.Value Then
-            Me.NumericSlot3.Value = Me.NumericSlot4.Value
-        ElseIf Object.Equals(sender, Me.NumericSlot3) AndAlso Me.NumericSlot3.Value < Me.NumericSlot4.Value Then
-            Me.NumericSlot4.Value = Me.NumericSlot3.Value
+        If Object.Equals(sender, Me.ClickCountLowerNumericUpDown) AndAlso Me.ClickCountLowerNumericUpDown.Value > Me.ClickCountUpperNumericUpDown.Value Then
+            Me.ClickCountUpperNumericUpDown.Value = Me.ClickCountLowerNumericUpDown.Value
+        ElseIf Object.Equals(sender, Me.ClickCountUpperNumericUpDown) AndAlso Me.ClickCountUpperNumericUpDown.Value < Me.ClickCountLowerNumericUpDown.Value Then
+            Me.ClickCountLowerNumericUpDown.Value = Me.ClickCountUpperNumericUpDown.Value
         End If
     End Sub
 
     Private Sub ClampSpinPairMutualSecond(ByVal sender As Object, ByVal e As System.EventArgs)
-        If Object.Equals(sender, Me.DelayUpDown) AndAlso Me.DelayUpDown.Value > Me.NumericSlot1.Value Then
-            Me.NumericSlot1.Value = Me.DelayUpDown.Value
-        ElseIf Object.Equals(sender, Me.NumericSlot1) AndAlso Me.NumericSlot1.Value < Me.DelayUpDown.Value Then
-            Me.DelayUpDown.Value = Me.NumericSlot1.Value
+        If Object.Equals(sender, Me.favoriteCountLowerNumericUpDown) AndAlso Me.favoriteCountLowerNumericUpDown.Value > Me.FavoriteCountUpperNumericUpDown.Value Then
+            Me.FavoriteCountUpperNumericUpDown.Value = Me.favoriteCountLowerNumericUpDown.Value
+        ElseIf Object.Equals(sender, Me.FavoriteCountUpperNumericUpDown) AndAlso Me.FavoriteCountUpperNumericUpDown.Value < Me.favoriteCountLowerNumericUpDown.Value Then
+            Me.favoriteCountLowerNumericUpDown.Value = Me.FavoriteCountUpperNumericUpDown.Value
         End If
     End Sub
 
@@ -450,16 +450,16 @@ Partial Public NotInheritable Class OptionsPanel
     Private Sub ShowPreviewLabel(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Requiring more than six trimmed characters guarantees the untrimmed text is long enough
         ' for Substring(0, 6). At six or fewer, the label keeps its previous text.
-        If Me.TextSlot3.Text.Trim().Length > 6 Then
+        If Me.FtpServerTextBox.Text.Trim().Length > 6 Then
             Dim suffixTag As String = String.Empty
-            If Not Me.SuffixTextBox.Tag Is Nothing Then
-                suffixTag = Me.SuffixTextBox.Tag.ToString()
+            If Not Me.ftpServerFolderTextBox.Tag Is Nothing Then
+                suffixTag = Me.ftpServerFolderTextBox.Tag.ToString()
             End If
             ' The prefix is added only when the first six characters are not already that prefix.
             ' A non-blank suffix gets the separator only if it does not already start with it. A
-            ' blank suffix is replaced by the SuffixTextBox Tag text, or by nothing when Tag is
+            ' blank suffix is replaced by the ftpServerFolderTextBox Tag text, or by nothing when Tag is
             ' Nothing.
-            Me.TwelfthLabel.Text = StringTable.GetString(305107178) & IIf(Me.TextSlot3.Text.Substring(0, 6) <> StringTable.GetString(305075334), StringTable.GetString(305075334), String.Empty) & Me.TextSlot3.Text & StringTable.GetString(305075353) & Me.NumericSlot2.Value & IIf(Me.SuffixTextBox.Text.Trim.Length > 0, IIf(Me.SuffixTextBox.Text.Length > 0 AndAlso Me.SuffixTextBox.Text.Substring(0, 1) = StringTable.GetString(305088049), String.Empty, StringTable.GetString(305088049)) & Me.SuffixTextBox.Text, suffixTag)
+            Me.ftpDirectoryLabel.Text = StringTable.GetString(305107178) & IIf(Me.FtpServerTextBox.Text.Substring(0, 6) <> StringTable.GetString(305075334), StringTable.GetString(305075334), String.Empty) & Me.FtpServerTextBox.Text & StringTable.GetString(305075353) & Me.FtpPortNumericUpDown.Value & IIf(Me.ftpServerFolderTextBox.Text.Trim.Length > 0, IIf(Me.ftpServerFolderTextBox.Text.Length > 0 AndAlso Me.ftpServerFolderTextBox.Text.Substring(0, 1) = StringTable.GetString(305088049), String.Empty, StringTable.GetString(305088049)) & Me.ftpServerFolderTextBox.Text, suffixTag)
         End If
     End Sub
 

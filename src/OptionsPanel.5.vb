@@ -8,16 +8,16 @@ Partial Public NotInheritable Class OptionsPanel
     Private _isUpdatingMode As Boolean
 
     Private Sub UpdateDependentControlsEnabled(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        GetSecondNumericUpDown().Enabled = GetProductTitleCheckBox().Checked
-        GetFirstLabel().Enabled = GetProductTitleCheckBox().Checked
-        GetSecondGroupBox2().Enabled = GetProductTitleCheckBox().Checked
-        GetFirstGroupBox().Enabled = IIf(GetProductTitleCheckBox().Checked = True And onlyGuideProductsCheckBox.Checked = False And taobaoOffSiteRadioButton.Checked = True, True, False)
-        ' offSiteCollectShopCheckBox is enabled only while the title option is off.
-        offSiteCollectShopCheckBox.Enabled = Not GetProductTitleCheckBox().Checked
+        galleryArticleCountNumericUpDown.Enabled = enableSpecialUploadCheckBox.Checked
+        galleryArticleCountLabel.Enabled = enableSpecialUploadCheckBox.Checked
+        galleryColumnGroupBox.Enabled = enableSpecialUploadCheckBox.Checked
+        articleColumnGroupBox.Enabled = IIf(enableSpecialUploadCheckBox.Checked = True And onlyGuideProductsCheckBox.Checked = False And taobaoOffSiteRadioButton.Checked = True, True, False)
+        ' offSiteCollectShopCheckBox is enabled only while enableSpecialUploadCheckBox is off.
+        offSiteCollectShopCheckBox.Enabled = Not enableSpecialUploadCheckBox.Checked
     End Sub
 
     Private Sub HandleFirstOptionToggled(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        GetFirstGroupBox().Enabled = IIf(GetProductTitleCheckBox().Checked = True And onlyGuideProductsCheckBox.Checked = False, True, False)
+        articleColumnGroupBox.Enabled = IIf(enableSpecialUploadCheckBox.Checked = True And onlyGuideProductsCheckBox.Checked = False, True, False)
         If onlyGuideProductsCheckBox.Checked = True Then
             articlesOnlyCheckBox.Checked = False
             offSiteCollectShopCheckBox.Enabled = True

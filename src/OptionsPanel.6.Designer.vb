@@ -26,10 +26,10 @@ Partial NotInheritable Class OptionsPanel
     Friend WithEvents deduplicateShuffleCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents enableSpecialUploadCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents galleryArticleCountNumericUpDown As System.Windows.Forms.NumericUpDown
-    Friend WithEvents tabControl3 As System.Windows.Forms.TabControl
-    Friend WithEvents tabPage6 As System.Windows.Forms.TabPage
-    Friend WithEvents tabPage7 As System.Windows.Forms.TabPage
-    Friend WithEvents captionLabel48 As System.Windows.Forms.Label
+    Friend WithEvents specialUploadTabControl As System.Windows.Forms.TabControl
+    Friend WithEvents articleTabPage As System.Windows.Forms.TabPage
+    Friend WithEvents galleryTabPage As System.Windows.Forms.TabPage
+    Friend WithEvents galleryArticleCountLabel As System.Windows.Forms.Label
     Public WithEvents articleColumnGroupBox As System.Windows.Forms.GroupBox
     Public WithEvents articleColumnComboBox As System.Windows.Forms.ComboBox
     Public WithEvents articleColumnRadioButton As System.Windows.Forms.RadioButton

@@ -17,7 +17,7 @@ Partial Class OptionsPanel
     ''' Clicking raises LinkClicked. The label opens nothing by itself, so any navigation happens
     ''' only in a handler.
     ''' </summary>
-    Friend WithEvents LinkLabel1 As System.Windows.Forms.LinkLabel
+    Friend WithEvents howToGetPidLinkLabel As System.Windows.Forms.LinkLabel
     Friend WithEvents TaobaoSiteApiCollectionPanel As System.Windows.Forms.Panel
     Friend WithEvents TaobaoSiteApiCollectionRadioButton As System.Windows.Forms.RadioButton
     Friend WithEvents TaobaoSitePidCollectionRadioButton As System.Windows.Forms.RadioButton

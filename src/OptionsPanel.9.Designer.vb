@@ -42,8 +42,8 @@ Partial NotInheritable Class OptionsPanel
     Friend WithEvents columnHeader3 As ColumnHeader
     Friend WithEvents columnHeader4 As ColumnHeader
     Public WithEvents articlesOnlyCheckBox As CheckBox
-    Friend WithEvents panel2 As Panel
-    Public WithEvents panel1 As Panel
+    Friend WithEvents pidHelpPanel As Panel
+    Public WithEvents pidInputPanel As Panel
     Friend WithEvents taoDianJinUserPidCheckBox As CheckBox
     ''' <summary>
     ''' Cell values are typed Object. An empty cell holds Nothing, or DBNull.Value when the grid is

@@ -121,10 +121,10 @@ Partial Public NotInheritable Class OptionsPanel
 
     Public WithEvents CollectionSiteComboBox As System.Windows.Forms.ComboBox
 
-    Public WithEvents ThirdTab As System.Windows.Forms.TabPage
+    Public WithEvents uploadSettingsTabPage As System.Windows.Forms.TabPage
 
-    Public WithEvents DelayUpDown As System.Windows.Forms.NumericUpDown
+    Public WithEvents favoriteCountLowerNumericUpDown As System.Windows.Forms.NumericUpDown
 
-    Public WithEvents LabelSlot1 As System.Windows.Forms.Label
+    Public WithEvents favoriteCountLabel As System.Windows.Forms.Label
 
 End Class

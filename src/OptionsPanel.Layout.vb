@@ -30,7 +30,7 @@ Partial Public NotInheritable Class OptionsPanel
 
         FirstTab = AddPage(MainTabs, New TabPage, "数据库设置")
         CollectionSettingsTabPage = AddPage(MainTabs, New TabPage, "采集设置")
-        ThirdTab = AddPage(MainTabs, New TabPage, "上传设置")
+        uploadSettingsTabPage = AddPage(MainTabs, New TabPage, "上传设置")
         _taskListTabPage = AddPage(MainTabs, New TabPage, "任务列表")
         _otherSettingsTabPage = AddPage(MainTabs, New TabPage, "其它设置")
         advancedUploadSettingsTabPage = AddPage(MainTabs, New TabPage, "高级上传")
@@ -326,8 +326,8 @@ Partial Public NotInheritable Class OptionsPanel
         deduplicateShuffleCheckBox = Place(CollectionSettingsTabPage, New CheckBox, 490, 480, 200, 20, "评价随机打乱")
 
         '== 上传设置
-        ThirdTab.AutoScroll = True
-        splitContainer2 = DockIn(ThirdTab, New SplitContainer, DockStyle.Fill)
+        uploadSettingsTabPage.AutoScroll = True
+        splitContainer2 = DockIn(uploadSettingsTabPage, New SplitContainer, DockStyle.Fill)
         Split(splitContainer2, 470)
         Dim upPanel As SplitterPanel = splitContainer2.Panel1
         upPanel.AutoScroll = True
@@ -345,8 +345,8 @@ Partial Public NotInheritable Class OptionsPanel
         ReviewStatusComboBox = Place(upPanel, New ComboBox, 90, 87, 120, 21)
         CaptionLabel16 = Place(upPanel, New Label, 220, 90, 70, 18, "文章来源:")
         ArticleSourceTextBox = Place(upPanel, New TextBox, 295, 87, 160, 21)
-        LabelSlot1 = Place(upPanel, New Label, 5, 118, 80, 18, "收藏数:")
-        DelayUpDown = Spin(upPanel, 90, 115, 80, 0, 99999999)
+        favoriteCountLabel = Place(upPanel, New Label, 5, 118, 80, 18, "收藏数:")
+        favoriteCountLowerNumericUpDown = Spin(upPanel, 90, 115, 80, 0, 99999999)
         CaptionLabel19 = Place(upPanel, New Label, 175, 118, 20, 18, "至")
         FavoriteCountUpperNumericUpDown = Spin(upPanel, 195, 115, 80, 0, 99999999)
         CaptionLabel17 = Place(upPanel, New Label, 5, 146, 80, 18, "点击数:")
@@ -381,11 +381,11 @@ Partial Public NotInheritable Class OptionsPanel
         UploadPidConversionRadioButton.Checked = True
         UploadPidConversionPanel = Place(GroupBox8, New Panel, 4, 40, 440, 86)
         taoDianJinUserPidCheckBox = Place(UploadPidConversionPanel, New CheckBox, 4, 2, 200, 20, "淘点金用户PID")
-        panel1 = Place(UploadPidConversionPanel, New Panel, 0, 26, 440, 30)
-        CaptionLabel71 = Place(panel1, New Label, 4, 6, 40, 18, "PID:")
-        PidTextBox = Place(panel1, New TextBox, 50, 3, 300, 21)
-        panel2 = Place(UploadPidConversionPanel, New Panel, 0, 56, 440, 28)
-        LinkLabel1 = Place(panel2, New LinkLabel, 4, 6, 200, 18, "如何获取PID?")
+        pidInputPanel = Place(UploadPidConversionPanel, New Panel, 0, 26, 440, 30)
+        CaptionLabel71 = Place(pidInputPanel, New Label, 4, 6, 40, 18, "PID:")
+        PidTextBox = Place(pidInputPanel, New TextBox, 50, 3, 300, 21)
+        pidHelpPanel = Place(UploadPidConversionPanel, New Panel, 0, 56, 440, 28)
+        howToGetPidLinkLabel = Place(pidHelpPanel, New LinkLabel, 4, 6, 200, 18, "如何获取PID?")
         UploadApiConversionPanel = Place(GroupBox8, New Panel, 4, 40, 440, 86)
         UploadApiConversionPanel.Visible = False
         CaptionLabel20 = Place(UploadApiConversionPanel, New Label, 4, 8, 80, 18, "AppKey:")
@@ -393,16 +393,16 @@ Partial Public NotInheritable Class OptionsPanel
         CaptionLabel21 = Place(UploadApiConversionPanel, New Label, 4, 36, 80, 18, "AppSecret:")
         AppSecretTextBox = Place(UploadApiConversionPanel, New TextBox, 90, 33, 250, 21)
         Place(upPanel, New Label, 5, 680, 60, 18, "表名:")
-        atsATable = Place(upPanel, atsATable, 70, 677, 150, 21)
-        atsSdMainTable = Place(upPanel, atsSdMainTable, 230, 678, 100, 20, "存入主表")
-        atsSdSelect = Place(upPanel, atsSdSelect, 335, 678, 110, 20, "存入副表")
+        tableNameTextBox = Place(upPanel, tableNameTextBox, 70, 677, 150, 21)
+        mainTableCheckBox = Place(upPanel, mainTableCheckBox, 230, 678, 100, 20, "存入主表")
+        secondaryTableCheckBox = Place(upPanel, secondaryTableCheckBox, 335, 678, 110, 20, "存入副表")
         Place(upPanel, New Label, 5, 708, 60, 18, "更新文件:")
         更新文件 = Place(upPanel, 更新文件, 70, 705, 100, 21)
         更新文件.Maximum = 99999999
         enableSpecialUploadCheckBox = Place(upPanel, New CheckBox, 5, 500, 200, 20, "启用文章/图集上传")
-        tabControl3 = Place(upPanel, New TabControl, 5, 522, 450, 150)
-        tabPage6 = AddPage(tabControl3, New TabPage, "文章")
-        tableLayoutPanel3 = DockIn(tabPage6, New TableLayoutPanel, DockStyle.Fill)
+        specialUploadTabControl = Place(upPanel, New TabControl, 5, 522, 450, 150)
+        articleTabPage = AddPage(specialUploadTabControl, New TabPage, "文章")
+        tableLayoutPanel3 = DockIn(articleTabPage, New TableLayoutPanel, DockStyle.Fill)
         tableLayoutPanel3.ColumnCount = 2
         articleColumnGroupBox = Cell(tableLayoutPanel3, New GroupBox, 0, 0, "文章栏目")
         articleColumnGroupBox.Size = New Size(210, 60)
@@ -413,16 +413,16 @@ Partial Public NotInheritable Class OptionsPanel
         groupBox15 = Cell(tableLayoutPanel3, New GroupBox, 1, 0, "文章频道模型")
         groupBox15.Size = New Size(210, 60)
         articleChannelModelComboBox = Place(groupBox15, New ComboBox, 6, 20, 195, 21)
-        tabPage7 = AddPage(tabControl3, New TabPage, "图集")
-        galleryColumnGroupBox = Place(tabPage7, New GroupBox, 4, 4, 210, 60, "图集栏目")
+        galleryTabPage = AddPage(specialUploadTabControl, New TabPage, "图集")
+        galleryColumnGroupBox = Place(galleryTabPage, New GroupBox, 4, 4, 210, 60, "图集栏目")
         galleryColumnPanel = Place(galleryColumnGroupBox, New Panel, 4, 16, 202, 40)
         galleryColumnRadioButton = Place(galleryColumnPanel, New RadioButton, 2, 4, 20, 20)
         galleryColumnRadioButton.Checked = True
         galleryColumnComboBox = Place(galleryColumnPanel, New ComboBox, 24, 3, 170, 21)
-        groupBox14 = Place(tabPage7, New GroupBox, 220, 4, 210, 60, "图集频道模型")
+        groupBox14 = Place(galleryTabPage, New GroupBox, 220, 4, 210, 60, "图集频道模型")
         galleryChannelModelComboBox = Place(groupBox14, New ComboBox, 6, 20, 195, 21)
-        captionLabel48 = Place(tabPage7, New Label, 4, 74, 110, 18, "每图集文章数:")
-        galleryArticleCountNumericUpDown = Spin(tabPage7, 120, 71, 80, 0, 9999)
+        galleryArticleCountLabel = Place(galleryTabPage, New Label, 4, 74, 110, 18, "每图集文章数:")
+        galleryArticleCountNumericUpDown = Spin(galleryTabPage, 120, 71, 80, 0, 9999)
 
         ContentGroupBox = DockIn(splitContainer2.Panel2, New GroupBox, DockStyle.Fill, "内容模板")
         ContentTabControl = DockIn(ContentGroupBox, New TabControl, DockStyle.Fill)
@@ -538,7 +538,7 @@ Partial Public NotInheritable Class OptionsPanel
         _yOffsetGroupBox = Place(_tabPage4, New GroupBox, 215, 156, 110, 50, "Y偏移")
         _yOffsetNumericUpDown = Spin(_yOffsetGroupBox, 8, 20, 90, -9999, 9999)
         Place(_tabPage4, New Label, 335, 100, 60, 18, "透明度:")
-        SetNumericUpDown12 = Place(_tabPage4, SetNumericUpDown12, 335, 120, 80, 21)
+        watermarkOpacityNumericUpDown = Place(_tabPage4, watermarkOpacityNumericUpDown, 335, 120, 80, 21)
         _imageWatermarkPictureBox = Place(_tabPage4, New PictureBox, 8, 214, 440, 200)
         _imageWatermarkPictureBox.SizeMode = PictureBoxSizeMode.Zoom
 
@@ -847,7 +847,6 @@ Partial Public NotInheritable Class OptionsPanel
         TagTextBox = advancedUploadFieldTextBox
         _captionLabel11 = NoteLabel : _captionLabel33 = TitleLabel
         _captionLabel13 = StatusLabel : _captionLabel12 = HintLabel : _captionLabel8 = WarningLabel
-        _uploadSettingsTabPage = ThirdTab : _favoriteCountLowerNumericUpDown = DelayUpDown : CaptionLabel18 = LabelSlot1
         MenuItemFirst = continuousExecuteMenuItem : _toolStripSeparator1 = SeparatorFirst : _storeOneRecordMenuItem = MenuItemSecond
         _storeAllRecordsMenuItem = MenuItemThird : _splitter1 = SplitterFirst : _executionResultTextBox = TextBoxFirst
         _advancedUploadDebugResultGridView = DataGridFirst : _captionLabel46 = LabelSecond : _advancedUploadOpenFileComboBox = ComboBoxFirst
@@ -956,22 +955,22 @@ Partial Public NotInheritable Class OptionsPanel
         AddHandler reviewCollectionCheckBox.CheckedChanged, AddressOf EnableFirstOption
         AddHandler reviewCollectionSpecifiedPagesRadioButton.CheckedChanged, AddressOf EnableSecondOption
         '== 上传设置（SyncSpinPair8..12 按处理器所读的勾选框挂接）
-        AddHandler CheckSlot6.CheckedChanged, AddressOf SyncSpinPair8Enabled
-        AddHandler CheckSlot7.CheckedChanged, AddressOf SyncSpinPair9Enabled
-        AddHandler CheckSlot5.CheckedChanged, AddressOf SyncSpinPair10Enabled
-        AddHandler CheckSlot4.CheckedChanged, AddressOf SyncSpinPair11Enabled
-        AddHandler CheckSlot3.CheckedChanged, AddressOf SyncSpinPair12Enabled
-        AddHandler NumericSlot4.ValueChanged, AddressOf ClampSpinPairMutualFirst
-        AddHandler NumericSlot3.ValueChanged, AddressOf ClampSpinPairMutualFirst
-        AddHandler DelayUpDown.ValueChanged, AddressOf ClampSpinPairMutualSecond
-        AddHandler NumericSlot1.ValueChanged, AddressOf ClampSpinPairMutualSecond
-        AddHandler GetProductTitleCheckBox.CheckedChanged, AddressOf UpdateDependentControlsEnabled
-        AddHandler ToggleViewCheckBox.CheckedChanged, AddressOf ShowFirstPanelWhenChecked
-        AddHandler LinkLabel1.LinkClicked, AddressOf OpenLinkOnClick
+        AddHandler AddInternalLinkCheckBox.CheckedChanged, AddressOf SyncSpinPair8Enabled
+        AddHandler AddTagCheckBox.CheckedChanged, AddressOf SyncSpinPair9Enabled
+        AddHandler ThumbnailCheckBox.CheckedChanged, AddressOf SyncSpinPair10Enabled
+        AddHandler ImageWatermarkCheckBox.CheckedChanged, AddressOf SyncSpinPair11Enabled
+        AddHandler ResizeImageCheckBox.CheckedChanged, AddressOf SyncSpinPair12Enabled
+        AddHandler ClickCountLowerNumericUpDown.ValueChanged, AddressOf ClampSpinPairMutualFirst
+        AddHandler ClickCountUpperNumericUpDown.ValueChanged, AddressOf ClampSpinPairMutualFirst
+        AddHandler favoriteCountLowerNumericUpDown.ValueChanged, AddressOf ClampSpinPairMutualSecond
+        AddHandler FavoriteCountUpperNumericUpDown.ValueChanged, AddressOf ClampSpinPairMutualSecond
+        AddHandler enableSpecialUploadCheckBox.CheckedChanged, AddressOf UpdateDependentControlsEnabled
+        AddHandler taoDianJinUserPidCheckBox.CheckedChanged, AddressOf ShowFirstPanelWhenChecked
+        AddHandler howToGetPidLinkLabel.LinkClicked, AddressOf OpenLinkOnClick
         AddHandler SetTextBox2.TextChanged, AddressOf RefreshPreviewHtml
-        AddHandler TextSlot3.TextChanged, AddressOf ShowPreviewLabel
-        AddHandler NumericSlot2.ValueChanged, AddressOf ShowPreviewLabel
-        AddHandler SuffixTextBox.TextChanged, AddressOf ShowPreviewLabel
+        AddHandler FtpServerTextBox.TextChanged, AddressOf ShowPreviewLabel
+        AddHandler FtpPortNumericUpDown.ValueChanged, AddressOf ShowPreviewLabel
+        AddHandler ftpServerFolderTextBox.TextChanged, AddressOf ShowPreviewLabel
         '== 数据库设置：IP 绑定
         AddHandler SetTextBox12.TextChanged, AddressOf SyncEnabledWithText
         '== 其它设置：标签替换、分词字库

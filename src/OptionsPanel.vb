@@ -30,8 +30,6 @@ Partial Public NotInheritable Class OptionsPanel
     Friend WithEvents _captionLabel13 As System.Windows.Forms.Label
     Friend WithEvents _captionLabel12 As System.Windows.Forms.Label
     Friend WithEvents _captionLabel8 As System.Windows.Forms.Label
-    Friend WithEvents _uploadSettingsTabPage As System.Windows.Forms.TabPage
-    Friend WithEvents _favoriteCountLowerNumericUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents _toolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents _storeOneRecordMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents _storeAllRecordsMenuItem As System.Windows.Forms.ToolStripMenuItem

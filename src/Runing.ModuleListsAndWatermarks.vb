@@ -181,19 +181,19 @@ Partial Public Module Runing
     ''' Needs an update address and an account name. The password may be empty.
     ''' </summary>
     Private Sub TestFtpLogin(ByVal sender As Object, ByVal e As EventArgs)
-        If GetTaskManageGroup().更新地址.Text.Trim.Length > 0 Then
-            If GetTaskManageGroup().用户帐号.Text.Trim.Length > 0 Then
+        If GetTaskManageGroup().FtpServerTextBox.Text.Trim.Length > 0 Then
+            If GetTaskManageGroup().FtpUsernameTextBox.Text.Trim.Length > 0 Then
                 Dim client As New System.Net.WebClient
-                client.Credentials = New System.Net.NetworkCredential(GetTaskManageGroup().用户帐号.Text, GetTaskManageGroup().用户密码.Text)
+                client.Credentials = New System.Net.NetworkCredential(GetTaskManageGroup().FtpUsernameTextBox.Text, GetTaskManageGroup().FtpPasswordTextBox.Text)
 
-                Dim url As String = IIf(Not GetTaskManageGroup().更新地址.Text.StartsWith("http://"), "http://", String.Empty) & GetTaskManageGroup().更新地址.Text & "/" & GetTaskManageGroup().更新文件.Value
-                If GetTaskManageGroup().端口.Text.Trim.Length > 0 Then url = url.Insert(url.IndexOfAny("/\".ToCharArray(), url.IndexOf("//") + 2), ":" & GetTaskManageGroup().端口.Text)
+                Dim url As String = IIf(Not GetTaskManageGroup().FtpServerTextBox.Text.StartsWith("http://"), "http://", String.Empty) & GetTaskManageGroup().FtpServerTextBox.Text & "/" & GetTaskManageGroup().更新文件.Value
+                If GetTaskManageGroup().FtpPortNumericUpDown.Text.Trim.Length > 0 Then url = url.Insert(url.IndexOfAny("/\".ToCharArray(), url.IndexOf("//") + 2), ":" & GetTaskManageGroup().FtpPortNumericUpDown.Text)
                 url = url.Replace("http://", String.Empty).Replace("\", "/")
                 If Not url.Contains("http://") Then url = "http://" & url
                 ' The trailing slash lets a file name be appended directly, as the upload and log
                 ' branches do.
                 If url.Substring(url.Length - 1, 1) <> "/" Then url &= "/"
-                If GetTaskManageGroup().上传.Checked Then
+                If GetTaskManageGroup().UploadFileRadioButton.Checked Then
 
                     ' A separator is inserted only when StartupPath does not already end with one.
                     Dim localFile As String = Application.StartupPath & IIf(Application.StartupPath.Substring(Application.StartupPath.Length - 1, 1) <> System.IO.Path.DirectorySeparatorChar, System.IO.Path.DirectorySeparatorChar, String.Empty) & "淘客采集大师.exe"
@@ -216,11 +216,11 @@ Partial Public Module Runing
                     End Try
                     MessageBox.Show("更新文件[" & remoteName & "]上传成功！", "出错提示", MessageBoxButtons.OK, _
                                        MessageBoxIcon.Exclamation)
-                ElseIf GetTaskManageGroup().下载.Checked Then
+                ElseIf GetTaskManageGroup().CreateFolderRadioButton.Checked Then
 
                     ' The log name is stamped per day, like the uploaded file.
                     Dim logName As String = "软件更新日志" & Format(Now, "yyyyMMdd")
-                    If CheckFtpPath(url & logName, GetTaskManageGroup().用户帐号.Text, GetTaskManageGroup().用户密码.Text) Then
+                    If CheckFtpPath(url & logName, GetTaskManageGroup().FtpUsernameTextBox.Text, GetTaskManageGroup().FtpPasswordTextBox.Text) Then
                         MessageBox.Show("更新日志[" & logName & "]上传成功，您每天只需要更新一次，请相信大多的用户都愿意及时更新软件版本的，稍微花点小时间是有必要的，请用户配合！", _
                                         "出错提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Else
@@ -354,18 +354,18 @@ Partial Public Module Runing
         End If
 
         GetTaskManageGroup().规则标题.Items.Clear()
-        GetTaskManageGroup().规则名称.Items.Clear()
+        GetTaskManageGroup().ImageWatermarkComboBox.Items.Clear()
 
         For Each item As KeyValuePair(Of String, ApplicationData.CollectSite) In AppData.GetSites()
             GetTaskManageGroup().规则标题.Items.Add(item)
-            GetTaskManageGroup().规则名称.Items.Add(item)
+            GetTaskManageGroup().ImageWatermarkComboBox.Items.Add(item)
         Next
 
         GetTaskManageGroup().规则标题.DisplayMember = "Key"
-        GetTaskManageGroup().规则名称.DisplayMember = "Key"
+        GetTaskManageGroup().ImageWatermarkComboBox.DisplayMember = "Key"
         ' Index 0 is always valid here, because the rule just saved is in both lists.
         GetTaskManageGroup().规则标题.SelectedIndex = 0
-        GetTaskManageGroup().规则名称.SelectedIndex = 0
+        GetTaskManageGroup().ImageWatermarkComboBox.SelectedIndex = 0
         AppData.SaveApplicationData()
     End Sub
 
@@ -377,7 +377,7 @@ Partial Public Module Runing
                 AppData.SaveApplicationData()
                 Try
                     GetTaskManageGroup().规则标题.Items.Remove(item)
-                    GetTaskManageGroup().规则名称.Items.Remove(item)
+                    GetTaskManageGroup().ImageWatermarkComboBox.Items.Remove(item)
                 Catch ex As Exception
                 End Try
 

@@ -119,28 +119,28 @@ Partial Public Module Runing
         ' checked, the combo stays empty.
         GetTaskManageGroup().cmbCollectRules.Items.Clear()
         If GetTaskManageGroup().rdoCheckFunc.Checked = True Then  '如果是入库规则
-            GetTaskManageGroup().条件_植入规则_删除器.Items.Clear()
+            GetTaskManageGroup().ThumbnailComboBox.Items.Clear()
             For Each item In AppData.GetCategories()  '加入规则项到ComboBox
 
                 GetTaskManageGroup().cmbCollectRules.Items.Add(item)
-                GetTaskManageGroup().条件_植入规则_删除器.Items.Add(item)
+                GetTaskManageGroup().ThumbnailComboBox.Items.Add(item)
             Next
-            GetTaskManageGroup().条件_植入规则_删除器.DisplayMember = StringTable.GetString(305102166)
+            GetTaskManageGroup().ThumbnailComboBox.DisplayMember = StringTable.GetString(305102166)
 
-            If GetTaskManageGroup().条件_植入规则_删除器.Items.Count > 0 Then
-                GetTaskManageGroup().条件_植入规则_删除器.SelectedIndex = 0
+            If GetTaskManageGroup().ThumbnailComboBox.Items.Count > 0 Then
+                GetTaskManageGroup().ThumbnailComboBox.SelectedIndex = 0
             End If
         ElseIf GetTaskManageGroup().rdoCollectFunc.Checked = True Then  '如果是采集规则
-            GetTaskManageGroup().规则_采集过滤_删除器.Items.Clear()
+            GetTaskManageGroup().ResizeImageComboBox.Items.Clear()
             For Each item In AppData.GetShopCategories()
                 GetTaskManageGroup().cmbCollectRules.Items.Add(item)
-                GetTaskManageGroup().规则_采集过滤_删除器.Items.Add(item)
+                GetTaskManageGroup().ResizeImageComboBox.Items.Add(item)
             Next
 
-            GetTaskManageGroup().规则_采集过滤_删除器.DisplayMember = StringTable.GetString(305102166)
+            GetTaskManageGroup().ResizeImageComboBox.DisplayMember = StringTable.GetString(305102166)
 
-            If GetTaskManageGroup().规则_采集过滤_删除器.Items.Count > 0 Then
-                GetTaskManageGroup().规则_采集过滤_删除器.SelectedIndex = 0
+            If GetTaskManageGroup().ResizeImageComboBox.Items.Count > 0 Then
+                GetTaskManageGroup().ResizeImageComboBox.SelectedIndex = 0
             End If
 
         End If
@@ -354,7 +354,7 @@ Partial Public Module Runing
         ' A Tag that is not Nothing blocks the load, so it runs only while the option is
         ' checked and the Tag is still unset.
         If GetTaskManageGroup().配置_数据库窗体_自动加载.Checked AndAlso GetTaskManageGroup().配置_数据库窗体_自动加载.Tag Is Nothing Then
-            StartBackgroundLoad(GetTaskManageGroup().配置_数据库表视图_选择器, Nothing)
+            StartBackgroundLoad(GetTaskManageGroup().DatabaseComboBox, Nothing)
         End If
     End Sub
 
@@ -446,11 +446,11 @@ Partial Public Module Runing
             index = GetTaskManageGroup().配置_数据库窗体_删除器.SelectedIndex
         End If
         GetTaskManageGroup().配置_数据库窗体_删除器.Items.Clear()
-        GetTaskManageGroup().配置_数据库表视图_选择器.Items.Clear()
+        GetTaskManageGroup().DatabaseComboBox.Items.Clear()
         GetTaskManageGroup().配置_数据库字段视图_选择器.Items.Clear()
         For Each item In AppData.GetDataBaseInfos()
             GetTaskManageGroup().配置_数据库窗体_删除器.Items.Add(item)
-            GetTaskManageGroup().配置_数据库表视图_选择器.Items.Add(item)
+            GetTaskManageGroup().DatabaseComboBox.Items.Add(item)
             GetTaskManageGroup().配置_数据库字段视图_选择器.Items.Add(item)
         Next
         If GetTaskManageGroup().配置_数据库窗体_删除器.Items.Count > 0 Then
@@ -458,14 +458,14 @@ Partial Public Module Runing
             ' selected, removing one leaves 2 items, so index 2 becomes 0.
             GetTaskManageGroup().配置_数据库窗体_删除器.SelectedIndex = CInt(IIf(GetTaskManageGroup().配置_数据库窗体_删除器.Items.Count - 1 >= index, index, 0))
         End If
-        If GetTaskManageGroup().配置_数据库表视图_选择器.Items.Count > 0 Then
-            GetTaskManageGroup().配置_数据库表视图_选择器.SelectedIndex = CInt(IIf(GetTaskManageGroup().配置_数据库表视图_选择器.Items.Count - 1 >= index, index, 0))
+        If GetTaskManageGroup().DatabaseComboBox.Items.Count > 0 Then
+            GetTaskManageGroup().DatabaseComboBox.SelectedIndex = CInt(IIf(GetTaskManageGroup().DatabaseComboBox.Items.Count - 1 >= index, index, 0))
         End If
         If GetTaskManageGroup().配置_数据库字段视图_选择器.Items.Count > 0 Then
             GetTaskManageGroup().配置_数据库字段视图_选择器.SelectedIndex = CInt(IIf(GetTaskManageGroup().配置_数据库字段视图_选择器.Items.Count - 1 >= index, index, 0))
         End If
         GetTaskManageGroup().配置_数据库窗体_删除器.DisplayMember = StringTable.GetString(305102166)
-        GetTaskManageGroup().配置_数据库表视图_选择器.DisplayMember = StringTable.GetString(305102166)
+        GetTaskManageGroup().DatabaseComboBox.DisplayMember = StringTable.GetString(305102166)
         GetTaskManageGroup().配置_数据库字段视图_选择器.DisplayMember = StringTable.GetString(305102166)
     End Sub
 

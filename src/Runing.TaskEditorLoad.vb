@@ -471,14 +471,14 @@ Partial Module Runing
                 ' project file is loaded at step 17 instead.
                 If CurrentTask.GetHUpRules() Is Nothing Then
                     If AppData.GetDataBaseInfos().ContainsKey(CurrentTask.GetUploadRules().GetDatabase) Then
-                        For i As Integer = 0 To .ComboSlot7.Items.Count - 1
-                            If CurrentTask.GetUploadRules().GetDatabase = CType(.ComboSlot7.Items(i), KeyValuePair(Of String, ApplicationData.DataBaseInfo)).Key Then
+                        For i As Integer = 0 To .DatabaseComboBox.Items.Count - 1
+                            If CurrentTask.GetUploadRules().GetDatabase = CType(.DatabaseComboBox.Items(i), KeyValuePair(Of String, ApplicationData.DataBaseInfo)).Key Then
                                 ' The handler is detached while the index is set in code, so
                                 ' StartBackgroundLoad does not run for this selection. It is
                                 ' attached again immediately afterwards.
-                                RemoveHandler .ComboSlot7.SelectedIndexChanged, AddressOf StartBackgroundLoad
-                                .ComboSlot7.SelectedIndex = i
-                                AddHandler .ComboSlot7.SelectedIndexChanged, AddressOf StartBackgroundLoad
+                                RemoveHandler .DatabaseComboBox.SelectedIndexChanged, AddressOf StartBackgroundLoad
+                                .DatabaseComboBox.SelectedIndex = i
+                                AddHandler .DatabaseComboBox.SelectedIndexChanged, AddressOf StartBackgroundLoad
                                 Exit For
                             End If
                         Next
@@ -486,45 +486,45 @@ Partial Module Runing
                 End If
 
                 FormStep = 8
-                .TextSlot6.Text = CurrentTask.GetUploadRules().TableName
-                .ComboSlot6.SelectedIndex = CInt(CurrentTask.GetUploadRules().TableModel)
-                ' Storage is stored as "a-b", so "3-10" puts 3 in NumericSlot4 and 10 in
-                ' NumericSlot3. Fewer than two parts throws.
-                .NumericSlot4.Value = CInt(CurrentTask.GetUploadRules().Storage.Split("-"c)(0))
-                .NumericSlot3.Value = CInt(CurrentTask.GetUploadRules().Storage.Split("-"c)(1))
+                .ArticleSourceTextBox.Text = CurrentTask.GetUploadRules().TableName
+                .ReviewStatusComboBox.SelectedIndex = CInt(CurrentTask.GetUploadRules().TableModel)
+                ' Storage is stored as "a-b", so "3-10" puts 3 in ClickCountLowerNumericUpDown and 10 in
+                ' ClickCountUpperNumericUpDown. Fewer than two parts throws.
+                .ClickCountLowerNumericUpDown.Value = CInt(CurrentTask.GetUploadRules().Storage.Split("-"c)(0))
+                .ClickCountUpperNumericUpDown.Value = CInt(CurrentTask.GetUploadRules().Storage.Split("-"c)(1))
                 ' A Category of Nothing means template mode driven by the app key and secret;
                 ' otherwise category mode is used. This runs for every acquisition type, so it
                 ' decides the final radio state.
                 If CurrentTask.GetUploadRules().Category Is Nothing Then
-                    .TemplateRadio.Checked = True
-                    .TextSlot5.Text = CurrentTask.GetUploadRules().GetAppKey
-                    .TextSlot4.Text = CurrentTask.GetUploadRules().GetAppSecret
+                    .UploadApiConversionRadioButton.Checked = True
+                    .AppKeyTextBox.Text = CurrentTask.GetUploadRules().GetAppKey
+                    .AppSecretTextBox.Text = CurrentTask.GetUploadRules().GetAppSecret
                 Else
-                    .CategoryRadio.Checked = True
-                    .CategoryTextBox.Text = CurrentTask.GetUploadRules().Category
-                    .SubclassCheckBox.Checked = CurrentTask.GetUploadRules().IncludeSubclass
+                    .UploadPidConversionRadioButton.Checked = True
+                    .tableNameTextBox.Text = CurrentTask.GetUploadRules().Category
+                    .taoDianJinUserPidCheckBox.Checked = CurrentTask.GetUploadRules().IncludeSubclass
                 End If
 
                 FormStep = 9
                 ' Timing uses the same "a-b" form as Storage.
-                .DelayUpDown.Value = CInt(CurrentTask.GetUploadRules().Timing.Split("-"c)(0))
-                .NumericSlot1.Value = CInt(CurrentTask.GetUploadRules().Timing.Split("-"c)(1))
+                .favoriteCountLowerNumericUpDown.Value = CInt(CurrentTask.GetUploadRules().Timing.Split("-"c)(0))
+                .FavoriteCountUpperNumericUpDown.Value = CInt(CurrentTask.GetUploadRules().Timing.Split("-"c)(1))
                 ' Each of these rule strings turns its checkbox on when non-empty, so they must
                 ' not be Nothing.
-                .CheckSlot6.Checked = CurrentTask.GetUploadRules().LimitMemberCollection.Length > 0
-                .CheckSlot2.Checked = CurrentTask.GetUploadRules().AddPicture
-                .CheckSlot1.Checked = CurrentTask.GetUploadRules().AutomaticDemand
+                .AddInternalLinkCheckBox.Checked = CurrentTask.GetUploadRules().LimitMemberCollection.Length > 0
+                .PseudoOriginalTitleCheckBox.Checked = CurrentTask.GetUploadRules().AddPicture
+                .PseudoOriginalBodyCheckBox.Checked = CurrentTask.GetUploadRules().AutomaticDemand
                 If CurrentTask.GetHUpRules() Is Nothing Then
                     If CurrentTask.GetUploadRules().DescriptionCount > 0 Then
-                        .SecondNumericUpDown.Value = CurrentTask.GetUploadRules().DescriptionCount
+                        .galleryArticleCountNumericUpDown.Value = CurrentTask.GetUploadRules().DescriptionCount
                         ' Tag is True only while Checked is being assigned here and is Nothing
                         ' afterwards. Anything that reads Tag during CheckedChanged can therefore
                         ' tell this assignment apart from a user click.
-                        .DescriptionCheckBox.Tag = True
-                        .DescriptionCheckBox.Checked = True
-                        .DescriptionCheckBox.Tag = Nothing
+                        .enableSpecialUploadCheckBox.Tag = True
+                        .enableSpecialUploadCheckBox.Checked = True
+                        .enableSpecialUploadCheckBox.Tag = Nothing
                     Else
-                        .DescriptionCheckBox.Checked = False
+                        .enableSpecialUploadCheckBox.Checked = False
                     End If
                 End If
 
@@ -532,44 +532,44 @@ Partial Module Runing
                 If CurrentTask.GetUploadRules().LimitMemberCollection.Length > 0 Then
                     ' The stored value is selected only if the combo already lists it; otherwise
                     ' the current selection stays.
-                    If .ComboSlot2.Items.Contains(CurrentTask.GetUploadRules().LimitMemberCollection) Then
-                        .ComboSlot2.SelectedItem = CurrentTask.GetUploadRules().LimitMemberCollection
+                    If .AddInternalLinkComboBox.Items.Contains(CurrentTask.GetUploadRules().LimitMemberCollection) Then
+                        .AddInternalLinkComboBox.SelectedItem = CurrentTask.GetUploadRules().LimitMemberCollection
                     End If
                 End If
 
                 FormStep = 11
-                .CheckSlot7.Checked = CurrentTask.GetUploadRules().SellerNickCollection.Length > 0
+                .AddTagCheckBox.Checked = CurrentTask.GetUploadRules().SellerNickCollection.Length > 0
                 If CurrentTask.GetUploadRules().SellerNickCollection.Length > 0 Then
-                    If .ComboSlot1.Items.Contains(CurrentTask.GetUploadRules().SellerNickCollection) Then
-                        .ComboSlot1.SelectedItem = CurrentTask.GetUploadRules().SellerNickCollection
+                    If .AddTagComboBox.Items.Contains(CurrentTask.GetUploadRules().SellerNickCollection) Then
+                        .AddTagComboBox.SelectedItem = CurrentTask.GetUploadRules().SellerNickCollection
                     End If
                 End If
 
                 FormStep = 12
-                .CheckSlot5.Checked = CurrentTask.GetUploadRules().SellTypeCollection.Length > 0
+                .ThumbnailCheckBox.Checked = CurrentTask.GetUploadRules().SellTypeCollection.Length > 0
                 If CurrentTask.GetUploadRules().SellTypeCollection.Length > 0 Then
                     If AppData.GetCategories().ContainsKey(CurrentTask.GetUploadRules().SellTypeCollection) Then
                         ' Items are key/value pairs, so the match is made on the key and the index
                         ' is selected directly.
-                        For i As Integer = 0 To .ComboSlot3.Items.Count - 1
-                            Dim t As KeyValuePair(Of String, ApplicationData.Category) = CType(.ComboSlot3.Items(i), KeyValuePair(Of String, ApplicationData.Category))
+                        For i As Integer = 0 To .ThumbnailComboBox.Items.Count - 1
+                            Dim t As KeyValuePair(Of String, ApplicationData.Category) = CType(.ThumbnailComboBox.Items(i), KeyValuePair(Of String, ApplicationData.Category))
                             If CurrentTask.GetUploadRules().SellTypeCollection = t.Key Then
-                                .ComboSlot3.SelectedIndex = i
+                                .ThumbnailComboBox.SelectedIndex = i
                                 Exit For
                             End If
                         Next
-                        .ComboSlot3.SelectedItem = AppData.GetCategories()(CurrentTask.GetUploadRules().SellTypeCollection)
+                        .ThumbnailComboBox.SelectedItem = AppData.GetCategories()(CurrentTask.GetUploadRules().SellTypeCollection)
                     End If
                 End If
 
                 FormStep = 13
-                .CheckSlot4.Checked = CurrentTask.GetUploadRules().ItemGuarantee.Length > 0
+                .ImageWatermarkCheckBox.Checked = CurrentTask.GetUploadRules().ItemGuarantee.Length > 0
                 If CurrentTask.GetUploadRules().ItemGuarantee.Length > 0 Then
                     If AppData.GetSites().ContainsKey(CurrentTask.GetUploadRules().ItemGuarantee) Then
-                        For i As Integer = 0 To .ComboSlot5.Items.Count - 1
-                            Dim t As KeyValuePair(Of String, ApplicationData.CollectSite) = CType(.ComboSlot5.Items(i), KeyValuePair(Of String, ApplicationData.CollectSite))
+                        For i As Integer = 0 To .ImageWatermarkComboBox.Items.Count - 1
+                            Dim t As KeyValuePair(Of String, ApplicationData.CollectSite) = CType(.ImageWatermarkComboBox.Items(i), KeyValuePair(Of String, ApplicationData.CollectSite))
                             If CurrentTask.GetUploadRules().ItemGuarantee = t.Key Then
-                                .ComboSlot5.SelectedIndex = i
+                                .ImageWatermarkComboBox.SelectedIndex = i
                                 Exit For
                             End If
                         Next
@@ -577,13 +577,13 @@ Partial Module Runing
                 End If
 
                 FormStep = 14
-                .CheckSlot3.Checked = CurrentTask.GetUploadRules().BizCodeCollection.Length > 0
+                .ResizeImageCheckBox.Checked = CurrentTask.GetUploadRules().BizCodeCollection.Length > 0
                 If CurrentTask.GetUploadRules().BizCodeCollection.Length > 0 Then
                     If AppData.GetShopCategories().ContainsKey(CurrentTask.GetUploadRules().BizCodeCollection) Then
-                        For i As Integer = 0 To .ComboSlot4.Items.Count - 1
-                            Dim t As KeyValuePair(Of String, ApplicationData.Category) = CType(.ComboSlot4.Items(i), KeyValuePair(Of String, ApplicationData.Category))
+                        For i As Integer = 0 To .ResizeImageComboBox.Items.Count - 1
+                            Dim t As KeyValuePair(Of String, ApplicationData.Category) = CType(.ResizeImageComboBox.Items(i), KeyValuePair(Of String, ApplicationData.Category))
                             If CurrentTask.GetUploadRules().BizCodeCollection = t.Key Then
-                                .ComboSlot4.SelectedIndex = i
+                                .ResizeImageComboBox.SelectedIndex = i
                                 Exit For
                             End If
                         Next
@@ -606,15 +606,15 @@ Partial Module Runing
 
 
                 FormStep = 16
-                .CheckSlot8.Checked = CurrentTask.GetUploadRules().Description
+                .EnableFtpUploadCheckBox.Checked = CurrentTask.GetUploadRules().Description
                 ' These fields are restored only when Description is on; otherwise the text boxes
                 ' keep whatever they already hold.
                 If CurrentTask.GetUploadRules().Description Then
-                    .TextSlot3.Text = CurrentTask.GetUploadRules().Root
-                    .NumericSlot2.Value = CInt(CurrentTask.GetUploadRules().Sleep)
-                    .SubheadTextBox.Text = CurrentTask.GetUploadRules().Subhead
-                    .TextSlot2.Text = CurrentTask.GetUploadRules().ItemName
-                    .TextSlot1.Text = CurrentTask.GetUploadRules().ItemNick
+                    .FtpServerTextBox.Text = CurrentTask.GetUploadRules().Root
+                    .FtpPortNumericUpDown.Value = CInt(CurrentTask.GetUploadRules().Sleep)
+                    .ftpServerFolderTextBox.Text = CurrentTask.GetUploadRules().Subhead
+                    .FtpUsernameTextBox.Text = CurrentTask.GetUploadRules().ItemName
+                    .FtpPasswordTextBox.Text = CurrentTask.GetUploadRules().ItemNick
                 End If
 
 
@@ -639,7 +639,7 @@ Partial Module Runing
                     If CurrentTask.GetUploadRules().DescriptionCount > 0 Then
                         ' A positive DescriptionCount uses the second tab and fills the
                         ' description panels; otherwise the first tab is used.
-                        .TabControlMain.SelectTab(1)
+                        .specialUploadTabControl.SelectTab(1)
                         Do
 
                             ' This walks a chain of ids starting at TopClassId: each query that
@@ -671,7 +671,7 @@ Partial Module Runing
                             ' which is passed on as [5, 12].
                             topcategory.Reverse()
                             CategoryDtb.Reverse()
-                            BuildRadioRows(topcategory, CategoryDtb, .DescriptionPanel, .FourthRadioButton, .DescriptionComboBox)
+                            BuildRadioRows(topcategory, CategoryDtb, .galleryColumnPanel, .galleryColumnRadioButton, .galleryColumnComboBox)
                         Else
                             MessageBox.Show("区域范围内没有类目记录!!!")
                             ' Returning here leaves the sample list and the sub-class chain
@@ -688,11 +688,11 @@ Partial Module Runing
                         ' The list is bound to the table, so the stored ItemSamp is matched
                         ' against the id column and selected through the binding's Position rather
                         ' than by display text.
-                        .SecondComboBox.DataSource = DtbSamp
-                        .SecondComboBox.DisplayMember = "TitleName"
+                        .galleryChannelModelComboBox.DataSource = DtbSamp
+                        .galleryChannelModelComboBox.DisplayMember = "TitleName"
                         For i As Integer = 0 To DtbSamp.Rows.Count - 1
                             If DtbSamp.Rows(i)("id") = CurrentTask.GetUploadRules().ItemSamp Then
-                                .SecondComboBox.BindingContext(DtbSamp).Position = i
+                                .galleryChannelModelComboBox.BindingContext(DtbSamp).Position = i
                                 Exit For
                             End If
                         Next
@@ -725,7 +725,7 @@ Partial Module Runing
                             If topcategory.Count > 0 Then
                                 topcategory.Reverse()
                                 CategoryDtb.Reverse()
-                                BuildRadioRows(topcategory, CategoryDtb, .SecondPanel, .ThirdRadioButton, .SetFirstComboBox2)
+                                BuildRadioRows(topcategory, CategoryDtb, .articleColumnPanel, .articleColumnRadioButton, .articleColumnComboBox)
                             Else
                                 MessageBox.Show("区域范围内没有类目记录!!!")
                             End If
@@ -736,12 +736,12 @@ Partial Module Runing
                                 Return
                             End If
 
-                            .ThirdComboBox.DataSource = DtbSamp
-                            .ThirdComboBox.DisplayMember = "TitleName"
+                            .articleChannelModelComboBox.DataSource = DtbSamp
+                            .articleChannelModelComboBox.DisplayMember = "TitleName"
                             For i As Integer = 0 To DtbSamp.Rows.Count - 1
                                 ' This list is matched on ItemMemberPrice, not ItemSamp.
                                 If DtbSamp.Rows(i)("id") = CurrentTask.GetUploadRules().ItemMemberPrice Then
-                                    .ThirdComboBox.BindingContext(DtbSamp).Position = i
+                                    .articleChannelModelComboBox.BindingContext(DtbSamp).Position = i
                                     Exit For
                                 End If
                             Next
@@ -750,7 +750,7 @@ Partial Module Runing
                     Else
                         ' Without a description count there is only one chain, starting at
                         ' TopClassId, and its result goes to the first panel.
-                        .TabControlMain.SelectTab(0)
+                        .specialUploadTabControl.SelectTab(0)
 
                         Do
 
@@ -770,7 +770,7 @@ Partial Module Runing
                         If topcategory.Count > 0 Then
                             topcategory.Reverse()
                             CategoryDtb.Reverse()
-                            BuildRadioRows(topcategory, CategoryDtb, .FirstPanel, .RadioButton1, .ComboBox1)
+                            BuildRadioRows(topcategory, CategoryDtb, ._uploadColumnGroupBox, ._uploadColumnRadioButton, ._uploadColumnComboBox)
                         Else
                             MessageBox.Show("区域范围内没有类目记录!!!")
                         End If
@@ -781,11 +781,11 @@ Partial Module Runing
                             Return
                         End If
 
-                        .SampleComboBox.DataSource = DtbSamp
-                        .SampleComboBox.DisplayMember = "TitleName"
+                        .channelModelComboBox.DataSource = DtbSamp
+                        .channelModelComboBox.DisplayMember = "TitleName"
                         For i As Integer = 0 To DtbSamp.Rows.Count - 1
                             If DtbSamp.Rows(i)("id") = CurrentTask.GetUploadRules().ItemSamp Then
-                                .SampleComboBox.BindingContext(DtbSamp).Position = i
+                                .channelModelComboBox.BindingContext(DtbSamp).Position = i
                                 Exit For
                             End If
                         Next

@@ -87,13 +87,13 @@ Partial Public Module Runing
                 Exit Sub
             End If
 
-            If GetTaskManageGroup().atsDataBase.SelectedItem Is Nothing Then
+            If GetTaskManageGroup().DatabaseComboBox.SelectedItem Is Nothing Then
                 MessageBox.Show(StringTable.GetString(305072559), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Exit Sub
             End If
             ' The combo items are key/value pairs of name and DataBaseInfo. The Value may be
             ' Nothing; that is checked below only when it is used without secondary storage.
-            Dim oldDateInfo As Runing.ApplicationData.DataBaseInfo = CType(GetTaskManageGroup().atsDataBase.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)).Value
+            Dim oldDateInfo As Runing.ApplicationData.DataBaseInfo = CType(GetTaskManageGroup().DatabaseComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)).Value
 
             '判断公共类表中是否已存在同样的库
             If Not GetTaskManageGroup().atsStorageSecondaryData.Checked Then
@@ -116,74 +116,74 @@ Partial Public Module Runing
             End If
 
             '二次库
-            If GetTaskManageGroup().atsSecondaryData.Checked Then
+            If GetTaskManageGroup().UploadApiConversionRadioButton.Checked Then
                 ' Secondary data needs both the app key and the secret; the main table path needs
                 ' a table name instead.
-                If GetTaskManageGroup().atsAppKey.Text.Trim.Length = 0 Then
+                If GetTaskManageGroup().AppKeyTextBox.Text.Trim.Length = 0 Then
                     MessageBox.Show(StringTable.GetString(305072466), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Exit Sub
                 End If
-                If GetTaskManageGroup().atsAppSecret.Text.Trim.Length = 0 Then
+                If GetTaskManageGroup().AppSecretTextBox.Text.Trim.Length = 0 Then
                     MessageBox.Show(StringTable.GetString(305072433), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Exit Sub
                 End If
             Else
-                If GetTaskManageGroup().atsATable.Text.Trim.Length = 0 Then
+                If GetTaskManageGroup().tableNameTextBox.Text.Trim.Length = 0 Then
                     MessageBox.Show(StringTable.GetString(305072874), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Exit Sub
                 End If
                 ' Table names that contain this string, or that end with this two-character
                 ' suffix, are refused.
-                If GetTaskManageGroup().atsATable.Text.Trim.Contains(StringTable.GetString(305072847)) OrElse GetTaskManageGroup().atsATable.Text.Trim.Substring(GetTaskManageGroup().atsATable.Text.Trim.Length - 2, 2) = StringTable.GetString(305072837) Then
+                If GetTaskManageGroup().tableNameTextBox.Text.Trim.Contains(StringTable.GetString(305072847)) OrElse GetTaskManageGroup().tableNameTextBox.Text.Trim.Substring(GetTaskManageGroup().tableNameTextBox.Text.Trim.Length - 2, 2) = StringTable.GetString(305072837) Then
                     MessageBox.Show(StringTable.GetString(305072860), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Exit Sub
                 End If
             End If
 
-            If GetTaskManageGroup().atsCheckClickPrefix.Checked AndAlso GetTaskManageGroup().atsNudClickPrefix.SelectedItem Is Nothing Then
+            If GetTaskManageGroup().AddInternalLinkCheckBox.Checked AndAlso GetTaskManageGroup().AddInternalLinkComboBox.SelectedItem Is Nothing Then
                 MessageBox.Show(StringTable.GetString(305072825), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Exit Sub
             End If
 
-            If GetTaskManageGroup().atsCheckClickValue.Checked AndAlso GetTaskManageGroup().atsNdCrickUirValue.SelectedItem Is Nothing Then
+            If GetTaskManageGroup().AddTagCheckBox.Checked AndAlso GetTaskManageGroup().AddTagComboBox.SelectedItem Is Nothing Then
                 MessageBox.Show(StringTable.GetString(305072760), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Exit Sub
             End If
 
-            If GetTaskManageGroup().atsCheckB2C.Checked AndAlso GetTaskManageGroup().atsB2CSel.SelectedItem Is Nothing Then
+            If GetTaskManageGroup().ThumbnailCheckBox.Checked AndAlso GetTaskManageGroup().ThumbnailComboBox.SelectedItem Is Nothing Then
                 MessageBox.Show(StringTable.GetString(305072695), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Exit Sub
             End If
 
             ' B2C, sort type and credit filters all require downloadImagesCheckBox. For sort type and credit, this
             ' dependency is checked before their selection.
-            If GetTaskManageGroup().atsCheckB2C.Checked AndAlso Not GetTaskManageGroup().downloadImagesCheckBox.Checked Then
+            If GetTaskManageGroup().ThumbnailCheckBox.Checked AndAlso Not GetTaskManageGroup().downloadImagesCheckBox.Checked Then
                 MessageBox.Show(StringTable.GetString(305073138), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Exit Sub
             End If
 
-            If GetTaskManageGroup().atsCheckSortType.Checked AndAlso Not GetTaskManageGroup().downloadImagesCheckBox.Checked Then
+            If GetTaskManageGroup().ResizeImageCheckBox.Checked AndAlso Not GetTaskManageGroup().downloadImagesCheckBox.Checked Then
                 MessageBox.Show(StringTable.GetString(305073035), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Exit Sub
             End If
 
-            If GetTaskManageGroup().atsCheckCredit.Checked AndAlso Not GetTaskManageGroup().downloadImagesCheckBox.Checked Then
+            If GetTaskManageGroup().ImageWatermarkCheckBox.Checked AndAlso Not GetTaskManageGroup().downloadImagesCheckBox.Checked Then
                 MessageBox.Show(StringTable.GetString(305072966), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Exit Sub
             End If
 
-            If GetTaskManageGroup().atsCheckCredit.Checked AndAlso GetTaskManageGroup().atsCreditSel.SelectedItem Is Nothing Then
+            If GetTaskManageGroup().ImageWatermarkCheckBox.Checked AndAlso GetTaskManageGroup().ImageWatermarkComboBox.SelectedItem Is Nothing Then
                 MessageBox.Show(StringTable.GetString(305072927), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Exit Sub
             End If
 
-            If GetTaskManageGroup().atsCheckSortType.Checked AndAlso GetTaskManageGroup().atsNudSortType.SelectedItem Is Nothing Then
+            If GetTaskManageGroup().ResizeImageCheckBox.Checked AndAlso GetTaskManageGroup().ResizeImageComboBox.SelectedItem Is Nothing Then
                 MessageBox.Show(StringTable.GetString(305083610), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Exit Sub
             End If
 
-            If GetTaskManageGroup().atsCheckOem.Checked Then
-                If GetTaskManageGroup().atsOemHost.Text.Trim.Length = 0 OrElse GetTaskManageGroup().atsOemUser.Text.Trim.Length = 0 Then
+            If GetTaskManageGroup().EnableFtpUploadCheckBox.Checked Then
+                If GetTaskManageGroup().FtpServerTextBox.Text.Trim.Length = 0 OrElse GetTaskManageGroup().FtpUsernameTextBox.Text.Trim.Length = 0 Then
                     MessageBox.Show(StringTable.GetString(305083539), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Exit Sub
                 End If
@@ -203,7 +203,7 @@ Partial Public Module Runing
             ' Database writes start here, before several later checks (sort field, API categories
             ' and others). If one of those checks exits, the key, secret or table name stays stored in the site
             ' database.
-            If Not GetTaskManageGroup().atsStorageSecondaryData.Checked AndAlso GetTaskManageGroup().atsSecondaryData.Checked Then
+            If Not GetTaskManageGroup().atsStorageSecondaryData.Checked AndAlso GetTaskManageGroup().UploadApiConversionRadioButton.Checked Then
                 StrSql = StringTable.GetString(305083403) & oldDateInfo.TablePrefix & StringTable.GetString(305083878)
                 DataTab = AppUtilities.QueryTable(oldDateInfo.ConnStr, StrSql, ErrStr)
                 FormStep = 2
@@ -227,7 +227,7 @@ Partial Public Module Runing
                     ' The key and secret pass through MySqlHelper.EscapeString before they are
                     ' joined into the SQL text. Any new user value in this statement needs the
                     ' same treatment.
-                    StrSql = StringTable.GetString(305074339) & oldDateInfo.TablePrefix & StringTable.GetString(305083714) & CStr(NewId) & StringTable.GetString(305083651) & MySqlHelper.EscapeString(GetTaskManageGroup().atsAppKey.Text.Trim) & StringTable.GetString(305084068) & oldDateInfo.TablePrefix & StringTable.GetString(305083714) & CStr(NewId + 1) & StringTable.GetString(305084044) & MySqlHelper.EscapeString(GetTaskManageGroup().atsAppSecret.Text.Trim) & StringTable.GetString(305074528)
+                    StrSql = StringTable.GetString(305074339) & oldDateInfo.TablePrefix & StringTable.GetString(305083714) & CStr(NewId) & StringTable.GetString(305083651) & MySqlHelper.EscapeString(GetTaskManageGroup().AppKeyTextBox.Text.Trim) & StringTable.GetString(305084068) & oldDateInfo.TablePrefix & StringTable.GetString(305083714) & CStr(NewId + 1) & StringTable.GetString(305084044) & MySqlHelper.EscapeString(GetTaskManageGroup().AppSecretTextBox.Text.Trim) & StringTable.GetString(305074528)
                     FormStep = 4
                     If Not AppUtilities.ExecuteScript(oldDateInfo.ConnStr, StrSql, ErrStr) Then
                         MessageBox.Show(StringTable.GetString(305083808), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -240,10 +240,10 @@ Partial Public Module Runing
                     ' no matching row, nothing is written and the task goes ahead.
                     Dim KeyRows() As DataRow = DataTab.Select(StringTable.GetString(305083937))
                     If KeyRows.Length > 0 Then
-                        If KeyRows(0)(StringTable.GetString(305083910)) <> GetTaskManageGroup().atsAppKey.Text.Trim Then
+                        If KeyRows(0)(StringTable.GetString(305083910)) <> GetTaskManageGroup().AppKeyTextBox.Text.Trim Then
                             ' Answering No stops the task and leaves the stored key as it is.
                             If MessageBox.Show(StringTable.GetString(305083930), StringTable.GetString(305074141), MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.Yes Then
-                                StrSql = StringTable.GetString(305077459) & oldDateInfo.TablePrefix & StringTable.GetString(305084349) & MySqlHelper.EscapeString(GetTaskManageGroup().atsAppKey.Text.Trim) & StringTable.GetString(305084289) & oldDateInfo.TablePrefix & StringTable.GetString(305084349) & MySqlHelper.EscapeString(GetTaskManageGroup().atsAppSecret.Text.Trim) & StringTable.GetString(305084276)
+                                StrSql = StringTable.GetString(305077459) & oldDateInfo.TablePrefix & StringTable.GetString(305084349) & MySqlHelper.EscapeString(GetTaskManageGroup().AppKeyTextBox.Text.Trim) & StringTable.GetString(305084289) & oldDateInfo.TablePrefix & StringTable.GetString(305084349) & MySqlHelper.EscapeString(GetTaskManageGroup().AppSecretTextBox.Text.Trim) & StringTable.GetString(305084276)
                                 If Not AppUtilities.ExecuteScript(oldDateInfo.ConnStr, StrSql, ErrStr) Then
                                     MessageBox.Show(StringTable.GetString(305083808), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                                     Exit Sub
@@ -256,7 +256,7 @@ Partial Public Module Runing
                     End If
                 End If
             Else
-                If Not GetTaskManageGroup().atsStorageSecondaryData.Checked AndAlso GetTaskManageGroup().atsSdMainTable.Checked Then
+                If Not GetTaskManageGroup().atsStorageSecondaryData.Checked AndAlso GetTaskManageGroup().mainTableCheckBox.Checked Then
                     StrSql = StringTable.GetString(305083403) & oldDateInfo.TablePrefix & StringTable.GetString(305084189)
                     DataTab = AppUtilities.QueryTable(oldDateInfo.ConnStr, StrSql, ErrStr)
                     FormStep = 2
@@ -275,7 +275,7 @@ Partial Public Module Runing
                         Dim NewId As Integer = If(DataTab.Rows.Count = 0, 1, CInt(DataTab.Rows(0)(0)) + 1)
                         ' The table name goes in under a new id, computed as for the key and secret
                         ' above. If the query returns 7, the row gets 8.
-                        StrSql = StringTable.GetString(305074339) & oldDateInfo.TablePrefix & StringTable.GetString(305083714) & CStr(NewId) & StringTable.GetString(305082613) & MySqlHelper.EscapeString(GetTaskManageGroup().atsATable.Text.Trim) & StringTable.GetString(305074528)
+                        StrSql = StringTable.GetString(305074339) & oldDateInfo.TablePrefix & StringTable.GetString(305083714) & CStr(NewId) & StringTable.GetString(305082613) & MySqlHelper.EscapeString(GetTaskManageGroup().tableNameTextBox.Text.Trim) & StringTable.GetString(305074528)
                         FormStep = 4
                         If Not AppUtilities.ExecuteScript(oldDateInfo.ConnStr, StrSql, ErrStr) Then
                             MessageBox.Show(StringTable.GetString(305083808), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -287,9 +287,9 @@ Partial Public Module Runing
                         If TableRows.Length > 0 Then
                             ' Same rule as for the app key above, for the main table name: a
                             ' different stored name needs the user's consent to overwrite, and a refusal stops the task.
-                            If TableRows(0)(StringTable.GetString(305083910)) <> GetTaskManageGroup().atsATable.Text.Trim Then
+                            If TableRows(0)(StringTable.GetString(305083910)) <> GetTaskManageGroup().tableNameTextBox.Text.Trim Then
                                 If MessageBox.Show(StringTable.GetString(305082476), StringTable.GetString(305074141), MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.Yes Then
-                                    StrSql = StringTable.GetString(305077459) & oldDateInfo.TablePrefix & StringTable.GetString(305084349) & MySqlHelper.EscapeString(GetTaskManageGroup().atsATable.Text.Trim) & StringTable.GetString(305082425)
+                                    StrSql = StringTable.GetString(305077459) & oldDateInfo.TablePrefix & StringTable.GetString(305084349) & MySqlHelper.EscapeString(GetTaskManageGroup().tableNameTextBox.Text.Trim) & StringTable.GetString(305082425)
                                     If Not AppUtilities.ExecuteScript(oldDateInfo.ConnStr, StrSql, ErrStr) Then
                                         MessageBox.Show(StringTable.GetString(305083808), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                                         Exit Sub
@@ -305,20 +305,20 @@ Partial Public Module Runing
             End If
 
             Dim ItemTable As String = Nothing  '将此数据保存到主数据表(自定义数据表)
-            ' An API task with atsSdSelect must also use the main table.
-            If GetTaskManageGroup().taobaoSiteRadioButton.Checked AndAlso GetTaskManageGroup().atsSdSelect.Checked Then
-                If Not GetTaskManageGroup().atsSdMainTable.Checked Then
+            ' An API task with secondaryTableCheckBox must also use the main table.
+            If GetTaskManageGroup().taobaoSiteRadioButton.Checked AndAlso GetTaskManageGroup().secondaryTableCheckBox.Checked Then
+                If Not GetTaskManageGroup().mainTableCheckBox.Checked Then
                     MessageBox.Show(StringTable.GetString(305082876), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Exit Sub
                 End If
             End If
 
-            If GetTaskManageGroup().atsSdMainTable.Checked Then
-                If GetTaskManageGroup().atsATable.Text.Trim.Length = 0 Then
+            If GetTaskManageGroup().mainTableCheckBox.Checked Then
+                If GetTaskManageGroup().tableNameTextBox.Text.Trim.Length = 0 Then
                     MessageBox.Show(StringTable.GetString(305082785), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Exit Sub
                 End If
-                ItemTable = GetTaskManageGroup().atsATable.Text.Trim
+                ItemTable = GetTaskManageGroup().tableNameTextBox.Text.Trim
                 ' The prefix string is prepended unless the first three characters already match
                 ' it. Names of three characters or fewer are kept exactly as typed.
                 If ItemTable.Length > 3 AndAlso ItemTable.Substring(0, 3) <> StringTable.GetString(305082758) Then
@@ -328,8 +328,8 @@ Partial Public Module Runing
 
             ' The module fields get the key and secret before the later checks. They keep these
             ' values even when the handler exits afterwards.
-            _userAppKey = GetTaskManageGroup().atsAppKey.Text.Trim
-            _userAppSecret = GetTaskManageGroup().atsAppSecret.Text.Trim
+            _userAppKey = GetTaskManageGroup().AppKeyTextBox.Text.Trim
+            _userAppSecret = GetTaskManageGroup().AppSecretTextBox.Text.Trim
 
             FormStep = 6
 
@@ -342,11 +342,11 @@ Partial Public Module Runing
             Dim SonSortType As String = String.Empty '副排序顺序
 
             If Not GetTaskManageGroup().atsStorageSecondaryData.Checked Then
-                If GetTaskManageGroup().atsNudCategorySelect.Checked Then
+                If GetTaskManageGroup().enableSpecialUploadCheckBox.Checked Then
 
-                    For Each radio As Control In GetTaskManageGroup().atsNdSortSelectApi_1.Controls
+                    For Each radio As Control In GetTaskManageGroup().galleryColumnPanel.Controls
                         If TypeOf radio Is RadioButton AndAlso DirectCast(radio, RadioButton).Checked Then
-                            For Each combo As Control In GetTaskManageGroup().atsNdSortSelectApi_1.Controls
+                            For Each combo As Control In GetTaskManageGroup().galleryColumnPanel.Controls
                                 ' Either an empty combo box or a combo box with nothing selected
                                 ' stops the task. The checked radio button must lead to a real
                                 ' choice.
@@ -372,9 +372,9 @@ Partial Public Module Runing
                     Next
 
                     If Not GetTaskManageGroup().onlyGuideProductsCheckBox.Checked Then
-                        For Each radio As Control In GetTaskManageGroup().atsNdSortSelectApi_2.Controls
+                        For Each radio As Control In GetTaskManageGroup().articleColumnPanel.Controls
                             If TypeOf radio Is RadioButton AndAlso DirectCast(radio, RadioButton).Checked Then
-                                For Each combo As Control In GetTaskManageGroup().atsNdSortSelectApi_2.Controls
+                                For Each combo As Control In GetTaskManageGroup().articleColumnPanel.Controls
                                     If TypeOf combo Is ComboBox AndAlso combo.Tag = radio.Tag Then
                                         If DirectCast(combo, ComboBox).Items.Count > 0 Then
                                             If Not DirectCast(combo, ComboBox).SelectedItem Is Nothing Then
@@ -399,9 +399,9 @@ Partial Public Module Runing
 
                 Else
 
-                    For Each radio As Control In GetTaskManageGroup().atsSortSelectChannel.Controls
+                    For Each radio As Control In GetTaskManageGroup()._uploadColumnGroupBox.Controls
                         If TypeOf radio Is RadioButton AndAlso DirectCast(radio, RadioButton).Checked Then
-                            For Each combo As Control In GetTaskManageGroup().atsSortSelectChannel.Controls
+                            For Each combo As Control In GetTaskManageGroup()._uploadColumnGroupBox.Controls
                                 If TypeOf combo Is ComboBox AndAlso combo.Tag = radio.Tag Then
                                     If DirectCast(combo, ComboBox).Items.Count > 0 Then
                                         If Not DirectCast(combo, ComboBox).SelectedItem Is Nothing Then
@@ -427,44 +427,44 @@ Partial Public Module Runing
             End If
 
             FormStep = 7
-            Dim ruleGroup As Runing.UpRules = New Runing.UpRules(CType(GetTaskManageGroup().atsDataBase.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)).Key)
+            Dim ruleGroup As Runing.UpRules = New Runing.UpRules(CType(GetTaskManageGroup().DatabaseComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)).Key)
             ' This reduces to: the target is secondary storage, or a primary sort field was
             ' chosen. Otherwise the task is rejected in the Else below.
             If GetTaskManageGroup().atsStorageSecondaryData.Checked OrElse (Not GetTaskManageGroup().atsStorageSecondaryData.Checked AndAlso SortField <> StringTable.GetString(305082780)) Then
                 FormStep = 9
                 With ruleGroup
-                    .SetDatabase(CType(GetTaskManageGroup().atsDataBase.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)).Key)
+                    .SetDatabase(CType(GetTaskManageGroup().DatabaseComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)).Key)
                     ' IIf evaluates both arguments, so the casts in SetBusiness, SetCredit and
                     ' SetSortType run even when their checkbox is unchecked. Only the result for an unchecked box is
                     ' discarded.
-                    .SetBusiness(CStr(IIf(GetTaskManageGroup().atsCheckB2C.Checked, CType(GetTaskManageGroup().atsB2CSel.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.Category)).Key, String.Empty)))
-                    .SetCredit(CStr(IIf(GetTaskManageGroup().atsCheckCredit.Checked, CType(GetTaskManageGroup().atsCreditSel.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.CollectSite)).Key, String.Empty)))
+                    .SetBusiness(CStr(IIf(GetTaskManageGroup().ThumbnailCheckBox.Checked, CType(GetTaskManageGroup().ThumbnailComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.Category)).Key, String.Empty)))
+                    .SetCredit(CStr(IIf(GetTaskManageGroup().ImageWatermarkCheckBox.Checked, CType(GetTaskManageGroup().ImageWatermarkComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.CollectSite)).Key, String.Empty)))
 
                     FormStep = 10
-                    .SetIsCoupon(GetTaskManageGroup().checkBoxCoupon.Checked)
-                    .SetIsCod(GetTaskManageGroup().checkBoxCod.Checked)
-                    If GetTaskManageGroup().atsCheckClickPrefix.Checked Then
-                        .SetClickUri(CStr(GetTaskManageGroup().atsNudClickPrefix.SelectedItem))
+                    .SetIsCoupon(GetTaskManageGroup().PseudoOriginalTitleCheckBox.Checked)
+                    .SetIsCod(GetTaskManageGroup().PseudoOriginalBodyCheckBox.Checked)
+                    If GetTaskManageGroup().AddInternalLinkCheckBox.Checked Then
+                        .SetClickUri(CStr(GetTaskManageGroup().AddInternalLinkComboBox.SelectedItem))
                     Else
                         .SetClickUri(String.Empty)
                     End If
-                    If GetTaskManageGroup().atsCheckClickValue.Checked Then
-                        .SetClickUriValue(CStr(GetTaskManageGroup().atsNdCrickUirValue.SelectedItem))
+                    If GetTaskManageGroup().AddTagCheckBox.Checked Then
+                        .SetClickUriValue(CStr(GetTaskManageGroup().AddTagComboBox.SelectedItem))
                     Else
                         .SetClickUriValue(String.Empty)
                     End If
                     .SetBusinessSel(CType(GetTaskManageGroup().atsBusiness.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.ConnectionEntry)).Key)
                     ' Two numeric values are joined by the separator string that the other value
                     ' pairs in this handler use too. Readers of this value split on that same string.
-                    .SetClickIntervalTime(CStr(GetTaskManageGroup().atsNumSlateDr.Value) & StringTable.GetString(305089746) & CStr(GetTaskManageGroup().atsNumSdHt.Value))
-                    .SetOemSearchUri(GetTaskManageGroup().atsOemSearch.Text)
-                    .SetOemReplaceValue(CStr(GetTaskManageGroup().atsNudTagName.Value) & StringTable.GetString(305089746) & CStr(GetTaskManageGroup().atsNusHeadReplace.Value))
+                    .SetClickIntervalTime(CStr(GetTaskManageGroup().ClickCountLowerNumericUpDown.Value) & StringTable.GetString(305089746) & CStr(GetTaskManageGroup().ClickCountUpperNumericUpDown.Value))
+                    .SetOemSearchUri(GetTaskManageGroup().ArticleSourceTextBox.Text)
+                    .SetOemReplaceValue(CStr(GetTaskManageGroup().favoriteCountLowerNumericUpDown.Value) & StringTable.GetString(305089746) & CStr(GetTaskManageGroup().FavoriteCountUpperNumericUpDown.Value))
 
                     FormStep = 11
-                    .SetSortType(CStr(IIf(GetTaskManageGroup().atsCheckSortType.Checked, CType(GetTaskManageGroup().atsNudSortType.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.Category)).Key, String.Empty)))
+                    .SetSortType(CStr(IIf(GetTaskManageGroup().ResizeImageCheckBox.Checked, CType(GetTaskManageGroup().ResizeImageComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.Category)).Key, String.Empty)))
                     ' The sort parity is the negated combo index. Index 0 gives "0", index 2 gives
                     ' "-2", and no selection (-1) gives "1".
-                    .SetSortOdd(CStr(-GetTaskManageGroup().atsCombOddEven.SelectedIndex))
+                    .SetSortOdd(CStr(-GetTaskManageGroup().ReviewStatusComboBox.SelectedIndex))
                     ' The pictures' and the FTP uploads' folder is named by the month: ConvertDateTokens keeps
                     ' y and M as they are (a "d" would become its "第N第" text).
                     .AddonSavetype = "yyyyMM"
@@ -474,43 +474,43 @@ Partial Public Module Runing
                     .SetSonSortOrder(SonSortType)
                     ' With secondary data, the app key and secret go into the rules and the item
                     ' table is cleared. Otherwise the keys are blanked and ItemTable is used,
-                    ' which is Nothing when atsSdMainTable is unchecked. Only this second branch
+                    ' which is Nothing when mainTableCheckBox is unchecked. Only this second branch
                     ' sets the validity flag.
-                    If GetTaskManageGroup().atsSecondaryData.Checked Then
-                        .SetAppKey(GetTaskManageGroup().atsAppKey.Text.Trim)
-                        .SetAppSecret(GetTaskManageGroup().atsAppSecret.Text.Trim)
+                    If GetTaskManageGroup().UploadApiConversionRadioButton.Checked Then
+                        .SetAppKey(GetTaskManageGroup().AppKeyTextBox.Text.Trim)
+                        .SetAppSecret(GetTaskManageGroup().AppSecretTextBox.Text.Trim)
                         .SetItemTable(Nothing)
                     Else
                         .SetAppKey(String.Empty)
                         .SetAppSecret(String.Empty)
                         .SetItemTable(ItemTable)
-                        .SetIsValid(GetTaskManageGroup().checkBoxValid.Checked)
+                        .SetIsValid(GetTaskManageGroup().taoDianJinUserPidCheckBox.Checked)
                     End If
-                    .SetUseOem(GetTaskManageGroup().atsCheckOem.Checked)
+                    .SetUseOem(GetTaskManageGroup().EnableFtpUploadCheckBox.Checked)
 
                     If Not GetTaskManageGroup().atsStorageSecondaryData.Checked Then
-                        If GetTaskManageGroup().atsNudCategorySelect.Checked Then
-                            .SetCategoryId(CInt(GetTaskManageGroup().atsNdApiCateId.Value))
-                            .SetCateSortField(CStr(CType(GetTaskManageGroup().atsNudApiSortSelect.SelectedItem, DataRowView)(StringTable.GetString(305077394))))
-                            .SetCateSortOrder(CStr(CType(GetTaskManageGroup().atsNudApiSortSelect.SelectedItem, DataRowView)(StringTable.GetString(305082625))))
+                        If GetTaskManageGroup().enableSpecialUploadCheckBox.Checked Then
+                            .SetCategoryId(CInt(GetTaskManageGroup().galleryArticleCountNumericUpDown.Value))
+                            .SetCateSortField(CStr(CType(GetTaskManageGroup().galleryChannelModelComboBox.SelectedItem, DataRowView)(StringTable.GetString(305077394))))
+                            .SetCateSortOrder(CStr(CType(GetTaskManageGroup().galleryChannelModelComboBox.SelectedItem, DataRowView)(StringTable.GetString(305082625))))
                             If Not GetTaskManageGroup().onlyGuideProductsCheckBox.Checked Then
-                                .SetCateSonSortField(CStr(CType(GetTaskManageGroup().atsNdApiCodSelect.SelectedItem, DataRowView)(StringTable.GetString(305077394))))
-                                .SetCateSonSortOrder(CStr(CType(GetTaskManageGroup().atsNdApiCodSelect.SelectedItem, DataRowView)(StringTable.GetString(305082625))))
+                                .SetCateSonSortField(CStr(CType(GetTaskManageGroup().articleChannelModelComboBox.SelectedItem, DataRowView)(StringTable.GetString(305077394))))
+                                .SetCateSonSortOrder(CStr(CType(GetTaskManageGroup().articleChannelModelComboBox.SelectedItem, DataRowView)(StringTable.GetString(305082625))))
                             End If
                         Else
-                            .SetCateSortField(CStr(CType(GetTaskManageGroup().atsNudNewCategory.SelectedItem, DataRowView)(StringTable.GetString(305077394))))
-                            .SetCateSortOrder(CStr(CType(GetTaskManageGroup().atsNudNewCategory.SelectedItem, DataRowView)(StringTable.GetString(305082625))))
+                            .SetCateSortField(CStr(CType(GetTaskManageGroup().channelModelComboBox.SelectedItem, DataRowView)(StringTable.GetString(305077394))))
+                            .SetCateSortOrder(CStr(CType(GetTaskManageGroup().channelModelComboBox.SelectedItem, DataRowView)(StringTable.GetString(305082625))))
                         End If
                     End If
 
                     FormStep = 12
-                    If GetTaskManageGroup().atsCheckOem.Checked Then
+                    If GetTaskManageGroup().EnableFtpUploadCheckBox.Checked Then
                         ' The prefix string is prepended unless the host already starts with it.
-                        .SetOemHost(CStr(IIf(Not GetTaskManageGroup().atsOemHost.Text.StartsWith(StringTable.GetString(305075334)), StringTable.GetString(305075334), String.Empty) & GetTaskManageGroup().atsOemHost.Text))
-                        .SetOemUser(GetTaskManageGroup().atsOemUser.Text)
-                        .SetOemPassword(GetTaskManageGroup().atsOemPassword.Text)
-                        .SetOemPort(CStr(GetTaskManageGroup().atsOemPort.Value))
-                        .SetOemPath(GetTaskManageGroup().atsOemPath.Text)
+                        .SetOemHost(CStr(IIf(Not GetTaskManageGroup().FtpServerTextBox.Text.StartsWith(StringTable.GetString(305075334)), StringTable.GetString(305075334), String.Empty) & GetTaskManageGroup().FtpServerTextBox.Text))
+                        .SetOemUser(GetTaskManageGroup().FtpUsernameTextBox.Text)
+                        .SetOemPassword(GetTaskManageGroup().FtpPasswordTextBox.Text)
+                        .SetOemPort(CStr(GetTaskManageGroup().FtpPortNumericUpDown.Value))
+                        .SetOemPath(GetTaskManageGroup().ftpServerFolderTextBox.Text)
                         ' The path is normalised to start with the separator string and to lose
                         ' one trailing separator. Only a single trailing separator is removed.
                         If Not .GetOemPath().StartsWith(StringTable.GetString(305088049)) Then
@@ -701,7 +701,7 @@ Partial Public Module Runing
                             Try
                                 ' Parent id 0L asks for the top-level categories. Both an API
                                 ' error response and a thrown exception stop the task.
-                                categoriesResponse = GetItemCategories(GetTaskManageGroup().atsAppKey.Text.Trim, GetTaskManageGroup().atsAppSecret.Text.Trim, 0L)
+                                categoriesResponse = GetItemCategories(GetTaskManageGroup().AppKeyTextBox.Text.Trim, GetTaskManageGroup().AppSecretTextBox.Text.Trim, 0L)
 
                                 If categoriesResponse.IsError Then
                                     MessageBox.Show(StringTable.GetString(305083287), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Error)

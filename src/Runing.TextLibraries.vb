@@ -167,8 +167,8 @@ Partial Module Runing
                 File.WriteAllText(folder & GetTaskManageGroup().TextBox47.Text.Trim & StringTable.GetString(305093687), content)
                 ' Each name is listed in the combo box only once, so repeated saves don't add
                 ' duplicates.
-                If Not GetTaskManageGroup().cb_ImportExistingP.Items.Contains(GetTaskManageGroup().TextBox47.Text) Then
-                    GetTaskManageGroup().cb_ImportExistingP.Items.Add(GetTaskManageGroup().TextBox47.Text)
+                If Not GetTaskManageGroup().AddTagComboBox.Items.Contains(GetTaskManageGroup().TextBox47.Text) Then
+                    GetTaskManageGroup().AddTagComboBox.Items.Add(GetTaskManageGroup().TextBox47.Text)
                 End If
                 System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076895))
             Else
@@ -258,8 +258,8 @@ Partial Module Runing
                     content = content & IIf(i > 0, StringTable.GetString(305088171), String.Empty) & GetTaskManageGroup().ListView1.Items(i).Text & StringTable.GetString(305088618) & GetTaskManageGroup().ListView1.Items(i).SubItems(1).Text
                 Next
                 File.WriteAllText(folder & GetTaskManageGroup().TextBox25.Text.Trim & StringTable.GetString(305093687), content)
-                If Not GetTaskManageGroup().cb_ImportExistingCL.Items.Contains(GetTaskManageGroup().TextBox25.Text) Then
-                    GetTaskManageGroup().cb_ImportExistingCL.Items.Add(GetTaskManageGroup().TextBox25.Text)
+                If Not GetTaskManageGroup().AddInternalLinkComboBox.Items.Contains(GetTaskManageGroup().TextBox25.Text) Then
+                    GetTaskManageGroup().AddInternalLinkComboBox.Items.Add(GetTaskManageGroup().TextBox25.Text)
                 End If
                 System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076895))
             Else

@@ -21,7 +21,7 @@ Partial Public Module Runing
             If Not AppData.GetFilters.ContainsKey("默认") Then AppData.GetFilters().Add("默认", New ApplicationData.ConnectionEntry("默认", "何*"))
             ' The handlers are attached before the SelectedIndex assignments further down. Those
             ' assignments therefore already run the handlers during startup, for example
-            ' StartBackgroundLoad when ComboSlot7 gets index 0. Moving this block below them would
+            ' StartBackgroundLoad when DatabaseComboBox gets index 0. Moving this block below them would
             ' stop that.
             AddHandler .CollectionSiteComboBox.SelectedIndexChanged, AddressOf OnSourceIndexChanged
             AddHandler .添加采集列表.Click, AddressOf StartSelectedLoad
@@ -41,12 +41,12 @@ Partial Public Module Runing
             AddHandler .FirstComboBox.SelectedIndexChanged, AddressOf FillConnectionFields
             AddHandler .addSpecifiedTimeButton.Click, AddressOf GenerateTimeSlots
             AddHandler .ComboSlot8.SelectedIndexChanged, AddressOf ShowSelectedConnection
-            AddHandler .ButtonSlot7.Click, AddressOf TestFtpLogin
+            AddHandler .FtpTestLoginButton.Click, AddressOf TestFtpLogin
             AddHandler .ButtonSlot8.Click, AddressOf RemoveSelectedConnection
-            AddHandler .SetComboBox1.SelectedIndexChanged, AddressOf OnLevelSelected
-            AddHandler .RuleComboBox.SelectedIndexChanged, AddressOf OnLevelSelected
-            AddHandler .SetFirstComboBox2.SelectedIndexChanged, AddressOf OnLevelSelected
-            AddHandler .ComboSlot7.SelectedIndexChanged, AddressOf StartBackgroundLoad
+            AddHandler ._uploadColumnComboBox.SelectedIndexChanged, AddressOf OnLevelSelected
+            AddHandler .galleryColumnComboBox.SelectedIndexChanged, AddressOf OnLevelSelected
+            AddHandler .articleColumnComboBox.SelectedIndexChanged, AddressOf OnLevelSelected
+            AddHandler .DatabaseComboBox.SelectedIndexChanged, AddressOf StartBackgroundLoad
             AddHandler .FirstButton.Click, AddressOf AddInternalLink
             AddHandler .ThirdTextBox.KeyDown, AddressOf AddInternalLinkOnEnter
             AddHandler .TextBox16.KeyDown, AddressOf AddInternalLinkOnEnter
@@ -60,9 +60,9 @@ Partial Public Module Runing
             AddHandler .SetButton1.Click, AddressOf OnSaveTaskClick
             AddHandler .FourthButton.Click, AddressOf OnDeleteTaskClick
             AddHandler .SetButton52.Click, AddressOf BrowseWatermarkFile
-            AddHandler .CheckSlot7.CheckedChanged, AddressOf RefreshDatabaseListsOnChange
-            AddHandler .CheckSlot6.CheckedChanged, AddressOf RefreshDatabaseListsOnChange
-            AddHandler .SetNumericUpDown12.ValueChanged, AddressOf RefreshDatabaseListsOnChange
+            AddHandler .AddTagCheckBox.CheckedChanged, AddressOf RefreshDatabaseListsOnChange
+            AddHandler .AddInternalLinkCheckBox.CheckedChanged, AddressOf RefreshDatabaseListsOnChange
+            AddHandler .watermarkOpacityNumericUpDown.ValueChanged, AddressOf RefreshDatabaseListsOnChange
             AddHandler .ButtonSlot6.Click, AddressOf ShowThumbnailResizeTab
             AddHandler .SetTextBox7.TextChanged, AddressOf OnPreviewClick
             AddHandler .SetComboBox3.SelectedIndexChanged, AddressOf LoadWatermarkScheme
@@ -136,7 +136,7 @@ Partial Public Module Runing
             If CInt(AppUtilities.UserName) = 0 Then
                 .CollectionSiteComboBox.Enabled = False
                 .TenthLabel.Visible = True
-                .ComboSlot4.Enabled = False
+                .ResizeImageComboBox.Enabled = False
                 .pageRangeRadioButton.Checked = True
                 .startPageNumericUpDown.Value = 1
                 .endPageNumericUpDown.Value = 1
@@ -146,10 +146,10 @@ Partial Public Module Runing
                 RemoveHandler .endPageNumericUpDown.ValueChanged, AddressOf .LowerLowerToUpper
                 AddHandler .startPageNumericUpDown.ValueChanged, AddressOf OnLimitChanged
                 AddHandler .endPageNumericUpDown.ValueChanged, AddressOf OnLimitChanged
-                .ComboSlot2.Enabled = False
+                .AddInternalLinkComboBox.Enabled = False
                 ' In this mode the address is fixed, and the combo box is disabled so it cannot be
                 ' changed.
-                .ComboSlot2.Text = "www.baidu.com"
+                .AddInternalLinkComboBox.Text = "www.baidu.com"
                 .CollectionSiteComboBox.Items.Add("通用")
                 .collectPageCountCheckBox.Enabled = False
                 .shopPageCountCheckBox.Enabled = False
@@ -175,71 +175,71 @@ Partial Public Module Runing
                 .ComboSlot8.SelectedIndex = 0
             End If
             For Each kvp As KeyValuePair(Of String, ApplicationData.Category) In AppData.GetCategories
-                .ComboSlot3.Items.Add(kvp)
+                .ThumbnailComboBox.Items.Add(kvp)
                 .SetComboBox2.Items.Add(kvp)
             Next
-            .ComboSlot3.DisplayMember = "Key"
+            .ThumbnailComboBox.DisplayMember = "Key"
             .SetComboBox2.DisplayMember = "Key"
             If AppData.GetCategories.Count > 0 Then
-                .ComboSlot3.SelectedIndex = 0
+                .ThumbnailComboBox.SelectedIndex = 0
             End If
             If AppData.GetCategories.Count > 0 Then
                 .SetComboBox2.SelectedIndex = 0
             End If
             For Each kvp As KeyValuePair(Of String, ApplicationData.Category) In AppData.GetShopCategories()
-                .ComboSlot4.Items.Add(kvp)
+                .ResizeImageComboBox.Items.Add(kvp)
             Next
-            .ComboSlot4.DisplayMember = "Key"
+            .ResizeImageComboBox.DisplayMember = "Key"
             If AppData.GetShopCategories.Count > 0 Then
-                .ComboSlot4.SelectedIndex = 0
+                .ResizeImageComboBox.SelectedIndex = 0
             End If
             For Each kvp As KeyValuePair(Of String, ApplicationData.CollectSite) In AppData.GetSites
                 .SetComboBox3.Items.Add(kvp)
-                .ComboSlot5.Items.Add(kvp)
+                .ImageWatermarkComboBox.Items.Add(kvp)
             Next
             .SetComboBox3.DisplayMember = "Key"
-            .ComboSlot5.DisplayMember = "Key"
+            .ImageWatermarkComboBox.DisplayMember = "Key"
             If AppData.GetSites.Count > 0 Then
                 .SetComboBox3.SelectedIndex = 0
             End If
             If AppData.GetSites.Count > 0 Then
-                .ComboSlot5.SelectedIndex = 0
+                .ImageWatermarkComboBox.SelectedIndex = 0
             End If
             For Each kvp As KeyValuePair(Of String, ApplicationData.DataBaseInfo) In AppData.GetDataBaseInfos
                 .FirstComboBox.Items.Add(kvp)
-                .ComboSlot7.Items.Add(kvp)
+                .DatabaseComboBox.Items.Add(kvp)
                 .ComboBoxSecond.Items.Add(kvp)
             Next
             .FirstComboBox.DisplayMember = "Key"
-            .ComboSlot7.DisplayMember = "Key"
+            .DatabaseComboBox.DisplayMember = "Key"
             .ComboBoxSecond.DisplayMember = "Key"
             If AppData.GetDataBaseInfos.Count > 0 Then
                 .FirstComboBox.SelectedIndex = 0
             End If
             If AppData.GetDataBaseInfos.Count > 0 Then
-                .ComboSlot7.SelectedIndex = 0
+                .DatabaseComboBox.SelectedIndex = 0
             End If
             If AppData.GetDataBaseInfos.Count > 0 Then
                 .ComboBoxSecond.SelectedIndex = 0
             End If
-            .ComboSlot6.Items.AddRange(New String() {"标题敏感词", "内容敏感词"})
+            .ReviewStatusComboBox.Items.AddRange(New String() {"标题敏感词", "内容敏感词"})
 
-            .ComboSlot6.SelectedIndex = 0
-            .SetComboBox1.DisplayMember = "Key"
-            .OptionComboBox.DisplayMember = "Key"
-            .RuleComboBox.DisplayMember = "Key"
-            .SetFirstComboBox2.DisplayMember = "Key"
-            .GetSecondComboBox.DisplayMember = "Key"
-            .GetThirdComboBox.DisplayMember = "Key"
-            ' These three bindings form a loop. Text typed into any of atsAppKey,
+            .ReviewStatusComboBox.SelectedIndex = 0
+            ._uploadColumnComboBox.DisplayMember = "Key"
+            .channelModelComboBox.DisplayMember = "Key"
+            .galleryColumnComboBox.DisplayMember = "Key"
+            .articleColumnComboBox.DisplayMember = "Key"
+            .galleryChannelModelComboBox.DisplayMember = "Key"
+            .articleChannelModelComboBox.DisplayMember = "Key"
+            ' These three bindings form a loop. Text typed into any of AppKeyTextBox,
             ' shopCollectionAppKeyTextBox or taobaoSiteAppKeyTextBox is carried to the other two. The same holds for the
-            ' atsAppSecret group below.
-            .shopCollectionAppKeyTextBox.DataBindings.Add("Text", .atsAppKey, "Text")
+            ' AppSecretTextBox group below.
+            .shopCollectionAppKeyTextBox.DataBindings.Add("Text", .AppKeyTextBox, "Text")
             .taobaoSiteAppKeyTextBox.DataBindings.Add("Text", .shopCollectionAppKeyTextBox, "Text")
-            .atsAppKey.DataBindings.Add("Text", .taobaoSiteAppKeyTextBox, "Text")
-            .shopCollectionAppSecretTextBox.DataBindings.Add("Text", .atsAppSecret, "Text")
+            .AppKeyTextBox.DataBindings.Add("Text", .taobaoSiteAppKeyTextBox, "Text")
+            .shopCollectionAppSecretTextBox.DataBindings.Add("Text", .AppSecretTextBox, "Text")
             .TextBoxThird.DataBindings.Add("Text", .shopCollectionAppSecretTextBox, "Text")
-            .atsAppSecret.DataBindings.Add("Text", .TextBoxThird, "Text")
+            .AppSecretTextBox.DataBindings.Add("Text", .TextBoxThird, "Text")
 
             ' Only file names without their extension are listed. Files that differ only by
             ' extension appear as repeated entries. If the folder is missing, the list stays
@@ -248,19 +248,19 @@ Partial Public Module Runing
                 Dim files() As String = System.IO.Directory.GetFiles(Application.StartupPath & "\config\", "*.*")
                 ' For an empty folder UBound returns -1, so the loop body never runs.
                 For i As Integer = 0 To UBound(files)
-                    .ComboSlot2.Items.Add(Path.GetFileNameWithoutExtension(files(i)))
+                    .AddInternalLinkComboBox.Items.Add(Path.GetFileNameWithoutExtension(files(i)))
                 Next
                 If files.Length > 0 Then
-                    .ComboSlot2.SelectedIndex = 0
+                    .AddInternalLinkComboBox.SelectedIndex = 0
                 End If
             End If
             If System.IO.Directory.Exists(Application.StartupPath & "\Dic\") Then
                 Dim files() As String = System.IO.Directory.GetFiles(Application.StartupPath & "\Dic\", "*.*")
                 For i As Integer = 0 To UBound(files)
-                    .ComboSlot1.Items.Add(Path.GetFileNameWithoutExtension(files(i)))
+                    .AddTagComboBox.Items.Add(Path.GetFileNameWithoutExtension(files(i)))
                 Next
                 If files.Length > 0 Then
-                    .ComboSlot1.SelectedIndex = 0
+                    .AddTagComboBox.SelectedIndex = 0
                 End If
             End If
             If System.IO.File.Exists(Application.StartupPath & "\config\辅助词库.ini") Then

@@ -115,7 +115,7 @@ Public Class PanelTests
     <Fact>
     Public Sub TheFtpBoxLeaves提取规则AloneAnd过滤SwitchesThem()
         Dim panel As OptionsPanel = OpenPanelAtLevel("1")
-        panel.CheckSlot8.Checked = True
+        panel.EnableFtpUploadCheckBox.Checked = True
         Assert.True(panel.FtpSettingsGroupBox.Enabled)
         Assert.True(panel.RulesGroupBox.Enabled)
         panel.filterValue.Text = "1"

@@ -72,11 +72,11 @@ Public Class SettingsEditorTests
                                      context.Response.Close()
                                  End Sub, Nothing)
         Try
-            panel.更新地址.Text = "127.0.0.1"
-            panel.端口.Value = port
-            panel.用户帐号.Text = "u"
-            panel.上传.Checked = True
-            ClickOnItsTab(panel.ButtonSlot7)
+            panel.FtpServerTextBox.Text = "127.0.0.1"
+            panel.FtpPortNumericUpDown.Value = port
+            panel.FtpUsernameTextBox.Text = "u"
+            panel.UploadFileRadioButton.Checked = True
+            ClickOnItsTab(panel.FtpTestLoginButton)
             Assert.True(PumpUntil(Function() _messages.Count = 1))
             Assert.Equal("/0/淘客采集大师" & Format(Now, "yyyyMMdd") & ".exe", received)
         Finally
@@ -97,17 +97,17 @@ Public Class SettingsEditorTests
         panel.shopCategoryTreeView.Nodes("12").Checked = True
         panel._taskNameTextBox.Text = "任务甲"
         panel.dataSaveTextBox.Text = _folder
-        panel.atsATable.Text = "goods"
+        panel.tableNameTextBox.Text = "goods"
         ' An advanced-upload project; its tree hangs the list fields under 列表及颜色, a name the stand-in hides.
         Dim project As New Runing.SourceCatalog("方案甲")
         project.PrimaryFields.Add("列表及颜色", New Runing.SourceCatalog.CatalogEntry("列表及颜色", "列表及颜色", Runing.SourceCatalog.ValueKind.Text, project, False))
         panel.atsOtherAPI.Tag = project
         panel.atsStorageSecondaryData.Checked = True
         panel.atsSecondaryDataBase.SelectedIndex = 0
-        panel.atsCheckOem.Checked = True
-        panel.atsOemHost.Text = "a.cn"
-        panel.atsOemUser.Text = "u"
-        panel.atsOemPath.Text = String.Empty
+        panel.EnableFtpUploadCheckBox.Checked = True
+        panel.FtpServerTextBox.Text = "a.cn"
+        panel.FtpUsernameTextBox.Text = "u"
+        panel.ftpServerFolderTextBox.Text = String.Empty
         ClickOnItsTab(panel.SetButton1)
         Assert.True(Runing.Tasks IsNot Nothing AndAlso Runing.Tasks.ContainsKey("任务甲"), String.Join("|", _messages))
         Assert.Equal(StringTable.GetString(305075334) & "a.cn", Runing.Tasks("任务甲").GetUploadRules().GetFtpHost())

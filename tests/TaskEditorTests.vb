@@ -42,7 +42,7 @@ Public Class TaskEditorTests
         ' The 任务名称 box beside 保存任务.
         panel._taskNameTextBox.Text = caption
         panel.dataSaveTextBox.Text = _folder
-        panel.atsATable.Text = "goods"
+        panel.tableNameTextBox.Text = "goods"
         panel.atsOtherAPI.Tag = NewProject()
         panel.atsStorageSecondaryData.Checked = True
         panel.atsSecondaryDataBase.SelectedIndex = 0
@@ -145,7 +145,7 @@ Public Class TaskEditorTests
         Assert.True(panel.scheduledCollectionCheckBox.Checked)
         Assert.Equal({"08:30:00"}, panel.specifiedTimesListBox.Items.Cast(Of Object)().Select(Function(i) i.ToString()))
         Assert.True(panel.DailyRepeatCheckBox.Checked)
-        Assert.Equal("goods", panel.atsATable.Text)
+        Assert.Equal("goods", panel.tableNameTextBox.Text)
     End Sub
 
     <Fact>
@@ -163,7 +163,7 @@ Public Class TaskEditorTests
                       End Sub
         refused(Sub() panel.atsCombinationName.Text = " ", Sub() panel.atsCombinationName.Text = "任务丁")
         refused(Sub() panel.dataSaveTextBox.Text = String.Empty, Sub() panel.dataSaveTextBox.Text = _folder)
-        refused(Sub() panel.atsATable.Text = String.Empty, Sub() panel.atsATable.Text = "goods")
+        refused(Sub() panel.tableNameTextBox.Text = String.Empty, Sub() panel.tableNameTextBox.Text = "goods")
         refused(Sub() panel.shopCategoryTreeView.Nodes("12").Checked = False, Sub() panel.shopCategoryTreeView.Nodes("12").Checked = True)
         refused(Sub() panel.downloadImagesCheckBox.Checked = True, Sub() panel.downloadImagesCheckBox.Checked = False)
         refused(Sub() panel.scheduledCollectionCheckBox.Checked = True, Sub() panel.scheduledCollectionCheckBox.Checked = False)
@@ -231,7 +231,7 @@ Public Class TaskEditorTests
         Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         FillTask(panel, "任务戊")
         ' 上传设置 ▸ 链接转换 ▸ API转换, whose key boxes follow the shop's.
-        panel.TemplateRadio.Checked = True
+        panel.UploadApiConversionRadioButton.Checked = True
         ClickOnItsTab(panel.SetButton1)
         Dim rules As Runing.UpRules = Runing.Tasks("任务戊").GetUploadRules()
         Assert.Equal({"appkey", "secret"}, {rules.GetAppKey(), rules.GetAppSecret()})
