@@ -7,70 +7,70 @@ Partial Public Module Runing
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub RefreshNodeTexts()
-        Dim stmm As SourceCatalog = DirectCast(GetTaskManageGroup().GetTreeView1().Tag, SourceCatalog)
-        Dim ab As TreeNode = GetTaskManageGroup().GetTreeView1().Nodes("系统标签")
+        Dim catalog As SourceCatalog = DirectCast(GetTaskManageGroup().GetTreeView1().Tag, SourceCatalog)
+        Dim root As TreeNode = GetTaskManageGroup().GetTreeView1().Nodes("系统标签")
         ' The label tree has not been built yet, so there is nothing to refresh.
-        If ab Is Nothing Then
+        If root Is Nothing Then
             MessageBox.Show("1")
             Exit Sub
         End If
-        For Each n As TreeNode In ab.Nodes
+        For Each n As TreeNode In root.Nodes
             ' Node names were set to the catalog keys when the tree was built, so every name here
             ' must be a key of PrimaryFields.
-            n.Text = stmm.PrimaryFields(n.Name).GetValue()
+            n.Text = catalog.PrimaryFields(n.Name).GetValue()
         Next
         ' A system label's Tag holds the matched nodes from other trees. They copy the label's
         ' text, so this loop must run after the texts are refreshed above.
-        For index1 = 0 To ab.Nodes.Count - 1
-            If Not ab.Nodes(index1).Tag Is Nothing Then
-                Dim tbl As List(Of TreeNode) = DirectCast(ab.Nodes(index1).Tag, List(Of TreeNode))
-                For index = 0 To tbl.Count - 1
-                    tbl(index).Text = ab.Nodes(index1).Text
+        For labelIndex = 0 To root.Nodes.Count - 1
+            If Not root.Nodes(labelIndex).Tag Is Nothing Then
+                Dim linked As List(Of TreeNode) = DirectCast(root.Nodes(labelIndex).Tag, List(Of TreeNode))
+                For index = 0 To linked.Count - 1
+                    linked(index).Text = root.Nodes(labelIndex).Text
                 Next
             End If
         Next
 
-        ab = GetTaskManageGroup().GetTreeView1().Nodes("运营商标签")
+        root = GetTaskManageGroup().GetTreeView1().Nodes("运营商标签")
 
-        For Each n As TreeNode In ab.Nodes
-            n.Text = stmm.ExtraFields(n.Name).GetExtraValue()
+        For Each n As TreeNode In root.Nodes
+            n.Text = catalog.ExtraFields(n.Name).GetExtraValue()
         Next
-        FillTree(stmm.Nodes, GetTaskManageGroup().TreeViewFirst().Nodes, False)
+        FillTree(catalog.Nodes, GetTaskManageGroup().TreeViewFirst().Nodes, False)
 
     End Sub
 
     ''' <summary>
     ''' 获取所有标签和内容
     ''' </summary>
-    ''' <param name="tvlab">树</param>
+    ''' <param name="labelTree">树</param>
     ''' <returns>内容表</returns>
     ''' <remarks></remarks>
-    Public Function BuildTableSummaries(ByVal tvlab As TreeView) As Dictionary(Of String, String)
+    Public Function BuildTableSummaries(ByVal labelTree As TreeView) As Dictionary(Of String, String)
         ' Each top-level node becomes one entry. For a node "goods" whose children "title" (first
         ' grandchild named "c1") and "price" (no children) are listed, the value is <table
         ' width="goods">{title{</table>[c1]. Several labels are joined with {换行}. Children without
         ' their own children are skipped, and a table left with no labels gets no entry. Two
         ' top-level nodes with the same text make Dictionary.Add throw.
-        Dim ct As New Dictionary(Of String, String)
-        For index1 = 0 To tvlab.Nodes.Count - 1
+        Dim summaries As New Dictionary(Of String, String)
+        For tableIndex = 0 To labelTree.Nodes.Count - 1
             Dim lbls = New List(Of String)
             Dim lblnames = New List(Of String)
-            Dim ter() As String
-            If tvlab.Nodes(index1).Nodes.Count > 0 Then
-                For index = 0 To tvlab.Nodes(index1).Nodes.Count - 1
-                    If tvlab.Nodes(index1).Nodes(index).Nodes.Count > 0 Then
-                        lbls.Add("{" & tvlab.Nodes(index1).Nodes(index).Text & "{")
-                        lblnames.Add("[" & tvlab.Nodes(index1).Nodes(index).Nodes(0).Name & "]")
+            Dim parts() As String
+            If labelTree.Nodes(tableIndex).Nodes.Count > 0 Then
+                For index = 0 To labelTree.Nodes(tableIndex).Nodes.Count - 1
+                    If labelTree.Nodes(tableIndex).Nodes(index).Nodes.Count > 0 Then
+                        lbls.Add("{" & labelTree.Nodes(tableIndex).Nodes(index).Text & "{")
+                        lblnames.Add("[" & labelTree.Nodes(tableIndex).Nodes(index).Nodes(0).Name & "]")
                     End If
                 Next
                 If lbls.Count > 0 Then
-                    ter = {"<table width=""", tvlab.Nodes(index1).Text, """>", Join(lbls.ToArray, "{换行}"), "</table>", Join(lblnames.ToArray, "{换行}"), ""}
-                    ct.Add(tvlab.Nodes(index1).Text, String.Concat(ter))
+                    parts = {"<table width=""", labelTree.Nodes(tableIndex).Text, """>", Join(lbls.ToArray, "{换行}"), "</table>", Join(lblnames.ToArray, "{换行}"), ""}
+                    summaries.Add(labelTree.Nodes(tableIndex).Text, String.Concat(parts))
                 End If
             End If
         Next
 
-        BuildTableSummaries = ct
+        BuildTableSummaries = summaries
     End Function
 
     Private Sub PopulateTree(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -81,48 +81,48 @@ Partial Public Module Runing
         End If
         ' The catalog already in the Tag is reused, so its settings survive a rebuild. A new one
         ' is used only when the tree has none, and it is written back to the Tag at the end.
-        Dim aa As New SourceCatalog("临时标签对象")
+        Dim catalog As New SourceCatalog("临时标签对象")
         If GetTaskManageGroup().GetTreeView1().Tag Is Nothing Then
-            aa = New SourceCatalog("临时标签对象")
+            catalog = New SourceCatalog("临时标签对象")
         Else
-            aa = DirectCast(GetTaskManageGroup().GetTreeView1().Tag, SourceCatalog)
+            catalog = DirectCast(GetTaskManageGroup().GetTreeView1().Tag, SourceCatalog)
         End If
         GetTaskManageGroup().GetTreeView1().Nodes.Clear()
-        Dim ab As New TreeNode("系统标签")
-        ab.Name = "系统标签"
-        ab.ToolTipText = "系统预定义的标签，用户不能删除或修改。"
-        ab.ImageIndex = 0
-        For Each tabwait In aa.PrimaryFields
-            Dim tbn As New TreeNode(tabwait.Key)
-            tbn.ToolTipText = tabwait.Value.Caption2
+        Dim root As New TreeNode("系统标签")
+        root.Name = "系统标签"
+        root.ToolTipText = "系统预定义的标签，用户不能删除或修改。"
+        root.ImageIndex = 0
+        For Each pair In catalog.PrimaryFields
+            Dim node As New TreeNode(pair.Key)
+            node.ToolTipText = pair.Value.Caption2
             ' Name equals the catalog key, so later lookups with Nodes(name) and the catalog's
             ' ContainsKey find this node.
-            tbn.Name = tabwait.Key
-            ab.Nodes.Add(tbn)
+            node.Name = pair.Key
+            root.Nodes.Add(node)
         Next
         ' These nodes go under the "列表及颜色" node, which exists only if PrimaryFields supplied it in
         ' the loop above. That loop must run first.
-        For Each tabwait In aa.SecondaryFields
-            Dim tbn As New TreeNode(tabwait.Key)
-            tbn.ToolTipText = tabwait.Value.Caption2
-            tbn.Name = tabwait.Key
-            ab.Nodes("列表及颜色").Nodes.Add(tbn)
+        For Each pair In catalog.SecondaryFields
+            Dim node As New TreeNode(pair.Key)
+            node.ToolTipText = pair.Value.Caption2
+            node.Name = pair.Key
+            root.Nodes("列表及颜色").Nodes.Add(node)
         Next
-        GetTaskManageGroup().GetTreeView1().Nodes.Add(ab)
-        ab = New TreeNode("运营商标签")
-        ab.Name = "运营商标签"
-        ab.ToolTipText = "根据原数据中某字段所取值与原数据中另一字段所取的运营商名称匹配所创建的标签。"
-        ab.ImageIndex = 0
-        For Each tabwait In aa.ExtraFields
-            Dim tbn As New TreeNode(tabwait.Key)
-            tbn.ToolTipText = tabwait.Value.Caption2
-            tbn.Name = tabwait.Key
-            ab.Nodes.Add(tbn)
+        GetTaskManageGroup().GetTreeView1().Nodes.Add(root)
+        root = New TreeNode("运营商标签")
+        root.Name = "运营商标签"
+        root.ToolTipText = "根据原数据中某字段所取值与原数据中另一字段所取的运营商名称匹配所创建的标签。"
+        root.ImageIndex = 0
+        For Each pair In catalog.ExtraFields
+            Dim node As New TreeNode(pair.Key)
+            node.ToolTipText = pair.Value.Caption2
+            node.Name = pair.Key
+            root.Nodes.Add(node)
         Next
-        GetTaskManageGroup().GetTreeView1().Nodes.Add(ab)
+        GetTaskManageGroup().GetTreeView1().Nodes.Add(root)
 
         GetTaskManageGroup().GetTreeView1().ExpandAll()
-        GetTaskManageGroup().GetTreeView1().Tag = aa
+        GetTaskManageGroup().GetTreeView1().Tag = catalog
     End Sub
 
     ''' <summary>
@@ -170,9 +170,9 @@ Partial Public Module Runing
                 .GetButton3().Text = "向右转移"
             End If
             ' The Tag must already hold a SourceCatalog, which is put there by PopulateTree.
-            Dim stmm As SourceCatalog = DirectCast(.GetTreeView1().Tag, SourceCatalog)
-            If stmm.PrimaryFields.ContainsKey(e.Node.Name) Then
-                Dim tab As SourceCatalog.CatalogEntry = stmm.PrimaryFields(e.Node.Name)
+            Dim catalog As SourceCatalog = DirectCast(.GetTreeView1().Tag, SourceCatalog)
+            If catalog.PrimaryFields.ContainsKey(e.Node.Name) Then
+                Dim tab As SourceCatalog.CatalogEntry = catalog.PrimaryFields(e.Node.Name)
                 .GetTextBox3().Text = tab.Name
                 If tab.Kind = SourceCatalog.ValueKind.数值 Then
                     .GetRadioButton4().Checked = True
@@ -180,8 +180,8 @@ Partial Public Module Runing
                     .GetRadioButton3().Checked = True
                 End If
                 .GetTextBox2().Text = tab.Caption2
-            ElseIf stmm.SecondaryFields.ContainsKey(e.Node.Name) Then
-                Dim tab As SourceCatalog.CatalogEntry = stmm.SecondaryFields(e.Node.Name)
+            ElseIf catalog.SecondaryFields.ContainsKey(e.Node.Name) Then
+                Dim tab As SourceCatalog.CatalogEntry = catalog.SecondaryFields(e.Node.Name)
                 .GetTextBox3().Text = tab.Name
                 If tab.Kind = SourceCatalog.ValueKind.数值 Then
                     .GetRadioButton4().Checked = True
@@ -189,8 +189,8 @@ Partial Public Module Runing
                     .GetRadioButton3().Checked = True
                 End If
                 .GetTextBox2().Text = tab.Caption2
-            ElseIf stmm.ExtraFields.ContainsKey(e.Node.Name) Then
-                Dim tab As SourceCatalog.CatalogEntry = stmm.ExtraFields(e.Node.Name)
+            ElseIf catalog.ExtraFields.ContainsKey(e.Node.Name) Then
+                Dim tab As SourceCatalog.CatalogEntry = catalog.ExtraFields(e.Node.Name)
                 .GetTextBox3().Text = tab.Name
                 If tab.Kind = SourceCatalog.ValueKind.数值 Then
                     .GetRadioButton4().Checked = True
@@ -227,12 +227,12 @@ Partial Public Module Runing
 
         ' Every column node under every table is reset to blue first, so only the matches of the
         ' node just selected end up red.
-        For Each tn As TreeNode In GetTaskManageGroup().GetTableTreeView().Nodes
-            If tn.Nodes.Count > 0 Then
-                For Each tn1 As TreeNode In tn.Nodes
-                    If tn1.Nodes.Count > 0 Then
-                        For Each tn2 As TreeNode In tn1.Nodes
-                            tn2.ForeColor = Color.Blue
+        For Each tableNode As TreeNode In GetTaskManageGroup().GetTableTreeView().Nodes
+            If tableNode.Nodes.Count > 0 Then
+                For Each columnNode As TreeNode In tableNode.Nodes
+                    If columnNode.Nodes.Count > 0 Then
+                        For Each linkNode As TreeNode In columnNode.Nodes
+                            linkNode.ForeColor = Color.Blue
                         Next
                     End If
                 Next
@@ -240,10 +240,10 @@ Partial Public Module Runing
         Next
         If e.Node.Tag Is Nothing = False Then
             '找到当前标签表中的所有与原数据中对应的项，并将其字体颜色改为红色
-            Dim tt1 As List(Of TreeNode)
-            tt1 = DirectCast(e.Node.Tag, List(Of TreeNode))
-            For index = 0 To tt1.Count - 1
-                tt1(index).ForeColor = Color.Red
+            Dim linked As List(Of TreeNode)
+            linked = DirectCast(e.Node.Tag, List(Of TreeNode))
+            For index = 0 To linked.Count - 1
+                linked(index).ForeColor = Color.Red
             Next
         End If
     End Sub
@@ -273,13 +273,13 @@ Partial Public Module Runing
                 Exit Sub
             End If
         End If
-        Dim dns = CType(GetTaskManageGroup().ComboBoxSecond().SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo))
-        Dim dti As ApplicationData.DataBaseInfo = dns.Value
+        Dim selected = CType(GetTaskManageGroup().ComboBoxSecond().SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo))
+        Dim dbInfo As ApplicationData.DataBaseInfo = selected.Value
         Dim dt As System.Data.DataTable = Nothing
-        Dim cms As String
+        Dim sql As String
         Dim err As String = String.Empty
-        cms = 定义常量.mysqlColumn
-        dt = AppUtilities.QueryTable(dti.ConnStr, cms, err)
+        sql = 定义常量.mysqlColumn
+        dt = AppUtilities.QueryTable(dbInfo.ConnStr, sql, err)
         ' A non-empty error text means the query failed, and the returned table is not used.
         If err.Length > 0 Then
             MessageBox.Show(err, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -291,16 +291,16 @@ Partial Public Module Runing
                     .GetTableTreeView().Nodes.Clear()
                 End If
                 '为匹配表中的每一项建立TreeNode
-                For index1 = 0 To dt.Rows.Count - 1
+                For tableIndex = 0 To dt.Rows.Count - 1
                     ' When existing nodes are kept, tables already in the tree are skipped so they
                     ' are not added twice.
-                    If Not clearAll AndAlso .GetTableTreeView().Nodes(dt.Rows(index1).Item(0)) Is Nothing = False Then
+                    If Not clearAll AndAlso .GetTableTreeView().Nodes(dt.Rows(tableIndex).Item(0)) Is Nothing = False Then
                         Continue For
                     End If
-                    Dim ter As New TreeNode(dt.Rows(index1).Item(0))
-                    ter.Name = dt.Rows(index1).Item(0)
-                    ter.ToolTipText = "列表" & ChrW(&H201C) & ter.Text
-                    .GetTableTreeView().Nodes.Add(ter)
+                    Dim tableNode As New TreeNode(dt.Rows(tableIndex).Item(0))
+                    tableNode.Name = dt.Rows(tableIndex).Item(0)
+                    tableNode.ToolTipText = "列表" & ChrW(&H201C) & tableNode.Text
+                    .GetTableTreeView().Nodes.Add(tableNode)
                 Next
             End With
 
@@ -315,9 +315,9 @@ Partial Public Module Runing
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub ResetTree()
-        Dim stmm As SourceCatalog = DirectCast(GetTaskManageGroup().GetTreeView1().Tag, SourceCatalog)
+        Dim catalog As SourceCatalog = DirectCast(GetTaskManageGroup().GetTreeView1().Tag, SourceCatalog)
         '创建匹配表和标签表
-        stmm.ResetToDefault()
+        catalog.ResetToDefault()
         ' The catalog is reset before the label tree is rebuilt from it. If the label check box is
         ' unchecked, PopulateTree exits and the tree is not rebuilt.
         PopulateTree(GetTaskManageGroup().GetLabelCheckBox(), Nothing)
@@ -347,32 +347,32 @@ Partial Public Module Runing
                 Exit Sub
             End If
             Dim err As String = String.Empty
-            Dim dns = CType(GetTaskManageGroup().ButtonSlot4().SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo))
-            Dim dti As ApplicationData.DataBaseInfo = dns.Value
+            Dim selected = CType(GetTaskManageGroup().ButtonSlot4().SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo))
+            Dim dbInfo As ApplicationData.DataBaseInfo = selected.Value
             ' The selected table's text is sent as the query text.
-            Dim cms As String = "" & .GetTableTreeView().SelectedNode.Text & ""
-            Dim dt As System.Data.DataTable = AppUtilities.QueryTable(dti.ConnStr, cms, err)
+            Dim sql As String = "" & .GetTableTreeView().SelectedNode.Text & ""
+            Dim dt As System.Data.DataTable = AppUtilities.QueryTable(dbInfo.ConnStr, sql, err)
             If err.Length > 0 Then
                 MessageBox.Show(err, "标签", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Exit Sub
             End If
             If dt.Columns.Count > 0 Then
-                Dim tn As TreeNode = .GetTableTreeView().SelectedNode
+                Dim tableNode As TreeNode = .GetTableTreeView().SelectedNode
                 For index = 0 To dt.Columns.Count - 1
                     ' Columns already under the table are skipped, so loading again adds only new
                     ' ones.
-                    If tn.Nodes(dt.Columns(index).Caption) Is Nothing = False Then
+                    If tableNode.Nodes(dt.Columns(index).Caption) Is Nothing = False Then
                         Continue For
                     End If
                     Dim col As New TreeNode(dt.Columns(index).Caption)
                     col.Name = dt.Columns(index).Caption
                     col.ToolTipText = "" & col.Text
                     col.ImageIndex = 4
-                    tn.Nodes.Add(col)
+                    tableNode.Nodes.Add(col)
                 Next
-                tn.Expand()
+                tableNode.Expand()
                 ' This scrolls the tree so the expanded table is at the top.
-                .GetTableTreeView().TopNode = tn
+                .GetTableTreeView().TopNode = tableNode
             Else
                 MessageBox.Show("", "标签", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Exit Sub
@@ -391,8 +391,8 @@ Partial Public Module Runing
             MessageBox.Show("没有选择链接！", Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
         End If
-        Dim dns = CType(GetTaskManageGroup().ButtonSlot4().SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo))
-        Dim dti As ApplicationData.DataBaseInfo = dns.Value
+        Dim selected = CType(GetTaskManageGroup().ButtonSlot4().SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo))
+        Dim dbInfo As ApplicationData.DataBaseInfo = selected.Value
         Dim frm As New TestSQL()
         ' A tree is handed to the test window only when it has nodes. Otherwise that property is
         ' not set.
@@ -402,7 +402,7 @@ Partial Public Module Runing
         If GetTaskManageGroup().GetTableTreeView().Nodes.Count > 0 Then
             frm.DataBase = GetTaskManageGroup().GetTableTreeView()
         End If
-        frm.Dti = dti
+        frm.Dti = dbInfo
         ' The window is shown modeless, so this method returns at once.
         frm.Show()
     End Sub

@@ -15,12 +15,12 @@ Partial Public Module Runing
             current.GetTextBox3().Focus()
             Return
         End If
-        Dim tag As SourceCatalog = GetTaskManageGroup().GetTreeView1().Tag
-        Dim fenge As SourceCatalog.CatalogEntry
-        If tag.ExtraFields.ContainsKey(current.GetTextBox3().Text.Trim()) Then
-            fenge = tag.ExtraFields(current.GetTextBox3().Text.Trim())
+        Dim catalog As SourceCatalog = GetTaskManageGroup().GetTreeView1().Tag
+        Dim entry As SourceCatalog.CatalogEntry
+        If catalog.ExtraFields.ContainsKey(current.GetTextBox3().Text.Trim()) Then
+            entry = catalog.ExtraFields(current.GetTextBox3().Text.Trim())
         Else
-            fenge = New SourceCatalog.CatalogEntry(current.GetTextBox3().Text.Trim(), IIf(current.GetRadioButton4().Checked, SourceCatalog.ValueKind.数值, SourceCatalog.ValueKind.字符), tag, True)
+            entry = New SourceCatalog.CatalogEntry(current.GetTextBox3().Text.Trim(), IIf(current.GetRadioButton4().Checked, SourceCatalog.ValueKind.数值, SourceCatalog.ValueKind.字符), catalog, True)
         End If
         ' The text box is checked before anything is assigned, so a refused save leaves an
         ' existing entry as it was. RadioButton1 selects match mode, where the match text may not
@@ -29,71 +29,71 @@ Partial Public Module Runing
             MessageBox.Show("没有填写用于匹配的文本...", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
             current.GetFifthTextBox().Focus()
             Return
-        ElseIf Not current.GetRadioButton1().Checked AndAlso fenge.Kind <> SourceCatalog.ValueKind.数值 AndAlso current.GetFifthTextBox().Text.Trim().Length = 0 Then
+        ElseIf Not current.GetRadioButton1().Checked AndAlso entry.Kind <> SourceCatalog.ValueKind.数值 AndAlso current.GetFifthTextBox().Text.Trim().Length = 0 Then
             If MessageBox.Show("分隔符没有填写，是否继续？", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Error) = DialogResult.No Then
                 current.GetFifthTextBox().Focus()
                 Return
             End If
         End If
-        fenge.Caption2 = current.GetTextBox2().Text.Trim()
-        fenge.IsNullable = current.GetRadioButton1().Checked
-        fenge.IsHidden = current.GetCheckBox3().Checked
-        fenge.IsReadOnly = current.GetCheckBox4().Checked
+        entry.Caption2 = current.GetTextBox2().Text.Trim()
+        entry.IsNullable = current.GetRadioButton1().Checked
+        entry.IsHidden = current.GetCheckBox3().Checked
+        entry.IsReadOnly = current.GetCheckBox4().Checked
 
-        If fenge.IsHidden Then
-            fenge.MaxLength = Convert.ToInt32(current.GetNumericUpDown2().Value)
-            fenge.DefaultValue = current.GetNumericUpDown3().Value
-        ElseIf fenge.IsReadOnly Then
-            fenge.MaxLength = Convert.ToInt32(current.GetNumericUpDown4().Value)
-            fenge.DefaultValue = current.GetNumericUpDown3().Value
+        If entry.IsHidden Then
+            entry.MaxLength = Convert.ToInt32(current.GetNumericUpDown2().Value)
+            entry.DefaultValue = current.GetNumericUpDown3().Value
+        ElseIf entry.IsReadOnly Then
+            entry.MaxLength = Convert.ToInt32(current.GetNumericUpDown4().Value)
+            entry.DefaultValue = current.GetNumericUpDown3().Value
         End If
         ' RadioButton1 selects match mode, where Hint holds the match text. Otherwise the entry is
         ' a delimiter rule.
-        If fenge.IsNullable Then
-            fenge.Hint = current.GetFifthTextBox().Text.Trim()
+        If entry.IsNullable Then
+            entry.Hint = current.GetFifthTextBox().Text.Trim()
             ' Each reference is routed by the text before its first "." to PrimaryFields,
             ' SecondaryFields or ExtraFields, keyed by the text after its first ":". For "过滤.x:y"
             ' that is SecondaryFields("y"). A match with no ":", or with ":" at position 0, is
             ' skipped.
-            Dim matchIndetify As MatchCollection = System.Text.RegularExpressions.Regex.Matches(fenge.Hint, StringTable.GetString(305084910))
-            For Each item As Match In matchIndetify
+            Dim matches As MatchCollection = System.Text.RegularExpressions.Regex.Matches(entry.Hint, StringTable.GetString(305084910))
+            For Each item As Match In matches
                 If item.Length > 0 Then
-                    Dim s1 As String = item.Value.Split(New Char() {"."c})(0)
-                    Dim n1 As Integer = item.Value.IndexOf(":")
-                    If n1 > 0 Then
-                        Dim n2 As String = item.Value.Substring(n1 + 1)
-                        Select Case s1
+                    Dim fieldSet As String = item.Value.Split(New Char() {"."c})(0)
+                    Dim colonIndex As Integer = item.Value.IndexOf(":")
+                    If colonIndex > 0 Then
+                        Dim fieldName As String = item.Value.Substring(colonIndex + 1)
+                        Select Case fieldSet
                             Case "配置"
-                                fenge.AddLink(item.Value, tag.PrimaryFields(n2))
+                                entry.AddLink(item.Value, catalog.PrimaryFields(fieldName))
                             Case "过滤"
-                                fenge.AddLink(item.Value, tag.SecondaryFields(n2))
+                                entry.AddLink(item.Value, catalog.SecondaryFields(fieldName))
                             Case "标签"
-                                fenge.AddLink(item.Value, tag.ExtraFields(n2))
+                                entry.AddLink(item.Value, catalog.ExtraFields(fieldName))
                         End Select
                     End If
                 End If
             Next
         Else
             ' Numeric tags take NumericUpDown3 as MinLength and ignore the text box.
-            If fenge.Kind = SourceCatalog.ValueKind.数值 Then
-                fenge.MinLength = Convert.ToInt32(current.GetNumericUpDown3().Value)
+            If entry.Kind = SourceCatalog.ValueKind.数值 Then
+                entry.MinLength = Convert.ToInt32(current.GetNumericUpDown3().Value)
             Else
-                fenge.DefaultValue = current.GetFifthTextBox().Text.Trim()
-                If fenge.DefaultValue.Length > 0 Then
-                    Dim matchIndetify As MatchCollection = System.Text.RegularExpressions.Regex.Matches(fenge.DefaultValue, StringTable.GetString(305084910))
-                    For Each item As Match In matchIndetify
+                entry.DefaultValue = current.GetFifthTextBox().Text.Trim()
+                If entry.DefaultValue.Length > 0 Then
+                    Dim matches As MatchCollection = System.Text.RegularExpressions.Regex.Matches(entry.DefaultValue, StringTable.GetString(305084910))
+                    For Each item As Match In matches
                         If item.Length > 0 Then
-                            Dim s1 As String = item.Value.Split(New Char() {"."c})(0)
-                            Dim n1 As Integer = item.Value.IndexOf(":")
-                            If n1 > 0 Then
-                                Dim n2 As String = item.Value.Substring(n1 + 1)
-                                Select Case s1
+                            Dim fieldSet As String = item.Value.Split(New Char() {"."c})(0)
+                            Dim colonIndex As Integer = item.Value.IndexOf(":")
+                            If colonIndex > 0 Then
+                                Dim fieldName As String = item.Value.Substring(colonIndex + 1)
+                                Select Case fieldSet
                                     Case "配置"
-                                        fenge.AddLink(item.Value, tag.PrimaryFields(n2))
+                                        entry.AddLink(item.Value, catalog.PrimaryFields(fieldName))
                                     Case "过滤"
-                                        fenge.AddLink(item.Value, tag.SecondaryFields(n2))
+                                        entry.AddLink(item.Value, catalog.SecondaryFields(fieldName))
                                     Case "标签"
-                                        fenge.AddLink(item.Value, tag.ExtraFields(n2))
+                                        entry.AddLink(item.Value, catalog.ExtraFields(fieldName))
                                 End Select
                             End If
                         End If
@@ -103,21 +103,21 @@ Partial Public Module Runing
         End If
         ' Only a new name gets a node under "运营商标签"; an existing entry keeps its node and its old
         ' tooltip.
-        If Not tag.ExtraFields.ContainsKey(fenge.Name) Then
-            tag.ExtraFields.Add(fenge.Name, fenge)
+        If Not catalog.ExtraFields.ContainsKey(entry.Name) Then
+            catalog.ExtraFields.Add(entry.Name, entry)
             '更新目录树
-            Dim treenode As New System.Windows.Forms.TreeNode(fenge.Name)
-            treenode.Name = fenge.Name
-            treenode.ToolTipText = fenge.Caption2
-            current.GetTreeView1().Nodes("运营商标签").Nodes.Add(treenode)
+            Dim node As New System.Windows.Forms.TreeNode(entry.Name)
+            node.Name = entry.Name
+            node.ToolTipText = entry.Caption2
+            current.GetTreeView1().Nodes("运营商标签").Nodes.Add(node)
             current.GetTreeView1().ExpandAll()
         End If
         current = Nothing
 
-        FillTree(tag.Nodes, GetTaskManageGroup().GetTreeView2().Nodes, False)
+        FillTree(catalog.Nodes, GetTaskManageGroup().GetTreeView2().Nodes, False)
         GetTaskManageGroup().TreeViewFirst().Nodes.Clear()
-        ' TreeViewFirst is cleared first, so it is rebuilt entirely from tag.Nodes.
-        FillTree(tag.Nodes, GetTaskManageGroup().TreeViewFirst().Nodes, True)
+        ' TreeViewFirst is cleared first, so it is rebuilt entirely from catalog.Nodes.
+        FillTree(catalog.Nodes, GetTaskManageGroup().TreeViewFirst().Nodes, True)
         GetTaskManageGroup().TreeViewFirst().ExpandAll()
     End Sub
     ''' <summary>
@@ -133,26 +133,26 @@ Partial Public Module Runing
             For Each s As KeyValuePair(Of String, SourceCatalog.CatalogEntry) In catalog.ExtraFields
                 If s.Value.IsNullable Then
                     If Not GetTaskManageGroup().GetTreeView2().Nodes(s.Key) Is Nothing Then
-                        Dim treenode As System.Windows.Forms.TreeNode = GetTaskManageGroup().GetTreeView2().Nodes(s.Key)
-                        treenode.Text = "标签：" & s.Key & "[" & s.Value.Hint
-                        treenode.ToolTipText = "标签：" & s.Key & "[" & s.Value.Hint
+                        Dim node As System.Windows.Forms.TreeNode = GetTaskManageGroup().GetTreeView2().Nodes(s.Key)
+                        node.Text = "标签：" & s.Key & "[" & s.Value.Hint
+                        node.ToolTipText = "标签：" & s.Key & "[" & s.Value.Hint
                     Else
-                        Dim treenode As New System.Windows.Forms.TreeNode("标签：" & s.Key & "[" & s.Value.Hint)
-                        treenode.Name = s.Key
-                        treenode.Tag = catalog.Nodes(s.Value.Name)
-                        treenode.ToolTipText = "标签：" & s.Key & "[" & s.Value.Hint
-                        GetTaskManageGroup().GetTreeView2().Nodes.Add(treenode)
+                        Dim node As New System.Windows.Forms.TreeNode("标签：" & s.Key & "[" & s.Value.Hint)
+                        node.Name = s.Key
+                        node.Tag = catalog.Nodes(s.Value.Name)
+                        node.ToolTipText = "标签：" & s.Key & "[" & s.Value.Hint
+                        GetTaskManageGroup().GetTreeView2().Nodes.Add(node)
                     End If
 
                     If Not GetTaskManageGroup().TreeViewFirst().Nodes("可用标签").Nodes(s.Key) Is Nothing Then
-                        Dim treenode As System.Windows.Forms.TreeNode = GetTaskManageGroup().TreeViewFirst().Nodes("可用标签").Nodes(s.Key)
-                        treenode.Text = s.Value.Hint
-                        treenode.ToolTipText = s.Value.Hint
+                        Dim node As System.Windows.Forms.TreeNode = GetTaskManageGroup().TreeViewFirst().Nodes("可用标签").Nodes(s.Key)
+                        node.Text = s.Value.Hint
+                        node.ToolTipText = s.Value.Hint
                     Else
-                        Dim treenode As New System.Windows.Forms.TreeNode(s.Value.Hint)
-                        treenode.Name = s.Key
-                        treenode.ToolTipText = s.Value.Hint
-                        GetTaskManageGroup().TreeViewFirst().Nodes("可用标签").Nodes.Add(treenode)
+                        Dim node As New System.Windows.Forms.TreeNode(s.Value.Hint)
+                        node.Name = s.Key
+                        node.ToolTipText = s.Value.Hint
+                        GetTaskManageGroup().TreeViewFirst().Nodes("可用标签").Nodes.Add(node)
                         GetTaskManageGroup().TreeViewFirst().ExpandAll()
                     End If
 
@@ -164,39 +164,39 @@ Partial Public Module Runing
 
 #Region "添加匹配配置"
     Private Sub AddRowRuleClick(ByVal sender As Object, ByVal e As EventArgs)
-        Dim tag As SourceCatalog = GetTaskManageGroup().GetTreeView1().Tag
+        Dim catalog As SourceCatalog = GetTaskManageGroup().GetTreeView1().Tag
         ' New record names are "记录：" plus the next number not already taken.
-        Dim jilu As String = "记录：" & NextFreeIndex("记录：", tag.Nodes, 1)
-        Dim jilutag As New SourceCatalog.CatalogEntry2(tag, jilu)
-        jilutag.Kind = SourceCatalog.CatalogEntry2.EntryKind.提取行
+        Dim ruleName As String = "记录：" & NextFreeIndex("记录：", catalog.Nodes, 1)
+        Dim rule As New SourceCatalog.CatalogEntry2(catalog, ruleName)
+        rule.Kind = SourceCatalog.CatalogEntry2.EntryKind.提取行
         ' Every new record starts with one child "名称" of kind 标签.
-        Dim jilutag1 As New SourceCatalog.CatalogEntry2(tag, "名称")
-        jilutag1.Kind = SourceCatalog.CatalogEntry2.EntryKind.标签
-        jilutag.Children.Add("名称", jilutag1)
-        tag.Nodes.Add(jilu, jilutag)
+        Dim nameRule As New SourceCatalog.CatalogEntry2(catalog, "名称")
+        nameRule.Kind = SourceCatalog.CatalogEntry2.EntryKind.标签
+        rule.Children.Add("名称", nameRule)
+        catalog.Nodes.Add(ruleName, rule)
 
-        FillTree(tag.Nodes, GetTaskManageGroup().GetTreeView2().Nodes, False)
+        FillTree(catalog.Nodes, GetTaskManageGroup().GetTreeView2().Nodes, False)
         GetTaskManageGroup().TreeViewFirst().Nodes.Clear()
-        FillTree(tag.Nodes, GetTaskManageGroup().TreeViewFirst().Nodes, True)
+        FillTree(catalog.Nodes, GetTaskManageGroup().TreeViewFirst().Nodes, True)
         GetTaskManageGroup().TreeViewFirst().ExpandAll()
     End Sub
 #End Region
 
 #Region "添加提取配置"
     Private Sub AddColumnRuleClick(ByVal sender As Object, ByVal e As EventArgs)
-        Dim tag As SourceCatalog = GetTaskManageGroup().GetTreeView1().Tag
+        Dim catalog As SourceCatalog = GetTaskManageGroup().GetTreeView1().Tag
         ' Same steps as AddRowRuleClick, but for a column rule (提取列) named "抓取：N".
-        Dim jilu As String = "抓取：" & NextFreeIndex("抓取：", tag.Nodes, 1)
-        Dim jilutag As New SourceCatalog.CatalogEntry2(tag, jilu)
-        jilutag.Kind = SourceCatalog.CatalogEntry2.EntryKind.提取列
-        Dim jilutag1 As New SourceCatalog.CatalogEntry2(tag, "名称")
-        jilutag1.Kind = SourceCatalog.CatalogEntry2.EntryKind.标签
-        jilutag.Children.Add("名称", jilutag1)
-        tag.Nodes.Add(jilu, jilutag)
+        Dim ruleName As String = "抓取：" & NextFreeIndex("抓取：", catalog.Nodes, 1)
+        Dim rule As New SourceCatalog.CatalogEntry2(catalog, ruleName)
+        rule.Kind = SourceCatalog.CatalogEntry2.EntryKind.提取列
+        Dim nameRule As New SourceCatalog.CatalogEntry2(catalog, "名称")
+        nameRule.Kind = SourceCatalog.CatalogEntry2.EntryKind.标签
+        rule.Children.Add("名称", nameRule)
+        catalog.Nodes.Add(ruleName, rule)
 
-        FillTree(tag.Nodes, GetTaskManageGroup().GetTreeView2().Nodes, False)
+        FillTree(catalog.Nodes, GetTaskManageGroup().GetTreeView2().Nodes, False)
         GetTaskManageGroup().TreeViewFirst().Nodes.Clear()
-        FillTree(tag.Nodes, GetTaskManageGroup().TreeViewFirst().Nodes, True)
+        FillTree(catalog.Nodes, GetTaskManageGroup().TreeViewFirst().Nodes, True)
         GetTaskManageGroup().TreeViewFirst().ExpandAll()
     End Sub
 #End Region
@@ -208,14 +208,13 @@ Partial Public Module Runing
     ''' start of 1 returns 3. index never decreases.
     ''' </summary>
     Private Function NextFreeIndex(ByVal prefix As String, ByVal entries As Dictionary(Of String, SourceCatalog.CatalogEntry2), ByVal index As Integer) As Integer
-        Dim s0 As String = prefix
-        Dim z As KeyValuePair(Of String, SourceCatalog.CatalogEntry2)
-        For Each z In entries
-            If z.Value.Children.Count > 0 Then
-                index = NextFreeIndex(prefix, z.Value.Children, index)
+        Dim pair As KeyValuePair(Of String, SourceCatalog.CatalogEntry2)
+        For Each pair In entries
+            If pair.Value.Children.Count > 0 Then
+                index = NextFreeIndex(prefix, pair.Value.Children, index)
             End If
         Next
-        While entries.ContainsKey(s0 & index)
+        While entries.ContainsKey(prefix & index)
             index = index + 1
         End While
         Return index
@@ -234,17 +233,17 @@ Partial Public Module Runing
             MessageBox.Show("所属域名没有选择...", "错误", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
-        Dim tag As SourceCatalog = GetTaskManageGroup().GetTreeView1().Tag
+        Dim catalog As SourceCatalog = GetTaskManageGroup().GetTreeView1().Tag
 
-        If IsNothing(tag) Then
+        If IsNothing(catalog) Then
             MessageBox.Show("你没有创建或选择模板，不能保存任务...", "错误", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
         ' Name, description and category are copied from the form just before Save.
-        tag.TemplateName = GetTaskManageGroup().GetTextBox1().Text.Trim()
-        tag.Description = GetTaskManageGroup().GetFourthTextBox().Text
-        tag.Category = GetTaskManageGroup().ComboBoxSecond().Text
-        tag.Save()
+        catalog.TemplateName = GetTaskManageGroup().GetTextBox1().Text.Trim()
+        catalog.Description = GetTaskManageGroup().GetFourthTextBox().Text
+        catalog.Category = GetTaskManageGroup().ComboBoxSecond().Text
+        catalog.Save()
         MessageBox.Show("任务保存成功...", "错误", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
     End Sub
 #End Region
@@ -263,20 +262,20 @@ Partial Public Module Runing
     ''' If LoadFromFile returns False, the current template and trees are left as they are.
     ''' </summary>
     Private Sub LoadProject(ByVal fileName As String)
-        Dim tag As New SourceCatalog
-        If tag.LoadFromFile(fileName) Then
-            Dim yuming As String = tag.Category
+        Dim catalog As New SourceCatalog
+        If catalog.LoadFromFile(fileName) Then
+            Dim domain As String = catalog.Category
             ' A category not found in the database list leaves the combo box selection unchanged.
-            If AppData.GetDataBaseInfos().ContainsKey(yuming) Then
-                GetTaskManageGroup().ComboBoxSecond().SelectedItem = New KeyValuePair(Of String, ApplicationData.DataBaseInfo)(yuming, AppData.GetDataBaseInfos()(yuming))
+            If AppData.GetDataBaseInfos().ContainsKey(domain) Then
+                GetTaskManageGroup().ComboBoxSecond().SelectedItem = New KeyValuePair(Of String, ApplicationData.DataBaseInfo)(domain, AppData.GetDataBaseInfos()(domain))
             End If
-            GetTaskManageGroup().GetTextBox1().Text = tag.TemplateName
-            GetTaskManageGroup().GetTreeView1().Tag = tag
+            GetTaskManageGroup().GetTextBox1().Text = catalog.TemplateName
+            GetTaskManageGroup().GetTreeView1().Tag = catalog
             PopulateTree(GetTaskManageGroup().GetLoadButton(), Nothing)
-            RebuildSourceTrees(tag)
-            FillTree(tag.Nodes, GetTaskManageGroup().GetTreeView2().Nodes, False)
+            RebuildSourceTrees(catalog)
+            FillTree(catalog.Nodes, GetTaskManageGroup().GetTreeView2().Nodes, False)
             GetTaskManageGroup().TreeViewFirst().Nodes.Clear()
-            FillTree(tag.Nodes, GetTaskManageGroup().TreeViewFirst().Nodes, True)
+            FillTree(catalog.Nodes, GetTaskManageGroup().TreeViewFirst().Nodes, True)
             GetTaskManageGroup().GetTreeView2().ExpandAll()
             GetTaskManageGroup().TreeViewFirst().ExpandAll()
         Else
@@ -288,56 +287,56 @@ Partial Public Module Runing
 
 #Region "删除标签和配置标签"
     Private Sub DeleteNodeClick(ByVal sender As Object, ByVal e As EventArgs)
-        Dim tag As SourceCatalog = GetTaskManageGroup().GetTreeView1().Tag
+        Dim catalog As SourceCatalog = GetTaskManageGroup().GetTreeView1().Tag
         ' The context menu item's Tag carries the node that was right-clicked.
-        Dim seltnode As TreeNode = GetTaskManageGroup().GetSecondMenuItem().Tag
-        If seltnode.TreeView Is GetTaskManageGroup().GetTreeView1() Then
+        Dim selectedNode As TreeNode = GetTaskManageGroup().GetSecondMenuItem().Tag
+        If selectedNode.TreeView Is GetTaskManageGroup().GetTreeView1() Then
             ' Choosing the "标签" root deletes every tag beneath it.
-            If seltnode.Name = "标签" Then
+            If selectedNode.Name = "标签" Then
                 If MessageBox.Show("确定要删除全部配置标签吗？", "提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Exclamation) = DialogResult.OK Then
                     ' Always take item 0, because each Remove shifts the rest down. The loop ends
                     ' when the root is empty.
-                    While seltnode.Nodes.Count <> 0
-                        Dim s0 As TreeNode = seltnode.Nodes.Item(0)
-                        tag.RemoveTag(s0.Name)
+                    While selectedNode.Nodes.Count <> 0
+                        Dim child As TreeNode = selectedNode.Nodes.Item(0)
+                        catalog.RemoveTag(child.Name)
                         ' When set, a node's Tag is the list of nodes linked to it in other trees;
                         ' they are removed along with it.
-                        If Not s0.Tag Is Nothing Then
-                            Dim nodes As List(Of TreeNode) = s0.Tag
+                        If Not child.Tag Is Nothing Then
+                            Dim nodes As List(Of TreeNode) = child.Tag
                             For n As Integer = 0 To nodes.Count - 1
                                 nodes.Item(n).Remove()
                             Next n
                         End If
-                        s0.Remove()
+                        child.Remove()
                     End While
                     GetTaskManageGroup().GetTreeView2().Nodes.Clear()
-                    FillTree(tag.Nodes, GetTaskManageGroup().GetTreeView2().Nodes, False)
+                    FillTree(catalog.Nodes, GetTaskManageGroup().GetTreeView2().Nodes, False)
                     GetTaskManageGroup().GetTreeView2().ExpandAll()
                     GetTaskManageGroup().TreeViewFirst().Nodes.Clear()
-                    FillTree(tag.Nodes, GetTaskManageGroup().TreeViewFirst().Nodes, True)
+                    FillTree(catalog.Nodes, GetTaskManageGroup().TreeViewFirst().Nodes, True)
                     GetTaskManageGroup().TreeViewFirst().ExpandAll()
                 End If
             Else
-                If MessageBox.Show("确定要删除标签：" & seltnode.Name & " 吗？", "提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Exclamation) = DialogResult.OK Then
-                    tag.RemoveTag(seltnode.Name)
-                    If Not seltnode.Tag Is Nothing Then
-                        Dim nodes As List(Of TreeNode) = seltnode.Tag
+                If MessageBox.Show("确定要删除标签：" & selectedNode.Name & " 吗？", "提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Exclamation) = DialogResult.OK Then
+                    catalog.RemoveTag(selectedNode.Name)
+                    If Not selectedNode.Tag Is Nothing Then
+                        Dim nodes As List(Of TreeNode) = selectedNode.Tag
                         For n As Integer = 0 To nodes.Count - 1
                             nodes.Item(n).Remove()
                         Next n
                     End If
-                    seltnode.Remove()
+                    selectedNode.Remove()
                     ' After the removal, both dependent trees are cleared and rebuilt from
-                    ' tag.Nodes.
+                    ' catalog.Nodes.
                     GetTaskManageGroup().GetTreeView2().Nodes.Clear()
-                    FillTree(tag.Nodes, GetTaskManageGroup().GetTreeView2().Nodes, False)
+                    FillTree(catalog.Nodes, GetTaskManageGroup().GetTreeView2().Nodes, False)
                     GetTaskManageGroup().GetTreeView2().ExpandAll()
                     GetTaskManageGroup().TreeViewFirst().Nodes.Clear()
-                    FillTree(tag.Nodes, GetTaskManageGroup().TreeViewFirst().Nodes, True)
+                    FillTree(catalog.Nodes, GetTaskManageGroup().TreeViewFirst().Nodes, True)
                     GetTaskManageGroup().TreeViewFirst().ExpandAll()
                 End If
             End If
-        ElseIf seltnode.TreeView Is GetTaskManageGroup().GetTreeView3() Then
+        ElseIf selectedNode.TreeView Is GetTaskManageGroup().GetTreeView3() Then
 
         End If
     End Sub
@@ -347,9 +346,9 @@ Partial Public Module Runing
     Private Sub OnDomainChanged(ByVal sender As Object, ByVal e As EventArgs)
         ' With no template loaded there is nothing to update. Otherwise the category follows the
         ' combo box at once, in memory only, until the next save.
-        Dim tag As SourceCatalog = GetTaskManageGroup().GetTreeView1().Tag
-        If Not tag Is Nothing Then
-            tag.Category = GetTaskManageGroup().ComboBoxSecond().Text
+        Dim catalog As SourceCatalog = GetTaskManageGroup().GetTreeView1().Tag
+        If Not catalog Is Nothing Then
+            catalog.Category = GetTaskManageGroup().ComboBoxSecond().Text
         End If
     End Sub
 #End Region
