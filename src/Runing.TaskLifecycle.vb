@@ -14,10 +14,10 @@ Partial Public Module Runing
             Try
                 Me.Line = Line
                 If GetUploadRules().GetSiteKey().Length > 0 Then
-                    Dim CPath As String = AppData.GetSites()(GetUploadRules().GetSiteKey()).GetPath()
-                    If Not System.IO.File.Exists(CPath) Then
+                    Dim sitePath As String = AppData.GetSites()(GetUploadRules().GetSiteKey()).GetPath()
+                    If Not System.IO.File.Exists(sitePath) Then
                         ' BeginInvoke posts the log line to the main form without waiting for it.
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305089537) & CPath & StringTable.GetString(305090026)) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305089537) & sitePath & StringTable.GetString(305090026)) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
                     End If
                 End If
                 If GetUploadRules().GetConfigTableName().Length > 0 Then
@@ -161,23 +161,23 @@ Partial Public Module Runing
         Public Function LoadTaskConfig(ByVal MissionFile As String) As Boolean
             ' The key depends only on the file's extension. One extension selects a fixed key, and
             ' any other uses AppUtilities.ConfigKey.
-            Dim sExtension As String = IIf(System.IO.Path.GetExtension(MissionFile) = StringTable.GetString(305090258), StringTable.GetString(305090215), AppUtilities.ConfigKey)
-            Dim XmlResources As String = AppUtilities.DecryptFile(MissionFile, sExtension)
+            Dim key As String = IIf(System.IO.Path.GetExtension(MissionFile) = StringTable.GetString(305090258), StringTable.GetString(305090215), AppUtilities.ConfigKey)
+            Dim xmlText As String = AppUtilities.DecryptFile(MissionFile, key)
             ' An empty result from decryption means the file cannot be used.
-            If XmlResources.Length = 0 Then Return False
+            If xmlText.Length = 0 Then Return False
 
             Dim RunXmlDoc As New XmlDocument
             Try
-                RunXmlDoc.LoadXml(XmlResources)
+                RunXmlDoc.LoadXml(xmlText)
             Catch ex As Exception : Return False : End Try
             If RunXmlDoc(StringTable.GetString(305090232)) Is Nothing Then Return False
             ' These two pairs feed SetPage and SetPriceRange below. Elements read without a null
             ' check are required: a missing one throws a NullReferenceException out of this
             ' function, and non-numeric text fails the cast.
-            Dim 加载时间分 = CType(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090178))(StringTable.GetString(305090199)).InnerText, Integer)
-            Dim 加载时间秒 = CType(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090178))(StringTable.GetString(305090159)).InnerText, Integer)
-            Dim 卸载时间分 = CType(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090151))(StringTable.GetString(305090199)).InnerText, Integer)
-            Dim 卸载时间秒 = CType(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090151))(StringTable.GetString(305090159)).InnerText, Integer)
+            Dim pageFrom = CType(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090178))(StringTable.GetString(305090199)).InnerText, Integer)
+            Dim pageTo = CType(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090178))(StringTable.GetString(305090159)).InnerText, Integer)
+            Dim priceFrom = CType(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090151))(StringTable.GetString(305090199)).InnerText, Integer)
+            Dim priceTo = CType(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090151))(StringTable.GetString(305090159)).InnerText, Integer)
             SetCaption(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090166)).InnerText)
             SetWebsite(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305087074)).InnerText)
             SetCaseName(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305087121)).InnerText)
@@ -193,9 +193,9 @@ Partial Public Module Runing
             If Not (RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090076)) Is Nothing) Then SetOnlyInfomation(CBool(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090076)).InnerText))
             If Not (RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090535)) Is Nothing) Then SetHUpRules(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090535)).InnerText)
             ' A pair of zeros means unset and becomes Empty; 3 and 10 give Point(3, 10).
-            SetPage(CType(IIf(加载时间分 = 0 AndAlso 加载时间秒 = 0, Point.Empty, New Point(加载时间分, 加载时间秒)), Point))
+            SetPage(CType(IIf(pageFrom = 0 AndAlso pageTo = 0, Point.Empty, New Point(pageFrom, pageTo)), Point))
             SetPicLocation(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090552)).InnerText)
-            SetPriceRange(CType(IIf(卸载时间分 = 0 AndAlso 卸载时间秒 = 0, PointF.Empty, New PointF(卸载时间分, 卸载时间秒)), PointF))
+            SetPriceRange(CType(IIf(priceFrom = 0 AndAlso priceTo = 0, PointF.Empty, New PointF(priceFrom, priceTo)), PointF))
             SetUploadRules(New UpRules(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305087046))))
             SetEveryDay(CBool(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090502)).InnerText))
             If RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090519)) IsNot Nothing Then
@@ -248,14 +248,14 @@ Partial Public Module Runing
             Dim FilePath As String = IO.Path.GetDirectoryName(MissionFile)
             ' A separator is added only when the directory does not already end in one. The
             ' directory must not be empty, or Substring throws.
-            Dim WordsFile As String = FilePath & IIf(FilePath.Substring(FilePath.Length - 1, 1) = IO.Path.DirectorySeparatorChar, String.Empty, IO.Path.DirectorySeparatorChar) & System.IO.Path.GetFileNameWithoutExtension(MissionFile) & StringTable.GetString(305093687)
-            If IO.File.Exists(WordsFile) Then
+            Dim idsFile As String = FilePath & IIf(FilePath.Substring(FilePath.Length - 1, 1) = IO.Path.DirectorySeparatorChar, String.Empty, IO.Path.DirectorySeparatorChar) & System.IO.Path.GetFileNameWithoutExtension(MissionFile) & StringTable.GetString(305093687)
+            If IO.File.Exists(idsFile) Then
                 ' The sidecar file holds result ids, then optionally shop ids after a '|', each
                 ' list separated by ';'. For "a;b|c", result ids get a and b and shop ids get c.
                 ' An empty file adds one empty result id.
-                Dim WordsList() As String = IO.File.ReadAllText(WordsFile).Split("|"c)
-                GetCompleteResultIds().AddRange(WordsList(0).Split(";"c))
-                If WordsList.Length > 1 Then GetCompleteShopIds().AddRange(WordsList(1).Split(";"c))
+                Dim idLists() As String = IO.File.ReadAllText(idsFile).Split("|"c)
+                GetCompleteResultIds().AddRange(idLists(0).Split(";"c))
+                If idLists.Length > 1 Then GetCompleteShopIds().AddRange(idLists(1).Split(";"c))
             End If
             Return True
         End Function
