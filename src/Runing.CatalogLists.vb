@@ -36,7 +36,7 @@ Partial Public Module Runing
         GetTaskManageGroup().collectionLevel4CategoryListBox.Enabled = True
     End Sub
 
-    Private Sub OnCachedFirstChanged(ByVal e As Object, ByVal ev As System.EventArgs)
+    Private Sub OnCachedFirstChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If GetTaskManageGroup().collectionLevel2CategoryListBox Is Nothing Then
             Exit Sub
         End If
@@ -49,7 +49,7 @@ Partial Public Module Runing
         GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedIndex = 0
     End Sub
 
-    Private Sub OnCachedSecondChanged(ByVal e As Object, ByVal ev As System.EventArgs)
+    Private Sub OnCachedSecondChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If GetTaskManageGroup().collectionLevel3CategoryListBox Is Nothing Then
             Exit Sub
         End If
@@ -61,7 +61,7 @@ Partial Public Module Runing
         GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedIndex = 0
     End Sub
 
-    Private Sub OnCachedThirdChanged(ByVal e As Object, ByVal ev As System.EventArgs)
+    Private Sub OnCachedThirdChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If GetTaskManageGroup().collectionLevel4CategoryListBox Is Nothing Then
             Exit Sub
         End If
@@ -72,7 +72,7 @@ Partial Public Module Runing
         GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedIndex = 0
     End Sub
 
-    Private Sub BuildCachedLeafText(ByVal e As Object, ByVal ev As System.EventArgs)
+    Private Sub BuildCachedLeafText(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Only the third list is checked. The first, second and fourth lists must also have a
         ' selection, or SelectedItem is Nothing and ToString fails.
         If GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedIndex < 0 Then
@@ -84,17 +84,17 @@ Partial Public Module Runing
             GetTaskManageGroup().collectionLinkTextBox.Text = CachedCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedItem.ToString())
             Exit Sub
         End If
-        Dim str1 As String = "http://search.taobao.com/search?sort=coefp&q="
-        Dim str2 As String = CachedCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedItem.ToString())
+        Dim searchUrl As String = "http://search.taobao.com/search?sort=coefp&q="
+        Dim leafValue As String = CachedCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedItem.ToString())
         ' Drops the last "&name=value" pair through the end, then keeps only what follows the
         ' first "=". Example: "list?cat=50&x=1" becomes "list?cat=50", then "50". With no "=",
         ' IndexOf gives -1, so the whole string is kept.
-        str2 = Regex.Replace(str2, "(&[^&]+$)", String.Empty)
+        leafValue = Regex.Replace(leafValue, "(&[^&]+$)", String.Empty)
         ' The filter text goes in trimmed and as typed, after the fixed parameters and their
         ' trailing "&".
-        Dim str3 As String = str1 & str2.Substring(str2.IndexOf("=") + 1) & "&seller_type=taobao&viewFlag=C&app=list&js=1&ssid=s5-e&search_type=mall&sourceId=tb.index&" & GetTaskManageGroup().keywordTextBox.Text.Trim
-        str3 = UrlEncodeText(str3, 25)
-        GetTaskManageGroup().collectionLinkTextBox.Text = str3
+        Dim link As String = searchUrl & leafValue.Substring(leafValue.IndexOf("=") + 1) & "&seller_type=taobao&viewFlag=C&app=list&js=1&ssid=s5-e&search_type=mall&sourceId=tb.index&" & GetTaskManageGroup().keywordTextBox.Text.Trim
+        link = UrlEncodeText(link, 25)
+        GetTaskManageGroup().collectionLinkTextBox.Text = link
     End Sub
 
     Public Sub LoadHomePageCatalog()
@@ -102,94 +102,94 @@ Partial Public Module Runing
         ' Invoke waits for the update, while BeginInvoke only posts the progress text.
         GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, "正在分析中..", False, -1, -1})
         Try
-            Dim flaginfo As String = "http://www.taobao.com/?style=anony"
-            Dim homecode As String = GetHtml(flaginfo, Nothing, Nothing, Encoding.UTF8, True)
+            Dim homeUrl As String = "http://www.taobao.com/?style=anony"
+            Dim homePage As String = GetHtml(homeUrl, Nothing, Nothing, Encoding.UTF8, True)
             ' Without RegexOptions.Singleline "." does not match a newline, so each block must sit on
             ' one line of the page to be found. This applies to every pattern in this method.
-            Dim flaginfo_regex As MatchCollection = Regex.Matches(homecode, "<dl class=""category-alink"">.*?<a.*?href=""(.*?)"".*?>(.*?)</a>.*?</em></dt>.*?</dl>")
+            Dim blockMatches As MatchCollection = Regex.Matches(homePage, "<dl class=""category-alink"">.*?<a.*?href=""(.*?)"".*?>(.*?)</a>.*?</em></dt>.*?</dl>")
             LoadedCatalog = New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String))))
-            For Each flaginfo_reg As Match In flaginfo_regex
-                Dim dic_p1 As New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))
+            For Each block As Match In blockMatches
+                Dim groups As New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))
                 ' The block's link (group 1) is appended straight onto the home URL, so it must already
                 ' be a valid continuation of that URL. The link's text (group 2) names the block.
-                Dim flaginfo_html As String = GetHtml(flaginfo & flaginfo_reg.Groups(1).Value, Nothing, Nothing, Encoding.UTF8, True)
+                Dim blockPage As String = GetHtml(homeUrl & block.Groups(1).Value, Nothing, Nothing, Encoding.UTF8, True)
 
                 ' Pages come in two layouts. If there is no J_Cat block, the J_NavCommonCate list is
                 ' parsed instead.
-                Dim flaginfo_uttltxt As String = Regex.Match(flaginfo_html, "<div.*?id=""J_Cat"".*?>.*?</div>").Value
-                If flaginfo_uttltxt.Length = 0 Then
-                    Dim regex_first As String = Regex.Match(flaginfo_html, "<ul.*?id=""J_NavCommonCate"".*?>.*?</ul>").Value
-                    Dim flaginfo_li As MatchCollection = Regex.Matches(regex_first, "<li[^>]*?>.*?</li>")
-                    Dim flaginfo_href As MatchCollection = Regex.Matches(regex_first, "<a[^>]*?>.*?</a>")
-                    For t As Integer = 0 To flaginfo_li.Count - 1
-                        Dim dic_p2 As New Dictionary(Of String, Dictionary(Of String, String))
-                        Dim li1 As String = Regex.Match(flaginfo_li(t).Value, "<li.*?data-value=""(.*?)"".*?>").Groups(1).Value
-                        GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, "正在分析：" & li1, False, -1, -1})
-                        Dim p2_li_meta As MatchCollection = Regex.Matches(flaginfo_li(t).Value, "<a.*?data-value=""(.*?)"".*?>(.*?)</a>")
-                        For Each p2_li As Match In p2_li_meta
-                            Dim dic_p3 As New Dictionary(Of String, String)
-                            Dim p2_href As String = flaginfo & StringTable.GetString(305124608) & Regex.Match(p2_li.Value, "href=""(.*?)""").Groups(1).Value
+                Dim catHtml As String = Regex.Match(blockPage, "<div.*?id=""J_Cat"".*?>.*?</div>").Value
+                If catHtml.Length = 0 Then
+                    Dim navHtml As String = Regex.Match(blockPage, "<ul.*?id=""J_NavCommonCate"".*?>.*?</ul>").Value
+                    Dim navItems As MatchCollection = Regex.Matches(navHtml, "<li[^>]*?>.*?</li>")
+                    Dim navLinks As MatchCollection = Regex.Matches(navHtml, "<a[^>]*?>.*?</a>")
+                    For t As Integer = 0 To navItems.Count - 1
+                        Dim entries As New Dictionary(Of String, Dictionary(Of String, String))
+                        Dim groupName As String = Regex.Match(navItems(t).Value, "<li.*?data-value=""(.*?)"".*?>").Groups(1).Value
+                        GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, "正在分析：" & groupName, False, -1, -1})
+                        Dim entryLinks As MatchCollection = Regex.Matches(navItems(t).Value, "<a.*?data-value=""(.*?)"".*?>(.*?)</a>")
+                        For Each entryLink As Match In entryLinks
+                            Dim urls As New Dictionary(Of String, String)
+                            Dim url As String = homeUrl & StringTable.GetString(305124608) & Regex.Match(entryLink.Value, "href=""(.*?)""").Groups(1).Value
                             ' Order matters. "&amp;" is removed outright, not turned into "&". The
                             ' fragment and everything from "sort=" on are cut, and only then is one
                             ' trailing "&" dropped. Example: "list?cat=50&sort=d#x" becomes
                             ' "list?cat=50".
-                            p2_href = Regex.Replace(p2_href, "&amp;", String.Empty)
-                            p2_href = Regex.Replace(p2_href, "#.*$", String.Empty)
-                            p2_href = Regex.Replace(p2_href, "sort=.*$", String.Empty)
-                            p2_href = Regex.Replace(p2_href, "&$", String.Empty)
-                            Dim p1 As String = Regex.Match(p2_li.Value, StringTable.GetString(305125005)).Groups(1).Value
+                            url = Regex.Replace(url, "&amp;", String.Empty)
+                            url = Regex.Replace(url, "#.*$", String.Empty)
+                            url = Regex.Replace(url, "sort=.*$", String.Empty)
+                            url = Regex.Replace(url, "&$", String.Empty)
+                            Dim entryName As String = Regex.Match(entryLink.Value, StringTable.GetString(305125005)).Groups(1).Value
                             ' Each leaf holds two entries, "链接" and "id", so the fourth list offers
                             ' those two keys and the text box shows the chosen URL.
-                            dic_p3.Add("链接", p2_href & "&bcoffset=0&")
-                            dic_p3.Add("id", p2_href & StringTable.GetString(305124989))
+                            urls.Add("链接", url & "&bcoffset=0&")
+                            urls.Add("id", url & StringTable.GetString(305124989))
                             ' Dictionary.Add throws ArgumentException on a repeated name, so a
                             ' duplicate category on the page ends the whole load.
-                            dic_p2.Add(p1, dic_p3)
-                            GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, "正在分析：" & p1, False, -1, -1})
+                            entries.Add(entryName, urls)
+                            GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, "正在分析：" & entryName, False, -1, -1})
                         Next
-                        dic_p1.Add(li1, dic_p2)
+                        groups.Add(groupName, entries)
                     Next
                 Else
-                    Dim p1_flaginfo_regex As MatchCollection = Regex.Matches(flaginfo_uttltxt, "<dl id=""cat-.*?>.*?</dl>")
-                    For Each p1_flaginfo_reg As Match In p1_flaginfo_regex
-                        Dim dic_p2 As New Dictionary(Of String, Dictionary(Of String, String))
-                        Dim p3_tt As Match = Regex.Match(p1_flaginfo_reg.Value, "<a.*?href=""(.*?)"".*?>(.*?)</a>")
-                        Dim p1 As String = Regex.Match(p3_tt.Value, StringTable.GetString(305125005)).Groups(1).Value
-                        Dim dic_p3 As New Dictionary(Of String, String)
-                        Dim p2_uttltxt As String = Regex.Match(p1_flaginfo_reg.Value, "<ul.*?>.*?</ul>").Value
+                    Dim headingBlocks As MatchCollection = Regex.Matches(catHtml, "<dl id=""cat-.*?>.*?</dl>")
+                    For Each headingBlock As Match In headingBlocks
+                        Dim entries As New Dictionary(Of String, Dictionary(Of String, String))
+                        Dim headingLink As Match = Regex.Match(headingBlock.Value, "<a.*?href=""(.*?)"".*?>(.*?)</a>")
+                        Dim groupName As String = Regex.Match(headingLink.Value, StringTable.GetString(305125005)).Groups(1).Value
+                        Dim firstUrls As New Dictionary(Of String, String)
+                        Dim listHtml As String = Regex.Match(headingBlock.Value, "<ul.*?>.*?</ul>").Value
                         ' When the heading name is not found, the alternate pattern names it and no
                         ' entry for the heading link itself is added.
-                        If p1.Length = 0 Then
-                            p1 = Regex.Match(p3_tt.Value, StringTable.GetString(305125341)).Groups(1).Value.Trim()
+                        If groupName.Length = 0 Then
+                            groupName = Regex.Match(headingLink.Value, StringTable.GetString(305125341)).Groups(1).Value.Trim()
                         Else
-                            Dim p1_href As String = Regex.Match(p2_uttltxt, "<a.*?href="".*?"".*?>(.*?)</a>").Value
-                            Dim p3_request_cc As String = flaginfo & Regex.Match(p2_uttltxt, "href=""(.*?)""").Groups(1).Value
-                            Dim p3 As String = Regex.Match(p1_href, StringTable.GetString(305125005)).Groups(1).Value
-                            dic_p3.Add("链接", p3_request_cc & "&bcoffset=0&")
-                            dic_p3.Add("id", p3_request_cc & StringTable.GetString(305124989))
-                            dic_p2.Add(p3, dic_p3)
+                            Dim firstLink As String = Regex.Match(listHtml, "<a.*?href="".*?"".*?>(.*?)</a>").Value
+                            Dim firstUrl As String = homeUrl & Regex.Match(listHtml, "href=""(.*?)""").Groups(1).Value
+                            Dim firstName As String = Regex.Match(firstLink, StringTable.GetString(305125005)).Groups(1).Value
+                            firstUrls.Add("链接", firstUrl & "&bcoffset=0&")
+                            firstUrls.Add("id", firstUrl & StringTable.GetString(305124989))
+                            entries.Add(firstName, firstUrls)
                         End If
-                        GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, "正在分析：" & p1, False, -1, -1})
-                        Dim p2_uttlregex As MatchCollection = Regex.Matches(p2_uttltxt, "<a.*?href="".*?"".*?>(.*?)</a>")
-                        For Each p1_uttlreg As Match In p2_uttlregex
-                            Dim dic_p4 As New Dictionary(Of String, String)
-                            Dim p4_tt As String = flaginfo & Regex.Match(p1_uttlreg.Value, "href=""(.*?)""").Groups(1).Value
-                            p4_tt = Regex.Replace(p4_tt, "&amp;", String.Empty)
-                            p4_tt = Regex.Replace(p4_tt, "#.*$", String.Empty)
-                            p4_tt = Regex.Replace(p4_tt, "sort=.*$", String.Empty)
-                            p4_tt = Regex.Replace(p4_tt, "&$", String.Empty)
-                            Dim p4 As String = Regex.Match(p1_uttlreg.Value, StringTable.GetString(305125005)).Groups(1).Value
-                            dic_p4.Add("链接", p4_tt & "&bcoffset=0&")
-                            dic_p4.Add("id", p4_tt & StringTable.GetString(305124989))
-                            dic_p2.Add(p4, dic_p4)
-                            GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, "正在分析：" & p4, False, -1, -1})
+                        GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, "正在分析：" & groupName, False, -1, -1})
+                        Dim listLinks As MatchCollection = Regex.Matches(listHtml, "<a.*?href="".*?"".*?>(.*?)</a>")
+                        For Each listLink As Match In listLinks
+                            Dim urls As New Dictionary(Of String, String)
+                            Dim url As String = homeUrl & Regex.Match(listLink.Value, "href=""(.*?)""").Groups(1).Value
+                            url = Regex.Replace(url, "&amp;", String.Empty)
+                            url = Regex.Replace(url, "#.*$", String.Empty)
+                            url = Regex.Replace(url, "sort=.*$", String.Empty)
+                            url = Regex.Replace(url, "&$", String.Empty)
+                            Dim entryName As String = Regex.Match(listLink.Value, StringTable.GetString(305125005)).Groups(1).Value
+                            urls.Add("链接", url & "&bcoffset=0&")
+                            urls.Add("id", url & StringTable.GetString(305124989))
+                            entries.Add(entryName, urls)
+                            GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {True, "正在分析：" & entryName, False, -1, -1})
                         Next
-                        dic_p1.Add(p1, dic_p2)
+                        groups.Add(groupName, entries)
                     Next
                 End If
                 ' An empty second level is taken to mean the server refused the requests. All roots
                 ' read so far are discarded, not just this one.
-                If dic_p1.Count = 0 Then
+                If groups.Count = 0 Then
                     MessageBox.Show("[TMALL000]分析太猛烈,服务器已将我拒之门外.", "友情提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     LoadedCatalog = Nothing
                     ' True makes RefreshList leave collectionLevel1CategoryListBox empty, because LoadedCatalog is now
@@ -199,7 +199,7 @@ Partial Public Module Runing
                     Exit Sub
                 End If
 
-                LoadedCatalog.Add(flaginfo_reg.Groups(2).Value, dic_p1)
+                LoadedCatalog.Add(block.Groups(2).Value, groups)
             Next
             GetMainForm().Invoke(New BusyStateCallback(AddressOf RefreshList), False)
             GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {False, "提取天猫分类", False, -1, -1})
@@ -212,11 +212,11 @@ Partial Public Module Runing
         End Try
     End Sub
 
-    Private Sub RefreshList(ByVal val As Boolean)
+    Private Sub RefreshList(ByVal loadFailed As Boolean)
         GetTaskManageGroup().collectionLevel1CategoryListBox.Items.Clear()
         ' False means a successful load: the root list is refilled from LoadedCatalog. True is the
         ' failure path and only re-enables CollectionSiteComboBox.
-        If Not val Then
+        If Not loadFailed Then
             For Each d As KeyValuePair(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))) In LoadedCatalog
                 GetTaskManageGroup().collectionLevel1CategoryListBox.Items.Add(d.Key)
             Next
@@ -234,7 +234,7 @@ Partial Public Module Runing
         GetTaskManageGroup().collectionLevel4CategoryListBox.Enabled = True
     End Sub
 
-    Private Sub OnLoadedFirstChanged(ByVal e As Object, ByVal ev As System.EventArgs)
+    Private Sub OnLoadedFirstChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If GetTaskManageGroup().collectionLevel2CategoryListBox Is Nothing Then
             Exit Sub
         End If
@@ -245,7 +245,7 @@ Partial Public Module Runing
         GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedIndex = 0
     End Sub
 
-    Private Sub OnLoadedSecondChanged(ByVal e As Object, ByVal ev As System.EventArgs)
+    Private Sub OnLoadedSecondChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If GetTaskManageGroup().collectionLevel3CategoryListBox Is Nothing Then
             Exit Sub
         End If
@@ -257,7 +257,7 @@ Partial Public Module Runing
         GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedIndex = 0
     End Sub
 
-    Private Sub OnLoadedThirdChanged(ByVal e As Object, ByVal ev As System.EventArgs)
+    Private Sub OnLoadedThirdChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If GetTaskManageGroup().collectionLevel4CategoryListBox Is Nothing Then
             Exit Sub
         End If
@@ -268,7 +268,7 @@ Partial Public Module Runing
         GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedIndex = 0
     End Sub
 
-    Private Sub ShowLoadedLeafText(ByVal e As Object, ByVal ev As System.EventArgs)
+    Private Sub ShowLoadedLeafText(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Only the third list is checked, and unlike the cached path the filter text is not used
         ' here.
         If GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedIndex >= 0 Then

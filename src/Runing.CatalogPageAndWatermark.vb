@@ -19,8 +19,8 @@ Partial Module Runing
         If Not doc Is Nothing Then
             Try
                 Dim nodes As XmlNodeList = doc.SelectNodes(StringTable.GetString(305125215))
-                For i As Int32 = 0 To nodes.Count - 1
-                    Dim categoryNode As XmlNode = nodes(i).ChildNodes(0).ChildNodes(0)
+                For categoryIndex As Int32 = 0 To nodes.Count - 1
+                    Dim categoryNode As XmlNode = nodes(categoryIndex).ChildNodes(0).ChildNodes(0)
                     ' Three levels up from categoryNode is the parent of the matched node. The
                     ' category id is read from there and used to find this category's group list.
                     Dim attributes As XmlAttributeCollection = categoryNode.ParentNode.ParentNode.ParentNode.Attributes
@@ -43,13 +43,13 @@ Partial Module Runing
                         children.Add(StringTable.GetString(305124518), allGroup)
                     End If
 
-                    For i2 As Int32 = 0 To groupsNode.ChildNodes.Count - 1
+                    For groupIndex As Int32 = 0 To groupsNode.ChildNodes.Count - 1
                         ' Groups whose attribute equals this value are skipped entirely.
-                        If groupsNode.ChildNodes(i2).Attributes(StringTable.GetString(305123464)).Value = StringTable.GetString(305123484) Then
+                        If groupsNode.ChildNodes(groupIndex).Attributes(StringTable.GetString(305123464)).Value = StringTable.GetString(305123484) Then
                             Continue For
                         End If
-                        Dim titleNode As XmlNode = groupsNode.ChildNodes(i2).ChildNodes(0)
-                        Dim listNode As XmlNode = groupsNode.ChildNodes(i2).ChildNodes(1)
+                        Dim titleNode As XmlNode = groupsNode.ChildNodes(groupIndex).ChildNodes(0)
+                        Dim listNode As XmlNode = groupsNode.ChildNodes(groupIndex).ChildNodes(1)
 
                         Dim fieldNodes As XmlNodeList = listNode.ChildNodes(0).ChildNodes '字段列表
                         Dim group As New Dictionary(Of String, Dictionary(Of String, String))
@@ -61,8 +61,8 @@ Partial Module Runing
                             group.Add(StringTable.GetString(305124518), groupUrls)
                         End If
 
-                        For i3 As Int32 = 0 To fieldNodes.Count - 1
-                            Dim fieldLink As String = fieldNodes(i3).Attributes(StringTable.GetString(305124539)).Value
+                        For fieldIndex As Int32 = 0 To fieldNodes.Count - 1
+                            Dim fieldLink As String = fieldNodes(fieldIndex).Attributes(StringTable.GetString(305124539)).Value
 
                             Dim fieldUrls As New Dictionary(Of String, String)
                             ' A field link with the marker is stored unchanged under a single key,
@@ -77,8 +77,8 @@ Partial Module Runing
                             ' Names are cleaned the same way here and in the progress text. A
                             ' duplicate name makes Add throw, which reaches the Catch and discards
                             ' the catalog.
-                            group.Add(fieldNodes(i3).InnerText.Replace(StringTable.GetString(305090717), String.Empty).Trim(), fieldUrls)
-                            GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.GetString(305123371) + fieldNodes(i3).InnerText.Replace(StringTable.GetString(305090717), String.Empty).Trim(), False, -1, -1)
+                            group.Add(fieldNodes(fieldIndex).InnerText.Replace(StringTable.GetString(305090717), String.Empty).Trim(), fieldUrls)
+                            GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.GetString(305123371) + fieldNodes(fieldIndex).InnerText.Replace(StringTable.GetString(305090717), String.Empty).Trim(), False, -1, -1)
                         Next
 
                         children.Add(titleNode.InnerText.Replace(StringTable.GetString(305090717), String.Empty).Trim(), group)

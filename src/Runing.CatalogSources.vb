@@ -3,7 +3,7 @@ Imports System.Text
 
 Partial Public Module Runing
 
-    Private Sub GenerateTimeSlots(ByVal e As Object, ByVal s As System.EventArgs)
+    Private Sub GenerateTimeSlots(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
             If GetTaskManageGroup().minuteRadioButton.Checked Then
                 Dim minutes As Integer = CInt(GetTaskManageGroup().scheduledCollectionNumericUpDown.Value)
@@ -58,10 +58,10 @@ Partial Public Module Runing
         End Try
     End Sub
 
-    Private Sub ToggleAllRows(ByVal e As Object, ByVal s As DataGridViewCellEventArgs) Handles TaskListGrid.CellClick
+    Private Sub ToggleAllRows(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles TaskListGrid.CellClick
         ' Only a click on the first column's header, where the row index is below zero, toggles
         ' all rows.
-        If s.ColumnIndex = 0 AndAlso s.RowIndex < 0 Then
+        If e.ColumnIndex = 0 AndAlso e.RowIndex < 0 Then
             ' The flag flips on every header click regardless of the rows' actual states.
             _allRowsChecked = Not _allRowsChecked
             If GetTaskListGrid().CurrentRow IsNot Nothing Then
@@ -76,13 +76,13 @@ Partial Public Module Runing
         End If
     End Sub
 
-    Private Sub SyncRowCheckState(ByVal e As Object, ByVal s As DataGridViewCellEventArgs) Handles TaskListGrid.CellContentClick
+    Private Sub SyncRowCheckState(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles TaskListGrid.CellContentClick
         ' This handles body cells of the first column only; header clicks go to ToggleAllRows.
-        If s.ColumnIndex = 0 AndAlso s.RowIndex >= 0 Then
+        If e.ColumnIndex = 0 AndAlso e.RowIndex >= 0 Then
             ' EditedFormattedValue is read because during the click the checkbox's new state is
             ' still a pending edit, and Value would still hold the state from before the click.
-            Dim isChecked As Boolean = CBool(GetTaskListGrid().Rows(s.RowIndex).Cells(StringTable.GetString(305102063)).EditedFormattedValue)
-            CType(GetTaskListGrid().Rows(s.RowIndex).Tag, AcquisitionTask).SetExecute(isChecked)
+            Dim isChecked As Boolean = CBool(GetTaskListGrid().Rows(e.RowIndex).Cells(StringTable.GetString(305102063)).EditedFormattedValue)
+            CType(GetTaskListGrid().Rows(e.RowIndex).Tag, AcquisitionTask).SetExecute(isChecked)
         End If
     End Sub
 
@@ -107,11 +107,11 @@ Partial Public Module Runing
 
 #Region "线程开始按钮事件"
 
-    Private Sub OnOptionCheckedChanged(ByVal e As Object, ByVal s As System.EventArgs) Handles UploadAfterCollectCheckBox.CheckedChanged
+    Private Sub OnOptionCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles UploadAfterCollectCheckBox.CheckedChanged
         OptionEnabled = GetUploadAfterCollectCheckBox().Checked
     End Sub
 
-    Private Sub StartSelectedLoad(ByVal e As Object, ByVal s As System.EventArgs)
+    Private Sub StartSelectedLoad(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Each source is loaded at most once. When its dictionary is already set, no thread starts
         ' and only the add button is disabled.
         Select Case GetTaskManageGroup().CollectionSiteComboBox.SelectedIndex
@@ -146,15 +146,15 @@ Partial Public Module Runing
 
 #Region "分类下拉框选中事件"
 
-    Private Sub OnSourceIndexChanged(ByVal e As Object, ByVal s As System.EventArgs)
-        ' The sender arrives in e. The index is -1 when the box has no selection, and then nothing
-        ' is rebound.
-        Dim val As Integer = CType(e, ComboBox).SelectedIndex
-        If val >= 0 Then
+    Private Sub OnSourceIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        ' The index is -1 when the box has no selection, and then nothing is
+        ' rebound.
+        Dim index As Integer = CType(sender, ComboBox).SelectedIndex
+        If index >= 0 Then
             ' Handlers are rebound before the lists are filled, so selection events raised while
             ' filling reach this source's handlers.
-            RebindSelectionHandlers(val)
-            Select Case val
+            RebindSelectionHandlers(index)
+            Select Case index
                 Case 0
                     If CachedCatalog Is Nothing Then
                         GetTaskManageGroup().collectionLevel1CategoryListBox.Enabled = False
@@ -254,11 +254,11 @@ Partial Public Module Runing
         Dim html As String = Regex.Match(catalogPage, StringTable.GetString(305081068)).Groups(0).Value
         If Not html Is Nothing Then
             Dim categoryMatches As MatchCollection = Regex.Matches(html, StringTable.GetString(305081049))
-            For Each match As Match In categoryMatches
+            For Each categoryMatch As Match In categoryMatches
                 Dim areas As New Dictionary(Of String, Dictionary(Of String, String))
                 ' The category link has its query string cut off; area and brand links keep
                 ' theirs.
-                Dim categoryUrl As String = Regex.Match(match.Value, StringTable.GetString(305081022)).Value.Replace("href=""", String.Empty).Replace("""", String.Empty).Split("?")(0)
+                Dim categoryUrl As String = Regex.Match(categoryMatch.Value, StringTable.GetString(305081022)).Value.Replace("href=""", String.Empty).Replace("""", String.Empty).Split("?")(0)
                 Dim categoryPage As String = GetHtml(categoryUrl, Nothing, Nothing, Nothing, True)
                 Dim areaHtml As String = Regex.Match(categoryPage, StringTable.GetString(305080986)).Groups(0).Value
                 If Not areaHtml Is Nothing Then
@@ -269,23 +269,23 @@ Partial Public Module Runing
                     categoryEntry.Add(StringTable.GetString(305080927), categoryUrl)
                     areas.Add(StringTable.GetString(305080927), categoryEntry)
                     Dim areaMatches As MatchCollection = Regex.Matches(areaHtml, StringTable.GetString(305081049))
-                    For Each match1 As Match In areaMatches
+                    For Each areaMatch As Match In areaMatches
                         Dim brands As New Dictionary(Of String, String)
-                        Dim areaUrl As String = Regex.Match(match1.Value, StringTable.GetString(305081022)).Value.Replace("href=""", String.Empty).Replace("""", String.Empty)
+                        Dim areaUrl As String = Regex.Match(areaMatch.Value, StringTable.GetString(305081022)).Value.Replace("href=""", String.Empty).Replace("""", String.Empty)
                         Dim areaPage As String = GetHtml(areaUrl, Nothing, Nothing, Nothing, True)
                         Dim brandHtml As String = Regex.Match(areaPage, StringTable.GetString(305080916)).Groups(0).Value
                         If Not brandHtml Is Nothing Then
                             Dim brandMatches As MatchCollection = Regex.Matches(brandHtml, StringTable.GetString(305081049))
                             brands.Add(StringTable.GetString(305080927), areaUrl)
-                            For Each match2 As Match In brandMatches
-                                Dim brandName As String = Regex.Match(match2.Value, StringTable.GetString(305080858)).Value.Replace(StringTable.GetString(305098669), String.Empty).Replace(StringTable.GetString(305098682), String.Empty)
-                                brands.Add(brandName, Regex.Match(match2.Value, StringTable.GetString(305081022)).Value.Replace("href=""", String.Empty).Replace("""", String.Empty))
+                            For Each brandMatch As Match In brandMatches
+                                Dim brandName As String = Regex.Match(brandMatch.Value, StringTable.GetString(305080858)).Value.Replace(StringTable.GetString(305098669), String.Empty).Replace(StringTable.GetString(305098682), String.Empty)
+                                brands.Add(brandName, Regex.Match(brandMatch.Value, StringTable.GetString(305081022)).Value.Replace("href=""", String.Empty).Replace("""", String.Empty))
                                 ' BeginInvoke does not wait for the form, so progress text is
                                 ' posted without holding up the requests. The closing calls use
                                 ' Invoke and wait.
                                 GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.GetString(305081319) & brandName, False, -1, -1)
                             Next
-                            Dim areaName As String = Regex.Match(match1.Value, StringTable.GetString(305080858)).Value.Replace(StringTable.GetString(305098669), String.Empty).Replace(StringTable.GetString(305098682), String.Empty)
+                            Dim areaName As String = Regex.Match(areaMatch.Value, StringTable.GetString(305080858)).Value.Replace(StringTable.GetString(305098669), String.Empty).Replace(StringTable.GetString(305098682), String.Empty)
                             ' Only area names are checked for duplicates. A repeated brand name
                             ' within an area, or a repeated category name, makes Add throw, and
                             ' nothing in this method catches it.
@@ -295,7 +295,7 @@ Partial Public Module Runing
                             GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.GetString(305081319) & areaName, False, -1, -1)
                         End If
                     Next
-                    Dim categoryName As String = Regex.Match(match.Value, StringTable.GetString(305080858)).Value.Replace(StringTable.GetString(305098669), String.Empty).Replace(StringTable.GetString(305098682), String.Empty)
+                    Dim categoryName As String = Regex.Match(categoryMatch.Value, StringTable.GetString(305080858)).Value.Replace(StringTable.GetString(305098669), String.Empty).Replace(StringTable.GetString(305098682), String.Empty)
                     CachedCatalogA.Add(categoryName, areas)
                     GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.GetString(305081319) & categoryName, False, -1, -1)
                 End If
@@ -335,7 +335,7 @@ Partial Public Module Runing
                     Dim categoryUrl As String = link.Groups(1).Value
                     ' Pages are decoded with the system's ANSI code page.
                     Dim xml As Xml.XmlDocument = AppUtilities.FetchWebPageAsXml(categoryUrl, System.Text.Encoding.Default, Nothing, Nothing)
-                    Dim brandsList As Xml.XmlNodeList = xml.SelectNodes("//div[@class='mainnav']")
+                    Dim navDivs As Xml.XmlNodeList = xml.SelectNodes("//div[@class='mainnav']")
                     Dim map As New Dictionary(Of String, String)
                     ' Every link used here must contain "?". The part after the first "?" is appended
                     ' to both fixed strings, and a link without one throws.
@@ -344,13 +344,13 @@ Partial Public Module Runing
                     Dim allEntries As New Dictionary(Of String, Dictionary(Of String, String))
                     allEntries.Add(StringTable.GetString(305124518), map)
                     groups.Add(StringTable.GetString(305124518), allEntries)
-                    If brandsList.Count > 0 Then
-                        For Each c As Xml.XmlNode In brandsList
+                    If navDivs.Count > 0 Then
+                        For Each navDiv As Xml.XmlNode In navDivs
                             Dim entries As New Dictionary(Of String, Dictionary(Of String, String))
                             ' Each mainnav div is read by position as a title node followed by a list
                             ' node.
-                            Dim titleNode As Xml.XmlNode = c.ChildNodes(0)
-                            Dim listNode As Xml.XmlNode = c.ChildNodes(1)
+                            Dim titleNode As Xml.XmlNode = navDiv.ChildNodes(0)
+                            Dim listNode As Xml.XmlNode = navDiv.ChildNodes(1)
                             If listNode.ChildNodes.Count > 0 Then
                                 ' A title without an href gets no group-wide entry, but its list items
                                 ' are still added.
@@ -371,7 +371,7 @@ Partial Public Module Runing
                                     entries.Add(node.InnerText, entry)
                                 Next
                             Else
-                                listNode = c.ChildNodes(1)
+                                listNode = navDiv.ChildNodes(1)
                             End If
                             ' A group that gathered no entries is left out.
                             If entries.Count > 0 Then

@@ -9,75 +9,75 @@ Partial Public Module Runing
 #Region "用于线程的公用函数等"
 
     ''' <summary>
-    ''' e must be a String array of at least 11 entries. Param(0) to Param(3) build the connection
-    ''' string, Param(4) is spliced into every statement, and Param(5) to Param(10) are boolean
-    ''' flags.
+    ''' data must be a String array of at least 11 entries. infos(0) to infos(3) build the
+    ''' connection string, infos(4) is spliced into every statement, and infos(5) to infos(10) are
+    ''' boolean flags.
     ''' </summary>
-    Private Sub RunExportJob(ByVal e As Object)
-        ' pn records the last step reached and is reported in the error message: 1 for the query,
-        ' 2 when rows are found, 3 for the delete script and 4 for the table script.
-        Dim pn As Integer = 0
+    Private Sub RunExportJob(ByVal data As Object)
+        ' stepNo records the last step reached and is reported in the error message: 1 for the
+        ' query, 2 when rows are found, 3 for the delete script and 4 for the table script.
+        Dim stepNo As Integer = 0
         Try
-            Dim Param() As String = e
-            Dim dt As DataTable
-            Dim strsql As String
-            Dim Opstr As String
-            Dim IList() As String
-            Dim value As String
-            Dim oList As New List(Of String)
+            Dim infos() As String = data
+            Dim table As DataTable
+            Dim sql As String
+            Dim connectionString As String
+            Dim statements() As String
+            Dim errorText As String
+            Dim chosen As New List(Of String)
             GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.GetString(305079075), False, -1, -1)
-            Opstr = StringTable.GetString(305088626) & Param(0) & StringTable.GetString(305088580) & Param(1) & StringTable.GetString(305088550) & Param(2) & StringTable.GetString(305088570) & Param(3) & StringTable.GetString(305088526)
-            value = String.Empty
-            strsql = StringTable.GetString(305079044) & Param(4) & StringTable.GetString(305081576)
-            pn = 1
-            dt = AppUtilities.QueryTable(Opstr, strsql, value)
+            connectionString = StringTable.GetString(305088626) & infos(0) & StringTable.GetString(305088580) & infos(1) & StringTable.GetString(305088550) & infos(2) & StringTable.GetString(305088570) & infos(3) & StringTable.GetString(305088526)
+            errorText = String.Empty
+            sql = StringTable.GetString(305079044) & infos(4) & StringTable.GetString(305081576)
+            stepNo = 1
+            table = AppUtilities.QueryTable(connectionString, sql, errorText)
 
             ' An empty value means the query succeeded. At least one row is also required,
             ' otherwise the error box is shown.
-            If value.Length = 0 AndAlso dt.Rows.Count > 0 Then
-                pn = 2
+            If errorText.Length = 0 AndAlso table.Rows.Count > 0 Then
+                stepNo = 2
                 ' The delete step runs only when flags 5, 6 and 7 are all false.
-                If Not CBool(Param(5)) AndAlso Not CBool(Param(6)) AndAlso Not CBool(Param(7)) Then
-                    Dim MemberId As String = CStr(dt.Rows(0)(0))
-                    Dim DelList As String = MemberId & StringTable.GetString(305081538)
-                    strsql = StringTable.GetString(305077459) & Param(4) & StringTable.GetString(305081743) & DelList.Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)) & StringTable.GetString(305081710)
-                    pn = 3
-                    If False = AppUtilities.ExecuteScript(Opstr, strsql, value) Then
+                If Not CBool(infos(5)) AndAlso Not CBool(infos(6)) AndAlso Not CBool(infos(7)) Then
+                    Dim MemberId As String = CStr(table.Rows(0)(0))
+                    Dim deleteList As String = MemberId & StringTable.GetString(305081538)
+                    sql = StringTable.GetString(305077459) & infos(4) & StringTable.GetString(305081743) & deleteList.Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)) & StringTable.GetString(305081710)
+                    stepNo = 3
+                    If False = AppUtilities.ExecuteScript(connectionString, sql, errorText) Then
                         GetMainForm().BeginInvoke(New BusyStateCallback(AddressOf SetBusyState), True)
                         MessageBox.Show(StringTable.GetString(305081714), StringTable.GetString(305081639), MessageBoxButtons.OK, MessageBoxIcon.[Error])
                         Return
                     End If
                 End If
-                IList = New String() {
-                    StringTable.GetString(305081654) & Param(4) & StringTable.GetString(305081603), StringTable.GetString(305081654) & Param(4) & StringTable.GetString(305082060), StringTable.GetString(305081654) & Param(4) & StringTable.GetString(305082044), StringTable.GetString(305081654) & Param(4) & StringTable.GetString(305081964), StringTable.GetString(305081654) & Param(4) & StringTable.GetString(305081921),
-                    StringTable.GetString(305081654) & Param(4) & StringTable.GetString(305081911)
+                statements = New String() {
+                    StringTable.GetString(305081654) & infos(4) & StringTable.GetString(305081603), StringTable.GetString(305081654) & infos(4) & StringTable.GetString(305082060), StringTable.GetString(305081654) & infos(4) & StringTable.GetString(305082044), StringTable.GetString(305081654) & infos(4) & StringTable.GetString(305081964), StringTable.GetString(305081654) & infos(4) & StringTable.GetString(305081921),
+                    StringTable.GetString(305081654) & infos(4) & StringTable.GetString(305081911)
                 }
-                ' Each true flag in Param(5) to Param(10) leaves out the matching statement of
-                ' IList.
-                If Not CBool(Param(5)) Then
-                    oList.Add(IList(0))
+                ' Each true flag in infos(5) to infos(10) leaves out the matching statement of
+                ' statements.
+                If Not CBool(infos(5)) Then
+                    chosen.Add(statements(0))
                 End If
-                If Not CBool(Param(6)) Then
-                    oList.Add(IList(1))
+                If Not CBool(infos(6)) Then
+                    chosen.Add(statements(1))
                 End If
-                If Not CBool(Param(7)) Then
-                    oList.Add(IList(2))
+                If Not CBool(infos(7)) Then
+                    chosen.Add(statements(2))
                 End If
-                If Not CBool(Param(8)) Then
-                    oList.Add(IList(3))
+                If Not CBool(infos(8)) Then
+                    chosen.Add(statements(3))
                 End If
-                If Not CBool(Param(9)) Then
-                    oList.Add(IList(4))
+                If Not CBool(infos(9)) Then
+                    chosen.Add(statements(4))
                 End If
-                If Not CBool(Param(10)) Then
-                    oList.Add(IList(5))
+                If Not CBool(infos(10)) Then
+                    chosen.Add(statements(5))
                 End If
 
                 ' The chosen statements run as one script, so a single failure reports the whole
                 ' step as failed.
-                strsql = Join(oList.ToArray(), StringTable.GetString(305089400))
-                pn = 4
-                If AppUtilities.ExecuteScript(Opstr, strsql, value) Then
+                sql = Join(chosen.ToArray(), StringTable.GetString(305089400))
+                stepNo = 4
+                If AppUtilities.ExecuteScript(connectionString, sql, errorText) Then
                     ' False disables Execute and saves the database info named by the button's
                     ' Tag. The failure paths pass True to enable it again.
                     GetMainForm().BeginInvoke(New BusyStateCallback(AddressOf SetBusyState), False)
@@ -92,7 +92,7 @@ Partial Public Module Runing
             End If
             GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), False, StringTable.GetString(305092415), False, -1, -1)
         Catch ex As Exception
-            Call SendToForm(StringTable.GetString(305101337) & ex.Message & StringTable.GetString(305082315) & CStr(pn))
+            Call SendToForm(StringTable.GetString(305101337) & ex.Message & StringTable.GetString(305082315) & CStr(stepNo))
         End Try
     End Sub
 
@@ -111,18 +111,18 @@ Partial Public Module Runing
     ''' written only on failure.
     ''' </summary>
     Public Function TryConnect(ByVal title As String, ByVal connectString As String, ByRef errorText As String) As Boolean
-        Dim dt As DataTable
-        Dim value As String
-        Dim strsql As String
+        Dim table As DataTable
+        Dim queryError As String
+        Dim sql As String
         Try
-            value = String.Empty
-            strsql = StringTable.GetString(305079022)
-            dt = AppUtilities.QueryTable(connectString, strsql, value)
+            queryError = String.Empty
+            sql = StringTable.GetString(305079022)
+            table = AppUtilities.QueryTable(connectString, sql, queryError)
             ' Success depends only on value being empty, not on any rows returned.
-            If value.Length = 0 Then
+            If queryError.Length = 0 Then
                 Return True
             End If
-            errorText = value
+            errorText = queryError
             Return False
         Catch ex As Exception
             errorText = ex.Message
@@ -477,21 +477,21 @@ Partial Public Module Runing
         GetTaskManageGroup().ListBoxSource.Items.AddRange(IIf(GetTaskManageGroup().RadioButtonShowMatched.Checked, _matchedIds.ToArray(), _unmatchedIds.ToArray()))
     End Sub
 
-    Private Sub HandleCommand(ByVal e As String) Handles MainForm.ServerCommand
+    Private Sub HandleCommand(ByVal message As String) Handles MainForm.ServerCommand
 
-        ' The second command reads D(1), so its message must contain the separator. Unknown
+        ' The second command reads parts(1), so its message must contain the separator. Unknown
         ' commands are ignored.
-        Dim D() As String = Split(e, StringTable.GetString(305094351))
-        Select Case D(0)
+        Dim parts() As String = Split(message, StringTable.GetString(305094351))
+        Select Case parts(0)
             Case StringTable.GetString(305080753)
                 Call ApplyPendingChanges()
             Case StringTable.GetString(305080711)
-                Call ShowInfoMessage(D(1))
+                Call ShowInfoMessage(parts(1))
         End Select
     End Sub
 
-    Private Function SendToForm(ByVal MsgTxt As String) As Boolean
-        SendToForm = GetMainForm().SendMessage(MsgTxt)
+    Private Function SendToForm(ByVal message As String) As Boolean
+        SendToForm = GetMainForm().SendMessage(message)
     End Function
 
 #End Region
