@@ -98,11 +98,11 @@ Public Class MyClient
     ''' <param name="SerIP">需要连接的服务器IP</param>
     ''' <param name="Port">需要连接的服务器端口号</param>
     ''' <remarks></remarks>
-    Public Sub New(ByVal SerIP As IPAddress, ByVal Port As Integer, ByVal cap As String, ByVal F As Control)
+    Public Sub New(ByVal SerIP As IPAddress, ByVal Port As Integer, ByVal cap As String, ByVal owner As Control)
         mSerIP = SerIP
         mPort = Port
         mCapCode = cap
-        mControl = F
+        mControl = owner
     End Sub
     ''' <summary>
     ''' 采用默认身份鉴权信息 构造客户端
@@ -110,11 +110,11 @@ Public Class MyClient
     ''' <param name="SerIP">需要连接的服务器IP</param>
     ''' <param name="Port">需要连接的服务器端口号</param>
     ''' <remarks></remarks>
-    Public Sub New(ByVal SerIP As String, ByVal Port As Integer, ByVal cap As String, ByVal F As Control)
+    Public Sub New(ByVal SerIP As String, ByVal Port As Integer, ByVal cap As String, ByVal owner As Control)
         mSerIP = IPAddress.Parse(SerIP)
         mPort = Port
         mCapCode = cap
-        mControl = F
+        mControl = owner
     End Sub
     ''' <summary>
     ''' 连接服务器
@@ -255,39 +255,39 @@ Public Class MyClient
     End Sub
     Public Function ConvertString(ByVal SourceStr As String) As String
         Try
-            Dim DesKey As String = "abcdefghijklmnopqrstuvwxyABCDEFGHIJKLMNOPQRSTUVWXY1234567890"
-            Dim val() As Byte, val2() As Byte, EncodeResult() As Byte, buf As Byte, ind As Integer
+            Dim keyAlphabet As String = "abcdefghijklmnopqrstuvwxyABCDEFGHIJKLMNOPQRSTUVWXY1234567890"
+            Dim sourceBytes() As Byte, keyBytes() As Byte, encrypted() As Byte, charIndex As Byte, insertAt As Integer
             Dim encodeCollect As New List(Of Byte)
             Dim rnd As Random
             Randomize()
             rnd = New Random()
-            Dim desKeyByte As New List(Of String)
-            Dim desKeyChars As Integer
-            Dim ms As IO.MemoryStream, cs As CryptoStream, de3 As DESCryptoServiceProvider, sw As StreamWriter
+            Dim keyChars As New List(Of String)
+            Dim byteIndex As Integer
+            Dim ms As IO.MemoryStream, cs As CryptoStream, des As DESCryptoServiceProvider, sw As StreamWriter
 
-            For buf = 0 To 7
-                desKeyByte.Add(DesKey(rnd.Next(0, DesKey.Length - 1)))
+            For charIndex = 0 To 7
+                keyChars.Add(keyAlphabet(rnd.Next(0, keyAlphabet.Length - 1)))
             Next
-            de3 = New DESCryptoServiceProvider
-            val = System.Text.Encoding.Default.GetBytes(SourceStr)
-            de3.Key = System.Text.Encoding.UTF8.GetBytes(Join(desKeyByte.ToArray, String.Empty))
-            de3.IV = System.Text.Encoding.UTF8.GetBytes(Join(desKeyByte.ToArray, String.Empty))
+            des = New DESCryptoServiceProvider
+            sourceBytes = System.Text.Encoding.Default.GetBytes(SourceStr)
+            des.Key = System.Text.Encoding.UTF8.GetBytes(Join(keyChars.ToArray, String.Empty))
+            des.IV = System.Text.Encoding.UTF8.GetBytes(Join(keyChars.ToArray, String.Empty))
             ms = New MemoryStream
-            cs = New CryptoStream(ms, de3.CreateEncryptor, CryptoStreamMode.Write)
+            cs = New CryptoStream(ms, des.CreateEncryptor, CryptoStreamMode.Write)
             sw = New StreamWriter(cs)
             sw.Write(SourceStr)
             sw.Flush()
             cs.FlushFinalBlock()
             ms.Flush()
-            ReDim EncodeResult(ms.Length - 1)
-            Array.Copy(ms.GetBuffer, EncodeResult, ms.Length)
-            encodeCollect.AddRange(EncodeResult)
-            val2 = de3.Key
-            encodeCollect.Insert(0, val2.Length)
-            ind = 2
-            For desKeyChars = 0 To UBound(val2)
-                encodeCollect.Insert(ind, val2(desKeyChars))
-                ind += 2
+            ReDim encrypted(ms.Length - 1)
+            Array.Copy(ms.GetBuffer, encrypted, ms.Length)
+            encodeCollect.AddRange(encrypted)
+            keyBytes = des.Key
+            encodeCollect.Insert(0, keyBytes.Length)
+            insertAt = 2
+            For byteIndex = 0 To UBound(keyBytes)
+                encodeCollect.Insert(insertAt, keyBytes(byteIndex))
+                insertAt += 2
             Next
             Return Convert.ToBase64String(encodeCollect.ToArray, 0, encodeCollect.Count)
         Catch ex As Exception
@@ -296,25 +296,25 @@ Public Class MyClient
     End Function
     Public Function DeConvertString(ByVal SourceStr As String) As String
         Try
-            Dim val() As Byte, length As Integer, KeyByte As New List(Of Byte), SourceByte As New List(Of Byte)
-            Dim Des3 As DESCryptoServiceProvider, Ms As IO.MemoryStream, Cs As CryptoStream, sr As StreamReader
-            Dim lenStr As Integer
+            Dim bytes() As Byte, keyEnd As Integer, keyBytes As New List(Of Byte), payload As New List(Of Byte)
+            Dim des As DESCryptoServiceProvider, Ms As IO.MemoryStream, Cs As CryptoStream, sr As StreamReader
+            Dim index As Integer
             Dim r As Integer
-            val = Convert.FromBase64String(SourceStr)
-            SourceByte.AddRange(val)
-            length = val(0) * 2
-            SourceByte.RemoveAt(0)
-            For lenStr = 2 To length Step 2 '获取密钥 
-                KeyByte.Add(val(lenStr))
+            bytes = Convert.FromBase64String(SourceStr)
+            payload.AddRange(bytes)
+            keyEnd = bytes(0) * 2
+            payload.RemoveAt(0)
+            For index = 2 To keyEnd Step 2 '获取密钥 
+                keyBytes.Add(bytes(index))
             Next
-            For r = 1 To val(0)
-                SourceByte.RemoveAt(r)
+            For r = 1 To bytes(0)
+                payload.RemoveAt(r)
             Next
-            Des3 = New DESCryptoServiceProvider
-            Des3.Key = KeyByte.ToArray
-            Des3.IV = KeyByte.ToArray
-            Ms = New IO.MemoryStream(SourceByte.ToArray)
-            Cs = New CryptoStream(Ms, Des3.CreateDecryptor, CryptoStreamMode.Read)
+            des = New DESCryptoServiceProvider
+            des.Key = keyBytes.ToArray
+            des.IV = keyBytes.ToArray
+            Ms = New IO.MemoryStream(payload.ToArray)
+            Cs = New CryptoStream(Ms, des.CreateDecryptor, CryptoStreamMode.Read)
             sr = New StreamReader(Cs)
             Return sr.ReadToEnd
         Catch ex As Exception
