@@ -44,8 +44,8 @@ Partial Public NotInheritable Class OptionsPanel
     Public WithEvents replaceCharactersButton As System.Windows.Forms.Button
     Public WithEvents deleteDatabaseInfoButton As System.Windows.Forms.Button
     Public WithEvents secondaryTabControl As System.Windows.Forms.TabControl
-    Public WithEvents tabPage1 As System.Windows.Forms.TabPage
-    Public WithEvents tabPage5 As System.Windows.Forms.TabPage
+    Public WithEvents pseudoOriginalTabPage As System.Windows.Forms.TabPage
+    Public WithEvents tagAndInternalLinkTabPage As System.Windows.Forms.TabPage
     Public WithEvents pseudoOriginalLoadLibraryButton As System.Windows.Forms.Button
     Public WithEvents pseudoOriginalViewLibraryButton As System.Windows.Forms.Button
     Public WithEvents pseudoOriginalSaveButton As System.Windows.Forms.Button

@@ -21,7 +21,7 @@ Partial Public NotInheritable Class OptionsPanel
     Public WithEvents _tagLibraryNameTextBox As System.Windows.Forms.TextBox
     Public WithEvents _captionLabel32 As System.Windows.Forms.Label
     Public WithEvents _mainTabControl As System.Windows.Forms.TabControl
-    Public WithEvents _tabPage3 As System.Windows.Forms.TabPage
+    Public WithEvents _resizeImageTabPage As System.Windows.Forms.TabPage
     Public WithEvents _resizeThumbnailRadioButton As System.Windows.Forms.RadioButton
     Public WithEvents _resizeContentImageRadioButton As System.Windows.Forms.RadioButton
     Public WithEvents _resizePixelNumericUpDown As System.Windows.Forms.NumericUpDown
@@ -33,7 +33,7 @@ Partial Public NotInheritable Class OptionsPanel
     Public WithEvents _resizeSchemeSaveButton As System.Windows.Forms.Button
     Public WithEvents _captionLabel6 As System.Windows.Forms.Label
     Public WithEvents _resizeSchemeNameTextBox As System.Windows.Forms.TextBox
-    Public WithEvents _tabPage4 As System.Windows.Forms.TabPage
+    Public WithEvents _imageWatermarkTabPage As System.Windows.Forms.TabPage
     Public WithEvents _yOffsetGroupBox As System.Windows.Forms.GroupBox
     Public WithEvents _yOffsetNumericUpDown As System.Windows.Forms.NumericUpDown
     Public WithEvents _xOffsetGroupBox As System.Windows.Forms.GroupBox

@@ -60,13 +60,13 @@ Partial Public NotInheritable Class OptionsPanel
             ' GetPictureBox1.
             Me.GetToolTip1.RemoveAll()
             Me.GetToolTip1.SetToolTip(Me.GetPictureBox1, "禁用标签控制，禁用后将标签将恢复默认颜色。")
-            Me.MainGroup.Refresh()
+            Me.taskManagementGroupBox.Refresh()
         Else
             Me.ButtonSlot5.Visible = True
             Me.GetPictureBox1.Image = ResourceStrings.半透明标签情况红
             Me.GetToolTip1.RemoveAll()
             Me.GetToolTip1.SetToolTip(Me.GetPictureBox1, "启用标签控制将使用隐藏标签的处理方式。")
-            Me.MainGroup.Refresh()
+            Me.taskManagementGroupBox.Refresh()
         End If
     End Sub
 

@@ -406,7 +406,7 @@ Partial Public NotInheritable Class OptionsPanel
     Private Sub SyncEnabledWithText(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Any text at all enables the button, whitespace included. Unlike the trimmed checks
         ' below, nothing is trimmed here.
-        Me.ButtonSlot9.Enabled = Me.SetTextBox12.Text.Length > 0
+        Me.ContentSaveButton.Enabled = Me._contentTemplateNameTextBox.Text.Length > 0
     End Sub
 
     ''' <summary>
@@ -433,11 +433,11 @@ Partial Public NotInheritable Class OptionsPanel
         ' The button stays disabled unless all three fields are non-blank after trimming. This
         ' means ReplaceTextInTarget never receives an empty search string, which String.Replace
         ' rejects.
-        Me.FifthButton.Enabled = Me.SixthTextBox.Text.Trim.Length > 0 AndAlso Me.ReplacementTextBox.Text.Trim().Length > 0 AndAlso Me.SetTextBox4.Text.Trim().Length > 0
+        Me.replaceCharactersButton.Enabled = Me.tagReplaceFromTextBox.Text.Trim.Length > 0 AndAlso Me.tagReplaceWithTextBox.Text.Trim().Length > 0 AndAlso Me._tagLabelSettingsTextBox.Text.Trim().Length > 0
     End Sub
 
     Private Sub ReplaceTextInTarget(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.SetTextBox4.Text = Me.SetTextBox4.Text.Replace(Me.SixthTextBox.Text.Trim(), Me.ReplacementTextBox.Text.Trim())
+        Me._tagLabelSettingsTextBox.Text = Me._tagLabelSettingsTextBox.Text.Replace(Me.tagReplaceFromTextBox.Text.Trim(), Me.tagReplaceWithTextBox.Text.Trim())
     End Sub
 
     Private Sub ResetSpinOnRightClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)

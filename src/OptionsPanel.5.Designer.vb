@@ -14,7 +14,7 @@ Partial Class OptionsPanel
     Friend WithEvents ComboBoxFirst As System.Windows.Forms.ComboBox
     Friend WithEvents AdvancedUploadDataCountLabel As System.Windows.Forms.Label
     Friend WithEvents TreeViewFirst As System.Windows.Forms.TreeView
-    Friend WithEvents ComboBoxSecond As System.Windows.Forms.ComboBox
+    Friend WithEvents advancedUploadMyDatabaseComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents GroupBoxFirst As System.Windows.Forms.GroupBox
     Friend WithEvents ButtonFirst As System.Windows.Forms.Button
     Friend WithEvents SplitContainerFirst As System.Windows.Forms.SplitContainer

@@ -1,29 +1,36 @@
 Partial Public NotInheritable Class OptionsPanel
     Inherits System.Windows.Forms.UserControl
 
-    Public WithEvents MainGroup As System.Windows.Forms.GroupBox
+    ''' <summary>
+    ''' Each WithEvents field is wrapped in a property. Assigning a new control detaches
+    ''' every Handles-bound handler from the old instance and attaches it to the new one, and
+    ''' assigning Nothing detaches them all. A Handles clause binds through the field name, so
+    ''' renaming a field means changing every clause that names it. Public and Friend make all these
+    ''' controls reachable from anywhere in the assembly.
+    ''' </summary>
+    Public WithEvents taskManagementGroupBox As System.Windows.Forms.GroupBox
 
-    Public WithEvents MainTabs As System.Windows.Forms.TabControl
+    Public WithEvents taskManagementTabControl As System.Windows.Forms.TabControl
 
-    Public WithEvents FirstTab As System.Windows.Forms.TabPage
+    Public WithEvents databaseSettingsTabPage As System.Windows.Forms.TabPage
 
-    Public WithEvents SaveButton As System.Windows.Forms.Button
+    Public WithEvents completeDatabaseButton As System.Windows.Forms.Button
 
     Public WithEvents TestConnectionButton As System.Windows.Forms.Button
 
-    Public WithEvents NameTextBox As System.Windows.Forms.TextBox
+    Public WithEvents databasePasswordTextBox As System.Windows.Forms.TextBox
 
-    Public WithEvents TypeComboBox As System.Windows.Forms.ComboBox
+    Public WithEvents websiteProgramComboBox As System.Windows.Forms.ComboBox
 
     Public WithEvents DatabaseUserTextBox As System.Windows.Forms.TextBox
 
     Public WithEvents NameLabel As System.Windows.Forms.Label
 
-    Public WithEvents PathTextBox As System.Windows.Forms.TextBox
+    Public WithEvents databaseNameTextBox As System.Windows.Forms.TextBox
 
     Public WithEvents CaptionLabel2 As System.Windows.Forms.Label
 
-    Public WithEvents SizeTextBox As System.Windows.Forms.TextBox
+    Public WithEvents databaseAddressTextBox As System.Windows.Forms.TextBox
 
     Public WithEvents SizeLabel As System.Windows.Forms.Label
 

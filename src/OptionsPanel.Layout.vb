@@ -11,12 +11,12 @@ Partial Public NotInheritable Class OptionsPanel
             imageList1.Images.Add(New Bitmap(16, 16))
         Next
         fileSaveFolderBrowserDialog = New FolderBrowserDialog()
-        openFileDialog = New OpenFileDialog()
+        openFileDialog = New openFileDialog
 
         '== 外框与帮助区
-        MainGroup = DockIn(Me, New GroupBox, DockStyle.Fill, "任务管理")
-        MainTabs = DockIn(MainGroup, New TabControl, DockStyle.Fill)
-        taskManagementTipGroupBox = DockIn(MainGroup, New GroupBox, DockStyle.Bottom, "操作提示", 72)
+        taskManagementGroupBox = DockIn(Me, New GroupBox, DockStyle.Fill, "任务管理")
+        taskManagementTabControl = DockIn(taskManagementGroupBox, New TabControl, DockStyle.Fill)
+        taskManagementTipGroupBox = DockIn(taskManagementGroupBox, New GroupBox, DockStyle.Bottom, "操作提示", 72)
         helpTitleLabel = Place(taskManagementTipGroupBox, New Label, 8, 18, 160, 18, "提示")
         SetSecondTextBox2 = Place(taskManagementTipGroupBox, New TextBox, 170, 16, 200, 21)
         SetSecondTextBox2.ReadOnly = True
@@ -24,48 +24,48 @@ Partial Public NotInheritable Class OptionsPanel
         GetPictureBox1 = Place(taskManagementTipGroupBox, New PictureBox, 860, 16, 24, 24)
         ButtonSlot5 = Place(taskManagementTipGroupBox, New Button, 780, 16, 75, 23, "标签编辑")
         ButtonSlot5.Visible = False
-        trialNoticeLabel = DockIn(MainGroup, New Label, DockStyle.Top, "试用版：部分功能受限，注册后可使用全部功能。", 20)
+        trialNoticeLabel = DockIn(taskManagementGroupBox, New Label, DockStyle.Top, "试用版：部分功能受限，注册后可使用全部功能。", 20)
         trialNoticeLabel.ForeColor = Color.Red
         trialNoticeLabel.Visible = False
 
-        FirstTab = AddPage(MainTabs, New TabPage, "数据库设置")
-        CollectionSettingsTabPage = AddPage(MainTabs, New TabPage, "采集设置")
-        uploadSettingsTabPage = AddPage(MainTabs, New TabPage, "上传设置")
-        _taskListTabPage = AddPage(MainTabs, New TabPage, "任务列表")
-        _otherSettingsTabPage = AddPage(MainTabs, New TabPage, "其它设置")
-        advancedUploadSettingsTabPage = AddPage(MainTabs, New TabPage, "高级上传")
-        TabPage9 = AddPage(MainTabs, New TabPage, "链接转换")
+        databaseSettingsTabPage = AddPage(taskManagementTabControl, New TabPage, "数据库设置")
+        CollectionSettingsTabPage = AddPage(taskManagementTabControl, New TabPage, "采集设置")
+        uploadSettingsTabPage = AddPage(taskManagementTabControl, New TabPage, "上传设置")
+        _taskListTabPage = AddPage(taskManagementTabControl, New TabPage, "任务列表")
+        _otherSettingsTabPage = AddPage(taskManagementTabControl, New TabPage, "其它设置")
+        advancedUploadSettingsTabPage = AddPage(taskManagementTabControl, New TabPage, "高级上传")
+        TabPage9 = AddPage(taskManagementTabControl, New TabPage, "链接转换")
 
         '== 数据库设置
-        captionLabel38 = Place(FirstTab, New Label, 20, 23, 90, 18, "已存数据库:")
-        myDatabaseComboBox = Place(FirstTab, New ComboBox, 115, 20, 220, 21)
+        captionLabel38 = Place(databaseSettingsTabPage, New Label, 20, 23, 90, 18, "已存数据库:")
+        myDatabaseComboBox = Place(databaseSettingsTabPage, New ComboBox, 115, 20, 220, 21)
         myDatabaseComboBox.DropDownStyle = ComboBoxStyle.DropDownList
-        deleteDatabaseInfoButton = Place(FirstTab, New Button, 345, 19, 75, 23, "删除")
-        captionLabel39 = Place(FirstTab, New Label, 20, 58, 90, 18, "配置名称:")
-        databaseSettingsNameTextBox = Place(FirstTab, New TextBox, 115, 55, 220, 21)
-        SizeLabel = Place(FirstTab, New Label, 20, 88, 90, 18, "数据库地址:")
-        SizeTextBox = Place(FirstTab, New TextBox, 115, 85, 220, 21)
-        captionLabel76 = Place(FirstTab, New Label, 345, 88, 40, 18, "端口:")
-        databasePortNumericUpDown = Spin(FirstTab, 390, 85, 70, 0, 65535, 0, 3306)
-        CaptionLabel2 = Place(FirstTab, New Label, 20, 118, 90, 18, "数据库名:")
-        PathTextBox = Place(FirstTab, New TextBox, 115, 115, 220, 21)
-        NameLabel = Place(FirstTab, New Label, 20, 148, 90, 18, "用户名:")
-        DatabaseUserTextBox = Place(FirstTab, New TextBox, 115, 145, 220, 21)
-        DateLabel = Place(FirstTab, New Label, 20, 178, 90, 18, "密码:")
-        NameTextBox = Place(FirstTab, New TextBox, 115, 175, 220, 21)
-        NameTextBox.PasswordChar = "*"c
-        OwnerLabel = Place(FirstTab, New Label, 20, 208, 90, 18, "网站程序:")
-        TypeComboBox = Place(FirstTab, New ComboBox, 115, 205, 220, 21)
-        TypeComboBox.DropDownStyle = ComboBoxStyle.DropDownList
-        TypeComboBox.Items.Add(StringTable.GetString(305073327))
-        TestConnectionButton = Place(FirstTab, New Button, 115, 240, 100, 25, "测试连接")
-        SaveButton = Place(FirstTab, New Button, 235, 240, 100, 25, "完成")
-        配置_数据库窗体_自动加载 = Place(FirstTab, 配置_数据库窗体_自动加载, 115, 272, 220, 20, "启动时自动加载")
-        选择模块 = Place(FirstTab, 选择模块, 20, 302, 220, 20, "使用采集模块")
+        deleteDatabaseInfoButton = Place(databaseSettingsTabPage, New Button, 345, 19, 75, 23, "删除")
+        captionLabel39 = Place(databaseSettingsTabPage, New Label, 20, 58, 90, 18, "配置名称:")
+        databaseSettingsNameTextBox = Place(databaseSettingsTabPage, New TextBox, 115, 55, 220, 21)
+        SizeLabel = Place(databaseSettingsTabPage, New Label, 20, 88, 90, 18, "数据库地址:")
+        databaseAddressTextBox = Place(databaseSettingsTabPage, New TextBox, 115, 85, 220, 21)
+        captionLabel76 = Place(databaseSettingsTabPage, New Label, 345, 88, 40, 18, "端口:")
+        databasePortNumericUpDown = Spin(databaseSettingsTabPage, 390, 85, 70, 0, 65535, 0, 3306)
+        CaptionLabel2 = Place(databaseSettingsTabPage, New Label, 20, 118, 90, 18, "数据库名:")
+        databaseNameTextBox = Place(databaseSettingsTabPage, New TextBox, 115, 115, 220, 21)
+        NameLabel = Place(databaseSettingsTabPage, New Label, 20, 148, 90, 18, "用户名:")
+        DatabaseUserTextBox = Place(databaseSettingsTabPage, New TextBox, 115, 145, 220, 21)
+        DateLabel = Place(databaseSettingsTabPage, New Label, 20, 178, 90, 18, "密码:")
+        databasePasswordTextBox = Place(databaseSettingsTabPage, New TextBox, 115, 175, 220, 21)
+        databasePasswordTextBox.PasswordChar = "*"c
+        OwnerLabel = Place(databaseSettingsTabPage, New Label, 20, 208, 90, 18, "网站程序:")
+        websiteProgramComboBox = Place(databaseSettingsTabPage, New ComboBox, 115, 205, 220, 21)
+        websiteProgramComboBox.DropDownStyle = ComboBoxStyle.DropDownList
+        websiteProgramComboBox.Items.Add(StringTable.GetString(305073327))
+        TestConnectionButton = Place(databaseSettingsTabPage, New Button, 115, 240, 100, 25, "测试连接")
+        completeDatabaseButton = Place(databaseSettingsTabPage, New Button, 235, 240, 100, 25, "完成")
+        配置_数据库窗体_自动加载 = Place(databaseSettingsTabPage, 配置_数据库窗体_自动加载, 115, 272, 220, 20, "启动时自动加载")
+        选择模块 = Place(databaseSettingsTabPage, 选择模块, 20, 302, 220, 20, "使用采集模块")
         Dim moduleRow As Integer = 328
         For Each pair As KeyValuePair(Of String, ComboBox) In New Dictionary(Of String, ComboBox) From {{"采集模块:", 采集模块}, {"采集数据库:", 采集数据库}, {"配置模块:", 采集配置模块}, {"分类模块:", 采集分类模块}, {"代理模块:", 采集代理模块}, {"主题替换:", 主题替换模块}}
-            Place(FirstTab, New Label, 20, moduleRow + 3, 90, 18, pair.Key)
-            Place(FirstTab, pair.Value, 115, moduleRow, 220, 21).DropDownStyle = ComboBoxStyle.DropDownList
+            Place(databaseSettingsTabPage, New Label, 20, moduleRow + 3, 90, 18, pair.Key)
+            Place(databaseSettingsTabPage, pair.Value, 115, moduleRow, 220, 21).DropDownStyle = ComboBoxStyle.DropDownList
             moduleRow += 28
         Next
 
@@ -488,41 +488,41 @@ Partial Public NotInheritable Class OptionsPanel
         '== 其它设置
         secondaryTabControl = DockIn(_otherSettingsTabPage, New TabControl, DockStyle.Fill)
         _mainTabControl = DockIn(_otherSettingsTabPage, New TabControl, DockStyle.Left, Nothing, 470)
-        _tabPage3 = AddPage(_mainTabControl, New TabPage, "图片缩放")
-        _tabPage4 = AddPage(_mainTabControl, New TabPage, "图片水印")
-        tabPage1 = AddPage(secondaryTabControl, New TabPage, "伪原创词库")
-        tabPage5 = AddPage(secondaryTabControl, New TabPage, "标签与内链")
+        _resizeImageTabPage = AddPage(_mainTabControl, New TabPage, "图片缩放")
+        _imageWatermarkTabPage = AddPage(_mainTabControl, New TabPage, "图片水印")
+        pseudoOriginalTabPage = AddPage(secondaryTabControl, New TabPage, "伪原创词库")
+        tagAndInternalLinkTabPage = AddPage(secondaryTabControl, New TabPage, "标签与内链")
         tabPage8 = AddPage(_mainTabControl, New TabPage, "分词字库")
 
-        _captionLabel6 = Place(_tabPage3, New Label, 8, 12, 70, 18, "方案名称:")
-        _resizeSchemeNameTextBox = Place(_tabPage3, New TextBox, 80, 9, 160, 21)
-        _resizeSchemeSaveButton = Place(_tabPage3, New Button, 250, 8, 75, 23, "保存")
-        _resizeSchemeListComboBox = Place(_tabPage3, New ComboBox, 80, 38, 160, 21)
+        _captionLabel6 = Place(_resizeImageTabPage, New Label, 8, 12, 70, 18, "方案名称:")
+        _resizeSchemeNameTextBox = Place(_resizeImageTabPage, New TextBox, 80, 9, 160, 21)
+        _resizeSchemeSaveButton = Place(_resizeImageTabPage, New Button, 250, 8, 75, 23, "保存")
+        _resizeSchemeListComboBox = Place(_resizeImageTabPage, New ComboBox, 80, 38, 160, 21)
         _resizeSchemeListComboBox.DropDownStyle = ComboBoxStyle.DropDownList
-        deleteResizeImageButton = Place(_tabPage3, New Button, 250, 37, 75, 23, "删除")
-        Dim resizeTarget As Panel = Place(_tabPage3, New Panel, 8, 66, 300, 24)
+        deleteResizeImageButton = Place(_resizeImageTabPage, New Button, 250, 37, 75, 23, "删除")
+        Dim resizeTarget As Panel = Place(_resizeImageTabPage, New Panel, 8, 66, 300, 24)
         _resizeContentImageRadioButton = Place(resizeTarget, New RadioButton, 0, 2, 110, 20, "内容图片")
         _resizeThumbnailRadioButton = Place(resizeTarget, New RadioButton, 120, 2, 110, 20, "缩略图")
         _resizeThumbnailRadioButton.Checked = True
-        Dim resizeSide As Panel = Place(_tabPage3, New Panel, 8, 92, 300, 24)
+        Dim resizeSide As Panel = Place(_resizeImageTabPage, New Panel, 8, 92, 300, 24)
         _resizeWidthRadioButton = Place(resizeSide, New RadioButton, 0, 2, 110, 20, "按宽度")
         _resizeHeightRadioButton = Place(resizeSide, New RadioButton, 120, 2, 110, 20, "按高度")
         _resizeWidthRadioButton.Checked = True
-        _captionLabel35 = Place(_tabPage3, New Label, 8, 124, 70, 18, "像素:")
-        _resizePixelNumericUpDown = Spin(_tabPage3, 80, 121, 90, 1, 10000, 0, 400)
-        _resizeImagePictureBox = Place(_tabPage3, New PictureBox, 8, 152, 440, 260)
+        _captionLabel35 = Place(_resizeImageTabPage, New Label, 8, 124, 70, 18, "像素:")
+        _resizePixelNumericUpDown = Spin(_resizeImageTabPage, 80, 121, 90, 1, 10000, 0, 400)
+        _resizeImagePictureBox = Place(_resizeImageTabPage, New PictureBox, 8, 152, 440, 260)
         _resizeImagePictureBox.SizeMode = PictureBoxSizeMode.Zoom
 
-        _captionLabel36 = Place(_tabPage4, New Label, 8, 12, 70, 18, "方案名称:")
-        _watermarkSchemeTextBox = Place(_tabPage4, New TextBox, 80, 9, 160, 21)
-        _watermarkSchemeSaveButton = Place(_tabPage4, New Button, 250, 8, 75, 23, "保存")
-        _watermarkSchemeListComboBox = Place(_tabPage4, New ComboBox, 80, 38, 160, 21)
+        _captionLabel36 = Place(_imageWatermarkTabPage, New Label, 8, 12, 70, 18, "方案名称:")
+        _watermarkSchemeTextBox = Place(_imageWatermarkTabPage, New TextBox, 80, 9, 160, 21)
+        _watermarkSchemeSaveButton = Place(_imageWatermarkTabPage, New Button, 250, 8, 75, 23, "保存")
+        _watermarkSchemeListComboBox = Place(_imageWatermarkTabPage, New ComboBox, 80, 38, 160, 21)
         _watermarkSchemeListComboBox.DropDownStyle = ComboBoxStyle.DropDownList
-        deleteImageWatermarkButton = Place(_tabPage4, New Button, 250, 37, 75, 23, "删除")
-        _captionLabel37 = Place(_tabPage4, New Label, 8, 70, 70, 18, "水印图片:")
-        _watermarkFileTextBox = Place(_tabPage4, New TextBox, 80, 67, 260, 21)
-        _watermarkFileOpenButton = Place(_tabPage4, New Button, 350, 66, 75, 23, "浏览...")
-        _imageWatermarkBaseGroupBox = Place(_tabPage4, New GroupBox, 8, 96, 200, 110, "基准点")
+        deleteImageWatermarkButton = Place(_imageWatermarkTabPage, New Button, 250, 37, 75, 23, "删除")
+        _captionLabel37 = Place(_imageWatermarkTabPage, New Label, 8, 70, 70, 18, "水印图片:")
+        _watermarkFileTextBox = Place(_imageWatermarkTabPage, New TextBox, 80, 67, 260, 21)
+        _watermarkFileOpenButton = Place(_imageWatermarkTabPage, New Button, 350, 66, 75, 23, "浏览...")
+        _imageWatermarkBaseGroupBox = Place(_imageWatermarkTabPage, New GroupBox, 8, 96, 200, 110, "基准点")
         _basePointTopLeftRadioButton = Place(_imageWatermarkBaseGroupBox, New RadioButton, 10, 20, 60, 20, "左上")
         _basePointTopCenterRadioButton = Place(_imageWatermarkBaseGroupBox, New RadioButton, 70, 20, 60, 20, "中上")
         _basePointTopRightRadioButton = Place(_imageWatermarkBaseGroupBox, New RadioButton, 130, 20, 60, 20, "右上")
@@ -533,37 +533,37 @@ Partial Public NotInheritable Class OptionsPanel
         _basePointBottomCenterRadioButton = Place(_imageWatermarkBaseGroupBox, New RadioButton, 70, 80, 60, 20, "中下")
         _basePointBottomRightRadioButton = Place(_imageWatermarkBaseGroupBox, New RadioButton, 130, 80, 60, 20, "右下")
         _basePointBottomRightRadioButton.Checked = True
-        _xOffsetGroupBox = Place(_tabPage4, New GroupBox, 215, 96, 110, 50, "X偏移")
+        _xOffsetGroupBox = Place(_imageWatermarkTabPage, New GroupBox, 215, 96, 110, 50, "X偏移")
         _xOffsetNumericUpDown = Spin(_xOffsetGroupBox, 8, 20, 90, -9999, 9999)
-        _yOffsetGroupBox = Place(_tabPage4, New GroupBox, 215, 156, 110, 50, "Y偏移")
+        _yOffsetGroupBox = Place(_imageWatermarkTabPage, New GroupBox, 215, 156, 110, 50, "Y偏移")
         _yOffsetNumericUpDown = Spin(_yOffsetGroupBox, 8, 20, 90, -9999, 9999)
-        Place(_tabPage4, New Label, 335, 100, 60, 18, "透明度:")
-        watermarkOpacityNumericUpDown = Place(_tabPage4, watermarkOpacityNumericUpDown, 335, 120, 80, 21)
-        _imageWatermarkPictureBox = Place(_tabPage4, New PictureBox, 8, 214, 440, 200)
+        Place(_imageWatermarkTabPage, New Label, 335, 100, 60, 18, "透明度:")
+        watermarkOpacityNumericUpDown = Place(_imageWatermarkTabPage, watermarkOpacityNumericUpDown, 335, 120, 80, 21)
+        _imageWatermarkPictureBox = Place(_imageWatermarkTabPage, New PictureBox, 8, 214, 440, 200)
         _imageWatermarkPictureBox.SizeMode = PictureBoxSizeMode.Zoom
 
-        captionLabel40 = Place(tabPage1, New Label, 8, 12, 60, 18, "词语:")
-        pseudoOriginalWordTextBox = Place(tabPage1, New TextBox, 70, 9, 150, 21)
-        captionLabel41 = Place(tabPage1, New Label, 230, 12, 60, 18, "同义词:")
-        pseudoOriginalAddWordTextBox = Place(tabPage1, New TextBox, 290, 9, 150, 21)
-        pseudoOriginalAddButton = Place(tabPage1, New Button, 445, 8, 60, 23, "添加")
-        pseudoOriginalSynonymListBox = Place(tabPage1, New ListBox, 8, 38, 497, 300)
-        pseudoOriginalLoadLibraryButton = Place(tabPage1, New Button, 8, 344, 90, 25, "载入词库")
-        pseudoOriginalViewLibraryButton = Place(tabPage1, New Button, 104, 344, 90, 25, "查看词库")
-        pseudoOriginalSaveButton = Place(tabPage1, New Button, 200, 344, 90, 25, "保存词库")
+        captionLabel40 = Place(pseudoOriginalTabPage, New Label, 8, 12, 60, 18, "词语:")
+        pseudoOriginalWordTextBox = Place(pseudoOriginalTabPage, New TextBox, 70, 9, 150, 21)
+        captionLabel41 = Place(pseudoOriginalTabPage, New Label, 230, 12, 60, 18, "同义词:")
+        pseudoOriginalAddWordTextBox = Place(pseudoOriginalTabPage, New TextBox, 290, 9, 150, 21)
+        pseudoOriginalAddButton = Place(pseudoOriginalTabPage, New Button, 445, 8, 60, 23, "添加")
+        pseudoOriginalSynonymListBox = Place(pseudoOriginalTabPage, New ListBox, 8, 38, 497, 300)
+        pseudoOriginalLoadLibraryButton = Place(pseudoOriginalTabPage, New Button, 8, 344, 90, 25, "载入词库")
+        pseudoOriginalViewLibraryButton = Place(pseudoOriginalTabPage, New Button, 104, 344, 90, 25, "查看词库")
+        pseudoOriginalSaveButton = Place(pseudoOriginalTabPage, New Button, 200, 344, 90, 25, "保存词库")
 
-        _captionLabel32 = Place(tabPage5, New Label, 8, 12, 60, 18, "标签库:")
-        _tagLibraryNameTextBox = Place(tabPage5, New TextBox, 70, 9, 180, 21)
-        _tagLibraryOpenButton = Place(tabPage5, New Button, 255, 8, 60, 23, "打开")
-        _tagLibrarySaveButton = Place(tabPage5, New Button, 320, 8, 60, 23, "保存")
-        _tagLabelSettingsTextBox = Place(tabPage5, New TextBox, 8, 36, 497, 90)
+        _captionLabel32 = Place(tagAndInternalLinkTabPage, New Label, 8, 12, 60, 18, "标签库:")
+        _tagLibraryNameTextBox = Place(tagAndInternalLinkTabPage, New TextBox, 70, 9, 180, 21)
+        _tagLibraryOpenButton = Place(tagAndInternalLinkTabPage, New Button, 255, 8, 60, 23, "打开")
+        _tagLibrarySaveButton = Place(tagAndInternalLinkTabPage, New Button, 320, 8, 60, 23, "保存")
+        _tagLabelSettingsTextBox = Place(tagAndInternalLinkTabPage, New TextBox, 8, 36, 497, 90)
         _tagLabelSettingsTextBox.Multiline = True
         _tagLabelSettingsTextBox.ScrollBars = ScrollBars.Vertical
-        tagReplaceFromTextBox = Place(tabPage5, New TextBox, 8, 132, 150, 21)
-        tagReplaceWithTextBox = Place(tabPage5, New TextBox, 165, 132, 150, 21)
-        replaceCharactersButton = Place(tabPage5, New Button, 320, 131, 80, 23, "替换")
+        tagReplaceFromTextBox = Place(tagAndInternalLinkTabPage, New TextBox, 8, 132, 150, 21)
+        tagReplaceWithTextBox = Place(tagAndInternalLinkTabPage, New TextBox, 165, 132, 150, 21)
+        replaceCharactersButton = Place(tagAndInternalLinkTabPage, New Button, 320, 131, 80, 23, "替换")
         replaceCharactersButton.Enabled = False
-        _internalLinkSettingsGroupBox = Place(tabPage5, New GroupBox, 8, 160, 497, 230, "内链设置")
+        _internalLinkSettingsGroupBox = Place(tagAndInternalLinkTabPage, New GroupBox, 8, 160, 497, 230, "内链设置")
         captionLabel29 = Place(_internalLinkSettingsGroupBox, New Label, 8, 22, 60, 18, "内链库:")
         internalLinkLibraryNameTextBox = Place(_internalLinkSettingsGroupBox, New TextBox, 70, 19, 150, 21)
         internalLinkOpenButton = Place(_internalLinkSettingsGroupBox, New Button, 225, 18, 60, 23, "打开")
@@ -623,8 +623,8 @@ Partial Public NotInheritable Class OptionsPanel
         tableLayoutPanel1.ColumnCount = 2
         getTableButton = Cell(tableLayoutPanel1, New Button, 0, 0, "获取表")
         getFieldButton = Cell(tableLayoutPanel1, New Button, 1, 0, "获取字段")
-        ComboBoxSecond = DockIn(groupBox4, New ComboBox, DockStyle.Top)
-        ComboBoxSecond.DropDownStyle = ComboBoxStyle.DropDownList
+        advancedUploadMyDatabaseComboBox = DockIn(groupBox4, New ComboBox, DockStyle.Top)
+        advancedUploadMyDatabaseComboBox.DropDownStyle = ComboBoxStyle.DropDownList
         RulesGroupBox = DockIn(groupBox6, RulesGroupBox, DockStyle.Bottom, "提取规则", 150)
         Place(RulesGroupBox, New Label, 8, 21, 40, 18, "名称:")
         EntryNameTextBox = Place(RulesGroupBox, EntryNameTextBox, 50, 18, 120, 21)
@@ -840,9 +840,7 @@ Partial Public NotInheritable Class OptionsPanel
         ToolStrip3.Items.AddRange(New ToolStripItem() {StartConversionButton, ToolStripSeparator4, ConversionOptionsDropDownButton, displayDropDownButton, copyDropDownButton})
 
         '== 同一控件的其它名称
-        _taskManagementGroupBox = MainGroup : _taskManagementTabControl = MainTabs : _databaseSettingsTabPage = FirstTab
-        _completeDatabaseButton = SaveButton : _databasePasswordTextBox = NameTextBox : _websiteProgramComboBox = TypeComboBox
-        _captionLabel1 = NameLabel : _databaseNameTextBox = PathTextBox : _databaseAddressTextBox = SizeTextBox
+        _captionLabel1 = NameLabel
         _captionLabel3 = SizeLabel : _captionLabel5 = DateLabel : _captionLabel4 = OwnerLabel
         TagTextBox = advancedUploadFieldTextBox
         _captionLabel11 = NoteLabel : _captionLabel33 = TitleLabel
@@ -850,7 +848,7 @@ Partial Public NotInheritable Class OptionsPanel
         MenuItemFirst = continuousExecuteMenuItem : _toolStripSeparator1 = SeparatorFirst : _storeOneRecordMenuItem = MenuItemSecond
         _storeAllRecordsMenuItem = MenuItemThird : _splitter1 = SplitterFirst : _executionResultTextBox = TextBoxFirst
         _advancedUploadDebugResultGridView = DataGridFirst : _captionLabel46 = LabelSecond : _advancedUploadOpenFileComboBox = ComboBoxFirst
-        _sqlStatementTreeView = TreeViewFirst : _advancedUploadMyDatabaseComboBox = ComboBoxSecond : _groupBox2 = GroupBoxFirst
+        _sqlStatementTreeView = TreeViewFirst : _groupBox2 = GroupBoxFirst
         _taobaoSiteGetCategoryButton = ButtonFirst : _splitContainer1 = SplitContainerFirst
         _taobaoSiteAppSecretTextBox = TextBoxThird : _captionLabel49 = LabelFourth
         _captionLabel50 = LabelFifth : _captionLabel51 = LabelSixth
@@ -861,8 +859,7 @@ Partial Public NotInheritable Class OptionsPanel
         _taobaoSiteLoadRegionButton = ButtonSecond : _captionLabel65 = LabelTwelfth
         _captionLabel64 = LabelThirteenth : _captionLabel62 = LabelFourteenth
         _taobaoSiteGroupBox = GroupBoxThird : _taobaoOffSiteGroupBox = GroupBoxFourth
-        授权IP = ExistingTemplateComboBox : 添加标题 = _contentTemplateNameTextBox : ButtonSlot9 = ContentSaveButton : ButtonSlot8 = DeleteContentTemplateButton
-        ButtonSlot9.Enabled = False
+        ContentSaveButton.Enabled = False
         GetTreeView2 = loopStorageTreeView : GetTreeView3 = myDatabaseTreeView : GetNodeContextMenu = advancedUploadEditContextMenuStrip
         GetMoveUpMenuItem = addCustomDataMenuItem : GetSecondMenuItem = removeCustomDataMenuItem : GetFirstSeparator = toolStripSeparator2 : GetDeleteNodeMenuItem = RemoveStorageSettingsMenuItem
         GetSortUpMenuItem = ToolStripSeparator3 : GetSortDownMenuItem = GetTableMenuItem : GetGoToCollectedPageMenuItem = GetFieldMenuItem
@@ -972,12 +969,12 @@ Partial Public NotInheritable Class OptionsPanel
         AddHandler FtpPortNumericUpDown.ValueChanged, AddressOf ShowPreviewLabel
         AddHandler ftpServerFolderTextBox.TextChanged, AddressOf ShowPreviewLabel
         '== 数据库设置：IP 绑定
-        AddHandler SetTextBox12.TextChanged, AddressOf SyncEnabledWithText
+        AddHandler _contentTemplateNameTextBox.TextChanged, AddressOf SyncEnabledWithText
         '== 其它设置：标签替换、分词字库
-        AddHandler SixthTextBox.TextChanged, AddressOf UpdateButtonEnabledFromTextBoxes
-        AddHandler ReplacementTextBox.TextChanged, AddressOf UpdateButtonEnabledFromTextBoxes
-        AddHandler SetTextBox4.TextChanged, AddressOf UpdateButtonEnabledFromTextBoxes
-        AddHandler FifthButton.Click, AddressOf ReplaceTextInTarget
+        AddHandler tagReplaceFromTextBox.TextChanged, AddressOf UpdateButtonEnabledFromTextBoxes
+        AddHandler tagReplaceWithTextBox.TextChanged, AddressOf UpdateButtonEnabledFromTextBoxes
+        AddHandler _tagLabelSettingsTextBox.TextChanged, AddressOf UpdateButtonEnabledFromTextBoxes
+        AddHandler replaceCharactersButton.Click, AddressOf ReplaceTextInTarget
         AddHandler saveSpecialFilterButton.Click, AddressOf SaveTextToFile
         '== 高级上传：自定义数据
         AddHandler GetCheckBox3().CheckedChanged, AddressOf HandleModeRadioChanged

@@ -5,22 +5,7 @@ Partial Public NotInheritable Class OptionsPanel
     'Windows 窗体设计器所必需的
     Private _components As System.ComponentModel.IContainer
 
-    ''' <summary>
-    ''' Each Friend WithEvents field is wrapped in a property. Assigning a new control detaches
-    ''' every Handles-bound handler from the old instance and attaches it to the new one, and
-    ''' assigning Nothing detaches them all. A Handles clause binds through the field name, so
-    ''' renaming a field means changing every clause that names it. Friend makes all these controls
-    ''' reachable from anywhere in the assembly.
-    ''' </summary>
-    Friend WithEvents _taskManagementGroupBox As System.Windows.Forms.GroupBox
-    Friend WithEvents _taskManagementTabControl As System.Windows.Forms.TabControl
-    Friend WithEvents _databaseSettingsTabPage As System.Windows.Forms.TabPage
-    Friend WithEvents _completeDatabaseButton As System.Windows.Forms.Button
-    Friend WithEvents _databasePasswordTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents _websiteProgramComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents _captionLabel1 As System.Windows.Forms.Label
-    Friend WithEvents _databaseNameTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents _databaseAddressTextBox As System.Windows.Forms.TextBox
     Friend WithEvents _captionLabel3 As System.Windows.Forms.Label
     Friend WithEvents _captionLabel5 As System.Windows.Forms.Label
     Friend WithEvents _captionLabel4 As System.Windows.Forms.Label
@@ -43,7 +28,6 @@ Partial Public NotInheritable Class OptionsPanel
     Friend WithEvents _captionLabel46 As System.Windows.Forms.Label
     Friend WithEvents _advancedUploadOpenFileComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents _sqlStatementTreeView As System.Windows.Forms.TreeView
-    Friend WithEvents _advancedUploadMyDatabaseComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents _groupBox2 As System.Windows.Forms.GroupBox
     Friend WithEvents _taobaoSiteGetCategoryButton As System.Windows.Forms.Button
     Friend WithEvents _splitContainer1 As System.Windows.Forms.SplitContainer

@@ -224,7 +224,7 @@ Partial Module Runing
     End Sub
 
     Private Sub OnPreviewClick(sender As Object, e As EventArgs)
-        RenderPreview(GetTaskManageGroup().PreviewPictureBox)
+        RenderPreview(GetTaskManageGroup()._imageWatermarkPictureBox)
     End Sub
 
     Private Sub RenderPreview(box As PictureBox)
@@ -248,8 +248,8 @@ Partial Module Runing
         End If
 
         Dim watermark As Bitmap
-        If GetTaskManageGroup().WatermarkFileTextBox.Text.Trim().Length > 0 AndAlso File.Exists(GetTaskManageGroup().WatermarkFileTextBox.Text.Trim()) Then
-            watermark = CType(Image.FromStream(New FileStream(GetTaskManageGroup().WatermarkFileTextBox.Text.Trim(), FileMode.Open, FileAccess.Read, FileShare.ReadWrite), False, False), Bitmap)
+        If GetTaskManageGroup()._watermarkFileTextBox.Text.Trim().Length > 0 AndAlso File.Exists(GetTaskManageGroup()._watermarkFileTextBox.Text.Trim()) Then
+            watermark = CType(Image.FromStream(New FileStream(GetTaskManageGroup()._watermarkFileTextBox.Text.Trim(), FileMode.Open, FileAccess.Read, FileShare.ReadWrite), False, False), Bitmap)
         Else
             watermark = New Bitmap(128, 64)
             Dim g As Graphics = Graphics.FromImage(watermark)
@@ -269,11 +269,11 @@ Partial Module Runing
 
 
         ' Switch returns Nothing when no radio button is checked, and CByte turns that into 0.
-        Dim position As ApplicationData.WatermarkPosition = CType(CByte(Microsoft.VisualBasic.Switch(GetTaskManageGroup().TopLeftRadioButton.Checked, ApplicationData.WatermarkPosition.左上, GetTaskManageGroup().TopCenterRadioButton.Checked, ApplicationData.WatermarkPosition.中上, GetTaskManageGroup().TopRightRadioButton.Checked, ApplicationData.WatermarkPosition.右上,
-            GetTaskManageGroup().MiddleLeftRadioButton.Checked, ApplicationData.WatermarkPosition.左中, GetTaskManageGroup().CenterRadioButton.Checked, ApplicationData.WatermarkPosition.中中, GetTaskManageGroup().MiddleRightRadioButton.Checked, ApplicationData.WatermarkPosition.右中,
-            GetTaskManageGroup().BottomLeftRadioButton.Checked, ApplicationData.WatermarkPosition.左下, GetTaskManageGroup().BottomCenterRadioButton.Checked, ApplicationData.WatermarkPosition.中下, GetTaskManageGroup().BottomRightRadioButton.Checked, ApplicationData.WatermarkPosition.右下)), ApplicationData.WatermarkPosition)
+        Dim position As ApplicationData.WatermarkPosition = CType(CByte(Microsoft.VisualBasic.Switch(GetTaskManageGroup()._basePointTopLeftRadioButton.Checked, ApplicationData.WatermarkPosition.左上, GetTaskManageGroup()._basePointTopCenterRadioButton.Checked, ApplicationData.WatermarkPosition.中上, GetTaskManageGroup()._basePointTopRightRadioButton.Checked, ApplicationData.WatermarkPosition.右上,
+            GetTaskManageGroup()._basePointMiddleLeftRadioButton.Checked, ApplicationData.WatermarkPosition.左中, GetTaskManageGroup()._basePointMiddleCenterRadioButton.Checked, ApplicationData.WatermarkPosition.中中, GetTaskManageGroup()._basePointMiddleRightRadioButton.Checked, ApplicationData.WatermarkPosition.右中,
+            GetTaskManageGroup()._basePointBottomLeftRadioButton.Checked, ApplicationData.WatermarkPosition.左下, GetTaskManageGroup()._basePointBottomCenterRadioButton.Checked, ApplicationData.WatermarkPosition.中下, GetTaskManageGroup()._basePointBottomRightRadioButton.Checked, ApplicationData.WatermarkPosition.右下)), ApplicationData.WatermarkPosition)
 
-        Dim site As New ApplicationData.CollectSite(StringTable.GetString(305123719), String.Empty, position, New Point(Convert.ToInt32(GetTaskManageGroup().OffsetXNumeric.Value), Convert.ToInt32(GetTaskManageGroup().OffsetYNumeric.Value)))
+        Dim site As New ApplicationData.CollectSite(StringTable.GetString(305123719), String.Empty, position, New Point(Convert.ToInt32(GetTaskManageGroup()._xOffsetNumericUpDown.Value), Convert.ToInt32(GetTaskManageGroup()._yOffsetNumericUpDown.Value)))
         ' The preview area is inset 10 pixels on every side, so the width and height shrink by 20.
         ' The result is shifted back by 10 on the next line to land on canvas coordinates.
         Dim location As Point = ComputePosition(site, New Rectangle(10, 10, box.Width - 20, box.Height - 20), watermark.Size)

@@ -256,7 +256,7 @@ Partial Public Module Runing
     ''' <remarks></remarks>
     Private Sub OnLoadTablesClick(ByVal sender As Object, ByVal e As EventArgs)
         Dim clearAll As Boolean
-        If GetTaskManageGroup().ComboBoxSecond().SelectedItem Is Nothing Then
+        If GetTaskManageGroup().advancedUploadMyDatabaseComboBox.SelectedItem Is Nothing Then
             MessageBox.Show("没有选择链接！", Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
         End If
@@ -273,7 +273,7 @@ Partial Public Module Runing
                 Exit Sub
             End If
         End If
-        Dim selected = CType(GetTaskManageGroup().ComboBoxSecond().SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo))
+        Dim selected = CType(GetTaskManageGroup().advancedUploadMyDatabaseComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo))
         Dim dbInfo As ApplicationData.DataBaseInfo = selected.Value
         Dim dt As System.Data.DataTable = Nothing
         Dim sql As String
@@ -342,12 +342,12 @@ Partial Public Module Runing
                 MessageBox.Show("系统预定义的标签，用户不能删除或修改。", "标签", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Exit Sub
             End If
-            If GetTaskManageGroup().ButtonSlot4().SelectedItem Is Nothing Then
+            If GetTaskManageGroup().advancedUploadMyDatabaseComboBox.SelectedItem Is Nothing Then
                 MessageBox.Show("没有选择链接！", Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Exit Sub
             End If
             Dim err As String = String.Empty
-            Dim selected = CType(GetTaskManageGroup().ButtonSlot4().SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo))
+            Dim selected = CType(GetTaskManageGroup().advancedUploadMyDatabaseComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo))
             Dim dbInfo As ApplicationData.DataBaseInfo = selected.Value
             ' The selected table's text is sent as the query text.
             Dim sql As String = "" & .GetTableTreeView().SelectedNode.Text & ""
@@ -387,11 +387,11 @@ Partial Public Module Runing
     ''' <param name="e">事件参数</param>
     ''' <remarks></remarks>
     Private Sub OnTestSqlClick(ByVal sender As Object, ByVal e As EventArgs)
-        If GetTaskManageGroup().ButtonSlot4().SelectedItem Is Nothing Then
+        If GetTaskManageGroup().advancedUploadMyDatabaseComboBox.SelectedItem Is Nothing Then
             MessageBox.Show("没有选择链接！", Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
         End If
-        Dim selected = CType(GetTaskManageGroup().ButtonSlot4().SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo))
+        Dim selected = CType(GetTaskManageGroup().advancedUploadMyDatabaseComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo))
         Dim dbInfo As ApplicationData.DataBaseInfo = selected.Value
         Dim frm As New TestSQL()
         ' A tree is handed to the test window only when it has nodes. Otherwise that property is

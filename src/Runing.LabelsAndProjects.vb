@@ -229,7 +229,7 @@ Partial Public Module Runing
             GetTaskManageGroup().GetTextBox1().Focus()
             Exit Sub
         End If
-        If GetTaskManageGroup().ComboBoxSecond().SelectedItem Is Nothing Then
+        If GetTaskManageGroup().advancedUploadMyDatabaseComboBox.SelectedItem Is Nothing Then
             MessageBox.Show("所属域名没有选择...", "错误", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
@@ -242,7 +242,7 @@ Partial Public Module Runing
         ' Name, description and category are copied from the form just before Save.
         catalog.TemplateName = GetTaskManageGroup().GetTextBox1().Text.Trim()
         catalog.Description = GetTaskManageGroup().GetFourthTextBox().Text
-        catalog.Category = GetTaskManageGroup().ComboBoxSecond().Text
+        catalog.Category = GetTaskManageGroup().advancedUploadMyDatabaseComboBox.Text
         catalog.Save()
         MessageBox.Show("任务保存成功...", "错误", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
     End Sub
@@ -252,11 +252,11 @@ Partial Public Module Runing
     Private Sub OpenProjectClick(ByVal sender As Object, ByVal e As EventArgs)
         ' The dialog is shared. Its filter is switched to project files for this pick and set back
         ' to task files afterwards, even when the user cancels.
-        GetTaskManageGroup().GetOpenFileDialog().Filter = "采集项目|*.xm"
-        If GetTaskManageGroup().GetOpenFileDialog().ShowDialog() = DialogResult.OK Then
-            LoadProject(GetTaskManageGroup().GetOpenFileDialog().FileName)
+        GetTaskManageGroup().openFileDialog.Filter = "采集项目|*.xm"
+        If GetTaskManageGroup().openFileDialog.ShowDialog() = DialogResult.OK Then
+            LoadProject(GetTaskManageGroup().openFileDialog.FileName)
         End If
-        GetTaskManageGroup().GetOpenFileDialog().Filter = "任务文件|*.rw"
+        GetTaskManageGroup().openFileDialog.Filter = "任务文件|*.rw"
     End Sub
     ''' <summary>
     ''' If LoadFromFile returns False, the current template and trees are left as they are.
@@ -267,7 +267,7 @@ Partial Public Module Runing
             Dim domain As String = catalog.Category
             ' A category not found in the database list leaves the combo box selection unchanged.
             If AppData.GetDataBaseInfos().ContainsKey(domain) Then
-                GetTaskManageGroup().ComboBoxSecond().SelectedItem = New KeyValuePair(Of String, ApplicationData.DataBaseInfo)(domain, AppData.GetDataBaseInfos()(domain))
+                GetTaskManageGroup().advancedUploadMyDatabaseComboBox.SelectedItem = New KeyValuePair(Of String, ApplicationData.DataBaseInfo)(domain, AppData.GetDataBaseInfos()(domain))
             End If
             GetTaskManageGroup().GetTextBox1().Text = catalog.TemplateName
             GetTaskManageGroup().GetTreeView1().Tag = catalog
@@ -348,7 +348,7 @@ Partial Public Module Runing
         ' combo box at once, in memory only, until the next save.
         Dim catalog As SourceCatalog = GetTaskManageGroup().GetTreeView1().Tag
         If Not catalog Is Nothing Then
-            catalog.Category = GetTaskManageGroup().ComboBoxSecond().Text
+            catalog.Category = GetTaskManageGroup().advancedUploadMyDatabaseComboBox.Text
         End If
     End Sub
 #End Region

@@ -100,9 +100,9 @@ Partial Public Module Runing
     ''' Runs through BeginInvoke on the UI thread. Disabling also saves the database settings.
     ''' </summary>
     Private Sub SetBusyState(ByVal enabled As Boolean)
-        GetTaskManageGroup().ButtonExecute.Enabled = enabled
+        GetTaskManageGroup().completeDatabaseButton.Enabled = enabled
         If Not enabled Then
-            Call SaveDatabaseInfo(CStr(GetTaskManageGroup().ButtonExecute.Tag))
+            Call SaveDatabaseInfo(CStr(GetTaskManageGroup().completeDatabaseButton.Tag))
         End If
     End Sub
 

@@ -244,14 +244,14 @@ Partial Public Module Runing
 #Region "ip绑定"
 
     ''' <summary>
-    ''' The "不绑定IP" entry disables the IP binding controls. Items of 授权IP are KeyValuePair(Of
+    ''' The "不绑定IP" entry disables the IP binding controls. Items of ExistingTemplateComboBox are KeyValuePair(Of
     ''' String, ConnectionEntry).
     ''' </summary>
     Private Sub ShowSelectedConnection(ByVal sender As Object, ByVal e As EventArgs)
-        GetTaskManageGroup().IP绑定.Enabled = Not (GetTaskManageGroup().授权IP.Text = "不绑定IP")
-        GetTaskManageGroup().添加标题.Text = GetTaskManageGroup().授权IP.Text
+        GetTaskManageGroup().IP绑定.Enabled = Not (GetTaskManageGroup().ExistingTemplateComboBox.Text = "不绑定IP")
+        GetTaskManageGroup()._contentTemplateNameTextBox.Text = GetTaskManageGroup().ExistingTemplateComboBox.Text
         Dim ipBox As TextBox = GetTaskManageGroup().IP
-        Dim item As KeyValuePair(Of String, ApplicationData.ConnectionEntry) = CType(GetTaskManageGroup().授权IP.SelectedItem, KeyValuePair(Of String, ApplicationData.ConnectionEntry))
+        Dim item As KeyValuePair(Of String, ApplicationData.ConnectionEntry) = CType(GetTaskManageGroup().ExistingTemplateComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.ConnectionEntry))
         ipBox.Text = item.Value.Pattern
     End Sub
 
@@ -259,15 +259,15 @@ Partial Public Module Runing
         Dim filters As Dictionary(Of String, ApplicationData.ConnectionEntry) = AppData.GetFilters()
         ' Requires a selection. With none, the cast yields a pair whose Key is Nothing, and
         ' Dictionary.Remove throws ArgumentNullException.
-        filters.Remove(CType(GetTaskManageGroup().授权IP.SelectedItem, KeyValuePair(Of String, ApplicationData.ConnectionEntry)).Key)
-        GetTaskManageGroup().授权IP.Items.Clear()
+        filters.Remove(CType(GetTaskManageGroup().ExistingTemplateComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.ConnectionEntry)).Key)
+        GetTaskManageGroup().ExistingTemplateComboBox.Items.Clear()
 
         ' The list is rebuilt from the dictionary, so its order follows the dictionary and not the
         ' old list.
         For Each entry As KeyValuePair(Of String, ApplicationData.ConnectionEntry) In AppData.GetFilters()
-            GetTaskManageGroup().授权IP.Items.Add(entry)
+            GetTaskManageGroup().ExistingTemplateComboBox.Items.Add(entry)
         Next
-        If GetTaskManageGroup().授权IP.Items.Count > 0 Then GetTaskManageGroup().授权IP.SelectedIndex = 0
+        If GetTaskManageGroup().ExistingTemplateComboBox.Items.Count > 0 Then GetTaskManageGroup().ExistingTemplateComboBox.SelectedIndex = 0
     End Sub
 
     Private Sub FillConnectionFields(ByVal sender As Object, ByVal e As EventArgs)
@@ -275,23 +275,23 @@ Partial Public Module Runing
         Dim info As ApplicationData.DataBaseInfo = item.Value
         ' UserName must be numeric text for CInt. When it converts to 0, "localhost" is shown
         ' instead of the saved address.
-        GetTaskManageGroup().数据库地址.Text = IIf(CInt(AppUtilities.UserName) = 0, "localhost", info.Address)
-        GetTaskManageGroup().数据库名称.Text = info.DataBase
-        GetTaskManageGroup().数据库帐号.Text = info.User
-        GetTaskManageGroup().数据库密码.Text = info.Password
-        GetTaskManageGroup().表前缀.Text = info.Caption
+        GetTaskManageGroup().databaseAddressTextBox.Text = IIf(CInt(AppUtilities.UserName) = 0, "localhost", info.Address)
+        GetTaskManageGroup().databaseNameTextBox.Text = info.DataBase
+        GetTaskManageGroup().DatabaseUserTextBox.Text = info.User
+        GetTaskManageGroup().databasePasswordTextBox.Text = info.Password
+        GetTaskManageGroup().databaseSettingsNameTextBox.Text = info.Caption
     End Sub
 
     Private Sub SaveConnection(ByVal sender As Object, ByVal e As EventArgs)
-        If GetTaskManageGroup().添加标题.Text.Length = 0 Then
+        If GetTaskManageGroup()._contentTemplateNameTextBox.Text.Length = 0 Then
             MessageBox.Show("请输入标题！", "出错提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-            GetTaskManageGroup().添加标题.Focus()
+            GetTaskManageGroup()._contentTemplateNameTextBox.Focus()
             Exit Sub
         End If
 
         Dim isPattern As Boolean = Regex.IsMatch(GetTaskManageGroup().IP.Text, "^(?:(\[.*\])|.*?(?=:))", RegexOptions.IgnoreCase)
         Dim pattern As String = IIf(isPattern, GetTaskManageGroup().IP.Text, GetTaskManageGroup().IP.Text.Replace(":", "[:]"))
-        Dim entry As New ApplicationData.ConnectionEntry(GetTaskManageGroup().添加标题.Text, pattern)
+        Dim entry As New ApplicationData.ConnectionEntry(GetTaskManageGroup()._contentTemplateNameTextBox.Text, pattern)
         ' Saving under an existing title overwrites that entry instead of adding a duplicate.
         If AppData.GetFilters().ContainsKey(entry.Key) Then
             AppData.GetFilters()(entry.Key) = entry
@@ -302,50 +302,50 @@ Partial Public Module Runing
 
         ' The index is kept across the rebuild. Saving never shrinks the list, so an index that
         ' was valid stays valid, and -1 keeps nothing selected.
-        Dim selectedIndex As Integer = GetTaskManageGroup().授权IP.SelectedIndex
-        GetTaskManageGroup().授权IP.Items.Clear()
+        Dim selectedIndex As Integer = GetTaskManageGroup().ExistingTemplateComboBox.SelectedIndex
+        GetTaskManageGroup().ExistingTemplateComboBox.Items.Clear()
 
         For Each item As KeyValuePair(Of String, ApplicationData.ConnectionEntry) In AppData.GetFilters()
-            GetTaskManageGroup().授权IP.Items.Add(item)
+            GetTaskManageGroup().ExistingTemplateComboBox.Items.Add(item)
         Next
-        GetTaskManageGroup().授权IP.DisplayMember = "Key"
-        GetTaskManageGroup().授权IP.SelectedIndex = selectedIndex
+        GetTaskManageGroup().ExistingTemplateComboBox.DisplayMember = "Key"
+        GetTaskManageGroup().ExistingTemplateComboBox.SelectedIndex = selectedIndex
     End Sub
 
     Private Sub BrowseWatermarkFile(ByVal sender As Object, ByVal e As EventArgs)
-        GetTaskManageGroup().添加规则.Filter = "图片文件|*.png;*.jpg;*.jpeg;*.gif;*.bmp"
-        If GetTaskManageGroup().添加规则.ShowDialog = DialogResult.OK Then
-            GetTaskManageGroup().添加规则名.Text = GetTaskManageGroup().添加规则.FileName
+        GetTaskManageGroup().openFileDialog.Filter = "图片文件|*.png;*.jpg;*.jpeg;*.gif;*.bmp"
+        If GetTaskManageGroup().openFileDialog.ShowDialog = DialogResult.OK Then
+            GetTaskManageGroup()._watermarkFileTextBox.Text = GetTaskManageGroup().openFileDialog.FileName
         End If
     End Sub
 
     Private Sub SaveWatermarkScheme(ByVal sender As Object, ByVal e As EventArgs)
-        If GetTaskManageGroup().添加规则名.Text.Length = 0 Then
+        If GetTaskManageGroup()._watermarkFileTextBox.Text.Length = 0 Then
             MessageBox.Show("请输入规则名称！", "出错提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-            GetTaskManageGroup().添加规则名.Focus()
+            GetTaskManageGroup()._watermarkFileTextBox.Focus()
             Exit Sub
         End If
 
-        If GetTaskManageGroup().添加标题规则.Text.Length = 0 Then
+        If GetTaskManageGroup()._watermarkSchemeTextBox.Text.Length = 0 Then
             MessageBox.Show("请输入标题！", "出错提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-            GetTaskManageGroup().添加标题规则.Focus()
+            GetTaskManageGroup()._watermarkSchemeTextBox.Focus()
             Exit Sub
         End If
 
         ' Switch returns the value paired with the first checked radio button. If none is checked
         ' it returns Nothing, which CType turns into the enum value 0.
-        Dim position As ApplicationData.WatermarkPosition = CType(Microsoft.VisualBasic.Switch(GetTaskManageGroup().左上.Checked, ApplicationData.WatermarkPosition.左上, _
-                                                                        GetTaskManageGroup().中上.Checked, ApplicationData.WatermarkPosition.中上, _
-                                                                        GetTaskManageGroup().右上.Checked, ApplicationData.WatermarkPosition.右上, _
-                                                                        GetTaskManageGroup().左中.Checked, ApplicationData.WatermarkPosition.左中, _
-                                                                        GetTaskManageGroup().中中.Checked, ApplicationData.WatermarkPosition.中中, _
-                                                                        GetTaskManageGroup().右中.Checked, ApplicationData.WatermarkPosition.右中, _
-                                                                        GetTaskManageGroup().左下.Checked, ApplicationData.WatermarkPosition.左下, _
-                                                                        GetTaskManageGroup().中下.Checked, ApplicationData.WatermarkPosition.中下, _
-                                                                        GetTaskManageGroup().右下.Checked, ApplicationData.WatermarkPosition.右下), ApplicationData.WatermarkPosition)
+        Dim position As ApplicationData.WatermarkPosition = CType(Microsoft.VisualBasic.Switch(GetTaskManageGroup()._basePointTopLeftRadioButton.Checked, ApplicationData.WatermarkPosition.左上, _
+                                                                        GetTaskManageGroup()._basePointTopCenterRadioButton.Checked, ApplicationData.WatermarkPosition.中上, _
+                                                                        GetTaskManageGroup()._basePointTopRightRadioButton.Checked, ApplicationData.WatermarkPosition.右上, _
+                                                                        GetTaskManageGroup()._basePointMiddleLeftRadioButton.Checked, ApplicationData.WatermarkPosition.左中, _
+                                                                        GetTaskManageGroup()._basePointMiddleCenterRadioButton.Checked, ApplicationData.WatermarkPosition.中中, _
+                                                                        GetTaskManageGroup()._basePointMiddleRightRadioButton.Checked, ApplicationData.WatermarkPosition.右中, _
+                                                                        GetTaskManageGroup()._basePointBottomLeftRadioButton.Checked, ApplicationData.WatermarkPosition.左下, _
+                                                                        GetTaskManageGroup()._basePointBottomCenterRadioButton.Checked, ApplicationData.WatermarkPosition.中下, _
+                                                                        GetTaskManageGroup()._basePointBottomRightRadioButton.Checked, ApplicationData.WatermarkPosition.右下), ApplicationData.WatermarkPosition)
         ' CInt rounds the NumericUpDown decimals to the nearest integer, with halves going to the
         ' even number.
-        Dim site As New ApplicationData.CollectSite(GetTaskManageGroup().添加标题规则.Text, GetTaskManageGroup().添加规则名.Text, position, New Point(CInt(GetTaskManageGroup().X坐标.Value), CInt(GetTaskManageGroup().Y坐标.Value)))
+        Dim site As New ApplicationData.CollectSite(GetTaskManageGroup()._watermarkSchemeTextBox.Text, GetTaskManageGroup()._watermarkFileTextBox.Text, position, New Point(CInt(GetTaskManageGroup()._xOffsetNumericUpDown.Value), CInt(GetTaskManageGroup()._yOffsetNumericUpDown.Value)))
         ' A rule with the same title replaces the stored one.
         If AppData.GetSites().ContainsKey(site.Key) Then
             AppData.GetSites()(site.Key) = site
@@ -353,30 +353,30 @@ Partial Public Module Runing
             AppData.GetSites().Add(site.Key, site)
         End If
 
-        GetTaskManageGroup().规则标题.Items.Clear()
+        GetTaskManageGroup()._watermarkSchemeListComboBox.Items.Clear()
         GetTaskManageGroup().ImageWatermarkComboBox.Items.Clear()
 
         For Each item As KeyValuePair(Of String, ApplicationData.CollectSite) In AppData.GetSites()
-            GetTaskManageGroup().规则标题.Items.Add(item)
+            GetTaskManageGroup()._watermarkSchemeListComboBox.Items.Add(item)
             GetTaskManageGroup().ImageWatermarkComboBox.Items.Add(item)
         Next
 
-        GetTaskManageGroup().规则标题.DisplayMember = "Key"
+        GetTaskManageGroup()._watermarkSchemeListComboBox.DisplayMember = "Key"
         GetTaskManageGroup().ImageWatermarkComboBox.DisplayMember = "Key"
         ' Index 0 is always valid here, because the rule just saved is in both lists.
-        GetTaskManageGroup().规则标题.SelectedIndex = 0
+        GetTaskManageGroup()._watermarkSchemeListComboBox.SelectedIndex = 0
         GetTaskManageGroup().ImageWatermarkComboBox.SelectedIndex = 0
         AppData.SaveApplicationData()
     End Sub
 
     Private Sub DeleteWatermarkScheme(ByVal sender As Object, ByVal e As EventArgs)
-        If GetTaskManageGroup().规则标题.SelectedItem IsNot Nothing Then
-            If MessageBox.Show("确定删除规则 " & GetTaskManageGroup().规则标题.Text & " 吗？", "请问", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = DialogResult.Yes Then
-                Dim item As KeyValuePair(Of String, ApplicationData.CollectSite) = CType(GetTaskManageGroup().规则标题.SelectedItem, KeyValuePair(Of String, ApplicationData.CollectSite))
+        If GetTaskManageGroup()._watermarkSchemeListComboBox.SelectedItem IsNot Nothing Then
+            If MessageBox.Show("确定删除规则 " & GetTaskManageGroup()._watermarkSchemeListComboBox.Text & " 吗？", "请问", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = DialogResult.Yes Then
+                Dim item As KeyValuePair(Of String, ApplicationData.CollectSite) = CType(GetTaskManageGroup()._watermarkSchemeListComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.CollectSite))
                 AppData.GetSites().Remove(item.Key)
                 AppData.SaveApplicationData()
                 Try
-                    GetTaskManageGroup().规则标题.Items.Remove(item)
+                    GetTaskManageGroup()._watermarkSchemeListComboBox.Items.Remove(item)
                     GetTaskManageGroup().ImageWatermarkComboBox.Items.Remove(item)
                 Catch ex As Exception
                 End Try
@@ -392,37 +392,37 @@ Partial Public Module Runing
     ''' Does nothing without a selection, leaving the fields as they were.
     ''' </summary>
     Private Sub LoadWatermarkScheme(ByVal sender As Object, ByVal e As EventArgs)
-        If GetTaskManageGroup().规则标题.SelectedItem IsNot Nothing Then
-            Dim item As KeyValuePair(Of String, ApplicationData.CollectSite) = CType(GetTaskManageGroup().规则标题.SelectedItem, KeyValuePair(Of String, ApplicationData.CollectSite))
+        If GetTaskManageGroup()._watermarkSchemeListComboBox.SelectedItem IsNot Nothing Then
+            Dim item As KeyValuePair(Of String, ApplicationData.CollectSite) = CType(GetTaskManageGroup()._watermarkSchemeListComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.CollectSite))
             Dim site As ApplicationData.CollectSite = item.Value
             Select Case site.DockPos
                 Case ApplicationData.WatermarkPosition.左上
-                    GetTaskManageGroup().左上.Checked = True
+                    GetTaskManageGroup()._basePointTopLeftRadioButton.Checked = True
                 Case ApplicationData.WatermarkPosition.中上
-                    GetTaskManageGroup().中上.Checked = True
+                    GetTaskManageGroup()._basePointTopCenterRadioButton.Checked = True
                 Case ApplicationData.WatermarkPosition.右上
-                    GetTaskManageGroup().右上.Checked = True
+                    GetTaskManageGroup()._basePointTopRightRadioButton.Checked = True
                 Case ApplicationData.WatermarkPosition.左中
-                    GetTaskManageGroup().左中.Checked = True
+                    GetTaskManageGroup()._basePointMiddleLeftRadioButton.Checked = True
                 Case ApplicationData.WatermarkPosition.中中
-                    GetTaskManageGroup().中中.Checked = True
+                    GetTaskManageGroup()._basePointMiddleCenterRadioButton.Checked = True
                 Case ApplicationData.WatermarkPosition.右中
-                    GetTaskManageGroup().右中.Checked = True
+                    GetTaskManageGroup()._basePointMiddleRightRadioButton.Checked = True
                 Case ApplicationData.WatermarkPosition.左下
-                    GetTaskManageGroup().左下.Checked = True
+                    GetTaskManageGroup()._basePointBottomLeftRadioButton.Checked = True
                 Case ApplicationData.WatermarkPosition.中下
-                    GetTaskManageGroup().中下.Checked = True
+                    GetTaskManageGroup()._basePointBottomCenterRadioButton.Checked = True
                 Case ApplicationData.WatermarkPosition.右下
-                    GetTaskManageGroup().右下.Checked = True
+                    GetTaskManageGroup()._basePointBottomRightRadioButton.Checked = True
             End Select
             ' Setting Value outside the control's Minimum and Maximum throws
             ' ArgumentOutOfRangeException, so stored coordinates must fit those bounds.
-            GetTaskManageGroup().X坐标.Value = site.Pos.X
-            GetTaskManageGroup().Y坐标.Value = site.Pos.Y
-            GetTaskManageGroup().添加规则名.Text = site.Path
-            GetTaskManageGroup().添加标题规则.Text = site.Key
+            GetTaskManageGroup()._xOffsetNumericUpDown.Value = site.Pos.X
+            GetTaskManageGroup()._yOffsetNumericUpDown.Value = site.Pos.Y
+            GetTaskManageGroup()._watermarkFileTextBox.Text = site.Path
+            GetTaskManageGroup()._watermarkSchemeTextBox.Text = site.Key
             ' The preview is drawn only after every field holds the loaded rule.
-            RenderPreview(GetTaskManageGroup().水印预览)
+            RenderPreview(GetTaskManageGroup()._imageWatermarkPictureBox)
         End If
     End Sub
 #End Region

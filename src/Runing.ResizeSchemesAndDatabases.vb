@@ -11,9 +11,9 @@ Partial Public Module Runing
 
 #Region "事件 - 窗体 - 主窗体"
     Private Sub ShowWatermarkTab(ByVal sender As Object, ByVal e As EventArgs)
-        GetTaskManageGroup().TabControl1.SelectedTab = GetTaskManageGroup().TabPage3
-        GetTaskManageGroup()._mainTabControl.SelectedTab = GetTaskManageGroup()._tabPage4
-        GetTaskManageGroup().添加标题规则.Focus()
+        GetTaskManageGroup().taskManagementTabControl.SelectedTab = GetTaskManageGroup()._otherSettingsTabPage
+        GetTaskManageGroup()._mainTabControl.SelectedTab = GetTaskManageGroup()._imageWatermarkTabPage
+        GetTaskManageGroup()._watermarkSchemeTextBox.Focus()
     End Sub
 
     ''' <summary>
@@ -21,19 +21,19 @@ Partial Public Module Runing
     ''' saved before the lists are rebuilt.
     ''' </summary>
     Private Sub DeleteResizeScheme(ByVal sender As Object, ByVal e As EventArgs)
-        If GetTaskManageGroup().cmbCollectRules.SelectedItem Is Nothing Then
+        If GetTaskManageGroup()._resizeSchemeListComboBox.SelectedItem Is Nothing Then
             Exit Sub
         End If
-        Dim r = MessageBox.Show(StringTable.GetString(305071040) & GetTaskManageGroup().cmbCollectRules.Text & StringTable.GetString(305071023), StringTable.GetString(305071014), MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+        Dim r = MessageBox.Show(StringTable.GetString(305071040) & GetTaskManageGroup()._resizeSchemeListComboBox.Text & StringTable.GetString(305071023), StringTable.GetString(305071014), MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
         If r = Windows.Forms.DialogResult.Yes Then
-            If GetTaskManageGroup().rdoCheckFunc.Checked = True Then
+            If GetTaskManageGroup()._resizeThumbnailRadioButton.Checked = True Then
                 ' The radio button picks which dictionary the key is removed from. The combo
                 ' must have been filled from that same dictionary, which RefreshResizeSchemeLists
                 ' does for whichever radio button is checked.
-                Dim item = CType(GetTaskManageGroup().cmbCollectRules.SelectedItem, KeyValuePair(Of String, ApplicationData.Category))
+                Dim item = CType(GetTaskManageGroup()._resizeSchemeListComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.Category))
                 AppData.GetCategories().Remove(item.Key)
             Else
-                Dim item = CType(GetTaskManageGroup().cmbCollectRules.SelectedItem, KeyValuePair(Of String, ApplicationData.Category))
+                Dim item = CType(GetTaskManageGroup()._resizeSchemeListComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.Category))
                 AppData.GetShopCategories().Remove(item.Key)
             End If
             AppData.SaveApplicationData()
@@ -45,20 +45,20 @@ Partial Public Module Runing
     Private Sub SaveResizeScheme(ByVal sender As Object, ByVal e As EventArgs)
         ' Only an empty caption is refused. A caption made of spaces passes because Text is
         ' not trimmed here.
-        If GetTaskManageGroup().txtCollectRuleCaption.Text.Length = 0 Then
+        If GetTaskManageGroup()._resizeSchemeNameTextBox.Text.Length = 0 Then
             MessageBox.Show(StringTable.GetString(305070731), StringTable.GetString(305100479), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-            GetTaskManageGroup().txtCollectRuleCaption.Focus()
+            GetTaskManageGroup()._resizeSchemeNameTextBox.Focus()
         Else
-            Dim ruleCaption As String = GetTaskManageGroup().txtCollectRuleCaption.Text '标题文本
-            Dim ruleType As Boolean = GetTaskManageGroup().rdoCheckFunc.Checked '类型标识:True为入库，False为采集
-            Dim ruleWidth = New Point(CInt(GetTaskManageGroup().nudWSwap.Value), 0)
-            Dim ruleHeight = New Point(0, CInt(GetTaskManageGroup().nudHSwap.Value))
+            Dim ruleCaption As String = GetTaskManageGroup()._resizeSchemeNameTextBox.Text '标题文本
+            Dim ruleType As Boolean = GetTaskManageGroup()._resizeThumbnailRadioButton.Checked '类型标识:True为入库，False为采集
+            Dim ruleWidth = New Point(CInt(GetTaskManageGroup()._resizePixelNumericUpDown.Value), 0)
+            Dim ruleHeight = New Point(0, CInt(GetTaskManageGroup()._resizePixelNumericUpDown.Value))
             ' The rule type is kept in which coordinate is set. A check rule stores the width
             ' in X with Y = 0, and a collect rule stores the height in Y with X = 0. A width
             ' of 30 gives Point(30, 0); a height of 40 gives Point(0, 40).
             Dim ruleSize = CType(IIf(ruleType, ruleWidth, ruleHeight), Point)
             Dim rule = New ApplicationData.Category(ruleCaption, ruleSize)
-            If GetTaskManageGroup().rdoCheckFunc.Checked = True Then '如果是入库规则
+            If GetTaskManageGroup()._resizeThumbnailRadioButton.Checked = True Then '如果是入库规则
                 ' Saving under an existing caption replaces that rule instead of adding a
                 ' second one with the same key.
                 If AppData.GetCategories().ContainsKey(rule.Caption) = True Then  '添加/更新入库规则
@@ -67,7 +67,7 @@ Partial Public Module Runing
                     AppData.GetCategories().Add(rule.Caption, rule)
                 End If
 
-            ElseIf GetTaskManageGroup().rdoCollectFunc.Checked = True Then  '如果是采集规则
+            ElseIf GetTaskManageGroup()._resizeContentImageRadioButton.Checked = True Then  '如果是采集规则
 
                 If AppData.GetShopCategories().ContainsKey(rule.Caption) = True Then   '添加/更新采集规则
                     AppData.GetShopCategories()(rule.Caption) = rule
@@ -82,34 +82,34 @@ Partial Public Module Runing
     End Sub
 
     Private Sub ShowThumbnailResizeTab(ByVal sender As Object, ByVal e As EventArgs)
-        GetTaskManageGroup().TabControl1.SelectedTab = GetTaskManageGroup().TabPage3
-        GetTaskManageGroup()._mainTabControl.SelectedTab = GetTaskManageGroup()._tabPage3
-        GetTaskManageGroup().rdoCheckFunc.Checked = True
-        GetTaskManageGroup().rdoCheckFunc.Focus()
+        GetTaskManageGroup().taskManagementTabControl.SelectedTab = GetTaskManageGroup()._otherSettingsTabPage
+        GetTaskManageGroup()._mainTabControl.SelectedTab = GetTaskManageGroup()._resizeImageTabPage
+        GetTaskManageGroup()._resizeThumbnailRadioButton.Checked = True
+        GetTaskManageGroup()._resizeThumbnailRadioButton.Focus()
     End Sub
 
     Private Sub ShowImageResizeTab(ByVal sender As Object, ByVal e As EventArgs)
-        GetTaskManageGroup().TabControl1.SelectedTab = GetTaskManageGroup().TabPage3
-        GetTaskManageGroup()._mainTabControl.SelectedTab = GetTaskManageGroup()._tabPage3
-        GetTaskManageGroup().rdoCollectFunc.Checked = True
-        GetTaskManageGroup().rdoCollectFunc.Focus()
+        GetTaskManageGroup().taskManagementTabControl.SelectedTab = GetTaskManageGroup()._otherSettingsTabPage
+        GetTaskManageGroup()._mainTabControl.SelectedTab = GetTaskManageGroup()._resizeImageTabPage
+        GetTaskManageGroup()._resizeContentImageRadioButton.Checked = True
+        GetTaskManageGroup()._resizeContentImageRadioButton.Focus()
     End Sub
 
     Private Sub LoadResizeScheme(ByVal sender As Object, ByVal e As EventArgs)
-        If GetTaskManageGroup().cmbCollectRules.SelectedItem IsNot Nothing Then
-            Dim item = CType(GetTaskManageGroup().cmbCollectRules.SelectedItem, KeyValuePair(Of String, ApplicationData.Category))
+        If GetTaskManageGroup()._resizeSchemeListComboBox.SelectedItem IsNot Nothing Then
+            Dim item = CType(GetTaskManageGroup()._resizeSchemeListComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.Category))
             Dim c = item.Value
             Dim t = c.Size
             ' Only a positive X marks a check rule. X = 0 loads as a collect rule with the
             ' height read from Y, and that includes a check rule saved with width 0.
             If t.X > 0 Then
-                GetTaskManageGroup().rdoCheckFunc.Checked = True '规则类型
-                GetTaskManageGroup().nudWSwap.Value = CType(t.X, Decimal)
+                GetTaskManageGroup()._resizeThumbnailRadioButton.Checked = True '规则类型
+                GetTaskManageGroup()._resizePixelNumericUpDown.Value = CType(t.X, Decimal)
             Else
-                GetTaskManageGroup().rdoCollectFunc.Checked = True
-                GetTaskManageGroup().nudHSwap.Value = CType(t.Y, Decimal)
+                GetTaskManageGroup()._resizeContentImageRadioButton.Checked = True
+                GetTaskManageGroup()._resizePixelNumericUpDown.Value = CType(t.Y, Decimal)
             End If
-            GetTaskManageGroup().txtCollectRuleCaption.Text = c.Caption  '规则名称
+            GetTaskManageGroup()._resizeSchemeNameTextBox.Text = c.Caption  '规则名称
         End If
     End Sub
 
@@ -117,12 +117,12 @@ Partial Public Module Runing
         ' The shared combo is always cleared, but only the delete list of the checked group is
         ' rebuilt; the other group's list keeps its last contents. If neither radio button is
         ' checked, the combo stays empty.
-        GetTaskManageGroup().cmbCollectRules.Items.Clear()
-        If GetTaskManageGroup().rdoCheckFunc.Checked = True Then  '如果是入库规则
+        GetTaskManageGroup()._resizeSchemeListComboBox.Items.Clear()
+        If GetTaskManageGroup()._resizeThumbnailRadioButton.Checked = True Then  '如果是入库规则
             GetTaskManageGroup().ThumbnailComboBox.Items.Clear()
             For Each item In AppData.GetCategories()  '加入规则项到ComboBox
 
-                GetTaskManageGroup().cmbCollectRules.Items.Add(item)
+                GetTaskManageGroup()._resizeSchemeListComboBox.Items.Add(item)
                 GetTaskManageGroup().ThumbnailComboBox.Items.Add(item)
             Next
             GetTaskManageGroup().ThumbnailComboBox.DisplayMember = StringTable.GetString(305102166)
@@ -130,10 +130,10 @@ Partial Public Module Runing
             If GetTaskManageGroup().ThumbnailComboBox.Items.Count > 0 Then
                 GetTaskManageGroup().ThumbnailComboBox.SelectedIndex = 0
             End If
-        ElseIf GetTaskManageGroup().rdoCollectFunc.Checked = True Then  '如果是采集规则
+        ElseIf GetTaskManageGroup()._resizeContentImageRadioButton.Checked = True Then  '如果是采集规则
             GetTaskManageGroup().ResizeImageComboBox.Items.Clear()
             For Each item In AppData.GetShopCategories()
-                GetTaskManageGroup().cmbCollectRules.Items.Add(item)
+                GetTaskManageGroup()._resizeSchemeListComboBox.Items.Add(item)
                 GetTaskManageGroup().ResizeImageComboBox.Items.Add(item)
             Next
 
@@ -144,9 +144,9 @@ Partial Public Module Runing
             End If
 
         End If
-        If GetTaskManageGroup().cmbCollectRules.Items.Count > 0 Then
-            GetTaskManageGroup().cmbCollectRules.DisplayMember = StringTable.GetString(305102166)
-            GetTaskManageGroup().cmbCollectRules.SelectedIndex = 0
+        If GetTaskManageGroup()._resizeSchemeListComboBox.Items.Count > 0 Then
+            GetTaskManageGroup()._resizeSchemeListComboBox.DisplayMember = StringTable.GetString(305102166)
+            GetTaskManageGroup()._resizeSchemeListComboBox.SelectedIndex = 0
         End If
         RefreshDatabaseLists()
     End Sub
@@ -156,15 +156,15 @@ Partial Public Module Runing
     End Sub
 
     Private Sub ConfirmRemoveDatabase(ByVal sender As Object, ByVal e As EventArgs)
-        If GetTaskManageGroup().配置_数据库窗体_删除器.SelectedItem Is Nothing Then
+        If GetTaskManageGroup().myDatabaseComboBox.SelectedItem Is Nothing Then
             Exit Sub
         End If
-        If MessageBox.Show(StringTable.GetString(305071027) & GetTaskManageGroup().配置_数据库窗体_删除器.Text & StringTable.GetString(305070978), StringTable.GetString(305070951), MessageBoxButtons.OKCancel, MessageBoxIcon.Exclamation) <> DialogResult.OK Then
+        If MessageBox.Show(StringTable.GetString(305071027) & GetTaskManageGroup().myDatabaseComboBox.Text & StringTable.GetString(305070978), StringTable.GetString(305070951), MessageBoxButtons.OKCancel, MessageBoxIcon.Exclamation) <> DialogResult.OK Then
             Exit Sub
         End If
         ' The profile is found by the list's displayed Text, so a removal only happens when
         ' that text equals a key of GetDataBaseInfos.
-        RemoveDatabaseByName(GetTaskManageGroup().配置_数据库窗体_删除器.Text)
+        RemoveDatabaseByName(GetTaskManageGroup().myDatabaseComboBox.Text)
     End Sub
 
     Private Sub SubmitConfiguration(ByVal sender As Object, ByVal e As EventArgs)
@@ -173,40 +173,40 @@ Partial Public Module Runing
         Dim baoyouOk, youheiOk, huodaoOk, xiaoliangOk, maizhangOk, paimaiOk As Boolean
         ' Fields are checked in the order server, connection address, password, type, name,
         ' each one trimmed. The first empty field gets the message and the focus.
-        If GetTaskManageGroup().配置_数据库窗体_服务器地址.Text.Trim.Length > 0 Then
-            If GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim.Length > 0 Then
-                If GetTaskManageGroup().配置_数据库窗体_查询密码.Text.Trim.Length > 0 Then
+        If GetTaskManageGroup().databaseAddressTextBox.Text.Trim.Length > 0 Then
+            If GetTaskManageGroup().databaseNameTextBox.Text.Trim.Length > 0 Then
+                If GetTaskManageGroup().DatabaseUserTextBox.Text.Trim.Length > 0 Then
                     ' The outer test already requires an empty type, so the inner Length <> 0
                     ' is always False here. An empty type stops the submit unless the user
                     ' answers Yes, and in that case the empty type is carried on.
-                    If GetTaskManageGroup().配置_数据库窗体_类型选择.Text.Trim.Length <= 0 AndAlso (GetTaskManageGroup().配置_数据库窗体_类型选择.Text.Trim.Length <> 0 OrElse
+                    If GetTaskManageGroup().websiteProgramComboBox.Text.Trim.Length <= 0 AndAlso (GetTaskManageGroup().websiteProgramComboBox.Text.Trim.Length <> 0 OrElse
                                                                    MessageBox.Show(StringTable.GetString(305070962), StringTable.GetString(305070901), MessageBoxButtons.YesNo,
                                                                                    MessageBoxIcon.Exclamation) <> DialogResult.Yes) Then
-                        GetTaskManageGroup().配置_数据库窗体_类型选择.Focus()
+                        GetTaskManageGroup().websiteProgramComboBox.Focus()
                         Exit Sub
                     End If
-                    If GetTaskManageGroup().配置_数据库窗体_名称.Text.Trim.Length > 0 Then
+                    If GetTaskManageGroup().databaseSettingsNameTextBox.Text.Trim.Length > 0 Then
                         ' CInt throws when UserName does not convert to an integer. When it
                         ' converts to 0 and the server address is not this one table string,
                         ' nothing is tested; the user is only offered to start the process
                         ' named by another table string.
-                        If CInt(AppUtilities.UserName) <> 0 OrElse GetTaskManageGroup().配置_数据库窗体_服务器地址.Text.Trim = StringTable.GetString(305102231) Then
+                        If CInt(AppUtilities.UserName) <> 0 OrElse GetTaskManageGroup().databaseAddressTextBox.Text.Trim = StringTable.GetString(305102231) Then
                             ' Convert.ToInt32 rounds a fractional Value to the nearest even
                             ' whole number, so 2.5 gives 2 and 3.5 gives 4.
-                            Dim connStr = StringTable.GetString(305088626) & GetTaskManageGroup().配置_数据库窗体_服务器地址.Text.Trim & StringTable.GetString(305088595) &
-                                           CStr(Convert.ToInt32(GetTaskManageGroup().配置_数据库窗体_间隔器.Value)) & StringTable.GetString(305088580)
-                            connStr = connStr & GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim & StringTable.GetString(305088550)
-                            connStr = connStr & GetTaskManageGroup().配置_数据库窗体_查询密码.Text.Trim & StringTable.GetString(305088570) & GetTaskManageGroup().数据库密码.Text &
+                            Dim connStr = StringTable.GetString(305088626) & GetTaskManageGroup().databaseAddressTextBox.Text.Trim & StringTable.GetString(305088595) &
+                                           CStr(Convert.ToInt32(GetTaskManageGroup().databasePortNumericUpDown.Value)) & StringTable.GetString(305088580)
+                            connStr = connStr & GetTaskManageGroup().databaseNameTextBox.Text.Trim & StringTable.GetString(305088550)
+                            connStr = connStr & GetTaskManageGroup().DatabaseUserTextBox.Text.Trim & StringTable.GetString(305088570) & GetTaskManageGroup().databasePasswordTextBox.Text &
                                        StringTable.GetString(305088526)
                             Dim sqlString = String.Empty
                             ' Only the type that matches this table string runs
                             ' TryLoadSettings with its six flags. Any other type uses
                             ' TryConnect, which gives no flags, so its known key is saved
                             ' without a readiness check.
-                            If GetTaskManageGroup().配置_数据库窗体_类型选择.SelectedItem = StringTable.GetString(305073327) Then
-                                If TryLoadSettings(GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim, connStr, sqlString, baoyouOk, youheiOk, huodaoOk, xiaoliangOk, maizhangOk, paimaiOk) Then
-                                    Dim fullSqlString = GetTaskManageGroup().配置_数据库窗体_服务器地址.Text.Trim & StringTable.GetString(305088618) &
-                                                        GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim
+                            If GetTaskManageGroup().websiteProgramComboBox.SelectedItem = StringTable.GetString(305073327) Then
+                                If TryLoadSettings(GetTaskManageGroup().databaseNameTextBox.Text.Trim, connStr, sqlString, baoyouOk, youheiOk, huodaoOk, xiaoliangOk, maizhangOk, paimaiOk) Then
+                                    Dim fullSqlString = GetTaskManageGroup().databaseAddressTextBox.Text.Trim & StringTable.GetString(305088618) &
+                                                        GetTaskManageGroup().databaseNameTextBox.Text.Trim
                                     Dim bases = New List(Of String)
                                     ' Known keys are read from ApplicationTitle as a
                                     ' comma-separated list. A key that is not in it yet is
@@ -237,8 +237,8 @@ Partial Public Module Runing
                                             ' These Tags hand the test result and the SQL string
                                             ' to ApplyPendingChanges, which casts the 选项框 Tag to
                                             ' Boolean() without checking it.
-                                            GetTaskManageGroup().配置_数据库窗体_选项框.Tag = readiness
-                                            GetTaskManageGroup().配置_数据库窗体_类型选择.Tag = sqlString
+                                            GetTaskManageGroup().DatabaseUserTextBox.Tag = readiness
+                                            GetTaskManageGroup().websiteProgramComboBox.Tag = sqlString
 
                                             If SendToForm(StringTable.GetString(305073313) & fullSqlString) = False Then
                                                 MessageBox.Show(StringTable.GetString(305073332), StringTable.GetString(305070901), MessageBoxButtons.OK,
@@ -256,7 +256,7 @@ Partial Public Module Runing
                                                             MessageBoxIcon.Information)
                                             SaveDatabaseInfo(sqlString)
                                         Else
-                                            GetTaskManageGroup().配置_数据库窗体_类型选择.Enabled = True
+                                            GetTaskManageGroup().websiteProgramComboBox.Enabled = True
                                             ' sqlString appears twice in this message, placed
                                             ' between the three table strings.
                                             Dim messageParts = {
@@ -269,9 +269,9 @@ Partial Public Module Runing
                                                                           baoyouOk AndAlso youheiOk AndAlso huodaoOk AndAlso xiaoliangOk AndAlso maizhangOk AndAlso paimaiOk,
                                                                           baoyouOk, youheiOk, huodaoOk, xiaoliangOk, maizhangOk, paimaiOk
                                                                       }
-                                                GetTaskManageGroup().配置_数据库窗体_选项框.Tag = readiness
+                                                GetTaskManageGroup().DatabaseUserTextBox.Tag = readiness
 
-                                                GetTaskManageGroup().配置_数据库窗体_类型选择.Tag = sqlString
+                                                GetTaskManageGroup().websiteProgramComboBox.Tag = sqlString
                                                 OnSaveSettingsClick(Nothing, Nothing)
                                             Else
                                                 Dim readiness As Boolean() = New Boolean() _
@@ -279,9 +279,9 @@ Partial Public Module Runing
                                                                           baoyouOk AndAlso youheiOk AndAlso huodaoOk AndAlso xiaoliangOk AndAlso maizhangOk AndAlso paimaiOk,
                                                                           baoyouOk, youheiOk, huodaoOk, xiaoliangOk, maizhangOk, paimaiOk
                                                                       }
-                                                GetTaskManageGroup().配置_数据库窗体_选项框.Tag = readiness
+                                                GetTaskManageGroup().DatabaseUserTextBox.Tag = readiness
 
-                                                GetTaskManageGroup().配置_数据库窗体_类型选择.Tag = sqlString
+                                                GetTaskManageGroup().websiteProgramComboBox.Tag = sqlString
                                                 MessageBox.Show(StringTable.GetString(305073528), StringTable.GetString(305070901), MessageBoxButtons.OK,
                                                                 MessageBoxIcon.Information)
                                             End If
@@ -293,8 +293,8 @@ Partial Public Module Runing
                                 End If
                             Else
                                 Dim fullSqlString = String.Empty
-                                If TryConnect(GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim, connStr, fullSqlString) = True Then
-                                    Dim bi = GetTaskManageGroup().配置_数据库窗体_服务器地址.Text.Trim & StringTable.GetString(305088618) & GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim
+                                If TryConnect(GetTaskManageGroup().databaseNameTextBox.Text.Trim, connStr, fullSqlString) = True Then
+                                    Dim bi = GetTaskManageGroup().databaseAddressTextBox.Text.Trim & StringTable.GetString(305088618) & GetTaskManageGroup().databaseNameTextBox.Text.Trim
                                     Dim bases = New List(Of String)
                                     bases.AddRange(AppUtilities.ApplicationTitle.Split(","c))
 
@@ -333,19 +333,19 @@ Partial Public Module Runing
                         End If
                     Else
                         MessageBox.Show(StringTable.GetString(305073909), StringTable.GetString(305070901), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                        GetTaskManageGroup().配置_数据库窗体_名称.Focus()
+                        GetTaskManageGroup().databaseSettingsNameTextBox.Focus()
                     End If
                 Else
                     MessageBox.Show(StringTable.GetString(305073886), StringTable.GetString(305070901), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                    GetTaskManageGroup().配置_数据库窗体_查询密码.Focus()
+                    GetTaskManageGroup().DatabaseUserTextBox.Focus()
                 End If
             Else
                 MessageBox.Show(StringTable.GetString(305073829), StringTable.GetString(305070901), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                GetTaskManageGroup().配置_数据库窗体_连接地址.Focus()
+                GetTaskManageGroup().databaseNameTextBox.Focus()
             End If
         Else
             MessageBox.Show(StringTable.GetString(305073806), StringTable.GetString(305070901), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-            GetTaskManageGroup().配置_数据库窗体_服务器地址.Focus()
+            GetTaskManageGroup().databaseAddressTextBox.Focus()
         End If
 
     End Sub
@@ -368,22 +368,22 @@ Partial Public Module Runing
     Private Sub ApplyPendingChanges()
         Dim isReady As Boolean
         Dim sqlString As String
-        If GetTaskManageGroup().配置_数据库窗体_类型选择.SelectedItem = StringTable.GetString(305073327) Then
-            sqlString = CStr(GetTaskManageGroup().配置_数据库窗体_类型选择.Tag)
+        If GetTaskManageGroup().websiteProgramComboBox.SelectedItem = StringTable.GetString(305073327) Then
+            sqlString = CStr(GetTaskManageGroup().websiteProgramComboBox.Tag)
             ' The 选项框 Tag must already hold the Boolean array set in SubmitConfiguration. When
             ' it is Nothing, indexing element 0 throws before sqlString is checked.
-            isReady = DirectCast(GetTaskManageGroup().配置_数据库窗体_选项框.Tag, Boolean())(0)
+            isReady = DirectCast(GetTaskManageGroup().DatabaseUserTextBox.Tag, Boolean())(0)
             If sqlString IsNot Nothing Then
                 If isReady Then
                     MessageBox.Show(StringTable.GetString(305073180), StringTable.GetString(305070901), MessageBoxButtons.OK, MessageBoxIcon.Information)
                     SaveDatabaseInfo(sqlString)
                 Else
-                    GetTaskManageGroup().配置_数据库窗体_类型选择.Enabled = True
+                    GetTaskManageGroup().websiteProgramComboBox.Enabled = True
                     If MessageBox.Show(StringTable.GetString(305073643) & sqlString & StringTable.GetString(305073606) & sqlString & StringTable.GetString(305073599), StringTable.GetString(305070901), MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = DialogResult.Yes Then
-                        GetTaskManageGroup().配置_数据库窗体_类型选择.Tag = sqlString
+                        GetTaskManageGroup().websiteProgramComboBox.Tag = sqlString
                         OnSaveSettingsClick(Nothing, Nothing)
                     Else
-                        GetTaskManageGroup().配置_数据库窗体_类型选择.Tag = sqlString
+                        GetTaskManageGroup().websiteProgramComboBox.Tag = sqlString
                         MessageBox.Show(StringTable.GetString(305073528), StringTable.GetString(305070901), MessageBoxButtons.OK, MessageBoxIcon.Information)
                     End If
                 End If
@@ -401,8 +401,8 @@ Partial Public Module Runing
     End Sub
 
     Private Sub SaveDatabaseInfo(ByVal sqlString As String)
-        Dim caption As String = GetTaskManageGroup().配置_数据库窗体_名称.Text.Trim
-        Dim info As New ApplicationData.DataBaseInfo(GetTaskManageGroup().配置_数据库窗体_名称.Text.Trim, GetTaskManageGroup().配置_数据库窗体_服务器地址.Text.Trim, CStr(Convert.ToInt32(GetTaskManageGroup().配置_数据库窗体_间隔器.Value)), GetTaskManageGroup().配置_数据库窗体_连接地址.Text.Trim, GetTaskManageGroup().配置_数据库窗体_查询密码.Text.Trim, GetTaskManageGroup().数据库密码.Text, sqlString, ApplicationData.DataType.MySql)
+        Dim caption As String = GetTaskManageGroup().databaseSettingsNameTextBox.Text.Trim
+        Dim info As New ApplicationData.DataBaseInfo(GetTaskManageGroup().databaseSettingsNameTextBox.Text.Trim, GetTaskManageGroup().databaseAddressTextBox.Text.Trim, CStr(Convert.ToInt32(GetTaskManageGroup().databasePortNumericUpDown.Value)), GetTaskManageGroup().databaseNameTextBox.Text.Trim, GetTaskManageGroup().DatabaseUserTextBox.Text.Trim, GetTaskManageGroup().databasePasswordTextBox.Text, sqlString, ApplicationData.DataType.MySql)
         Dim key As String
         Dim bases As List(Of String)
         ' An existing caption is overwritten instead of being added twice. The lookup uses the
@@ -442,31 +442,31 @@ Partial Public Module Runing
         ' selected both restore to 0. The index is taken from the delete list alone and
         ' applied to all three lists.
         Dim index As Integer = 0
-        If GetTaskManageGroup().配置_数据库窗体_删除器.SelectedIndex > 0 Then
-            index = GetTaskManageGroup().配置_数据库窗体_删除器.SelectedIndex
+        If GetTaskManageGroup().myDatabaseComboBox.SelectedIndex > 0 Then
+            index = GetTaskManageGroup().myDatabaseComboBox.SelectedIndex
         End If
-        GetTaskManageGroup().配置_数据库窗体_删除器.Items.Clear()
+        GetTaskManageGroup().myDatabaseComboBox.Items.Clear()
         GetTaskManageGroup().DatabaseComboBox.Items.Clear()
-        GetTaskManageGroup().配置_数据库字段视图_选择器.Items.Clear()
+        GetTaskManageGroup().advancedUploadMyDatabaseComboBox.Items.Clear()
         For Each item In AppData.GetDataBaseInfos()
-            GetTaskManageGroup().配置_数据库窗体_删除器.Items.Add(item)
+            GetTaskManageGroup().myDatabaseComboBox.Items.Add(item)
             GetTaskManageGroup().DatabaseComboBox.Items.Add(item)
-            GetTaskManageGroup().配置_数据库字段视图_选择器.Items.Add(item)
+            GetTaskManageGroup().advancedUploadMyDatabaseComboBox.Items.Add(item)
         Next
-        If GetTaskManageGroup().配置_数据库窗体_删除器.Items.Count > 0 Then
+        If GetTaskManageGroup().myDatabaseComboBox.Items.Count > 0 Then
             ' An index past the new end falls back to 0. With 3 profiles and the third
             ' selected, removing one leaves 2 items, so index 2 becomes 0.
-            GetTaskManageGroup().配置_数据库窗体_删除器.SelectedIndex = CInt(IIf(GetTaskManageGroup().配置_数据库窗体_删除器.Items.Count - 1 >= index, index, 0))
+            GetTaskManageGroup().myDatabaseComboBox.SelectedIndex = CInt(IIf(GetTaskManageGroup().myDatabaseComboBox.Items.Count - 1 >= index, index, 0))
         End If
         If GetTaskManageGroup().DatabaseComboBox.Items.Count > 0 Then
             GetTaskManageGroup().DatabaseComboBox.SelectedIndex = CInt(IIf(GetTaskManageGroup().DatabaseComboBox.Items.Count - 1 >= index, index, 0))
         End If
-        If GetTaskManageGroup().配置_数据库字段视图_选择器.Items.Count > 0 Then
-            GetTaskManageGroup().配置_数据库字段视图_选择器.SelectedIndex = CInt(IIf(GetTaskManageGroup().配置_数据库字段视图_选择器.Items.Count - 1 >= index, index, 0))
+        If GetTaskManageGroup().advancedUploadMyDatabaseComboBox.Items.Count > 0 Then
+            GetTaskManageGroup().advancedUploadMyDatabaseComboBox.SelectedIndex = CInt(IIf(GetTaskManageGroup().advancedUploadMyDatabaseComboBox.Items.Count - 1 >= index, index, 0))
         End If
-        GetTaskManageGroup().配置_数据库窗体_删除器.DisplayMember = StringTable.GetString(305102166)
+        GetTaskManageGroup().myDatabaseComboBox.DisplayMember = StringTable.GetString(305102166)
         GetTaskManageGroup().DatabaseComboBox.DisplayMember = StringTable.GetString(305102166)
-        GetTaskManageGroup().配置_数据库字段视图_选择器.DisplayMember = StringTable.GetString(305102166)
+        GetTaskManageGroup().advancedUploadMyDatabaseComboBox.DisplayMember = StringTable.GetString(305102166)
     End Sub
 
 #End Region

@@ -246,11 +246,11 @@ restartScan:
 
 #Region "数据库信息窗体"
     Private Sub BindSelectedDatabase(ByVal e As Object, ByVal [as] As System.EventArgs)
-        If GetTaskManageGroup.DatabaseList.SelectedItem Is Nothing Then
+        If GetTaskManageGroup.advancedUploadMyDatabaseComboBox.SelectedItem Is Nothing Then
             MessageBox.Show("请先选择数据库信息再进行操作", StringTable.GetString(305079547), MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return
         End If
-        Dim dbInfo As ApplicationData.DataBaseInfo = CType(GetTaskManageGroup.DatabaseList.SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo)).Value
+        Dim dbInfo As ApplicationData.DataBaseInfo = CType(GetTaskManageGroup.advancedUploadMyDatabaseComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo)).Value
         Dim catalog As SourceCatalog = GetTaskManageGroup.RuleTree.Tag
         Dim binding As SourceCatalog.CatalogBinding = GetTaskManageGroup.DatabaseTree.Tag
         ' The binding is created once and kept in DatabaseTree.Tag. Later calls reuse it with the

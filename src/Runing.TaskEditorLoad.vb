@@ -13,14 +13,14 @@ Partial Module Runing
         Try
 
             ' With no row selected the user is prompted and nothing is loaded.
-            If GetTaskManageGroup().DataGridView1.CurrentRow Is Nothing Then
+            If GetTaskManageGroup()._taskManagementGridView.CurrentRow Is Nothing Then
                 MessageBox.Show("请先选择一条要编辑的任务!", "提示")
                 Return
             End If
             FormStep = 1
             ' CurrentTask is replaced before the null test, so a row whose Tag holds no task
             ' leaves CurrentTask as Nothing. A Tag of any other type throws on the cast.
-            CurrentTask = CType(GetTaskManageGroup().DataGridView1.CurrentRow.Tag, AcquisitionTask)
+            CurrentTask = CType(GetTaskManageGroup()._taskManagementGridView.CurrentRow.Tag, AcquisitionTask)
             If CurrentTask Is Nothing Then Return
             FormStep = 2
             With GetTaskManageGroup()
@@ -595,10 +595,10 @@ Partial Module Runing
                 ' Unlike the rules above, SpecialType has no checkbox; it is selected only when it
                 ' is a key in GetFilters.
                 If AppData.GetFilters().ContainsKey(CurrentTask.GetUploadRules().SpecialType) Then
-                    For i As Integer = 0 To .ComboSlot8.Items.Count - 1
-                        Dim t As KeyValuePair(Of String, ApplicationData.ConnectionEntry) = CType(.ComboSlot8.Items(i), KeyValuePair(Of String, ApplicationData.ConnectionEntry))
+                    For i As Integer = 0 To .ExistingTemplateComboBox.Items.Count - 1
+                        Dim t As KeyValuePair(Of String, ApplicationData.ConnectionEntry) = CType(.ExistingTemplateComboBox.Items(i), KeyValuePair(Of String, ApplicationData.ConnectionEntry))
                         If t.Key = CurrentTask.GetUploadRules().SpecialType Then
-                            .ComboSlot8.SelectedIndex = i
+                            .ExistingTemplateComboBox.SelectedIndex = i
                             Exit For
                         End If
                     Next
@@ -619,7 +619,7 @@ Partial Module Runing
 
 
                 FormStep = 17
-                .atsCombinationName.Text = CurrentTask.GetCaption()
+                ._taskNameTextBox.Text = CurrentTask.GetCaption()
                 If CurrentTask.GetHUpRules() Is Nothing Then
                     Dim topcategory As New List(Of String)
                     Dim CategoryDtb As New List(Of DataTable)

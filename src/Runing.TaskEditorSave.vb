@@ -189,9 +189,9 @@ Partial Public Module Runing
                 End If
             End If
 
-            If GetTaskManageGroup().atsCombinationName.Text.Trim.Length = 0 Then
+            If GetTaskManageGroup()._taskNameTextBox.Text.Trim.Length = 0 Then
                 MessageBox.Show(StringTable.GetString(305083424), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                GetTaskManageGroup().atsCombinationName.Focus()
+                GetTaskManageGroup()._taskNameTextBox.Focus()
                 Exit Sub
             End If
 
@@ -453,7 +453,7 @@ Partial Public Module Runing
                     Else
                         .SetClickUriValue(String.Empty)
                     End If
-                    .SetBusinessSel(CType(GetTaskManageGroup().atsBusiness.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.ConnectionEntry)).Key)
+                    .SetBusinessSel(CType(GetTaskManageGroup().ExistingTemplateComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.ConnectionEntry)).Key)
                     ' Two numeric values are joined by the separator string that the other value
                     ' pairs in this handler use too. Readers of this value split on that same string.
                     .SetClickIntervalTime(CStr(GetTaskManageGroup().ClickCountLowerNumericUpDown.Value) & StringTable.GetString(305089746) & CStr(GetTaskManageGroup().ClickCountUpperNumericUpDown.Value))
@@ -558,7 +558,7 @@ Partial Public Module Runing
             Dim classTask As AcquisitionTask = New AcquisitionTask
             With (classTask)
                 FormStep = 15
-                .SetCaption(GetTaskManageGroup().atsCombinationName.Text.Trim)
+                .SetCaption(GetTaskManageGroup()._taskNameTextBox.Text.Trim)
                 If (GetTaskManageGroup().taobaoSiteRadioButton.Checked) Then
                     .SetWebsite(StringTable.GetString(305102705))
 
@@ -917,11 +917,11 @@ Partial Public Module Runing
                 ' Secondary storage must pass the same allow-list check as the main database
                 ' above.
                 If GetTaskManageGroup().atsStorageSecondaryData.Checked Then
-                    If GetTaskManageGroup().atsSecondaryDataBase.SelectedItem Is Nothing Then
+                    If GetTaskManageGroup().advancedUploadMyDatabaseComboBox.SelectedItem Is Nothing Then
                         MessageBox.Show(StringTable.GetString(305072559), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         Exit Sub
                     End If
-                    Dim dbi As KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo) = CType(GetTaskManageGroup().atsSecondaryDataBase.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo))
+                    Dim dbi As KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo) = CType(GetTaskManageGroup().advancedUploadMyDatabaseComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo))
 
                     Dim DbFolder2 As New List(Of String)
                     DbFolder2.AddRange(AppUtilities.ApplicationTitle.Split(","c))
@@ -992,8 +992,8 @@ Partial Public Module Runing
 
                 FormStep = 21
                 '显示到定时器里面
-                rowIndex = CStr(GetTaskManageGroup().atsCombinationList.Rows.Add(classTask.GetCaption(), classTask.GetCaseName(), classTask.GetKeyword(), IIf(classTask.GetPriceRange() = PointF.Empty, StringTable.GetString(305102583), classTask.GetPriceRange().X & StringTable.GetString(305102536) & classTask.GetPriceRange().Y), classTask.GetUrl(), IIf(classTask.ApiAcquisition IsNot Nothing, IIf(classTask.GetPage().Y = 10, StringTable.GetString(305102558), classTask.GetPage().X), IIf(classTask.GetPage() = Point.Empty, StringTable.GetString(305102558), classTask.GetPage().X & StringTable.GetString(305102536) & classTask.GetPage().Y))))
-                GetTaskManageGroup().atsCombinationList.Rows.Item(CInt(rowIndex)).Tag = classTask
+                rowIndex = CStr(GetTaskManageGroup()._taskManagementGridView.Rows.Add(classTask.GetCaption(), classTask.GetCaseName(), classTask.GetKeyword(), IIf(classTask.GetPriceRange() = PointF.Empty, StringTable.GetString(305102583), classTask.GetPriceRange().X & StringTable.GetString(305102536) & classTask.GetPriceRange().Y), classTask.GetUrl(), IIf(classTask.ApiAcquisition IsNot Nothing, IIf(classTask.GetPage().Y = 10, StringTable.GetString(305102558), classTask.GetPage().X), IIf(classTask.GetPage() = Point.Empty, StringTable.GetString(305102558), classTask.GetPage().X & StringTable.GetString(305102536) & classTask.GetPage().Y))))
+                GetTaskManageGroup()._taskManagementGridView.Rows.Item(CInt(rowIndex)).Tag = classTask
                 classTask.SaveTaskConfig(My.Computer.Keyboard.CtrlKeyDown AndAlso File.Exists(StringTable.GetString(305085512)))
                 MessageBox.Show(StringTable.GetString(305085480))
             End If

@@ -12,11 +12,11 @@ Partial Public Module Runing
 
     Private Sub OnDeleteTaskClick(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
-            If GetTaskManageGroup().TaskGrid.CurrentRow Is Nothing Then
+            If GetTaskManageGroup()._taskManagementGridView.CurrentRow Is Nothing Then
                 MessageBox.Show(StringTable.GetString(305085951), StringTable.GetString(305085896), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Return
             End If
-            CurrentTask = CType(GetTaskManageGroup().TaskGrid.CurrentRow.Tag, AcquisitionTask)
+            CurrentTask = CType(GetTaskManageGroup()._taskManagementGridView.CurrentRow.Tag, AcquisitionTask)
             If CurrentTask Is Nothing Then Return
             Dim task As AcquisitionTask = CurrentTask
             ' A task in the 采集中 state cannot be deleted.
@@ -81,8 +81,8 @@ Partial Public Module Runing
             ' after a deletion the same index picks the next task.
             Dim manageGridIndex As Integer
             If GetTaskManageGroup() IsNot Nothing Then
-                If GetTaskManageGroup().TaskGrid.CurrentRow IsNot Nothing Then manageGridIndex = GetTaskManageGroup().TaskGrid.CurrentRow.Index
-                GetTaskManageGroup().TaskGrid.Rows.Clear()
+                If GetTaskManageGroup()._taskManagementGridView.CurrentRow IsNot Nothing Then manageGridIndex = GetTaskManageGroup()._taskManagementGridView.CurrentRow.Index
+                GetTaskManageGroup()._taskManagementGridView.Rows.Clear()
             End If
             ' Tasks stays Nothing if the task folder was missing. The exception this raises is
             ' caught below and reported.
@@ -109,15 +109,15 @@ Partial Public Module Runing
                     End With
                     GetTaskListGrid().Rows(index).Tag = task
                     If GetTaskManageGroup() IsNot Nothing Then
-                        ' Values are passed by position and must follow the TaskGrid column order.
-                        Dim manageRowIndex As Integer = GetTaskManageGroup().TaskGrid.Rows.Add(task.GetCaption(), task.GetCaseName(), task.GetKeyword(), IIf(task.GetPriceRange() = PointF.Empty, StringTable.GetString(305102583), task.GetPriceRange().X & StringTable.GetString(305102536) & task.GetPriceRange().Y), task.GetUrl(), IIf(task.ApiAcquisition IsNot Nothing, IIf(task.GetPage().Y = 10, StringTable.GetString(305102558), task.GetPage().X), IIf(task.GetPage() = Point.Empty, StringTable.GetString(305102558), task.GetPage().X & StringTable.GetString(305102536) & task.GetPage().Y)))
-                        GetTaskManageGroup().TaskGrid.Rows(manageRowIndex).Tag = task
+                        ' Values are passed by position and must follow the _taskManagementGridView column order.
+                        Dim manageRowIndex As Integer = GetTaskManageGroup()._taskManagementGridView.Rows.Add(task.GetCaption(), task.GetCaseName(), task.GetKeyword(), IIf(task.GetPriceRange() = PointF.Empty, StringTable.GetString(305102583), task.GetPriceRange().X & StringTable.GetString(305102536) & task.GetPriceRange().Y), task.GetUrl(), IIf(task.ApiAcquisition IsNot Nothing, IIf(task.GetPage().Y = 10, StringTable.GetString(305102558), task.GetPage().X), IIf(task.GetPage() = Point.Empty, StringTable.GetString(305102558), task.GetPage().X & StringTable.GetString(305102536) & task.GetPage().Y)))
+                        GetTaskManageGroup()._taskManagementGridView.Rows(manageRowIndex).Tag = task
                     End If
                 Next
 
                 ' If the grid now has fewer rows than the stored index, nothing is selected.
-                If GetTaskManageGroup() IsNot Nothing AndAlso GetTaskManageGroup().TaskGrid.Rows.Count > manageGridIndex Then
-                    GetTaskManageGroup().TaskGrid.Rows(manageGridIndex).Selected = True
+                If GetTaskManageGroup() IsNot Nothing AndAlso GetTaskManageGroup()._taskManagementGridView.Rows.Count > manageGridIndex Then
+                    GetTaskManageGroup()._taskManagementGridView.Rows(manageGridIndex).Selected = True
                 End If
             End If
         Catch ex As Exception
@@ -333,11 +333,11 @@ Partial Public Module Runing
     End Sub
 
     Private Sub OnOpenFileClick(ByVal sender As Object, ByVal e As System.EventArgs)
-        GetTaskManageGroup().OpenDataFileDialog.Filter = StringTable.GetString(305086174)
-        If GetTaskManageGroup().OpenDataFileDialog.ShowDialog() = DialogResult.OK Then
-            Dim content As String = AppUtilities.DecryptFile(GetTaskManageGroup().OpenDataFileDialog.FileName, AppUtilities.ConfigKey)
+        GetTaskManageGroup().openFileDialog.Filter = StringTable.GetString(305086174)
+        If GetTaskManageGroup().openFileDialog.ShowDialog() = DialogResult.OK Then
+            Dim content As String = AppUtilities.DecryptFile(GetTaskManageGroup().openFileDialog.FileName, AppUtilities.ConfigKey)
             Dim result As New AcquisitionResult(Nothing)
-            If result.LoadFromXml(GetTaskManageGroup().OpenDataFileDialog.FileName) Then
+            If result.LoadFromXml(GetTaskManageGroup().openFileDialog.FileName) Then
                 Dim catalog As SourceCatalog = CType(GetTaskManageGroup().SourceTreeView.Tag, SourceCatalog)
                 catalog.Records2 = result.Records
                 GetTaskManageGroup().RecordComboBox.DataSource = result.Records

@@ -5,9 +5,9 @@ Partial Module Runing
     '  编辑关联词
     Private Sub ShowWordGroupTab(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        GetTaskManageGroup().TabControl2.SelectedTab = GetTaskManageGroup().TabPage10
-        GetTaskManageGroup().TabControl4.SelectedTab = GetTaskManageGroup().TabPage31
-        GetTaskManageGroup().TextBox26.Focus()
+        GetTaskManageGroup().taskManagementTabControl.SelectedTab = GetTaskManageGroup()._otherSettingsTabPage
+        GetTaskManageGroup().secondaryTabControl.SelectedTab = GetTaskManageGroup().pseudoOriginalTabPage
+        GetTaskManageGroup().pseudoOriginalWordTextBox.Focus()
 
     End Sub
 
@@ -37,8 +37,8 @@ Partial Module Runing
 
     Private Sub AddWordPair(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
-            Dim mainWord As String = GetTaskManageGroup().TextBox26.Text.Trim()
-            Dim otherWord As String = GetTaskManageGroup().TextBox27.Text.Trim()
+            Dim mainWord As String = GetTaskManageGroup().pseudoOriginalWordTextBox.Text.Trim()
+            Dim otherWord As String = GetTaskManageGroup().pseudoOriginalAddWordTextBox.Text.Trim()
             ' Both words must be non-empty after trimming. Otherwise nothing changes and a warning
             ' is shown.
             If mainWord.Length > 0 AndAlso otherWord.Length > 0 Then
@@ -76,11 +76,11 @@ Partial Module Runing
                         AppData.GetReportItems().Add(otherWord, wordGroup)
                     End If
                 End If
-                GetTaskManageGroup().TextBox27.Text = String.Empty
-                GetTaskManageGroup().ListBox4.Items.Clear()
+                GetTaskManageGroup().pseudoOriginalAddWordTextBox.Text = String.Empty
+                GetTaskManageGroup().pseudoOriginalSynonymListBox.Items.Clear()
                 ' mainWord always has an entry by this point in each branch, so the list shows its
                 ' whole group.
-                GetTaskManageGroup().ListBox4.Items.AddRange(AppData.GetReportItems()(mainWord).Variants.ToArray)
+                GetTaskManageGroup().pseudoOriginalSynonymListBox.Items.AddRange(AppData.GetReportItems()(mainWord).Variants.ToArray)
             Else
                 System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076714), StringTable.GetString(305076249), MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End If
@@ -92,10 +92,10 @@ Partial Module Runing
 
     Private Sub FilterWordList(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim key As String = CType(sender, TextBox).Text.Trim
-        GetTaskManageGroup().ListBox4.Items.Clear()
+        GetTaskManageGroup().pseudoOriginalSynonymListBox.Items.Clear()
         ' An empty or unknown key leaves the list cleared rather than showing a stale group.
         If AppData.GetReportItems() IsNot Nothing AndAlso AppData.GetReportItems().ContainsKey(key) Then
-            GetTaskManageGroup().ListBox4.Items.AddRange(AppData.GetReportItems()(key).Variants.ToArray)
+            GetTaskManageGroup().pseudoOriginalSynonymListBox.Items.AddRange(AppData.GetReportItems()(key).Variants.ToArray)
         End If
     End Sub
 
@@ -120,32 +120,32 @@ Partial Module Runing
 
     '  添加
     Private Sub ShowTagLibraryTab(ByVal sender As Object, ByVal e As System.EventArgs)
-        GetTaskManageGroup().TabControl2.SelectedTab = GetTaskManageGroup().TabPage10
-        GetTaskManageGroup().TabControl4.SelectedTab = GetTaskManageGroup().TabPage32
-        GetTaskManageGroup().TextBox29.Focus()
+        GetTaskManageGroup().taskManagementTabControl.SelectedTab = GetTaskManageGroup()._otherSettingsTabPage
+        GetTaskManageGroup().secondaryTabControl.SelectedTab = GetTaskManageGroup().tagAndInternalLinkTabPage
+        GetTaskManageGroup()._tagLabelSettingsTextBox.Focus()
     End Sub
 
     '  导入采集文件
 
     Private Sub OpenTagFile(ByVal sender As Object, ByVal e As System.EventArgs)
-        GetTaskManageGroup().OpenFileDialog1.Filter = StringTable.GetString(305076568)
+        GetTaskManageGroup().openFileDialog.Filter = StringTable.GetString(305076568)
         ' The file name is cleared so the dialog does not offer the last chosen file.
-        GetTaskManageGroup().OpenFileDialog1.FileName = String.Empty
-        If GetTaskManageGroup().OpenFileDialog1.ShowDialog = DialogResult.OK Then
-            Dim content As String = File.ReadAllText(GetTaskManageGroup().OpenFileDialog1.FileName)
-            GetTaskManageGroup().TextBox29.Text = content
-            GetTaskManageGroup().TextBox47.Text = Path.GetFileNameWithoutExtension(GetTaskManageGroup().OpenFileDialog1.FileName)
+        GetTaskManageGroup().openFileDialog.FileName = String.Empty
+        If GetTaskManageGroup().openFileDialog.ShowDialog = DialogResult.OK Then
+            Dim content As String = File.ReadAllText(GetTaskManageGroup().openFileDialog.FileName)
+            GetTaskManageGroup()._tagLabelSettingsTextBox.Text = content
+            GetTaskManageGroup()._tagLibraryNameTextBox.Text = Path.GetFileNameWithoutExtension(GetTaskManageGroup().openFileDialog.FileName)
         End If
     End Sub
 
     '  添加采集完成
     Private Sub SaveTagFile(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        If GetTaskManageGroup().TextBox29.Text.Length > 0 Then
-            If GetTaskManageGroup().TextBox47.Text.Trim.Length > 0 Then
+        If GetTaskManageGroup()._tagLabelSettingsTextBox.Text.Length > 0 Then
+            If GetTaskManageGroup()._tagLibraryNameTextBox.Text.Trim.Length > 0 Then
                 ' Text over 100000 characters needs confirmation. Answering No leaves without
                 ' writing anything.
-                If GetTaskManageGroup().TextBox29.Text.Length > 100000 Then
+                If GetTaskManageGroup()._tagLabelSettingsTextBox.Text.Length > 100000 Then
                     If System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076541), StringTable.GetString(305076912), MessageBoxButtons.YesNo) = DialogResult.No Then
                         Exit Sub
                     End If
@@ -162,22 +162,22 @@ Partial Module Runing
                 If Not Directory.Exists(folder) Then
                     Directory.CreateDirectory(folder)
                 End If
-                Dim content As String = GetTaskManageGroup().TextBox29.Text
+                Dim content As String = GetTaskManageGroup()._tagLabelSettingsTextBox.Text
                 ' The file name is the trimmed name box text plus a fixed suffix.
-                File.WriteAllText(folder & GetTaskManageGroup().TextBox47.Text.Trim & StringTable.GetString(305093687), content)
+                File.WriteAllText(folder & GetTaskManageGroup()._tagLibraryNameTextBox.Text.Trim & StringTable.GetString(305093687), content)
                 ' Each name is listed in the combo box only once, so repeated saves don't add
                 ' duplicates.
-                If Not GetTaskManageGroup().AddTagComboBox.Items.Contains(GetTaskManageGroup().TextBox47.Text) Then
-                    GetTaskManageGroup().AddTagComboBox.Items.Add(GetTaskManageGroup().TextBox47.Text)
+                If Not GetTaskManageGroup().AddTagComboBox.Items.Contains(GetTaskManageGroup()._tagLibraryNameTextBox.Text) Then
+                    GetTaskManageGroup().AddTagComboBox.Items.Add(GetTaskManageGroup()._tagLibraryNameTextBox.Text)
                 End If
                 System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076895))
             Else
                 System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076846))
-                GetTaskManageGroup().TextBox47.Focus()
+                GetTaskManageGroup()._tagLibraryNameTextBox.Focus()
             End If
         Else
             System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076857))
-            GetTaskManageGroup().TextBox29.Focus()
+            GetTaskManageGroup()._tagLabelSettingsTextBox.Focus()
         End If
     End Sub
 
@@ -197,23 +197,23 @@ Partial Module Runing
     '  添加采集列表数据
     Private Sub ShowInternalLinkTab(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        GetTaskManageGroup().TabControl2.SelectedTab = GetTaskManageGroup().TabPage10
-        GetTaskManageGroup().TabControl4.SelectedTab = GetTaskManageGroup().TabPage32
-        GetTaskManageGroup().TextBox16.Focus()
+        GetTaskManageGroup().taskManagementTabControl.SelectedTab = GetTaskManageGroup()._otherSettingsTabPage
+        GetTaskManageGroup().secondaryTabControl.SelectedTab = GetTaskManageGroup().tagAndInternalLinkTabPage
+        GetTaskManageGroup().internalLinkKeywordTextBox.Focus()
     End Sub
 
     '  导入采集列表
     Private Sub OpenInternalLinkFile(ByVal sender As Object, ByVal e As System.EventArgs)
-        GetTaskManageGroup().OpenFileDialog1.Filter = StringTable.GetString(305076568)
-        If GetTaskManageGroup().OpenFileDialog1.ShowDialog = DialogResult.OK Then
-            Dim content As String = File.ReadAllText(GetTaskManageGroup().OpenFileDialog1.FileName)
+        GetTaskManageGroup().openFileDialog.Filter = StringTable.GetString(305076568)
+        If GetTaskManageGroup().openFileDialog.ShowDialog = DialogResult.OK Then
+            Dim content As String = File.ReadAllText(GetTaskManageGroup().openFileDialog.FileName)
             ' With a String argument this Split uses only the first character of vbCrLf, the
             ' carriage return. So each piece after the first still starts with a line feed, which
             ' TrimStart below removes.
             Dim lines() As String = content.Split(vbCrLf)
             Dim fields() As String
             Dim item As ListViewItem
-            GetTaskManageGroup().ListView1.Items.Clear()
+            GetTaskManageGroup()._internalLinkListView.Items.Clear()
 
             For i As Integer = 0 To UBound(lines)
                 ' A line needs at least one "|" to become a row: the text before it is the name
@@ -222,26 +222,26 @@ Partial Module Runing
                 If fields.Length > 1 Then
                     item = New ListViewItem(fields(0))
                     item.SubItems.Add(fields(1))
-                    GetTaskManageGroup().ListView1.Items.Add(item)
+                    GetTaskManageGroup()._internalLinkListView.Items.Add(item)
                 End If
             Next
             ' The name box takes the imported file's name, so saving again writes back under that
             ' name.
-            GetTaskManageGroup().TextBox25.Text = Path.GetFileNameWithoutExtension(GetTaskManageGroup().OpenFileDialog1.FileName)
+            GetTaskManageGroup().internalLinkLibraryNameTextBox.Text = Path.GetFileNameWithoutExtension(GetTaskManageGroup().openFileDialog.FileName)
         End If
     End Sub
 
     Private Sub BrowseFile(ByVal sender As Object, ByVal e As System.EventArgs)
-        GetTaskManageGroup().OpenFileDialog1.Filter = StringTable.GetString(305076568)
-        If GetTaskManageGroup().OpenFileDialog1.ShowDialog = DialogResult.OK Then
+        GetTaskManageGroup().openFileDialog.Filter = StringTable.GetString(305076568)
+        If GetTaskManageGroup().openFileDialog.ShowDialog = DialogResult.OK Then
 
         End If
     End Sub
     '  创建采集列表数据
     Private Sub SaveInternalLinkFile(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        If GetTaskManageGroup().ListView1.Items.Count > 0 Then
-            If GetTaskManageGroup().TextBox25.Text.Trim.Length > 0 Then
+        If GetTaskManageGroup()._internalLinkListView.Items.Count > 0 Then
+            If GetTaskManageGroup().internalLinkLibraryNameTextBox.Text.Trim.Length > 0 Then
                 Dim folder As String = System.Windows.Forms.Application.StartupPath
                 If Not folder.Substring(folder.Length - 1, 1) = Path.DirectorySeparatorChar Then
                     folder = folder & Path.DirectorySeparatorChar
@@ -251,20 +251,20 @@ Partial Module Runing
                     Directory.CreateDirectory(folder)
                 End If
                 Dim content As String = String.Empty
-                For i As Integer = 0 To GetTaskManageGroup().ListView1.Items.Count - 1
+                For i As Integer = 0 To GetTaskManageGroup()._internalLinkListView.Items.Count - 1
                     ' The separator goes before every item except the first, so the text never
                     ' starts with it. Each item is its name, a fixed separator and the second
                     ' column.
-                    content = content & IIf(i > 0, StringTable.GetString(305088171), String.Empty) & GetTaskManageGroup().ListView1.Items(i).Text & StringTable.GetString(305088618) & GetTaskManageGroup().ListView1.Items(i).SubItems(1).Text
+                    content = content & IIf(i > 0, StringTable.GetString(305088171), String.Empty) & GetTaskManageGroup()._internalLinkListView.Items(i).Text & StringTable.GetString(305088618) & GetTaskManageGroup()._internalLinkListView.Items(i).SubItems(1).Text
                 Next
-                File.WriteAllText(folder & GetTaskManageGroup().TextBox25.Text.Trim & StringTable.GetString(305093687), content)
-                If Not GetTaskManageGroup().AddInternalLinkComboBox.Items.Contains(GetTaskManageGroup().TextBox25.Text) Then
-                    GetTaskManageGroup().AddInternalLinkComboBox.Items.Add(GetTaskManageGroup().TextBox25.Text)
+                File.WriteAllText(folder & GetTaskManageGroup().internalLinkLibraryNameTextBox.Text.Trim & StringTable.GetString(305093687), content)
+                If Not GetTaskManageGroup().AddInternalLinkComboBox.Items.Contains(GetTaskManageGroup().internalLinkLibraryNameTextBox.Text) Then
+                    GetTaskManageGroup().AddInternalLinkComboBox.Items.Add(GetTaskManageGroup().internalLinkLibraryNameTextBox.Text)
                 End If
                 System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076895))
             Else
                 System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076846))
-                GetTaskManageGroup().TextBox25.Focus()
+                GetTaskManageGroup().internalLinkLibraryNameTextBox.Focus()
             End If
         Else
             System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076857))
@@ -274,19 +274,19 @@ Partial Module Runing
 
     '  添加采集列表数据
     Private Sub AddInternalLink(ByVal sender As Object, ByVal e As System.EventArgs)
-        If GetTaskManageGroup().TextBox16.Text.Trim.Length > 0 Then
-            If GetTaskManageGroup().TextBox13.Text.Trim.Length > 0 Then
+        If GetTaskManageGroup().internalLinkKeywordTextBox.Text.Trim.Length > 0 Then
+            If GetTaskManageGroup().internalLinkUrlTextBox.Text.Trim.Length > 0 Then
                 Dim item As ListViewItem
-                item = New ListViewItem(GetTaskManageGroup().TextBox16.Text.Trim)
-                Dim link As String = GetTaskManageGroup().TextBox13.Text.Trim
+                item = New ListViewItem(GetTaskManageGroup().internalLinkKeywordTextBox.Text.Trim)
+                Dim link As String = GetTaskManageGroup().internalLinkUrlTextBox.Text.Trim
                 If Not (link.Contains(StringTable.GetString(305076804)) AndAlso link.Contains(StringTable.GetString(305076822))) Then
                     link = StringTable.GetString(305076804) & link
                 End If
                 item.SubItems.Add(link)
-                GetTaskManageGroup().ListView1.Items.Add(item)
-                GetTaskManageGroup().TextBox16.Text = String.Empty
-                GetTaskManageGroup().TextBox13.Text = String.Empty
-                GetTaskManageGroup().TextBox16.Focus()
+                GetTaskManageGroup()._internalLinkListView.Items.Add(item)
+                GetTaskManageGroup().internalLinkKeywordTextBox.Text = String.Empty
+                GetTaskManageGroup().internalLinkUrlTextBox.Text = String.Empty
+                GetTaskManageGroup().internalLinkKeywordTextBox.Focus()
             Else
                 System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076775))
             End If

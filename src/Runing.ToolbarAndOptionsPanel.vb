@@ -16,7 +16,7 @@ Partial Public Module Runing
             GetMainForm().Controls.Add(GetTaskManageGroup())
             .BringToFront()
 
-            ' Makes sure the "默认" filter exists before ComboSlot8 is filled, so that list always
+            ' Makes sure the "默认" filter exists before ExistingTemplateComboBox is filled, so that list always
             ' has an entry to select.
             If Not AppData.GetFilters.ContainsKey("默认") Then AppData.GetFilters().Add("默认", New ApplicationData.ConnectionEntry("默认", "何*"))
             ' The handlers are attached before the SelectedIndex assignments further down. Those
@@ -25,64 +25,64 @@ Partial Public Module Runing
             ' stop that.
             AddHandler .CollectionSiteComboBox.SelectedIndexChanged, AddressOf OnSourceIndexChanged
             AddHandler .添加采集列表.Click, AddressOf StartSelectedLoad
-            AddHandler .rdoCheckFunc.CheckedChanged, AddressOf RefreshResizeSchemeLists
-            AddHandler .rdoCollectFunc.CheckedChanged, AddressOf RefreshResizeSchemeLists
-            AddHandler .SetComboBox2.SelectedIndexChanged, AddressOf LoadResizeScheme
-            AddHandler .SetButton4.Click, AddressOf SaveResizeScheme
-            AddHandler .ButtonSlot2.Click, AddressOf ShowImageResizeTab
-            AddHandler .EleventhButton.Click, AddressOf DeleteResizeScheme
-            AddHandler .SaveRuleButton.Click, AddressOf SaveWatermarkScheme
-            AddHandler .DeleteRuleButton.Click, AddressOf DeleteWatermarkScheme
-            AddHandler .ButtonSlot3.Click, AddressOf ShowWatermarkTab
-            AddHandler .ButtonSlot9.Click, AddressOf SaveConnection
-            AddHandler .SubmitButton.Click, AddressOf SubmitConfiguration
-            AddHandler .SaveButton.Click, AddressOf OnSaveSettingsClick
-            AddHandler .RemoveDatabaseButton.Click, AddressOf ConfirmRemoveDatabase
-            AddHandler .FirstComboBox.SelectedIndexChanged, AddressOf FillConnectionFields
+            AddHandler ._resizeThumbnailRadioButton.CheckedChanged, AddressOf RefreshResizeSchemeLists
+            AddHandler ._resizeContentImageRadioButton.CheckedChanged, AddressOf RefreshResizeSchemeLists
+            AddHandler ._resizeSchemeListComboBox.SelectedIndexChanged, AddressOf LoadResizeScheme
+            AddHandler ._resizeSchemeSaveButton.Click, AddressOf SaveResizeScheme
+            AddHandler .ResizeImageSettingsButton.Click, AddressOf ShowImageResizeTab
+            AddHandler .deleteResizeImageButton.Click, AddressOf DeleteResizeScheme
+            AddHandler ._watermarkSchemeSaveButton.Click, AddressOf SaveWatermarkScheme
+            AddHandler .deleteImageWatermarkButton.Click, AddressOf DeleteWatermarkScheme
+            AddHandler .ImageWatermarkSettingsButton.Click, AddressOf ShowWatermarkTab
+            AddHandler .ContentSaveButton.Click, AddressOf SaveConnection
+            AddHandler .TestConnectionButton.Click, AddressOf SubmitConfiguration
+            AddHandler .completeDatabaseButton.Click, AddressOf OnSaveSettingsClick
+            AddHandler .deleteDatabaseInfoButton.Click, AddressOf ConfirmRemoveDatabase
+            AddHandler .myDatabaseComboBox.SelectedIndexChanged, AddressOf FillConnectionFields
             AddHandler .addSpecifiedTimeButton.Click, AddressOf GenerateTimeSlots
-            AddHandler .ComboSlot8.SelectedIndexChanged, AddressOf ShowSelectedConnection
+            AddHandler .ExistingTemplateComboBox.SelectedIndexChanged, AddressOf ShowSelectedConnection
             AddHandler .FtpTestLoginButton.Click, AddressOf TestFtpLogin
-            AddHandler .ButtonSlot8.Click, AddressOf RemoveSelectedConnection
+            AddHandler .DeleteContentTemplateButton.Click, AddressOf RemoveSelectedConnection
             AddHandler ._uploadColumnComboBox.SelectedIndexChanged, AddressOf OnLevelSelected
             AddHandler .galleryColumnComboBox.SelectedIndexChanged, AddressOf OnLevelSelected
             AddHandler .articleColumnComboBox.SelectedIndexChanged, AddressOf OnLevelSelected
             AddHandler .DatabaseComboBox.SelectedIndexChanged, AddressOf StartBackgroundLoad
-            AddHandler .FirstButton.Click, AddressOf AddInternalLink
-            AddHandler .ThirdTextBox.KeyDown, AddressOf AddInternalLinkOnEnter
-            AddHandler .TextBox16.KeyDown, AddressOf AddInternalLinkOnEnter
-            AddHandler .SetButton7.Click, AddressOf SaveInternalLinkFile
-            AddHandler .SecondButton.Click, AddressOf OpenInternalLinkFile
-            AddHandler .ListView1.KeyDown, AddressOf DeleteSelectedItemsOnKey
+            AddHandler .internalLinkAddButton.Click, AddressOf AddInternalLink
+            AddHandler .internalLinkUrlTextBox.KeyDown, AddressOf AddInternalLinkOnEnter
+            AddHandler .internalLinkKeywordTextBox.KeyDown, AddressOf AddInternalLinkOnEnter
+            AddHandler ._internalLinkSaveButton.Click, AddressOf SaveInternalLinkFile
+            AddHandler .internalLinkOpenButton.Click, AddressOf OpenInternalLinkFile
+            AddHandler ._internalLinkListView.KeyDown, AddressOf DeleteSelectedItemsOnKey
             AddHandler .AddInternalLinkSettingsButton.Click, AddressOf ShowInternalLinkTab
-            AddHandler .SetButton3.Click, AddressOf SaveTagFile
-            AddHandler .SetButton22.Click, AddressOf OpenTagFile
+            AddHandler ._tagLibrarySaveButton.Click, AddressOf SaveTagFile
+            AddHandler ._tagLibraryOpenButton.Click, AddressOf OpenTagFile
             AddHandler .AddTagSettingsButton.Click, AddressOf ShowTagLibraryTab
-            AddHandler .SetButton1.Click, AddressOf OnSaveTaskClick
-            AddHandler .FourthButton.Click, AddressOf OnDeleteTaskClick
-            AddHandler .SetButton52.Click, AddressOf BrowseWatermarkFile
+            AddHandler ._saveTaskButton.Click, AddressOf OnSaveTaskClick
+            AddHandler .deleteTaskButton.Click, AddressOf OnDeleteTaskClick
+            AddHandler ._watermarkFileOpenButton.Click, AddressOf BrowseWatermarkFile
             AddHandler .AddTagCheckBox.CheckedChanged, AddressOf RefreshDatabaseListsOnChange
             AddHandler .AddInternalLinkCheckBox.CheckedChanged, AddressOf RefreshDatabaseListsOnChange
             AddHandler .watermarkOpacityNumericUpDown.ValueChanged, AddressOf RefreshDatabaseListsOnChange
-            AddHandler .ButtonSlot6.Click, AddressOf ShowThumbnailResizeTab
-            AddHandler .SetTextBox7.TextChanged, AddressOf OnPreviewClick
-            AddHandler .SetComboBox3.SelectedIndexChanged, AddressOf LoadWatermarkScheme
-            AddHandler .SetNumericUpDown32.ValueChanged, AddressOf OnPreviewClick
-            AddHandler .SetNumericUpDown2.ValueChanged, AddressOf OnPreviewClick
-            AddHandler .RuleCheckBox.CheckedChanged, AddressOf OnPreviewClick
-            AddHandler .BottomCenterRadioButton.CheckedChanged, AddressOf OnPreviewClick
-            AddHandler .SetCheckBox3.CheckedChanged, AddressOf OnPreviewClick
-            AddHandler .SetFourthCheckBox.CheckedChanged, AddressOf OnPreviewClick
-            AddHandler .SetCheckBox1.CheckedChanged, AddressOf OnPreviewClick
-            AddHandler .SetFirstCheckBox.CheckedChanged, AddressOf OnPreviewClick
-            AddHandler .SetFifthCheckBox.CheckedChanged, AddressOf OnPreviewClick
-            AddHandler .SetCheckBox2.CheckedChanged, AddressOf OnPreviewClick
-            AddHandler .SetSecondCheckBox2.CheckedChanged, AddressOf OnPreviewClick
-            AddHandler .SeventhButton.Click, AddressOf LoadWordGroups
-            AddHandler .EighthButton.Click, AddressOf OpenWordGroupsFile
-            AddHandler .EighthTextBox.TextChanged, AddressOf FilterWordList
-            AddHandler .TenthButton.Click, AddressOf AddWordPair
-            AddHandler .NinthButton.Click, AddressOf ExportWordGroups
-            AddHandler .ButtonSlot1.Click, AddressOf ShowWordGroupTab
+            AddHandler .ThumbnailSettingsButton.Click, AddressOf ShowThumbnailResizeTab
+            AddHandler ._watermarkFileTextBox.TextChanged, AddressOf OnPreviewClick
+            AddHandler ._watermarkSchemeListComboBox.SelectedIndexChanged, AddressOf LoadWatermarkScheme
+            AddHandler ._xOffsetNumericUpDown.ValueChanged, AddressOf OnPreviewClick
+            AddHandler ._yOffsetNumericUpDown.ValueChanged, AddressOf OnPreviewClick
+            AddHandler ._basePointBottomRightRadioButton.CheckedChanged, AddressOf OnPreviewClick
+            AddHandler ._basePointBottomCenterRadioButton.CheckedChanged, AddressOf OnPreviewClick
+            AddHandler ._basePointBottomLeftRadioButton.CheckedChanged, AddressOf OnPreviewClick
+            AddHandler ._basePointMiddleRightRadioButton.CheckedChanged, AddressOf OnPreviewClick
+            AddHandler ._basePointMiddleCenterRadioButton.CheckedChanged, AddressOf OnPreviewClick
+            AddHandler ._basePointMiddleLeftRadioButton.CheckedChanged, AddressOf OnPreviewClick
+            AddHandler ._basePointTopRightRadioButton.CheckedChanged, AddressOf OnPreviewClick
+            AddHandler ._basePointTopCenterRadioButton.CheckedChanged, AddressOf OnPreviewClick
+            AddHandler ._basePointTopLeftRadioButton.CheckedChanged, AddressOf OnPreviewClick
+            AddHandler .pseudoOriginalLoadLibraryButton.Click, AddressOf LoadWordGroups
+            AddHandler .pseudoOriginalViewLibraryButton.Click, AddressOf OpenWordGroupsFile
+            AddHandler .pseudoOriginalWordTextBox.TextChanged, AddressOf FilterWordList
+            AddHandler .pseudoOriginalAddButton.Click, AddressOf AddWordPair
+            AddHandler .pseudoOriginalSaveButton.Click, AddressOf ExportWordGroups
+            AddHandler .PseudoOriginalSettingsButton.Click, AddressOf ShowWordGroupTab
             AddHandler .UseRules.CheckedChanged, AddressOf OnUseRulesCheckedChanged
             AddHandler .LoadTablesButton.Click, AddressOf OnLoadTablesClick
             AddHandler .LoadTablesMenuItem.Click, AddressOf OnLoadTablesClick
@@ -107,7 +107,7 @@ Partial Public Module Runing
             AddHandler .taobaoSiteCategoryTreeView.AfterExpand, AddressOf OnTreeNodeExpanded
             AddHandler .ButtonSecond.Click, AddressOf OnLoadAreasClick
             AddHandler .taobaoShopGetCategoryButton.Click, AddressOf OnLoadShopCatsClick
-            AddHandler .OptionCheckBox.CheckedChanged, AddressOf OnAutoLoadChecked
+            AddHandler .配置_数据库窗体_自动加载.CheckedChanged, AddressOf OnAutoLoadChecked
             AddHandler .CatalogTree.DragDrop, AddressOf HandleCatalogTreeDrop
             AddHandler .GetMenuItemEight.Click, AddressOf AddRowRuleClick
             AddHandler .GetMenuItemNine.Click, AddressOf AddColumnRuleClick
@@ -117,7 +117,7 @@ Partial Public Module Runing
             AddHandler .TreeViewFirst.KeyDown, AddressOf OnF8KeyDown
             AddHandler .GetSecondMenuItem.Click, AddressOf DeleteNodeClick
             AddHandler .DeleteSelectionMenuItem.Click, AddressOf DeleteTreeSelection
-            AddHandler .ComboBoxSecond.SelectedIndexChanged, AddressOf OnDomainChanged
+            AddHandler .advancedUploadMyDatabaseComboBox.SelectedIndexChanged, AddressOf OnDomainChanged
             AddHandler .FetchPointsButton.Click, AddressOf OnFetchPointsClick
             AddHandler .TaobaoSitePidGetOtherConditionsButton.Click, AddressOf RunDetailSearch
             AddHandler .RelatedHotWordsButton.Click, AddressOf RunSearch
@@ -135,7 +135,7 @@ Partial Public Module Runing
             ' the restricted setup, and any other value selects the full one.
             If CInt(AppUtilities.UserName) = 0 Then
                 .CollectionSiteComboBox.Enabled = False
-                .TenthLabel.Visible = True
+                .trialNoticeLabel.Visible = True
                 .ResizeImageComboBox.Enabled = False
                 .pageRangeRadioButton.Checked = True
                 .startPageNumericUpDown.Value = 1
@@ -165,26 +165,26 @@ Partial Public Module Runing
             ' Index 0 exists in both setups, because each branch above adds at least "通用".
             .CollectionSiteComboBox.SelectedIndex = 0
             .taobaoSiteShopLevelComboBox.SelectedIndex = 0
-            .TypeComboBox.SelectedIndex = 0
+            .websiteProgramComboBox.SelectedIndex = 0
             ' The combo boxes hold the whole key/value pairs, not only the keys.
             For Each filter As KeyValuePair(Of String, ApplicationData.ConnectionEntry) In AppData.GetFilters()
-                .ComboSlot8.Items.Add(filter)
+                .ExistingTemplateComboBox.Items.Add(filter)
             Next
-            .ComboSlot8.DisplayMember = "Key"
+            .ExistingTemplateComboBox.DisplayMember = "Key"
             If AppData.GetFilters.Count > 0 Then
-                .ComboSlot8.SelectedIndex = 0
+                .ExistingTemplateComboBox.SelectedIndex = 0
             End If
             For Each kvp As KeyValuePair(Of String, ApplicationData.Category) In AppData.GetCategories
                 .ThumbnailComboBox.Items.Add(kvp)
-                .SetComboBox2.Items.Add(kvp)
+                ._resizeSchemeListComboBox.Items.Add(kvp)
             Next
             .ThumbnailComboBox.DisplayMember = "Key"
-            .SetComboBox2.DisplayMember = "Key"
+            ._resizeSchemeListComboBox.DisplayMember = "Key"
             If AppData.GetCategories.Count > 0 Then
                 .ThumbnailComboBox.SelectedIndex = 0
             End If
             If AppData.GetCategories.Count > 0 Then
-                .SetComboBox2.SelectedIndex = 0
+                ._resizeSchemeListComboBox.SelectedIndex = 0
             End If
             For Each kvp As KeyValuePair(Of String, ApplicationData.Category) In AppData.GetShopCategories()
                 .ResizeImageComboBox.Items.Add(kvp)
@@ -194,33 +194,33 @@ Partial Public Module Runing
                 .ResizeImageComboBox.SelectedIndex = 0
             End If
             For Each kvp As KeyValuePair(Of String, ApplicationData.CollectSite) In AppData.GetSites
-                .SetComboBox3.Items.Add(kvp)
+                ._watermarkSchemeListComboBox.Items.Add(kvp)
                 .ImageWatermarkComboBox.Items.Add(kvp)
             Next
-            .SetComboBox3.DisplayMember = "Key"
+            ._watermarkSchemeListComboBox.DisplayMember = "Key"
             .ImageWatermarkComboBox.DisplayMember = "Key"
             If AppData.GetSites.Count > 0 Then
-                .SetComboBox3.SelectedIndex = 0
+                ._watermarkSchemeListComboBox.SelectedIndex = 0
             End If
             If AppData.GetSites.Count > 0 Then
                 .ImageWatermarkComboBox.SelectedIndex = 0
             End If
             For Each kvp As KeyValuePair(Of String, ApplicationData.DataBaseInfo) In AppData.GetDataBaseInfos
-                .FirstComboBox.Items.Add(kvp)
+                .myDatabaseComboBox.Items.Add(kvp)
                 .DatabaseComboBox.Items.Add(kvp)
-                .ComboBoxSecond.Items.Add(kvp)
+                .advancedUploadMyDatabaseComboBox.Items.Add(kvp)
             Next
-            .FirstComboBox.DisplayMember = "Key"
+            .myDatabaseComboBox.DisplayMember = "Key"
             .DatabaseComboBox.DisplayMember = "Key"
-            .ComboBoxSecond.DisplayMember = "Key"
+            .advancedUploadMyDatabaseComboBox.DisplayMember = "Key"
             If AppData.GetDataBaseInfos.Count > 0 Then
-                .FirstComboBox.SelectedIndex = 0
+                .myDatabaseComboBox.SelectedIndex = 0
             End If
             If AppData.GetDataBaseInfos.Count > 0 Then
                 .DatabaseComboBox.SelectedIndex = 0
             End If
             If AppData.GetDataBaseInfos.Count > 0 Then
-                .ComboBoxSecond.SelectedIndex = 0
+                .advancedUploadMyDatabaseComboBox.SelectedIndex = 0
             End If
             .ReviewStatusComboBox.Items.AddRange(New String() {"标题敏感词", "内容敏感词"})
 
@@ -279,16 +279,16 @@ Partial Public Module Runing
                     ' tasks the page column shows "翻页" when Y is 10, otherwise X. For other tasks
                     ' it shows "翻页" when the page equals Nothing, otherwise "X,Y"; a page of 1 and
                     ' 5 shows "1,5".
-                    row = .SetDataGridView1.Rows.Add(task.GetCaption, task.GetCaseName, task.GetKeyword, IIf(task.GetPriceRange = Nothing, "未定位", task.GetPriceRange.X & "," & task.GetPriceRange.Y), task.GetUrl, IIf(Not task.ApiAcquisition Is Nothing, IIf(task.GetPage.Y = 10, "翻页", task.GetPage.X), IIf(task.GetPage = Nothing, "翻页", task.GetPage.X & "," & task.GetPage.Y)))
+                    row = ._taskManagementGridView.Rows.Add(task.GetCaption, task.GetCaseName, task.GetKeyword, IIf(task.GetPriceRange = Nothing, "未定位", task.GetPriceRange.X & "," & task.GetPriceRange.Y), task.GetUrl, IIf(Not task.ApiAcquisition Is Nothing, IIf(task.GetPage.Y = 10, "翻页", task.GetPage.X), IIf(task.GetPage = Nothing, "翻页", task.GetPage.X & "," & task.GetPage.Y)))
                     ' The row keeps the task object itself, so it can be reached again from the
                     ' row.
-                    .SetDataGridView1.Rows(row).Tag = task
+                    ._taskManagementGridView.Rows(row).Tag = task
                 Next
             End If
 
             ' The grid otherwise starts with its first row selected.
-            .SetDataGridView1.ClearSelection()
-            AddHandler .ShowTaskButton.Click, AddressOf ShowSelectedTask
+            ._taskManagementGridView.ClearSelection()
+            AddHandler .editTaskButton.Click, AddressOf ShowSelectedTask
             .InitializeItemList()
             .taobaoSiteSortComboBox.SelectedIndex = 0
             .shopCollectionSortComboBox.SelectedIndex = 0

@@ -406,12 +406,12 @@ Partial Public Module Runing
 
     '采集数据，发布淘宝,多线程
     Private Sub OnSaveSettingsClick(ByVal sender As Object, ByVal e As System.EventArgs)
-        ' widget.Tag must be a Boolean array with at least 7 elements, or the cast or the indexing
+        ' DatabaseUserTextBox.Tag must be a Boolean array with at least 7 elements, or the cast or the indexing
         ' below throws. Element 0 is not used.
-        Dim flags As Boolean() = CType(GetTaskManageGroup.widget.Tag, Boolean())
+        Dim flags As Boolean() = CType(GetTaskManageGroup.DatabaseUserTextBox.Tag, Boolean())
         ' In VB, CInt(True) is -1, so each flag is sent as "-1" or "0". The flags fill positions 5
-        ' to 10, and desshow.Text is the only text value not trimmed.
-        Dim infos() As String = {GetTaskManageGroup.配置_数据库窗体_服务器地址.Text.Trim, GetTaskManageGroup.配置_数据库窗体_连接地址.Text.Trim, GetTaskManageGroup.widget.Text.Trim, GetTaskManageGroup.数据库密码.Text, CStr(GetTaskManageGroup.desshow.Tag), CStr(CInt(flags(1))), CStr(CInt(flags(2))), CStr(CInt(flags(3))), CStr(CInt(flags(4))), CStr(CInt(flags(5))), CStr(CInt(flags(6)))}
+        ' to 10, and websiteProgramComboBox.Text is the only text value not trimmed.
+        Dim infos() As String = {GetTaskManageGroup.databaseAddressTextBox.Text.Trim, GetTaskManageGroup.databaseNameTextBox.Text.Trim, GetTaskManageGroup.DatabaseUserTextBox.Text.Trim, GetTaskManageGroup.databasePasswordTextBox.Text, CStr(GetTaskManageGroup.websiteProgramComboBox.Tag), CStr(CInt(flags(1))), CStr(CInt(flags(2))), CStr(CInt(flags(3))), CStr(CInt(flags(4))), CStr(CInt(flags(5))), CStr(CInt(flags(6)))}
 
         ' This is a foreground thread by default, so the process stays alive until RunExportJob
         ' returns.

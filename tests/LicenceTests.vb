@@ -30,7 +30,7 @@ Public Class LicenceTests
         Runing.GetTaskManageButton().PerformClick()
         Runing.Tasks = New Dictionary(Of String, Runing.AcquisitionTask) From {{"一", NewTask("一", "库")}, {"二", NewTask("二", "库")}, {"三", NewTask("三", "库")}}
         Dim messages As List(Of String) = DismissMessageBoxes()
-        ClickOnItsTab(Runing.GetTaskManageGroup().SetButton1)
+        ClickOnItsTab(Runing.GetTaskManageGroup()._saveTaskButton)
         Assert.True(PumpUntil(Function() messages.Count = 1))
         Assert.Equal(3, Runing.Tasks.Count)
     End Sub

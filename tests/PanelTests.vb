@@ -99,15 +99,15 @@ Public Class PanelTests
     <Fact>
     Public Sub Each设置ButtonOpensItsPageOf其它设置()
         Dim panel As OptionsPanel = OpenPanelAtLevel("1")
-        For Each jump In {Tuple.Create(panel.ResizeImageSettingsButton, panel._mainTabControl, panel._tabPage3),
-                          Tuple.Create(panel.ThumbnailSettingsButton, panel._mainTabControl, panel._tabPage3),
-                          Tuple.Create(panel.ImageWatermarkSettingsButton, panel._mainTabControl, panel._tabPage4),
-                          Tuple.Create(panel.PseudoOriginalSettingsButton, panel.secondaryTabControl, panel.tabPage1),
-                          Tuple.Create(panel.AddTagSettingsButton, panel.secondaryTabControl, panel.tabPage5),
-                          Tuple.Create(panel.AddInternalLinkSettingsButton, panel.secondaryTabControl, panel.tabPage5)}
+        For Each jump In {Tuple.Create(panel.ResizeImageSettingsButton, panel._mainTabControl, panel._resizeImageTabPage),
+                          Tuple.Create(panel.ThumbnailSettingsButton, panel._mainTabControl, panel._resizeImageTabPage),
+                          Tuple.Create(panel.ImageWatermarkSettingsButton, panel._mainTabControl, panel._imageWatermarkTabPage),
+                          Tuple.Create(panel.PseudoOriginalSettingsButton, panel.secondaryTabControl, panel.pseudoOriginalTabPage),
+                          Tuple.Create(panel.AddTagSettingsButton, panel.secondaryTabControl, panel.tagAndInternalLinkTabPage),
+                          Tuple.Create(panel.AddInternalLinkSettingsButton, panel.secondaryTabControl, panel.tagAndInternalLinkTabPage)}
             jump.Item2.SelectedIndex = If(jump.Item3 Is jump.Item2.TabPages(0), 1, 0)
             ClickOnItsTab(jump.Item1)
-            Assert.Same(panel._otherSettingsTabPage, panel.MainTabs.SelectedTab)
+            Assert.Same(panel._otherSettingsTabPage, panel.taskManagementTabControl.SelectedTab)
             Assert.Same(jump.Item3, jump.Item2.SelectedTab)
         Next
     End Sub
@@ -129,14 +129,14 @@ Public Class PanelTests
     <Fact>
     Public Sub AnIpBindingShowsAndSavesItsOwnPattern()
         Dim panel As OptionsPanel = OpenPanelAtLevel("1")
-        Dim entries = Function() panel.授权IP.Items.Cast(Of KeyValuePair(Of String, Runing.ApplicationData.ConnectionEntry))().Select(Function(k) k.Key).ToList()
-        panel.授权IP.SelectedIndex = entries().IndexOf("默认")
+        Dim entries = Function() panel.ExistingTemplateComboBox.Items.Cast(Of KeyValuePair(Of String, Runing.ApplicationData.ConnectionEntry))().Select(Function(k) k.Key).ToList()
+        panel.ExistingTemplateComboBox.SelectedIndex = entries().IndexOf("默认")
         Assert.Equal("何*", panel.IP.Text)
-        panel.添加标题.Text = "绑定甲"
+        panel._contentTemplateNameTextBox.Text = "绑定甲"
         panel.IP.Text = "[甲]*"
-        ClickOnItsTab(panel.ButtonSlot9)
-        panel.授权IP.SelectedIndex = entries().IndexOf("默认")
-        panel.授权IP.SelectedIndex = entries().IndexOf("绑定甲")
+        ClickOnItsTab(panel.ContentSaveButton)
+        panel.ExistingTemplateComboBox.SelectedIndex = entries().IndexOf("默认")
+        panel.ExistingTemplateComboBox.SelectedIndex = entries().IndexOf("绑定甲")
         Assert.Equal("[甲]*", panel.IP.Text)
         Runing.AppData.GetFilters().Remove("绑定甲")
     End Sub
@@ -150,11 +150,11 @@ Public Class PanelTests
         Runing.AppData.GetShopCategories().Clear()
         Runing.AppData.GetCategories()("缩略图甲") = New Runing.ApplicationData.Category("缩略图甲", New Drawing.Point(100, 0))
         Runing.AppData.GetShopCategories()("缩放甲") = New Runing.ApplicationData.Category("缩放甲", New Drawing.Point(0, 300))
-        Dim schemes = Function() panel.cmbCollectRules.Items.Cast(Of KeyValuePair(Of String, Runing.ApplicationData.Category))().Select(Function(k) k.Key).ToList()
-        panel.rdoCollectFunc.Checked = True
+        Dim schemes = Function() panel._resizeSchemeListComboBox.Items.Cast(Of KeyValuePair(Of String, Runing.ApplicationData.Category))().Select(Function(k) k.Key).ToList()
+        panel._resizeContentImageRadioButton.Checked = True
         Assert.Contains("缩放甲", schemes())
         Assert.DoesNotContain("缩略图甲", schemes())
-        panel.rdoCheckFunc.Checked = True
+        panel._resizeThumbnailRadioButton.Checked = True
         Assert.Contains("缩略图甲", schemes())
         Assert.DoesNotContain("缩放甲", schemes())
     End Sub

@@ -114,11 +114,11 @@ Public Class RuleTreeTests
         project.Records2 = New List(Of Runing.AcquisitionResult.Record)
         panel.GetTreeView1().Tag = project
         Dim other As New Runing.ApplicationData.DataBaseInfo("库乙", "127.0.0.1", "3306", "other", "taoke", "taoke", String.Empty, Runing.ApplicationData.DataType.MySql)
-        panel.ComboBoxSecond.Items.Add(New KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)("库乙", other))
-        panel.ComboBoxSecond.SelectedIndex = 0
+        panel.advancedUploadMyDatabaseComboBox.Items.Add(New KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)("库乙", other))
+        panel.advancedUploadMyDatabaseComboBox.SelectedIndex = 0
         ClickOnItsTab(panel.ConnectDatabaseButton)
         ClickOnItsTab(panel.ConnectDatabaseButton)
-        panel.ComboBoxSecond.SelectedIndex = 1
+        panel.advancedUploadMyDatabaseComboBox.SelectedIndex = 1
         ClickOnItsTab(panel.ConnectDatabaseButton)
         Dim binding As CatalogBinding = panel.DatabaseTree.Tag
         Assert.True(binding.IsBuilt())
@@ -176,7 +176,7 @@ Public Class RuleTreeTests
         Dim tree As TreeView = panel.myDatabaseTreeView
         ShowItsTab(tree)
         tree.SelectedNode = tree.Nodes.Add("goods", "goods")
-        panel.ComboBoxSecond.SelectedIndex = -1
+        panel.advancedUploadMyDatabaseComboBox.SelectedIndex = -1
         panel.LoadColumnsButton.PerformClick()
         Assert.True(PumpUntil(Function() _messages.Count = 1))
         Assert.Empty(tree.Nodes("goods").Nodes)

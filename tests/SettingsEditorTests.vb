@@ -29,10 +29,10 @@ Public Class SettingsEditorTests
     <Fact>
     Public Sub ALinkAddedWithoutItsMarkersIsStoredWithThePrefix()
         Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
-        panel.TextBox16.Text = "连衣裙"
-        panel.TextBox13.Text = "item.example/1"
-        ClickOnItsTab(panel.FirstButton)
-        Assert.Equal(StringTable.GetString(305076804) & "item.example/1", panel.ListView1.Items.Cast(Of ListViewItem)().Last().SubItems(1).Text)
+        panel.internalLinkKeywordTextBox.Text = "连衣裙"
+        panel.internalLinkUrlTextBox.Text = "item.example/1"
+        ClickOnItsTab(panel.internalLinkAddButton)
+        Assert.Equal(StringTable.GetString(305076804) & "item.example/1", panel._internalLinkListView.Items.Cast(Of ListViewItem)().Last().SubItems(1).Text)
     End Sub
 
     <Fact>
@@ -42,9 +42,9 @@ Public Class SettingsEditorTests
         Runing.AppData.SetCategories(New Dictionary(Of String, Runing.ApplicationData.KeywordGroup))
         Try
             For Each pair As String() In New String()() {New String() {"美丽", "漂亮"}, New String() {"便宜", "实惠"}, New String() {"美丽", "便宜"}}
-                panel.TextBox26.Text = pair(0)
-                panel.TextBox27.Text = pair(1)
-                ClickOnItsTab(panel.TenthButton)
+                panel.pseudoOriginalWordTextBox.Text = pair(0)
+                panel.pseudoOriginalAddWordTextBox.Text = pair(1)
+                ClickOnItsTab(panel.pseudoOriginalAddButton)
             Next
             Assert.Equal({"美丽", "漂亮"}, Runing.AppData.GetReportItems()("美丽").Variants)
             Assert.Equal({"便宜", "实惠"}, Runing.AppData.GetReportItems()("便宜").Variants)
@@ -103,12 +103,12 @@ Public Class SettingsEditorTests
         project.PrimaryFields.Add("列表及颜色", New Runing.SourceCatalog.CatalogEntry("列表及颜色", "列表及颜色", Runing.SourceCatalog.ValueKind.Text, project, False))
         panel.atsOtherAPI.Tag = project
         panel.atsStorageSecondaryData.Checked = True
-        panel.atsSecondaryDataBase.SelectedIndex = 0
+        panel.advancedUploadMyDatabaseComboBox.SelectedIndex = 0
         panel.EnableFtpUploadCheckBox.Checked = True
         panel.FtpServerTextBox.Text = "a.cn"
         panel.FtpUsernameTextBox.Text = "u"
         panel.ftpServerFolderTextBox.Text = String.Empty
-        ClickOnItsTab(panel.SetButton1)
+        ClickOnItsTab(panel._saveTaskButton)
         Assert.True(Runing.Tasks IsNot Nothing AndAlso Runing.Tasks.ContainsKey("任务甲"), String.Join("|", _messages))
         Assert.Equal(StringTable.GetString(305075334) & "a.cn", Runing.Tasks("任务甲").GetUploadRules().GetFtpHost())
     End Sub

@@ -45,7 +45,7 @@ Public Class TaskEditorTests
         panel.tableNameTextBox.Text = "goods"
         panel.atsOtherAPI.Tag = NewProject()
         panel.atsStorageSecondaryData.Checked = True
-        panel.atsSecondaryDataBase.SelectedIndex = 0
+        panel.advancedUploadMyDatabaseComboBox.SelectedIndex = 0
     End Sub
 
     ''' <summary>
@@ -80,25 +80,25 @@ Public Class TaskEditorTests
     Public Sub SavingAddsTheTaskToTheTasksAndBothGridsAndSavingItsCaptionAgainReplacesIt()
         Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         FillTask(panel, "任务甲")
-        ClickOnItsTab(panel.SetButton1)
+        ClickOnItsTab(panel._saveTaskButton)
         Dim task As Runing.AcquisitionTask = Runing.Tasks("任务甲")
         Assert.Equal(StringTable.GetString(305102658), task.GetWebsite())
         Assert.Equal("男装", task.GetCaseName())
         Assert.Equal("12", task.ApiShopAcquisition(StringTable.GetString(305095297)))
         Assert.Equal(_folder, task.GetDataLocation())
         Assert.Equal({"任务甲"}, GridCaptions(Runing.GetTaskListGrid()))
-        Assert.Equal({"任务甲"}, GridCaptions(panel.TaskGrid))
+        Assert.Equal({"任务甲"}, GridCaptions(panel._taskManagementGridView))
 
         ' A run has finished some items; the task is saved again with another folder.
         task.GetCompleteResultIds().Add("101")
         panel.dataSaveTextBox.Text = Path.Combine(_folder, "新")
-        ClickOnItsTab(panel.SetButton1)
+        ClickOnItsTab(panel._saveTaskButton)
         Dim replaced As Runing.AcquisitionTask = Runing.Tasks("任务甲")
         Assert.Equal(1, Runing.Tasks.Count)
         Assert.Equal(Path.Combine(_folder, "新"), replaced.GetDataLocation())
         Assert.Equal({"101"}, replaced.GetCompleteResultIds())
         Assert.Equal({"任务甲"}, GridCaptions(Runing.GetTaskListGrid()))
-        Assert.Equal({"任务甲"}, GridCaptions(panel.TaskGrid))
+        Assert.Equal({"任务甲"}, GridCaptions(panel._taskManagementGridView))
     End Sub
 
     ''' <summary>
@@ -117,7 +117,7 @@ Public Class TaskEditorTests
         panel.scheduledCollectionCheckBox.Checked = True
         panel.specifiedTimesListBox.Items.Add("08:30")
         panel.DailyRepeatCheckBox.Checked = True
-        ClickOnItsTab(panel.SetButton1)
+        ClickOnItsTab(panel._saveTaskButton)
         Assert.True(Runing.Tasks.ContainsKey("任务乙"))
 
         ' The user changes the fields, then picks the task again.
@@ -131,9 +131,9 @@ Public Class TaskEditorTests
         panel.specifiedTimesListBox.Items.Clear()
         panel.DailyRepeatCheckBox.Checked = False
         panel.taobaoOffSiteRadioButton.Checked = True
-        ShowItsTab(panel.TaskGrid)
-        panel.TaskGrid.CurrentCell = panel.TaskGrid.Rows(0).Cells(0)
-        ClickOnItsTab(panel.ShowTaskButton)
+        ShowItsTab(panel._taskManagementGridView)
+        panel._taskManagementGridView.CurrentCell = panel._taskManagementGridView.Rows(0).Cells(0)
+        ClickOnItsTab(panel.editTaskButton)
 
         Assert.True(panel.taobaoShopRadioButton.Checked)
         Assert.True(panel.shopCumulativePromotionCheckBox.Checked)
@@ -156,12 +156,12 @@ Public Class TaskEditorTests
         Dim refused = Sub(breakIt As Action, mendIt As Action)
                           breakIt()
                           _messages.Clear()
-                          ClickOnItsTab(panel.SetButton1)
+                          ClickOnItsTab(panel._saveTaskButton)
                           Assert.True(PumpUntil(Function() _messages.Count = 1))
                           Assert.True(Runing.Tasks Is Nothing OrElse Runing.Tasks.Count = 0)
                           mendIt()
                       End Sub
-        refused(Sub() panel.atsCombinationName.Text = " ", Sub() panel.atsCombinationName.Text = "任务丁")
+        refused(Sub() panel._taskNameTextBox.Text = " ", Sub() panel._taskNameTextBox.Text = "任务丁")
         refused(Sub() panel.dataSaveTextBox.Text = String.Empty, Sub() panel.dataSaveTextBox.Text = _folder)
         refused(Sub() panel.tableNameTextBox.Text = String.Empty, Sub() panel.tableNameTextBox.Text = "goods")
         refused(Sub() panel.shopCategoryTreeView.Nodes("12").Checked = False, Sub() panel.shopCategoryTreeView.Nodes("12").Checked = True)
@@ -169,7 +169,7 @@ Public Class TaskEditorTests
         refused(Sub() panel.scheduledCollectionCheckBox.Checked = True, Sub() panel.scheduledCollectionCheckBox.Checked = False)
         refused(Sub() AppUtilities.ApplicationTitle = String.Empty, Sub() AppUtilities.ApplicationTitle = licence)
 
-        ClickOnItsTab(panel.SetButton1)
+        ClickOnItsTab(panel._saveTaskButton)
         Assert.True(Runing.Tasks.ContainsKey("任务丁"))
     End Sub
 
@@ -177,7 +177,7 @@ Public Class TaskEditorTests
     Public Sub DeletingTheSelectedTaskRemovesItAndItsFiles()
         Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         FillTask(panel, "任务丙")
-        ClickOnItsTab(panel.SetButton1)
+        ClickOnItsTab(panel._saveTaskButton)
         ' The file the save writes (which the stand-in keeps from being written), and the list of
         ' the items its runs finished beside it.
         Dim taskFile As String = Path.Combine(_folder, "任务丙.task")
@@ -186,13 +186,13 @@ Public Class TaskEditorTests
         File.WriteAllText(doneFile, "101")
         Runing.Tasks("任务丙").SetTaskFileName(taskFile)
 
-        ShowItsTab(panel.TaskGrid)
-        panel.TaskGrid.CurrentCell = panel.TaskGrid.Rows(0).Cells(0)
+        ShowItsTab(panel._taskManagementGridView)
+        panel._taskManagementGridView.CurrentCell = panel._taskManagementGridView.Rows(0).Cells(0)
         _messages = DismissMessageBoxes("OK")
-        ClickOnItsTab(panel.FourthButton)
+        ClickOnItsTab(panel.deleteTaskButton)
         Assert.True(PumpUntil(Function() Not Runing.Tasks.ContainsKey("任务丙")), String.Join("|", _messages))
         Assert.Empty(Runing.GetTaskListGrid().Rows)
-        Assert.Empty(panel.TaskGrid.Rows)
+        Assert.Empty(panel._taskManagementGridView.Rows)
         Assert.False(File.Exists(taskFile))
         Assert.False(File.Exists(doneFile))
     End Sub
@@ -200,12 +200,12 @@ Public Class TaskEditorTests
     <Fact>
     Public Sub TheDatabaseListsShowTheProfileNamesAndDeletingRemovesTheChosenProfile()
         Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
-        Assert.Equal("测试库", panel.配置_数据库窗体_删除器.Text)
-        Assert.Equal("测试库", panel.ComboBoxSecond.Text)
+        Assert.Equal("测试库", panel.myDatabaseComboBox.Text)
+        Assert.Equal("测试库", panel.advancedUploadMyDatabaseComboBox.Text)
         _messages = DismissMessageBoxes("OK")
-        ClickOnItsTab(panel.RemoveDatabaseButton)
+        ClickOnItsTab(panel.deleteDatabaseInfoButton)
         Assert.True(PumpUntil(Function() Not Runing.AppData.GetDataBaseInfos().ContainsKey("测试库")))
-        Assert.Empty(panel.配置_数据库窗体_删除器.Items)
+        Assert.Empty(panel.myDatabaseComboBox.Items)
     End Sub
 
     <Fact>
@@ -217,13 +217,13 @@ Public Class TaskEditorTests
         ClickOnItsTab(panel.GetButton1)
         Dim projectFile As String = Application.StartupPath & StringTable.GetString(305089906) & project.TemplateName & StringTable.GetString(305089860)
         Try
-            panel.ComboBoxSecond.SelectedIndex = -1
+            panel.advancedUploadMyDatabaseComboBox.SelectedIndex = -1
             ' What 打开 does with the file the dialog gives it.
             GetType(Runing).GetMethod("LoadProject", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, {projectFile})
         Finally
             File.Delete(projectFile)
         End Try
-        Assert.Equal("测试库", panel.ComboBoxSecond.Text)
+        Assert.Equal("测试库", panel.advancedUploadMyDatabaseComboBox.Text)
     End Sub
 
     <Fact>
@@ -232,7 +232,7 @@ Public Class TaskEditorTests
         FillTask(panel, "任务戊")
         ' 上传设置 ▸ 链接转换 ▸ API转换, whose key boxes follow the shop's.
         panel.UploadApiConversionRadioButton.Checked = True
-        ClickOnItsTab(panel.SetButton1)
+        ClickOnItsTab(panel._saveTaskButton)
         Dim rules As Runing.UpRules = Runing.Tasks("任务戊").GetUploadRules()
         Assert.Equal({"appkey", "secret"}, {rules.GetAppKey(), rules.GetAppSecret()})
     End Sub
@@ -244,7 +244,7 @@ Public Class TaskEditorTests
         Dim pictures As String = Path.Combine(_folder, "pics")
         panel.downloadImagesCheckBox.Checked = True
         panel.imageSaveTextBox.Text = pictures
-        ClickOnItsTab(panel.SetButton1)
+        ClickOnItsTab(panel._saveTaskButton)
         ' The site and search that the stand-in hides, as an API task of the open platform has them.
         Dim task As Runing.AcquisitionTask = Runing.Tasks("任务庚")
         task.SetWebsite("商品信息JS")
