@@ -43,11 +43,11 @@ Partial Public Module Runing
                 End If
                 If GetHUpRules() IsNot Nothing AndAlso GetHur() Is Nothing Then
                     SetHur(New SourceCatalog())
-                    Dim MissionFile As String = System.Windows.Forms.Application.StartupPath & StringTable.GetString(305089906) & GetHUpRules() & StringTable.GetString(305089860)
-                    If Not System.IO.File.Exists(MissionFile) Then
+                    Dim catalogFile As String = System.Windows.Forms.Application.StartupPath & StringTable.GetString(305089906) & GetHUpRules() & StringTable.GetString(305089860)
+                    If Not System.IO.File.Exists(catalogFile) Then
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305089881)) : SetHur(Nothing) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
                     End If
-                    If Not GetHur().LoadFile(MissionFile) Then
+                    If Not GetHur().LoadFile(catalogFile) Then
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305089794)) : SetHur(Nothing) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
                     End If
                 End If
