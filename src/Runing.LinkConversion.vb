@@ -183,12 +183,12 @@ Partial Public Module Runing
     ''' Expects the item lines followed by the key and secret as the last two entries. Every line
     ''' ends up in either the matched or the unmatched lists.
     ''' </summary>
-    Private Sub FetchAndMatchItems(ByVal e() As String)
-        Dim key As String = e(UBound(e) - 1)
-        Dim secret As String = e(UBound(e))
-        ' Dropping the key and secret leaves e aligned with ids by index, which the matching loop
-        ' relies on when it adds e(idx).
-        ReDim Preserve e(UBound(e) - 2)
+    Private Sub FetchAndMatchItems(ByVal lines() As String)
+        Dim key As String = lines(UBound(lines) - 1)
+        Dim secret As String = lines(UBound(lines))
+        ' Dropping the key and secret leaves lines aligned with ids by index, which the matching loop
+        ' relies on when it adds lines(idx).
+        ReDim Preserve lines(UBound(lines) - 2)
         Dim unmatchedIds As List(Of String)
         Dim unmatchedUrls As List(Of String)
         Dim ids As New List(Of String)
@@ -208,8 +208,8 @@ Partial Public Module Runing
         Dim idx As Integer
         Dim r As Integer
 
-        For i = 0 To UBound(e)
-            url = e(i)
+        For i = 0 To UBound(lines)
+            url = lines(i)
             itemId = String.Empty
             Do
                 If url.Contains(StringTable.GetString(305100909)) OrElse url.Contains(StringTable.GetString(305080542)) Then
@@ -228,7 +228,7 @@ Partial Public Module Runing
                 End If
             Loop
             ' Every line adds an entry, an empty one when no id is found, so ids(i) always pairs
-            ' with e(i).
+            ' with lines(i).
             ids.Add(itemId)
         Next
 
@@ -243,7 +243,7 @@ Partial Public Module Runing
                             If ids(idx) = responses(r).TaobaokeItemDetails(n).Item.NumIid.ToString() Then
                                 clickUrls.Add(responses(r).TaobaokeItemDetails(n).ClickUrl)
                                 matchedIds.Add(ids(idx))
-                                matchedUrls.Add(e(idx))
+                                matchedUrls.Add(lines(idx))
                                 ' Only the first position holding a returned id is recorded, yet
                                 ' the Contains check below keeps every copy of that id out of the
                                 ' unmatched lists.
@@ -256,7 +256,7 @@ Partial Public Module Runing
             For m = 0 To ids.Count - 1
                 If Not matchedIds.Contains(ids(m)) Then
                     unmatchedIds.Add(ids(m))
-                    unmatchedUrls.Add(e(m))
+                    unmatchedUrls.Add(lines(m))
                 End If
             Next
             ' The fields are filled by position: _convertedUrls holds the click urls, and _unmatchedUrls
@@ -324,7 +324,7 @@ Partial Public Module Runing
     ''' <summary>
     ''' Expects the item lines followed by the promoter id as the last entry.
     ''' </summary>
-    Private Sub ResolveItemIds(ByVal e() As String)
+    Private Sub ResolveItemIds(ByVal lines() As String)
         Dim unmatchedIds As List(Of String)
         Dim unmatchedUrls As List(Of String)
         Dim converted As List(Of String)
@@ -336,18 +336,18 @@ Partial Public Module Runing
         Dim url As String
         Dim token As String
         Dim html As String
-        GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.GetString(305080415) & CStr(e.Length) & StringTable.GetString(305080356), True, 0, e.Length)
-        pid = e(UBound(e))
-        ReDim Preserve e(UBound(e) - 1)
+        GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.GetString(305080415) & CStr(lines.Length) & StringTable.GetString(305080356), True, 0, lines.Length)
+        pid = lines(UBound(lines))
+        ReDim Preserve lines(UBound(lines) - 1)
         matchedUrls = New List(Of String)
         matchedIds = New List(Of String)
         converted = New List(Of String)
         unmatchedUrls = New List(Of String)
         unmatchedIds = New List(Of String)
 
-        For n = 0 To UBound(e)
+        For n = 0 To UBound(lines)
             token = String.Empty
-            url = e(n)
+            url = lines(n)
             itemId = String.Empty
             Do
                 If url.Contains(StringTable.GetString(305100909)) Then
@@ -388,18 +388,18 @@ Partial Public Module Runing
                 If url.Length > 0 Then
                     ' The three matched lists grow together, so one index stays paired across
                     ' them.
-                    matchedUrls.Add(e(n))
+                    matchedUrls.Add(lines(n))
                     matchedIds.Add(itemId)
                     converted.Add(url)
                 Else
-                    unmatchedUrls.Add(e(n))
+                    unmatchedUrls.Add(lines(n))
                     unmatchedIds.Add(itemId)
                 End If
             Else
-                unmatchedUrls.Add(e(n))
+                unmatchedUrls.Add(lines(n))
                 unmatchedIds.Add(itemId)
             End If
-            GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.GetString(305080795) & CStr(e.Length) & StringTable.GetString(305080356), True, n, -1)
+            GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.GetString(305080795) & CStr(lines.Length) & StringTable.GetString(305080356), True, n, -1)
         Next
 
         _matchedUrls = matchedUrls

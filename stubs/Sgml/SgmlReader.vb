@@ -9,12 +9,12 @@ Namespace Sgml
     Public Class SgmlReader
         Inherits XmlReader
 
-        Private _r As XmlNodeReader
+        Private _inner As XmlNodeReader
         Public Property DocType As String
         Public Property InputStream As TextReader
 
-        Private Function R() As XmlReader
-            If _r Is Nothing Then
+        Private Function Inner() As XmlReader
+            If _inner Is Nothing Then
                 Dim html As New HtmlDocument()
                 html.LoadHtml(InputStream.ReadToEnd())
                 Dim doc As New XmlDocument()
@@ -22,9 +22,9 @@ Namespace Sgml
                 For Each n In html.DocumentNode.ChildNodes
                     Copy(root, n, n.NodeType = HtmlNodeType.Element AndAlso n.Name.ToLowerInvariant() = "html")
                 Next
-                _r = New XmlNodeReader(doc)
+                _inner = New XmlNodeReader(doc)
             End If
-            Return _r
+            Return _inner
         End Function
 
         Private Shared Sub Copy(parent As XmlNode, n As HtmlNode, merge As Boolean)
@@ -37,8 +37,8 @@ Namespace Sgml
                 If Not merge AndAlso ValidName(name) Then el = parent.AppendChild(doc.CreateElement(name))
                 If el IsNot parent OrElse merge Then
                     For Each a In n.Attributes
-                        Dim an = a.Name.ToLowerInvariant()
-                        If ValidName(an) AndAlso an <> "xmlns" AndAlso el.Attributes.GetNamedItem(an) Is Nothing Then CType(el, XmlElement).SetAttribute(an, Clean(HtmlEntity.DeEntitize(a.Value)))
+                        Dim attributeName = a.Name.ToLowerInvariant()
+                        If ValidName(attributeName) AndAlso attributeName <> "xmlns" AndAlso el.Attributes.GetNamedItem(attributeName) Is Nothing Then CType(el, XmlElement).SetAttribute(attributeName, Clean(HtmlEntity.DeEntitize(a.Value)))
                     Next
                 End If
                 For Each c In n.ChildNodes
@@ -71,103 +71,103 @@ Namespace Sgml
         End Function
 
         Public Overrides Sub Close()
-            If _r IsNot Nothing Then _r.Close()
+            If _inner IsNot Nothing Then _inner.Close()
         End Sub
         Public Overrides Function Read() As Boolean
-            Return R().Read()
+            Return Inner().Read()
         End Function
         Public Overrides ReadOnly Property NodeType As XmlNodeType
             Get
-                Return R().NodeType
+                Return Inner().NodeType
             End Get
         End Property
         Public Overrides ReadOnly Property LocalName As String
             Get
-                Return R().LocalName
+                Return Inner().LocalName
             End Get
         End Property
         Public Overrides ReadOnly Property NamespaceURI As String
             Get
-                Return R().NamespaceURI
+                Return Inner().NamespaceURI
             End Get
         End Property
         Public Overrides ReadOnly Property Prefix As String
             Get
-                Return R().Prefix
+                Return Inner().Prefix
             End Get
         End Property
         Public Overrides ReadOnly Property Value As String
             Get
-                Return R().Value
+                Return Inner().Value
             End Get
         End Property
         Public Overrides ReadOnly Property Depth As Integer
             Get
-                Return R().Depth
+                Return Inner().Depth
             End Get
         End Property
         Public Overrides ReadOnly Property BaseURI As String
             Get
-                Return R().BaseURI
+                Return Inner().BaseURI
             End Get
         End Property
         Public Overrides ReadOnly Property IsEmptyElement As Boolean
             Get
-                Return R().IsEmptyElement
+                Return Inner().IsEmptyElement
             End Get
         End Property
         Public Overrides ReadOnly Property AttributeCount As Integer
             Get
-                Return R().AttributeCount
+                Return Inner().AttributeCount
             End Get
         End Property
         Public Overrides ReadOnly Property EOF As Boolean
             Get
-                Return R().EOF
+                Return Inner().EOF
             End Get
         End Property
         Public Overrides ReadOnly Property ReadState As ReadState
             Get
-                Return R().ReadState
+                Return Inner().ReadState
             End Get
         End Property
         Public Overrides ReadOnly Property NameTable As XmlNameTable
             Get
-                Return R().NameTable
+                Return Inner().NameTable
             End Get
         End Property
         Public Overrides Function GetAttribute(i As Integer) As String
-            Return R().GetAttribute(i)
+            Return Inner().GetAttribute(i)
         End Function
         Public Overrides Function GetAttribute(name As String) As String
-            Return R().GetAttribute(name)
+            Return Inner().GetAttribute(name)
         End Function
         Public Overrides Function GetAttribute(name As String, ns As String) As String
-            Return R().GetAttribute(name, ns)
+            Return Inner().GetAttribute(name, ns)
         End Function
         Public Overrides Function LookupNamespace(prefix As String) As String
-            Return R().LookupNamespace(prefix)
+            Return Inner().LookupNamespace(prefix)
         End Function
         Public Overrides Function MoveToAttribute(name As String) As Boolean
-            Return R().MoveToAttribute(name)
+            Return Inner().MoveToAttribute(name)
         End Function
         Public Overrides Function MoveToAttribute(name As String, ns As String) As Boolean
-            Return R().MoveToAttribute(name, ns)
+            Return Inner().MoveToAttribute(name, ns)
         End Function
         Public Overrides Function MoveToElement() As Boolean
-            Return R().MoveToElement()
+            Return Inner().MoveToElement()
         End Function
         Public Overrides Function MoveToFirstAttribute() As Boolean
-            Return R().MoveToFirstAttribute()
+            Return Inner().MoveToFirstAttribute()
         End Function
         Public Overrides Function MoveToNextAttribute() As Boolean
-            Return R().MoveToNextAttribute()
+            Return Inner().MoveToNextAttribute()
         End Function
         Public Overrides Function ReadAttributeValue() As Boolean
-            Return R().ReadAttributeValue()
+            Return Inner().ReadAttributeValue()
         End Function
         Public Overrides Sub ResolveEntity()
-            R().ResolveEntity()
+            Inner().ResolveEntity()
         End Sub
     End Class
 End Namespace
