@@ -311,19 +311,19 @@ Partial Public Module Runing
         Public Property Pid As String
         Public Property IsTDJPid As Boolean
 
-        Public Property LitPicName As String
+        Public Property ThumbnailPreset As String
 
-        Public Property KeyLinkName As String
-        Public Property TagName As String
-        Public Property PicZoomName As String
-        Public Property WaterMarkName As String
+        Public Property KeyLinkTable As String
+        Public Property TagList As String
+        Public Property SmallPicturePreset As String
+        Public Property WatermarkPreset As String
 
         Public Property LikeNum As String
 
-        Public Property PseTitle As Boolean
+        Public Property RewriteTitle As Boolean
 
-        Public Property PseBody As Boolean
-        Public Property BodyName As String
+        Public Property RewriteContent As Boolean
+        Public Property BodyTemplate As String
 
         Public Property Click As String
 
@@ -379,23 +379,23 @@ Partial Public Module Runing
                 IsTDJPid = s("IsTDJPid").InnerText()
             End If
 
-            LitPicName = s("LitPicName").InnerText()
+            ThumbnailPreset = s("LitPicName").InnerText()
 
-            KeyLinkName = s("KeyLinkName").InnerText()
+            KeyLinkTable = s("KeyLinkName").InnerText()
 
-            TagName = s("TagName").InnerText()
+            TagList = s("TagName").InnerText()
 
-            PicZoomName = s("PicZoomName").InnerText()
+            SmallPicturePreset = s("PicZoomName").InnerText()
 
-            WaterMarkName = s("WaterMarkName").InnerText()
+            WatermarkPreset = s("WaterMarkName").InnerText()
 
             LikeNum = s("LikeNum").InnerText()
 
-            PseTitle = s("PseTitle").InnerText()
+            RewriteTitle = s("PseTitle").InnerText()
 
-            PseBody = s("PseBody").InnerText()
+            RewriteContent = s("PseBody").InnerText()
 
-            BodyName = s("BodyName").InnerText()
+            BodyTemplate = s("BodyName").InnerText()
 
             Click = s("Click").InnerText()
 

@@ -88,38 +88,38 @@ Partial Public Module Runing
             xmlElem.InnerText = IsTDJPid
             rootNode.AppendChild(xmlElem)
             xmlElem = xmlDoc.CreateElement("LitPicName")
-            xmlElem.InnerText = LitPicName
+            xmlElem.InnerText = ThumbnailPreset
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("KeyLinkName")
-            xmlElem.InnerText = KeyLinkName
+            xmlElem.InnerText = KeyLinkTable
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("TagName")
-            xmlElem.InnerText = TagName
+            xmlElem.InnerText = TagList
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("PicZoomName")
-            xmlElem.InnerText = PicZoomName
+            xmlElem.InnerText = SmallPicturePreset
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("WaterMarkName")
-            xmlElem.InnerText = WaterMarkName
+            xmlElem.InnerText = WatermarkPreset
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("LikeNum")
             xmlElem.InnerText = LikeNum
             rootNode.AppendChild(xmlElem)
             xmlElem = xmlDoc.CreateElement("PseTitle")
-            xmlElem.InnerText = PseTitle
+            xmlElem.InnerText = RewriteTitle
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("PseBody")
-            xmlElem.InnerText = PseBody
+            xmlElem.InnerText = RewriteContent
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("BodyName")
-            xmlElem.InnerText = BodyName
+            xmlElem.InnerText = BodyTemplate
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("Click")

@@ -204,127 +204,58 @@ Partial Public Module Runing
             LikeNum = value
         End Sub
 
-        ' LitPicName (thumbnail preset), PicZoomName (small picture preset), WaterMarkName (watermark)
-        Public Function axd() As String
-            Return LitPicName
+        ' ThumbnailPreset, SmallPicturePreset, WatermarkPreset (names of the picture presets)
+        Public Function GetThumbnailPreset() As String
+            Return ThumbnailPreset
         End Function
-        Public Function GetThumbSetting() As String
-            Return LitPicName
-        End Function
-        Public Function GetPicPathRule() As String
-            Return LitPicName
-        End Function
-        Public Function GetThumbnailKey() As String
-            Return LitPicName
-        End Function
-        Public Function SellTypeCollection() As String
-            Return LitPicName
-        End Function
-        Public Sub SetBusiness(ByVal value As String)
-            LitPicName = value
+        Public Sub SetThumbnailPreset(ByVal value As String)
+            ThumbnailPreset = value
         End Sub
-        Public Function GetSmallPicKey() As String
-            Return PicZoomName
+        Public Function GetSmallPicturePreset() As String
+            Return SmallPicturePreset
         End Function
-        Public Function BizCodeCollection() As String
-            Return PicZoomName
-        End Function
-        Public Sub SetSortType(ByVal value As String)
-            PicZoomName = value
+        Public Sub SetSmallPicturePreset(ByVal value As String)
+            SmallPicturePreset = value
         End Sub
-        Public Function GetWatermarkKey() As String
-            Return WaterMarkName
+        Public Function GetWatermarkPreset() As String
+            Return WatermarkPreset
         End Function
-        Public Function GetSiteKey() As String
-            Return WaterMarkName
-        End Function
-        Public Function ItemGuarantee() As String
-            Return WaterMarkName
-        End Function
-        Public Sub SetCredit(ByVal value As String)
-            WaterMarkName = value
+        Public Sub SetWatermarkPreset(ByVal value As String)
+            WatermarkPreset = value
         End Sub
 
-        ' BodyName (template), KeyLinkName (link table), TagName (tag list)
-        Public Function GetFilterKey() As String
-            Return BodyName
+        ' BodyTemplate (content template), KeyLinkTable (key link table), TagList (tag list)
+        Public Function GetBodyTemplate() As String
+            Return BodyTemplate
         End Function
-        Public Function SpecialType() As String
-            Return BodyName
-        End Function
-        Public Sub SetBusinessSel(ByVal value As String)
-            BodyName = value
+        Public Sub SetBodyTemplate(ByVal value As String)
+            BodyTemplate = value
         End Sub
-        Public Function GetConfigTableName() As String
-            Return KeyLinkName
+        Public Function GetKeyLinkTable() As String
+            Return KeyLinkTable
         End Function
-        Public Function GetSpinRule() As String
-            Return KeyLinkName
-        End Function
-        Public Function GetCodes() As String
-            Return KeyLinkName
-        End Function
-        Public Function LimitMemberCollection() As String
-            Return KeyLinkName
-        End Function
-        Public Sub SetClickUri(ByVal value As String)
-            KeyLinkName = value
+        Public Sub SetKeyLinkTable(ByVal value As String)
+            KeyLinkTable = value
         End Sub
-        Public Function GetListFileName() As String
-            Return TagName
+        Public Function GetTagList() As String
+            Return TagList
         End Function
-        Public Function GetTags() As String
-            Return TagName
-        End Function
-        Public Function GetTagRule() As String
-            Return TagName
-        End Function
-        Public Function GetTagField() As String
-            Return TagName
-        End Function
-        Public Function GetTagSetting() As String
-            Return TagName
-        End Function
-        Public Function axf() As String
-            Return TagName
-        End Function
-        Public Function SellerNickCollection() As String
-            Return TagName
-        End Function
-        Public Sub SetClickUriValue(ByVal value As String)
-            TagName = value
+        Public Sub SetTagList(ByVal value As String)
+            TagList = value
         End Sub
 
-        ' PseTitle, PseBody (rewrite title / content)
-        Public Function GetFilterTitle() As Boolean
-            Return PseTitle
+        ' RewriteTitle, RewriteContent
+        Public Function GetRewriteTitle() As Boolean
+            Return RewriteTitle
         End Function
-        Public Function GetSegmentTitle() As Boolean
-            Return PseTitle
-        End Function
-        Public Function GetTitleKey() As Boolean
-            Return PseTitle
-        End Function
-        Public Function AddPicture() As Boolean
-            Return PseTitle
-        End Function
-        Public Sub SetIsCoupon(ByVal value As Boolean)
-            PseTitle = value
+        Public Sub SetRewriteTitle(ByVal value As Boolean)
+            RewriteTitle = value
         End Sub
-        Public Function GetFilterContent() As Boolean
-            Return PseBody
+        Public Function GetRewriteContent() As Boolean
+            Return RewriteContent
         End Function
-        Public Function GetSegmentSynopsis() As Boolean
-            Return PseBody
-        End Function
-        Public Function GetContentKey() As Boolean
-            Return PseBody
-        End Function
-        Public Function AutomaticDemand() As Boolean
-            Return PseBody
-        End Function
-        Public Sub SetIsCod(ByVal value As Boolean)
-            PseBody = value
+        Public Sub SetRewriteContent(ByVal value As Boolean)
+            RewriteContent = value
         End Sub
 
         ' UpToFtp and the FTP account

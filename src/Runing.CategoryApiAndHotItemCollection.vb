@@ -30,7 +30,7 @@ Partial Public Module Runing
 
             ' Tags is created only when axf is non-empty; otherwise it keeps what the constructor
             ' gave it.
-            If task.GetUploadRules.axf.Length > 0 Then
+            If task.GetUploadRules.GetTagList.Length > 0 Then
                 Result.Tags = New AcquisitionResult.TagSet
                 Result.Tags.TagText = task.GetUploadRules.axp
             End If
@@ -268,7 +268,7 @@ Partial Public Module Runing
                 .Website = task.GetWebsite
             End With
 
-            If task.GetUploadRules.axf.Length > 0 Then
+            If task.GetUploadRules.GetTagList.Length > 0 Then
                 Result.Tags = New AcquisitionResult.TagSet
                 Result.Tags.TagText = task.GetUploadRules.axp
             End If

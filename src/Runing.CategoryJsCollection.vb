@@ -37,7 +37,7 @@ Partial Public Module Runing
 
             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & 任务.Line & StringTable.GetString(305101598))
 
-            If 任务.GetUploadRules.axf.Length > 0 Then
+            If 任务.GetUploadRules.GetTagList.Length > 0 Then
                 RunCategoryJsAcquisition.Tags = New AcquisitionResult.TagSet
                 RunCategoryJsAcquisition.Tags.TagText = 任务.GetUploadRules.axp
             End If

@@ -150,9 +150,9 @@ Partial Public Module Runing
                             Else
                                 stepNo = 5
                                 '处理关键字
-                                If records(i).GetResult().UploadRule.GetSpinRule().Length > 0 Then
+                                If records(i).GetResult().UploadRule.GetKeyLinkTable().Length > 0 Then
                                     Try
-                                        Dim spinRule As String = records(i).GetResult().UploadRule.GetSpinRule()
+                                        Dim spinRule As String = records(i).GetResult().UploadRule.GetKeyLinkTable()
                                         Dim record As AcquisitionResult.Record = records(i)
                                         Dim synopsis As String = record.GetSynopsis()
                                         ReplaceSpinTokens(spinRule, synopsis)
@@ -163,14 +163,14 @@ Partial Public Module Runing
                                 stepNo = 6
                                 ' Tags are picked only when the record has none yet; the API
                                 ' branch overwrites them every time.
-                                If records(i).GetResult().UploadRule.GetTagRule().Length > 0 AndAlso records(i).GetTag().Length = 0 Then '只要提取过的就不再提取
+                                If records(i).GetResult().UploadRule.GetTagList().Length > 0 AndAlso records(i).GetTag().Length = 0 Then '只要提取过的就不再提取
                                     Try
                                         records(i).SetTag(PickRandomTags(records(i)))
                                     Catch
                                     End Try
                                 End If
                                 stepNo = 7
-                                If records(i).GetResult().UploadRule.GetSegmentTitle() Then
+                                If records(i).GetResult().UploadRule.GetRewriteTitle() Then
                                     ' Randomize reseeds the VB Rnd generator from the system timer
                                     ' before the replacements are applied.
                                     Randomize()
@@ -192,7 +192,7 @@ Partial Public Module Runing
                                     End Try
                                 End If
                                 stepNo = 8
-                                If records(i).GetResult().UploadRule.GetSegmentSynopsis() Then
+                                If records(i).GetResult().UploadRule.GetRewriteContent() Then
                                     Randomize()
                                     Try
                                         Dim words As String() = AppData.Segment(records(i).GetSynopsis())
@@ -280,9 +280,9 @@ Partial Public Module Runing
                     Next
                     stepNo = 14
                     '处理关键字
-                    If records(i).GetResult().UploadRule.GetSpinRule().Length > 0 Then
+                    If records(i).GetResult().UploadRule.GetKeyLinkTable().Length > 0 Then
                         Try
-                            Dim spinRule As String = records(i).GetResult().UploadRule.GetSpinRule()
+                            Dim spinRule As String = records(i).GetResult().UploadRule.GetKeyLinkTable()
                             Dim record As AcquisitionResult.Record = records(i)
                             Dim synopsis As String = record.GetSynopsis()
                             ReplaceSpinTokens(spinRule, synopsis)
@@ -292,14 +292,14 @@ Partial Public Module Runing
                     End If
                     stepNo = 15
                     ' Tags are picked here even when the record already has them.
-                    If records(i).GetResult().UploadRule.GetTagRule().Length > 0 Then
+                    If records(i).GetResult().UploadRule.GetTagList().Length > 0 Then
                         Try
                             records(i).SetTag(PickRandomTags(records(i)))
                         Catch
                         End Try
                     End If
                     stepNo = 16
-                    If records(i).GetResult().UploadRule.GetSegmentTitle() Then
+                    If records(i).GetResult().UploadRule.GetRewriteTitle() Then
                         Randomize()
                         Try
                             Dim words As String() = AppData.Segment(records(i).GetTitle())
@@ -315,7 +315,7 @@ Partial Public Module Runing
                         End Try
                     End If
                     stepNo = 17
-                    If records(i).GetResult().UploadRule.GetSegmentSynopsis() Then
+                    If records(i).GetResult().UploadRule.GetRewriteContent() Then
                         Randomize()
                         Try
                             Dim words As String() = AppData.Segment(records(i).GetSynopsis())
@@ -398,7 +398,7 @@ Partial Public Module Runing
                         records(i).SetShopDesc(records(i).GetShopDesc().Replace(CStr(_unsafeChars(k)), String.Empty))
                     Next
                     ' The shop branch does no spin or segmentation, only tag picking.
-                    If records(i).GetResult().UploadRule.GetTagRule().Length > 0 Then
+                    If records(i).GetResult().UploadRule.GetTagList().Length > 0 Then
                         Try
                             records(i).SetTag(PickRandomTags(records(i)))
                         Catch

@@ -11,7 +11,7 @@ Partial Public Module Runing
     ''' is True, or all started at once with results arriving in OnDownloadFileCompleted.
     ''' </summary>
     Public Sub FetchPictures(ByVal result As AcquisitionResult, ByVal synchronous As Boolean)
-        If result.UploadRule.GetThumbnailKey().Length > 0 OrElse result.UploadRule.GetWatermarkKey().Length > 0 OrElse result.UploadRule.GetSmallPicKey().Length > 0 Then
+        If result.UploadRule.GetThumbnailPreset().Length > 0 OrElse result.UploadRule.GetWatermarkPreset().Length > 0 OrElse result.UploadRule.GetSmallPicturePreset().Length > 0 Then
             ' Built once per call, so every record in this batch shares the date folder of the
             ' moment processing started.
             Dim ftpDir As String = result.UploadRule.GetFtpPath() & "/" & ConvertDateTokens(result.UploadRule.GetDateFolderFormat(), DateTime.Now) & "/"
@@ -20,8 +20,8 @@ Partial Public Module Runing
             Dim remaining As Integer = result.Records.Count
             Dim watermarkSite As ApplicationData.CollectSite = Nothing
             Dim watermark As Bitmap = Nothing
-            If result.UploadRule.GetWatermarkKey().Length > 0 Then
-                watermarkSite = AppData.GetSites()(result.UploadRule.GetWatermarkKey())
+            If result.UploadRule.GetWatermarkPreset().Length > 0 Then
+                watermarkSite = AppData.GetSites()(result.UploadRule.GetWatermarkPreset())
                 Try
                     ' The stream is not closed because an image loaded with FromStream needs its
                     ' stream for as long as the image is in use.
@@ -66,9 +66,9 @@ Partial Public Module Runing
                 record.SetPicAddress(record.GetPicAddress() & stamp)
                 record.SetPicFtpUrl(ftpDir & stamp & ext)
                 '_____________________缩略图
-                If result.UploadRule.GetThumbnailKey().Length > 0 Then
+                If result.UploadRule.GetThumbnailPreset().Length > 0 Then
                     Try
-                        Dim category As ApplicationData.Category = AppData.GetCategories()(result.UploadRule.GetThumbnailKey())
+                        Dim category As ApplicationData.Category = AppData.GetCategories()(result.UploadRule.GetThumbnailPreset())
                         ' Size rules: both sides above zero stretches to exactly that size. A zero
                         ' width fixes the height and keeps the aspect ratio, but only when
                         ' shrinking. For example, height 300 and a 600x800 source gives 300 / 800
@@ -95,7 +95,7 @@ Partial Public Module Runing
                     End Try
                 End If
                 '_______________________________加水印
-                If result.UploadRule.GetWatermarkKey().Length > 0 Then
+                If result.UploadRule.GetWatermarkPreset().Length > 0 Then
                     Try
                         ' The watermark goes on a copy, so source stays unmarked. The small
                         ' picture below is scaled from source, so it carries neither the thumbnail
@@ -171,9 +171,9 @@ Partial Public Module Runing
                     Continue For
                 End Try
                 '__________________________生成小图
-                If result.UploadRule.GetSmallPicKey().Length > 0 Then
+                If result.UploadRule.GetSmallPicturePreset().Length > 0 Then
                     Try
-                        Dim smallCategory As ApplicationData.Category = AppData.GetShopCategories()(result.UploadRule.GetSmallPicKey())
+                        Dim smallCategory As ApplicationData.Category = AppData.GetShopCategories()(result.UploadRule.GetSmallPicturePreset())
                         If smallCategory.GetSize().X > 0 AndAlso smallCategory.GetSize().Y > 0 Then
                             thumb = New Bitmap(source, smallCategory.GetSize().X, smallCategory.GetSize().Y)
                         ElseIf smallCategory.GetSize().X = 0 AndAlso source.Width > smallCategory.GetSize().X Then

@@ -18,7 +18,7 @@ Partial Public Module Runing
         result.CaseName = task.GetCaseName()
         result.Website = task.GetWebsite()
 
-        If task.GetUploadRules.axf.Length > 0 Then
+        If task.GetUploadRules.GetTagList.Length > 0 Then
             result.Tags = New AcquisitionResult.TagSet
             result.Tags.TagText = task.GetUploadRules.axp
         End If
@@ -269,7 +269,7 @@ Partial Public Module Runing
         result.UploadRule = task.GetUploadRules
         result.CaseName = task.GetCaseName()
         result.Website = task.GetWebsite()
-        If task.GetUploadRules.axf.Length > 0 Then
+        If task.GetUploadRules.GetTagList.Length > 0 Then
             result.Tags = New AcquisitionResult.TagSet
             result.Tags.TagText = task.GetUploadRules.axp
         End If

@@ -59,13 +59,13 @@ Partial Public Module Runing
                         End If
                     End If
                 End If
-                If result.UploadRule.GetCodes().Length > 0 Then
+                If result.UploadRule.GetKeyLinkTable().Length > 0 Then
                     ' Any failure, such as an unknown rule id, leaves the synopsis unchanged,
                     ' because SetSynopsis runs only after every replacement has succeeded.
                     Try
                         Dim record As AcquisitionResult.Record = result.Records(I)
                         Dim synopsis As String = record.GetSynopsis()
-                        ReplaceSpinTokens(result.UploadRule.GetCodes(), synopsis)
+                        ReplaceSpinTokens(result.UploadRule.GetKeyLinkTable(), synopsis)
                         record.SetSynopsis(synopsis)
                     Catch ex As Exception
 
@@ -76,7 +76,7 @@ Partial Public Module Runing
                 ' The Is Nothing test comes first, so the Length check never runs on a Nothing
                 ' tag. Tags are assigned only when the rule has a tag list and the record has none
                 ' yet.
-                If (result.UploadRule.GetTags().Length > 0 AndAlso result.Records(I).GetTag() Is Nothing) OrElse (result.UploadRule.GetTags().Length > 0 AndAlso result.Records(I).GetTag().Length = 0) Then
+                If (result.UploadRule.GetTagList().Length > 0 AndAlso result.Records(I).GetTag() Is Nothing) OrElse (result.UploadRule.GetTagList().Length > 0 AndAlso result.Records(I).GetTag().Length = 0) Then
                     Try
                         result.Records(I).SetTag(PickRandomTags(result.Records(I)))
                     Catch ex As Exception
@@ -85,7 +85,7 @@ Partial Public Module Runing
 
 
                 End If
-                If result.UploadRule.GetTitleKey() Then
+                If result.UploadRule.GetRewriteTitle() Then
                     Randomize()
                     Try
                         ' If Segment returns Nothing, the title is left as it was. The pieces are
@@ -102,7 +102,7 @@ Partial Public Module Runing
                     Catch ex As Exception
                     End Try
                 End If
-                If result.UploadRule.GetContentKey() Then
+                If result.UploadRule.GetRewriteContent() Then
                     Randomize()
                     Try
                         Dim words() As String = AppData.Segment(result.Records(I).GetSynopsis())
@@ -220,7 +220,7 @@ EndFor:
     Private Function PickRandomTags(ByVal record As AcquisitionResult.Record) As String
         Dim result As String
         Dim text As String
-        Dim listName As String = record.GetResult().UploadRule.GetTags()
+        Dim listName As String = record.GetResult().UploadRule.GetTagList()
         ' Words are searched in the title, or in the first 30 characters of the synopsis when the
         ' title is empty and the rule allows it.
         If record.GetResult().UploadRule.GetTagFromSynopsis() > 0 AndAlso record.GetTitle().Length = 0 Then

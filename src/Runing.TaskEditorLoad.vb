@@ -511,9 +511,9 @@ Partial Module Runing
                 .FavoriteCountUpperNumericUpDown.Value = CInt(CurrentTask.GetUploadRules().Timing.Split("-"c)(1))
                 ' Each of these rule strings turns its checkbox on when non-empty, so they must
                 ' not be Nothing.
-                .AddInternalLinkCheckBox.Checked = CurrentTask.GetUploadRules().LimitMemberCollection.Length > 0
-                .PseudoOriginalTitleCheckBox.Checked = CurrentTask.GetUploadRules().AddPicture
-                .PseudoOriginalBodyCheckBox.Checked = CurrentTask.GetUploadRules().AutomaticDemand
+                .AddInternalLinkCheckBox.Checked = CurrentTask.GetUploadRules().GetKeyLinkTable.Length > 0
+                .PseudoOriginalTitleCheckBox.Checked = CurrentTask.GetUploadRules().GetRewriteTitle
+                .PseudoOriginalBodyCheckBox.Checked = CurrentTask.GetUploadRules().GetRewriteContent
                 If CurrentTask.GetHUpRules() Is Nothing Then
                     If CurrentTask.GetUploadRules().DescriptionCount > 0 Then
                         .galleryArticleCountNumericUpDown.Value = CurrentTask.GetUploadRules().DescriptionCount
@@ -529,46 +529,46 @@ Partial Module Runing
                 End If
 
                 FormStep = 10
-                If CurrentTask.GetUploadRules().LimitMemberCollection.Length > 0 Then
+                If CurrentTask.GetUploadRules().GetKeyLinkTable.Length > 0 Then
                     ' The stored value is selected only if the combo already lists it; otherwise
                     ' the current selection stays.
-                    If .AddInternalLinkComboBox.Items.Contains(CurrentTask.GetUploadRules().LimitMemberCollection) Then
-                        .AddInternalLinkComboBox.SelectedItem = CurrentTask.GetUploadRules().LimitMemberCollection
+                    If .AddInternalLinkComboBox.Items.Contains(CurrentTask.GetUploadRules().GetKeyLinkTable) Then
+                        .AddInternalLinkComboBox.SelectedItem = CurrentTask.GetUploadRules().GetKeyLinkTable
                     End If
                 End If
 
                 FormStep = 11
-                .AddTagCheckBox.Checked = CurrentTask.GetUploadRules().SellerNickCollection.Length > 0
-                If CurrentTask.GetUploadRules().SellerNickCollection.Length > 0 Then
-                    If .AddTagComboBox.Items.Contains(CurrentTask.GetUploadRules().SellerNickCollection) Then
-                        .AddTagComboBox.SelectedItem = CurrentTask.GetUploadRules().SellerNickCollection
+                .AddTagCheckBox.Checked = CurrentTask.GetUploadRules().GetTagList.Length > 0
+                If CurrentTask.GetUploadRules().GetTagList.Length > 0 Then
+                    If .AddTagComboBox.Items.Contains(CurrentTask.GetUploadRules().GetTagList) Then
+                        .AddTagComboBox.SelectedItem = CurrentTask.GetUploadRules().GetTagList
                     End If
                 End If
 
                 FormStep = 12
-                .ThumbnailCheckBox.Checked = CurrentTask.GetUploadRules().SellTypeCollection.Length > 0
-                If CurrentTask.GetUploadRules().SellTypeCollection.Length > 0 Then
-                    If AppData.GetCategories().ContainsKey(CurrentTask.GetUploadRules().SellTypeCollection) Then
+                .ThumbnailCheckBox.Checked = CurrentTask.GetUploadRules().GetThumbnailPreset.Length > 0
+                If CurrentTask.GetUploadRules().GetThumbnailPreset.Length > 0 Then
+                    If AppData.GetCategories().ContainsKey(CurrentTask.GetUploadRules().GetThumbnailPreset) Then
                         ' Items are key/value pairs, so the match is made on the key and the index
                         ' is selected directly.
                         For i As Integer = 0 To .ThumbnailComboBox.Items.Count - 1
                             Dim t As KeyValuePair(Of String, ApplicationData.Category) = CType(.ThumbnailComboBox.Items(i), KeyValuePair(Of String, ApplicationData.Category))
-                            If CurrentTask.GetUploadRules().SellTypeCollection = t.Key Then
+                            If CurrentTask.GetUploadRules().GetThumbnailPreset = t.Key Then
                                 .ThumbnailComboBox.SelectedIndex = i
                                 Exit For
                             End If
                         Next
-                        .ThumbnailComboBox.SelectedItem = AppData.GetCategories()(CurrentTask.GetUploadRules().SellTypeCollection)
+                        .ThumbnailComboBox.SelectedItem = AppData.GetCategories()(CurrentTask.GetUploadRules().GetThumbnailPreset)
                     End If
                 End If
 
                 FormStep = 13
-                .ImageWatermarkCheckBox.Checked = CurrentTask.GetUploadRules().ItemGuarantee.Length > 0
-                If CurrentTask.GetUploadRules().ItemGuarantee.Length > 0 Then
-                    If AppData.GetSites().ContainsKey(CurrentTask.GetUploadRules().ItemGuarantee) Then
+                .ImageWatermarkCheckBox.Checked = CurrentTask.GetUploadRules().GetWatermarkPreset.Length > 0
+                If CurrentTask.GetUploadRules().GetWatermarkPreset.Length > 0 Then
+                    If AppData.GetSites().ContainsKey(CurrentTask.GetUploadRules().GetWatermarkPreset) Then
                         For i As Integer = 0 To .ImageWatermarkComboBox.Items.Count - 1
                             Dim t As KeyValuePair(Of String, ApplicationData.CollectSite) = CType(.ImageWatermarkComboBox.Items(i), KeyValuePair(Of String, ApplicationData.CollectSite))
-                            If CurrentTask.GetUploadRules().ItemGuarantee = t.Key Then
+                            If CurrentTask.GetUploadRules().GetWatermarkPreset = t.Key Then
                                 .ImageWatermarkComboBox.SelectedIndex = i
                                 Exit For
                             End If
@@ -577,12 +577,12 @@ Partial Module Runing
                 End If
 
                 FormStep = 14
-                .ResizeImageCheckBox.Checked = CurrentTask.GetUploadRules().BizCodeCollection.Length > 0
-                If CurrentTask.GetUploadRules().BizCodeCollection.Length > 0 Then
-                    If AppData.GetShopCategories().ContainsKey(CurrentTask.GetUploadRules().BizCodeCollection) Then
+                .ResizeImageCheckBox.Checked = CurrentTask.GetUploadRules().GetSmallPicturePreset.Length > 0
+                If CurrentTask.GetUploadRules().GetSmallPicturePreset.Length > 0 Then
+                    If AppData.GetShopCategories().ContainsKey(CurrentTask.GetUploadRules().GetSmallPicturePreset) Then
                         For i As Integer = 0 To .ResizeImageComboBox.Items.Count - 1
                             Dim t As KeyValuePair(Of String, ApplicationData.Category) = CType(.ResizeImageComboBox.Items(i), KeyValuePair(Of String, ApplicationData.Category))
-                            If CurrentTask.GetUploadRules().BizCodeCollection = t.Key Then
+                            If CurrentTask.GetUploadRules().GetSmallPicturePreset = t.Key Then
                                 .ResizeImageComboBox.SelectedIndex = i
                                 Exit For
                             End If
@@ -592,12 +592,12 @@ Partial Module Runing
 
 
                 FormStep = 15
-                ' Unlike the rules above, SpecialType has no checkbox; it is selected only when it
+                ' Unlike the rules above, BodyTemplate has no checkbox; it is selected only when it
                 ' is a key in GetFilters.
-                If AppData.GetFilters().ContainsKey(CurrentTask.GetUploadRules().SpecialType) Then
+                If AppData.GetFilters().ContainsKey(CurrentTask.GetUploadRules().GetBodyTemplate) Then
                     For i As Integer = 0 To .ExistingTemplateComboBox.Items.Count - 1
                         Dim t As KeyValuePair(Of String, ApplicationData.ConnectionEntry) = CType(.ExistingTemplateComboBox.Items(i), KeyValuePair(Of String, ApplicationData.ConnectionEntry))
-                        If t.Key = CurrentTask.GetUploadRules().SpecialType Then
+                        If t.Key = CurrentTask.GetUploadRules().GetBodyTemplate Then
                             .ExistingTemplateComboBox.SelectedIndex = i
                             Exit For
                         End If

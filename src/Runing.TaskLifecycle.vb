@@ -13,30 +13,30 @@ Partial Public Module Runing
         Public Sub ExecuteMission(ByVal Line As Int16)
             Try
                 Me.Line = Line
-                If GetUploadRules().GetSiteKey().Length > 0 Then
-                    Dim sitePath As String = AppData.GetSites()(GetUploadRules().GetSiteKey()).GetPath()
+                If GetUploadRules().GetWatermarkPreset().Length > 0 Then
+                    Dim sitePath As String = AppData.GetSites()(GetUploadRules().GetWatermarkPreset()).GetPath()
                     If Not System.IO.File.Exists(sitePath) Then
                         ' BeginInvoke posts the log line to the main form without waiting for it.
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305089537) & sitePath & StringTable.GetString(305090026)) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
                     End If
                 End If
-                If GetUploadRules().GetConfigTableName().Length > 0 Then
-                    If Not (AppData.GetConfigTables() IsNot Nothing AndAlso AppData.GetConfigTables().ContainsKey(GetUploadRules().GetConfigTableName())) Then
-                        If Not AppData.LoadConfigTable(GetUploadRules().GetConfigTableName()) Then
-                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305090037) & GetUploadRules().GetConfigTableName() & StringTable.GetString(305089984)) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
+                If GetUploadRules().GetKeyLinkTable().Length > 0 Then
+                    If Not (AppData.GetConfigTables() IsNot Nothing AndAlso AppData.GetConfigTables().ContainsKey(GetUploadRules().GetKeyLinkTable())) Then
+                        If Not AppData.LoadConfigTable(GetUploadRules().GetKeyLinkTable()) Then
+                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305090037) & GetUploadRules().GetKeyLinkTable() & StringTable.GetString(305089984)) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
                         End If
                     End If
                 End If
-                If GetUploadRules().GetListFileName().Length > 0 Then
-                    If Not (AppData.GetListSettings() IsNot Nothing AndAlso AppData.GetListSettings().ContainsKey(GetUploadRules().GetListFileName())) Then
-                        If Not AppData.LoadListFile(GetUploadRules().GetListFileName()) Then
-                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305089959) & GetUploadRules().GetListFileName() & StringTable.GetString(305089984)) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
+                If GetUploadRules().GetTagList().Length > 0 Then
+                    If Not (AppData.GetListSettings() IsNot Nothing AndAlso AppData.GetListSettings().ContainsKey(GetUploadRules().GetTagList())) Then
+                        If Not AppData.LoadListFile(GetUploadRules().GetTagList()) Then
+                            GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305089959) & GetUploadRules().GetTagList() & StringTable.GetString(305089984)) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
                         End If
                     End If
                 End If
                 ' Keywords and the segmenter load only when either filter is on and no report
                 ' items exist yet. Both must succeed.
-                If (GetUploadRules().GetFilterTitle() AndAlso AppData.GetReportItems() Is Nothing) OrElse (GetUploadRules().GetFilterContent() AndAlso AppData.GetReportItems() Is Nothing) Then
+                If (GetUploadRules().GetRewriteTitle() AndAlso AppData.GetReportItems() Is Nothing) OrElse (GetUploadRules().GetRewriteContent() AndAlso AppData.GetReportItems() Is Nothing) Then
                     If Not (AppData.LoadKeywords(System.Windows.Forms.Application.StartupPath & StringTable.GetString(305089970)) AndAlso AppData.InitSegmenter()) Then
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305089947)) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
                     End If

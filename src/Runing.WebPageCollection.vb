@@ -40,7 +40,7 @@ Partial Public Module Runing
             .Website = task.GetWebsite()
 
             '新建任务标识 2013-3-8
-            If task.GetUploadRules().axf().Length > 0 Then
+            If task.GetUploadRules().GetTagList().Length > 0 Then
                 '商品标识, 2013-3-8 
                 .Tags = New AcquisitionResult.TagSet
                 .Tags.TagText = task.GetUploadRules().axp()

@@ -35,14 +35,14 @@ Public Class DataTests
     <Fact>
     Public Sub UploadRulesComeBackFromTheNodeTheyAreSavedAs()
         Dim rules As New UpRules("规则一") With {.Database = "主站", .Appkey = "12345", .AppSecret = "secret", .Pid = "mm_1_2_3", .IsTDJPid = True,
-            .LitPicName = "缩略图", .KeyLinkName = "内链表", .TagName = "标签表", .PicZoomName = "小图", .WaterMarkName = "水印", .LikeNum = "1-9",
-            .PseTitle = True, .PseBody = False, .BodyName = "模板", .Click = "10-99", .Source = "淘宝", .Arcrank = "-1", .MediasDir = "/uploads",
+            .ThumbnailPreset = "缩略图", .KeyLinkTable = "内链表", .TagList = "标签表", .SmallPicturePreset = "小图", .WatermarkPreset = "水印", .LikeNum = "1-9",
+            .RewriteTitle = True, .RewriteContent = False, .BodyTemplate = "模板", .Click = "10-99", .Source = "淘宝", .Arcrank = "-1", .MediasDir = "/uploads",
             .AddonSavetype = "{Y}{M}", .Typeid = "12", .TypeName = "女装", .Typeid2 = "13", .TypeName2 = "男装", .ChannelTypeid = "2",
             .ChannelTypeid2 = "3", .AddTable = "addon", .AddTable2 = "addon2", .UpToFtp = True, .FtpServer = "ftp.example", .FtpUser = "user",
             .FtpPwd = "pwd", .FtpPoint = "21", .FtpAddress = "/pic", .SpecialVersionNum = 3, .ItemTable = "items", .IsValid = True}
         Dim read As New UpRules(CType(rules.BuildRuleNode(New XmlDocument), XmlElement))
-        For Each name As String In {"Caption", "Database", "Appkey", "AppSecret", "Pid", "IsTDJPid", "LitPicName", "KeyLinkName", "TagName",
-                                    "PicZoomName", "WaterMarkName", "LikeNum", "PseTitle", "PseBody", "BodyName", "Click", "Source", "Arcrank",
+        For Each name As String In {"Caption", "Database", "Appkey", "AppSecret", "Pid", "IsTDJPid", "ThumbnailPreset", "KeyLinkTable", "TagList",
+                                    "SmallPicturePreset", "WatermarkPreset", "LikeNum", "RewriteTitle", "RewriteContent", "BodyTemplate", "Click", "Source", "Arcrank",
                                     "MediasDir", "AddonSavetype", "Typeid", "TypeName", "Typeid2", "TypeName2", "ChannelTypeid", "ChannelTypeid2",
                                     "AddTable", "AddTable2", "UpToFtp", "FtpServer", "FtpUser", "FtpPwd", "FtpPoint", "FtpAddress",
                                     "SpecialVersionNum", "ItemTable", "IsValid"}
@@ -272,7 +272,7 @@ Public Class TaskRunTests
     Private Shared Function NewTask(ByVal caption As String, ByVal database As String, ByVal ParamArray times() As Date) As AcquisitionTask
         Dim task As New AcquisitionTask
         task.SetCaption(caption)
-        task.SetUploadRules(New UpRules("规则") With {.Database = database, .WaterMarkName = "", .KeyLinkName = "", .TagName = ""})
+        task.SetUploadRules(New UpRules("规则") With {.Database = database, .WatermarkPreset = "", .KeyLinkTable = "", .TagList = ""})
         task.GetAcqTimes().AddRange(times)
         task.SetExecute(True)
         Runing.Tasks.Add(caption, task)

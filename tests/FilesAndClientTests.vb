@@ -206,7 +206,7 @@ Public Class TaskStateTests
     Private Shared Function NewTask(ByVal caption As String, ByVal ParamArray times() As Date) As AcquisitionTask
         Dim task As New AcquisitionTask
         task.SetCaption(caption)
-        task.SetUploadRules(New UpRules("规则") With {.Database = "主站", .WaterMarkName = "", .KeyLinkName = "", .TagName = ""})
+        task.SetUploadRules(New UpRules("规则") With {.Database = "主站", .WatermarkPreset = "", .KeyLinkTable = "", .TagList = ""})
         task.GetAcqTimes().AddRange(times)
         task.SetExecute(True)
         Runing.Tasks.Add(caption, task)
@@ -231,7 +231,7 @@ Public Class TaskStateTests
     Public Sub ATaskWhoseChecksFailIsMarkedFailedAtEachRun()
         ' A site the settings do not hold.
         Dim unknownSite As AcquisitionTask = NewTask("甲", Date.Now.AddMinutes(10))
-        unknownSite.GetUploadRules().WaterMarkName = "无此站点"
+        unknownSite.GetUploadRules().WatermarkPreset = "无此站点"
         unknownSite.ExecuteMission(1)
         Assert.Equal(MissionState.采集出错, unknownSite.GetState())
         Assert.True(PumpUntil(Function() GetTaskLogListBox().Items.Cast(Of String)().Any(Function(line) line.Contains(StringTable.GetString(305089584) & "甲"))))

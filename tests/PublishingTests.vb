@@ -34,7 +34,7 @@ Public Class PublishingTests
     Public Sub PicturesDownloadedAtOnceFailOnlyWhenTheirDownloadFails()
         StartMainWindow()
         Dim result As New AcquisitionResult(New AcquisitionTask) With {
-            .UploadRule = New UpRules("规则") With {.LitPicName = String.Empty, .WaterMarkName = String.Empty, .PicZoomName = String.Empty}}
+            .UploadRule = New UpRules("规则") With {.ThumbnailPreset = String.Empty, .WatermarkPreset = String.Empty, .SmallPicturePreset = String.Empty}}
         Dim fetched As Record = NewRecord(result, ServeOnce({1, 2, 3}, "image/png") & "item.png", _folder)
         Dim malformed As Record = NewRecord(result, "no address", _folder)
 

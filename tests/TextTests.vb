@@ -42,7 +42,7 @@ Public Class TextTests
         File.WriteAllText(_file, "连衣裙,裙装")
         AppData.LoadKeywords(_file)
         Dim result As New AcquisitionResult(New AcquisitionTask) With {.Tags = New TagSet,
-            .UploadRule = New UpRules("规则") With {.KeyLinkName = "内链", .TagName = "标签", .PseTitle = True, .PseBody = False}}
+            .UploadRule = New UpRules("规则") With {.KeyLinkTable = "内链", .TagList = "标签", .RewriteTitle = True, .RewriteContent = False}}
         For i As Integer = 1 To 20
             Dim record As New Record
             record.SetTitle("红色连衣裙")
