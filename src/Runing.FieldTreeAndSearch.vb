@@ -5,9 +5,8 @@ Partial Public Module Runing
     Private Sub HandleFieldTreeDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
         If e.Data.GetDataPresent(GetType(Object())) = False Then Exit Sub
         Dim targetTree As TreeView = GetTaskManageGroup().GetFieldTree()
-        Dim clientTree As TreeView = GetTaskManageGroup().GetFieldTree()
         Dim pos As New Point(e.X, e.Y)
-        Dim targetNode As TreeNode = targetTree.GetNodeAt(clientTree.PointToClient(pos))
+        Dim targetNode As TreeNode = targetTree.GetNodeAt(targetTree.PointToClient(pos))
         If targetNode Is Nothing OrElse targetNode.Parent Is Nothing Then Exit Sub
         '不能拖到父级节点中
         If targetNode.Parent IsNot Nothing AndAlso targetNode.Nodes.Count > 0 Then Exit Sub

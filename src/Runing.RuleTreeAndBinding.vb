@@ -105,15 +105,15 @@ Partial Public Module Runing
                 Else
                     ' For a node that is neither root nor leaf, only its first child is removed,
                     ' and the path used is the node's own full path.
-                    Dim pp As String = node.FullPath
+                    Dim path As String = node.FullPath
                     Dim nd As TreeNode = Nothing
                     If node.Nodes.Count > 0 Then
                         nd = node.Nodes(0)
                     End If
                     If nd Is Nothing Then Return
-                    If MessageBox.Show("是否删除节点['" & nd.Name & "']的路径['" & pp & "']下的所有规则数据", "提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.Cancel Then Return
+                    If MessageBox.Show("是否删除节点['" & nd.Name & "']的路径['" & path & "']下的所有规则数据", "提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.Cancel Then Return
                     Dim kind As String = nd.Name.Split(".")(0)
-                    RemoveNodeEntry(kind, nd, pp)
+                    RemoveNodeEntry(kind, nd, path)
                     nd.Remove()
                 End If
             End If
@@ -145,8 +145,8 @@ restartScan:
                         ' from the root map if it has no parent, otherwise from its parent's
                         ' Children. Its CatalogTree node is removed as well.
                         If target.CloseTags.Count = 0 Then
-                            Dim ntemp As TreeNode = FindTreeNode(GetTaskManageGroup.CatalogTree.Nodes, target.Name)
-                            If ntemp IsNot Nothing Then ntemp.Remove()
+                            Dim catalogNode As TreeNode = FindTreeNode(GetTaskManageGroup.CatalogTree.Nodes, target.Name)
+                            If catalogNode IsNot Nothing Then catalogNode.Remove()
                             If target.Parent Is Nothing Then
                                 catalog.Nodes.Remove(target.Name)
                             Else
@@ -185,27 +185,27 @@ restartScan:
     Private Sub RemoveNodeEntry(ByVal kind As String, ByVal nd As TreeNode, ByVal path As String)
         Dim catalog As SourceCatalog = GetTaskManageGroup.RuleTree.Tag
         Dim entry As SourceCatalog.CatalogEntry = Nothing
-        Dim ntemp As TreeNode = Nothing
+        Dim ruleNode As TreeNode = Nothing
         Select Case kind
             Case "采集内容"
                 ' Child names are the group name, the lookup string and the field name. Stripping
                 ' that prefix gives the key into the field map, which is the same form
                 ' StartNodeDrag builds.
                 entry = catalog.PrimaryFields(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
-                ntemp = GetTaskManageGroup.RuleTree.Nodes(kind).Nodes(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
+                ruleNode = GetTaskManageGroup.RuleTree.Nodes(kind).Nodes(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
             Case "过滤关键字"
                 entry = catalog.ExtraFields(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
-                ntemp = GetTaskManageGroup.RuleTree.Nodes(kind).Nodes(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
+                ruleNode = GetTaskManageGroup.RuleTree.Nodes(kind).Nodes(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
             Case "标题内容替换词组"
                 entry = catalog.SecondaryFields(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
                 ' The replacement-word group is no root: it sits under the content group.
-                ntemp = GetTaskManageGroup.RuleTree.Nodes("采集内容").Nodes(kind).Nodes(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
+                ruleNode = GetTaskManageGroup.RuleTree.Nodes("采集内容").Nodes(kind).Nodes(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
         End Select
         If entry Is Nothing Then Return
-        If ntemp IsNot Nothing Then
-            If ntemp.Tag IsNot Nothing Then
-                Dim linked As List(Of TreeNode) = CType(ntemp.Tag, List(Of TreeNode))
-                CType(ntemp.Tag, List(Of TreeNode)).Remove(nd)
+        If ruleNode IsNot Nothing Then
+            If ruleNode.Tag IsNot Nothing Then
+                Dim linked As List(Of TreeNode) = CType(ruleNode.Tag, List(Of TreeNode))
+                linked.Remove(nd)
             End If
         End If
         ' The catalog entry is looked up by the part of the path before the first ".".
@@ -245,7 +245,7 @@ restartScan:
 #End Region
 
 #Region "数据库信息窗体"
-    Private Sub BindSelectedDatabase(ByVal e As Object, ByVal [as] As System.EventArgs)
+    Private Sub BindSelectedDatabase(ByVal sender As Object, ByVal e As System.EventArgs)
         If GetTaskManageGroup.advancedUploadMyDatabaseComboBox.SelectedItem Is Nothing Then
             MessageBox.Show("请先选择数据库信息再进行操作", StringTable.GetString(305079547), MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return
@@ -291,22 +291,18 @@ restartScan:
     End Sub
 
     Private Sub OnF8KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
-        Dim kk As Integer
         ' Refresh runs only when the shortcut checkbox is checked and F8 was pressed.
         If GetTaskManageGroup.F8ShortcutCheckBox.Checked = True AndAlso e.KeyCode = Keys.F8 Then
-            kk = 1
-        Else
-            kk = 0
+            RunBinding(GetTaskManageGroup.RefreshDataButton, Nothing)
         End If
-        If kk = 1 Then RunBinding(GetTaskManageGroup.RefreshDataButton, Nothing)
     End Sub
 
     ''' <summary>
     ''' 测试连接当前所选的数据库，并显示数据
     ''' </summary>
+    ''' <param name="sender"></param>
     ''' <param name="e"></param>
-    ''' <param name="as"></param>
-    Private Sub RunBinding(ByVal e As Object, ByVal [as] As System.EventArgs)
+    Private Sub RunBinding(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim binding As SourceCatalog.CatalogBinding = GetTaskManageGroup.DatabaseTree.Tag
         ' If there is no binding yet, BindSelectedDatabase creates it. It stays Nothing only when
         ' no database is selected.
@@ -379,83 +375,83 @@ restartScan:
 #End Region
 
 #Region "规则目录树拖放处理"
-    Private Sub HandleCatalogTreeDrop(ByVal e As Object, ByVal e1 As System.Windows.Forms.DragEventArgs)
-        Dim dragged As TreeNode = e1.Data.GetData(GetType(TreeNode))
-        Dim pos As Point = GetTaskManageGroup.CatalogTree.PointToClient(New Point(e1.X, e1.Y))
-        Dim de As TreeNode = GetTaskManageGroup.CatalogTree.GetNodeAt(pos)
+    Private Sub HandleCatalogTreeDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+        Dim dragged As TreeNode = e.Data.GetData(GetType(TreeNode))
+        Dim pos As Point = GetTaskManageGroup.CatalogTree.PointToClient(New Point(e.X, e.Y))
+        Dim target As TreeNode = GetTaskManageGroup.CatalogTree.GetNodeAt(pos)
         ' Drops onto the AllDenodes node are ignored.
-        If de IsNot Nothing AndAlso de.Name = "AllDenodes" Then Return
+        If target IsNot Nothing AndAlso target.Name = "AllDenodes" Then Return
         ' So are drops onto the dragged node or into its subtree, where the clone would be removed
         ' together with the original.
-        Dim up As TreeNode = de
+        Dim up As TreeNode = target
         Do While up IsNot Nothing AndAlso up IsNot dragged
             up = up.Parent
         Loop
         If up IsNot Nothing Then Return
-        Dim xx As TreeNodeCollection
+        Dim sourceNodes As TreeNodeCollection
         If dragged.Parent Is Nothing Then
-            xx = GetTaskManageGroup.CatalogTree.Nodes
+            sourceNodes = GetTaskManageGroup.CatalogTree.Nodes
         Else
-            xx = dragged.Parent.Nodes
+            sourceNodes = dragged.Parent.Nodes
         End If
         ' A drop on empty space moves the node to the end of the top level.
-        If de Is Nothing Then
-            xx.Remove(dragged)
+        If target Is Nothing Then
+            sourceNodes.Remove(dragged)
             GetTaskManageGroup.CatalogTree.Nodes.Add(dragged)
         Else
-            Dim rect As Rectangle = de.Bounds
+            Dim rect As Rectangle = target.Bounds
             ' These are the drop zones: the top 30% inserts before the target, the bottom 30% sets
-            ' y to 1, and the rest sets y to 2. For example, bounds at top 40 with height 20 give
+            ' zone to 1, and the rest sets zone to 2. For example, bounds at top 40 with height 20 give
             ' 40–45 as the top zone, 54–59 as the bottom zone and 46–53 as the middle.
-            Dim rec1 As New Rectangle(rect.Location, New Size(rect.Width, rect.Height * 0.3))
-            Dim rec2 As New Rectangle(New Point(rect.Left, rect.Bottom - (rect.Height * 0.3)), New Size(rect.Width, rect.Height * 0.3))
-            Dim point As Point = GetTaskManageGroup.CatalogTree.PointToClient(New Point(e1.X, e1.Y))
-            Dim y As Byte
-            If rec1.Contains(point.X, point.Y) Then
-                y = 0
+            Dim topZone As New Rectangle(rect.Location, New Size(rect.Width, rect.Height * 0.3))
+            Dim bottomZone As New Rectangle(New Point(rect.Left, rect.Bottom - (rect.Height * 0.3)), New Size(rect.Width, rect.Height * 0.3))
+            Dim point As Point = GetTaskManageGroup.CatalogTree.PointToClient(New Point(e.X, e.Y))
+            Dim zone As Byte
+            If topZone.Contains(point.X, point.Y) Then
+                zone = 0
             Else
-                If rec2.Contains(point.X, point.Y) Then
-                    y = 1
+                If bottomZone.Contains(point.X, point.Y) Then
+                    zone = 1
                 Else
-                    y = 2
+                    zone = 2
                 End If
             End If
             Dim siblings As TreeNodeCollection
-            If de.Parent Is Nothing Then
+            If target.Parent Is Nothing Then
                 siblings = GetTaskManageGroup.CatalogTree.Nodes
             Else
-                siblings = de.Parent.Nodes
+                siblings = target.Parent.Nodes
             End If
 
             ' A target with no Url takes the drop as a container: a drop in the middle or the
             ' lower part adds the node as its child. Otherwise the node goes in as a sibling after
             ' the target. The target's Tag must hold a CatalogEntry2.
-            If CType(de.Tag, SourceCatalog.CatalogEntry2).Url Is Nothing Then
+            If CType(target.Tag, SourceCatalog.CatalogEntry2).Url Is Nothing Then
                 ' The clone keeps the original name, and the original is renamed before it is
                 ' removed, so the two nodes never share a name while both are in the tree.
-                Dim cde As TreeNode = dragged.Clone()
-                Dim us As String = dragged.Name & StringTable.GetString(305079408)
-                dragged.Name = us
-                If y = 0 Then
-                    siblings.Insert(de.Index, cde)
+                Dim clone As TreeNode = dragged.Clone()
+                Dim movedName As String = dragged.Name & StringTable.GetString(305079408)
+                dragged.Name = movedName
+                If zone = 0 Then
+                    siblings.Insert(target.Index, clone)
                 Else
-                    de.Nodes.Add(cde)
+                    target.Nodes.Add(clone)
                 End If
-                xx.Remove(dragged)
+                sourceNodes.Remove(dragged)
             Else
-                Dim cde As TreeNode = dragged.Clone()
-                Dim us As String = dragged.Name & StringTable.GetString(305079408)
-                dragged.Name = us
-                If y = 0 Then
-                    siblings.Insert(de.Index, cde)
+                Dim clone As TreeNode = dragged.Clone()
+                Dim movedName As String = dragged.Name & StringTable.GetString(305079408)
+                dragged.Name = movedName
+                If zone = 0 Then
+                    siblings.Insert(target.Index, clone)
                 Else
-                    If de.NextNode Is Nothing Then
-                        siblings.Add(cde)
+                    If target.NextNode Is Nothing Then
+                        siblings.Add(clone)
                     Else
-                        siblings.Insert(de.NextNode.Index, cde)
+                        siblings.Insert(target.NextNode.Index, clone)
                     End If
                 End If
-                xx.Remove(dragged)
+                sourceNodes.Remove(dragged)
             End If
         End If
 
@@ -481,8 +477,8 @@ restartScan:
         Next
         Return entries
     End Function
-    Private Sub StartNodeDrag(ByVal e As Object, ByVal e1 As System.Windows.Forms.ItemDragEventArgs)
-        Dim node As TreeNode = e1.Item
+    Private Sub StartNodeDrag(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemDragEventArgs)
+        Dim node As TreeNode = e.Item
         Dim canDrag As Integer
         ' The three group nodes cannot be dragged. Any other node is sent as its node together
         ' with its parent name, the lookup string and its own name.
@@ -492,11 +488,11 @@ restartScan:
             canDrag = 1
         End If
         If canDrag Then
-            Dim strs As String = node.Parent.Name & StringTable.GetString(305094370) & node.Name
-            Dim obj As Object() = New Object(1) {}
-            obj(0) = node
-            obj(1) = strs
-            GetTaskManageGroup.RuleTree.DoDragDrop(obj, DragDropEffects.Copy)
+            Dim path As String = node.Parent.Name & StringTable.GetString(305094370) & node.Name
+            Dim payload As Object() = New Object(1) {}
+            payload(0) = node
+            payload(1) = path
+            GetTaskManageGroup.RuleTree.DoDragDrop(payload, DragDropEffects.Copy)
         End If
     End Sub
 
