@@ -135,11 +135,11 @@ Partial Public Module Runing
     ''' <summary>
     '''  启动采集工作
     ''' </summary>
-    ''' <param name="e"></param>
+    ''' <param name="state"></param>
     ''' <remarks></remarks>
-    Public Sub ExecuteTask(ByVal e As Object)
+    Public Sub ExecuteTask(ByVal state As Object)
         Try
-            Dim Task As AcquisitionTask = DirectCast(e, AcquisitionTask)
+            Dim Task As AcquisitionTask = DirectCast(state, AcquisitionTask)
 
             Dim 采集结果 As AcquisitionResult = Nothing
 

@@ -7,7 +7,7 @@ Partial Public Module Runing
     ''' <remarks></remarks>
     Public Sub BuildTaskManageGroup()
 
-        ' A new panel is built on every call. OnToolClick only calls this while the group is
+        ' A new panel is built on every call. OnTaskManageClick only calls this while the group is
         ' Nothing, so each handler below is attached once.
         SetTaskManageGroup(New OptionsPanel())
 
@@ -300,14 +300,14 @@ Partial Public Module Runing
     '//////////////////////////////////////////////////////////////////////////////////
     '上面工具栏切换按钮
 
-    Private Sub OnNewsButtonClick(ByVal sender As Object, ByVal e As EventArgs) Handles CollectTaskButton.Click
+    Private Sub OnCollectTaskClick(ByVal sender As Object, ByVal e As EventArgs) Handles CollectTaskButton.Click
 
         ShowOnlyPanel(GetCollectTaskGroup())
         GetCollectTaskButton().Image = GetMainForm().bg_cj
 
 
     End Sub
-    Private Sub OnAccountClick(ByVal sender As Object, ByVal e As EventArgs) Handles ViewCollectButton.Click
+    Private Sub OnViewCollectClick(ByVal sender As Object, ByVal e As EventArgs) Handles ViewCollectButton.Click
         ' A value above zero unlocks the browser panels. They are built on first use only.
         If CInt(AppUtilities.UserName) > 0 Then
             If GetViewCollectGroup() Is Nothing Then
@@ -353,7 +353,7 @@ Partial Public Module Runing
 
 
     End Sub
-    Private Sub OnToolClick(ByVal sender As Object, ByVal e As EventArgs) Handles TaskManageButton.Click
+    Private Sub OnTaskManageClick(ByVal sender As Object, ByVal e As EventArgs) Handles TaskManageButton.Click
 
         ' This guard keeps a second panel from being added, and every handler from being attached
         ' twice.
