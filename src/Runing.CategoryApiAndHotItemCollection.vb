@@ -252,7 +252,7 @@ Partial Public Module Runing
         Return Result
 
     End Function
-    Function RunXmlAcquisition(ByVal task As AcquisitionTask) As AcquisitionResult
+    Function RunHotItemAcquisition(ByVal task As AcquisitionTask) As AcquisitionResult
         Dim Result As New AcquisitionResult(task)
         Dim 步骤 As Integer
         Try

@@ -152,7 +152,7 @@ Partial Public Module Runing
                 Case "分类参数API"
                     采集结果 = RunCategoryApiAcquisition(Task)
                 Case "爆款信息JS"
-                    采集结果 = RunXmlAcquisition(Task)
+                    采集结果 = RunHotItemAcquisition(Task)
                 Case "商品信息JS"
                     If Task.ApiAcquisition IsNot Nothing Then
                         采集结果 = RunApiAcquisition(Task)

@@ -90,10 +90,10 @@ Public Class ScrapingTests
         Assert.True(Returns(Function() Runing.RunCategoryApiAcquisition(NewTask("http://127.0.0.1/list", String.Empty))))
         ' A hot-item page with an empty result block.
         url = ServeAlways("<html><body><div class=""bd""></div></body></html>")
-        Assert.True(Returns(Function() Runing.RunXmlAcquisition(NewTask(url, String.Empty))))
+        Assert.True(Returns(Function() Runing.RunHotItemAcquisition(NewTask(url, String.Empty))))
         ' A hot-item page that cannot be fetched.
         _site.Close()
-        Assert.True(Returns(Function() Runing.RunXmlAcquisition(NewTask(url, String.Empty))))
+        Assert.True(Returns(Function() Runing.RunHotItemAcquisition(NewTask(url, String.Empty))))
     End Sub
 
     <Fact>
