@@ -8,18 +8,7 @@ Partial Public NotInheritable Class OptionsPanel
     Friend WithEvents GetPictureBox1 As System.Windows.Forms.PictureBox
     Friend WithEvents GetToolTip1 As System.Windows.Forms.ToolTip
     Friend WithEvents GetSeventhTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents SecondKeywordCheckBox As System.Windows.Forms.CheckBox
-    Friend WithEvents KeywordLayoutPanel As System.Windows.Forms.TableLayoutPanel
-    Friend WithEvents SecondKeywordTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents ThirdHintTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents ModeDropDownButton As System.Windows.Forms.ToolStripDropDownButton
-    Friend WithEvents FirstModeMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents SecondModeMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents GetDropDownButtonOne As System.Windows.Forms.ToolStripDropDownButton
-    Friend WithEvents GetMenuItemThree As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents GetMenuItemTwo As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents KeyListBox As System.Windows.Forms.ListBox
-    Friend WithEvents LinkListBox As System.Windows.Forms.ListBox
+    Friend WithEvents ConversionToolUseApiCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents LevelOneComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents LevelTwoComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents LevelThreeComboBox As System.Windows.Forms.ComboBox
@@ -105,24 +94,24 @@ Partial Public NotInheritable Class OptionsPanel
 #End Region
 
     Private Sub ToggleWatermarkRow(ByVal sender As Object, ByVal e As EventArgs)
-        If SecondKeywordCheckBox.Checked Then
-            ' A span of 1 frees the second column for SecondKeywordTextBox, and a span of 2 fills
+        If ConversionToolUseApiCheckBox.Checked Then
+            ' A span of 1 frees the second column for ConversionToolAppSecretTextBox, and a span of 2 fills
             ' the row when that box is hidden.
-            KeywordLayoutPanel.SetColumnSpan(ConversionToolAppKeyTextBox, 1)
+            ConversionToolKeyTableLayoutPanel.SetColumnSpan(ConversionToolAppKeyTextBox, 1)
             ' Only an empty box or the other mode's placeholder is replaced, so text the user
             ' typed survives a mode switch.
             If ConversionToolAppKeyTextBox.Text.Trim.Length = 0 OrElse ConversionToolAppKeyTextBox.Text = StringTable.GetString(305082224) Then
                 ConversionToolAppKeyTextBox.Text = StringTable.GetString(305082280)
                 ConversionToolAppKeyTextBox.ForeColor = Color.DarkGray
             End If
-            SecondKeywordTextBox.Visible = True
+            ConversionToolAppSecretTextBox.Visible = True
         Else
-            KeywordLayoutPanel.SetColumnSpan(ConversionToolAppKeyTextBox, 2)
+            ConversionToolKeyTableLayoutPanel.SetColumnSpan(ConversionToolAppKeyTextBox, 2)
             If ConversionToolAppKeyTextBox.Text.Trim.Length = 0 OrElse ConversionToolAppKeyTextBox.Text = StringTable.GetString(305082280) Then
                 ConversionToolAppKeyTextBox.Text = StringTable.GetString(305082224)
                 ConversionToolAppKeyTextBox.ForeColor = Color.DarkGray
             End If
-            SecondKeywordTextBox.Visible = False
+            ConversionToolAppSecretTextBox.Visible = False
         End If
     End Sub
 
@@ -138,61 +127,61 @@ Partial Public NotInheritable Class OptionsPanel
     Private Sub RestorePlaceholderOnLeave(ByVal sender As Object, ByVal e As EventArgs)
         If ConversionToolAppKeyTextBox.Text.Trim.Length = 0 Then
             ' This picks the same placeholder that ToggleWatermarkRow uses for the current mode.
-            ConversionToolAppKeyTextBox.Text = CStr(IIf(SecondKeywordCheckBox.Checked, StringTable.GetString(305082280), StringTable.GetString(305082224)))
+            ConversionToolAppKeyTextBox.Text = CStr(IIf(ConversionToolUseApiCheckBox.Checked, StringTable.GetString(305082280), StringTable.GetString(305082224)))
             ConversionToolAppKeyTextBox.ForeColor = Color.DarkGray
         End If
     End Sub
 
     Private Sub ClearSecondaryHintOnEnter(ByVal sender As Object, ByVal e As EventArgs)
-        If SecondKeywordTextBox.Text.Trim = StringTable.GetString(305098973) Then
-            SecondKeywordTextBox.Text = String.Empty
-            SecondKeywordTextBox.ForeColor = SystemColors.WindowText
+        If ConversionToolAppSecretTextBox.Text.Trim = StringTable.GetString(305098973) Then
+            ConversionToolAppSecretTextBox.Text = String.Empty
+            ConversionToolAppSecretTextBox.ForeColor = SystemColors.WindowText
         End If
     End Sub
 
     Private Sub RestoreSecondaryHintOnLeave(ByVal sender As Object, ByVal e As EventArgs)
-        If SecondKeywordTextBox.Text.Trim.Length = 0 Then
-            SecondKeywordTextBox.Text = StringTable.GetString(305098973)
-            SecondKeywordTextBox.ForeColor = Color.DarkGray
+        If ConversionToolAppSecretTextBox.Text.Trim.Length = 0 Then
+            ConversionToolAppSecretTextBox.Text = StringTable.GetString(305098973)
+            ConversionToolAppSecretTextBox.ForeColor = Color.DarkGray
         End If
     End Sub
 
     Private Sub ClearThirdHintOnEnter(ByVal sender As Object, ByVal e As EventArgs)
-        If ThirdHintTextBox.Text.Trim = StringTable.GetString(305082150) Then
-            ThirdHintTextBox.Text = String.Empty
-            ThirdHintTextBox.ForeColor = SystemColors.WindowText
+        If ConversionToolInputTextBox.Text.Trim = StringTable.GetString(305082150) Then
+            ConversionToolInputTextBox.Text = String.Empty
+            ConversionToolInputTextBox.ForeColor = SystemColors.WindowText
         End If
     End Sub
 
     Private Sub RestoreThirdHintOnLeave(ByVal sender As Object, ByVal e As EventArgs)
-        If ThirdHintTextBox.Text.Trim.Length = 0 Then
-            ThirdHintTextBox.Text = StringTable.GetString(305082150)
-            ThirdHintTextBox.ForeColor = Color.DarkGray
+        If ConversionToolInputTextBox.Text.Trim.Length = 0 Then
+            ConversionToolInputTextBox.Text = StringTable.GetString(305082150)
+            ConversionToolInputTextBox.ForeColor = Color.DarkGray
         End If
     End Sub
 
     Private Sub SelectFirstMode(ByVal sender As Object, ByVal e As EventArgs)
-        ModeDropDownButton.Text = StringTable.GetString(305103779)
-        FirstModeMenuItem.Checked = True
-        SecondModeMenuItem.Checked = False
+        ConversionOptionsDropDownButton.Text = StringTable.GetString(305103779)
+        SuccessfulConversionMenuItem.Checked = True
+        FailedConversionMenuItem.Checked = False
     End Sub
 
     Private Sub SelectSecondMode(ByVal sender As Object, ByVal e As EventArgs)
-        ModeDropDownButton.Text = StringTable.GetString(305118091)
-        FirstModeMenuItem.Checked = False
-        SecondModeMenuItem.Checked = True
+        ConversionOptionsDropDownButton.Text = StringTable.GetString(305118091)
+        SuccessfulConversionMenuItem.Checked = False
+        FailedConversionMenuItem.Checked = True
     End Sub
 
     Private Sub SelectFirstSource(ByVal sender As Object, ByVal e As EventArgs)
-        GetDropDownButtonOne.Text = StringTable.GetString(305106146)
-        GetMenuItemThree.Checked = True
-        GetMenuItemTwo.Checked = False
+        displayDropDownButton.Text = StringTable.GetString(305106146)
+        showRawDataMenuItem.Checked = True
+        showItemIdMenuItem.Checked = False
     End Sub
 
     Private Sub SelectSecondSource(ByVal sender As Object, ByVal e As EventArgs)
-        GetDropDownButtonOne.Text = StringTable.GetString(305118102)
-        GetMenuItemThree.Checked = False
-        GetMenuItemTwo.Checked = True
+        displayDropDownButton.Text = StringTable.GetString(305118102)
+        showRawDataMenuItem.Checked = False
+        showItemIdMenuItem.Checked = True
     End Sub
 
     Private Sub SyncListSelectionLeft(ByVal sender As Object, ByVal e As EventArgs)
@@ -200,44 +189,44 @@ Partial Public NotInheritable Class OptionsPanel
         ' handler, which finds its own Tag set and clears it instead of syncing back, and this
         ' prevents ping-pong. A SelectedIndex of -1 passes the count check and clears the other
         ' selection.
-        If KeyListBox.Tag IsNot Nothing Then
-            KeyListBox.Tag = Nothing
-        ElseIf LinkListBox.Items.Count - 1 >= KeyListBox.SelectedIndex Then
-            LinkListBox.Tag = 0
-            LinkListBox.SelectedIndex = KeyListBox.SelectedIndex
+        If ConversionToolSourceListBox.Tag IsNot Nothing Then
+            ConversionToolSourceListBox.Tag = Nothing
+        ElseIf ConversionToolResultListBox.Items.Count - 1 >= ConversionToolSourceListBox.SelectedIndex Then
+            ConversionToolResultListBox.Tag = 0
+            ConversionToolResultListBox.SelectedIndex = ConversionToolSourceListBox.SelectedIndex
         End If
     End Sub
 
     Private Sub SyncListSelectionRight(ByVal sender As Object, ByVal e As EventArgs)
-        If LinkListBox.Tag IsNot Nothing Then
-            LinkListBox.Tag = Nothing
-        ElseIf KeyListBox.Items.Count - 1 >= LinkListBox.SelectedIndex Then
-            KeyListBox.Tag = 0
-            KeyListBox.SelectedIndex = LinkListBox.SelectedIndex
+        If ConversionToolResultListBox.Tag IsNot Nothing Then
+            ConversionToolResultListBox.Tag = Nothing
+        ElseIf ConversionToolSourceListBox.Items.Count - 1 >= ConversionToolResultListBox.SelectedIndex Then
+            ConversionToolSourceListBox.Tag = 0
+            ConversionToolSourceListBox.SelectedIndex = ConversionToolResultListBox.SelectedIndex
         End If
     End Sub
 
     Private Sub CopySelectedItem(ByVal sender As Object, ByVal e As EventArgs)
-        If LinkListBox.SelectedItem IsNot Nothing Then
-            My.Computer.Clipboard.SetText(LinkListBox.SelectedItem.ToString)
+        If ConversionToolResultListBox.SelectedItem IsNot Nothing Then
+            My.Computer.Clipboard.SetText(ConversionToolResultListBox.SelectedItem.ToString)
         End If
     End Sub
 
     Private Sub CopyAllItems(ByVal sender As Object, ByVal e As EventArgs)
-        If LinkListBox.Items.Count > 0 Then
+        If ConversionToolResultListBox.Items.Count > 0 Then
             ' The upper bound is Count - 1, so the array holds exactly Count items.
-            Dim items(LinkListBox.Items.Count - 1) As String
-            LinkListBox.Items.CopyTo(items, 0)
+            Dim items(ConversionToolResultListBox.Items.Count - 1) As String
+            ConversionToolResultListBox.Items.CopyTo(items, 0)
             My.Computer.Clipboard.SetText(Join(items, StringTable.GetString(305088171)))
         End If
     End Sub
 
     Private Sub OpenSelectedItem(ByVal sender As Object, ByVal e As EventArgs)
-        If LinkListBox.SelectedItem IsNot Nothing Then
+        If ConversionToolResultListBox.SelectedItem IsNot Nothing Then
             Try
                 ' The item text is handed to the shell. Any failure shows a warning instead of
                 ' being raised.
-                Process.Start(LinkListBox.SelectedItem.ToString)
+                Process.Start(ConversionToolResultListBox.SelectedItem.ToString)
             Catch ex As Exception
                 MessageBox.Show(StringTable.GetString(305118051), StringTable.GetString(305118024), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End Try

@@ -274,12 +274,12 @@ Partial Public NotInheritable Class OptionsPanel
         If Me.UsePointCheckBox.Checked Then
             Me.PointXUpDown.Enabled = True
             Me.PointYUpDown.Enabled = True
-            Me.PointPickControl.Enabled = True
+            Me.FetchPointsButton.Enabled = True
             Me.PointListComboBox.Enabled = True
         Else
             Me.PointXUpDown.Enabled = False
             Me.PointYUpDown.Enabled = False
-            Me.PointPickControl.Enabled = False
+            Me.FetchPointsButton.Enabled = False
             Me.PointListComboBox.Enabled = False
             ' Clearing Tag together with the items makes LoadPointIntoFields do nothing until a
             ' new point list is loaded.

@@ -1,19 +1,22 @@
 Partial Class OptionsPanel
     Inherits System.Windows.Forms.UserControl
 
-    Friend WithEvents MenuItemFirst As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents SeparatorFirst As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents MenuItemSecond As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents MenuItemThird As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents toolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents storeOneRecordMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents storeAllRecordsMenuItem As System.Windows.Forms.ToolStripMenuItem
 
-    Friend WithEvents SplitterFirst As System.Windows.Forms.Splitter
-    Friend WithEvents TextBoxFirst As System.Windows.Forms.TextBox
-    Friend WithEvents DataGridFirst As System.Windows.Forms.DataGridView
-    Friend WithEvents CaptionLabel47 As System.Windows.Forms.Label
-    Friend WithEvents LabelSecond As System.Windows.Forms.Label
-    Friend WithEvents ComboBoxFirst As System.Windows.Forms.ComboBox
+    ''' <summary>
+    ''' A Splitter resizes the control docked to the same edge just before it in the z-order.
+    ''' Changing the docking order of the splitter or its neighbours changes which control it moves.
+    ''' </summary>
+    Friend WithEvents splitter1 As System.Windows.Forms.Splitter
+    Friend WithEvents executionResultTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents advancedUploadDebugResultGridView As System.Windows.Forms.DataGridView
+    Friend WithEvents tableNameLabel As System.Windows.Forms.Label
+    Friend WithEvents recordLabel As System.Windows.Forms.Label
+    Friend WithEvents recordComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents AdvancedUploadDataCountLabel As System.Windows.Forms.Label
-    Friend WithEvents TreeViewFirst As System.Windows.Forms.TreeView
+    Friend WithEvents sqlStatementTreeView As System.Windows.Forms.TreeView
     Friend WithEvents advancedUploadMyDatabaseComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents GroupBoxFirst As System.Windows.Forms.GroupBox
     Friend WithEvents ButtonFirst As System.Windows.Forms.Button

@@ -51,7 +51,7 @@ Partial Class OptionsPanel
     Friend WithEvents splitter3 As System.Windows.Forms.Splitter
     Friend WithEvents loopStorageTextBox As System.Windows.Forms.TextBox
     Friend WithEvents advancedUploadStartDebugButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents button1 As System.Windows.Forms.Button
+    Friend WithEvents insertSqlClearButton As System.Windows.Forms.Button
     Friend WithEvents advancedUploadEditContextMenuStrip As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents addCustomDataMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents removeCustomDataMenuItem As System.Windows.Forms.ToolStripMenuItem

@@ -44,19 +44,19 @@ Partial Class OptionsPanel
     Friend WithEvents TaobaoSitePidSortComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents CaptionLabel73 As System.Windows.Forms.Label
     Friend WithEvents CaptionLabel74 As System.Windows.Forms.Label
-    Friend WithEvents TabPage9 As System.Windows.Forms.TabPage
-    Friend WithEvents Panel4 As System.Windows.Forms.Panel
-    Friend WithEvents TableLayoutPanel6 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents LinkConversionTabPage As System.Windows.Forms.TabPage
+    Friend WithEvents ConversionToolOptionsPanel As System.Windows.Forms.Panel
+    Friend WithEvents ConversionToolKeyTableLayoutPanel As System.Windows.Forms.TableLayoutPanel
     Friend WithEvents ConversionToolAppKeyTextBox As System.Windows.Forms.TextBox
     Friend WithEvents ConversionToolAppSecretTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents Panel5 As System.Windows.Forms.Panel
+    Friend WithEvents ConversionToolModePanel As System.Windows.Forms.Panel
     Friend WithEvents ConversionToolPidRadioButton As System.Windows.Forms.RadioButton
     Friend WithEvents ConversionToolApiRadioButton As System.Windows.Forms.RadioButton
     Friend WithEvents ConversionToolInputTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents TableLayoutPanel7 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents ConversionToolListsTableLayoutPanel As System.Windows.Forms.TableLayoutPanel
     Friend WithEvents ConversionToolSourceListBox As System.Windows.Forms.ListBox
     Friend WithEvents ConversionToolResultListBox As System.Windows.Forms.ListBox
-    Friend WithEvents ToolStrip3 As System.Windows.Forms.ToolStrip
+    Friend WithEvents ConversionToolStrip As System.Windows.Forms.ToolStrip
     Friend WithEvents StartConversionButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents ToolStripSeparator4 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents ConversionOptionsDropDownButton As System.Windows.Forms.ToolStripDropDownButton

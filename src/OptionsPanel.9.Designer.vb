@@ -24,11 +24,11 @@ Partial NotInheritable Class OptionsPanel
     Friend WithEvents captionLabel80 As Label
     Friend WithEvents advancedUploadDataTextBox As TextBox
     Friend WithEvents advancedUploadFieldTextBox As TextBox
-    Friend WithEvents panel6 As Panel
+    Friend WithEvents insertSqlInputPanel As Panel
     Friend WithEvents captionLabel78 As Label
     Friend WithEvents captionLabel75 As Label
     Friend WithEvents advancedUploadInsertSqlAddButton As Button
-    Friend WithEvents textBox3 As TextBox
+    Friend WithEvents insertSqlValueTextBox As TextBox
     Friend WithEvents customStatementToolStripButton As ToolStripButton
     Friend WithEvents toolStripSeparator7 As ToolStripSeparator
     Friend WithEvents toolStripButton3 As ToolStripButton

@@ -34,7 +34,7 @@ Partial Public NotInheritable Class OptionsPanel
         _taskListTabPage = AddPage(taskManagementTabControl, New TabPage, "任务列表")
         _otherSettingsTabPage = AddPage(taskManagementTabControl, New TabPage, "其它设置")
         advancedUploadSettingsTabPage = AddPage(taskManagementTabControl, New TabPage, "高级上传")
-        TabPage9 = AddPage(taskManagementTabControl, New TabPage, "链接转换")
+        LinkConversionTabPage = AddPage(taskManagementTabControl, New TabPage, "链接转换")
 
         '== 数据库设置
         captionLabel38 = Place(databaseSettingsTabPage, New Label, 20, 23, 90, 18, "已存数据库:")
@@ -141,8 +141,8 @@ Partial Public NotInheritable Class OptionsPanel
         taobaoSiteCreditUpperPictureBox.Tag = 19
         Dim pointPanel As Panel = Place(sitePanel, New Panel, 5, 252, 560, 54)
         UsePointCheckBox = Place(pointPanel, UsePointCheckBox, 0, 2, 95, 20, "搭配套餐")
-        toalkeCombo = Place(pointPanel, toalkeCombo, 100, 0, 150, 21)
-        PointPickControl = Place(pointPanel, PointPickControl, 255, 0, 60, 23, "获取")
+        sellerNickComboBox = Place(pointPanel, sellerNickComboBox, 100, 0, 150, 21)
+        FetchPointsButton = Place(pointPanel, FetchPointsButton, 255, 0, 60, 23, "获取")
         PointListComboBox = Place(pointPanel, PointListComboBox, 320, 0, 200, 21)
         PointListComboBox.DropDownStyle = ComboBoxStyle.DropDownList
         PointXUpDown = Place(pointPanel, PointXUpDown, 100, 28, 120, 21)
@@ -150,8 +150,8 @@ Partial Public NotInheritable Class OptionsPanel
         For Each upDown As NumericUpDown In New NumericUpDown() {PointXUpDown, PointYUpDown}
             upDown.Maximum = Integer.MaxValue
         Next
-        allCatCheckbox = Place(pointPanel, allCatCheckbox, 350, 29, 100, 20, "所有类目")
-        For Each c As Control In New Control() {PointXUpDown, PointYUpDown, PointPickControl, PointListComboBox}
+        allCategoriesCheckBox = Place(pointPanel, allCategoriesCheckBox, 350, 29, 100, 20, "所有类目")
+        For Each c As Control In New Control() {PointXUpDown, PointYUpDown, FetchPointsButton, PointListComboBox}
             c.Enabled = False
         Next
         autoShipCheckBox = Place(sitePanel, New CheckBox, 340, 92, 110, 20, "自动发货")
@@ -614,9 +614,9 @@ Partial Public NotInheritable Class OptionsPanel
         splitPictureBox = DockIn(dataEditTabPage, New PictureBox, DockStyle.Left, Nothing, 6)
         groupBox3 = DockIn(dataEditTabPage, New GroupBox, DockStyle.Left, "待导入数据", 220)
         pendingImportDataTreeView = DockIn(groupBox3, New TreeView, DockStyle.Fill)
-        GetSixthTextBox = DockIn(groupBox3, GetSixthTextBox, DockStyle.Top)
-        GetSixthTextBox.ReadOnly = True
-        GetNodePathLabel = DockIn(groupBox3, GetNodePathLabel, DockStyle.Top, "", 18)
+        selectedNodeTextBox = DockIn(groupBox3, selectedNodeTextBox, DockStyle.Top)
+        selectedNodeTextBox.ReadOnly = True
+        selectedNodePathLabel = DockIn(groupBox3, selectedNodePathLabel, DockStyle.Top, "", 18)
         groupBox4 = DockIn(dataEditTabPage, New GroupBox, DockStyle.Right, "我的数据库", 240)
         myDatabaseTreeView = DockIn(groupBox4, New TreeView, DockStyle.Fill)
         tableLayoutPanel1 = DockIn(groupBox4, New TableLayoutPanel, DockStyle.Top, Nothing, 32)
@@ -630,7 +630,7 @@ Partial Public NotInheritable Class OptionsPanel
         EntryNameTextBox = Place(RulesGroupBox, EntryNameTextBox, 50, 18, 120, 21)
         Place(RulesGroupBox, New Label, 175, 21, 30, 18, "值:")
         ValueTextBox = Place(RulesGroupBox, ValueTextBox, 205, 18, 120, 21)
-        GetButtonOne = Place(RulesGroupBox, GetButtonOne, 330, 17, 70, 23, "保存规则")
+        saveRuleButton = Place(RulesGroupBox, saveRuleButton, 330, 17, 70, 23, "保存规则")
         Dim ruleKind As Panel = Place(RulesGroupBox, New Panel, 8, 44, 300, 24)
         TagListRadioButton = Place(ruleKind, TagListRadioButton, 0, 2, 80, 20, "标签列表")
         HtmlRadioButton = Place(ruleKind, HtmlRadioButton, 85, 2, 70, 20, "HTML")
@@ -666,14 +666,14 @@ Partial Public NotInheritable Class OptionsPanel
         advancedUploadRangeLowerNumericUpDown = Spin(advancedUploadNumberTypePanel, 86, 29, 90, -99999999, 99999999)
         advancedUploadRangeBoundsLabel = Place(advancedUploadNumberTypePanel, New Label, 181, 32, 20, 18, "至")
         advancedUploadRangeUpperNumericUpDown = Spin(advancedUploadNumberTypePanel, 201, 29, 90, -99999999, 99999999)
-        GetInsertItemControl = Place(advancedUploadCustomPanel, GetInsertItemControl, 300, 84, 75, 23, "插入")
-        GetInsertItemControl.Visible = False
-        GetDeleteTreeItemButton = Place(advancedUploadCustomPanel, GetDeleteTreeItemButton, 300, 112, 75, 23, "删除节点")
-        GetDeleteTreeItemButton.Enabled = False
-        GetLabelTextBox = Place(advancedUploadCustomPanel, GetLabelTextBox, 4, 142, 290, 21)
-        GetLabelTextBox.Enabled = False
-        GetFifthTextBox = Place(advancedUploadCustomPanel, GetFifthTextBox, 4, 168, 370, 56)
-        GetFifthTextBox.Multiline = True
+        advancedUploadInsertButton = Place(advancedUploadCustomPanel, advancedUploadInsertButton, 300, 84, 75, 23, "插入")
+        advancedUploadInsertButton.Visible = False
+        advancedUploadDeleteNodeButton = Place(advancedUploadCustomPanel, advancedUploadDeleteNodeButton, 300, 112, 75, 23, "删除节点")
+        advancedUploadDeleteNodeButton.Enabled = False
+        advancedUploadLabelTextBox = Place(advancedUploadCustomPanel, advancedUploadLabelTextBox, 4, 142, 290, 21)
+        advancedUploadLabelTextBox.Enabled = False
+        advancedUploadValueTextBox = Place(advancedUploadCustomPanel, advancedUploadValueTextBox, 4, 168, 370, 56)
+        advancedUploadValueTextBox.Multiline = True
 
         groupBox16 = DockIn(storageEditTabPage, New GroupBox, DockStyle.Fill, "入库语句")
         splitter4 = DockIn(storageEditTabPage, New Splitter, DockStyle.Bottom)
@@ -698,34 +698,34 @@ Partial Public NotInheritable Class OptionsPanel
             .View = View.Details
             .FullRowSelect = True
         End With
-        panel6 = DockIn(insertSqlPanel, New Panel, DockStyle.Top, Nothing, 30)
+        insertSqlInputPanel = DockIn(insertSqlPanel, New Panel, DockStyle.Top, Nothing, 30)
         insertSqlLabel = DockIn(insertSqlPanel, New Label, DockStyle.Top, "插入语句", 18)
-        captionLabel75 = Place(panel6, New Label, 4, 7, 40, 18, "表:")
-        advancedUploadTableTextBox = Place(panel6, New TextBox, 45, 4, 140, 21)
-        captionLabel78 = Place(panel6, New Label, 195, 7, 40, 18, "值:")
-        textBox3 = Place(panel6, New TextBox, 235, 4, 180, 21)
-        advancedUploadInsertSqlAddButton = Place(panel6, New Button, 420, 3, 60, 23, "添加")
-        button1 = Place(panel6, New Button, 485, 3, 60, 23, "清空")
+        captionLabel75 = Place(insertSqlInputPanel, New Label, 4, 7, 40, 18, "表:")
+        advancedUploadTableTextBox = Place(insertSqlInputPanel, New TextBox, 45, 4, 140, 21)
+        captionLabel78 = Place(insertSqlInputPanel, New Label, 195, 7, 40, 18, "值:")
+        insertSqlValueTextBox = Place(insertSqlInputPanel, New TextBox, 235, 4, 180, 21)
+        advancedUploadInsertSqlAddButton = Place(insertSqlInputPanel, New Button, 420, 3, 60, 23, "添加")
+        insertSqlClearButton = Place(insertSqlInputPanel, New Button, 485, 3, 60, 23, "清空")
 
-        DataGridFirst = DockIn(storageTestTabPage, New DataGridView, DockStyle.Fill)
-        DataGridFirst.AllowUserToAddRows = False
-        DataGridFirst.ReadOnly = True
-        SplitterFirst = DockIn(storageTestTabPage, New Splitter, DockStyle.Left)
+        advancedUploadDebugResultGridView = DockIn(storageTestTabPage, New DataGridView, DockStyle.Fill)
+        advancedUploadDebugResultGridView.AllowUserToAddRows = False
+        advancedUploadDebugResultGridView.ReadOnly = True
+        splitter1 = DockIn(storageTestTabPage, New Splitter, DockStyle.Left)
         Dim testLeft As Panel = DockIn(storageTestTabPage, New Panel, DockStyle.Left, Nothing, 300)
         toolStrip2 = DockIn(storageTestTabPage, New ToolStrip, DockStyle.Top)
-        TreeViewFirst = DockIn(testLeft, New TreeView, DockStyle.Fill)
+        sqlStatementTreeView = DockIn(testLeft, New TreeView, DockStyle.Fill)
         sqlStatementLabel = DockIn(testLeft, New Label, DockStyle.Top, "SQL语句", 20)
         executionResultLabel = DockIn(testLeft, New Label, DockStyle.Bottom, "执行结果", 20)
         executionResultPanel = DockIn(testLeft, New Panel, DockStyle.Bottom, Nothing, 110)
-        TextBoxFirst = DockIn(executionResultPanel, New TextBox, DockStyle.Fill)
-        TextBoxFirst.Multiline = True
-        TextBoxFirst.ScrollBars = ScrollBars.Vertical
+        executionResultTextBox = DockIn(executionResultPanel, New TextBox, DockStyle.Fill)
+        executionResultTextBox.Multiline = True
+        executionResultTextBox.ScrollBars = ScrollBars.Vertical
         fileInfoPanel = DockIn(testLeft, New Panel, DockStyle.Top, Nothing, 56)
         fileInfoLabel = DockIn(testLeft, New Label, DockStyle.Top, "文件信息", 20)
-        LabelSecond = Place(fileInfoPanel, New Label, 4, 6, 60, 18, "记录:")
-        ComboBoxFirst = Place(fileInfoPanel, New ComboBox, 66, 3, 120, 21)
-        ComboBoxFirst.DropDownStyle = ComboBoxStyle.DropDownList
-        CaptionLabel47 = Place(fileInfoPanel, New Label, 4, 32, 60, 18, "记录数:")
+        recordLabel = Place(fileInfoPanel, New Label, 4, 6, 60, 18, "记录:")
+        recordComboBox = Place(fileInfoPanel, New ComboBox, 66, 3, 120, 21)
+        recordComboBox.DropDownStyle = ComboBoxStyle.DropDownList
+        tableNameLabel = Place(fileInfoPanel, New Label, 4, 32, 60, 18, "记录数:")
         AdvancedUploadDataCountLabel = Place(fileInfoPanel, New Label, 66, 32, 120, 18, "0")
         ShowDataCheckBox = Place(fileInfoPanel, ShowDataCheckBox, 190, 4, 100, 20, "显示数据")
         PreviewTableCheckBox = Place(fileInfoPanel, PreviewTableCheckBox, 190, 30, 100, 20, "预览表")
@@ -736,12 +736,12 @@ Partial Public NotInheritable Class OptionsPanel
             header.TextAlign = ContentAlignment.MiddleCenter
             header.BackColor = SystemColors.ControlDark
         Next
-        For Each tree As TreeView In New TreeView() {pendingImportDataTreeView, myDatabaseTreeView, loopStorageTreeView, TreeViewFirst}
+        For Each tree As TreeView In New TreeView() {pendingImportDataTreeView, myDatabaseTreeView, loopStorageTreeView, sqlStatementTreeView}
             tree.ImageList = imageList1
             tree.AllowDrop = True
             tree.HideSelection = False
         Next
-        For Each box As TextBox In New TextBox() {advancedUploadDataTextBox, advancedUploadFieldTextBox, sqlStatementTextBox, loopStorageTextBox, textBox3, GetFifthTextBox}
+        For Each box As TextBox In New TextBox() {advancedUploadDataTextBox, advancedUploadFieldTextBox, sqlStatementTextBox, loopStorageTextBox, insertSqlValueTextBox, advancedUploadValueTextBox}
             box.AllowDrop = True
         Next
 
@@ -765,10 +765,10 @@ Partial Public NotInheritable Class OptionsPanel
         advancedUploadDebugSplitButton = New ToolStripSplitButton("调试设置")
         stepExecuteMenuItem = New ToolStripMenuItem("默认设置") With {.Checked = True}
         continuousExecuteMenuItem = New ToolStripMenuItem("自定义设置")
-        SeparatorFirst = New ToolStripSeparator()
-        MenuItemSecond = New ToolStripMenuItem("存储一条记录") With {.Checked = True, .Enabled = False}
-        MenuItemThird = New ToolStripMenuItem("存储全部记录") With {.Enabled = False}
-        advancedUploadDebugSplitButton.DropDownItems.AddRange(New ToolStripItem() {stepExecuteMenuItem, continuousExecuteMenuItem, SeparatorFirst, MenuItemSecond, MenuItemThird})
+        toolStripSeparator1 = New ToolStripSeparator()
+        storeOneRecordMenuItem = New ToolStripMenuItem("存储一条记录") With {.Checked = True, .Enabled = False}
+        storeAllRecordsMenuItem = New ToolStripMenuItem("存储全部记录") With {.Enabled = False}
+        advancedUploadDebugSplitButton.DropDownItems.AddRange(New ToolStripItem() {stepExecuteMenuItem, continuousExecuteMenuItem, toolStripSeparator1, storeOneRecordMenuItem, storeAllRecordsMenuItem})
         advancedUploadStartDebugButton = New ToolStripButton("开始调试")
         toolStrip2.Items.AddRange(New ToolStripItem() {toolStripFileMenuButton, advancedUploadDebugSplitButton, advancedUploadStartDebugButton})
         advancedUploadEditContextMenuStrip = New ContextMenuStrip(_components)
@@ -789,35 +789,35 @@ Partial Public NotInheritable Class OptionsPanel
         specifiedTimesListBox.ContextMenuStrip = clearContextMenuStrip
 
         '== 链接转换
-        TableLayoutPanel7 = DockIn(TabPage9, New TableLayoutPanel, DockStyle.Fill)
-        TableLayoutPanel7.ColumnCount = 2
-        TableLayoutPanel7.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 50))
-        TableLayoutPanel7.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 50))
-        ConversionToolSourceListBox = Cell(TableLayoutPanel7, New ListBox, 0, 0)
-        ConversionToolResultListBox = Cell(TableLayoutPanel7, New ListBox, 1, 0)
+        ConversionToolListsTableLayoutPanel = DockIn(LinkConversionTabPage, New TableLayoutPanel, DockStyle.Fill)
+        ConversionToolListsTableLayoutPanel.ColumnCount = 2
+        ConversionToolListsTableLayoutPanel.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 50))
+        ConversionToolListsTableLayoutPanel.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 50))
+        ConversionToolSourceListBox = Cell(ConversionToolListsTableLayoutPanel, New ListBox, 0, 0)
+        ConversionToolResultListBox = Cell(ConversionToolListsTableLayoutPanel, New ListBox, 1, 0)
         ConversionToolSourceListBox.Dock = DockStyle.Fill
         ConversionToolResultListBox.Dock = DockStyle.Fill
-        ToolStrip3 = DockIn(TabPage9, New ToolStrip, DockStyle.Top)
-        ConversionToolInputTextBox = DockIn(TabPage9, New TextBox, DockStyle.Top, Nothing, 80)
+        ConversionToolStrip = DockIn(LinkConversionTabPage, New ToolStrip, DockStyle.Top)
+        ConversionToolInputTextBox = DockIn(LinkConversionTabPage, New TextBox, DockStyle.Top, Nothing, 80)
         ConversionToolInputTextBox.Multiline = True
         ConversionToolInputTextBox.ScrollBars = ScrollBars.Vertical
-        Panel4 = DockIn(TabPage9, New Panel, DockStyle.Top, Nothing, 32)
-        Panel5 = DockIn(Panel4, New Panel, DockStyle.Left, Nothing, 200)
-        ConversionToolPidRadioButton = Place(Panel5, New RadioButton, 4, 6, 90, 20, "PID转换")
-        ConversionToolApiRadioButton = Place(Panel5, New RadioButton, 100, 6, 90, 20, "API转换")
+        ConversionToolOptionsPanel = DockIn(LinkConversionTabPage, New Panel, DockStyle.Top, Nothing, 32)
+        ConversionToolModePanel = DockIn(ConversionToolOptionsPanel, New Panel, DockStyle.Left, Nothing, 200)
+        ConversionToolPidRadioButton = Place(ConversionToolModePanel, New RadioButton, 4, 6, 90, 20, "PID转换")
+        ConversionToolApiRadioButton = Place(ConversionToolModePanel, New RadioButton, 100, 6, 90, 20, "API转换")
         ConversionToolPidRadioButton.Checked = True
-        TableLayoutPanel6 = DockIn(Panel4, New TableLayoutPanel, DockStyle.Fill)
-        TableLayoutPanel6.ColumnCount = 3
-        TableLayoutPanel6.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 50))
-        TableLayoutPanel6.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 50))
-        TableLayoutPanel6.ColumnStyles.Add(New ColumnStyle(SizeType.AutoSize))
-        TableLayoutPanel6.BringToFront()
-        ConversionToolAppKeyTextBox = Cell(TableLayoutPanel6, New TextBox, 0, 0)
-        ConversionToolAppSecretTextBox = Cell(TableLayoutPanel6, New TextBox, 1, 0)
-        SecondKeywordCheckBox = Cell(TableLayoutPanel6, New CheckBox, 2, 0, "API")
+        ConversionToolKeyTableLayoutPanel = DockIn(ConversionToolOptionsPanel, New TableLayoutPanel, DockStyle.Fill)
+        ConversionToolKeyTableLayoutPanel.ColumnCount = 3
+        ConversionToolKeyTableLayoutPanel.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 50))
+        ConversionToolKeyTableLayoutPanel.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 50))
+        ConversionToolKeyTableLayoutPanel.ColumnStyles.Add(New ColumnStyle(SizeType.AutoSize))
+        ConversionToolKeyTableLayoutPanel.BringToFront()
+        ConversionToolAppKeyTextBox = Cell(ConversionToolKeyTableLayoutPanel, New TextBox, 0, 0)
+        ConversionToolAppSecretTextBox = Cell(ConversionToolKeyTableLayoutPanel, New TextBox, 1, 0)
+        ConversionToolUseApiCheckBox = Cell(ConversionToolKeyTableLayoutPanel, New CheckBox, 2, 0, "API")
         ConversionToolAppKeyTextBox.Dock = DockStyle.Fill
         ConversionToolAppSecretTextBox.Dock = DockStyle.Fill
-        TableLayoutPanel6.SetColumnSpan(ConversionToolAppKeyTextBox, 2)
+        ConversionToolKeyTableLayoutPanel.SetColumnSpan(ConversionToolAppKeyTextBox, 2)
         ConversionToolAppSecretTextBox.Visible = False
         StartConversionButton = New ToolStripButton("开始转换")
         ToolStripSeparator4 = New ToolStripSeparator()
@@ -837,7 +837,7 @@ Partial Public NotInheritable Class OptionsPanel
         toolStripSeparator6 = New ToolStripSeparator()
         goToSelectedMenuItem = New ToolStripMenuItem("打开选中链接")
         copyDropDownButton.DropDownItems.AddRange(New ToolStripItem() {redoMenuItem, toolStripSeparator5, copyAllMenuItem, copySelectedMenuItem, toolStripSeparator6, goToSelectedMenuItem})
-        ToolStrip3.Items.AddRange(New ToolStripItem() {StartConversionButton, ToolStripSeparator4, ConversionOptionsDropDownButton, displayDropDownButton, copyDropDownButton})
+        ConversionToolStrip.Items.AddRange(New ToolStripItem() {StartConversionButton, ToolStripSeparator4, ConversionOptionsDropDownButton, displayDropDownButton, copyDropDownButton})
 
         '== 同一控件的其它名称
         _captionLabel1 = NameLabel
@@ -845,10 +845,7 @@ Partial Public NotInheritable Class OptionsPanel
         TagTextBox = advancedUploadFieldTextBox
         _captionLabel11 = NoteLabel : _captionLabel33 = TitleLabel
         _captionLabel13 = StatusLabel : _captionLabel12 = HintLabel : _captionLabel8 = WarningLabel
-        MenuItemFirst = continuousExecuteMenuItem : _toolStripSeparator1 = SeparatorFirst : _storeOneRecordMenuItem = MenuItemSecond
-        _storeAllRecordsMenuItem = MenuItemThird : _splitter1 = SplitterFirst : _executionResultTextBox = TextBoxFirst
-        _advancedUploadDebugResultGridView = DataGridFirst : _captionLabel46 = LabelSecond : _advancedUploadOpenFileComboBox = ComboBoxFirst
-        _sqlStatementTreeView = TreeViewFirst : _groupBox2 = GroupBoxFirst
+        _groupBox2 = GroupBoxFirst
         _taobaoSiteGetCategoryButton = ButtonFirst : _splitContainer1 = SplitContainerFirst
         _taobaoSiteAppSecretTextBox = TextBoxThird : _captionLabel49 = LabelFourth
         _captionLabel50 = LabelFifth : _captionLabel51 = LabelSixth
@@ -860,15 +857,8 @@ Partial Public NotInheritable Class OptionsPanel
         _captionLabel64 = LabelThirteenth : _captionLabel62 = LabelFourteenth
         _taobaoSiteGroupBox = GroupBoxThird : _taobaoOffSiteGroupBox = GroupBoxFourth
         ContentSaveButton.Enabled = False
-        GetTreeView2 = loopStorageTreeView : GetTreeView3 = myDatabaseTreeView : GetNodeContextMenu = advancedUploadEditContextMenuStrip
-        GetMoveUpMenuItem = addCustomDataMenuItem : GetSecondMenuItem = removeCustomDataMenuItem : GetFirstSeparator = toolStripSeparator2 : GetDeleteNodeMenuItem = RemoveStorageSettingsMenuItem
-        GetSortUpMenuItem = ToolStripSeparator3 : GetSortDownMenuItem = GetTableMenuItem : GetGoToCollectedPageMenuItem = GetFieldMenuItem
         GetToolTip1 = toolTip1 : FolderDialog = fileSaveFolderBrowserDialog : MenuItem = clearMenuItem
-        GetSeventhTextBox = specialCharacterFilterTextBox : KeyListBox = ConversionToolSourceListBox : LinkListBox = ConversionToolResultListBox
-        GetDropDownButtonOne = displayDropDownButton : GetMenuItemThree = showRawDataMenuItem : GetMenuItemTwo = showItemIdMenuItem
-        ModeDropDownButton = ConversionOptionsDropDownButton : FirstModeMenuItem = SuccessfulConversionMenuItem : SecondModeMenuItem = FailedConversionMenuItem
-        KeywordLayoutPanel = TableLayoutPanel6 : SecondKeywordTextBox = ConversionToolAppSecretTextBox
-        ThirdHintTextBox = ConversionToolInputTextBox
+        GetSeventhTextBox = specialCharacterFilterTextBox
         SetTextBox2 = _contentTextBox : SetWebBrowser1 = _contentWebBrowser
         GetFirstPanel2 = reviewCollectionPanel
         GetThirdGroupBox = taobaoShopCollectionGroupBox
@@ -977,47 +967,47 @@ Partial Public NotInheritable Class OptionsPanel
         AddHandler replaceCharactersButton.Click, AddressOf ReplaceTextInTarget
         AddHandler saveSpecialFilterButton.Click, AddressOf SaveTextToFile
         '== 高级上传：自定义数据
-        AddHandler GetCheckBox3().CheckedChanged, AddressOf HandleModeRadioChanged
-        AddHandler GetCollectWordsToggle().CheckedChanged, AddressOf HandleModeRadioChanged
-        AddHandler GetRadioButton1().CheckedChanged, AddressOf UpdateModeVisibility
-        AddHandler GetRadioButton2().CheckedChanged, AddressOf UpdateModeVisibility
-        AddHandler GetRadioButton4().CheckedChanged, AddressOf UpdateModeVisibility
-        AddHandler GetFifthTextBox().MouseClick, AddressOf SelectTextSpanAtMouse
+        AddHandler advancedUploadIncrementCheckBox.CheckedChanged, AddressOf HandleModeRadioChanged
+        AddHandler advancedUploadRangeValueCheckBox.CheckedChanged, AddressOf HandleModeRadioChanged
+        AddHandler advancedUploadDatabaseRadioButton.CheckedChanged, AddressOf UpdateModeVisibility
+        AddHandler advancedUploadCustomRadioButton.CheckedChanged, AddressOf UpdateModeVisibility
+        AddHandler advancedUploadNumberRadioButton.CheckedChanged, AddressOf UpdateModeVisibility
+        AddHandler advancedUploadValueTextBox.MouseClick, AddressOf SelectTextSpanAtMouse
         '== 高级上传：数据树与右键菜单
-        AddHandler GetTreeView1().AfterSelect, AddressOf ShowSelectedNodeText
-        AddHandler GetTreeView1().AfterSelect, AddressOf UpdateNodePathLabel
-        AddHandler GetTreeView1().NodeMouseClick, AddressOf ShowNodeContextMenu
-        AddHandler GetGroupTreeView().NodeMouseClick, AddressOf ShowNodeContextMenu
-        AddHandler GetNodeContextMenu().Opening, AddressOf ConfigureContextMenuOpening
-        AddHandler GetNodeContextMenu().Closed, AddressOf ResetContextMenuState
-        AddHandler GetSourceTreeView().ItemDrag, AddressOf BeginTreeNodeDrag
-        AddHandler GetSourceTreeView().DragEnter, AddressOf ValidateTreeNodeDrag
+        AddHandler pendingImportDataTreeView.AfterSelect, AddressOf ShowSelectedNodeText
+        AddHandler pendingImportDataTreeView.AfterSelect, AddressOf UpdateNodePathLabel
+        AddHandler pendingImportDataTreeView.NodeMouseClick, AddressOf ShowNodeContextMenu
+        AddHandler myDatabaseTreeView.NodeMouseClick, AddressOf ShowNodeContextMenu
+        AddHandler advancedUploadEditContextMenuStrip.Opening, AddressOf ConfigureContextMenuOpening
+        AddHandler advancedUploadEditContextMenuStrip.Closed, AddressOf ResetContextMenuState
+        AddHandler loopStorageTreeView.ItemDrag, AddressOf BeginTreeNodeDrag
+        AddHandler loopStorageTreeView.DragEnter, AddressOf ValidateTreeNodeDrag
         '== 高级上传：入库语句类型、调试设置、折叠标题
-        AddHandler GetToolStripButtonOne().Click, AddressOf HandleToolStripButtonChecked
-        AddHandler GetToolStripButtonTwo().Click, AddressOf HandleToolStripButtonChecked
-        AddHandler GetToolStripButtonThree().Click, AddressOf HandleToolStripButtonChecked
-        AddHandler GetToolStripButtonFour().Click, AddressOf HandleToolStripButtonChecked
-        AddHandler GetToolStripMenuItem2().Click, AddressOf ApplyDefaultSettings
-        AddHandler GetToolStripMenuItem3().Click, AddressOf SelectCustomSettings
-        AddHandler MenuItemSecond().Click, AddressOf SelectOptionOneTooltip
-        AddHandler GetAlternateMenuItem().Click, AddressOf SelectOptionTwoTooltip
-        AddHandler GetLabel10().Click, AddressOf ToggleFirstPanelVisibility
-        AddHandler GetLabelOne().Click, AddressOf ToggleSecondPanelVisibility
-        AddHandler GetLabel8().Click, AddressOf ToggleThirdPanelVisibility
+        AddHandler insertToolStripButton.Click, AddressOf HandleToolStripButtonChecked
+        AddHandler updateToolStripButton.Click, AddressOf HandleToolStripButtonChecked
+        AddHandler deleteToolStripButton.Click, AddressOf HandleToolStripButtonChecked
+        AddHandler customStatementToolStripButton.Click, AddressOf HandleToolStripButtonChecked
+        AddHandler stepExecuteMenuItem.Click, AddressOf ApplyDefaultSettings
+        AddHandler continuousExecuteMenuItem.Click, AddressOf SelectCustomSettings
+        AddHandler storeOneRecordMenuItem.Click, AddressOf SelectOptionOneTooltip
+        AddHandler storeAllRecordsMenuItem.Click, AddressOf SelectOptionTwoTooltip
+        AddHandler executionResultLabel.Click, AddressOf ToggleFirstPanelVisibility
+        AddHandler fileInfoLabel.Click, AddressOf ToggleSecondPanelVisibility
+        AddHandler sqlStatementLabel.Click, AddressOf ToggleThirdPanelVisibility
         '== 链接转换
-        AddHandler SecondKeywordCheckBox.CheckedChanged, AddressOf ToggleWatermarkRow
+        AddHandler ConversionToolUseApiCheckBox.CheckedChanged, AddressOf ToggleWatermarkRow
         AddHandler ConversionToolAppKeyTextBox.Enter, AddressOf ClearPlaceholderOnEnter
         AddHandler ConversionToolAppKeyTextBox.Leave, AddressOf RestorePlaceholderOnLeave
-        AddHandler SecondKeywordTextBox.Enter, AddressOf ClearSecondaryHintOnEnter
-        AddHandler SecondKeywordTextBox.Leave, AddressOf RestoreSecondaryHintOnLeave
-        AddHandler ThirdHintTextBox.Enter, AddressOf ClearThirdHintOnEnter
-        AddHandler ThirdHintTextBox.Leave, AddressOf RestoreThirdHintOnLeave
-        AddHandler FirstModeMenuItem.Click, AddressOf SelectFirstMode
-        AddHandler SecondModeMenuItem.Click, AddressOf SelectSecondMode
-        AddHandler GetMenuItemThree.Click, AddressOf SelectFirstSource
-        AddHandler GetMenuItemTwo.Click, AddressOf SelectSecondSource
-        AddHandler KeyListBox.SelectedIndexChanged, AddressOf SyncListSelectionLeft
-        AddHandler LinkListBox.SelectedIndexChanged, AddressOf SyncListSelectionRight
+        AddHandler ConversionToolAppSecretTextBox.Enter, AddressOf ClearSecondaryHintOnEnter
+        AddHandler ConversionToolAppSecretTextBox.Leave, AddressOf RestoreSecondaryHintOnLeave
+        AddHandler ConversionToolInputTextBox.Enter, AddressOf ClearThirdHintOnEnter
+        AddHandler ConversionToolInputTextBox.Leave, AddressOf RestoreThirdHintOnLeave
+        AddHandler SuccessfulConversionMenuItem.Click, AddressOf SelectFirstMode
+        AddHandler FailedConversionMenuItem.Click, AddressOf SelectSecondMode
+        AddHandler showRawDataMenuItem.Click, AddressOf SelectFirstSource
+        AddHandler showItemIdMenuItem.Click, AddressOf SelectSecondSource
+        AddHandler ConversionToolSourceListBox.SelectedIndexChanged, AddressOf SyncListSelectionLeft
+        AddHandler ConversionToolResultListBox.SelectedIndexChanged, AddressOf SyncListSelectionRight
         AddHandler copySelectedMenuItem.Click, AddressOf CopySelectedItem
         AddHandler copyAllMenuItem.Click, AddressOf CopyAllItems
         AddHandler goToSelectedMenuItem.Click, AddressOf OpenSelectedItem

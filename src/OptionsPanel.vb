@@ -15,19 +15,6 @@ Partial Public NotInheritable Class OptionsPanel
     Friend WithEvents _captionLabel13 As System.Windows.Forms.Label
     Friend WithEvents _captionLabel12 As System.Windows.Forms.Label
     Friend WithEvents _captionLabel8 As System.Windows.Forms.Label
-    Friend WithEvents _toolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents _storeOneRecordMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents _storeAllRecordsMenuItem As System.Windows.Forms.ToolStripMenuItem
-    ''' <summary>
-    ''' A Splitter resizes the control docked to the same edge just before it in the z-order.
-    ''' Changing the docking order of the splitter or its neighbours changes which control it moves.
-    ''' </summary>
-    Friend WithEvents _splitter1 As System.Windows.Forms.Splitter
-    Friend WithEvents _executionResultTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents _advancedUploadDebugResultGridView As System.Windows.Forms.DataGridView
-    Friend WithEvents _captionLabel46 As System.Windows.Forms.Label
-    Friend WithEvents _advancedUploadOpenFileComboBox As System.Windows.Forms.ComboBox
-    Friend WithEvents _sqlStatementTreeView As System.Windows.Forms.TreeView
     Friend WithEvents _groupBox2 As System.Windows.Forms.GroupBox
     Friend WithEvents _taobaoSiteGetCategoryButton As System.Windows.Forms.Button
     Friend WithEvents _splitContainer1 As System.Windows.Forms.SplitContainer

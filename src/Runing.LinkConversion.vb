@@ -134,13 +134,13 @@ Partial Public Module Runing
         Dim lines() As String
         Dim detailThread As Thread
         Dim encodeThread As Thread
-        If GetTaskManageGroup().CheckBoxUseApi.Checked Then
+        If GetTaskManageGroup().ConversionToolUseApiCheckBox.Checked Then
             ' Text equal to the prompt string counts as no key.
             If GetTaskManageGroup().ConversionToolAppKeyTextBox.Text.Trim().Length = 0 OrElse GetTaskManageGroup().ConversionToolAppKeyTextBox.Text.Trim() = StringTable.GetString(305082280) Then
                 MessageBox.Show(StringTable.GetString(305082299), StringTable.GetString(305082240), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
-            If GetTaskManageGroup().TextBoxSecret.Text.Trim().Length = 0 OrElse GetTaskManageGroup().TextBoxSecret.Text.Trim() = StringTable.GetString(305098973) Then
+            If GetTaskManageGroup().ConversionToolAppSecretTextBox.Text.Trim().Length = 0 OrElse GetTaskManageGroup().ConversionToolAppSecretTextBox.Text.Trim() = StringTable.GetString(305098973) Then
                 MessageBox.Show(StringTable.GetString(305082257), StringTable.GetString(305082240), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
@@ -151,19 +151,19 @@ Partial Public Module Runing
             End If
         End If
         ' Text equal to the grey prompt that ResetView puts in the box counts as empty input.
-        If GetTaskManageGroup().TextBoxUrls.Text.Trim().Length = 0 OrElse GetTaskManageGroup().TextBoxUrls.Text.Trim() = StringTable.GetString(305082150) Then
+        If GetTaskManageGroup().ConversionToolInputTextBox.Text.Trim().Length = 0 OrElse GetTaskManageGroup().ConversionToolInputTextBox.Text.Trim() = StringTable.GetString(305082150) Then
             MessageBox.Show(StringTable.GetString(305080571), StringTable.GetString(305082240), MessageBoxButtons.OK, MessageBoxIcon.Error)
         Else
-            GetTaskManageGroup().ListBoxSource.Items.Clear()
-            GetTaskManageGroup().ListBoxResult.Items.Clear()
-            lines = GetTaskManageGroup().TextBoxUrls.Lines
-            If GetTaskManageGroup().CheckBoxUseApi.Checked Then
+            GetTaskManageGroup().ConversionToolSourceListBox.Items.Clear()
+            GetTaskManageGroup().ConversionToolResultListBox.Items.Clear()
+            lines = GetTaskManageGroup().ConversionToolInputTextBox.Lines
+            If GetTaskManageGroup().ConversionToolUseApiCheckBox.Checked Then
                 ' The upper bound becomes Length + 1, which adds two slots. With 3 URL lines the
                 ' array holds 5 entries: the key at index 3 and the secret at 4.
                 ' FetchAndMatchItems reads them back from the end in that order.
                 ReDim Preserve lines(lines.Length + 1)
                 lines(UBound(lines) - 1) = GetTaskManageGroup().ConversionToolAppKeyTextBox.Text.Trim()
-                lines(UBound(lines)) = GetTaskManageGroup().TextBoxSecret.Text.Trim()
+                lines(UBound(lines)) = GetTaskManageGroup().ConversionToolAppSecretTextBox.Text.Trim()
                 detailThread = New Thread(Sub(o) FetchAndMatchItems(o))
                 detailThread.Start(lines)
             Else
@@ -175,7 +175,7 @@ Partial Public Module Runing
                 encodeThread.Start(lines)
             End If
             ' Start stays disabled until ResetView or EnableStartButton turns it back on.
-            GetTaskManageGroup().ButtonStart.Enabled = False
+            GetTaskManageGroup().StartConversionButton.Enabled = False
         End If
     End Sub
 
@@ -276,7 +276,7 @@ Partial Public Module Runing
     End Sub
 
     Public Sub EnableStartButton()
-        GetTaskManageGroup().ButtonStart.Enabled = True
+        GetTaskManageGroup().StartConversionButton.Enabled = True
     End Sub
 
     Public Function FetchItemDetailsBatches(ByVal ids() As String, ByVal key As String, ByVal secret As String) As TaobaokeItemsDetailGetResponse()
@@ -415,14 +415,14 @@ Partial Public Module Runing
     ''' finished run.
     ''' </summary>
     Private Sub ShowResults()
-        GetTaskManageGroup().TextBoxUrls.Visible = False
-        GetTaskManageGroup().PanelResult.Visible = True
-        GetTaskManageGroup().ListBoxSource.Items.AddRange(_matchedUrls.ToArray())
-        GetTaskManageGroup().ListBoxResult.Items.AddRange(_convertedUrls.ToArray())
-        GetTaskManageGroup().ButtonShowMatched.Visible = True
-        GetTaskManageGroup().ButtonShowUnmatched.Visible = True
-        GetTaskManageGroup().ButtonShowUrls.Visible = True
-        GetTaskManageGroup().ButtonShowIds.Visible = True
+        GetTaskManageGroup().ConversionToolInputTextBox.Visible = False
+        GetTaskManageGroup().ConversionToolListsTableLayoutPanel.Visible = True
+        GetTaskManageGroup().ConversionToolSourceListBox.Items.AddRange(_matchedUrls.ToArray())
+        GetTaskManageGroup().ConversionToolResultListBox.Items.AddRange(_convertedUrls.ToArray())
+        GetTaskManageGroup().ConversionOptionsDropDownButton.Visible = True
+        GetTaskManageGroup().copyDropDownButton.Visible = True
+        GetTaskManageGroup().displayDropDownButton.Visible = True
+        GetTaskManageGroup().ToolStripSeparator4.Visible = True
         GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), False, StringTable.GetString(305092415), False, -1, -1)
     End Sub
 
@@ -436,45 +436,45 @@ Partial Public Module Runing
         _convertedUrls = Nothing
         _unmatchedUrls = Nothing
         _unmatchedIds = Nothing
-        GetTaskManageGroup().TextBoxUrls.Text = StringTable.GetString(305082150)
-        GetTaskManageGroup().TextBoxUrls.ForeColor = Color.DarkGray
-        GetTaskManageGroup().TextBoxUrls.Visible = True
-        GetTaskManageGroup().PanelResult.Visible = False
-        GetTaskManageGroup().ListBoxSource.Items.Clear()
-        GetTaskManageGroup().ListBoxResult.Items.Clear()
-        GetTaskManageGroup().ButtonShowMatched.Visible = False
-        GetTaskManageGroup().ButtonShowUnmatched.Visible = False
-        GetTaskManageGroup().ButtonShowUrls.Visible = False
-        GetTaskManageGroup().ButtonShowIds.Visible = False
-        GetTaskManageGroup().ButtonStart.Enabled = True
+        GetTaskManageGroup().ConversionToolInputTextBox.Text = StringTable.GetString(305082150)
+        GetTaskManageGroup().ConversionToolInputTextBox.ForeColor = Color.DarkGray
+        GetTaskManageGroup().ConversionToolInputTextBox.Visible = True
+        GetTaskManageGroup().ConversionToolListsTableLayoutPanel.Visible = False
+        GetTaskManageGroup().ConversionToolSourceListBox.Items.Clear()
+        GetTaskManageGroup().ConversionToolResultListBox.Items.Clear()
+        GetTaskManageGroup().ConversionOptionsDropDownButton.Visible = False
+        GetTaskManageGroup().copyDropDownButton.Visible = False
+        GetTaskManageGroup().displayDropDownButton.Visible = False
+        GetTaskManageGroup().ToolStripSeparator4.Visible = False
+        GetTaskManageGroup().StartConversionButton.Enabled = True
     End Sub
 
     Private Sub ShowMatchedList(ByVal sender As Object, ByVal e As EventArgs)
-        GetTaskManageGroup().ListBoxSource.Items.Clear()
-        GetTaskManageGroup().ListBoxResult.Items.Clear()
+        GetTaskManageGroup().ConversionToolSourceListBox.Items.Clear()
+        GetTaskManageGroup().ConversionToolResultListBox.Items.Clear()
         ' IIf evaluates both arguments, so both lists must be set. After ResetView sets them to
         ' Nothing, this throws until a new run finishes.
-        GetTaskManageGroup().ListBoxSource.Items.AddRange(IIf(GetTaskManageGroup().RadioButtonShowUrls.Checked, _matchedUrls.ToArray(), _matchedIds.ToArray()))
-        GetTaskManageGroup().ListBoxResult.Items.AddRange(_convertedUrls.ToArray())
+        GetTaskManageGroup().ConversionToolSourceListBox.Items.AddRange(IIf(GetTaskManageGroup().showRawDataMenuItem.Checked, _matchedUrls.ToArray(), _matchedIds.ToArray()))
+        GetTaskManageGroup().ConversionToolResultListBox.Items.AddRange(_convertedUrls.ToArray())
     End Sub
 
     Private Sub ShowUnmatchedList(ByVal sender As Object, ByVal e As EventArgs)
-        GetTaskManageGroup().ListBoxSource.Items.Clear()
-        GetTaskManageGroup().ListBoxResult.Items.Clear()
+        GetTaskManageGroup().ConversionToolSourceListBox.Items.Clear()
+        GetTaskManageGroup().ConversionToolResultListBox.Items.Clear()
         ' Both lists are evaluated by IIf, so this needs a completed run.
-        GetTaskManageGroup().ListBoxSource.Items.AddRange(IIf(GetTaskManageGroup().RadioButtonShowUrls.Checked, _unmatchedUrls.ToArray(), _unmatchedIds.ToArray()))
+        GetTaskManageGroup().ConversionToolSourceListBox.Items.AddRange(IIf(GetTaskManageGroup().showRawDataMenuItem.Checked, _unmatchedUrls.ToArray(), _unmatchedIds.ToArray()))
     End Sub
 
     Private Sub ShowItemsList(ByVal sender As Object, ByVal e As EventArgs)
-        GetTaskManageGroup().ListBoxSource.Items.Clear()
+        GetTaskManageGroup().ConversionToolSourceListBox.Items.Clear()
         ' Both lists are evaluated by IIf, so this needs a completed run.
-        GetTaskManageGroup().ListBoxSource.Items.AddRange(IIf(GetTaskManageGroup().RadioButtonShowMatched.Checked, _matchedUrls.ToArray(), _unmatchedUrls.ToArray()))
+        GetTaskManageGroup().ConversionToolSourceListBox.Items.AddRange(IIf(GetTaskManageGroup().SuccessfulConversionMenuItem.Checked, _matchedUrls.ToArray(), _unmatchedUrls.ToArray()))
     End Sub
 
     Private Sub ShowIdsList(ByVal sender As Object, ByVal e As EventArgs)
-        GetTaskManageGroup().ListBoxSource.Items.Clear()
+        GetTaskManageGroup().ConversionToolSourceListBox.Items.Clear()
         ' Both lists are evaluated by IIf, so this needs a completed run.
-        GetTaskManageGroup().ListBoxSource.Items.AddRange(IIf(GetTaskManageGroup().RadioButtonShowMatched.Checked, _matchedIds.ToArray(), _unmatchedIds.ToArray()))
+        GetTaskManageGroup().ConversionToolSourceListBox.Items.AddRange(IIf(GetTaskManageGroup().SuccessfulConversionMenuItem.Checked, _matchedIds.ToArray(), _unmatchedIds.ToArray()))
     End Sub
 
     Private Sub HandleCommand(ByVal message As String) Handles MainForm.ServerCommand

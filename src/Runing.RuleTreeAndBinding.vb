@@ -8,11 +8,11 @@ Partial Public Module Runing
     ''' <param name="e"></param>
     Private Sub DeleteTreeSelection(ByVal sender As Object, ByVal e As System.EventArgs)
         ' The context menu's Tag holds the node to delete. Without one, nothing happens.
-        Dim node As TreeNode = GetTaskManageGroup.TreeContextMenu.Tag
+        Dim node As TreeNode = GetTaskManageGroup.advancedUploadEditContextMenuStrip.Tag
         If node Is Nothing Then Return
-        ' RuleTree.Tag holds the catalog being edited.
-        Dim catalog As SourceCatalog = GetTaskManageGroup.RuleTree.Tag
-        If node.TreeView Is GetTaskManageGroup.RuleTree Then
+        ' pendingImportDataTreeView.Tag holds the catalog being edited.
+        Dim catalog As SourceCatalog = GetTaskManageGroup.pendingImportDataTreeView.Tag
+        If node.TreeView Is GetTaskManageGroup.pendingImportDataTreeView Then
             '根节点则删除其下所有的规则数据
             If node.Parent Is Nothing Then
                 ' Choosing Cancel returns before anything is changed.
@@ -74,7 +74,7 @@ Partial Public Module Runing
                 End Select
             End If
         Else
-            If node.TreeView Is GetTaskManageGroup.AddressTree Then
+            If node.TreeView Is GetTaskManageGroup.myDatabaseTreeView Then
                 If node.Parent Is Nothing Then
                     If MessageBox.Show(StringTable.GetString(305085309) & node.Name & StringTable.GetString(305085258), "提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.Cancel Then
                         Return
@@ -120,13 +120,13 @@ Partial Public Module Runing
         End If
 
         ' Both trees are rebuilt from catalog.Nodes after any delete so they match the catalog.
-        GetTaskManageGroup.CatalogTree.Nodes.Clear()
-        FillTree(catalog.Nodes, GetTaskManageGroup.CatalogTree.Nodes, False)
-        GetTaskManageGroup.CatalogTree.ExpandAll()
+        GetTaskManageGroup.loopStorageTreeView.Nodes.Clear()
+        FillTree(catalog.Nodes, GetTaskManageGroup.loopStorageTreeView.Nodes, False)
+        GetTaskManageGroup.loopStorageTreeView.ExpandAll()
 
-        GetTaskManageGroup.DatabaseTree.Nodes.Clear()
-        FillTree(catalog.Nodes, GetTaskManageGroup.DatabaseTree.Nodes, True)
-        GetTaskManageGroup.DatabaseTree.ExpandAll()
+        GetTaskManageGroup.sqlStatementTreeView.Nodes.Clear()
+        FillTree(catalog.Nodes, GetTaskManageGroup.sqlStatementTreeView.Nodes, True)
+        GetTaskManageGroup.sqlStatementTreeView.ExpandAll()
     End Sub
 
     Private Sub ClearEntryNodes(ByVal catalog As SourceCatalog, ByVal fieldName As String, ByVal entry As SourceCatalog.CatalogEntry, ByVal nd As TreeNode)
@@ -143,9 +143,9 @@ restartScan:
                         target.OpenTags.RemoveAt(n)
                         ' Once a target has no close tags left, it is dropped from the catalog:
                         ' from the root map if it has no parent, otherwise from its parent's
-                        ' Children. Its CatalogTree node is removed as well.
+                        ' Children. Its loopStorageTreeView node is removed as well.
                         If target.CloseTags.Count = 0 Then
-                            Dim catalogNode As TreeNode = FindTreeNode(GetTaskManageGroup.CatalogTree.Nodes, target.Name)
+                            Dim catalogNode As TreeNode = FindTreeNode(GetTaskManageGroup.loopStorageTreeView.Nodes, target.Name)
                             If catalogNode IsNot Nothing Then catalogNode.Remove()
                             If target.Parent Is Nothing Then
                                 catalog.Nodes.Remove(target.Name)
@@ -183,7 +183,7 @@ restartScan:
     End Sub
 
     Private Sub RemoveNodeEntry(ByVal kind As String, ByVal nd As TreeNode, ByVal path As String)
-        Dim catalog As SourceCatalog = GetTaskManageGroup.RuleTree.Tag
+        Dim catalog As SourceCatalog = GetTaskManageGroup.pendingImportDataTreeView.Tag
         Dim entry As SourceCatalog.CatalogEntry = Nothing
         Dim ruleNode As TreeNode = Nothing
         Select Case kind
@@ -192,14 +192,14 @@ restartScan:
                 ' that prefix gives the key into the field map, which is the same form
                 ' StartNodeDrag builds.
                 entry = catalog.PrimaryFields(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
-                ruleNode = GetTaskManageGroup.RuleTree.Nodes(kind).Nodes(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
+                ruleNode = GetTaskManageGroup.pendingImportDataTreeView.Nodes(kind).Nodes(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
             Case "过滤关键字"
                 entry = catalog.ExtraFields(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
-                ruleNode = GetTaskManageGroup.RuleTree.Nodes(kind).Nodes(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
+                ruleNode = GetTaskManageGroup.pendingImportDataTreeView.Nodes(kind).Nodes(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
             Case "标题内容替换词组"
                 entry = catalog.SecondaryFields(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
                 ' The replacement-word group is no root: it sits under the content group.
-                ruleNode = GetTaskManageGroup.RuleTree.Nodes("采集内容").Nodes(kind).Nodes(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
+                ruleNode = GetTaskManageGroup.pendingImportDataTreeView.Nodes("采集内容").Nodes(kind).Nodes(nd.Name.Replace(kind & StringTable.GetString(305094370), String.Empty))
         End Select
         If entry Is Nothing Then Return
         If ruleNode IsNot Nothing Then
@@ -251,13 +251,13 @@ restartScan:
             Return
         End If
         Dim dbInfo As ApplicationData.DataBaseInfo = CType(GetTaskManageGroup.advancedUploadMyDatabaseComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo)).Value
-        Dim catalog As SourceCatalog = GetTaskManageGroup.RuleTree.Tag
-        Dim binding As SourceCatalog.CatalogBinding = GetTaskManageGroup.DatabaseTree.Tag
-        ' The binding is created once and kept in DatabaseTree.Tag. Later calls reuse it with the
+        Dim catalog As SourceCatalog = GetTaskManageGroup.pendingImportDataTreeView.Tag
+        Dim binding As SourceCatalog.CatalogBinding = GetTaskManageGroup.sqlStatementTreeView.Tag
+        ' The binding is created once and kept in sqlStatementTreeView.Tag. Later calls reuse it with the
         ' database selected now.
         If binding Is Nothing Then
-            binding = New SourceCatalog.CatalogBinding(catalog.Nodes, dbInfo, GetTaskManageGroup.DatabaseTree.Nodes)
-            GetTaskManageGroup.DatabaseTree.Tag = binding
+            binding = New SourceCatalog.CatalogBinding(catalog.Nodes, dbInfo, GetTaskManageGroup.sqlStatementTreeView.Nodes)
+            GetTaskManageGroup.sqlStatementTreeView.Tag = binding
         Else
             binding.DataBase2 = dbInfo
         End If
@@ -266,10 +266,10 @@ restartScan:
         ' if Begin succeeds.
         If binding.IsBuilt() Then
             binding.Reset()
-            GetTaskManageGroup.ConnectDatabaseButton.Image = ResourceStrings.StopImage
-            GetTaskManageGroup.ConnectDatabaseButton.Text = StringTable.GetString(305079547)
-            GetTaskManageGroup.ConnectDatabaseButton.ToolTipText = GetTaskManageGroup.ConnectDatabaseButton.Text
-            AddHandler GetTaskManageGroup.PageComboBox.SelectedIndexChanged, AddressOf OnRecordSelected
+            GetTaskManageGroup.advancedUploadStartDebugButton.Image = ResourceStrings.StopImage
+            GetTaskManageGroup.advancedUploadStartDebugButton.Text = StringTable.GetString(305079547)
+            GetTaskManageGroup.advancedUploadStartDebugButton.ToolTipText = GetTaskManageGroup.advancedUploadStartDebugButton.Text
+            AddHandler GetTaskManageGroup.recordComboBox.SelectedIndexChanged, AddressOf OnRecordSelected
 
             catalog.AddIndexHandler(New SourceCatalog.IndexChangedHandler(AddressOf SelectPage))
             catalog.AddIndexHandler(New SourceCatalog.IndexHandler(AddressOf IgnoreIndexChange))
@@ -277,10 +277,10 @@ restartScan:
             binding.RemoveCompletedHandler(New SourceCatalog.CatalogBinding.CompletedHandler(AddressOf ShowNotice))
         Else
             If binding.Begin() Then
-                GetTaskManageGroup.ConnectDatabaseButton.Image = ResourceStrings.ConnectImage
-                GetTaskManageGroup.ConnectDatabaseButton.Text = "测试连接数据库"
-                GetTaskManageGroup.ConnectDatabaseButton.ToolTipText = GetTaskManageGroup.ConnectDatabaseButton.Text
-                RemoveHandler GetTaskManageGroup.PageComboBox.SelectedIndexChanged, AddressOf OnRecordSelected
+                GetTaskManageGroup.advancedUploadStartDebugButton.Image = ResourceStrings.ConnectImage
+                GetTaskManageGroup.advancedUploadStartDebugButton.Text = "测试连接数据库"
+                GetTaskManageGroup.advancedUploadStartDebugButton.ToolTipText = GetTaskManageGroup.advancedUploadStartDebugButton.Text
+                RemoveHandler GetTaskManageGroup.recordComboBox.SelectedIndexChanged, AddressOf OnRecordSelected
 
                 catalog.RemoveIndexHandler(New SourceCatalog.IndexChangedHandler(AddressOf SelectPage))
                 catalog.RemoveIndexHandler(New SourceCatalog.IndexHandler(AddressOf IgnoreIndexChange))
@@ -292,8 +292,8 @@ restartScan:
 
     Private Sub OnF8KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
         ' Refresh runs only when the shortcut checkbox is checked and F8 was pressed.
-        If GetTaskManageGroup.F8ShortcutCheckBox.Checked = True AndAlso e.KeyCode = Keys.F8 Then
-            RunBinding(GetTaskManageGroup.RefreshDataButton, Nothing)
+        If GetTaskManageGroup.stepExecuteMenuItem.Checked = True AndAlso e.KeyCode = Keys.F8 Then
+            RunBinding(GetTaskManageGroup.advancedUploadDebugSplitButton, Nothing)
         End If
     End Sub
 
@@ -303,12 +303,12 @@ restartScan:
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     Private Sub RunBinding(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim binding As SourceCatalog.CatalogBinding = GetTaskManageGroup.DatabaseTree.Tag
+        Dim binding As SourceCatalog.CatalogBinding = GetTaskManageGroup.sqlStatementTreeView.Tag
         ' If there is no binding yet, BindSelectedDatabase creates it. It stays Nothing only when
         ' no database is selected.
         If binding Is Nothing Then
             BindSelectedDatabase(Nothing, Nothing)
-            binding = GetTaskManageGroup.DatabaseTree.Tag
+            binding = GetTaskManageGroup.sqlStatementTreeView.Tag
             If binding Is Nothing Then Return
         End If
         If GetTaskManageGroup.ShowDataCheckBox.Checked Then
@@ -319,30 +319,30 @@ restartScan:
                     binding.LoadTable(tableName, dt)
                     ' An empty table name shows the alternate label instead of a name.
                     If tableName.Length > 0 Then
-                        GetTaskManageGroup.TableNameLabel.Text = StringTable.GetString(305079517) & tableName
+                        GetTaskManageGroup.tableNameLabel.Text = StringTable.GetString(305079517) & tableName
                     Else
-                        GetTaskManageGroup.TableNameLabel.Text = StringTable.GetString(305079456)
+                        GetTaskManageGroup.tableNameLabel.Text = StringTable.GetString(305079456)
                     End If
-                    GetTaskManageGroup.TableDataGrid.DataSource = dt
+                    GetTaskManageGroup.advancedUploadDebugResultGridView.DataSource = dt
                 Else
                     BindSelectedDatabase(Nothing, Nothing)
                 End If
             Else
-                ' BindSelectedDatabase stores its binding in DatabaseTree.Tag, so the local
+                ' BindSelectedDatabase stores its binding in sqlStatementTreeView.Tag, so the local
                 ' variable still refers to the same binding.
                 If Not binding.IsBuilt() Then BindSelectedDatabase(Nothing, Nothing)
                 Dim tableName As String = String.Empty
                 If binding.RunSteps(tableName) Then
-                    GetTaskManageGroup.TableNameLabel.Text = StringTable.GetString(305079456)
+                    GetTaskManageGroup.tableNameLabel.Text = StringTable.GetString(305079456)
                 Else
-                    GetTaskManageGroup.TableNameLabel.Text = StringTable.GetString(305079517) & tableName
+                    GetTaskManageGroup.tableNameLabel.Text = StringTable.GetString(305079517) & tableName
                 End If
             End If
         Else
             If binding.RunAll() Then
-                GetTaskManageGroup.TableNameLabel.Text = StringTable.GetString(305079456)
+                GetTaskManageGroup.tableNameLabel.Text = StringTable.GetString(305079456)
             Else
-                GetTaskManageGroup.TableNameLabel.Text = "表名称：聚合所有数据库表"
+                GetTaskManageGroup.tableNameLabel.Text = "表名称：聚合所有数据库表"
             End If
         End If
     End Sub
@@ -353,7 +353,7 @@ restartScan:
             BindSelectedDatabase(Nothing, Nothing)
             MessageBox.Show("请关闭数据窗体里面的复选框然后再进行批量处理。")
         End If
-        Dim catalog As SourceCatalog = GetTaskManageGroup.RuleTree.Tag
+        Dim catalog As SourceCatalog = GetTaskManageGroup.pendingImportDataTreeView.Tag
         For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogEntry) In catalog.ExtraFields
             pair.Value.ResetState()
         Next
@@ -364,7 +364,7 @@ restartScan:
 #Region "数据库｛启动停止绑定分页绑定连接或断开｝"
     Private Sub SelectPage(ByVal pageIndex As Integer)
         ' Page numbers start at 1 and combo indices at 0, so page 3 selects index 2.
-        GetTaskManageGroup.PageComboBox.SelectedIndex = pageIndex - 1
+        GetTaskManageGroup.recordComboBox.SelectedIndex = pageIndex - 1
     End Sub
     ''' <summary>
     ''' This is deliberately empty. It is registered and removed alongside SelectPage.
@@ -377,8 +377,8 @@ restartScan:
 #Region "规则目录树拖放处理"
     Private Sub HandleCatalogTreeDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
         Dim dragged As TreeNode = e.Data.GetData(GetType(TreeNode))
-        Dim pos As Point = GetTaskManageGroup.CatalogTree.PointToClient(New Point(e.X, e.Y))
-        Dim target As TreeNode = GetTaskManageGroup.CatalogTree.GetNodeAt(pos)
+        Dim pos As Point = GetTaskManageGroup.loopStorageTreeView.PointToClient(New Point(e.X, e.Y))
+        Dim target As TreeNode = GetTaskManageGroup.loopStorageTreeView.GetNodeAt(pos)
         ' Drops onto the AllDenodes node are ignored.
         If target IsNot Nothing AndAlso target.Name = "AllDenodes" Then Return
         ' So are drops onto the dragged node or into its subtree, where the clone would be removed
@@ -390,14 +390,14 @@ restartScan:
         If up IsNot Nothing Then Return
         Dim sourceNodes As TreeNodeCollection
         If dragged.Parent Is Nothing Then
-            sourceNodes = GetTaskManageGroup.CatalogTree.Nodes
+            sourceNodes = GetTaskManageGroup.loopStorageTreeView.Nodes
         Else
             sourceNodes = dragged.Parent.Nodes
         End If
         ' A drop on empty space moves the node to the end of the top level.
         If target Is Nothing Then
             sourceNodes.Remove(dragged)
-            GetTaskManageGroup.CatalogTree.Nodes.Add(dragged)
+            GetTaskManageGroup.loopStorageTreeView.Nodes.Add(dragged)
         Else
             Dim rect As Rectangle = target.Bounds
             ' These are the drop zones: the top 30% inserts before the target, the bottom 30% sets
@@ -405,7 +405,7 @@ restartScan:
             ' 40–45 as the top zone, 54–59 as the bottom zone and 46–53 as the middle.
             Dim topZone As New Rectangle(rect.Location, New Size(rect.Width, rect.Height * 0.3))
             Dim bottomZone As New Rectangle(New Point(rect.Left, rect.Bottom - (rect.Height * 0.3)), New Size(rect.Width, rect.Height * 0.3))
-            Dim point As Point = GetTaskManageGroup.CatalogTree.PointToClient(New Point(e.X, e.Y))
+            Dim point As Point = GetTaskManageGroup.loopStorageTreeView.PointToClient(New Point(e.X, e.Y))
             Dim zone As Byte
             If topZone.Contains(point.X, point.Y) Then
                 zone = 0
@@ -418,7 +418,7 @@ restartScan:
             End If
             Dim siblings As TreeNodeCollection
             If target.Parent Is Nothing Then
-                siblings = GetTaskManageGroup.CatalogTree.Nodes
+                siblings = GetTaskManageGroup.loopStorageTreeView.Nodes
             Else
                 siblings = target.Parent.Nodes
             End If
@@ -455,17 +455,17 @@ restartScan:
             End If
         End If
 
-        GetTaskManageGroup.CatalogTree.ExpandAll()
-        Dim catalog As SourceCatalog = GetTaskManageGroup.RuleTree.Tag
-        ' The catalog map is rebuilt from the new tree order. Every CatalogTree node must carry
+        GetTaskManageGroup.loopStorageTreeView.ExpandAll()
+        Dim catalog As SourceCatalog = GetTaskManageGroup.pendingImportDataTreeView.Tag
+        ' The catalog map is rebuilt from the new tree order. Every loopStorageTreeView node must carry
         ' its CatalogEntry2 in Tag, and sibling names must be unique, or Dictionary.Add throws.
         ' SetParents then relinks the parents.
-        catalog.Nodes = BuildEntryMap(GetTaskManageGroup.CatalogTree.Nodes)
+        catalog.Nodes = BuildEntryMap(GetTaskManageGroup.loopStorageTreeView.Nodes)
         catalog.SetParents(catalog.Nodes, Nothing)
 
-        GetTaskManageGroup.DatabaseTree.Nodes.Clear()
-        FillTree(catalog.Nodes, GetTaskManageGroup.DatabaseTree.Nodes, True)
-        GetTaskManageGroup.DatabaseTree.ExpandAll()
+        GetTaskManageGroup.sqlStatementTreeView.Nodes.Clear()
+        FillTree(catalog.Nodes, GetTaskManageGroup.sqlStatementTreeView.Nodes, True)
+        GetTaskManageGroup.sqlStatementTreeView.ExpandAll()
     End Sub
     Private Function BuildEntryMap(ByVal nodes As TreeNodeCollection) As Dictionary(Of String, SourceCatalog.CatalogEntry2)
         Dim entries As New Dictionary(Of String, SourceCatalog.CatalogEntry2)
@@ -492,7 +492,7 @@ restartScan:
             Dim payload As Object() = New Object(1) {}
             payload(0) = node
             payload(1) = path
-            GetTaskManageGroup.RuleTree.DoDragDrop(payload, DragDropEffects.Copy)
+            GetTaskManageGroup.pendingImportDataTreeView.DoDragDrop(payload, DragDropEffects.Copy)
         End If
     End Sub
 

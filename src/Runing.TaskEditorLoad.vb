@@ -798,7 +798,7 @@ Partial Module Runing
                     Dim ProjectPath As String = Application.StartupPath & StringTable.GetString(305089906) & CurrentTask.GetHUpRules() & StringTable.GetString(305089860)
                     If System.IO.File.Exists(ProjectPath) Then
                         LoadProject(ProjectPath)
-                        .ProjectRadio.Checked = True
+                        .enableAdvancedUploadCheckBox.Checked = True
                     Else
                         MessageBox.Show(StringTable.GetString(305071944), "提示", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     End If

@@ -96,7 +96,7 @@ Partial Public Module Runing
             Dim oldDateInfo As Runing.ApplicationData.DataBaseInfo = CType(GetTaskManageGroup().DatabaseComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)).Value
 
             '判断公共类表中是否已存在同样的库
-            If Not GetTaskManageGroup().atsStorageSecondaryData.Checked Then
+            If Not GetTaskManageGroup().enableAdvancedUploadCheckBox.Checked Then
                 If oldDateInfo Is Nothing Then
                     MessageBox.Show(StringTable.GetString(305072562), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Exit Sub
@@ -203,7 +203,7 @@ Partial Public Module Runing
             ' Database writes start here, before several later checks (sort field, API categories
             ' and others). If one of those checks exits, the key, secret or table name stays stored in the site
             ' database.
-            If Not GetTaskManageGroup().atsStorageSecondaryData.Checked AndAlso GetTaskManageGroup().UploadApiConversionRadioButton.Checked Then
+            If Not GetTaskManageGroup().enableAdvancedUploadCheckBox.Checked AndAlso GetTaskManageGroup().UploadApiConversionRadioButton.Checked Then
                 StrSql = StringTable.GetString(305083403) & oldDateInfo.TablePrefix & StringTable.GetString(305083878)
                 DataTab = AppUtilities.QueryTable(oldDateInfo.ConnStr, StrSql, ErrStr)
                 FormStep = 2
@@ -256,7 +256,7 @@ Partial Public Module Runing
                     End If
                 End If
             Else
-                If Not GetTaskManageGroup().atsStorageSecondaryData.Checked AndAlso GetTaskManageGroup().mainTableCheckBox.Checked Then
+                If Not GetTaskManageGroup().enableAdvancedUploadCheckBox.Checked AndAlso GetTaskManageGroup().mainTableCheckBox.Checked Then
                     StrSql = StringTable.GetString(305083403) & oldDateInfo.TablePrefix & StringTable.GetString(305084189)
                     DataTab = AppUtilities.QueryTable(oldDateInfo.ConnStr, StrSql, ErrStr)
                     FormStep = 2
@@ -341,7 +341,7 @@ Partial Public Module Runing
             Dim SonSortField As String = StringTable.GetString(305082780) '副排序字段
             Dim SonSortType As String = String.Empty '副排序顺序
 
-            If Not GetTaskManageGroup().atsStorageSecondaryData.Checked Then
+            If Not GetTaskManageGroup().enableAdvancedUploadCheckBox.Checked Then
                 If GetTaskManageGroup().enableSpecialUploadCheckBox.Checked Then
 
                     For Each radio As Control In GetTaskManageGroup().galleryColumnPanel.Controls
@@ -430,7 +430,7 @@ Partial Public Module Runing
             Dim ruleGroup As Runing.UpRules = New Runing.UpRules(CType(GetTaskManageGroup().DatabaseComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)).Key)
             ' This reduces to: the target is secondary storage, or a primary sort field was
             ' chosen. Otherwise the task is rejected in the Else below.
-            If GetTaskManageGroup().atsStorageSecondaryData.Checked OrElse (Not GetTaskManageGroup().atsStorageSecondaryData.Checked AndAlso SortField <> StringTable.GetString(305082780)) Then
+            If GetTaskManageGroup().enableAdvancedUploadCheckBox.Checked OrElse (Not GetTaskManageGroup().enableAdvancedUploadCheckBox.Checked AndAlso SortField <> StringTable.GetString(305082780)) Then
                 FormStep = 9
                 With ruleGroup
                     .SetDatabase(CType(GetTaskManageGroup().DatabaseComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)).Key)
@@ -488,7 +488,7 @@ Partial Public Module Runing
                     End If
                     .SetUseOem(GetTaskManageGroup().EnableFtpUploadCheckBox.Checked)
 
-                    If Not GetTaskManageGroup().atsStorageSecondaryData.Checked Then
+                    If Not GetTaskManageGroup().enableAdvancedUploadCheckBox.Checked Then
                         If GetTaskManageGroup().enableSpecialUploadCheckBox.Checked Then
                             .SetCategoryId(CInt(GetTaskManageGroup().galleryArticleCountNumericUpDown.Value))
                             .SetCateSortField(CStr(CType(GetTaskManageGroup().galleryChannelModelComboBox.SelectedItem, DataRowView)(StringTable.GetString(305077394))))
@@ -523,7 +523,7 @@ Partial Public Module Runing
                 End With
 
                 FormStep = 13
-                If Not GetTaskManageGroup().atsStorageSecondaryData.Checked Then
+                If Not GetTaskManageGroup().enableAdvancedUploadCheckBox.Checked Then
                     StrSql = StringTable.GetString(305082642) & oldDateInfo.TablePrefix & StringTable.GetString(305083121)
                     DataTab = AppUtilities.QueryTable(oldDateInfo.ConnStr, StrSql, ErrStr)
                     If ErrStr.Length = 0 Then
@@ -916,7 +916,7 @@ Partial Public Module Runing
 
                 ' Secondary storage must pass the same allow-list check as the main database
                 ' above.
-                If GetTaskManageGroup().atsStorageSecondaryData.Checked Then
+                If GetTaskManageGroup().enableAdvancedUploadCheckBox.Checked Then
                     If GetTaskManageGroup().advancedUploadMyDatabaseComboBox.SelectedItem Is Nothing Then
                         MessageBox.Show(StringTable.GetString(305072559), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         Exit Sub
@@ -934,9 +934,9 @@ Partial Public Module Runing
                     ' This replaces the key set when ruleGroup was made, so the rules point at the
                     ' secondary database.
                     ruleGroup.SetDatabase(dbi.Key)
-                    ' atsOtherAPI.Tag must hold a SourceCatalog. Any other type makes the cast
+                    ' pendingImportDataTreeView.Tag must hold a SourceCatalog. Any other type makes the cast
                     ' throw.
-                    Dim project As Runing.SourceCatalog = CType(GetTaskManageGroup().atsOtherAPI.Tag, Runing.SourceCatalog)
+                    Dim project As Runing.SourceCatalog = CType(GetTaskManageGroup().pendingImportDataTreeView.Tag, Runing.SourceCatalog)
                     .SetHUpRules(project.TemplateName)
                 End If
 

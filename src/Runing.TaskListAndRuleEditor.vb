@@ -225,7 +225,7 @@ Partial Public Module Runing
     Private Sub OnSaveRuleClick(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim fieldPath As String = GetTaskManageGroup().ValueTextBox.Text
         Dim parts() As String = fieldPath.Split("."c)
-        Dim catalog As SourceCatalog = CType(GetTaskManageGroup().SourceTreeView.Tag, SourceCatalog)
+        Dim catalog As SourceCatalog = CType(GetTaskManageGroup().pendingImportDataTreeView.Tag, SourceCatalog)
         Dim entry As SourceCatalog.CatalogEntry = Nothing
         ' The first path segment picks the field set. The first two cases need a second segment,
         ' while the third uses the whole text as the key. A path without its segment or naming no
@@ -280,15 +280,15 @@ Partial Public Module Runing
             End If
         End If
         RebuildSourceTrees(catalog)
-        FillTree(catalog.Nodes, GetTaskManageGroup().RuleTreeView.Nodes, False)
-        GetTaskManageGroup().PreviewTreeView.Nodes.Clear()
-        FillTree(catalog.Nodes, GetTaskManageGroup().PreviewTreeView.Nodes, True)
-        GetTaskManageGroup().PreviewTreeView.ExpandAll()
+        FillTree(catalog.Nodes, GetTaskManageGroup().loopStorageTreeView.Nodes, False)
+        GetTaskManageGroup().sqlStatementTreeView.Nodes.Clear()
+        FillTree(catalog.Nodes, GetTaskManageGroup().sqlStatementTreeView.Nodes, True)
+        GetTaskManageGroup().sqlStatementTreeView.ExpandAll()
         ShowRuleDetails(rule.Name)
     End Sub
 
     Private Sub ShowRuleDetails(ByVal name As String)
-        Dim catalog As SourceCatalog = CType(GetTaskManageGroup().SourceTreeView.Tag, SourceCatalog)
+        Dim catalog As SourceCatalog = CType(GetTaskManageGroup().pendingImportDataTreeView.Tag, SourceCatalog)
         Dim rule As SourceCatalog.CatalogEntry2 = FindEntry(catalog.Nodes, name)
         GetTaskManageGroup().RuleListView.Items.Clear()
         If (rule IsNot Nothing AndAlso rule.Kind = SourceCatalog.CatalogEntry2.EntryKind.None) OrElse (rule IsNot Nothing AndAlso rule.Kind = SourceCatalog.CatalogEntry2.EntryKind.TagList) Then
@@ -311,7 +311,7 @@ Partial Public Module Runing
     End Sub
 
     Private Sub OnTreeNodeSelected(ByVal sender As Object, ByVal e As TreeViewEventArgs)
-        GetTaskManageGroup().NodeTextLabel.Text = e.Node.Text
+        GetTaskManageGroup().selectedNodeTextBox.Text = e.Node.Text
         ShowRuleDetails(e.Node.Name)
     End Sub
 
@@ -338,14 +338,14 @@ Partial Public Module Runing
             Dim content As String = AppUtilities.DecryptFile(GetTaskManageGroup().openFileDialog.FileName, AppUtilities.ConfigKey)
             Dim result As New AcquisitionResult(Nothing)
             If result.LoadFromXml(GetTaskManageGroup().openFileDialog.FileName) Then
-                Dim catalog As SourceCatalog = CType(GetTaskManageGroup().SourceTreeView.Tag, SourceCatalog)
+                Dim catalog As SourceCatalog = CType(GetTaskManageGroup().pendingImportDataTreeView.Tag, SourceCatalog)
                 catalog.Records2 = result.Records
-                GetTaskManageGroup().RecordComboBox.DataSource = result.Records
-                GetTaskManageGroup().RecordComboBox.DisplayMember = StringTable.GetString(305086982)
-                GetTaskManageGroup().RecordCountLabel.Text = CStr(result.Records.Count) & StringTable.GetString(305100995)
+                GetTaskManageGroup().recordComboBox.DataSource = result.Records
+                GetTaskManageGroup().recordComboBox.DisplayMember = StringTable.GetString(305086982)
+                GetTaskManageGroup().AdvancedUploadDataCountLabel.Text = CStr(result.Records.Count) & StringTable.GetString(305100995)
                 ' The first record is shown straight after loading without waiting for a selection
                 ' event.
-                OnRecordSelected(GetTaskManageGroup().RecordComboBox, Nothing)
+                OnRecordSelected(GetTaskManageGroup().recordComboBox, Nothing)
             Else
                 MessageBox.Show(StringTable.GetString(305086143), StringTable.GetString(305087104), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
@@ -354,11 +354,11 @@ Partial Public Module Runing
 
     Private Sub OnRecordSelected(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Events that fire before records are bound are ignored.
-        If GetTaskManageGroup().RecordComboBox.DataSource Is Nothing Then Return
-        If GetTaskManageGroup().SourceTreeView.Nodes.Count = 0 Then
+        If GetTaskManageGroup().recordComboBox.DataSource Is Nothing Then Return
+        If GetTaskManageGroup().pendingImportDataTreeView.Nodes.Count = 0 Then
             MessageBox.Show(StringTable.GetString(305086098))
         Else
-            Dim catalog As SourceCatalog = CType(GetTaskManageGroup().SourceTreeView.Tag, SourceCatalog)
+            Dim catalog As SourceCatalog = CType(GetTaskManageGroup().pendingImportDataTreeView.Tag, SourceCatalog)
             ' The combo's index addresses the same list that was stored as Records2.
             catalog.SelectRecord(DirectCast(sender, ComboBox).SelectedIndex)
             RefreshNodeTexts()

@@ -84,53 +84,53 @@ Partial Public Module Runing
             AddHandler .pseudoOriginalSaveButton.Click, AddressOf ExportWordGroups
             AddHandler .PseudoOriginalSettingsButton.Click, AddressOf ShowWordGroupTab
             AddHandler .UseRules.CheckedChanged, AddressOf OnUseRulesCheckedChanged
-            AddHandler .LoadTablesButton.Click, AddressOf OnLoadTablesClick
-            AddHandler .LoadTablesMenuItem.Click, AddressOf OnLoadTablesClick
-            AddHandler .LoadColumnsButton.Click, AddressOf OnLoadColumnsClick
-            AddHandler .LoadColumnsMenuItem.Click, AddressOf OnLoadColumnsClick
-            AddHandler .ShowTreeCheckBox.CheckedChanged, AddressOf PopulateTree
-            AddHandler .GetTreeView1.AfterSelect, AddressOf OnLabelNodeSelected
-            AddHandler .GetButton2.Click, AddressOf OnTestSqlClick
-            AddHandler .GetButton4.Click, AddressOf OnSelectDataNodeClick
-            AddHandler .SelectDataNodeMenuItem.Click, AddressOf OnSelectDataNodeClick
-            AddHandler .GetButton3.Click, AddressOf SaveLabelClick
-            AddHandler .GetTreeView1.ItemDrag, AddressOf StartNodeDrag
-            AddHandler .TargetTreeView.DragDrop, AddressOf HandleFieldTreeDrop
-            AddHandler .TargetTreeView.DragEnter, AddressOf AllowTreeDragOver
-            AddHandler .GetToolStripMenuItem1.Click, AddressOf OnOpenFileClick
-            AddHandler .ComboBoxFirst.SelectedIndexChanged, AddressOf OnRecordSelected
-            AddHandler .GetFifthTextBox.DragDrop, AddressOf HandleTextDrop
-            AddHandler .TargetTreeView.ItemDrag, AddressOf BeginNodeDrag
-            AddHandler .GetFifthTextBox.DragEnter, AddressOf AllowTextDragOver
-            AddHandler .GetButton1.Click, AddressOf SaveProjectClick
+            AddHandler .getTableButton.Click, AddressOf OnLoadTablesClick
+            AddHandler .GetTableMenuItem.Click, AddressOf OnLoadTablesClick
+            AddHandler .getFieldButton.Click, AddressOf OnLoadColumnsClick
+            AddHandler .GetFieldMenuItem.Click, AddressOf OnLoadColumnsClick
+            AddHandler .enableAdvancedUploadCheckBox.CheckedChanged, AddressOf PopulateTree
+            AddHandler .pendingImportDataTreeView.AfterSelect, AddressOf OnLabelNodeSelected
+            AddHandler .sqlTesterButton.Click, AddressOf OnTestSqlClick
+            AddHandler .advancedUploadNewButton.Click, AddressOf OnSelectDataNodeClick
+            AddHandler .addCustomDataMenuItem.Click, AddressOf OnSelectDataNodeClick
+            AddHandler .advancedUploadAddButton.Click, AddressOf SaveLabelClick
+            AddHandler .pendingImportDataTreeView.ItemDrag, AddressOf StartNodeDrag
+            AddHandler .myDatabaseTreeView.DragDrop, AddressOf HandleFieldTreeDrop
+            AddHandler .myDatabaseTreeView.DragEnter, AddressOf AllowTreeDragOver
+            AddHandler .openCollectionFileMenuItem.Click, AddressOf OnOpenFileClick
+            AddHandler .recordComboBox.SelectedIndexChanged, AddressOf OnRecordSelected
+            AddHandler .advancedUploadValueTextBox.DragDrop, AddressOf HandleTextDrop
+            AddHandler .myDatabaseTreeView.ItemDrag, AddressOf BeginNodeDrag
+            AddHandler .advancedUploadValueTextBox.DragEnter, AddressOf AllowTextDragOver
+            AddHandler .advancedUploadSaveButton.Click, AddressOf SaveProjectClick
             AddHandler .ButtonFirst.Click, AddressOf OnLoadItemCatsClick
             AddHandler .taobaoSiteCategoryTreeView.AfterExpand, AddressOf OnTreeNodeExpanded
             AddHandler .ButtonSecond.Click, AddressOf OnLoadAreasClick
             AddHandler .taobaoShopGetCategoryButton.Click, AddressOf OnLoadShopCatsClick
             AddHandler .配置_数据库窗体_自动加载.CheckedChanged, AddressOf OnAutoLoadChecked
-            AddHandler .CatalogTree.DragDrop, AddressOf HandleCatalogTreeDrop
-            AddHandler .GetMenuItemEight.Click, AddressOf AddRowRuleClick
-            AddHandler .GetMenuItemNine.Click, AddressOf AddColumnRuleClick
-            AddHandler .GetButton5.Click, AddressOf OpenProjectClick
-            AddHandler .StatusSplitButton.ButtonClick, AddressOf RunBinding
-            AddHandler .GetFirstToolStripButton.Click, AddressOf BindSelectedDatabase
-            AddHandler .TreeViewFirst.KeyDown, AddressOf OnF8KeyDown
-            AddHandler .GetSecondMenuItem.Click, AddressOf DeleteNodeClick
-            AddHandler .DeleteSelectionMenuItem.Click, AddressOf DeleteTreeSelection
+            AddHandler .loopStorageTreeView.DragDrop, AddressOf HandleCatalogTreeDrop
+            AddHandler .loopAcquisitionDataMenuItem.Click, AddressOf AddRowRuleClick
+            AddHandler .loopRatesMenuItem.Click, AddressOf AddColumnRuleClick
+            AddHandler .advancedUploadOpenButton.Click, AddressOf OpenProjectClick
+            AddHandler .advancedUploadDebugSplitButton.ButtonClick, AddressOf RunBinding
+            AddHandler .advancedUploadStartDebugButton.Click, AddressOf BindSelectedDatabase
+            AddHandler .sqlStatementTreeView.KeyDown, AddressOf OnF8KeyDown
+            AddHandler .removeCustomDataMenuItem.Click, AddressOf DeleteNodeClick
+            AddHandler .RemoveStorageSettingsMenuItem.Click, AddressOf DeleteTreeSelection
             AddHandler .advancedUploadMyDatabaseComboBox.SelectedIndexChanged, AddressOf OnDomainChanged
             AddHandler .FetchPointsButton.Click, AddressOf OnFetchPointsClick
             AddHandler .TaobaoSitePidGetOtherConditionsButton.Click, AddressOf RunDetailSearch
             AddHandler .RelatedHotWordsButton.Click, AddressOf RunSearch
             AddHandler .RelatedHotWordsComboBox.SelectedIndexChanged, AddressOf SyncSearchSelection
-            AddHandler .StartButton.Click, AddressOf OnStartClicked
-            AddHandler .ResetViewButton.Click, AddressOf ResetView
-            AddHandler .MatchedListButton.Click, AddressOf ShowMatchedList
-            AddHandler .UnmatchedListButton.Click, AddressOf ShowUnmatchedList
-            AddHandler .GetMenuItemThree.Click, AddressOf ShowItemsList
-            AddHandler .GetMenuItemTwo.Click, AddressOf ShowIdsList
-            AddHandler .GetButtonOne.Click, AddressOf OnSaveRuleClick
-            AddHandler .SourceTreeView.AfterSelect, AddressOf OnTreeNodeSelected
-            AddHandler .TargetTreeView.AfterSelect, AddressOf SyncNodeSelection
+            AddHandler .StartConversionButton.Click, AddressOf OnStartClicked
+            AddHandler .redoMenuItem.Click, AddressOf ResetView
+            AddHandler .SuccessfulConversionMenuItem.Click, AddressOf ShowMatchedList
+            AddHandler .FailedConversionMenuItem.Click, AddressOf ShowUnmatchedList
+            AddHandler .showRawDataMenuItem.Click, AddressOf ShowItemsList
+            AddHandler .showItemIdMenuItem.Click, AddressOf ShowIdsList
+            AddHandler .saveRuleButton.Click, AddressOf OnSaveRuleClick
+            AddHandler .pendingImportDataTreeView.AfterSelect, AddressOf OnTreeNodeSelected
+            AddHandler .myDatabaseTreeView.AfterSelect, AddressOf SyncNodeSelection
             ' AppUtilities.UserName must convert to an integer, or CInt throws here. Zero selects
             ' the restricted setup, and any other value selects the full one.
             If CInt(AppUtilities.UserName) = 0 Then

@@ -18,11 +18,11 @@ Partial Public Module Runing
     Private Sub OnFetchPointsClick(ByVal sender As Object, ByVal e As System.EventArgs)
 
         With GetTaskManageGroup()
-            If .toalkeCombo.Text.Trim.Length = 0 Then
+            If .sellerNickComboBox.Text.Trim.Length = 0 Then
                 MessageBox.Show("没有与该货源匹配的记录", "提示", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                .toalkeCombo.Focus()
+                .sellerNickComboBox.Focus()
             Else
-                Dim sellerNick As String = .toalkeCombo.Text.Trim
+                Dim sellerNick As String = .sellerNickComboBox.Text.Trim
                 Dim comboUrl As String = "http://gw.alimama.com/tkapi/queryTaoCanPage.htm?type=taocanpage&sellerNickName=" & sellerNick
 
                 Try
@@ -63,27 +63,27 @@ Partial Public Module Runing
                                 itemPoints(i) = swapPoint
                             End If
                         Next
-                        .combos.Items.Clear()
+                        .PointListComboBox.Items.Clear()
                         For i = 0 To pids.Count - 1
                             ' X is item_id and Y is nid. A zero X shows pid-nid marked 未授权, a zero
                             ' Y shows pid-itemId marked 未添加, and otherwise the item reads
                             ' pid-itemId-nid.
                             If itemPoints(i).X = 0 Then
-                                .combos.Items.Add(pids(i) & "-" & itemPoints(i).Y & "(未授权)")
+                                .PointListComboBox.Items.Add(pids(i) & "-" & itemPoints(i).Y & "(未授权)")
                             Else
                                 If itemPoints(i).Y = 0 Then
-                                    .combos.Items.Add(pids(i) & "-" & itemPoints(i).X & "(未添加)")
+                                    .PointListComboBox.Items.Add(pids(i) & "-" & itemPoints(i).X & "(未添加)")
                                 Else
-                                    .combos.Items.Add(pids(i) & "-" & itemPoints(i).X & "-" & itemPoints(i).Y)
+                                    .PointListComboBox.Items.Add(pids(i) & "-" & itemPoints(i).X & "-" & itemPoints(i).Y)
                                 End If
                             End If
                         Next
                         ' If nothing matched, the combo is now empty and index 0 throws. Control
                         ' then jumps to the Catch, so Tag below keeps its earlier list.
-                        .combos.SelectedIndex = 0
+                        .PointListComboBox.SelectedIndex = 0
                         ' Tag holds itemPoints in the same order as the combo items, so SelectedIndex can
                         ' be used directly as an index into it.
-                        .combos.Tag = itemPoints
+                        .PointListComboBox.Tag = itemPoints
                     Else
                         MessageBox.Show(StringTable.GetString(305078502), "提示", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     End If
@@ -185,7 +185,7 @@ Partial Public Module Runing
         '获取当前展开的节点
         Dim currentNode As TreeNode = e.Node
         ' With all categories selected, expanding a node below the top level loads nothing.
-        If GetTaskManageGroup.allCatCheckbox.Checked = True AndAlso e.Node.Parent IsNot Nothing Then
+        If GetTaskManageGroup.allCategoriesCheckBox.Checked = True AndAlso e.Node.Parent IsNot Nothing Then
             '获取所有子节点时，非一级节点直接退出
             Return
         End If
@@ -220,7 +220,7 @@ Partial Public Module Runing
                 catNode.Tag = res.ItemCats(i)
                 ' The empty child exists only so the tree draws an expand glyph.
                 ' OnTreeNodeExpanded replaces it on the first expand.
-                If GetTaskManageGroup.allCatCheckbox.Checked = False AndAlso res.ItemCats(i).IsParent Then
+                If GetTaskManageGroup.allCategoriesCheckBox.Checked = False AndAlso res.ItemCats(i).IsParent Then
                     '只需要下一级时，判断当前节点是否有子节点
                     '添加一个空节点，只用于展开
                     Dim expandMarker As New TreeNode(String.Empty)

@@ -17,14 +17,14 @@ Public Class LinkConversionTests
         StartMainWindow()
         Runing.GetTaskManageButton().PerformClick()
         With Runing.GetTaskManageGroup()
-            .CheckBoxUseApi.Checked = True
+            .ConversionToolUseApiCheckBox.Checked = True
             .ConversionToolAppKeyTextBox.Text = "appkey"
-            .TextBoxSecret.Text = "secret"
-            .TextBoxUrls.Text = "123456" & vbCrLf & "654321"
-            ClickOnItsTab(.StartButton)
-            Assert.True(PumpUntil(Function() .ListBoxResult.Items.Count > 0))
-            Assert.Equal({"http://s.click.example/t=1"}, .ListBoxResult.Items.Cast(Of String)())
-            Assert.Equal({"123456"}, .ListBoxSource.Items.Cast(Of String)())
+            .ConversionToolAppSecretTextBox.Text = "secret"
+            .ConversionToolInputTextBox.Text = "123456" & vbCrLf & "654321"
+            ClickOnItsTab(.StartConversionButton)
+            Assert.True(PumpUntil(Function() .ConversionToolResultListBox.Items.Count > 0))
+            Assert.Equal({"http://s.click.example/t=1"}, .ConversionToolResultListBox.Items.Cast(Of String)())
+            Assert.Equal({"123456"}, .ConversionToolSourceListBox.Items.Cast(Of String)())
         End With
     End Sub
 End Class

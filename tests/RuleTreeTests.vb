@@ -20,9 +20,9 @@ Public Class RuleTreeTests
         Dim project As New Runing.SourceCatalog()
         project.PrimaryFields.Add("标题", New CatalogEntry("标题", "标题", ValueKind.Text, project, False))
         project.SecondaryFields.Add(word, New CatalogEntry(word, word, ValueKind.Text, project, False))
-        panel.GetTreeView1().Tag = project
-        panel.GetTreeView1().Nodes.Clear()
-        Dim content As TreeNode = panel.GetTreeView1().Nodes.Add("采集内容", "采集内容")
+        panel.pendingImportDataTreeView.Tag = project
+        panel.pendingImportDataTreeView.Nodes.Clear()
+        Dim content As TreeNode = panel.pendingImportDataTreeView.Nodes.Add("采集内容", "采集内容")
         content.Nodes.Add("标题", "标题")
         Return content.Nodes.Add("标题内容替换词组", "标题内容替换词组").Nodes.Add(word, word)
     End Function
@@ -36,8 +36,8 @@ Public Class RuleTreeTests
     End Function
 
     Private Shared Sub DeleteFromMenu(ByVal panel As OptionsPanel, ByVal node As TreeNode)
-        panel.TreeContextMenu.Tag = node
-        panel.DeleteSelectionMenuItem.PerformClick()
+        panel.advancedUploadEditContextMenuStrip.Tag = node
+        panel.RemoveStorageSettingsMenuItem.PerformClick()
     End Sub
 
     <Fact>
@@ -80,8 +80,8 @@ Public Class RuleTreeTests
         Dim a As New CatalogEntry2(project, "甲"), b As New CatalogEntry2(project, "乙")
         a.Children.Add("乙", b)
         project.Nodes.Add("甲", a)
-        panel.GetTreeView1().Tag = project
-        Dim tree As TreeView = panel.CatalogTree
+        panel.pendingImportDataTreeView.Tag = project
+        Dim tree As TreeView = panel.loopStorageTreeView
         Dim nodeA As TreeNode = tree.Nodes.Add("甲", "甲")
         nodeA.Tag = a
         Dim nodeB As TreeNode = nodeA.Nodes.Add("乙", "乙")
@@ -102,8 +102,8 @@ Public Class RuleTreeTests
         ' Its last child 乙 out onto empty space.
         drop(nodeB, New Drawing.Point(2, tree.ClientSize.Height - 2))
         Assert.Empty(project.Nodes("甲").Children)
-        Assert.Equal(0, panel.DatabaseTree.Nodes("甲").Nodes.Count)
-        Assert.NotNull(panel.DatabaseTree.Nodes("乙"))
+        Assert.Equal(0, panel.sqlStatementTreeView.Nodes("甲").Nodes.Count)
+        Assert.NotNull(panel.sqlStatementTreeView.Nodes("乙"))
     End Sub
 
     <Fact>
@@ -112,15 +112,15 @@ Public Class RuleTreeTests
         Dim project As New Runing.SourceCatalog()
         project.Nodes.Add("甲", New CatalogEntry2(project, "甲"))
         project.Records2 = New List(Of Runing.AcquisitionResult.Record)
-        panel.GetTreeView1().Tag = project
+        panel.pendingImportDataTreeView.Tag = project
         Dim other As New Runing.ApplicationData.DataBaseInfo("库乙", "127.0.0.1", "3306", "other", "taoke", "taoke", String.Empty, Runing.ApplicationData.DataType.MySql)
         panel.advancedUploadMyDatabaseComboBox.Items.Add(New KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)("库乙", other))
         panel.advancedUploadMyDatabaseComboBox.SelectedIndex = 0
-        ClickOnItsTab(panel.ConnectDatabaseButton)
-        ClickOnItsTab(panel.ConnectDatabaseButton)
+        ClickOnItsTab(panel.advancedUploadStartDebugButton)
+        ClickOnItsTab(panel.advancedUploadStartDebugButton)
         panel.advancedUploadMyDatabaseComboBox.SelectedIndex = 1
-        ClickOnItsTab(panel.ConnectDatabaseButton)
-        Dim binding As CatalogBinding = panel.DatabaseTree.Tag
+        ClickOnItsTab(panel.advancedUploadStartDebugButton)
+        Dim binding As CatalogBinding = panel.sqlStatementTreeView.Tag
         Assert.True(binding.IsBuilt())
         Assert.Same(other, binding.DataBase2)
     End Sub
@@ -129,11 +129,11 @@ Public Class RuleTreeTests
     Public Sub SavingARuleWhosePathNamesNoFieldSavesNothing()
         Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         Dim project As New Runing.SourceCatalog("方案甲")
-        panel.GetTreeView1().Tag = project
+        panel.pendingImportDataTreeView.Tag = project
         panel.EntryNameTextBox.Text = "goods"
         For Each path As String In {StringTable.GetString(305089435), StringTable.GetString(305089435) & ".无此字段"}
             panel.ValueTextBox.Text = path
-            ClickOnItsTab(panel.GetButtonOne)
+            ClickOnItsTab(panel.saveRuleButton)
             Assert.Empty(project.Nodes)
         Next
     End Sub
@@ -144,27 +144,27 @@ Public Class RuleTreeTests
         ' The label tree hangs the list fields under 列表及颜色, a name the stand-in hides.
         Dim project As New Runing.SourceCatalog("方案甲")
         project.PrimaryFields.Add("列表及颜色", New CatalogEntry("列表及颜色", "列表及颜色", ValueKind.Text, project, False))
-        panel.GetTreeView1().Tag = project
-        panel.ShowTreeCheckBox.Checked = True
-        panel.GetTextBox3().Text = "颜色"
-        panel.GetRadioButton3().Checked = True
-        panel.GetRadioButton1().Checked = True
-        panel.GetFifthTextBox().Text = "红"
-        ClickOnItsTab(panel.GetButton3)
+        panel.pendingImportDataTreeView.Tag = project
+        panel.enableAdvancedUploadCheckBox.Checked = True
+        panel.advancedUploadDataNameTextBox.Text = "颜色"
+        panel.advancedUploadCharacterRadioButton.Checked = True
+        panel.advancedUploadDatabaseRadioButton.Checked = True
+        panel.advancedUploadValueTextBox.Text = "红"
+        ClickOnItsTab(panel.advancedUploadAddButton)
         Dim tag As CatalogEntry = project.ExtraFields("颜色")
 
         ' The match text emptied and the tag hidden: the save is refused.
         _messages = DismissMessageBoxes()
-        panel.GetCheckBox3().Checked = True
-        panel.GetFifthTextBox().Text = String.Empty
-        ClickOnItsTab(panel.GetButton3)
+        panel.advancedUploadIncrementCheckBox.Checked = True
+        panel.advancedUploadValueTextBox.Text = String.Empty
+        ClickOnItsTab(panel.advancedUploadAddButton)
         Assert.Equal(1, _messages.Count)
         Assert.Equal({"红", "False"}, {tag.Hint, tag.IsHidden.ToString()})
 
         ' As a delimiter rule with no delimiter, answered No.
         _messages = DismissMessageBoxes("No")
-        panel.GetRadioButton2().Checked = True
-        ClickOnItsTab(panel.GetButton3)
+        panel.advancedUploadCustomRadioButton.Checked = True
+        ClickOnItsTab(panel.advancedUploadAddButton)
         Assert.Equal(1, _messages.Count)
         Assert.Equal({"True", "False"}, {tag.IsNullable.ToString(), tag.IsHidden.ToString()})
     End Sub
@@ -172,12 +172,12 @@ Public Class RuleTreeTests
     <Fact>
     Public Sub 获取字段WithNoConnectionChosenSaysSo()
         Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
-        panel.GetTreeView1().Tag = New Runing.SourceCatalog()
+        panel.pendingImportDataTreeView.Tag = New Runing.SourceCatalog()
         Dim tree As TreeView = panel.myDatabaseTreeView
         ShowItsTab(tree)
         tree.SelectedNode = tree.Nodes.Add("goods", "goods")
         panel.advancedUploadMyDatabaseComboBox.SelectedIndex = -1
-        panel.LoadColumnsButton.PerformClick()
+        panel.getFieldButton.PerformClick()
         Assert.True(PumpUntil(Function() _messages.Count = 1))
         Assert.Empty(tree.Nodes("goods").Nodes)
     End Sub

@@ -101,8 +101,8 @@ Public Class SettingsEditorTests
         ' An advanced-upload project; its tree hangs the list fields under 列表及颜色, a name the stand-in hides.
         Dim project As New Runing.SourceCatalog("方案甲")
         project.PrimaryFields.Add("列表及颜色", New Runing.SourceCatalog.CatalogEntry("列表及颜色", "列表及颜色", Runing.SourceCatalog.ValueKind.Text, project, False))
-        panel.atsOtherAPI.Tag = project
-        panel.atsStorageSecondaryData.Checked = True
+        panel.pendingImportDataTreeView.Tag = project
+        panel.enableAdvancedUploadCheckBox.Checked = True
         panel.advancedUploadMyDatabaseComboBox.SelectedIndex = 0
         panel.EnableFtpUploadCheckBox.Checked = True
         panel.FtpServerTextBox.Text = "a.cn"

@@ -43,8 +43,8 @@ Public Class TaskEditorTests
         panel._taskNameTextBox.Text = caption
         panel.dataSaveTextBox.Text = _folder
         panel.tableNameTextBox.Text = "goods"
-        panel.atsOtherAPI.Tag = NewProject()
-        panel.atsStorageSecondaryData.Checked = True
+        panel.pendingImportDataTreeView.Tag = NewProject()
+        panel.enableAdvancedUploadCheckBox.Checked = True
         panel.advancedUploadMyDatabaseComboBox.SelectedIndex = 0
     End Sub
 
@@ -61,10 +61,10 @@ Public Class TaskEditorTests
     ''' <summary>The panel with 启用高级上传 ticked on a project, whose label tree it builds.</summary>
     Private Function OpenProject() As OptionsPanel
         Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
-        panel.GetTreeView1().Tag = NewProject()
-        panel.ShowTreeCheckBox.Checked = True
+        panel.pendingImportDataTreeView.Tag = NewProject()
+        panel.enableAdvancedUploadCheckBox.Checked = True
         ' The trees of the rules look the system labels' root up by a name the stand-in hides.
-        panel.GetTreeView1().Nodes("系统标签").Name = StringTable.GetString(305089435)
+        panel.pendingImportDataTreeView.Nodes("系统标签").Name = StringTable.GetString(305089435)
         Return panel
     End Function
 
@@ -212,9 +212,9 @@ Public Class TaskEditorTests
     Public Sub AnAdvancedUploadProjectSavedAndOpenedAgainKeepsItsDatabase()
         Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         Dim project As New Runing.SourceCatalog("方案" & Guid.NewGuid().ToString("N"))
-        panel.GetTreeView1().Tag = project
-        panel.GetTextBox1().Text = project.TemplateName
-        ClickOnItsTab(panel.GetButton1)
+        panel.pendingImportDataTreeView.Tag = project
+        panel.advancedUploadSchemeNameTextBox.Text = project.TemplateName
+        ClickOnItsTab(panel.advancedUploadSaveButton)
         Dim projectFile As String = Application.StartupPath & StringTable.GetString(305089906) & project.TemplateName & StringTable.GetString(305089860)
         Try
             panel.advancedUploadMyDatabaseComboBox.SelectedIndex = -1
@@ -260,7 +260,7 @@ Public Class TaskEditorTests
         ' 查重 off: the records are exported, not published.
         Runing.GetUploadAfterCollectCheckBox().Checked = False
         Dim log = Function() String.Join("|", Runing.GetTaskLogListBox().Items.Cast(Of String)())
-        Dim project As Runing.SourceCatalog = panel.atsOtherAPI.Tag
+        Dim project As Runing.SourceCatalog = panel.pendingImportDataTreeView.Tag
         project.Save()
         Try
             Runing.GetCollectTaskButton().PerformClick()
@@ -278,12 +278,12 @@ Public Class TaskEditorTests
     <Fact>
     Public Sub SavingARuleStoresTheFieldTypedIn字段()
         Dim panel As OptionsPanel = OpenProject()
-        Dim project As Runing.SourceCatalog = panel.GetTreeView1().Tag
+        Dim project As Runing.SourceCatalog = panel.pendingImportDataTreeView.Tag
         Dim titleKey As String = StringTable.GetString(305086982)
         panel.EntryNameTextBox.Text = "goods"
         panel.advancedUploadFieldTextBox.Text = "title"
         panel.ValueTextBox.Text = StringTable.GetString(305089435) & "." & titleKey
-        ClickOnItsTab(panel.GetButtonOne)
+        ClickOnItsTab(panel.saveRuleButton)
         Dim stored As Runing.SourceCatalog.CatalogEntry.FieldOption = project.PrimaryFields(titleKey).Options.Last()
         Assert.Equal({"goods", "title"}, {stored.Key, stored.Text})
     End Sub
@@ -291,7 +291,7 @@ Public Class TaskEditorTests
     <Fact>
     Public Sub AFieldDroppedOnAColumnOf我的数据库IsStoredForThatColumn()
         Dim panel As OptionsPanel = OpenProject()
-        Dim project As Runing.SourceCatalog = panel.GetTreeView1().Tag
+        Dim project As Runing.SourceCatalog = panel.pendingImportDataTreeView.Tag
         Dim titleKey As String = StringTable.GetString(305086982)
         ' 我的数据库 as 获取表 and 获取字段 fill it.
         Dim tree As TreeView = panel.myDatabaseTreeView
@@ -311,16 +311,16 @@ Public Class TaskEditorTests
     <Fact>
     Public Sub ANewTagIsAddedUnder运营商标签AndShownAgainWithItsKindAndSource()
         Dim panel As OptionsPanel = OpenProject()
-        panel.GetTextBox3().Text = "尺码"
-        panel.GetRadioButton4().Checked = True
-        panel.GetRadioButton2().Checked = True
-        ClickOnItsTab(panel.GetButton3)
-        Dim tags As TreeNode = panel.GetTreeView1().Nodes("运营商标签")
+        panel.advancedUploadDataNameTextBox.Text = "尺码"
+        panel.advancedUploadNumberRadioButton.Checked = True
+        panel.advancedUploadCustomRadioButton.Checked = True
+        ClickOnItsTab(panel.advancedUploadAddButton)
+        Dim tags As TreeNode = panel.pendingImportDataTreeView.Nodes("运营商标签")
         Assert.NotNull(tags.Nodes("尺码"))
-        panel.GetRadioButton3().Checked = True
-        panel.GetRadioButton1().Checked = True
-        panel.GetTreeView1().SelectedNode = tags
-        panel.GetTreeView1().SelectedNode = tags.Nodes("尺码")
-        Assert.Equal({True, True}, {panel.GetRadioButton4().Checked, panel.GetRadioButton2().Checked})
+        panel.advancedUploadCharacterRadioButton.Checked = True
+        panel.advancedUploadDatabaseRadioButton.Checked = True
+        panel.pendingImportDataTreeView.SelectedNode = tags
+        panel.pendingImportDataTreeView.SelectedNode = tags.Nodes("尺码")
+        Assert.Equal({True, True}, {panel.advancedUploadNumberRadioButton.Checked, panel.advancedUploadCustomRadioButton.Checked})
     End Sub
 End Class
