@@ -318,14 +318,14 @@ Partial Public Module Runing
         Public Property SmallPicturePreset As String
         Public Property WatermarkPreset As String
 
-        Public Property LikeNum As String
+        Public Property FavoriteCountRange As String
 
         Public Property RewriteTitle As Boolean
 
         Public Property RewriteContent As Boolean
         Public Property BodyTemplate As String
 
-        Public Property Click As String
+        Public Property ClickCountRange As String
 
         Public Property Source As String
 
@@ -338,15 +338,15 @@ Partial Public Module Runing
         Public Property Typeid As String
         Public Property TypeName As String
 
-        Public Property Typeid2 As String
-        Public Property TypeName2 As String
+        Public Property SecondTypeid As String
+        Public Property SecondTypeName As String
 
         Public Property ChannelTypeid As String = "1"
-        Public Property AddTable As String = "article"
+        Public Property AddonTable As String = "article"
 
 
-        Public Property ChannelTypeid2 As String = "1"
-        Public Property AddTable2 As String
+        Public Property SecondChannelTypeid As String = "1"
+        Public Property SecondAddonTable As String
 
         Public Property UpToFtp As Boolean
         Public Property FtpServer As String
@@ -362,7 +362,7 @@ Partial Public Module Runing
         ''' <summary>
         ''' Elements read without an Is Nothing check are required, and a missing one throws
         ''' NullReferenceException. Optional ones keep the property defaults, e.g. ChannelTypeid "1"
-        ''' and AddTable "article".
+        ''' and AddonTable "article".
         ''' </summary>
         Public Sub New(s As XmlElement)
             Caption = s("名称").InnerText()
@@ -389,7 +389,7 @@ Partial Public Module Runing
 
             WatermarkPreset = s("WaterMarkName").InnerText()
 
-            LikeNum = s("LikeNum").InnerText()
+            FavoriteCountRange = s("LikeNum").InnerText()
 
             RewriteTitle = s("PseTitle").InnerText()
 
@@ -397,7 +397,7 @@ Partial Public Module Runing
 
             BodyTemplate = s("BodyName").InnerText()
 
-            Click = s("Click").InnerText()
+            ClickCountRange = s("Click").InnerText()
 
             Source = s("Source").InnerText()
 
@@ -419,11 +419,11 @@ Partial Public Module Runing
             End If
 
             If Not s("TypeName2") Is Nothing Then
-                TypeName2 = s("TypeName2").InnerText()
+                SecondTypeName = s("TypeName2").InnerText()
             End If
 
             If Not s("Typeid2") Is Nothing Then
-                Typeid2 = s("Typeid2").InnerText()
+                SecondTypeid = s("Typeid2").InnerText()
             End If
 
             If Not s("ChannelTypeid") Is Nothing Then
@@ -431,15 +431,15 @@ Partial Public Module Runing
             End If
 
             If Not s("ChannelTypeid2") Is Nothing Then
-                ChannelTypeid2 = s("ChannelTypeid2").InnerText()
+                SecondChannelTypeid = s("ChannelTypeid2").InnerText()
             End If
 
             If Not s("AddTable") Is Nothing Then
-                AddTable = s("AddTable").InnerText()
+                AddonTable = s("AddTable").InnerText()
             End If
 
             If Not s("AddTable2") Is Nothing Then
-                AddTable2 = s("AddTable2").InnerText()
+                SecondAddonTable = s("AddTable2").InnerText()
             End If
 
             UpToFtp = s("UpToFtp").InnerText()

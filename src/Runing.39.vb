@@ -108,7 +108,7 @@ Partial Public Module Runing
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("LikeNum")
-            xmlElem.InnerText = LikeNum
+            xmlElem.InnerText = FavoriteCountRange
             rootNode.AppendChild(xmlElem)
             xmlElem = xmlDoc.CreateElement("PseTitle")
             xmlElem.InnerText = RewriteTitle
@@ -123,7 +123,7 @@ Partial Public Module Runing
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("Click")
-            xmlElem.InnerText = Click
+            xmlElem.InnerText = ClickCountRange
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("Source")
@@ -150,11 +150,11 @@ Partial Public Module Runing
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("TypeName2")
-            xmlElem.InnerText = TypeName2
+            xmlElem.InnerText = SecondTypeName
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("Typeid2")
-            xmlElem.InnerText = Typeid2
+            xmlElem.InnerText = SecondTypeid
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("ChannelTypeid")
@@ -162,15 +162,15 @@ Partial Public Module Runing
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("ChannelTypeid2")
-            xmlElem.InnerText = ChannelTypeid2
+            xmlElem.InnerText = SecondChannelTypeid
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("AddTable")
-            xmlElem.InnerText = AddTable
+            xmlElem.InnerText = AddonTable
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("AddTable2")
-            xmlElem.InnerText = AddTable2
+            xmlElem.InnerText = SecondAddonTable
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("UpToFtp")

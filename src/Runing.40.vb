@@ -70,138 +70,81 @@ Partial Public Module Runing
             Return IsTDJPid
         End Function
 
-        ' Typeid, TypeName, Typeid2, TypeName2
-        Public Function axp() As String
-            Return Typeid
-        End Function
+        ' Typeid, TypeName, SecondTypeid, SecondTypeName
         Public Function GetTypeId() As String
             Return Typeid
         End Function
-        Public Function CategoryId() As String
-            Return Typeid
-        End Function
-        Public Function TopClassId() As String
-            Return Typeid
-        End Function
-        Public Sub SetSortField(ByVal value As String)
+        Public Sub SetTypeId(ByVal value As String)
             Typeid = value
         End Sub
-        Public Function CategoryName() As String
+        Public Function GetTypeName() As String
             Return TypeName
         End Function
-        Public Function GetSortOrder() As String
-            Return TypeName
-        End Function
-        Public Sub SetSortOrder(ByVal value As String)
+        Public Sub SetTypeName(ByVal value As String)
             TypeName = value
         End Sub
         Public Function GetSecondTypeId() As String
-            Return Typeid2
+            Return SecondTypeid
         End Function
-        Public Function SubClassId() As String
-            Return Typeid2
-        End Function
-        Public Sub SetSonSortField(ByVal value As String)
-            Typeid2 = value
+        Public Sub SetSecondTypeId(ByVal value As String)
+            SecondTypeid = value
         End Sub
-        Public Sub SetSonSortOrder(ByVal value As String)
-            TypeName2 = value
+        Public Sub SetSecondTypeName(ByVal value As String)
+            SecondTypeName = value
         End Sub
 
-        ' ChannelTypeid, ChannelTypeid2, AddTable, AddTable2
-        Public Function axt() As String
+        ' ChannelTypeid, SecondChannelTypeid, AddonTable, SecondAddonTable
+        Public Function GetChannelTypeId() As String
             Return ChannelTypeid
         End Function
-        Public Function GetMemberId() As String
-            Return ChannelTypeid
-        End Function
-        Public Function GetChannelId() As String
-            Return ChannelTypeid
-        End Function
-        Public Function ItemSamp() As String
-            Return ChannelTypeid
-        End Function
-        Public Sub SetCateSortField(ByVal value As String)
+        Public Sub SetChannelTypeId(ByVal value As String)
             ChannelTypeid = value
         End Sub
-        Public Function GetSecondChannelId() As String
-            Return ChannelTypeid2
+        Public Function GetSecondChannelTypeId() As String
+            Return SecondChannelTypeid
         End Function
-        Public Function ItemMemberPrice() As String
-            Return ChannelTypeid2
-        End Function
-        Public Sub SetCateSonSortField(ByVal value As String)
-            ChannelTypeid2 = value
+        Public Sub SetSecondChannelTypeId(ByVal value As String)
+            SecondChannelTypeid = value
         End Sub
         Public Function GetAddonTable() As String
-            Return AddTable
+            Return AddonTable
         End Function
-        Public Function axu() As String
-            Return AddTable
-        End Function
-        Public Sub SetCateSortOrder(ByVal value As String)
-            AddTable = value
+        Public Sub SetAddonTable(ByVal value As String)
+            AddonTable = value
         End Sub
-        Public Function GetExtraTable() As String
-            Return AddTable2
+        Public Function GetSecondAddonTable() As String
+            Return SecondAddonTable
         End Function
-        Public Sub SetCateSonSortOrder(ByVal value As String)
-            AddTable2 = value
+        Public Sub SetSecondAddonTable(ByVal value As String)
+            SecondAddonTable = value
         End Sub
 
-        ' Arcrank, Source
-        Public Function axm() As String
+        ' Arcrank (review status), Source (article source)
+        Public Function GetArcrank() As String
             Return Arcrank
         End Function
-        Public Function GetArcRank() As String
-            Return Arcrank
-        End Function
-        Public Function GetWriter() As String
-            Return Arcrank
-        End Function
-        Public Function TableModel() As String
-            Return Arcrank
-        End Function
-        Public Sub SetSortOdd(ByVal value As String)
+        Public Sub SetArcrank(ByVal value As String)
             Arcrank = value
         End Sub
-        Public Function GetFlag() As String
+        Public Function GetSource() As String
             Return Source
         End Function
-        Public Function axl() As String
-            Return Source
-        End Function
-        Public Function TableName() As String
-            Return Source
-        End Function
-        Public Sub SetOemSearchUri(ByVal value As String)
+        Public Sub SetSource(ByVal value As String)
             Source = value
         End Sub
 
-        ' Click, LikeNum ("a-b" ranges)
-        Public Function GetClickRange() As String
-            Return Click
+        ' ClickCountRange, FavoriteCountRange ("a-b" ranges)
+        Public Function GetClickCountRange() As String
+            Return ClickCountRange
         End Function
-        Public Function GetPubSpan() As String
-            Return Click
-        End Function
-        Public Function Timing() As String
-            Return LikeNum
-        End Function
-        Public Sub SetClickIntervalTime(ByVal value As String)
-            Click = value
+        Public Sub SetClickCountRange(ByVal value As String)
+            ClickCountRange = value
         End Sub
-        Public Function GetDayRange() As String
-            Return LikeNum
+        Public Function GetFavoriteCountRange() As String
+            Return FavoriteCountRange
         End Function
-        Public Function GetViewCount() As String
-            Return LikeNum
-        End Function
-        Public Function Storage() As String
-            Return Click
-        End Function
-        Public Sub SetOemReplaceValue(ByVal value As String)
-            LikeNum = value
+        Public Sub SetFavoriteCountRange(ByVal value As String)
+            FavoriteCountRange = value
         End Sub
 
         ' ThumbnailPreset, SmallPicturePreset, WatermarkPreset (names of the picture presets)

@@ -32,7 +32,7 @@ Partial Public Module Runing
             ' gave it.
             If task.GetUploadRules.GetTagList.Length > 0 Then
                 Result.Tags = New AcquisitionResult.TagSet
-                Result.Tags.TagText = task.GetUploadRules.axp
+                Result.Tags.TagText = task.GetUploadRules.GetTypeId
             End If
             步骤 = 2
             ' Zero-based list index. X of 0 or 1 gives 0 and X=5 gives 4; the log adds 1 back.
@@ -270,7 +270,7 @@ Partial Public Module Runing
 
             If task.GetUploadRules.GetTagList.Length > 0 Then
                 Result.Tags = New AcquisitionResult.TagSet
-                Result.Tags.TagText = task.GetUploadRules.axp
+                Result.Tags.TagText = task.GetUploadRules.GetTypeId
             End If
             步骤 = 2
             ' Unlike the other mode, this page number is one-based; X of 0 is treated as 1.

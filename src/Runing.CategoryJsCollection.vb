@@ -39,7 +39,7 @@ Partial Public Module Runing
 
             If 任务.GetUploadRules.GetTagList.Length > 0 Then
                 RunCategoryJsAcquisition.Tags = New AcquisitionResult.TagSet
-                RunCategoryJsAcquisition.Tags.TagText = 任务.GetUploadRules.axp
+                RunCategoryJsAcquisition.Tags.TagText = 任务.GetUploadRules.GetTypeId
             End If
 
             Dim 已采集ID As New List(Of String)

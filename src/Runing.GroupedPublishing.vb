@@ -74,7 +74,7 @@ Partial Module Runing
             End If
             tablePrefix = dbInfo.TablePrefix
             addonTable = result.UploadRule.GetAddonTable()
-            extraTable = result.UploadRule.GetExtraTable()
+            extraTable = result.UploadRule.GetSecondAddonTable()
             stage = 1
             publishDate = ToUnixTime(Date.Now)
             hasImage = 0
@@ -91,8 +91,8 @@ Partial Module Runing
                         If unpricedPass AndAlso record.GetPrice() > 0 Then Continue For
                         recordId += 1
                         publishDate = ToUnixTime(DateAdd(DateInterval.Day, -1, Date.Now))
-                        clickRange = result.UploadRule.GetPubSpan().Split("-"c)
-                        dayRange = result.UploadRule.GetViewCount().Split("-"c)
+                        clickRange = result.UploadRule.GetClickCountRange().Split("-"c)
+                        dayRange = result.UploadRule.GetFavoriteCountRange().Split("-"c)
                         dayCount = rnd.Next(dayRange(0), dayRange(1))
                         synopsis = String.Empty
                         sendDate = ToUnixTime(Date.Parse(record.GetSendDate()))
@@ -118,10 +118,10 @@ Partial Module Runing
                         stage = 4
                         sqls.Add(StringTable.GetString(305074339) & dbInfo.TablePrefix & StringTable.GetString(305074413) & StringTable.GetString(305077542) & recordId & StringTable.GetString(305074649) &
                             IIf(unpricedPass, result.UploadRule.GetSecondTypeId(), result.UploadRule.GetTypeId()) & StringTable.GetString(305074649) & publishDate & StringTable.GetString(305074649) & StringTable.GetString(305074607) & hasImage & StringTable.GetString(305074649) &
-                            IIf(unpricedPass, result.UploadRule.GetSecondChannelId(), result.UploadRule.GetChannelId()) & StringTable.GetString(305074649) & result.UploadRule.GetWriter() & StringTable.GetString(305074649) &
+                            IIf(unpricedPass, result.UploadRule.GetSecondChannelTypeId(), result.UploadRule.GetChannelTypeId()) & StringTable.GetString(305074649) & result.UploadRule.GetArcrank() & StringTable.GetString(305074649) &
                             rnd.Next(clickRange(0), clickRange(1)) & StringTable.GetString(305074596) & title & StringTable.GetString(305074649) &
                             record.GetNick().Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129)) & StringTable.GetString(305074649) &
-                            IIf(result.UploadRule.GetFlag().Trim().Length = 0, StringTable.GetString(305074614), result.UploadRule.GetFlag().Trim()) & StringTable.GetString(305074649) &
+                            IIf(result.UploadRule.GetSource().Trim().Length = 0, StringTable.GetString(305074614), result.UploadRule.GetSource().Trim()) & StringTable.GetString(305074649) &
                             SqlValue(paramValues, IIf(result.UploadRule.GetThumbnailPreset().Length > 0, record.GetPicFtpUrl().Substring(0, record.GetPicFtpUrl().LastIndexOf(StringTable.GetString(305088049)) + 1) & Path.GetFileName(record.GetLitPicAddress()), IIf(record.GetPicAddress().Length > 0, record.GetPicFtpUrl(), record.GetPicUrl()))) & StringTable.GetString(305074649) &
                             sendDate & StringTable.GetString(305074649) & sendDate & StringTable.GetString(305074571) & synopsis & StringTable.GetString(305074649) & SqlValue(paramValues, record.GetTag()) & StringTable.GetString(305074581) &
                             IIf(dayCount <> StringTable.GetString(305094166), publishDate, StringTable.GetString(305094166)) & StringTable.GetString(305074649) & dayCount & StringTable.GetString(305074649) & dayCount & StringTable.GetString(305074528))
@@ -155,8 +155,8 @@ Partial Module Runing
                         End If
                         stage = 7
                         sqls.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305074729) & recordId & StringTable.GetString(305074649) &
-                            IIf(unpricedPass, result.UploadRule.GetSecondTypeId(), result.UploadRule.GetTypeId()) & StringTable.GetString(305074649) & result.UploadRule.GetWriter() & StringTable.GetString(305074649) &
-                            IIf(unpricedPass, result.UploadRule.GetSecondChannelId(), result.UploadRule.GetChannelId()) & StringTable.GetString(305074649) & sendDate & StringTable.GetString(305074649) & publishDate & StringTable.GetString(305074802))
+                            IIf(unpricedPass, result.UploadRule.GetSecondTypeId(), result.UploadRule.GetTypeId()) & StringTable.GetString(305074649) & result.UploadRule.GetArcrank() & StringTable.GetString(305074649) &
+                            IIf(unpricedPass, result.UploadRule.GetSecondChannelTypeId(), result.UploadRule.GetChannelTypeId()) & StringTable.GetString(305074649) & sendDate & StringTable.GetString(305074649) & publishDate & StringTable.GetString(305074802))
                         undoSqls.Add(StringTable.GetString(305074551) & tablePrefix & StringTable.GetString(305075168) & recordId & StringTable.GetString(305089244))
                         If Not unpricedPass Then
                             sqls.Add(StringTable.GetString(305074339) & extraTable & StringTable.GetString(305077874) & recordId & StringTable.GetString(305074649) &

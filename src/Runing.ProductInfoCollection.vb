@@ -20,7 +20,7 @@ Partial Public Module Runing
 
         If task.GetUploadRules.GetTagList.Length > 0 Then
             result.Tags = New AcquisitionResult.TagSet
-            result.Tags.TagText = task.GetUploadRules.axp
+            result.Tags.TagText = task.GetUploadRules.GetTypeId
         End If
 
         Dim seenIds As New List(Of String) '存放已采集的淘宝卖家Sid
@@ -271,7 +271,7 @@ Partial Public Module Runing
         result.Website = task.GetWebsite()
         If task.GetUploadRules.GetTagList.Length > 0 Then
             result.Tags = New AcquisitionResult.TagSet
-            result.Tags.TagText = task.GetUploadRules.axp
+            result.Tags.TagText = task.GetUploadRules.GetTypeId
         End If
         Dim seen As New List(Of String)(task.GetCompleteResultIds())
         Dim client As New DefaultTopClient(AppKey, task.GetUploadRules.GetAppKey, task.GetUploadRules.GetAppSecret)

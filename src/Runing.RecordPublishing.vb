@@ -50,8 +50,8 @@ Partial Public Module Runing
                 publishDate = ToUnixTime(DateAdd(DateInterval.Day, -1, DateTime.Now))
 
 
-                Dim clickRange() = result.UploadRule.GetClickRange().Split("-"c)
-                Dim dayRange() = result.UploadRule.GetDayRange().Split("-"c)
+                Dim clickRange() = result.UploadRule.GetClickCountRange().Split("-"c)
+                Dim dayRange() = result.UploadRule.GetFavoriteCountRange().Split("-"c)
 
                 Dim dayCount As String = rnd.Next(dayRange(0), dayRange(1))
                 Dim synopsis As String = String.Empty
@@ -79,11 +79,11 @@ Partial Public Module Runing
                 stage = 4
 
                 sqls.Add(String.Concat(StringTable.GetString(305074339), dbInfo.TablePrefix, StringTable.GetString(305074413), StringTable.GetString(305074352), recordId, StringTable.GetString(305074649), result.UploadRule.GetTypeId(), StringTable.GetString(305074649), _
-                                       publishDate, StringTable.GetString(305074649), StringTable.GetString(305074607), hasImage, StringTable.GetString(305074649), result.UploadRule.GetMemberId(), StringTable.GetString(305074649), _
-                                       result.UploadRule.GetArcRank(), StringTable.GetString(305074649), rnd.Next(clickRange(0), clickRange(1)), StringTable.GetString(305074596), _
+                                       publishDate, StringTable.GetString(305074649), StringTable.GetString(305074607), hasImage, StringTable.GetString(305074649), result.UploadRule.GetChannelTypeId(), StringTable.GetString(305074649), _
+                                       result.UploadRule.GetArcrank(), StringTable.GetString(305074649), rnd.Next(clickRange(0), clickRange(1)), StringTable.GetString(305074596), _
                                        record.GetTitle().Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129)), StringTable.GetString(305074649), _
                                        record.GetNick().Replace(StringTable.GetString(305093644), StringTable.GetString(305088009)).Replace(StringTable.GetString(305089244), StringTable.GetString(305089236)).Replace(StringTable.GetString(305088034), StringTable.GetString(305088043)).Replace(StringTable.GetString(305089195), StringTable.GetString(305089187)).Replace(StringTable.GetString(305088092), StringTable.GetString(305089210)).Replace(StringTable.GetString(305088111), StringTable.GetString(305089200)).Replace(StringTable.GetString(305088152), StringTable.GetString(305089158)).Replace(StringTable.GetString(305088126), StringTable.GetString(305089180)).Replace(StringTable.GetString(305089170), StringTable.GetString(305089129)), StringTable.GetString(305074649), _
-                                       IIf(result.UploadRule.GetWriter().Trim.Length = 0, StringTable.GetString(305074614), result.UploadRule.GetWriter().Trim), StringTable.GetString(305074649), _
+                                       IIf(result.UploadRule.GetArcrank().Trim.Length = 0, StringTable.GetString(305074614), result.UploadRule.GetArcrank().Trim), StringTable.GetString(305074649), _
                                        SqlValue(paramValues, IIf(result.UploadRule.GetThumbnailPreset().Length > 0, record.GetPicFtpUrl().Substring(0, record.GetPicFtpUrl().LastIndexOf(StringTable.GetString(305088049)) + 1) & System.IO.Path.GetFileName(record.GetLitPicAddress()), IIf(record.GetPicAddress().Length > 0, record.GetPicFtpUrl(), record.GetPicUrl()))) _
                                        , StringTable.GetString(305074649), sendDate, StringTable.GetString(305074649), sendDate, StringTable.GetString(305074571), synopsis, StringTable.GetString(305074649), SqlValue(paramValues, record.GetTag()), StringTable.GetString(305074581), IIf(dayCount <> StringTable.GetString(305094166), publishDate, StringTable.GetString(305094166)), StringTable.GetString(305074649), dayCount, StringTable.GetString(305074649), dayCount, StringTable.GetString(305074528)))
 
@@ -121,7 +121,7 @@ Partial Public Module Runing
                 End If
 
                 stage = 7
-                sqls.Add(String.Concat(StringTable.GetString(305074339), tablePrefix, StringTable.GetString(305074729), recordId, StringTable.GetString(305074649), result.UploadRule.GetTypeId(), StringTable.GetString(305074649), result.UploadRule.GetArcRank(), StringTable.GetString(305074649), result.UploadRule.GetMemberId(), StringTable.GetString(305074649), sendDate, StringTable.GetString(305074649), publishDate, StringTable.GetString(305074802)))
+                sqls.Add(String.Concat(StringTable.GetString(305074339), tablePrefix, StringTable.GetString(305074729), recordId, StringTable.GetString(305074649), result.UploadRule.GetTypeId(), StringTable.GetString(305074649), result.UploadRule.GetArcrank(), StringTable.GetString(305074649), result.UploadRule.GetChannelTypeId(), StringTable.GetString(305074649), sendDate, StringTable.GetString(305074649), publishDate, StringTable.GetString(305074802)))
                 undoSqls.Add(String.Concat(StringTable.GetString(305074551), tablePrefix, StringTable.GetString(305075168), recordId, StringTable.GetString(305089244)))
 
                 stage = 8

@@ -39,7 +39,7 @@ Partial Module Runing
             dtb.Dispose()
 
             tablePrefix = dbInfo.TablePrefix
-            addonTable = result.UploadRule.axu()
+            addonTable = result.UploadRule.GetAddonTable()
 
             stage = 1
 
@@ -82,10 +82,10 @@ Partial Module Runing
                 Dim undoSqls As New List(Of String)
                 Dim paramValues As New List(Of String)
                 stage = 4
-                sqls.Add(StringTable.GetString(305074339) & dbInfo.TablePrefix & StringTable.GetString(305074413) & StringTable.GetString(305074352) & recordId & StringTable.GetString(305074649) & result.UploadRule.axp() & StringTable.GetString(305074649) & publishDate & StringTable.GetString(305074649) & StringTable.GetString(305074607) & hasImage & StringTable.GetString(305074649) & result.UploadRule.axt() & StringTable.GetString(305074649) & result.UploadRule.axm() & StringTable.GetString(305074649) & StringTable.GetString(305077669) & SqlValue(paramValues, record.GetShopTitle()) & StringTable.GetString(305074649) & StringTable.GetString(305074649) & IIf(result.UploadRule.axl().Trim().Length = 0, StringTable.GetString(305074614), result.UploadRule.axl().Trim()) & StringTable.GetString(305074649) & SqlValue(paramValues, IIf(result.UploadRule.GetThumbnailPreset().Length > 0, record.GetPicFtpUrl().Substring(0, record.GetPicFtpUrl().LastIndexOf(StringTable.GetString(305088049)) + 1) & IO.Path.GetFileName(record.GetLitPicAddress()), IIf(record.GetPicAddress().Length > 0, record.GetPicFtpUrl(), record.GetPicUrl()))) & StringTable.GetString(305074649) & sendDate & StringTable.GetString(305074649) & sendDate & StringTable.GetString(305074571) & StringTable.GetString(305074649) & SqlValue(paramValues, record.GetTag()) & StringTable.GetString(305077686))
+                sqls.Add(StringTable.GetString(305074339) & dbInfo.TablePrefix & StringTable.GetString(305074413) & StringTable.GetString(305074352) & recordId & StringTable.GetString(305074649) & result.UploadRule.GetTypeId() & StringTable.GetString(305074649) & publishDate & StringTable.GetString(305074649) & StringTable.GetString(305074607) & hasImage & StringTable.GetString(305074649) & result.UploadRule.GetChannelTypeId() & StringTable.GetString(305074649) & result.UploadRule.GetArcrank() & StringTable.GetString(305074649) & StringTable.GetString(305077669) & SqlValue(paramValues, record.GetShopTitle()) & StringTable.GetString(305074649) & StringTable.GetString(305074649) & IIf(result.UploadRule.GetSource().Trim().Length = 0, StringTable.GetString(305074614), result.UploadRule.GetSource().Trim()) & StringTable.GetString(305074649) & SqlValue(paramValues, IIf(result.UploadRule.GetThumbnailPreset().Length > 0, record.GetPicFtpUrl().Substring(0, record.GetPicFtpUrl().LastIndexOf(StringTable.GetString(305088049)) + 1) & IO.Path.GetFileName(record.GetLitPicAddress()), IIf(record.GetPicAddress().Length > 0, record.GetPicFtpUrl(), record.GetPicUrl()))) & StringTable.GetString(305074649) & sendDate & StringTable.GetString(305074649) & sendDate & StringTable.GetString(305074571) & StringTable.GetString(305074649) & SqlValue(paramValues, record.GetTag()) & StringTable.GetString(305077686))
                 stage = 5
                 undoSqls.Add(StringTable.GetString(305074551) & dbInfo.TablePrefix & StringTable.GetString(305074500) & recordId & StringTable.GetString(305089244))
-                sqls.Add(StringTable.GetString(305074339) & addonTable & StringTable.GetString(305077654) & recordId & StringTable.GetString(305074649) & result.UploadRule.axp() & StringTable.GetString(305074649) & SqlValue(paramValues, record.GetShopLink()) & StringTable.GetString(305074649) & SqlValue(paramValues, record.GetShopDesc()) & StringTable.GetString(305074528))
+                sqls.Add(StringTable.GetString(305074339) & addonTable & StringTable.GetString(305077654) & recordId & StringTable.GetString(305074649) & result.UploadRule.GetTypeId() & StringTable.GetString(305074649) & SqlValue(paramValues, record.GetShopLink()) & StringTable.GetString(305074649) & SqlValue(paramValues, record.GetShopDesc()) & StringTable.GetString(305074528))
                 undoSqls.Add(StringTable.GetString(305074551) & addonTable & StringTable.GetString(305074895) & recordId & StringTable.GetString(305089244))
 
                 stage = 6
@@ -103,7 +103,7 @@ Partial Module Runing
                 End If
 
                 stage = 7
-                sqls.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305074729) & recordId & StringTable.GetString(305074649) & result.UploadRule.axp() & StringTable.GetString(305074649) & result.UploadRule.axm() & StringTable.GetString(305074649) & result.UploadRule.axt() & StringTable.GetString(305074649) & sendDate & StringTable.GetString(305074649) & publishDate & StringTable.GetString(305074802))
+                sqls.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305074729) & recordId & StringTable.GetString(305074649) & result.UploadRule.GetTypeId() & StringTable.GetString(305074649) & result.UploadRule.GetArcrank() & StringTable.GetString(305074649) & result.UploadRule.GetChannelTypeId() & StringTable.GetString(305074649) & sendDate & StringTable.GetString(305074649) & publishDate & StringTable.GetString(305074802))
                 undoSqls.Add(StringTable.GetString(305074551) & tablePrefix & StringTable.GetString(305075168) & recordId & StringTable.GetString(305089244))
 
                 stage = 8

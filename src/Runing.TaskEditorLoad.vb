@@ -486,12 +486,12 @@ Partial Module Runing
                 End If
 
                 FormStep = 8
-                .ArticleSourceTextBox.Text = CurrentTask.GetUploadRules().TableName
-                .ReviewStatusComboBox.SelectedIndex = CInt(CurrentTask.GetUploadRules().TableModel)
-                ' Storage is stored as "a-b", so "3-10" puts 3 in ClickCountLowerNumericUpDown and 10 in
+                .ArticleSourceTextBox.Text = CurrentTask.GetUploadRules().GetSource
+                .ReviewStatusComboBox.SelectedIndex = CInt(CurrentTask.GetUploadRules().GetArcrank)
+                ' The click count range is stored as "a-b", so "3-10" puts 3 in ClickCountLowerNumericUpDown and 10 in
                 ' ClickCountUpperNumericUpDown. Fewer than two parts throws.
-                .ClickCountLowerNumericUpDown.Value = CInt(CurrentTask.GetUploadRules().Storage.Split("-"c)(0))
-                .ClickCountUpperNumericUpDown.Value = CInt(CurrentTask.GetUploadRules().Storage.Split("-"c)(1))
+                .ClickCountLowerNumericUpDown.Value = CInt(CurrentTask.GetUploadRules().GetClickCountRange.Split("-"c)(0))
+                .ClickCountUpperNumericUpDown.Value = CInt(CurrentTask.GetUploadRules().GetClickCountRange.Split("-"c)(1))
                 ' A Category of Nothing means template mode driven by the app key and secret;
                 ' otherwise category mode is used. This runs for every acquisition type, so it
                 ' decides the final radio state.
@@ -506,9 +506,9 @@ Partial Module Runing
                 End If
 
                 FormStep = 9
-                ' Timing uses the same "a-b" form as Storage.
-                .favoriteCountLowerNumericUpDown.Value = CInt(CurrentTask.GetUploadRules().Timing.Split("-"c)(0))
-                .FavoriteCountUpperNumericUpDown.Value = CInt(CurrentTask.GetUploadRules().Timing.Split("-"c)(1))
+                ' The favorite count range uses the same "a-b" form.
+                .favoriteCountLowerNumericUpDown.Value = CInt(CurrentTask.GetUploadRules().GetFavoriteCountRange.Split("-"c)(0))
+                .FavoriteCountUpperNumericUpDown.Value = CInt(CurrentTask.GetUploadRules().GetFavoriteCountRange.Split("-"c)(1))
                 ' Each of these rule strings turns its checkbox on when non-empty, so they must
                 ' not be Nothing.
                 .AddInternalLinkCheckBox.Checked = CurrentTask.GetUploadRules().GetKeyLinkTable.Length > 0
@@ -623,7 +623,7 @@ Partial Module Runing
                 If CurrentTask.GetHUpRules() Is Nothing Then
                     Dim topcategory As New List(Of String)
                     Dim CategoryDtb As New List(Of DataTable)
-                    Dim classId As String = CurrentTask.GetUploadRules().TopClassId
+                    Dim classId As String = CurrentTask.GetUploadRules().GetTypeId
                     Dim DbInfo As ApplicationData.DataBaseInfo
                     ' A task's own DemoDtb takes precedence. Otherwise GetDatabase must be a key in
                     ' GetDataBaseInfos or the lookup throws.
@@ -642,7 +642,7 @@ Partial Module Runing
                         .specialUploadTabControl.SelectTab(1)
                         Do
 
-                            ' This walks a chain of ids starting at TopClassId: each query that
+                            ' This walks a chain of ids starting at Typeid: each query that
                             ' returns rows records the current id and its table, then the second
                             ' column of the first row becomes the next id. The walk stops at the
                             ' first error or empty result, so an id with no rows yields an empty
@@ -665,7 +665,7 @@ Partial Module Runing
                         Loop
                         FormStep = 21
                         If topcategory.Count > 0 Then
-                            ' The ids were collected from TopClassId outward, so both lists are
+                            ' The ids were collected from Typeid outward, so both lists are
                             ' reversed together to keep each id paired with its own table. For
                             ' example, a walk of 12, then 5, then an empty result gives [12, 5],
                             ' which is passed on as [5, 12].
@@ -685,22 +685,22 @@ Partial Module Runing
                             Return
                         End If
 
-                        ' The list is bound to the table, so the stored ItemSamp is matched
+                        ' The list is bound to the table, so the stored ChannelTypeid is matched
                         ' against the id column and selected through the binding's Position rather
                         ' than by display text.
                         .galleryChannelModelComboBox.DataSource = DtbSamp
                         .galleryChannelModelComboBox.DisplayMember = "TitleName"
                         For i As Integer = 0 To DtbSamp.Rows.Count - 1
-                            If DtbSamp.Rows(i)("id") = CurrentTask.GetUploadRules().ItemSamp Then
+                            If DtbSamp.Rows(i)("id") = CurrentTask.GetUploadRules().GetChannelTypeId Then
                                 .galleryChannelModelComboBox.BindingContext(DtbSamp).Position = i
                                 Exit For
                             End If
                         Next
 
-                        ' A negative SubClassId skips the second chain. A non-numeric value throws
+                        ' A negative SecondTypeid skips the second chain. A non-numeric value throws
                         ' on CInt.
-                        If CInt(CurrentTask.GetUploadRules().SubClassId) >= 0 Then
-                            classId = CurrentTask.GetUploadRules().SubClassId
+                        If CInt(CurrentTask.GetUploadRules().GetSecondTypeId) >= 0 Then
+                            classId = CurrentTask.GetUploadRules().GetSecondTypeId
                             ' The lists are cleared so the second chain does not carry entries
                             ' from the first.
                             topcategory.Clear()
@@ -739,8 +739,8 @@ Partial Module Runing
                             .articleChannelModelComboBox.DataSource = DtbSamp
                             .articleChannelModelComboBox.DisplayMember = "TitleName"
                             For i As Integer = 0 To DtbSamp.Rows.Count - 1
-                                ' This list is matched on ItemMemberPrice, not ItemSamp.
-                                If DtbSamp.Rows(i)("id") = CurrentTask.GetUploadRules().ItemMemberPrice Then
+                                ' This list is matched on SecondChannelTypeid, not ChannelTypeid.
+                                If DtbSamp.Rows(i)("id") = CurrentTask.GetUploadRules().GetSecondChannelTypeId Then
                                     .articleChannelModelComboBox.BindingContext(DtbSamp).Position = i
                                     Exit For
                                 End If
@@ -749,7 +749,7 @@ Partial Module Runing
 
                     Else
                         ' Without a description count there is only one chain, starting at
-                        ' TopClassId, and its result goes to the first panel.
+                        ' Typeid, and its result goes to the first panel.
                         .specialUploadTabControl.SelectTab(0)
 
                         Do
@@ -784,7 +784,7 @@ Partial Module Runing
                         .channelModelComboBox.DataSource = DtbSamp
                         .channelModelComboBox.DisplayMember = "TitleName"
                         For i As Integer = 0 To DtbSamp.Rows.Count - 1
-                            If DtbSamp.Rows(i)("id") = CurrentTask.GetUploadRules().ItemSamp Then
+                            If DtbSamp.Rows(i)("id") = CurrentTask.GetUploadRules().GetChannelTypeId Then
                                 .channelModelComboBox.BindingContext(DtbSamp).Position = i
                                 Exit For
                             End If

@@ -456,22 +456,22 @@ Partial Public Module Runing
                     .SetBodyTemplate(CType(GetTaskManageGroup().ExistingTemplateComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.ConnectionEntry)).Key)
                     ' Two numeric values are joined by the separator string that the other value
                     ' pairs in this handler use too. Readers of this value split on that same string.
-                    .SetClickIntervalTime(CStr(GetTaskManageGroup().ClickCountLowerNumericUpDown.Value) & StringTable.GetString(305089746) & CStr(GetTaskManageGroup().ClickCountUpperNumericUpDown.Value))
-                    .SetOemSearchUri(GetTaskManageGroup().ArticleSourceTextBox.Text)
-                    .SetOemReplaceValue(CStr(GetTaskManageGroup().favoriteCountLowerNumericUpDown.Value) & StringTable.GetString(305089746) & CStr(GetTaskManageGroup().FavoriteCountUpperNumericUpDown.Value))
+                    .SetClickCountRange(CStr(GetTaskManageGroup().ClickCountLowerNumericUpDown.Value) & StringTable.GetString(305089746) & CStr(GetTaskManageGroup().ClickCountUpperNumericUpDown.Value))
+                    .SetSource(GetTaskManageGroup().ArticleSourceTextBox.Text)
+                    .SetFavoriteCountRange(CStr(GetTaskManageGroup().favoriteCountLowerNumericUpDown.Value) & StringTable.GetString(305089746) & CStr(GetTaskManageGroup().FavoriteCountUpperNumericUpDown.Value))
 
                     FormStep = 11
                     .SetSmallPicturePreset(CStr(IIf(GetTaskManageGroup().ResizeImageCheckBox.Checked, CType(GetTaskManageGroup().ResizeImageComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.Category)).Key, String.Empty)))
                     ' The sort parity is the negated combo index. Index 0 gives "0", index 2 gives
                     ' "-2", and no selection (-1) gives "1".
-                    .SetSortOdd(CStr(-GetTaskManageGroup().ReviewStatusComboBox.SelectedIndex))
+                    .SetArcrank(CStr(-GetTaskManageGroup().ReviewStatusComboBox.SelectedIndex))
                     ' The pictures' and the FTP uploads' folder is named by the month: ConvertDateTokens keeps
                     ' y and M as they are (a "d" would become its "第N第" text).
                     .AddonSavetype = "yyyyMM"
-                    .SetSortField(SortField)
-                    .SetSortOrder(SortType)
-                    .SetSonSortField(SonSortField)
-                    .SetSonSortOrder(SonSortType)
+                    .SetTypeId(SortField)
+                    .SetTypeName(SortType)
+                    .SetSecondTypeId(SonSortField)
+                    .SetSecondTypeName(SonSortType)
                     ' With secondary data, the app key and secret go into the rules and the item
                     ' table is cleared. Otherwise the keys are blanked and ItemTable is used,
                     ' which is Nothing when mainTableCheckBox is unchecked. Only this second branch
@@ -491,15 +491,15 @@ Partial Public Module Runing
                     If Not GetTaskManageGroup().enableAdvancedUploadCheckBox.Checked Then
                         If GetTaskManageGroup().enableSpecialUploadCheckBox.Checked Then
                             .SetCategoryId(CInt(GetTaskManageGroup().galleryArticleCountNumericUpDown.Value))
-                            .SetCateSortField(CStr(CType(GetTaskManageGroup().galleryChannelModelComboBox.SelectedItem, DataRowView)(StringTable.GetString(305077394))))
-                            .SetCateSortOrder(CStr(CType(GetTaskManageGroup().galleryChannelModelComboBox.SelectedItem, DataRowView)(StringTable.GetString(305082625))))
+                            .SetChannelTypeId(CStr(CType(GetTaskManageGroup().galleryChannelModelComboBox.SelectedItem, DataRowView)(StringTable.GetString(305077394))))
+                            .SetAddonTable(CStr(CType(GetTaskManageGroup().galleryChannelModelComboBox.SelectedItem, DataRowView)(StringTable.GetString(305082625))))
                             If Not GetTaskManageGroup().onlyGuideProductsCheckBox.Checked Then
-                                .SetCateSonSortField(CStr(CType(GetTaskManageGroup().articleChannelModelComboBox.SelectedItem, DataRowView)(StringTable.GetString(305077394))))
-                                .SetCateSonSortOrder(CStr(CType(GetTaskManageGroup().articleChannelModelComboBox.SelectedItem, DataRowView)(StringTable.GetString(305082625))))
+                                .SetSecondChannelTypeId(CStr(CType(GetTaskManageGroup().articleChannelModelComboBox.SelectedItem, DataRowView)(StringTable.GetString(305077394))))
+                                .SetSecondAddonTable(CStr(CType(GetTaskManageGroup().articleChannelModelComboBox.SelectedItem, DataRowView)(StringTable.GetString(305082625))))
                             End If
                         Else
-                            .SetCateSortField(CStr(CType(GetTaskManageGroup().channelModelComboBox.SelectedItem, DataRowView)(StringTable.GetString(305077394))))
-                            .SetCateSortOrder(CStr(CType(GetTaskManageGroup().channelModelComboBox.SelectedItem, DataRowView)(StringTable.GetString(305082625))))
+                            .SetChannelTypeId(CStr(CType(GetTaskManageGroup().channelModelComboBox.SelectedItem, DataRowView)(StringTable.GetString(305077394))))
+                            .SetAddonTable(CStr(CType(GetTaskManageGroup().channelModelComboBox.SelectedItem, DataRowView)(StringTable.GetString(305082625))))
                         End If
                     End If
 
@@ -978,7 +978,7 @@ Partial Public Module Runing
                     .Cells.Item(StringTable.GetString(305102069)).Value = classTask.GetWebsite()
                     .Cells.Item(StringTable.GetString(305102022)).Value = classTask.GetCaseName()
                     .Cells.Item(StringTable.GetString(305102039)).Value = classTask.GetUploadRules().GetDatabase()
-                    .Cells.Item(StringTable.GetString(305101996)).Value = classTask.GetUploadRules().GetSortOrder()
+                    .Cells.Item(StringTable.GetString(305101996)).Value = classTask.GetUploadRules().GetTypeName()
                     .Cells.Item(StringTable.GetString(305102013)).Value = classTask.GetKeyword()
                     .Cells.Item(StringTable.GetString(305102000)).Value = IIf(classTask.GetPriceRange() = PointF.Empty, StringTable.GetString(305102583), classTask.GetPriceRange().X & StringTable.GetString(305102536) & classTask.GetPriceRange().Y)
                     ' API tasks show fixed text when Page.Y is 10 and otherwise the start page.

@@ -97,7 +97,7 @@ Partial Public Module Runing
                         .Cells(StringTable.GetString(305102022)).Value = task.GetCaseName()
                         .Cells(StringTable.GetString(305102039)).Value = task.GetUploadRules().GetDatabase
                         ' An empty category name falls back to the category id.
-                        .Cells(StringTable.GetString(305101996)).Value = IIf(task.GetUploadRules().CategoryName.Length > 0, task.GetUploadRules().CategoryName, task.GetUploadRules().CategoryId)
+                        .Cells(StringTable.GetString(305101996)).Value = IIf(task.GetUploadRules().GetTypeName.Length > 0, task.GetUploadRules().GetTypeName, task.GetUploadRules().GetTypeId)
                         .Cells(StringTable.GetString(305102013)).Value = task.GetKeyword()
                         ' An empty PointF means no price range. Otherwise the range shows as X,
                         ' separator, Y.

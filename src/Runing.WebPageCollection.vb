@@ -43,7 +43,7 @@ Partial Public Module Runing
             If task.GetUploadRules().GetTagList().Length > 0 Then
                 '商品标识, 2013-3-8 
                 .Tags = New AcquisitionResult.TagSet
-                .Tags.TagText = task.GetUploadRules().axp()
+                .Tags.TagText = task.GetUploadRules().GetTypeId()
             End If
         End With
 
