@@ -53,9 +53,9 @@ Partial Public Module Runing
             Dim ruleType As Boolean = GetTaskManageGroup()._resizeThumbnailRadioButton.Checked '类型标识:True为入库，False为采集
             Dim ruleWidth = New Point(CInt(GetTaskManageGroup()._resizePixelNumericUpDown.Value), 0)
             Dim ruleHeight = New Point(0, CInt(GetTaskManageGroup()._resizePixelNumericUpDown.Value))
-            ' The rule type is kept in which coordinate is set. A check rule stores the width
-            ' in X with Y = 0, and a collect rule stores the height in Y with X = 0. A width
-            ' of 30 gives Point(30, 0); a height of 40 gives Point(0, 40).
+            ' The scheme type is kept in which coordinate is set. A thumbnail scheme stores the
+            ' width in X with Y = 0, and a content-image scheme stores the height in Y with
+            ' X = 0. A width of 30 gives Point(30, 0); a height of 40 gives Point(0, 40).
             Dim ruleSize = CType(IIf(ruleType, ruleWidth, ruleHeight), Point)
             Dim rule = New ApplicationData.Category(ruleCaption, ruleSize)
             If GetTaskManageGroup()._resizeThumbnailRadioButton.Checked = True Then '如果是入库规则
@@ -100,8 +100,9 @@ Partial Public Module Runing
             Dim item = CType(GetTaskManageGroup()._resizeSchemeListComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.Category))
             Dim c = item.Value
             Dim t = c.Size
-            ' Only a positive X marks a check rule. X = 0 loads as a collect rule with the
-            ' height read from Y, and that includes a check rule saved with width 0.
+            ' Only a positive X marks a thumbnail scheme. X = 0 loads as a content-image scheme
+            ' with the height read from Y, and that includes a thumbnail scheme saved with
+            ' width 0.
             If t.X > 0 Then
                 GetTaskManageGroup()._resizeThumbnailRadioButton.Checked = True '规则类型
                 GetTaskManageGroup()._resizePixelNumericUpDown.Value = CType(t.X, Decimal)
