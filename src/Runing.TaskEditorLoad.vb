@@ -117,10 +117,10 @@ Partial Module Runing
                         ' The panel is reset before the loop so any setting missing from the
                         ' dictionary keeps its default instead of the previous task's value.
                         .ResetOptionPanel()
-                        For Each d As KeyValuePair(Of String, String) In CurrentTask.ApiAcquisition
-                            Select Case d.Key
+                        For Each setting As KeyValuePair(Of String, String) In CurrentTask.ApiAcquisition
+                            Select Case setting.Key
                                 Case "信息模板名称"
-                                    .taobaoSiteKeywordTextBox.Text = d.Value
+                                    .taobaoSiteKeywordTextBox.Text = setting.Value
                                 Case "Api接口.主分类"
                                     .taobaoSiteCategoryTreeView.Nodes.Clear()
                                     ' Names come from the case name and ids from the value, both
@@ -128,7 +128,7 @@ Partial Module Runing
                                     ' entries than the name throws and aborts the rest of the
                                     ' load.
                                     Dim name() As String = CurrentTask.GetCaseName().Split(","c)
-                                    Dim v() As String = d.Value.Split(","c)
+                                    Dim v() As String = setting.Value.Split(","c)
                                     For i As Integer = 0 To name.Length - 1
                                         Dim t As New TreeNode(name(i))
                                         t.Name = v(i)
@@ -144,18 +144,18 @@ Partial Module Runing
                                     ' NumericUpDown.Value throws when the number is outside the
                                     ' control's Minimum and Maximum, which aborts the load at step
                                     ' 2.
-                                    .taobaoSitePriceLowerNumericUpDown.Value = CDbl(d.Value)
+                                    .taobaoSitePriceLowerNumericUpDown.Value = CDbl(setting.Value)
                                     .taobaoSitePriceRangeCheckBox.Checked = True
 
                                 Case "Api接口.降序"
                                     .taobaoSitePriceRangeCheckBox.Checked = False
-                                    .taobaoSitePriceUpperNumericUpDown.Value = CDbl(d.Value)
+                                    .taobaoSitePriceUpperNumericUpDown.Value = CDbl(setting.Value)
                                     .taobaoSitePriceRangeCheckBox.Checked = True
                                 Case "Api接口.类型"
                                     .autoShipCheckBox.Checked = True
                                 Case StringTable.GetString(305095216)
                                     .taobaoSiteRegionTreeView.Nodes.Clear()
-                                    Dim name() As String = d.Value.Split(","c)
+                                    Dim name() As String = setting.Value.Split(","c)
                                     For i As Integer = 0 To name.Length - 1
                                         Dim t As New TreeNode(name(i))
                                         t.Checked = True
@@ -167,7 +167,7 @@ Partial Module Runing
                                     ' and Choose(0) returns Nothing, which clears the image. A
                                     ' value at index 3 gives Choose(4), which is _3. Only indexes
                                     ' 0 to 19 map to an image.
-                                    .taobaoSiteCreditLowerPictureBox.Tag = .SharedStrings.IndexOf(d.Value)
+                                    .taobaoSiteCreditLowerPictureBox.Tag = .SharedStrings.IndexOf(setting.Value)
                                     .taobaoSiteCreditLowerPictureBox.Image = Choose(CInt(.taobaoSiteCreditLowerPictureBox.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
                                     ' Both pictures are redrawn because either key may arrive
                                     ' first. CInt of a Tag that is still Nothing is 0, so the
@@ -175,12 +175,12 @@ Partial Module Runing
                                     .taobaoSiteCreditUpperPictureBox.Image = Choose(CInt(.taobaoSiteCreditUpperPictureBox.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
                                 Case StringTable.GetString(305095186)
                                     .creditRangeCheckBox.Checked = True
-                                    .taobaoSiteCreditUpperPictureBox.Tag = .SharedStrings.IndexOf(d.Value)
+                                    .taobaoSiteCreditUpperPictureBox.Tag = .SharedStrings.IndexOf(setting.Value)
                                     .taobaoSiteCreditLowerPictureBox.Image = Choose(CInt(.taobaoSiteCreditLowerPictureBox.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
                                     .taobaoSiteCreditUpperPictureBox.Image = Choose(CInt(.taobaoSiteCreditUpperPictureBox.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
 
                                 Case "Api接口.是否白名单"
-                                    Select Case d.Value
+                                    Select Case setting.Value
                                         ' The stored text must match exactly; each label maps to a
                                         ' fixed position in taobaoSiteSortComboBox's item list, and
                                         ' anything unrecognised selects index 0.
@@ -215,27 +215,27 @@ Partial Module Runing
                                 Case "Api接口.添加人气基数最小"
                                     .commissionRateCheckBox.Checked = False
                                     ' Stored amounts are in hundredths, so "250" is shown as 2.5.
-                                    .taobaoSiteCommissionLowerNumericUpDown.Value = CType(d.Value, Integer) / 100
+                                    .taobaoSiteCommissionLowerNumericUpDown.Value = CType(setting.Value, Integer) / 100
                                     .commissionRateCheckBox.Checked = True
                                 Case "Api接口.添加人气基数最大"
                                     .commissionRateCheckBox.Checked = False
-                                    .taobaoSiteCommissionUpperNumericUpDown.Value = CType(d.Value, Integer) / 100
+                                    .taobaoSiteCommissionUpperNumericUpDown.Value = CType(setting.Value, Integer) / 100
                                     .commissionRateCheckBox.Checked = True
                                 Case StringTable.GetString(305095602)
                                     .thirtyDayPromotionCheckBox.Checked = False
-                                    .taobaoSitePromotionLowerNumericUpDown.Value = CType(d.Value, Integer)
+                                    .taobaoSitePromotionLowerNumericUpDown.Value = CType(setting.Value, Integer)
                                     .thirtyDayPromotionCheckBox.Checked = True
                                 Case StringTable.GetString(305095576)
                                     .thirtyDayPromotionCheckBox.Checked = False
-                                    .taobaoSitePromotionUpperNumericUpDown.Value = CType(d.Value, Integer)
+                                    .taobaoSitePromotionUpperNumericUpDown.Value = CType(setting.Value, Integer)
                                     .thirtyDayPromotionCheckBox.Checked = True
                                 Case StringTable.GetString(305095520)
                                     .totalDealCheckBox.Checked = False
-                                    .taobaoSiteDealLowerNumericUpDown.Value = CType(d.Value, Integer)
+                                    .taobaoSiteDealLowerNumericUpDown.Value = CType(setting.Value, Integer)
                                     .totalDealCheckBox.Checked = True
                                 Case StringTable.GetString(305095499)
                                     .totalDealCheckBox.Checked = False
-                                    .taobaoSiteDealUpperNumericUpDown.Value = CType(d.Value, Integer)
+                                    .taobaoSiteDealUpperNumericUpDown.Value = CType(setting.Value, Integer)
                                     .totalDealCheckBox.Checked = True
                                 Case StringTable.GetString(305095512)
                                     .couponCheckBox.Checked = True
@@ -277,12 +277,12 @@ Partial Module Runing
                         .TaobaoSitePidPriceRangeCheckBox.Checked = False
                         Dim logBrands As List(Of String) = Nothing
 
-                        For Each d As KeyValuePair(Of String, String) In CurrentTask.PidAcquisition
-                            Select Case d.Key
+                        For Each setting As KeyValuePair(Of String, String) In CurrentTask.PidAcquisition
+                            Select Case setting.Key
                                 Case "采集模式"
-                                    .TaobaoSitePidPageNumericUpDown.Value = CInt(d.Value)
+                                    .TaobaoSitePidPageNumericUpDown.Value = CInt(setting.Value)
                                 Case "模版名称"
-                                    .TaobaoSitePidKeywordTextBox.Text = d.Value
+                                    .TaobaoSitePidKeywordTextBox.Text = setting.Value
                                 Case StringTable.GetString(305097735)
                                     ' The presence of the key enables the price range, but the
                                     ' bounds come from the task's price range, not from d.Value.
@@ -290,7 +290,7 @@ Partial Module Runing
                                     .TaobaoSitePidPriceLowerNumericUpDown.Value = CurrentTask.GetPriceRange().X
                                     .TaobaoSitePidPriceUpperNumericUpDown.Value = CurrentTask.GetPriceRange().Y
                                 Case "Api接口.是否白名单"
-                                    Select Case d.Value
+                                    Select Case setting.Value
                                         Case StringTable.GetString(305071167)
                                             .TaobaoSitePidSortComboBox.SelectedIndex = 0
                                         Case StringTable.GetString(305071153)
@@ -309,13 +309,13 @@ Partial Module Runing
                                 Case "淘客类型"
                                     ' The value is "id-label": the label becomes the node text and
                                     ' the id becomes its Name. A value without "-" throws.
-                                    Dim parts() As String = d.Value.Split("-"c)
+                                    Dim parts() As String = setting.Value.Split("-"c)
                                     Dim t As New TreeNode(parts(1))
                                     t.Name = parts(0)
                                     t.Checked = True
                                     .taobaoSiteCategoryTreeView.Nodes.Add(t)
                                 Case "类目"
-                                    Dim parts() As String = d.Value.Split(","c)
+                                    Dim parts() As String = setting.Value.Split(","c)
                                     For i As Integer = 0 To parts.Length - 1
                                         Dim t As New TreeNode(parts(i))
                                         t.Checked = True
@@ -328,8 +328,8 @@ Partial Module Runing
                                     ' position as the item. A value with no "|" throws and aborts
                                     ' at the current step.
                                     If logBrands Is Nothing Then logBrands = New List(Of String)
-                                    logBrands.Add(d.Value)
-                                    .TaobaoSitePidOtherConditionsCheckedListBox.Items.Add(d.Value.Split("|"c)(1))
+                                    logBrands.Add(setting.Value)
+                                    .TaobaoSitePidOtherConditionsCheckedListBox.Items.Add(setting.Value.Split("|"c)(1))
                                     .TaobaoSitePidOtherConditionsCheckedListBox.SetItemChecked(.TaobaoSitePidOtherConditionsCheckedListBox.Items.Count - 1, True)
                                     .TaobaoSitePidOtherConditionsCheckedListBox.Tag = logBrands
                             End Select
@@ -338,17 +338,17 @@ Partial Module Runing
                         .taobaoShopRadioButton.Checked = True
                         .ResetSecondOptionPanel()
 
-                        For Each d As KeyValuePair(Of String, String) In CurrentTask.ApiShopAcquisition
-                            Select Case d.Key
+                        For Each setting As KeyValuePair(Of String, String) In CurrentTask.ApiShopAcquisition
+                            Select Case setting.Key
                                 Case "信息模板名称"
-                                    .shopCollectionKeywordTextBox.Text = d.Value
+                                    .shopCollectionKeywordTextBox.Text = setting.Value
                                 Case "Api接口.主分类"
                                     ' The shop category tree is loaded only when it is still
                                     ' empty, using the upload rules' app key and secret. Keys
                                     ' are looked up by node Name; a key with no node returns
                                     ' Nothing and the Checked assignment throws.
                                     If .shopCategoryTreeView.Nodes.Count = 0 Then LoadShopCats(CurrentTask.GetUploadRules().GetAppKey, CurrentTask.GetUploadRules().GetAppSecret)
-                                    Dim keys() As String = d.Value.Split(","c)
+                                    Dim keys() As String = setting.Value.Split(","c)
                                     For i As Integer = 0 To keys.Length - 1
                                         ' Keys are node Names in the shop category tree.
                                         .shopCategoryTreeView.Nodes(keys(i)).Checked = True
@@ -356,18 +356,18 @@ Partial Module Runing
 
                                 Case "Api接口.获取邮费"
                                     .shopCreditRangeCheckBox.Checked = True
-                                    .taobaoShopCreditLowerPictureBox.Tag = .SharedStrings.IndexOf(d.Value)
+                                    .taobaoShopCreditLowerPictureBox.Tag = .SharedStrings.IndexOf(setting.Value)
                                     .taobaoShopCreditLowerPictureBox.Image = Choose(CInt(.taobaoShopCreditLowerPictureBox.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
 
                                 Case StringTable.GetString(305095186)
                                     .shopCreditRangeCheckBox.Checked = True
-                                    .taobaoShopCreditUpperPictureBox.Tag = .SharedStrings.IndexOf(d.Value)
+                                    .taobaoShopCreditUpperPictureBox.Tag = .SharedStrings.IndexOf(setting.Value)
                                     .taobaoShopCreditUpperPictureBox.Image = Choose(CInt(.taobaoShopCreditUpperPictureBox.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
 
                                 Case StringTable.GetString(305071532)
                                     ' Three recognised values select indexes 1 to 3; anything else
                                     ' selects 0.
-                                    Select Case d.Value
+                                    Select Case setting.Value
                                         Case StringTable.GetString(305071547)
                                             .shopCollectionSortComboBox.SelectedIndex = 1
                                         Case StringTable.GetString(305071493)
@@ -381,7 +381,7 @@ Partial Module Runing
                                 Case StringTable.GetString(305071485)
                                     ' Only this one value selects shopSortDescendingRadioButton; every other
                                     ' value selects shopSortAscendingRadioButton.
-                                    If d.Value = StringTable.GetString(305071437) Then
+                                    If setting.Value = StringTable.GetString(305071437) Then
                                         .shopSortDescendingRadioButton.Checked = True
                                     Else
                                         .shopSortAscendingRadioButton.Checked = True
@@ -391,27 +391,27 @@ Partial Module Runing
                                     .shopCommissionRateCheckBox.Checked = False
                                     ' As in the API branch, the two shop price bounds are stored
                                     ' in hundredths.
-                                    .shopCommissionLowerNumericUpDown.Value = CType(d.Value, Integer) / 100
+                                    .shopCommissionLowerNumericUpDown.Value = CType(setting.Value, Integer) / 100
                                     .shopCommissionRateCheckBox.Checked = True
                                 Case StringTable.GetString(305071399)
                                     .shopCommissionRateCheckBox.Checked = False
-                                    .shopCommissionUpperNumericUpDown.Value = CType(d.Value, Integer) / 100
+                                    .shopCommissionUpperNumericUpDown.Value = CType(setting.Value, Integer) / 100
                                     .shopCommissionRateCheckBox.Checked = True
                                 Case StringTable.GetString(305096890)
                                     .shopCumulativePromotionCheckBox.Checked = False
-                                    .shopCumulativePromotionLowerNumericUpDown.Value = CType(d.Value, Integer)
+                                    .shopCumulativePromotionLowerNumericUpDown.Value = CType(setting.Value, Integer)
                                     .shopCumulativePromotionCheckBox.Checked = True
                                 Case StringTable.GetString(305096834)
                                     .shopCumulativePromotionCheckBox.Checked = False
-                                    .shopCumulativePromotionUpperNumericUpDown.Value = CType(d.Value, Integer)
+                                    .shopCumulativePromotionUpperNumericUpDown.Value = CType(setting.Value, Integer)
                                     .shopCumulativePromotionCheckBox.Checked = True
                                 Case StringTable.GetString(305096906)
                                     .shopProductCountCheckBox.Checked = False
-                                    .shopProductCountLowerNumericUpDown.Value = CType(d.Value, Integer)
+                                    .shopProductCountLowerNumericUpDown.Value = CType(setting.Value, Integer)
                                     .shopProductCountCheckBox.Checked = True
                                 Case StringTable.GetString(305096913)
                                     .shopProductCountCheckBox.Checked = False
-                                    .shopProductCountUpperNumericUpDown.Value = CType(d.Value, Integer)
+                                    .shopProductCountUpperNumericUpDown.Value = CType(setting.Value, Integer)
                                     .shopProductCountCheckBox.Checked = True
                                 Case StringTable.GetString(305096812)
                                     .tmallShopCheckBox.Checked = True
@@ -621,8 +621,8 @@ Partial Module Runing
                 FormStep = 17
                 ._taskNameTextBox.Text = CurrentTask.GetCaption()
                 If CurrentTask.GetHUpRules() Is Nothing Then
-                    Dim topcategory As New List(Of String)
-                    Dim CategoryDtb As New List(Of DataTable)
+                    Dim classIds As New List(Of String)
+                    Dim classTables As New List(Of DataTable)
                     Dim classId As String = CurrentTask.GetUploadRules().GetTypeId
                     Dim DbInfo As ApplicationData.DataBaseInfo
                     ' A task's own DemoDtb takes precedence. Otherwise GetDatabase must be a key in
@@ -632,7 +632,7 @@ Partial Module Runing
                     Else
                         DbInfo = AppData.GetDataBaseInfos()(CurrentTask.GetUploadRules().GetDatabase)
                     End If
-                    Dim er As String = String.Empty
+                    Dim errorText As String = String.Empty
 
                     FormStep = 18
                     '先转到最小的记录
@@ -647,31 +647,31 @@ Partial Module Runing
                             ' column of the first row becomes the next id. The walk stops at the
                             ' first error or empty result, so an id with no rows yields an empty
                             ' chain.
-                            Dim Readsql As String = StringTable.GetString(305071374) & DbInfo.TablePrefix & StringTable.GetString(305071817) & DbInfo.TablePrefix & StringTable.GetString(305071805) & classId & StringTable.GetString(305071748)
+                            Dim sql As String = StringTable.GetString(305071374) & DbInfo.TablePrefix & StringTable.GetString(305071817) & DbInfo.TablePrefix & StringTable.GetString(305071805) & classId & StringTable.GetString(305071748)
 
-                            Dim sDtb As DataTable = AppUtilities.QueryTable(DbInfo.ConnStr, Readsql, er)
+                            Dim classTable As DataTable = AppUtilities.QueryTable(DbInfo.ConnStr, sql, errorText)
                             FormStep = 19
 
-                            ' er is tested before Rows is touched, so a query that reported an
+                            ' errorText is tested before Rows is touched, so a query that reported an
                             ' error never has its table read.
-                            If er.Length = 0 AndAlso sDtb.Rows.Count > 0 Then
+                            If errorText.Length = 0 AndAlso classTable.Rows.Count > 0 Then
                                 FormStep = 20
-                                topcategory.Add(classId)
-                                CategoryDtb.Add(sDtb)
-                                classId = CType(sDtb.Rows(0).Item(1), String)
+                                classIds.Add(classId)
+                                classTables.Add(classTable)
+                                classId = CType(classTable.Rows(0).Item(1), String)
                             Else
                                 Exit Do
                             End If
                         Loop
                         FormStep = 21
-                        If topcategory.Count > 0 Then
+                        If classIds.Count > 0 Then
                             ' The ids were collected from Typeid outward, so both lists are
                             ' reversed together to keep each id paired with its own table. For
                             ' example, a walk of 12, then 5, then an empty result gives [12, 5],
                             ' which is passed on as [5, 12].
-                            topcategory.Reverse()
-                            CategoryDtb.Reverse()
-                            BuildRadioRows(topcategory, CategoryDtb, .galleryColumnPanel, .galleryColumnRadioButton, .galleryColumnComboBox)
+                            classIds.Reverse()
+                            classTables.Reverse()
+                            BuildRadioRows(classIds, classTables, .galleryColumnPanel, .galleryColumnRadioButton, .galleryColumnComboBox)
                         Else
                             MessageBox.Show("区域范围内没有类目记录!!!")
                             ' Returning here leaves the sample list and the sub-class chain
@@ -679,8 +679,8 @@ Partial Module Runing
                             Return
                         End If
 
-                        Dim DtbSamp As DataTable = AppUtilities.QueryTable(DbInfo.ConnStr, StringTable.GetString(305071704) & DbInfo.TablePrefix & StringTable.GetString(305071664), er)
-                        If er.Length > 0 Then
+                        Dim sampleTable As DataTable = AppUtilities.QueryTable(DbInfo.ConnStr, StringTable.GetString(305071704) & DbInfo.TablePrefix & StringTable.GetString(305071664), errorText)
+                        If errorText.Length > 0 Then
                             MessageBox.Show("采集描述遇到未知错误!!")
                             Return
                         End If
@@ -688,11 +688,11 @@ Partial Module Runing
                         ' The list is bound to the table, so the stored ChannelTypeid is matched
                         ' against the id column and selected through the binding's Position rather
                         ' than by display text.
-                        .galleryChannelModelComboBox.DataSource = DtbSamp
+                        .galleryChannelModelComboBox.DataSource = sampleTable
                         .galleryChannelModelComboBox.DisplayMember = "TitleName"
-                        For i As Integer = 0 To DtbSamp.Rows.Count - 1
-                            If DtbSamp.Rows(i)("id") = CurrentTask.GetUploadRules().GetChannelTypeId Then
-                                .galleryChannelModelComboBox.BindingContext(DtbSamp).Position = i
+                        For i As Integer = 0 To sampleTable.Rows.Count - 1
+                            If sampleTable.Rows(i)("id") = CurrentTask.GetUploadRules().GetChannelTypeId Then
+                                .galleryChannelModelComboBox.BindingContext(sampleTable).Position = i
                                 Exit For
                             End If
                         Next
@@ -703,45 +703,45 @@ Partial Module Runing
                             classId = CurrentTask.GetUploadRules().GetSecondTypeId
                             ' The lists are cleared so the second chain does not carry entries
                             ' from the first.
-                            topcategory.Clear()
-                            CategoryDtb.Clear()
+                            classIds.Clear()
+                            classTables.Clear()
                             Do
 
-                                Dim Readsql As String = StringTable.GetString(305071374) & DbInfo.TablePrefix & StringTable.GetString(305071817) & DbInfo.TablePrefix & StringTable.GetString(305071805) & classId & StringTable.GetString(305071748)
+                                Dim sql As String = StringTable.GetString(305071374) & DbInfo.TablePrefix & StringTable.GetString(305071817) & DbInfo.TablePrefix & StringTable.GetString(305071805) & classId & StringTable.GetString(305071748)
 
-                                Dim sDtb As DataTable = AppUtilities.QueryTable(DbInfo.ConnStr, Readsql, er)
+                                Dim classTable As DataTable = AppUtilities.QueryTable(DbInfo.ConnStr, sql, errorText)
                                 FormStep = 19
 
-                                If er.Length = 0 AndAlso sDtb.Rows.Count > 0 Then
+                                If errorText.Length = 0 AndAlso classTable.Rows.Count > 0 Then
                                     FormStep = 20
-                                    topcategory.Add(classId)
-                                    CategoryDtb.Add(sDtb)
-                                    classId = CType(sDtb.Rows(0).Item(1), String)
+                                    classIds.Add(classId)
+                                    classTables.Add(classTable)
+                                    classId = CType(classTable.Rows(0).Item(1), String)
                                 Else
                                     Exit Do
                                 End If
                             Loop
                             FormStep = 21
-                            If topcategory.Count > 0 Then
-                                topcategory.Reverse()
-                                CategoryDtb.Reverse()
-                                BuildRadioRows(topcategory, CategoryDtb, .articleColumnPanel, .articleColumnRadioButton, .articleColumnComboBox)
+                            If classIds.Count > 0 Then
+                                classIds.Reverse()
+                                classTables.Reverse()
+                                BuildRadioRows(classIds, classTables, .articleColumnPanel, .articleColumnRadioButton, .articleColumnComboBox)
                             Else
                                 MessageBox.Show("区域范围内没有类目记录!!!")
                             End If
 
-                            DtbSamp = AppUtilities.QueryTable(DbInfo.ConnStr, StringTable.GetString(305071704) & DbInfo.TablePrefix & StringTable.GetString(305071664), er)
-                            If er.Length > 0 Then
+                            sampleTable = AppUtilities.QueryTable(DbInfo.ConnStr, StringTable.GetString(305071704) & DbInfo.TablePrefix & StringTable.GetString(305071664), errorText)
+                            If errorText.Length > 0 Then
                                 MessageBox.Show(StringTable.GetString(305072086))
                                 Return
                             End If
 
-                            .articleChannelModelComboBox.DataSource = DtbSamp
+                            .articleChannelModelComboBox.DataSource = sampleTable
                             .articleChannelModelComboBox.DisplayMember = "TitleName"
-                            For i As Integer = 0 To DtbSamp.Rows.Count - 1
+                            For i As Integer = 0 To sampleTable.Rows.Count - 1
                                 ' This list is matched on SecondChannelTypeid, not ChannelTypeid.
-                                If DtbSamp.Rows(i)("id") = CurrentTask.GetUploadRules().GetSecondChannelTypeId Then
-                                    .articleChannelModelComboBox.BindingContext(DtbSamp).Position = i
+                                If sampleTable.Rows(i)("id") = CurrentTask.GetUploadRules().GetSecondChannelTypeId Then
+                                    .articleChannelModelComboBox.BindingContext(sampleTable).Position = i
                                     Exit For
                                 End If
                             Next
@@ -754,38 +754,38 @@ Partial Module Runing
 
                         Do
 
-                            Dim Readsql As String = StringTable.GetString(305071374) & DbInfo.TablePrefix & StringTable.GetString(305071817) & DbInfo.TablePrefix & StringTable.GetString(305071805) & classId & StringTable.GetString(305071748)
+                            Dim sql As String = StringTable.GetString(305071374) & DbInfo.TablePrefix & StringTable.GetString(305071817) & DbInfo.TablePrefix & StringTable.GetString(305071805) & classId & StringTable.GetString(305071748)
 
-                            Dim sDtb As DataTable = AppUtilities.QueryTable(DbInfo.ConnStr, Readsql, er)
+                            Dim classTable As DataTable = AppUtilities.QueryTable(DbInfo.ConnStr, sql, errorText)
                             FormStep = 19
 
-                            If er.Length = 0 AndAlso sDtb.Rows.Count > 0 Then
-                                topcategory.Add(classId)
-                                CategoryDtb.Add(sDtb)
-                                classId = CType(sDtb.Rows(0).Item(1), String)
+                            If errorText.Length = 0 AndAlso classTable.Rows.Count > 0 Then
+                                classIds.Add(classId)
+                                classTables.Add(classTable)
+                                classId = CType(classTable.Rows(0).Item(1), String)
                             Else
                                 Exit Do
                             End If
                         Loop
-                        If topcategory.Count > 0 Then
-                            topcategory.Reverse()
-                            CategoryDtb.Reverse()
-                            BuildRadioRows(topcategory, CategoryDtb, ._uploadColumnGroupBox, ._uploadColumnRadioButton, ._uploadColumnComboBox)
+                        If classIds.Count > 0 Then
+                            classIds.Reverse()
+                            classTables.Reverse()
+                            BuildRadioRows(classIds, classTables, ._uploadColumnGroupBox, ._uploadColumnRadioButton, ._uploadColumnComboBox)
                         Else
                             MessageBox.Show("区域范围内没有类目记录!!!")
                         End If
-                        Dim DtbSamp As DataTable = AppUtilities.QueryTable(DbInfo.ConnStr, StringTable.GetString(305071704) & DbInfo.TablePrefix & StringTable.GetString(305071664), er)
+                        Dim sampleTable As DataTable = AppUtilities.QueryTable(DbInfo.ConnStr, StringTable.GetString(305071704) & DbInfo.TablePrefix & StringTable.GetString(305071664), errorText)
 
-                        If er.Length > 0 Then
+                        If errorText.Length > 0 Then
                             MessageBox.Show("采集描述遇到未知错误!!")
                             Return
                         End If
 
-                        .channelModelComboBox.DataSource = DtbSamp
+                        .channelModelComboBox.DataSource = sampleTable
                         .channelModelComboBox.DisplayMember = "TitleName"
-                        For i As Integer = 0 To DtbSamp.Rows.Count - 1
-                            If DtbSamp.Rows(i)("id") = CurrentTask.GetUploadRules().GetChannelTypeId Then
-                                .channelModelComboBox.BindingContext(DtbSamp).Position = i
+                        For i As Integer = 0 To sampleTable.Rows.Count - 1
+                            If sampleTable.Rows(i)("id") = CurrentTask.GetUploadRules().GetChannelTypeId Then
+                                .channelModelComboBox.BindingContext(sampleTable).Position = i
                                 Exit For
                             End If
                         Next
