@@ -333,7 +333,7 @@ Partial Public Module Runing
 
         Public Property MediasDir As String
 
-        Public Property AddonSavetype As String
+        Public Property DateFolderFormat As String
 
         Public Property Typeid As String
         Public Property TypeName As String
@@ -348,12 +348,12 @@ Partial Public Module Runing
         Public Property SecondChannelTypeid As String = "1"
         Public Property SecondAddonTable As String
 
-        Public Property UpToFtp As Boolean
+        Public Property UploadToFtp As Boolean
         Public Property FtpServer As String
         Public Property FtpUser As String
-        Public Property FtpPwd As String
-        Public Property FtpPoint As String
-        Public Property FtpAddress As String
+        Public Property FtpPassword As String
+        Public Property FtpPort As String
+        Public Property FtpDirectory As String
 
         Public Sub New(s As String)
             Caption = s
@@ -405,7 +405,7 @@ Partial Public Module Runing
 
             MediasDir = s("MediasDir").InnerText()
 
-            AddonSavetype = s("AddonSavetype").InnerText()
+            DateFolderFormat = s("AddonSavetype").InnerText()
 
             ' CInt checks and normalizes the id before it is stored as text: " 12 " becomes "12"
             ' and "12.6" becomes "13". Non-numeric text throws.
@@ -442,18 +442,18 @@ Partial Public Module Runing
                 SecondAddonTable = s("AddTable2").InnerText()
             End If
 
-            UpToFtp = s("UpToFtp").InnerText()
+            UploadToFtp = s("UpToFtp").InnerText()
 
             FtpServer = s("FtpServer").InnerText()
 
             FtpUser = s("FtpUser").InnerText()
 
-            FtpPwd = s("FtpPwd").InnerText()
+            FtpPassword = s("FtpPwd").InnerText()
 
-            FtpPoint = s("FtpPoint").InnerText()
+            FtpPort = s("FtpPoint").InnerText()
 
             If Not s("FtpAddress") Is Nothing Then
-                FtpAddress = s("FtpAddress").InnerText()
+                FtpDirectory = s("FtpAddress").InnerText()
             End If
 
             If Not s("SpecialVersionNum") Is Nothing Then

@@ -138,7 +138,7 @@ Partial Public Module Runing
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("AddonSavetype")
-            xmlElem.InnerText = AddonSavetype
+            xmlElem.InnerText = DateFolderFormat
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("Typeid")
@@ -174,7 +174,7 @@ Partial Public Module Runing
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("UpToFtp")
-            xmlElem.InnerText = UpToFtp
+            xmlElem.InnerText = UploadToFtp
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("FtpServer")
@@ -186,15 +186,15 @@ Partial Public Module Runing
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("FtpPwd")
-            xmlElem.InnerText = FtpPwd
+            xmlElem.InnerText = FtpPassword
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("FtpPoint")
-            xmlElem.InnerText = FtpPoint
+            xmlElem.InnerText = FtpPort
             rootNode.AppendChild(xmlElem)
 
             xmlElem = xmlDoc.CreateElement("FtpAddress")
-            xmlElem.InnerText = FtpAddress
+            xmlElem.InnerText = FtpDirectory
             rootNode.AppendChild(xmlElem)
 
             ' The element appears only for values above zero; without it the reader keeps 0.

@@ -201,108 +201,69 @@ Partial Public Module Runing
             RewriteContent = value
         End Sub
 
-        ' UpToFtp and the FTP account
-        Public Function GetUploadImages() As Boolean
-            Return UpToFtp
+        ' UploadToFtp and the FTP account
+        Public Function GetUploadToFtp() As Boolean
+            Return UploadToFtp
         End Function
-        Public Function Description() As Boolean
-            Return UpToFtp
-        End Function
-        Public Sub SetUseOem(ByVal value As Boolean)
-            UpToFtp = value
+        Public Sub SetUploadToFtp(ByVal value As Boolean)
+            UploadToFtp = value
         End Sub
-        Public Function GetFtpHost() As String
+        Public Function GetFtpServer() As String
             Return FtpServer
         End Function
-        Public Function Root() As String
-            Return FtpServer
-        End Function
-        Public Sub SetOemHost(ByVal value As String)
+        Public Sub SetFtpServer(ByVal value As String)
             FtpServer = value
         End Sub
         Public Function GetFtpUser() As String
             Return FtpUser
         End Function
-        Public Function ItemName() As String
-            Return FtpUser
-        End Function
-        Public Sub SetOemUser(ByVal value As String)
+        Public Sub SetFtpUser(ByVal value As String)
             FtpUser = value
         End Sub
         Public Function GetFtpPassword() As String
-            Return FtpPwd
+            Return FtpPassword
         End Function
-        Public Function ItemNick() As String
-            Return FtpPwd
-        End Function
-        Public Sub SetOemPassword(ByVal value As String)
-            FtpPwd = value
+        Public Sub SetFtpPassword(ByVal value As String)
+            FtpPassword = value
         End Sub
         Public Function GetFtpPort() As String
-            Return FtpPoint
+            Return FtpPort
         End Function
-        Public Function Sleep() As String
-            Return FtpPoint
-        End Function
-        Public Sub SetOemPort(ByVal value As String)
-            FtpPoint = value
+        Public Sub SetFtpPort(ByVal value As String)
+            FtpPort = value
         End Sub
         Public Function GetFtpDirectory() As String
-            Return FtpAddress
+            Return FtpDirectory
         End Function
-        Public Function GetPicDirectory() As String
-            Return FtpAddress
-        End Function
-        Public Function Subhead() As String
-            Return FtpAddress
-        End Function
-        Public Function GetOemPath() As String
-            Return FtpAddress
-        End Function
-        Public Sub SetOemPath(ByVal value As String)
-            FtpAddress = value
+        Public Sub SetFtpDirectory(ByVal value As String)
+            FtpDirectory = value
         End Sub
 
-        ' MediasDir, AddonSavetype (date folder format), SpecialVersionNum
-        Public Function axn() As String
+        ' MediasDir, DateFolderFormat, SpecialVersionNum
+        Public Function GetMediasDir() As String
             Return MediasDir
         End Function
-        Public Function GetFtpPath() As String
-            Return MediasDir
-        End Function
-        Public Sub SetSiteRoot(ByVal value As String)
+        Public Sub SetMediasDir(ByVal value As String)
             MediasDir = value
         End Sub
-        Public Function axo() As String
-            Return AddonSavetype
-        End Function
-        Public Function GetDateFormat() As String
-            Return AddonSavetype
-        End Function
         Public Function GetDateFolderFormat() As String
-            Return AddonSavetype
+            Return DateFolderFormat
         End Function
-        Public Function GetTimeDelay() As Integer
+        Public Function GetSpecialVersionNum() As Integer
             Return SpecialVersionNum
         End Function
-        Public Function GetViewSpan() As Integer
-            Return SpecialVersionNum
-        End Function
-        Public Function DescriptionCount() As Integer
-            Return SpecialVersionNum
-        End Function
-        Public Sub SetCategoryId(ByVal value As Integer)
+        Public Sub SetSpecialVersionNum(ByVal value As Integer)
             SpecialVersionNum = value
         End Sub
 
         ' ItemTable, IsValid
-        Public Function Category() As String
+        Public Function GetItemTable() As String
             Return ItemTable
         End Function
         Public Sub SetItemTable(ByVal value As String)
             ItemTable = value
         End Sub
-        Public Function IncludeSubclass() As Boolean
+        Public Function GetIsValid() As Boolean
             Return IsValid
         End Function
         Public Sub SetIsValid(ByVal value As Boolean)

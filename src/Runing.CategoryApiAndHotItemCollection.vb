@@ -134,7 +134,7 @@ Partial Public Module Runing
                             ' Adds a separator only if the location lacks one, e.g. "D:\pics"
                             ' becomes "D:\pics\<date folder>\".
                             If task.GetPicLocation.Length > 0 Then
-                                图片目录 = task.GetPicLocation & IIf(task.GetPicLocation.Substring(task.GetPicLocation.Length - 1, 1) = IO.Path.DirectorySeparatorChar, "", IO.Path.DirectorySeparatorChar) & ConvertDateTokens(task.GetUploadRules.axo, Date.Now) & IO.Path.DirectorySeparatorChar
+                                图片目录 = task.GetPicLocation & IIf(task.GetPicLocation.Substring(task.GetPicLocation.Length - 1, 1) = IO.Path.DirectorySeparatorChar, "", IO.Path.DirectorySeparatorChar) & ConvertDateTokens(task.GetUploadRules.GetDateFolderFormat, Date.Now) & IO.Path.DirectorySeparatorChar
                                 If Not Directory.Exists(图片目录) Then Directory.CreateDirectory(图片目录)
                             End If
                             步骤 = 12
@@ -144,7 +144,7 @@ Partial Public Module Runing
                                 .SetSendDate(商品发布时间)
                                 .SetLink(商品链接)
                                 .SetPicAddress(图片目录)
-                                .SetPicFtpUrl(task.GetUploadRules.axn)
+                                .SetPicFtpUrl(task.GetUploadRules.GetMediasDir)
                                 .SetPicUrl(商品图片地址)
                                 .SetSynopsis(商品简介)
                                 .SetTitle(商品标题)

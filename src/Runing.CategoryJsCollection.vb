@@ -72,7 +72,7 @@ Partial Public Module Runing
 
                 Dim 图片目录 As String = String.Empty
                 If 任务.GetPicLocation.Length > 0 Then
-                    图片目录 = 任务.GetPicLocation() & IIf(任务.GetPicLocation.Substring(任务.GetPicLocation.Length - 1, 1) = System.IO.Path.DirectorySeparatorChar, String.Empty, System.IO.Path.DirectorySeparatorChar) & ConvertDateTokens(任务.GetUploadRules.axo, Date.Now) & System.IO.Path.DirectorySeparatorChar
+                    图片目录 = 任务.GetPicLocation() & IIf(任务.GetPicLocation.Substring(任务.GetPicLocation.Length - 1, 1) = System.IO.Path.DirectorySeparatorChar, String.Empty, System.IO.Path.DirectorySeparatorChar) & ConvertDateTokens(任务.GetUploadRules.GetDateFolderFormat, Date.Now) & System.IO.Path.DirectorySeparatorChar
                     If Not Directory.Exists(图片目录) Then Directory.CreateDirectory(图片目录)
                 End If
 
@@ -185,7 +185,7 @@ Partial Public Module Runing
                                                         .SetLink(CType(CType(临时标签(临时标签Index), Hashtable)(StringTable.GetString(305096567)), String))
                                                         .SetLink(UnescapeText(临时结果.GetLink()))
                                                         .SetPicAddress(图片目录)
-                                                        .SetPicFtpUrl(任务.GetUploadRules.axn)
+                                                        .SetPicFtpUrl(任务.GetUploadRules.GetMediasDir)
                                                         .SetPicUrl(CType(CType(临时标签(临时标签Index), Hashtable)(StringTable.GetString(305096525)), String))
                                                         .SetSynopsis(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringTable.GetString(305096512)), String))
                                                         .SetTitle(CType(CType(临时标签(临时标签Index), Hashtable)(StringTable.GetString(305096494)), String))
@@ -220,7 +220,7 @@ Partial Public Module Runing
                                                     .SetSendDate(Now.ToShortDateString)
                                                 End If
                                                 .SetPicAddress(图片目录)
-                                                .SetPicFtpUrl(任务.GetUploadRules.axn)
+                                                .SetPicFtpUrl(任务.GetUploadRules.GetMediasDir)
                                                 .SetPicUrl(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringTable.GetString(305096500)), String))
                                                 .SetSynopsis(CType(CType(保存的数据(保存的数据Index), Hashtable)(StringTable.GetString(305096512)), String))
                                                 .SetTitle(.GetSynopsis())

@@ -40,7 +40,7 @@ Partial Public Module Runing
                     If result.Task.GetPicLocation().Length > 0 Then
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100843))
                         FetchPictures(result, True)
-                        If OptionEnabled AndAlso result.UploadRule.GetUploadImages() Then
+                        If OptionEnabled AndAlso result.UploadRule.GetUploadToFtp() Then
                             UploadPictures(result, True)
                         End If
                     End If
@@ -62,7 +62,7 @@ Partial Public Module Runing
                         Else
                             '直接发布到网站数据库
                             '提交成功的信息进库
-                            If result.UploadRule.GetTimeDelay() > 0 Then '有时间差
+                            If result.UploadRule.GetSpecialVersionNum() > 0 Then '有时间差
                                 ' With a time delay, the records are published through
                                 ' UploadRecordsInGroups instead of UploadRecords.
                                 UploadRecordsInGroups(result)
@@ -138,13 +138,13 @@ Partial Public Module Runing
                     ' This reduces to "a delay is set, or at least one record matched". With no
                     ' delay and no matches, every record is skipped, the message at the Else is
                     ' logged, and the records are still exported.
-                    If (result.UploadRule.GetTimeDelay() = 0 AndAlso matchedRecords.Count > 0) OrElse result.UploadRule.GetTimeDelay() > 0 Then
+                    If (result.UploadRule.GetSpecialVersionNum() = 0 AndAlso matchedRecords.Count > 0) OrElse result.UploadRule.GetSpecialVersionNum() > 0 Then
                         For i As Integer = 0 To records.Count - 1
                             ' A record is rejected if any of these hold: the task is shopping-only
                             ' and the record was not matched; its title and synopsis are both
                             ' empty; or a delay is set and its synopsis is under 10 characters, so
                             ' a 9-character synopsis is rejected.
-                            If (result.Task.GetOnlyShopping() AndAlso Not matchedRecords.Contains(records(i))) OrElse (records(i).GetTitle().Length = 0 AndAlso records(i).GetSynopsis().Length = 0) OrElse (result.UploadRule.GetTimeDelay() > 0 AndAlso records(i).GetSynopsis().Length < 10) Then '如果时间差入库不成功，即已到达时间差，而没有关键词的。
+                            If (result.Task.GetOnlyShopping() AndAlso Not matchedRecords.Contains(records(i))) OrElse (records(i).GetTitle().Length = 0 AndAlso records(i).GetSynopsis().Length = 0) OrElse (result.UploadRule.GetSpecialVersionNum() > 0 AndAlso records(i).GetSynopsis().Length < 10) Then '如果时间差入库不成功，即已到达时间差，而没有关键词的。
                                 stepNo = 4
                                 rejectedRecords.Add(records(i))
                             Else
@@ -238,7 +238,7 @@ Partial Public Module Runing
                         If result.Task.GetPicLocation().Length > 0 Then
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100843))
                             FetchPictures(result, True)
-                            If OptionEnabled AndAlso result.UploadRule.GetUploadImages() Then
+                            If OptionEnabled AndAlso result.UploadRule.GetUploadToFtp() Then
                                 UploadPictures(result, True)
                             End If
                         End If
@@ -258,7 +258,7 @@ Partial Public Module Runing
                             Else
                                 '直接发布到网站数据库
                                 '提交成功的信息进库
-                                If result.UploadRule.GetTimeDelay() > 0 Then '有时间差
+                                If result.UploadRule.GetSpecialVersionNum() > 0 Then '有时间差
                                     UploadRecordsInGroups(result)
                                 Else
                                     UploadRecords(result)
@@ -362,7 +362,7 @@ Partial Public Module Runing
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101353))
                         GoTo MissionEnd
                     End If
-                    If OptionEnabled AndAlso result.UploadRule.GetUploadImages() Then
+                    If OptionEnabled AndAlso result.UploadRule.GetUploadToFtp() Then
                         UploadPictures(result, True)
                     End If
                 End If
@@ -382,7 +382,7 @@ Partial Public Module Runing
                     Else
                         '直接发布到网站数据库
                         '提交成功的信息进库
-                        If result.UploadRule.GetTimeDelay() > 0 Then '有时间差
+                        If result.UploadRule.GetSpecialVersionNum() > 0 Then '有时间差
                             UploadRecordsInGroups(result)
                         Else
                             UploadRecords(result)
@@ -419,7 +419,7 @@ Partial Public Module Runing
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101353))
                         GoTo MissionEnd
                     End If
-                    If OptionEnabled AndAlso result.UploadRule.GetUploadImages() Then
+                    If OptionEnabled AndAlso result.UploadRule.GetUploadToFtp() Then
                         UploadPictures(result, True)
                     End If
                 End If

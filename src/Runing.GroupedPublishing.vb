@@ -209,7 +209,7 @@ Partial Module Runing
                     End If
                     If Not unpricedPass AndAlso record.GetPrice() > 0 Then
                         groupPosition += 1
-                        If groupPosition > result.UploadRule.GetViewSpan() - 1 Then
+                        If groupPosition > result.UploadRule.GetSpecialVersionNum() - 1 Then
                             groupPosition = 0
                         End If
                     End If

@@ -14,7 +14,7 @@ Partial Public Module Runing
         If result.UploadRule.GetThumbnailPreset().Length > 0 OrElse result.UploadRule.GetWatermarkPreset().Length > 0 OrElse result.UploadRule.GetSmallPicturePreset().Length > 0 Then
             ' Built once per call, so every record in this batch shares the date folder of the
             ' moment processing started.
-            Dim ftpDir As String = result.UploadRule.GetFtpPath() & "/" & ConvertDateTokens(result.UploadRule.GetDateFolderFormat(), DateTime.Now) & "/"
+            Dim ftpDir As String = result.UploadRule.GetMediasDir() & "/" & ConvertDateTokens(result.UploadRule.GetDateFolderFormat(), DateTime.Now) & "/"
             ' Counted down before the skip check, so records already marked failed still reduce
             ' the "remaining" figure in the log.
             Dim remaining As Integer = result.Records.Count
@@ -211,7 +211,7 @@ Partial Public Module Runing
         Else
             Dim client As DownloadClient = Nothing
             If synchronous Then
-                Dim ftpDir As String = result.UploadRule.GetFtpPath() & "/" & ConvertDateTokens(result.UploadRule.GetDateFolderFormat(), DateTime.Now) & "/"
+                Dim ftpDir As String = result.UploadRule.GetMediasDir() & "/" & ConvertDateTokens(result.UploadRule.GetDateFolderFormat(), DateTime.Now) & "/"
                 Dim remaining As Integer = result.Records.Count
 
                 For Each record As AcquisitionResult.Record In result.Records

@@ -8,11 +8,11 @@ Partial Public Module Runing
             ftp.Credentials = New NetworkCredential(Result.UploadRule.GetFtpUser(), Result.UploadRule.GetFtpPassword())
             ' The date folder is fixed once from DateTime.Now, so a run that crosses midnight
             ' still uploads into a single folder.
-            Dim dateFolder As String = StringTable.GetString(305088049) & ConvertDateTokens(Result.UploadRule.GetDateFormat(), DateTime.Now) & StringTable.GetString(305088049)
+            Dim dateFolder As String = StringTable.GetString(305088049) & ConvertDateTokens(Result.UploadRule.GetDateFolderFormat(), DateTime.Now) & StringTable.GetString(305088049)
             ' The host must be at least six characters long, or Substring throws before any upload
             ' starts. The prefix is added only when the host does not already begin with it.
-            Dim folderUrl As String = IIf(Result.UploadRule.GetFtpHost().Substring(0, 6) <> StringTable.GetString(305075334), StringTable.GetString(305075334), String.Empty) _
-                                    & Result.UploadRule.GetFtpHost() & StringTable.GetString(305075353) & Result.UploadRule.GetFtpPort() & IIf(Result.UploadRule.GetFtpDirectory().Length > 0, (IIf(Result.UploadRule.GetFtpDirectory().Substring(0, 1) <> StringTable.GetString(305088049), StringTable.GetString(305088049), String.Empty) & Result.UploadRule.GetFtpDirectory()), String.Empty) & dateFolder
+            Dim folderUrl As String = IIf(Result.UploadRule.GetFtpServer().Substring(0, 6) <> StringTable.GetString(305075334), StringTable.GetString(305075334), String.Empty) _
+                                    & Result.UploadRule.GetFtpServer() & StringTable.GetString(305075353) & Result.UploadRule.GetFtpPort() & IIf(Result.UploadRule.GetFtpDirectory().Length > 0, (IIf(Result.UploadRule.GetFtpDirectory().Substring(0, 1) <> StringTable.GetString(305088049), StringTable.GetString(305088049), String.Empty) & Result.UploadRule.GetFtpDirectory()), String.Empty) & dateFolder
             ' The target folder has to exist before any file goes into it. The Boolean result is
             ' ignored, so a failure here only shows up later as per-file upload errors.
             CheckFtpPath(folderUrl, Result.UploadRule.GetFtpUser(), Result.UploadRule.GetFtpPassword())
@@ -55,7 +55,7 @@ NextRecord:
         Else
             ' Unlike the branch above, no scheme prefix or leading separator is added here, so the
             ' host and picture directory must already supply them.
-            Dim folderUrl As String = Result.UploadRule.GetFtpHost() & StringTable.GetString(305075353) & Result.UploadRule.GetFtpPort() & Result.UploadRule.GetPicDirectory() & ConvertDateTokens(Result.UploadRule.GetDateFormat(), DateTime.Now) & StringTable.GetString(305088049)
+            Dim folderUrl As String = Result.UploadRule.GetFtpServer() & StringTable.GetString(305075353) & Result.UploadRule.GetFtpPort() & Result.UploadRule.GetFtpDirectory() & ConvertDateTokens(Result.UploadRule.GetDateFolderFormat(), DateTime.Now) & StringTable.GetString(305088049)
             CheckFtpPath(folderUrl, Result.UploadRule.GetFtpUser(), Result.UploadRule.GetFtpPassword())
             For Each record As AcquisitionResult.Record In Result.Records
                 ' Each record gets its own client because its uploads run at the same time. The

@@ -89,7 +89,7 @@ Partial Public Module Runing
                         If task.GetPicLocation.Length > 0 Then
                             ' A separator is added only when the picture path doesn't already end
                             ' with one. "D:\pics" becomes "D:\pics\<dated folder>\".
-                            picFolder = task.GetPicLocation() & IIf(task.GetPicLocation.Substring(task.GetPicLocation.Length - 1, 1) <> System.IO.Path.DirectorySeparatorChar, System.IO.Path.DirectorySeparatorChar, String.Empty) & ConvertDateTokens(task.GetUploadRules.axo, Date.Now) & System.IO.Path.DirectorySeparatorChar
+                            picFolder = task.GetPicLocation() & IIf(task.GetPicLocation.Substring(task.GetPicLocation.Length - 1, 1) <> System.IO.Path.DirectorySeparatorChar, System.IO.Path.DirectorySeparatorChar, String.Empty) & ConvertDateTokens(task.GetUploadRules.GetDateFolderFormat, Date.Now) & System.IO.Path.DirectorySeparatorChar
                             If Not System.IO.Directory.Exists(picFolder) Then System.IO.Directory.CreateDirectory(picFolder)
                         End If
                         Dim record As New AcquisitionResult.Record
@@ -107,7 +107,7 @@ Partial Public Module Runing
                             .SetOnSale(True)
                             .SetResult(result)
                             .SetPicAddress(picFolder)
-                            .SetPicFtpUrl(task.GetUploadRules.axn)
+                            .SetPicFtpUrl(task.GetUploadRules.GetMediasDir)
                         End With
                         result.Records.Add(record)
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & "_" & task.Line & "_" + "采集到宝贝Pid:" & record.GetTitle())
@@ -289,7 +289,7 @@ Partial Public Module Runing
                 seen.Add(CStr(item.NumIid))
                 Dim folder As String = String.Empty
                 If task.GetPicLocation.Length > 0 Then
-                    folder = System.IO.Path.Combine(task.GetPicLocation(), ConvertDateTokens(task.GetUploadRules.axo, Date.Now)) & System.IO.Path.DirectorySeparatorChar
+                    folder = System.IO.Path.Combine(task.GetPicLocation(), ConvertDateTokens(task.GetUploadRules.GetDateFolderFormat, Date.Now)) & System.IO.Path.DirectorySeparatorChar
                     If Not System.IO.Directory.Exists(folder) Then System.IO.Directory.CreateDirectory(folder)
                 End If
                 Dim record As New AcquisitionResult.Record
@@ -307,7 +307,7 @@ Partial Public Module Runing
                     .SetOnSale(True)
                     .SetResult(result)
                     .SetPicAddress(folder)
-                    .SetPicFtpUrl(task.GetUploadRules.axn)
+                    .SetPicFtpUrl(task.GetUploadRules.GetMediasDir)
                 End With
                 result.Records.Add(record)
             Next

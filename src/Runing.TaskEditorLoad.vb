@@ -492,17 +492,17 @@ Partial Module Runing
                 ' ClickCountUpperNumericUpDown. Fewer than two parts throws.
                 .ClickCountLowerNumericUpDown.Value = CInt(CurrentTask.GetUploadRules().GetClickCountRange.Split("-"c)(0))
                 .ClickCountUpperNumericUpDown.Value = CInt(CurrentTask.GetUploadRules().GetClickCountRange.Split("-"c)(1))
-                ' A Category of Nothing means template mode driven by the app key and secret;
+                ' An ItemTable of Nothing means template mode driven by the app key and secret;
                 ' otherwise category mode is used. This runs for every acquisition type, so it
                 ' decides the final radio state.
-                If CurrentTask.GetUploadRules().Category Is Nothing Then
+                If CurrentTask.GetUploadRules().GetItemTable Is Nothing Then
                     .UploadApiConversionRadioButton.Checked = True
                     .AppKeyTextBox.Text = CurrentTask.GetUploadRules().GetAppKey
                     .AppSecretTextBox.Text = CurrentTask.GetUploadRules().GetAppSecret
                 Else
                     .UploadPidConversionRadioButton.Checked = True
-                    .tableNameTextBox.Text = CurrentTask.GetUploadRules().Category
-                    .taoDianJinUserPidCheckBox.Checked = CurrentTask.GetUploadRules().IncludeSubclass
+                    .tableNameTextBox.Text = CurrentTask.GetUploadRules().GetItemTable
+                    .taoDianJinUserPidCheckBox.Checked = CurrentTask.GetUploadRules().GetIsValid
                 End If
 
                 FormStep = 9
@@ -515,8 +515,8 @@ Partial Module Runing
                 .PseudoOriginalTitleCheckBox.Checked = CurrentTask.GetUploadRules().GetRewriteTitle
                 .PseudoOriginalBodyCheckBox.Checked = CurrentTask.GetUploadRules().GetRewriteContent
                 If CurrentTask.GetHUpRules() Is Nothing Then
-                    If CurrentTask.GetUploadRules().DescriptionCount > 0 Then
-                        .galleryArticleCountNumericUpDown.Value = CurrentTask.GetUploadRules().DescriptionCount
+                    If CurrentTask.GetUploadRules().GetSpecialVersionNum > 0 Then
+                        .galleryArticleCountNumericUpDown.Value = CurrentTask.GetUploadRules().GetSpecialVersionNum
                         ' Tag is True only while Checked is being assigned here and is Nothing
                         ' afterwards. Anything that reads Tag during CheckedChanged can therefore
                         ' tell this assignment apart from a user click.
@@ -606,15 +606,15 @@ Partial Module Runing
 
 
                 FormStep = 16
-                .EnableFtpUploadCheckBox.Checked = CurrentTask.GetUploadRules().Description
-                ' These fields are restored only when Description is on; otherwise the text boxes
+                .EnableFtpUploadCheckBox.Checked = CurrentTask.GetUploadRules().GetUploadToFtp
+                ' These fields are restored only when UploadToFtp is on; otherwise the text boxes
                 ' keep whatever they already hold.
-                If CurrentTask.GetUploadRules().Description Then
-                    .FtpServerTextBox.Text = CurrentTask.GetUploadRules().Root
-                    .FtpPortNumericUpDown.Value = CInt(CurrentTask.GetUploadRules().Sleep)
-                    .ftpServerFolderTextBox.Text = CurrentTask.GetUploadRules().Subhead
-                    .FtpUsernameTextBox.Text = CurrentTask.GetUploadRules().ItemName
-                    .FtpPasswordTextBox.Text = CurrentTask.GetUploadRules().ItemNick
+                If CurrentTask.GetUploadRules().GetUploadToFtp Then
+                    .FtpServerTextBox.Text = CurrentTask.GetUploadRules().GetFtpServer
+                    .FtpPortNumericUpDown.Value = CInt(CurrentTask.GetUploadRules().GetFtpPort)
+                    .ftpServerFolderTextBox.Text = CurrentTask.GetUploadRules().GetFtpDirectory
+                    .FtpUsernameTextBox.Text = CurrentTask.GetUploadRules().GetFtpUser
+                    .FtpPasswordTextBox.Text = CurrentTask.GetUploadRules().GetFtpPassword
                 End If
 
 
@@ -636,8 +636,8 @@ Partial Module Runing
 
                     FormStep = 18
                     '先转到最小的记录
-                    If CurrentTask.GetUploadRules().DescriptionCount > 0 Then
-                        ' A positive DescriptionCount uses the second tab and fills the
+                    If CurrentTask.GetUploadRules().GetSpecialVersionNum > 0 Then
+                        ' A positive SpecialVersionNum uses the second tab and fills the
                         ' description panels; otherwise the first tab is used.
                         .specialUploadTabControl.SelectTab(1)
                         Do

@@ -467,7 +467,7 @@ Partial Public Module Runing
                     .SetArcrank(CStr(-GetTaskManageGroup().ReviewStatusComboBox.SelectedIndex))
                     ' The pictures' and the FTP uploads' folder is named by the month: ConvertDateTokens keeps
                     ' y and M as they are (a "d" would become its "第N第" text).
-                    .AddonSavetype = "yyyyMM"
+                    .DateFolderFormat = "yyyyMM"
                     .SetTypeId(SortField)
                     .SetTypeName(SortType)
                     .SetSecondTypeId(SonSortField)
@@ -486,11 +486,11 @@ Partial Public Module Runing
                         .SetItemTable(ItemTable)
                         .SetIsValid(GetTaskManageGroup().taoDianJinUserPidCheckBox.Checked)
                     End If
-                    .SetUseOem(GetTaskManageGroup().EnableFtpUploadCheckBox.Checked)
+                    .SetUploadToFtp(GetTaskManageGroup().EnableFtpUploadCheckBox.Checked)
 
                     If Not GetTaskManageGroup().enableAdvancedUploadCheckBox.Checked Then
                         If GetTaskManageGroup().enableSpecialUploadCheckBox.Checked Then
-                            .SetCategoryId(CInt(GetTaskManageGroup().galleryArticleCountNumericUpDown.Value))
+                            .SetSpecialVersionNum(CInt(GetTaskManageGroup().galleryArticleCountNumericUpDown.Value))
                             .SetChannelTypeId(CStr(CType(GetTaskManageGroup().galleryChannelModelComboBox.SelectedItem, DataRowView)(StringTable.GetString(305077394))))
                             .SetAddonTable(CStr(CType(GetTaskManageGroup().galleryChannelModelComboBox.SelectedItem, DataRowView)(StringTable.GetString(305082625))))
                             If Not GetTaskManageGroup().onlyGuideProductsCheckBox.Checked Then
@@ -506,18 +506,18 @@ Partial Public Module Runing
                     FormStep = 12
                     If GetTaskManageGroup().EnableFtpUploadCheckBox.Checked Then
                         ' The prefix string is prepended unless the host already starts with it.
-                        .SetOemHost(CStr(IIf(Not GetTaskManageGroup().FtpServerTextBox.Text.StartsWith(StringTable.GetString(305075334)), StringTable.GetString(305075334), String.Empty) & GetTaskManageGroup().FtpServerTextBox.Text))
-                        .SetOemUser(GetTaskManageGroup().FtpUsernameTextBox.Text)
-                        .SetOemPassword(GetTaskManageGroup().FtpPasswordTextBox.Text)
-                        .SetOemPort(CStr(GetTaskManageGroup().FtpPortNumericUpDown.Value))
-                        .SetOemPath(GetTaskManageGroup().ftpServerFolderTextBox.Text)
+                        .SetFtpServer(CStr(IIf(Not GetTaskManageGroup().FtpServerTextBox.Text.StartsWith(StringTable.GetString(305075334)), StringTable.GetString(305075334), String.Empty) & GetTaskManageGroup().FtpServerTextBox.Text))
+                        .SetFtpUser(GetTaskManageGroup().FtpUsernameTextBox.Text)
+                        .SetFtpPassword(GetTaskManageGroup().FtpPasswordTextBox.Text)
+                        .SetFtpPort(CStr(GetTaskManageGroup().FtpPortNumericUpDown.Value))
+                        .SetFtpDirectory(GetTaskManageGroup().ftpServerFolderTextBox.Text)
                         ' The path is normalised to start with the separator string and to lose
                         ' one trailing separator. Only a single trailing separator is removed.
-                        If Not .GetOemPath().StartsWith(StringTable.GetString(305088049)) Then
-                            .SetOemPath(StringTable.GetString(305088049) & .GetOemPath())
+                        If Not .GetFtpDirectory().StartsWith(StringTable.GetString(305088049)) Then
+                            .SetFtpDirectory(StringTable.GetString(305088049) & .GetFtpDirectory())
                         End If
-                        If .GetOemPath().Substring(.GetOemPath().Length - 1, 1) = StringTable.GetString(305088049) Then
-                            .SetOemPath(.GetOemPath().Substring(0, .GetOemPath().Length - 1))
+                        If .GetFtpDirectory().Substring(.GetFtpDirectory().Length - 1, 1) = StringTable.GetString(305088049) Then
+                            .SetFtpDirectory(.GetFtpDirectory().Substring(0, .GetFtpDirectory().Length - 1))
                         End If
                     End If
                 End With
@@ -531,7 +531,7 @@ Partial Public Module Runing
                             ' Each DataTab.Select filter must match at least one row; otherwise
                             ' indexing (0) throws and the catch reports FormStep 13. A fixed suffix
                             ' is appended to the site root.
-                            .SetSiteRoot(CStr(DataTab.Select(StringTable.GetString(305083010))(0)(StringTable.GetString(305083910)) & StringTable.GetString(305082979)))
+                            .SetMediasDir(CStr(DataTab.Select(StringTable.GetString(305083010))(0)(StringTable.GetString(305083910)) & StringTable.GetString(305082979)))
                             .SetCaption(CStr(DataTab.Select(StringTable.GetString(305082997))(0)(StringTable.GetString(305083910))))
                         End With
                         DataTab.Dispose()
@@ -542,7 +542,7 @@ Partial Public Module Runing
                 Else
                     ' Secondary storage reads no site settings. The root stays empty and the name
                     ' is a fixed string.
-                    ruleGroup.SetSiteRoot(String.Empty)
+                    ruleGroup.SetMediasDir(String.Empty)
                     ruleGroup.SetCaption(StringTable.GetString(305082889))
                 End If
             Else

@@ -83,7 +83,7 @@ Partial Public Module Runing
             If task.GetPicLocation().Length > 0 Then
                 ' Adds a separator only when the location lacks one, then a dated subfolder built
                 ' from the upload rule.
-                picFolder = task.GetPicLocation() & IIf(task.GetPicLocation().Substring(task.GetPicLocation().Length - 1, 1) <> Path.DirectorySeparatorChar, Path.DirectorySeparatorChar, String.Empty) & ConvertDateTokens(task.GetUploadRules().axo(), Date.Now) & Path.DirectorySeparatorChar
+                picFolder = task.GetPicLocation() & IIf(task.GetPicLocation().Substring(task.GetPicLocation().Length - 1, 1) <> Path.DirectorySeparatorChar, Path.DirectorySeparatorChar, String.Empty) & ConvertDateTokens(task.GetUploadRules().GetDateFolderFormat(), Date.Now) & Path.DirectorySeparatorChar
                 If Directory.Exists(picFolder) = False Then
                     Directory.CreateDirectory(picFolder)
                 End If
@@ -152,7 +152,7 @@ KeywordMatched:
                     .SetSendDate(sendDateMatches(i).Groups(1).Value)
                     .SetLink(Regex.Match(detailHtml, StringTable.GetString(305095978)).Groups(1).Value)
                     .SetPicAddress(picFolder)
-                    .SetPicFtpUrl(task.GetUploadRules().axn())
+                    .SetPicFtpUrl(task.GetUploadRules().GetMediasDir())
                     .SetPicUrl(picUrlMatches(i).Groups(1).Value)
                     .SetSynopsis(DecodeEntityList(synopsisMatches(i).Groups(1).Value))
                     .SetTitle(title)

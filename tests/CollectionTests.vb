@@ -31,7 +31,7 @@ Public Class CollectionTests
         task.SetWebsite("商品信息JS")
         task.SetPage(New Point(1, 1))
         task.SetPicLocation(String.Empty)
-        task.SetUploadRules(New Runing.UpRules("规则") With {.Appkey = "appkey", .AppSecret = "secret", .TagList = String.Empty, .MediasDir = "/uploads", .AddonSavetype = String.Empty})
+        task.SetUploadRules(New Runing.UpRules("规则") With {.Appkey = "appkey", .AppSecret = "secret", .TagList = String.Empty, .MediasDir = "/uploads", .DateFolderFormat = String.Empty})
         task.GetCompleteResultIds().Add("222")
 
         Dim result As Runing.AcquisitionResult = Runing.RunApiAcquisition(task)

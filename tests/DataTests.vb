@@ -37,14 +37,14 @@ Public Class DataTests
         Dim rules As New UpRules("规则一") With {.Database = "主站", .Appkey = "12345", .AppSecret = "secret", .Pid = "mm_1_2_3", .IsTDJPid = True,
             .ThumbnailPreset = "缩略图", .KeyLinkTable = "内链表", .TagList = "标签表", .SmallPicturePreset = "小图", .WatermarkPreset = "水印", .FavoriteCountRange = "1-9",
             .RewriteTitle = True, .RewriteContent = False, .BodyTemplate = "模板", .ClickCountRange = "10-99", .Source = "淘宝", .Arcrank = "-1", .MediasDir = "/uploads",
-            .AddonSavetype = "{Y}{M}", .Typeid = "12", .TypeName = "女装", .SecondTypeid = "13", .SecondTypeName = "男装", .ChannelTypeid = "2",
-            .SecondChannelTypeid = "3", .AddonTable = "addon", .SecondAddonTable = "addon2", .UpToFtp = True, .FtpServer = "ftp.example", .FtpUser = "user",
-            .FtpPwd = "pwd", .FtpPoint = "21", .FtpAddress = "/pic", .SpecialVersionNum = 3, .ItemTable = "items", .IsValid = True}
+            .DateFolderFormat = "{Y}{M}", .Typeid = "12", .TypeName = "女装", .SecondTypeid = "13", .SecondTypeName = "男装", .ChannelTypeid = "2",
+            .SecondChannelTypeid = "3", .AddonTable = "addon", .SecondAddonTable = "addon2", .UploadToFtp = True, .FtpServer = "ftp.example", .FtpUser = "user",
+            .FtpPassword = "pwd", .FtpPort = "21", .FtpDirectory = "/pic", .SpecialVersionNum = 3, .ItemTable = "items", .IsValid = True}
         Dim read As New UpRules(CType(rules.BuildRuleNode(New XmlDocument), XmlElement))
         For Each name As String In {"Caption", "Database", "Appkey", "AppSecret", "Pid", "IsTDJPid", "ThumbnailPreset", "KeyLinkTable", "TagList",
                                     "SmallPicturePreset", "WatermarkPreset", "FavoriteCountRange", "RewriteTitle", "RewriteContent", "BodyTemplate", "ClickCountRange", "Source", "Arcrank",
-                                    "MediasDir", "AddonSavetype", "Typeid", "TypeName", "SecondTypeid", "SecondTypeName", "ChannelTypeid", "SecondChannelTypeid",
-                                    "AddonTable", "SecondAddonTable", "UpToFtp", "FtpServer", "FtpUser", "FtpPwd", "FtpPoint", "FtpAddress",
+                                    "MediasDir", "DateFolderFormat", "Typeid", "TypeName", "SecondTypeid", "SecondTypeName", "ChannelTypeid", "SecondChannelTypeid",
+                                    "AddonTable", "SecondAddonTable", "UploadToFtp", "FtpServer", "FtpUser", "FtpPassword", "FtpPort", "FtpDirectory",
                                     "SpecialVersionNum", "ItemTable", "IsValid"}
             Assert.Equal(CallByName(rules, name, CallType.Get), CallByName(read, name, CallType.Get))
         Next

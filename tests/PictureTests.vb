@@ -38,7 +38,7 @@ Public Class PictureTests
         Runing.AppData.GetCategories()("宽200") = New Runing.ApplicationData.Category("宽200", New Point(200, 0))
         Runing.AppData.GetShopCategories()("50x40") = New Runing.ApplicationData.Category("50x40", New Point(50, 40))
         Runing.AppData.GetSites()("水印") = New Runing.ApplicationData.CollectSite("水印", folder & "mark.png", Runing.ApplicationData.WatermarkPosition.右下, New Point(5, 5))
-        Dim rules As New Runing.UpRules("规则") With {.ThumbnailPreset = "宽200", .WatermarkPreset = "水印", .SmallPicturePreset = "50x40", .MediasDir = "/uploads", .AddonSavetype = String.Empty}
+        Dim rules As New Runing.UpRules("规则") With {.ThumbnailPreset = "宽200", .WatermarkPreset = "水印", .SmallPicturePreset = "50x40", .MediasDir = "/uploads", .DateFolderFormat = String.Empty}
         Dim result As Runing.AcquisitionResult = Collected(rules, folder)
 
         Runing.FetchPictures(result, True)
@@ -60,7 +60,7 @@ Public Class PictureTests
     Public Sub APictureThatCannotBeFetchedMarksItsRecordFailed()
         StartMainWindow()
         Runing.AppData.GetCategories()("宽200") = New Runing.ApplicationData.Category("宽200", New Point(200, 0))
-        Dim rules As New Runing.UpRules("规则") With {.ThumbnailPreset = "宽200", .WatermarkPreset = String.Empty, .SmallPicturePreset = String.Empty, .MediasDir = String.Empty, .AddonSavetype = String.Empty}
+        Dim rules As New Runing.UpRules("规则") With {.ThumbnailPreset = "宽200", .WatermarkPreset = String.Empty, .SmallPicturePreset = String.Empty, .MediasDir = String.Empty, .DateFolderFormat = String.Empty}
         Dim result As New Runing.AcquisitionResult(New Runing.AcquisitionTask) With {.UploadRule = rules}
         Dim record As New Runing.AcquisitionResult.Record
         record.SetPicUrl("http://127.0.0.1:1/none.png")

@@ -50,7 +50,7 @@ Public Class PublishingTests
         StartMainWindow()
         ' The address is read as host, port, picture folder and date folder; an HTTP host takes the upload here.
         Dim result As New AcquisitionResult(New AcquisitionTask) With {
-            .UploadRule = New UpRules("规则") With {.FtpServer = ServeOnce({}, "text/plain") & "up", .FtpPoint = "1", .FtpAddress = "/", .AddonSavetype = String.Empty}}
+            .UploadRule = New UpRules("规则") With {.FtpServer = ServeOnce({}, "text/plain") & "up", .FtpPort = "1", .FtpDirectory = "/", .DateFolderFormat = String.Empty}}
         File.WriteAllBytes(_folder & "item.png", {1, 2, 3})
         NewRecord(result, String.Empty, _folder & "item.png")
 

@@ -59,7 +59,7 @@ Public Class ScrapingTests
         ' No end page.
         task.SetPage(New Point(1, 0))
         task.SetPicLocation(String.Empty)
-        task.SetUploadRules(New Runing.UpRules("规则") With {.TagList = String.Empty, .MediasDir = "/uploads", .AddonSavetype = String.Empty})
+        task.SetUploadRules(New Runing.UpRules("规则") With {.TagList = String.Empty, .MediasDir = "/uploads", .DateFolderFormat = String.Empty})
         Return task
     End Function
 

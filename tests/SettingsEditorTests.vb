@@ -110,6 +110,6 @@ Public Class SettingsEditorTests
         panel.ftpServerFolderTextBox.Text = String.Empty
         ClickOnItsTab(panel._saveTaskButton)
         Assert.True(Runing.Tasks IsNot Nothing AndAlso Runing.Tasks.ContainsKey("任务甲"), String.Join("|", _messages))
-        Assert.Equal(StringTable.GetString(305075334) & "a.cn", Runing.Tasks("任务甲").GetUploadRules().GetFtpHost())
+        Assert.Equal(StringTable.GetString(305075334) & "a.cn", Runing.Tasks("任务甲").GetUploadRules().GetFtpServer())
     End Sub
 End Class
