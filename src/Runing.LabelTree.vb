@@ -73,7 +73,7 @@ Partial Public Module Runing
         BuildTableSummaries = summaries
     End Function
 
-    Private Sub PopulateTree(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub BuildLabelTree(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' The text box always follows the check box. When unchecked, the tree is left as it is.
         GetTaskManageGroup().advancedUploadLabelTextBox().Enabled = DirectCast(sender, CheckBox).Checked
         If Not DirectCast(sender, CheckBox).Checked Then
@@ -169,7 +169,7 @@ Partial Public Module Runing
                 End If
                 .advancedUploadAddButton().Text = "向右转移"
             End If
-            ' The Tag must already hold a SourceCatalog, which is put there by PopulateTree.
+            ' The Tag must already hold a SourceCatalog, which is put there by BuildLabelTree.
             Dim catalog As SourceCatalog = DirectCast(.pendingImportDataTreeView().Tag, SourceCatalog)
             If catalog.PrimaryFields.ContainsKey(e.Node.Name) Then
                 Dim tab As SourceCatalog.CatalogEntry = catalog.PrimaryFields(e.Node.Name)
@@ -319,8 +319,8 @@ Partial Public Module Runing
         '创建匹配表和标签表
         catalog.ResetToDefault()
         ' The catalog is reset before the label tree is rebuilt from it. If the label check box is
-        ' unchecked, PopulateTree exits and the tree is not rebuilt.
-        PopulateTree(GetTaskManageGroup().enableAdvancedUploadCheckBox(), Nothing)
+        ' unchecked, BuildLabelTree exits and the tree is not rebuilt.
+        BuildLabelTree(GetTaskManageGroup().enableAdvancedUploadCheckBox(), Nothing)
         GetTaskManageGroup().loopStorageTreeView().Nodes.Clear()
     End Sub
 

@@ -125,7 +125,7 @@ Partial Public Module Runing
     ''' a missing one is added. sqlStatementTreeView must hold a "可用标签" root, and catalog.Nodes must hold
     ''' an entry under the tag's Name, or the lookups fail.
     ''' </summary>
-    Private Sub RebuildTrees(ByVal catalog As SourceCatalog)
+    Private Sub RebuildLabelTrees(ByVal catalog As SourceCatalog)
         If catalog Is Nothing Then
             Exit Sub
         End If
@@ -271,7 +271,7 @@ Partial Public Module Runing
             End If
             GetTaskManageGroup().advancedUploadSchemeNameTextBox().Text = catalog.TemplateName
             GetTaskManageGroup().pendingImportDataTreeView().Tag = catalog
-            PopulateTree(GetTaskManageGroup().enableAdvancedUploadCheckBox(), Nothing)
+            BuildLabelTree(GetTaskManageGroup().enableAdvancedUploadCheckBox(), Nothing)
             RebuildSourceTrees(catalog)
             FillTree(catalog.Nodes, GetTaskManageGroup().loopStorageTreeView().Nodes, False)
             GetTaskManageGroup().sqlStatementTreeView().Nodes.Clear()

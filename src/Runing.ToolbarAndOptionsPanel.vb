@@ -88,7 +88,7 @@ Partial Public Module Runing
             AddHandler .GetTableMenuItem.Click, AddressOf OnLoadTablesClick
             AddHandler .getFieldButton.Click, AddressOf OnLoadColumnsClick
             AddHandler .GetFieldMenuItem.Click, AddressOf OnLoadColumnsClick
-            AddHandler .enableAdvancedUploadCheckBox.CheckedChanged, AddressOf PopulateTree
+            AddHandler .enableAdvancedUploadCheckBox.CheckedChanged, AddressOf BuildLabelTree
             AddHandler .pendingImportDataTreeView.AfterSelect, AddressOf OnLabelNodeSelected
             AddHandler .sqlTesterButton.Click, AddressOf OnTestSqlClick
             AddHandler .advancedUploadNewButton.Click, AddressOf OnSelectDataNodeClick
