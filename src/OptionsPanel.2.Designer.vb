@@ -2,7 +2,7 @@ Partial Class OptionsPanel
     Inherits System.Windows.Forms.UserControl
 
     Public WithEvents PseudoOriginalSettingsButton As System.Windows.Forms.Button
-    Public WithEvents CaptionLabel19 As System.Windows.Forms.Label
+    Public WithEvents FavoriteCountToLabel As System.Windows.Forms.Label
     Public WithEvents ThumbnailSettingsButton As System.Windows.Forms.Button
     Public WithEvents FavoriteCountUpperNumericUpDown As System.Windows.Forms.NumericUpDown
     Public WithEvents PseudoOriginalBodyCheckBox As System.Windows.Forms.CheckBox
@@ -25,16 +25,16 @@ Partial Class OptionsPanel
     ''' </summary>
     Public WithEvents FtpPortNumericUpDown As System.Windows.Forms.NumericUpDown
     Public WithEvents FtpTestLoginButton As System.Windows.Forms.Button
-    Public WithEvents CaptionLabel26 As System.Windows.Forms.Label
-    Public WithEvents CaptionLabel25 As System.Windows.Forms.Label
-    Public WithEvents CaptionLabel27 As System.Windows.Forms.Label
-    Public WithEvents CaptionLabel24 As System.Windows.Forms.Label
+    Public WithEvents FtpUsernameLabel As System.Windows.Forms.Label
+    Public WithEvents FtpPortLabel As System.Windows.Forms.Label
+    Public WithEvents FtpPasswordLabel As System.Windows.Forms.Label
+    Public WithEvents FtpServerLabel As System.Windows.Forms.Label
     Public WithEvents FtpPasswordTextBox As System.Windows.Forms.TextBox
     Public WithEvents FtpUsernameTextBox As System.Windows.Forms.TextBox
     Public WithEvents FtpServerTextBox As System.Windows.Forms.TextBox
     Public WithEvents ClickCountUpperNumericUpDown As System.Windows.Forms.NumericUpDown
     Public WithEvents ClickCountLowerNumericUpDown As System.Windows.Forms.NumericUpDown
-    Public WithEvents CaptionLabel17 As System.Windows.Forms.Label
+    Public WithEvents ClickCountLabel As System.Windows.Forms.Label
     Public WithEvents AppSecretTextBox As System.Windows.Forms.TextBox
     Public WithEvents AppKeyTextBox As System.Windows.Forms.TextBox
     Public WithEvents ArticleSourceTextBox As System.Windows.Forms.TextBox
@@ -45,19 +45,19 @@ Partial Class OptionsPanel
     Public WithEvents ImageWatermarkComboBox As System.Windows.Forms.ComboBox
     Public WithEvents ReviewStatusComboBox As System.Windows.Forms.ComboBox
     Public WithEvents DatabaseComboBox As System.Windows.Forms.ComboBox
-    Public WithEvents CaptionLabel34 As System.Windows.Forms.Label
-    Public WithEvents CaptionLabel16 As System.Windows.Forms.Label
-    Public WithEvents CaptionLabel22 As System.Windows.Forms.Label
-    Public WithEvents CaptionLabel20 As System.Windows.Forms.Label
-    Public WithEvents CaptionLabel21 As System.Windows.Forms.Label
-    Public WithEvents CaptionLabel15 As System.Windows.Forms.Label
-    Public WithEvents CaptionLabel14 As System.Windows.Forms.Label
+    Public WithEvents ProcessingOrderNoteLabel As System.Windows.Forms.Label
+    Public WithEvents ArticleSourceLabel As System.Windows.Forms.Label
+    Public WithEvents ClickCountToLabel As System.Windows.Forms.Label
+    Public WithEvents AppKeyLabel As System.Windows.Forms.Label
+    Public WithEvents AppSecretLabel As System.Windows.Forms.Label
+    Public WithEvents ReviewStatusLabel As System.Windows.Forms.Label
+    Public WithEvents DatabaseLabel As System.Windows.Forms.Label
     Public WithEvents ContentGroupBox As System.Windows.Forms.GroupBox
     Public WithEvents ContentTabControl As System.Windows.Forms.TabControl
     Public WithEvents FilesTabPage As System.Windows.Forms.TabPage
     Public WithEvents ExistingTemplateComboBox As System.Windows.Forms.ComboBox
-    Public WithEvents CaptionLabel10 As System.Windows.Forms.Label
-    Public WithEvents CaptionLabel23 As System.Windows.Forms.Label
+    Public WithEvents ExistingTemplateLabel As System.Windows.Forms.Label
+    Public WithEvents ContentTemplateNameLabel As System.Windows.Forms.Label
     Public WithEvents DeleteContentTemplateButton As System.Windows.Forms.Button
     Public WithEvents ContentSaveButton As System.Windows.Forms.Button
 End Class

@@ -6,17 +6,17 @@ Partial Public NotInheritable Class OptionsPanel
     ''' Assigning another control to such a field moves those handlers to the new control. It does
     ''' not add that control to Controls or take the old one out.
     ''' </summary>
-    Public WithEvents columnHeader1 As System.Windows.Forms.ColumnHeader
-    Public WithEvents columnHeader2 As System.Windows.Forms.ColumnHeader
+    Public WithEvents internalLinkKeywordColumnHeader As System.Windows.Forms.ColumnHeader
+    Public WithEvents internalLinkUrlColumnHeader As System.Windows.Forms.ColumnHeader
     Public WithEvents internalLinkAddButton As System.Windows.Forms.Button
     Public WithEvents internalLinkOpenButton As System.Windows.Forms.Button
     Public WithEvents internalLinkImportButton As System.Windows.Forms.Button
     Public WithEvents internalLinkLibraryNameTextBox As System.Windows.Forms.TextBox
     Public WithEvents internalLinkUrlTextBox As System.Windows.Forms.TextBox
     Public WithEvents internalLinkKeywordTextBox As System.Windows.Forms.TextBox
-    Public WithEvents captionLabel30 As System.Windows.Forms.Label
-    Public WithEvents captionLabel31 As System.Windows.Forms.Label
-    Public WithEvents captionLabel29 As System.Windows.Forms.Label
+    Public WithEvents internalLinkKeywordLabel As System.Windows.Forms.Label
+    Public WithEvents internalLinkUrlLabel As System.Windows.Forms.Label
+    Public WithEvents internalLinkLibraryNameLabel As System.Windows.Forms.Label
     Public WithEvents taskManagementTipGroupBox As System.Windows.Forms.GroupBox
     Public WithEvents helpDescriptionLabel As System.Windows.Forms.Label
     ''' <summary>
@@ -31,9 +31,9 @@ Partial Public NotInheritable Class OptionsPanel
     Public WithEvents clearContextMenuStrip As System.Windows.Forms.ContextMenuStrip
     Public WithEvents clearMenuItem As System.Windows.Forms.ToolStripMenuItem
     Public WithEvents myDatabaseComboBox As System.Windows.Forms.ComboBox
-    Public WithEvents captionLabel38 As System.Windows.Forms.Label
+    Public WithEvents savedDatabaseLabel As System.Windows.Forms.Label
     Public WithEvents databaseSettingsNameTextBox As System.Windows.Forms.TextBox
-    Public WithEvents captionLabel39 As System.Windows.Forms.Label
+    Public WithEvents databaseSettingsNameLabel As System.Windows.Forms.Label
     Public WithEvents deleteTaskButton As System.Windows.Forms.Button
     ''' <summary>
     ''' Read FileName only when ShowDialog returns DialogResult.OK.
@@ -50,11 +50,11 @@ Partial Public NotInheritable Class OptionsPanel
     Public WithEvents pseudoOriginalViewLibraryButton As System.Windows.Forms.Button
     Public WithEvents pseudoOriginalSaveButton As System.Windows.Forms.Button
     Public WithEvents pseudoOriginalAddButton As System.Windows.Forms.Button
-    Public WithEvents captionLabel41 As System.Windows.Forms.Label
+    Public WithEvents pseudoOriginalSynonymLabel As System.Windows.Forms.Label
     Public WithEvents pseudoOriginalSynonymListBox As System.Windows.Forms.ListBox
     Public WithEvents pseudoOriginalAddWordTextBox As System.Windows.Forms.TextBox
     Public WithEvents pseudoOriginalWordTextBox As System.Windows.Forms.TextBox
-    Public WithEvents captionLabel40 As System.Windows.Forms.Label
+    Public WithEvents pseudoOriginalWordLabel As System.Windows.Forms.Label
     Public WithEvents deleteResizeImageButton As System.Windows.Forms.Button
     Public WithEvents deleteImageWatermarkButton As System.Windows.Forms.Button
     Public WithEvents helpTitleLabel As System.Windows.Forms.Label
@@ -63,19 +63,19 @@ Partial Public NotInheritable Class OptionsPanel
     ''' Making one Public lets other assemblies read it or assign it, which also moves its handlers.
     ''' </summary>
     Friend WithEvents trialNoticeLabel As System.Windows.Forms.Label
-    Friend WithEvents groupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents collectionCategoryGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents collectionLevel1CategoryListBox As System.Windows.Forms.ListBox
     Friend WithEvents collectionLevel3CategoryListBox As System.Windows.Forms.ListBox
     Friend WithEvents collectionLevel2CategoryListBox As System.Windows.Forms.ListBox
     Friend WithEvents editTaskButton As System.Windows.Forms.Button
     Friend WithEvents getColumnButton As System.Windows.Forms.Button
     Friend WithEvents ftpServerFolderTextBox As System.Windows.Forms.TextBox
-    Public WithEvents captionLabel7 As System.Windows.Forms.Label
+    Public WithEvents ftpServerFolderLabel As System.Windows.Forms.Label
     Friend WithEvents ftpDirectoryLabel As System.Windows.Forms.Label
     Friend WithEvents advancedUploadSettingsTabPage As System.Windows.Forms.TabPage
     Friend WithEvents advancedUploadSettingsGroupBox As System.Windows.Forms.GroupBox
-    Friend WithEvents groupBox4 As System.Windows.Forms.GroupBox
-    Friend WithEvents tableLayoutPanel1 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents myDatabaseGroupBox As System.Windows.Forms.GroupBox
+    Friend WithEvents myDatabaseButtonsTableLayoutPanel As System.Windows.Forms.TableLayoutPanel
     Friend WithEvents getFieldButton As System.Windows.Forms.Button
     Friend WithEvents getTableButton As System.Windows.Forms.Button
     Friend WithEvents myDatabaseTreeView As System.Windows.Forms.TreeView

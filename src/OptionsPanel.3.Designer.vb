@@ -4,7 +4,7 @@ Partial Public NotInheritable Class OptionsPanel
     Public WithEvents _contentTemplateNameTextBox As System.Windows.Forms.TextBox
     Public WithEvents _codeTabPage As System.Windows.Forms.TabPage
     Public WithEvents _contentTextBox As System.Windows.Forms.TextBox
-    Public WithEvents _extraTabPage2 As System.Windows.Forms.TabPage
+    Public WithEvents _contentPreviewTabPage As System.Windows.Forms.TabPage
     Public WithEvents _contentWebBrowser As System.Windows.Forms.WebBrowser
     Public WithEvents _uploadColumnGroupBox As System.Windows.Forms.GroupBox
     Public WithEvents _uploadColumnComboBox As System.Windows.Forms.ComboBox
@@ -12,37 +12,37 @@ Partial Public NotInheritable Class OptionsPanel
     Public WithEvents _taskListTabPage As System.Windows.Forms.TabPage
     Public WithEvents _saveTaskButton As System.Windows.Forms.Button
     Public WithEvents _taskNameTextBox As System.Windows.Forms.TextBox
-    Public WithEvents _captionLabel28 As System.Windows.Forms.Label
+    Public WithEvents _taskNameLabel As System.Windows.Forms.Label
     Public WithEvents _taskManagementGridView As System.Windows.Forms.DataGridView
     Public WithEvents _otherSettingsTabPage As System.Windows.Forms.TabPage
     Public WithEvents _tagLibraryOpenButton As System.Windows.Forms.Button
     Public WithEvents _tagLabelSettingsTextBox As System.Windows.Forms.TextBox
     Public WithEvents _tagLibrarySaveButton As System.Windows.Forms.Button
     Public WithEvents _tagLibraryNameTextBox As System.Windows.Forms.TextBox
-    Public WithEvents _captionLabel32 As System.Windows.Forms.Label
+    Public WithEvents _tagLibraryNameLabel As System.Windows.Forms.Label
     Public WithEvents _mainTabControl As System.Windows.Forms.TabControl
     Public WithEvents _resizeImageTabPage As System.Windows.Forms.TabPage
     Public WithEvents _resizeThumbnailRadioButton As System.Windows.Forms.RadioButton
     Public WithEvents _resizeContentImageRadioButton As System.Windows.Forms.RadioButton
     Public WithEvents _resizePixelNumericUpDown As System.Windows.Forms.NumericUpDown
-    Public WithEvents _captionLabel35 As System.Windows.Forms.Label
+    Public WithEvents _resizePixelLabel As System.Windows.Forms.Label
     Public WithEvents _resizeHeightRadioButton As System.Windows.Forms.RadioButton
     Public WithEvents _resizeWidthRadioButton As System.Windows.Forms.RadioButton
     Public WithEvents _resizeSchemeListComboBox As System.Windows.Forms.ComboBox
     Public WithEvents _resizeImagePictureBox As System.Windows.Forms.PictureBox
     Public WithEvents _resizeSchemeSaveButton As System.Windows.Forms.Button
-    Public WithEvents _captionLabel6 As System.Windows.Forms.Label
+    Public WithEvents _resizeSchemeNameLabel As System.Windows.Forms.Label
     Public WithEvents _resizeSchemeNameTextBox As System.Windows.Forms.TextBox
     Public WithEvents _imageWatermarkTabPage As System.Windows.Forms.TabPage
     Public WithEvents _yOffsetGroupBox As System.Windows.Forms.GroupBox
     Public WithEvents _yOffsetNumericUpDown As System.Windows.Forms.NumericUpDown
     Public WithEvents _xOffsetGroupBox As System.Windows.Forms.GroupBox
     Public WithEvents _xOffsetNumericUpDown As System.Windows.Forms.NumericUpDown
-    Public WithEvents _captionLabel37 As System.Windows.Forms.Label
+    Public WithEvents _watermarkFileLabel As System.Windows.Forms.Label
     Public WithEvents _watermarkSchemeListComboBox As System.Windows.Forms.ComboBox
     Public WithEvents _watermarkFileOpenButton As System.Windows.Forms.Button
     Public WithEvents _watermarkSchemeSaveButton As System.Windows.Forms.Button
-    Public WithEvents _captionLabel36 As System.Windows.Forms.Label
+    Public WithEvents _watermarkSchemeNameLabel As System.Windows.Forms.Label
     Public WithEvents _watermarkFileTextBox As System.Windows.Forms.TextBox
     Public WithEvents _watermarkSchemeTextBox As System.Windows.Forms.TextBox
     Public WithEvents _imageWatermarkPictureBox As System.Windows.Forms.PictureBox

@@ -3,23 +3,15 @@ Imports System.Text.RegularExpressions
 Partial Public NotInheritable Class OptionsPanel
     Inherits System.Windows.Forms.UserControl
 
-    Friend WithEvents SetSecondTextBox2 As System.Windows.Forms.TextBox
-    Friend WithEvents ButtonSlot5 As System.Windows.Forms.Button
-    Friend WithEvents GetPictureBox1 As System.Windows.Forms.PictureBox
-    Friend WithEvents GetToolTip1 As System.Windows.Forms.ToolTip
-    Friend WithEvents GetSeventhTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents helpTitleTextBox As System.Windows.Forms.TextBox
+    Friend WithEvents labelEditButton As System.Windows.Forms.Button
+    Friend WithEvents labelControlPictureBox As System.Windows.Forms.PictureBox
     Friend WithEvents ConversionToolUseApiCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents LevelOneComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents LevelTwoComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents LevelThreeComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents LevelFourComboBox As System.Windows.Forms.ComboBox
-    Friend WithEvents SetTextBox2 As System.Windows.Forms.TextBox
-    Friend WithEvents SetWebBrowser1 As System.Windows.Forms.WebBrowser
-    Friend WithEvents MenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents FolderDialog As System.Windows.Forms.FolderBrowserDialog
-    Friend WithEvents GetFirstPanel2 As System.Windows.Forms.Panel
     Friend WithEvents ImagePickerComboBox As System.Windows.Forms.ComboBox
-    Friend WithEvents GetThirdGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents FreeSelectCheckBox As System.Windows.Forms.CheckBox
 
 #Region "设置窗体处理"
@@ -33,39 +25,39 @@ Partial Public NotInheritable Class OptionsPanel
             Dim 分隔符号 As Integer = 数据.IndexOf(StringTable.GetString(305075597))   '查找字符的位置
             ' The entry is split at the first separator only. The text after it may contain
             ' further separators, and the +1 assumes the separator is one character long.
-            Me.SetSecondTextBox2.Text = 数据.Substring(0, 分隔符号)
+            Me.helpTitleTextBox.Text = 数据.Substring(0, 分隔符号)
             Me.helpDescriptionLabel.Text = 数据.Substring(分隔符号 + 1)
         End If
     End Sub
 
     Private Sub ToggleOptionsPanel(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        ' ButtonSlot5's visibility is the only record of this state. The hover and leave handlers
+        ' labelEditButton's visibility is the only record of this state. The hover and leave handlers
         ' read it to pick the matching image.
-        Dim 改变值 As Boolean = Me.ButtonSlot5.Visible
+        Dim 改变值 As Boolean = Me.labelEditButton.Visible
         If 改变值 Then
-            Me.ButtonSlot5.Visible = False
-            Me.GetPictureBox1.Image = ResourceStrings.半透明标签情况蓝
-            ' RemoveAll clears every tooltip held by GetToolTip1, not only the one on
-            ' GetPictureBox1.
-            Me.GetToolTip1.RemoveAll()
-            Me.GetToolTip1.SetToolTip(Me.GetPictureBox1, "禁用标签控制，禁用后将标签将恢复默认颜色。")
+            Me.labelEditButton.Visible = False
+            Me.labelControlPictureBox.Image = ResourceStrings.半透明标签情况蓝
+            ' RemoveAll clears every tooltip held by toolTip1, not only the one on
+            ' labelControlPictureBox.
+            Me.toolTip1.RemoveAll()
+            Me.toolTip1.SetToolTip(Me.labelControlPictureBox, "禁用标签控制，禁用后将标签将恢复默认颜色。")
             Me.taskManagementGroupBox.Refresh()
         Else
-            Me.ButtonSlot5.Visible = True
-            Me.GetPictureBox1.Image = ResourceStrings.半透明标签情况红
-            Me.GetToolTip1.RemoveAll()
-            Me.GetToolTip1.SetToolTip(Me.GetPictureBox1, "启用标签控制将使用隐藏标签的处理方式。")
+            Me.labelEditButton.Visible = True
+            Me.labelControlPictureBox.Image = ResourceStrings.半透明标签情况红
+            Me.toolTip1.RemoveAll()
+            Me.toolTip1.SetToolTip(Me.labelControlPictureBox, "启用标签控制将使用隐藏标签的处理方式。")
             Me.taskManagementGroupBox.Refresh()
         End If
     End Sub
 
     ''' <summary> 鼠标移入移出控制 </summary>
     Private Sub UpdateToggleIcon(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim 改变值 As Boolean = Me.ButtonSlot5.Visible
+        Dim 改变值 As Boolean = Me.labelEditButton.Visible
         If 改变值 Then
-            Me.GetPictureBox1.Image = ResourceStrings.半透明标签红上
+            Me.labelControlPictureBox.Image = ResourceStrings.半透明标签红上
         Else
-            Me.GetPictureBox1.Image = ResourceStrings.半透明标签蓝上
+            Me.labelControlPictureBox.Image = ResourceStrings.半透明标签蓝上
         End If
     End Sub
 
@@ -73,11 +65,11 @@ Partial Public NotInheritable Class OptionsPanel
     Private Sub UpdateToggleIconReversed(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' The resting images match those set in ToggleOptionsPanel, so leaving shows the state
         ' from the last toggle.
-        Dim 改变值 As Boolean = Me.ButtonSlot5.Visible
+        Dim 改变值 As Boolean = Me.labelEditButton.Visible
         If 改变值 Then
-            Me.GetPictureBox1.Image = ResourceStrings.半透明标签情况红
+            Me.labelControlPictureBox.Image = ResourceStrings.半透明标签情况红
         Else
-            Me.GetPictureBox1.Image = ResourceStrings.半透明标签情况蓝
+            Me.labelControlPictureBox.Image = ResourceStrings.半透明标签情况蓝
         End If
     End Sub
 #End Region
@@ -85,7 +77,7 @@ Partial Public NotInheritable Class OptionsPanel
 #Region "相关处理事件"
     ''' <summary> 保存修改后的分词词典 </summary>
     Private Sub SaveTextToFile(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim 分词语 As String = Me.GetSeventhTextBox.Text
+        Dim 分词语 As String = Me.specialCharacterFilterTextBox.Text
         淘客采集大师.Runing._unsafeChars.Clear()
         淘客采集大师.Runing._unsafeChars.AddRange(分词语.ToCharArray)
         System.IO.File.WriteAllText(Application.StartupPath & "\config\辅助词库.ini", 分词语)
@@ -257,14 +249,14 @@ Partial Public NotInheritable Class OptionsPanel
         ' The Static value survives across calls and always holds the last template that contained
         ' both markers. A template missing either marker is replaced by this value.
         Static _cachedSource As String = StringTable.GetString(305117988)
-        If SetTextBox2.Text.IndexOf(StringTable.GetString(305074925)) < 0 OrElse SetTextBox2.Text.IndexOf(StringTable.GetString(305074942)) < 0 Then
-            SetTextBox2.Text = _cachedSource
+        If _contentTextBox.Text.IndexOf(StringTable.GetString(305074925)) < 0 OrElse _contentTextBox.Text.IndexOf(StringTable.GetString(305074942)) < 0 Then
+            _contentTextBox.Text = _cachedSource
         Else
-            _cachedSource = SetTextBox2.Text
+            _cachedSource = _contentTextBox.Text
             ' The first marker is replaced with a path that depends on whether the template
             ' matches the local-path pattern. The second marker is replaced with fixed text.
             Dim usesLocalPath As Boolean = Regex.IsMatch(_cachedSource, StringTable.GetString(305070742), RegexOptions.IgnoreCase)
-            SetWebBrowser1.DocumentText = SetTextBox2.Text.Replace(StringTable.GetString(305074925), CStr(IIf(usesLocalPath, Application.StartupPath & StringTable.GetString(305117979), StringTable.GetString(305112299) & Application.StartupPath & StringTable.GetString(305112314)))).Replace(StringTable.GetString(305074942), StringTable.GetString(305112262))
+            _contentWebBrowser.DocumentText = _contentTextBox.Text.Replace(StringTable.GetString(305074925), CStr(IIf(usesLocalPath, Application.StartupPath & StringTable.GetString(305117979), StringTable.GetString(305112299) & Application.StartupPath & StringTable.GetString(305112314)))).Replace(StringTable.GetString(305074942), StringTable.GetString(305112262))
         End If
     End Sub
 
@@ -293,7 +285,7 @@ Partial Public NotInheritable Class OptionsPanel
 
     Private Sub EnableOnRightClick(ByVal sender As Object, ByVal e As MouseEventArgs)
         If e.Button = MouseButtons.Right Then
-            MenuItem.Enabled = specifiedTimesListBox.SelectedIndex >= 0
+            clearMenuItem.Enabled = specifiedTimesListBox.SelectedIndex >= 0
         End If
     End Sub
 
@@ -308,14 +300,14 @@ Partial Public NotInheritable Class OptionsPanel
     End Sub
 
     Private Sub PickFolderForText(ByVal sender As Object, ByVal e As EventArgs)
-        If FolderDialog.ShowDialog = DialogResult.OK Then
-            imageSaveTextBox.Text = FolderDialog.SelectedPath
+        If fileSaveFolderBrowserDialog.ShowDialog = DialogResult.OK Then
+            imageSaveTextBox.Text = fileSaveFolderBrowserDialog.SelectedPath
         End If
     End Sub
 
     Private Sub PickFolderForSecond(ByVal sender As Object, ByVal e As EventArgs)
-        If FolderDialog.ShowDialog = DialogResult.OK Then
-            dataSaveTextBox.Text = FolderDialog.SelectedPath
+        If fileSaveFolderBrowserDialog.ShowDialog = DialogResult.OK Then
+            dataSaveTextBox.Text = fileSaveFolderBrowserDialog.SelectedPath
         End If
     End Sub
 
@@ -372,7 +364,7 @@ Partial Public NotInheritable Class OptionsPanel
     End Sub
 
     Private Sub EnableFirstOption(ByVal sender As Object, ByVal e As EventArgs)
-        GetFirstPanel2.Enabled = reviewCollectionCheckBox.Checked
+        reviewCollectionPanel.Enabled = reviewCollectionCheckBox.Checked
     End Sub
 
     Private Sub EnableSecondOption(ByVal sender As Object, ByVal e As EventArgs)
@@ -402,7 +394,7 @@ Partial Public NotInheritable Class OptionsPanel
         ' The box that was not just edited is moved to match the edited one, so the upper box's
         ' index never stays below the lower box's. For example, with lower = 4 and upper = 2,
         ' picking 7 for the lower box sets the upper to 7, while picking 1 for the upper sets the lower to 1.
-        If GroupBoxThird.Visible Then
+        If taobaoSiteGroupBox.Visible Then
             Dim lowerIndex As Integer = CInt(taobaoSiteCreditLowerPictureBox.Tag)
             Dim upperIndex As Integer = CInt(taobaoSiteCreditUpperPictureBox.Tag)
             If target Is taobaoSiteCreditLowerPictureBox Then
@@ -416,7 +408,7 @@ Partial Public NotInheritable Class OptionsPanel
             End If
             taobaoSiteCreditLowerPictureBox.Image = CType(ImagePickerComboBox.Items(CInt(taobaoSiteCreditLowerPictureBox.Tag)), Image)
             taobaoSiteCreditUpperPictureBox.Image = CType(ImagePickerComboBox.Items(CInt(taobaoSiteCreditUpperPictureBox.Tag)), Image)
-        ElseIf GetThirdGroupBox.Visible Then
+        ElseIf taobaoShopCollectionGroupBox.Visible Then
             Dim lowerIndex As Integer = CInt(taobaoShopCreditLowerPictureBox.Tag)
             Dim upperIndex As Integer = CInt(taobaoShopCreditUpperPictureBox.Tag)
             If target Is taobaoShopCreditLowerPictureBox Then
@@ -435,7 +427,7 @@ Partial Public NotInheritable Class OptionsPanel
     End Sub
 
     Private Sub ShowImagePicker(ByVal sender As Object, ByVal e As EventArgs)
-        If (GroupBoxThird.Visible AndAlso creditRangeCheckBox.Checked) OrElse (GetThirdGroupBox.Visible AndAlso shopCreditRangeCheckBox.Checked) Then
+        If (taobaoSiteGroupBox.Visible AndAlso creditRangeCheckBox.Checked) OrElse (taobaoShopCollectionGroupBox.Visible AndAlso shopCreditRangeCheckBox.Checked) Then
             If ImagePickerComboBox.Items.Count = 0 Then
                 ' The list is filled only once, on first use. Choose is 1-based, which is why it
                 ' receives index + 1, and this gives picker indexes 0 to 19.
@@ -444,14 +436,14 @@ Partial Public NotInheritable Class OptionsPanel
                 Next
             End If
             ' The picker is reparented to the clicked box's grandparent. Its position is the box
-            ' offset plus the TableLayoutFirst offset, moved 3 pixels up and left so that it
+            ' offset plus the taobaoSiteCreditTableLayoutPanel offset, moved 3 pixels up and left so that it
             ' covers the box.
             ImagePickerComboBox.Parent = CType(sender, Control).Parent.Parent
             ImagePickerComboBox.BringToFront()
             ' Tag is set before SelectedIndex, so any selection handler already sees the clicked
             ' box as the target.
             ImagePickerComboBox.Tag = sender
-            Dim pickerLocation As New Point(CType(sender, PictureBox).Left + TableLayoutFirst.Left, CType(sender, PictureBox).Top + TableLayoutFirst.Top)
+            Dim pickerLocation As New Point(CType(sender, PictureBox).Left + taobaoSiteCreditTableLayoutPanel.Left, CType(sender, PictureBox).Top + taobaoSiteCreditTableLayoutPanel.Top)
             pickerLocation.Offset(-3, -3)
             ImagePickerComboBox.Location = pickerLocation
             ImagePickerComboBox.SelectedIndex = CInt(CType(sender, PictureBox).Tag)
@@ -463,9 +455,9 @@ Partial Public NotInheritable Class OptionsPanel
         ' CheckedChanged fires on both the radio being unchecked and the one being checked, so
         ' only the checked one continues.
         If Not CType(sender, RadioButton).Checked Then Exit Sub
-        GroupBoxThird.Visible = taobaoSiteRadioButton.Checked
-        GroupBoxFourth.Visible = taobaoOffSiteRadioButton.Checked
-        GetThirdGroupBox.Visible = taobaoShopRadioButton.Checked
+        taobaoSiteGroupBox.Visible = taobaoSiteRadioButton.Checked
+        taobaoOffSiteGroupBox.Visible = taobaoOffSiteRadioButton.Checked
+        taobaoShopCollectionGroupBox.Visible = taobaoShopRadioButton.Checked
         reviewCollectionCheckBox.Enabled = Not taobaoShopRadioButton.Checked
         ' When taobaoShopRadioButton is checked, both dependent checkboxes are forced off and
         ' disabled.

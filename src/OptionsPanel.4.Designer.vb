@@ -1,20 +1,20 @@
 Partial Class OptionsPanel
     Inherits System.Windows.Forms.UserControl
 
-    Friend WithEvents groupBox3 As System.Windows.Forms.GroupBox
+    Friend WithEvents pendingImportDataGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents pendingImportDataTreeView As System.Windows.Forms.TreeView
     Friend WithEvents enableAdvancedUploadCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents advancedUploadSaveButton As System.Windows.Forms.Button
-    Friend WithEvents groupBox5 As System.Windows.Forms.GroupBox
+    Friend WithEvents advancedUploadSchemeGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents advancedUploadSchemeNameTextBox As System.Windows.Forms.TextBox
     Friend WithEvents advancedUploadRemarkTextBox As System.Windows.Forms.TextBox
     Friend WithEvents advancedUploadDataNameTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents captionLabel44 As System.Windows.Forms.Label
-    Friend WithEvents captionLabel43 As System.Windows.Forms.Label
-    Friend WithEvents captionLabel42 As System.Windows.Forms.Label
-    Friend WithEvents captionLabel9 As System.Windows.Forms.Label
+    Friend WithEvents advancedUploadDataNameLabel As System.Windows.Forms.Label
+    Friend WithEvents advancedUploadRemarkLabel As System.Windows.Forms.Label
+    Friend WithEvents advancedUploadSchemeNameLabel As System.Windows.Forms.Label
+    Friend WithEvents advancedUploadSchemeInfoLabel As System.Windows.Forms.Label
     Friend WithEvents advancedUploadCustomPanel As System.Windows.Forms.Panel
-    Friend WithEvents captionLabel45 As System.Windows.Forms.Label
+    Friend WithEvents advancedUploadValueLabel As System.Windows.Forms.Label
     Friend WithEvents advancedUploadIncrementNumericUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents advancedUploadIncrementCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents advancedUploadValueIdLabel As System.Windows.Forms.Label
@@ -37,7 +37,7 @@ Partial Class OptionsPanel
     ''' </summary>
     Friend WithEvents toolTip1 As System.Windows.Forms.ToolTip
     Friend WithEvents sqlTesterButton As System.Windows.Forms.Button
-    Friend WithEvents groupBox6 As System.Windows.Forms.GroupBox
+    Friend WithEvents customDataGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents advancedUploadAddButton As System.Windows.Forms.Button
     Friend WithEvents advancedUploadNewButton As System.Windows.Forms.Button
     ''' <summary>
@@ -46,9 +46,9 @@ Partial Class OptionsPanel
     ''' by name and are unaffected by order.
     ''' </summary>
     Friend WithEvents imageList1 As System.Windows.Forms.ImageList
-    Friend WithEvents groupBox7 As System.Windows.Forms.GroupBox
+    Friend WithEvents loopStorageGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents loopStorageTreeView As System.Windows.Forms.TreeView
-    Friend WithEvents toolStrip1 As System.Windows.Forms.ToolStrip
+    Friend WithEvents loopStorageToolStrip As System.Windows.Forms.ToolStrip
     Friend WithEvents toolStripMenuButton As System.Windows.Forms.ToolStripDropDownButton
     Friend WithEvents advancedUploadOpenButton As System.Windows.Forms.Button
     Friend WithEvents storageTestTabPage As System.Windows.Forms.TabPage
@@ -57,7 +57,7 @@ Partial Class OptionsPanel
     Friend WithEvents sqlStatementLabel As System.Windows.Forms.Label
     Friend WithEvents fileInfoPanel As System.Windows.Forms.Panel
     Friend WithEvents fileInfoLabel As System.Windows.Forms.Label
-    Friend WithEvents toolStrip2 As System.Windows.Forms.ToolStrip
+    Friend WithEvents storageTestToolStrip As System.Windows.Forms.ToolStrip
     Friend WithEvents toolStripFileMenuButton As System.Windows.Forms.ToolStripDropDownButton
     Friend WithEvents openCollectionFileMenuItem As System.Windows.Forms.ToolStripMenuItem
     ''' <summary>

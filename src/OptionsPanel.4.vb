@@ -247,7 +247,7 @@ Partial Public NotInheritable Class OptionsPanel
     ''' list is empty. The tags match the indices the images are taken from elsewhere.
     ''' </summary>
     Public Sub ResetOptionPanel()
-        For Each item As Control In Me.SplitContainerFirst.Panel2.Controls
+        For Each item As Control In Me.taobaoSiteSplitContainer.Panel2.Controls
             If TypeOf item Is CheckBox Then
                 CType(item, CheckBox).Checked = False
             End If
@@ -366,7 +366,7 @@ Partial Public NotInheritable Class OptionsPanel
     End Sub
 
     Public Sub ResetSecondOptionPanel()
-        For Each item As Control In Me.splitContainer5.Panel2.Controls
+        For Each item As Control In Me.taobaoShopSplitContainer.Panel2.Controls
             If TypeOf item Is CheckBox Then
                 CType(item, CheckBox).Checked = False
             End If

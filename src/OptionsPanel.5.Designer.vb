@@ -9,7 +9,7 @@ Partial Class OptionsPanel
     ''' A Splitter resizes the control docked to the same edge just before it in the z-order.
     ''' Changing the docking order of the splitter or its neighbours changes which control it moves.
     ''' </summary>
-    Friend WithEvents splitter1 As System.Windows.Forms.Splitter
+    Friend WithEvents storageTestSplitter As System.Windows.Forms.Splitter
     Friend WithEvents executionResultTextBox As System.Windows.Forms.TextBox
     Friend WithEvents advancedUploadDebugResultGridView As System.Windows.Forms.DataGridView
     Friend WithEvents tableNameLabel As System.Windows.Forms.Label
@@ -18,20 +18,20 @@ Partial Class OptionsPanel
     Friend WithEvents AdvancedUploadDataCountLabel As System.Windows.Forms.Label
     Friend WithEvents sqlStatementTreeView As System.Windows.Forms.TreeView
     Friend WithEvents advancedUploadMyDatabaseComboBox As System.Windows.Forms.ComboBox
-    Friend WithEvents GroupBoxFirst As System.Windows.Forms.GroupBox
-    Friend WithEvents ButtonFirst As System.Windows.Forms.Button
-    Friend WithEvents SplitContainerFirst As System.Windows.Forms.SplitContainer
+    Friend WithEvents taobaoSiteCategoryGroupBox As System.Windows.Forms.GroupBox
+    Friend WithEvents taobaoSiteGetCategoryButton As System.Windows.Forms.Button
+    Friend WithEvents taobaoSiteSplitContainer As System.Windows.Forms.SplitContainer
     Friend WithEvents taobaoSiteShopLevelComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents taobaoSiteAppKeyTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents TextBoxThird As System.Windows.Forms.TextBox
-    Public WithEvents LabelFourth As System.Windows.Forms.Label
-    Public WithEvents LabelFifth As System.Windows.Forms.Label
-    Friend WithEvents LabelSixth As System.Windows.Forms.Label
+    Friend WithEvents taobaoSiteAppSecretTextBox As System.Windows.Forms.TextBox
+    Public WithEvents taobaoSiteAppKeyLabel As System.Windows.Forms.Label
+    Public WithEvents taobaoSiteAppSecretLabel As System.Windows.Forms.Label
+    Friend WithEvents taobaoSiteShopLevelLabel As System.Windows.Forms.Label
     Friend WithEvents taobaoSiteCreditUpperPictureBox As System.Windows.Forms.PictureBox
     Friend WithEvents taobaoSiteCreditLowerPictureBox As System.Windows.Forms.PictureBox
-    Friend WithEvents TableLayoutFirst As System.Windows.Forms.TableLayoutPanel
-    Friend WithEvents LabelSeventh As System.Windows.Forms.Label
-    Friend WithEvents LabelEighth As System.Windows.Forms.Label
+    Friend WithEvents taobaoSiteCreditTableLayoutPanel As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents taobaoSiteCreditFromLabel As System.Windows.Forms.Label
+    Friend WithEvents taobaoSiteCreditToLabel As System.Windows.Forms.Label
     ''' <summary>
     ''' Like the other lower and upper pairs, these two NumericUpDown controls do not constrain each
     ''' other.
@@ -42,22 +42,22 @@ Partial Class OptionsPanel
     Friend WithEvents taobaoSiteCommissionLowerNumericUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents taobaoSitePriceLowerNumericUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents taobaoSitePromotionLowerNumericUpDown As System.Windows.Forms.NumericUpDown
-    Friend WithEvents LabelNinth As System.Windows.Forms.Label
+    Friend WithEvents taobaoSiteKeywordLabel As System.Windows.Forms.Label
     Friend WithEvents taobaoSitePageCountNumericUpDown As System.Windows.Forms.NumericUpDown
-    Friend WithEvents LabelTenth As System.Windows.Forms.Label
-    Friend WithEvents LabelEleventh As System.Windows.Forms.Label
-    Friend WithEvents GroupBoxSecond As System.Windows.Forms.GroupBox
-    Friend WithEvents ButtonSecond As System.Windows.Forms.Button
+    Friend WithEvents taobaoSitePriceToLabel As System.Windows.Forms.Label
+    Friend WithEvents taobaoSitePromotionToLabel As System.Windows.Forms.Label
+    Friend WithEvents taobaoSiteRegionGroupBox As System.Windows.Forms.GroupBox
+    Friend WithEvents taobaoSiteLoadRegionButton As System.Windows.Forms.Button
     Friend WithEvents taobaoSiteRegionTreeView As System.Windows.Forms.TreeView
-    Friend WithEvents LabelTwelfth As System.Windows.Forms.Label
+    Friend WithEvents taobaoSiteSortLabel As System.Windows.Forms.Label
     Friend WithEvents taobaoSiteSortComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents taobaoSiteDealUpperNumericUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents taobaoSiteDealLowerNumericUpDown As System.Windows.Forms.NumericUpDown
-    Friend WithEvents LabelThirteenth As System.Windows.Forms.Label
-    Friend WithEvents LabelFourteenth As System.Windows.Forms.Label
+    Friend WithEvents taobaoSiteDealToLabel As System.Windows.Forms.Label
+    Friend WithEvents taobaoSiteCommissionToLabel As System.Windows.Forms.Label
     Friend WithEvents taobaoSiteRadioButton As System.Windows.Forms.RadioButton
     Friend WithEvents taobaoOffSiteRadioButton As System.Windows.Forms.RadioButton
-    Friend WithEvents GroupBoxThird As System.Windows.Forms.GroupBox
-    Friend WithEvents GroupBoxFourth As System.Windows.Forms.GroupBox
+    Friend WithEvents taobaoSiteGroupBox As System.Windows.Forms.GroupBox
+    Friend WithEvents taobaoOffSiteGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents totalDealCheckBox As System.Windows.Forms.CheckBox
 End Class

@@ -38,21 +38,21 @@ Partial NotInheritable Class OptionsPanel
     Public WithEvents galleryColumnRadioButton As System.Windows.Forms.RadioButton
     Friend WithEvents articleColumnPanel As System.Windows.Forms.Panel
     Friend WithEvents galleryColumnPanel As System.Windows.Forms.Panel
-    Friend WithEvents splitContainer2 As System.Windows.Forms.SplitContainer
-    Friend WithEvents tableLayoutPanel3 As System.Windows.Forms.TableLayoutPanel
-    Friend WithEvents splitContainer3 As System.Windows.Forms.SplitContainer
-    Friend WithEvents splitContainer4 As System.Windows.Forms.SplitContainer
-    Friend WithEvents tableLayoutPanel4 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents uploadSettingsSplitContainer As System.Windows.Forms.SplitContainer
+    Friend WithEvents articleTableLayoutPanel As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents taobaoSitePidSplitContainer As System.Windows.Forms.SplitContainer
+    Friend WithEvents taobaoOffSiteSplitContainer As System.Windows.Forms.SplitContainer
+    Friend WithEvents taobaoSitePidTableLayoutPanel As System.Windows.Forms.TableLayoutPanel
     Friend WithEvents offSiteCollectShopCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents taobaoShopCollectionGroupBox As System.Windows.Forms.GroupBox
-    Friend WithEvents splitContainer5 As System.Windows.Forms.SplitContainer
-    Friend WithEvents groupBox13 As System.Windows.Forms.GroupBox
+    Friend WithEvents taobaoShopSplitContainer As System.Windows.Forms.SplitContainer
+    Friend WithEvents shopCategoryGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents shopCategoryTreeView As System.Windows.Forms.TreeView
     Friend WithEvents shopCollectionKeywordTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents captionLabel52 As System.Windows.Forms.Label
+    Friend WithEvents shopCollectionKeywordLabel As System.Windows.Forms.Label
     Friend WithEvents shopCollectionSortComboBox As System.Windows.Forms.ComboBox
-    Friend WithEvents captionLabel53 As System.Windows.Forms.Label
-    Friend WithEvents captionLabel54 As System.Windows.Forms.Label
+    Friend WithEvents shopCollectionSortLabel As System.Windows.Forms.Label
+    Friend WithEvents shopCommissionToLabel As System.Windows.Forms.Label
     ''' <summary>
     ''' Each shop lower and upper pair is two independent controls, so neither value limits the
     ''' other.

@@ -4,20 +4,20 @@ Partial Class OptionsPanel
     Friend WithEvents shopCommissionUpperNumericUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents shopCumulativePromotionLowerNumericUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents shopCommissionLowerNumericUpDown As System.Windows.Forms.NumericUpDown
-    Friend WithEvents captionLabel58 As System.Windows.Forms.Label
+    Friend WithEvents shopProductCountToLabel As System.Windows.Forms.Label
     Friend WithEvents shopProductCountLowerNumericUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents shopPageCountNumericUpDown As System.Windows.Forms.NumericUpDown
-    Friend WithEvents captionLabel63 As System.Windows.Forms.Label
-    Friend WithEvents captionLabel66 As System.Windows.Forms.Label
-    Friend WithEvents captionLabel67 As System.Windows.Forms.Label
-    Friend WithEvents tableLayoutPanel5 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents shopCumulativePromotionToLabel As System.Windows.Forms.Label
+    Friend WithEvents shopPageCountUnitLabel As System.Windows.Forms.Label
+    Friend WithEvents taobaoShopCreditFromLabel As System.Windows.Forms.Label
+    Friend WithEvents taobaoShopCreditTableLayoutPanel As System.Windows.Forms.TableLayoutPanel
     Friend WithEvents taobaoShopCreditLowerPictureBox As System.Windows.Forms.PictureBox
-    Friend WithEvents captionLabel68 As System.Windows.Forms.Label
+    Friend WithEvents taobaoShopCreditToLabel As System.Windows.Forms.Label
     Friend WithEvents taobaoShopCreditUpperPictureBox As System.Windows.Forms.PictureBox
     Friend WithEvents shopCollectionAppKeyTextBox As System.Windows.Forms.TextBox
     Friend WithEvents shopCollectionAppSecretTextBox As System.Windows.Forms.TextBox
-    Public WithEvents captionLabel69 As System.Windows.Forms.Label
-    Public WithEvents captionLabel70 As System.Windows.Forms.Label
+    Public WithEvents shopCollectionAppKeyLabel As System.Windows.Forms.Label
+    Public WithEvents shopCollectionAppSecretLabel As System.Windows.Forms.Label
     Friend WithEvents shopCumulativePromotionCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents shopProductCountCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents shopCommissionRateCheckBox As System.Windows.Forms.CheckBox
@@ -27,19 +27,19 @@ Partial Class OptionsPanel
     Friend WithEvents taobaoShopRadioButton As System.Windows.Forms.RadioButton
     Friend WithEvents shopSortAscendingRadioButton As System.Windows.Forms.RadioButton
     Friend WithEvents shopSortDescendingRadioButton As System.Windows.Forms.RadioButton
-    Friend WithEvents groupBox12 As System.Windows.Forms.GroupBox
+    Friend WithEvents channelModelGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents channelModelComboBox As System.Windows.Forms.ComboBox
-    Friend WithEvents groupBox14 As System.Windows.Forms.GroupBox
+    Friend WithEvents galleryChannelModelGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents galleryChannelModelComboBox As System.Windows.Forms.ComboBox
-    Friend WithEvents groupBox15 As System.Windows.Forms.GroupBox
+    Friend WithEvents articleChannelModelGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents articleChannelModelComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents onSiteCollectShopCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents taobaoShopGetCategoryButton As System.Windows.Forms.Button
-    Friend WithEvents tabPage8 As System.Windows.Forms.TabPage
+    Friend WithEvents wordSegmentationTabPage As System.Windows.Forms.TabPage
     Friend WithEvents specialCharacterFilterTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents panel3 As System.Windows.Forms.Panel
+    Friend WithEvents specialFilterButtonPanel As System.Windows.Forms.Panel
     Friend WithEvents saveSpecialFilterButton As System.Windows.Forms.Button
-    Friend WithEvents groupBox16 As System.Windows.Forms.GroupBox
+    Friend WithEvents storageStatementGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents advancedUploadRuleDescriptionTextBox As System.Windows.Forms.TextBox
     Friend WithEvents advancedUploadSourceTextBox As System.Windows.Forms.TextBox
     Friend WithEvents sqlStatementTextBox As System.Windows.Forms.TextBox
@@ -47,8 +47,8 @@ Partial Class OptionsPanel
     ''' Like the other Splitter controls, this one resizes the control docked to the same edge just
     ''' before it in the z-order.
     ''' </summary>
-    Friend WithEvents splitter2 As System.Windows.Forms.Splitter
-    Friend WithEvents splitter3 As System.Windows.Forms.Splitter
+    Friend WithEvents loopStorageTextSplitter As System.Windows.Forms.Splitter
+    Friend WithEvents loopStorageSplitter As System.Windows.Forms.Splitter
     Friend WithEvents loopStorageTextBox As System.Windows.Forms.TextBox
     Friend WithEvents advancedUploadStartDebugButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents insertSqlClearButton As System.Windows.Forms.Button

@@ -8,9 +8,9 @@ Partial Class OptionsPanel
     Friend WithEvents collectionLevel4CategoryListBox As System.Windows.Forms.ListBox
     Friend WithEvents UploadPidConversionPanel As System.Windows.Forms.Panel
     Friend WithEvents PidTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents CaptionLabel71 As System.Windows.Forms.Label
+    Friend WithEvents PidLabel As System.Windows.Forms.Label
     Friend WithEvents UploadApiConversionPanel As System.Windows.Forms.Panel
-    Friend WithEvents GroupBox8 As System.Windows.Forms.GroupBox
+    Friend WithEvents UploadLinkConversionGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents UploadPidConversionRadioButton As System.Windows.Forms.RadioButton
     Friend WithEvents UploadApiConversionRadioButton As System.Windows.Forms.RadioButton
     ''' <summary>
@@ -21,18 +21,18 @@ Partial Class OptionsPanel
     Friend WithEvents TaobaoSiteApiCollectionPanel As System.Windows.Forms.Panel
     Friend WithEvents TaobaoSiteApiCollectionRadioButton As System.Windows.Forms.RadioButton
     Friend WithEvents TaobaoSitePidCollectionRadioButton As System.Windows.Forms.RadioButton
-    Friend WithEvents GroupBox9 As System.Windows.Forms.GroupBox
+    Friend WithEvents taobaoSiteInterfaceGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents TaobaoSitePidCollectionPanel As System.Windows.Forms.Panel
     Friend WithEvents TaobaoSiteMarketAnalysisComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents TaobaoSiteMarketAnalysisButton As System.Windows.Forms.Button
     Friend WithEvents TaobaoSitePidPriceUpperNumericUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents TaobaoSitePidPriceLowerNumericUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents TaobaoSitePidPriceRangeCheckBox As System.Windows.Forms.CheckBox
-    Friend WithEvents CaptionLabel72 As System.Windows.Forms.Label
+    Friend WithEvents TaobaoSitePidPageLabel As System.Windows.Forms.Label
     Friend WithEvents TaobaoSitePidPageNumericUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents TaobaoSitePidKeywordTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents CaptionLabel60 As System.Windows.Forms.Label
-    Friend WithEvents GroupBox10 As System.Windows.Forms.GroupBox
+    Friend WithEvents TaobaoSitePidKeywordLabel As System.Windows.Forms.Label
+    Friend WithEvents TaobaoSitePidOtherConditionsGroupBox As System.Windows.Forms.GroupBox
     ''' <summary>
     ''' CheckedItems and SelectedItems are independent collections. With CheckOnClick at its default
     ''' of False, the first click on an item only selects it and a second click toggles its check.
@@ -42,8 +42,8 @@ Partial Class OptionsPanel
     Friend WithEvents RelatedHotWordsComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents RelatedHotWordsButton As System.Windows.Forms.Button
     Friend WithEvents TaobaoSitePidSortComboBox As System.Windows.Forms.ComboBox
-    Friend WithEvents CaptionLabel73 As System.Windows.Forms.Label
-    Friend WithEvents CaptionLabel74 As System.Windows.Forms.Label
+    Friend WithEvents TaobaoSitePidSortLabel As System.Windows.Forms.Label
+    Friend WithEvents TaobaoSiteMarketAnalysisLabel As System.Windows.Forms.Label
     Friend WithEvents LinkConversionTabPage As System.Windows.Forms.TabPage
     Friend WithEvents ConversionToolOptionsPanel As System.Windows.Forms.Panel
     Friend WithEvents ConversionToolKeyTableLayoutPanel As System.Windows.Forms.TableLayoutPanel

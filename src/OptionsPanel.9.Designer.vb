@@ -12,26 +12,26 @@ Partial NotInheritable Class OptionsPanel
     Friend WithEvents toolStripSeparator6 As ToolStripSeparator
     Friend WithEvents goToSelectedMenuItem As ToolStripMenuItem
     Friend WithEvents insertSqlLabel As Label
-    Friend WithEvents splitter4 As Splitter
+    Friend WithEvents insertSqlSplitter As Splitter
     Friend WithEvents insertSqlPanel As Panel
     Friend WithEvents insertToolStripButton As ToolStripButton
     Friend WithEvents updateToolStripButton As ToolStripButton
     Friend WithEvents deleteToolStripButton As ToolStripButton
     Friend WithEvents loopAcquisitionDataMenuItem As ToolStripMenuItem
     Friend WithEvents loopRatesMenuItem As ToolStripMenuItem
-    Friend WithEvents tableLayoutPanel8 As TableLayoutPanel
-    Friend WithEvents captionLabel79 As Label
-    Friend WithEvents captionLabel80 As Label
+    Friend WithEvents advancedUploadDataFieldTableLayoutPanel As TableLayoutPanel
+    Friend WithEvents advancedUploadDataLabel As Label
+    Friend WithEvents advancedUploadFieldLabel As Label
     Friend WithEvents advancedUploadDataTextBox As TextBox
     Friend WithEvents advancedUploadFieldTextBox As TextBox
     Friend WithEvents insertSqlInputPanel As Panel
-    Friend WithEvents captionLabel78 As Label
-    Friend WithEvents captionLabel75 As Label
+    Friend WithEvents insertSqlValueLabel As Label
+    Friend WithEvents insertSqlTableLabel As Label
     Friend WithEvents advancedUploadInsertSqlAddButton As Button
     Friend WithEvents insertSqlValueTextBox As TextBox
     Friend WithEvents customStatementToolStripButton As ToolStripButton
     Friend WithEvents toolStripSeparator7 As ToolStripSeparator
-    Friend WithEvents toolStripButton3 As ToolStripButton
+    Friend WithEvents refreshToolStripButton As ToolStripButton
     Friend WithEvents toolStripSeparator8 As ToolStripSeparator
     Friend WithEvents advancedUploadTableTextBox As TextBox
     Friend WithEvents advancedUploadInsertSqlListView As ListView
@@ -39,8 +39,8 @@ Partial NotInheritable Class OptionsPanel
     ''' The first column shows the ListViewItem's Text, which is SubItems(0); the second shows
     ''' SubItems(1).
     ''' </summary>
-    Friend WithEvents columnHeader3 As ColumnHeader
-    Friend WithEvents columnHeader4 As ColumnHeader
+    Friend WithEvents insertSqlFieldColumnHeader As ColumnHeader
+    Friend WithEvents insertSqlDataColumnHeader As ColumnHeader
     Public WithEvents articlesOnlyCheckBox As CheckBox
     Friend WithEvents pidHelpPanel As Panel
     Public WithEvents pidInputPanel As Panel
@@ -49,17 +49,17 @@ Partial NotInheritable Class OptionsPanel
     ''' Cell values are typed Object. An empty cell holds Nothing, or DBNull.Value when the grid is
     ''' bound to a DataTable, so convert each cell only after checking for both.
     ''' </summary>
-    Friend WithEvents column1 As DataGridViewTextBoxColumn
-    Friend WithEvents column2 As DataGridViewTextBoxColumn
-    Friend WithEvents column3 As DataGridViewTextBoxColumn
-    Friend WithEvents column4 As DataGridViewTextBoxColumn
-    Friend WithEvents column5 As DataGridViewTextBoxColumn
-    Friend WithEvents column6 As DataGridViewTextBoxColumn
+    Friend WithEvents taskNameColumn As DataGridViewTextBoxColumn
+    Friend WithEvents categoryColumn As DataGridViewTextBoxColumn
+    Friend WithEvents keywordColumn As DataGridViewTextBoxColumn
+    Friend WithEvents priceRangeColumn As DataGridViewTextBoxColumn
+    Friend WithEvents collectionUrlColumn As DataGridViewTextBoxColumn
+    Friend WithEvents pageCountColumn As DataGridViewTextBoxColumn
     ''' <summary>
     ''' Value is a Decimal; convert it to Integer before using it as a port number.
     ''' </summary>
     Friend WithEvents databasePortNumericUpDown As NumericUpDown
-    Public WithEvents captionLabel76 As Label
+    Public WithEvents databasePortLabel As Label
 
     Public Sub InitializeItemList()
         InitializeComponents()

@@ -24,19 +24,19 @@ Partial Public NotInheritable Class OptionsPanel
 
     Public WithEvents DatabaseUserTextBox As System.Windows.Forms.TextBox
 
-    Public WithEvents NameLabel As System.Windows.Forms.Label
+    Public WithEvents databaseUserLabel As System.Windows.Forms.Label
 
     Public WithEvents databaseNameTextBox As System.Windows.Forms.TextBox
 
-    Public WithEvents CaptionLabel2 As System.Windows.Forms.Label
+    Public WithEvents databaseNameLabel As System.Windows.Forms.Label
 
     Public WithEvents databaseAddressTextBox As System.Windows.Forms.TextBox
 
-    Public WithEvents SizeLabel As System.Windows.Forms.Label
+    Public WithEvents databaseAddressLabel As System.Windows.Forms.Label
 
-    Public WithEvents DateLabel As System.Windows.Forms.Label
+    Public WithEvents databasePasswordLabel As System.Windows.Forms.Label
 
-    Public WithEvents OwnerLabel As System.Windows.Forms.Label
+    Public WithEvents websiteProgramLabel As System.Windows.Forms.Label
 
     Public WithEvents CollectionSettingsTabPage As System.Windows.Forms.TabPage
 
@@ -81,7 +81,6 @@ Partial Public NotInheritable Class OptionsPanel
 
     Public WithEvents dataSaveTextBox As System.Windows.Forms.TextBox
 
-    Public WithEvents TagTextBox As System.Windows.Forms.TextBox
 
     Public WithEvents keywordTextBox As System.Windows.Forms.TextBox
 
@@ -116,15 +115,15 @@ Partial Public NotInheritable Class OptionsPanel
 
     Public WithEvents collectionLinkTextBox As System.Windows.Forms.TextBox
 
-    Public WithEvents NoteLabel As System.Windows.Forms.Label
+    Public WithEvents collectionLinkLabel As System.Windows.Forms.Label
 
-    Public WithEvents TitleLabel As System.Windows.Forms.Label
+    Public WithEvents priceToLabel As System.Windows.Forms.Label
 
-    Public WithEvents StatusLabel As System.Windows.Forms.Label
+    Public WithEvents pageToLabel As System.Windows.Forms.Label
 
-    Public WithEvents HintLabel As System.Windows.Forms.Label
+    Public WithEvents pageUnitLabel As System.Windows.Forms.Label
 
-    Public WithEvents WarningLabel As System.Windows.Forms.Label
+    Public WithEvents collectionSiteLabel As System.Windows.Forms.Label
 
     Public WithEvents CollectionSiteComboBox As System.Windows.Forms.ComboBox
 

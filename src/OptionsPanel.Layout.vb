@@ -18,12 +18,12 @@ Partial Public NotInheritable Class OptionsPanel
         taskManagementTabControl = DockIn(taskManagementGroupBox, New TabControl, DockStyle.Fill)
         taskManagementTipGroupBox = DockIn(taskManagementGroupBox, New GroupBox, DockStyle.Bottom, "操作提示", 72)
         helpTitleLabel = Place(taskManagementTipGroupBox, New Label, 8, 18, 160, 18, "提示")
-        SetSecondTextBox2 = Place(taskManagementTipGroupBox, New TextBox, 170, 16, 200, 21)
-        SetSecondTextBox2.ReadOnly = True
+        helpTitleTextBox = Place(taskManagementTipGroupBox, New TextBox, 170, 16, 200, 21)
+        helpTitleTextBox.ReadOnly = True
         helpDescriptionLabel = Place(taskManagementTipGroupBox, New Label, 8, 40, 700, 28, "将鼠标移到设置项上可查看说明。")
-        GetPictureBox1 = Place(taskManagementTipGroupBox, New PictureBox, 860, 16, 24, 24)
-        ButtonSlot5 = Place(taskManagementTipGroupBox, New Button, 780, 16, 75, 23, "标签编辑")
-        ButtonSlot5.Visible = False
+        labelControlPictureBox = Place(taskManagementTipGroupBox, New PictureBox, 860, 16, 24, 24)
+        labelEditButton = Place(taskManagementTipGroupBox, New Button, 780, 16, 75, 23, "标签编辑")
+        labelEditButton.Visible = False
         trialNoticeLabel = DockIn(taskManagementGroupBox, New Label, DockStyle.Top, "试用版：部分功能受限，注册后可使用全部功能。", 20)
         trialNoticeLabel.ForeColor = Color.Red
         trialNoticeLabel.Visible = False
@@ -37,24 +37,24 @@ Partial Public NotInheritable Class OptionsPanel
         LinkConversionTabPage = AddPage(taskManagementTabControl, New TabPage, "链接转换")
 
         '== 数据库设置
-        captionLabel38 = Place(databaseSettingsTabPage, New Label, 20, 23, 90, 18, "已存数据库:")
+        savedDatabaseLabel = Place(databaseSettingsTabPage, New Label, 20, 23, 90, 18, "已存数据库:")
         myDatabaseComboBox = Place(databaseSettingsTabPage, New ComboBox, 115, 20, 220, 21)
         myDatabaseComboBox.DropDownStyle = ComboBoxStyle.DropDownList
         deleteDatabaseInfoButton = Place(databaseSettingsTabPage, New Button, 345, 19, 75, 23, "删除")
-        captionLabel39 = Place(databaseSettingsTabPage, New Label, 20, 58, 90, 18, "配置名称:")
+        databaseSettingsNameLabel = Place(databaseSettingsTabPage, New Label, 20, 58, 90, 18, "配置名称:")
         databaseSettingsNameTextBox = Place(databaseSettingsTabPage, New TextBox, 115, 55, 220, 21)
-        SizeLabel = Place(databaseSettingsTabPage, New Label, 20, 88, 90, 18, "数据库地址:")
+        databaseAddressLabel = Place(databaseSettingsTabPage, New Label, 20, 88, 90, 18, "数据库地址:")
         databaseAddressTextBox = Place(databaseSettingsTabPage, New TextBox, 115, 85, 220, 21)
-        captionLabel76 = Place(databaseSettingsTabPage, New Label, 345, 88, 40, 18, "端口:")
+        databasePortLabel = Place(databaseSettingsTabPage, New Label, 345, 88, 40, 18, "端口:")
         databasePortNumericUpDown = Spin(databaseSettingsTabPage, 390, 85, 70, 0, 65535, 0, 3306)
-        CaptionLabel2 = Place(databaseSettingsTabPage, New Label, 20, 118, 90, 18, "数据库名:")
+        databaseNameLabel = Place(databaseSettingsTabPage, New Label, 20, 118, 90, 18, "数据库名:")
         databaseNameTextBox = Place(databaseSettingsTabPage, New TextBox, 115, 115, 220, 21)
-        NameLabel = Place(databaseSettingsTabPage, New Label, 20, 148, 90, 18, "用户名:")
+        databaseUserLabel = Place(databaseSettingsTabPage, New Label, 20, 148, 90, 18, "用户名:")
         DatabaseUserTextBox = Place(databaseSettingsTabPage, New TextBox, 115, 145, 220, 21)
-        DateLabel = Place(databaseSettingsTabPage, New Label, 20, 178, 90, 18, "密码:")
+        databasePasswordLabel = Place(databaseSettingsTabPage, New Label, 20, 178, 90, 18, "密码:")
         databasePasswordTextBox = Place(databaseSettingsTabPage, New TextBox, 115, 175, 220, 21)
         databasePasswordTextBox.PasswordChar = "*"c
-        OwnerLabel = Place(databaseSettingsTabPage, New Label, 20, 208, 90, 18, "网站程序:")
+        websiteProgramLabel = Place(databaseSettingsTabPage, New Label, 20, 208, 90, 18, "网站程序:")
         websiteProgramComboBox = Place(databaseSettingsTabPage, New ComboBox, 115, 205, 220, 21)
         websiteProgramComboBox.DropDownStyle = ComboBoxStyle.DropDownList
         websiteProgramComboBox.Items.Add(StringTable.GetString(305073327))
@@ -77,66 +77,66 @@ Partial Public NotInheritable Class OptionsPanel
         taobaoOffSiteRadioButton.Checked = True
 
         '== 采集设置：淘宝站内
-        GroupBoxThird = Place(CollectionSettingsTabPage, New GroupBox, 5, 30, 945, 330, "淘宝站内采集")
-        GroupBoxThird.Visible = False
-        SplitContainerFirst = DockIn(GroupBoxThird, New SplitContainer, DockStyle.Fill)
-        Split(SplitContainerFirst, 260)
-        GroupBox9 = DockIn(GroupBoxThird, New GroupBox, DockStyle.Top, "采集接口", 42)
-        TaobaoSiteApiCollectionRadioButton = Place(GroupBox9, New RadioButton, 10, 16, 100, 20, "API采集")
-        TaobaoSitePidCollectionRadioButton = Place(GroupBox9, New RadioButton, 120, 16, 100, 20, "PID采集")
+        taobaoSiteGroupBox = Place(CollectionSettingsTabPage, New GroupBox, 5, 30, 945, 330, "淘宝站内采集")
+        taobaoSiteGroupBox.Visible = False
+        taobaoSiteSplitContainer = DockIn(taobaoSiteGroupBox, New SplitContainer, DockStyle.Fill)
+        Split(taobaoSiteSplitContainer, 260)
+        taobaoSiteInterfaceGroupBox = DockIn(taobaoSiteGroupBox, New GroupBox, DockStyle.Top, "采集接口", 42)
+        TaobaoSiteApiCollectionRadioButton = Place(taobaoSiteInterfaceGroupBox, New RadioButton, 10, 16, 100, 20, "API采集")
+        TaobaoSitePidCollectionRadioButton = Place(taobaoSiteInterfaceGroupBox, New RadioButton, 120, 16, 100, 20, "PID采集")
         TaobaoSiteApiCollectionRadioButton.Checked = True
-        GroupBoxFirst = DockIn(SplitContainerFirst.Panel1, New GroupBox, DockStyle.Fill, "商品类目")
-        taobaoSiteCategoryTreeView = DockIn(GroupBoxFirst, New TreeView, DockStyle.Fill)
+        taobaoSiteCategoryGroupBox = DockIn(taobaoSiteSplitContainer.Panel1, New GroupBox, DockStyle.Fill, "商品类目")
+        taobaoSiteCategoryTreeView = DockIn(taobaoSiteCategoryGroupBox, New TreeView, DockStyle.Fill)
         taobaoSiteCategoryTreeView.CheckBoxes = True
-        ButtonFirst = DockIn(GroupBoxFirst, New Button, DockStyle.Top, "获取类目", 25)
-        FreeSelectCheckBox = DockIn(GroupBoxFirst, New CheckBox, DockStyle.Bottom, "自由选择类目", 20)
-        GroupBoxSecond = DockIn(SplitContainerFirst.Panel1, New GroupBox, DockStyle.Bottom, "所在地区", 130)
-        taobaoSiteRegionTreeView = DockIn(GroupBoxSecond, New TreeView, DockStyle.Fill)
+        taobaoSiteGetCategoryButton = DockIn(taobaoSiteCategoryGroupBox, New Button, DockStyle.Top, "获取类目", 25)
+        FreeSelectCheckBox = DockIn(taobaoSiteCategoryGroupBox, New CheckBox, DockStyle.Bottom, "自由选择类目", 20)
+        taobaoSiteRegionGroupBox = DockIn(taobaoSiteSplitContainer.Panel1, New GroupBox, DockStyle.Bottom, "所在地区", 130)
+        taobaoSiteRegionTreeView = DockIn(taobaoSiteRegionGroupBox, New TreeView, DockStyle.Fill)
         taobaoSiteRegionTreeView.CheckBoxes = True
         taobaoSiteRegionTreeView.Nodes.Add(StringTable.GetString(305094166), "【无】").Checked = True
-        ButtonSecond = DockIn(GroupBoxSecond, New Button, DockStyle.Top, "加载地区", 25)
-        Dim sitePanel As SplitterPanel = SplitContainerFirst.Panel2
+        taobaoSiteLoadRegionButton = DockIn(taobaoSiteRegionGroupBox, New Button, DockStyle.Top, "加载地区", 25)
+        Dim sitePanel As SplitterPanel = taobaoSiteSplitContainer.Panel2
         TaobaoSiteApiCollectionPanel = DockIn(sitePanel, New Panel, DockStyle.Top, Nothing, 86)
-        LabelFourth = Place(TaobaoSiteApiCollectionPanel, New Label, 5, 7, 70, 18, "AppKey:")
+        taobaoSiteAppKeyLabel = Place(TaobaoSiteApiCollectionPanel, New Label, 5, 7, 70, 18, "AppKey:")
         taobaoSiteAppKeyTextBox = Place(TaobaoSiteApiCollectionPanel, New TextBox, 80, 4, 150, 21)
-        LabelFifth = Place(TaobaoSiteApiCollectionPanel, New Label, 240, 7, 80, 18, "AppSecret:")
-        TextBoxThird = Place(TaobaoSiteApiCollectionPanel, New TextBox, 325, 4, 200, 21)
-        LabelSixth = Place(TaobaoSiteApiCollectionPanel, New Label, 5, 34, 70, 18, "店铺等级:")
+        taobaoSiteAppSecretLabel = Place(TaobaoSiteApiCollectionPanel, New Label, 240, 7, 80, 18, "AppSecret:")
+        taobaoSiteAppSecretTextBox = Place(TaobaoSiteApiCollectionPanel, New TextBox, 325, 4, 200, 21)
+        taobaoSiteShopLevelLabel = Place(TaobaoSiteApiCollectionPanel, New Label, 5, 34, 70, 18, "店铺等级:")
         taobaoSiteShopLevelComboBox = Place(TaobaoSiteApiCollectionPanel, New ComboBox, 80, 31, 150, 21)
         taobaoSiteShopLevelComboBox.DropDownStyle = ComboBoxStyle.DropDownList
         taobaoSiteShopLevelComboBox.Items.AddRange(New Object() {"不限", "1(彩色钻石店)", "2(黄金店铺)", "3(旺铺专业版)", "78(C店)", "7(三皇冠账户)", "9(四皇冠账户)", "11(五皇冠账户)", "14(一钻账户)", "16(二钻账户)", "18(三钻账户)", "20五钻账户以及以上所有月币月捷豹客户"})
-        LabelTwelfth = Place(TaobaoSiteApiCollectionPanel, New Label, 240, 34, 80, 18, "排序方式:")
+        taobaoSiteSortLabel = Place(TaobaoSiteApiCollectionPanel, New Label, 240, 34, 80, 18, "排序方式:")
         taobaoSiteSortComboBox = Place(TaobaoSiteApiCollectionPanel, New ComboBox, 325, 31, 200, 21)
         taobaoSiteSortComboBox.DropDownStyle = ComboBoxStyle.DropDownList
         taobaoSiteSortComboBox.Items.AddRange(New Object() {"默认排序", StringTable.GetString(305077048), StringTable.GetString(305076999), StringTable.GetString(305077015), StringTable.GetString(305071333), StringTable.GetString(305071307), StringTable.GetString(305071314), StringTable.GetString(305071289), StringTable.GetString(305071233), StringTable.GetString(305071205), StringTable.GetString(305071178), StringTable.GetString(305071188)})
-        LabelNinth = Place(TaobaoSiteApiCollectionPanel, New Label, 5, 61, 70, 18, "关键字:")
+        taobaoSiteKeywordLabel = Place(TaobaoSiteApiCollectionPanel, New Label, 5, 61, 70, 18, "关键字:")
         taobaoSiteKeywordTextBox = Place(TaobaoSiteApiCollectionPanel, New TextBox, 80, 58, 300, 21)
         onSiteCollectShopCheckBox = Place(TaobaoSiteApiCollectionPanel, New CheckBox, 390, 59, 130, 20, "同时采集店铺")
         totalDealCheckBox = Place(sitePanel, New CheckBox, 5, 92, 100, 20, "累计成交")
         taobaoSiteDealLowerNumericUpDown = Spin(sitePanel, 110, 91, 90, 0, 99999999)
-        LabelThirteenth = Place(sitePanel, New Label, 205, 94, 20, 18, "至")
+        taobaoSiteDealToLabel = Place(sitePanel, New Label, 205, 94, 20, 18, "至")
         taobaoSiteDealUpperNumericUpDown = Spin(sitePanel, 225, 91, 90, 0, 99999999)
         taobaoSitePriceRangeCheckBox = Place(sitePanel, New CheckBox, 5, 118, 100, 20, "价格区间")
         taobaoSitePriceLowerNumericUpDown = Spin(sitePanel, 110, 117, 90, 0, 99999999, 2)
-        LabelTenth = Place(sitePanel, New Label, 205, 120, 20, 18, "至")
+        taobaoSitePriceToLabel = Place(sitePanel, New Label, 205, 120, 20, 18, "至")
         taobaoSitePriceUpperNumericUpDown = Spin(sitePanel, 225, 117, 90, 0, 99999999, 2)
         thirtyDayPromotionCheckBox = Place(sitePanel, New CheckBox, 5, 144, 100, 20, "30天推广量")
         taobaoSitePromotionLowerNumericUpDown = Spin(sitePanel, 110, 143, 90, 0, 99999999)
-        LabelEleventh = Place(sitePanel, New Label, 205, 146, 20, 18, "至")
+        taobaoSitePromotionToLabel = Place(sitePanel, New Label, 205, 146, 20, 18, "至")
         taobaoSitePromotionUpperNumericUpDown = Spin(sitePanel, 225, 143, 90, 0, 99999999)
         commissionRateCheckBox = Place(sitePanel, New CheckBox, 5, 170, 100, 20, "佣金比率(%)")
         taobaoSiteCommissionLowerNumericUpDown = Spin(sitePanel, 110, 169, 90, 0, 100, 2)
-        LabelFourteenth = Place(sitePanel, New Label, 205, 172, 20, 18, "至")
+        taobaoSiteCommissionToLabel = Place(sitePanel, New Label, 205, 172, 20, 18, "至")
         taobaoSiteCommissionUpperNumericUpDown = Spin(sitePanel, 225, 169, 90, 0, 100, 2)
         collectPageCountCheckBox = Place(sitePanel, New CheckBox, 5, 196, 100, 20, "采集页数")
         taobaoSitePageCountNumericUpDown = Spin(sitePanel, 110, 195, 90, 1, 9999, 0, 1)
         creditRangeCheckBox = Place(sitePanel, New CheckBox, 5, 224, 100, 20, "信用范围")
-        TableLayoutFirst = Place(sitePanel, New TableLayoutPanel, 110, 220, 210, 30)
-        TableLayoutFirst.ColumnCount = 4
-        LabelSeventh = Cell(TableLayoutFirst, New Label, 0, 0, "从")
-        taobaoSiteCreditLowerPictureBox = Cell(TableLayoutFirst, New PictureBox, 1, 0)
-        LabelEighth = Cell(TableLayoutFirst, New Label, 2, 0, "到")
-        taobaoSiteCreditUpperPictureBox = Cell(TableLayoutFirst, New PictureBox, 3, 0)
+        taobaoSiteCreditTableLayoutPanel = Place(sitePanel, New TableLayoutPanel, 110, 220, 210, 30)
+        taobaoSiteCreditTableLayoutPanel.ColumnCount = 4
+        taobaoSiteCreditFromLabel = Cell(taobaoSiteCreditTableLayoutPanel, New Label, 0, 0, "从")
+        taobaoSiteCreditLowerPictureBox = Cell(taobaoSiteCreditTableLayoutPanel, New PictureBox, 1, 0)
+        taobaoSiteCreditToLabel = Cell(taobaoSiteCreditTableLayoutPanel, New Label, 2, 0, "到")
+        taobaoSiteCreditUpperPictureBox = Cell(taobaoSiteCreditTableLayoutPanel, New PictureBox, 3, 0)
         taobaoSiteCreditLowerPictureBox.Tag = 0
         taobaoSiteCreditUpperPictureBox.Tag = 19
         Dim pointPanel As Panel = Place(sitePanel, New Panel, 5, 252, 560, 54)
@@ -172,55 +172,55 @@ Partial Public NotInheritable Class OptionsPanel
         TaobaoSitePidCollectionPanel = DockIn(sitePanel, New Panel, DockStyle.Fill)
         TaobaoSitePidCollectionPanel.Visible = False
         TaobaoSitePidCollectionPanel.BringToFront()
-        splitContainer3 = DockIn(TaobaoSitePidCollectionPanel, New SplitContainer, DockStyle.Fill)
-        Split(splitContainer3, 380)
-        tableLayoutPanel4 = DockIn(splitContainer3.Panel1, New TableLayoutPanel, DockStyle.Fill)
-        tableLayoutPanel4.ColumnCount = 3
-        CaptionLabel60 = Cell(tableLayoutPanel4, New Label, 0, 0, "模板名称:")
-        TaobaoSitePidKeywordTextBox = Cell(tableLayoutPanel4, New TextBox, 1, 0)
-        CaptionLabel72 = Cell(tableLayoutPanel4, New Label, 0, 1, "采集页数:")
-        TaobaoSitePidPageNumericUpDown = Cell(tableLayoutPanel4, Spin(Nothing, 0, 0, 90, 1, 100, 0, 1), 1, 1)
-        TaobaoSitePidPriceRangeCheckBox = Cell(tableLayoutPanel4, New CheckBox, 0, 2, "价格区间")
-        TaobaoSitePidPriceLowerNumericUpDown = Cell(tableLayoutPanel4, Spin(Nothing, 0, 0, 90, 0, 99999999, 2), 1, 2)
-        TaobaoSitePidPriceUpperNumericUpDown = Cell(tableLayoutPanel4, Spin(Nothing, 0, 0, 90, 0, 99999999, 2), 2, 2)
-        CaptionLabel73 = Cell(tableLayoutPanel4, New Label, 0, 3, "排序方式:")
-        TaobaoSitePidSortComboBox = Cell(tableLayoutPanel4, New ComboBox, 1, 3)
+        taobaoSitePidSplitContainer = DockIn(TaobaoSitePidCollectionPanel, New SplitContainer, DockStyle.Fill)
+        Split(taobaoSitePidSplitContainer, 380)
+        taobaoSitePidTableLayoutPanel = DockIn(taobaoSitePidSplitContainer.Panel1, New TableLayoutPanel, DockStyle.Fill)
+        taobaoSitePidTableLayoutPanel.ColumnCount = 3
+        TaobaoSitePidKeywordLabel = Cell(taobaoSitePidTableLayoutPanel, New Label, 0, 0, "模板名称:")
+        TaobaoSitePidKeywordTextBox = Cell(taobaoSitePidTableLayoutPanel, New TextBox, 1, 0)
+        TaobaoSitePidPageLabel = Cell(taobaoSitePidTableLayoutPanel, New Label, 0, 1, "采集页数:")
+        TaobaoSitePidPageNumericUpDown = Cell(taobaoSitePidTableLayoutPanel, Spin(Nothing, 0, 0, 90, 1, 100, 0, 1), 1, 1)
+        TaobaoSitePidPriceRangeCheckBox = Cell(taobaoSitePidTableLayoutPanel, New CheckBox, 0, 2, "价格区间")
+        TaobaoSitePidPriceLowerNumericUpDown = Cell(taobaoSitePidTableLayoutPanel, Spin(Nothing, 0, 0, 90, 0, 99999999, 2), 1, 2)
+        TaobaoSitePidPriceUpperNumericUpDown = Cell(taobaoSitePidTableLayoutPanel, Spin(Nothing, 0, 0, 90, 0, 99999999, 2), 2, 2)
+        TaobaoSitePidSortLabel = Cell(taobaoSitePidTableLayoutPanel, New Label, 0, 3, "排序方式:")
+        TaobaoSitePidSortComboBox = Cell(taobaoSitePidTableLayoutPanel, New ComboBox, 1, 3)
         TaobaoSitePidSortComboBox.DropDownStyle = ComboBoxStyle.DropDownList
         TaobaoSitePidSortComboBox.Items.AddRange(New Object() {StringTable.GetString(305071167), StringTable.GetString(305071153), StringTable.GetString(305071104), StringTable.GetString(305071120), StringTable.GetString(305071614), StringTable.GetString(305071565), StringTable.GetString(305071580)})
-        CaptionLabel74 = Cell(tableLayoutPanel4, New Label, 0, 4, "市场分析:")
-        TaobaoSiteMarketAnalysisComboBox = Cell(tableLayoutPanel4, New ComboBox, 1, 4)
-        TaobaoSiteMarketAnalysisButton = Cell(tableLayoutPanel4, New Button, 2, 4, "分析")
-        RelatedHotWordsComboBox = Cell(tableLayoutPanel4, New ComboBox, 1, 5)
-        RelatedHotWordsButton = Cell(tableLayoutPanel4, New Button, 2, 5, "相关热词")
-        GroupBox10 = DockIn(splitContainer3.Panel2, New GroupBox, DockStyle.Fill, "其它条件")
-        TaobaoSitePidOtherConditionsCheckedListBox = DockIn(GroupBox10, New CheckedListBox, DockStyle.Fill)
+        TaobaoSiteMarketAnalysisLabel = Cell(taobaoSitePidTableLayoutPanel, New Label, 0, 4, "市场分析:")
+        TaobaoSiteMarketAnalysisComboBox = Cell(taobaoSitePidTableLayoutPanel, New ComboBox, 1, 4)
+        TaobaoSiteMarketAnalysisButton = Cell(taobaoSitePidTableLayoutPanel, New Button, 2, 4, "分析")
+        RelatedHotWordsComboBox = Cell(taobaoSitePidTableLayoutPanel, New ComboBox, 1, 5)
+        RelatedHotWordsButton = Cell(taobaoSitePidTableLayoutPanel, New Button, 2, 5, "相关热词")
+        TaobaoSitePidOtherConditionsGroupBox = DockIn(taobaoSitePidSplitContainer.Panel2, New GroupBox, DockStyle.Fill, "其它条件")
+        TaobaoSitePidOtherConditionsCheckedListBox = DockIn(TaobaoSitePidOtherConditionsGroupBox, New CheckedListBox, DockStyle.Fill)
         TaobaoSitePidOtherConditionsCheckedListBox.CheckOnClick = True
-        TaobaoSitePidGetOtherConditionsButton = DockIn(GroupBox10, New Button, DockStyle.Top, "获取其它条件", 25)
+        TaobaoSitePidGetOtherConditionsButton = DockIn(TaobaoSitePidOtherConditionsGroupBox, New Button, DockStyle.Top, "获取其它条件", 25)
 
         '== 采集设置：自定义站点
-        GroupBoxFourth = Place(CollectionSettingsTabPage, New GroupBox, 5, 30, 945, 330, "自定义站点采集")
-        splitContainer4 = DockIn(GroupBoxFourth, New SplitContainer, DockStyle.Fill)
-        Split(splitContainer4, 440)
-        WarningLabel = Place(splitContainer4.Panel1, New Label, 0, 3, 75, 18, "采集站点:")
-        CollectionSiteComboBox = Place(splitContainer4.Panel1, New ComboBox, 80, 0, 200, 21)
+        taobaoOffSiteGroupBox = Place(CollectionSettingsTabPage, New GroupBox, 5, 30, 945, 330, "自定义站点采集")
+        taobaoOffSiteSplitContainer = DockIn(taobaoOffSiteGroupBox, New SplitContainer, DockStyle.Fill)
+        Split(taobaoOffSiteSplitContainer, 440)
+        collectionSiteLabel = Place(taobaoOffSiteSplitContainer.Panel1, New Label, 0, 3, 75, 18, "采集站点:")
+        CollectionSiteComboBox = Place(taobaoOffSiteSplitContainer.Panel1, New ComboBox, 80, 0, 200, 21)
         CollectionSiteComboBox.DropDownStyle = ComboBoxStyle.DropDownList
         CollectionSiteComboBox.Items.AddRange(New Object() {StringTable.GetString(305102183), StringTable.GetString(305102204), StringTable.GetString(305102718)})
-        来源确认 = Place(splitContainer4.Panel1, 来源确认, 285, 0, 70, 23, "确认")
-        添加采集列表 = Place(splitContainer4.Panel1, 添加采集列表, 360, 0, 75, 23, "刷新列表")
-        groupBox1 = Place(splitContainer4.Panel1, New GroupBox, 0, 26, 435, 280, "商品分类")
-        collectionLevel1CategoryListBox = Place(groupBox1, New ListBox, 6, 18, 102, 254)
-        collectionLevel2CategoryListBox = Place(groupBox1, New ListBox, 112, 18, 102, 254)
-        collectionLevel3CategoryListBox = Place(groupBox1, New ListBox, 218, 18, 102, 254)
-        collectionLevel4CategoryListBox = Place(groupBox1, New ListBox, 324, 18, 102, 254)
-        Dim customPanel As SplitterPanel = splitContainer4.Panel2
-        NoteLabel = Place(customPanel, New Label, 5, 8, 70, 18, "采集链接:")
+        来源确认 = Place(taobaoOffSiteSplitContainer.Panel1, 来源确认, 285, 0, 70, 23, "确认")
+        添加采集列表 = Place(taobaoOffSiteSplitContainer.Panel1, 添加采集列表, 360, 0, 75, 23, "刷新列表")
+        collectionCategoryGroupBox = Place(taobaoOffSiteSplitContainer.Panel1, New GroupBox, 0, 26, 435, 280, "商品分类")
+        collectionLevel1CategoryListBox = Place(collectionCategoryGroupBox, New ListBox, 6, 18, 102, 254)
+        collectionLevel2CategoryListBox = Place(collectionCategoryGroupBox, New ListBox, 112, 18, 102, 254)
+        collectionLevel3CategoryListBox = Place(collectionCategoryGroupBox, New ListBox, 218, 18, 102, 254)
+        collectionLevel4CategoryListBox = Place(collectionCategoryGroupBox, New ListBox, 324, 18, 102, 254)
+        Dim customPanel As SplitterPanel = taobaoOffSiteSplitContainer.Panel2
+        collectionLinkLabel = Place(customPanel, New Label, 5, 8, 70, 18, "采集链接:")
         collectionLinkTextBox = Place(customPanel, New TextBox, 80, 5, 400, 21)
         keywordCheckBox = Place(customPanel, New CheckBox, 5, 36, 80, 20, "关键字")
         keywordTextBox = Place(customPanel, New TextBox, 90, 35, 200, 21)
         keywordTextBox.Enabled = False
         priceRangeCheckBox = Place(customPanel, New CheckBox, 5, 64, 80, 20, "价格区间")
         priceLowerLimitNumericUpDown = Spin(customPanel, 90, 63, 90, 0, 99999999, 2)
-        TitleLabel = Place(customPanel, New Label, 185, 66, 20, 18, "至")
+        priceToLabel = Place(customPanel, New Label, 185, 66, 20, 18, "至")
         PriceUpperLimitNumericUpDown = Spin(customPanel, 205, 63, 90, 0, 99999999, 2)
         priceLowerLimitNumericUpDown.Enabled = False
         PriceUpperLimitNumericUpDown.Enabled = False
@@ -228,9 +228,9 @@ Partial Public NotInheritable Class OptionsPanel
         pageRangeRadioButton = Place(customPanel, New RadioButton, 90, 92, 80, 20, "指定页")
         allPagesRadioButton.Checked = True
         startPageNumericUpDown = Spin(customPanel, 175, 91, 70, 0, 9999)
-        StatusLabel = Place(customPanel, New Label, 250, 94, 20, 18, "至")
+        pageToLabel = Place(customPanel, New Label, 250, 94, 20, 18, "至")
         endPageNumericUpDown = Spin(customPanel, 270, 91, 70, 0, 9999)
-        HintLabel = Place(customPanel, New Label, 345, 94, 20, 18, "页")
+        pageUnitLabel = Place(customPanel, New Label, 345, 94, 20, 18, "页")
         startPageNumericUpDown.Enabled = False
         endPageNumericUpDown.Enabled = False
         onlyGuideProductsCheckBox = Place(customPanel, New CheckBox, 5, 120, 150, 20, "只采集导购商品")
@@ -240,20 +240,20 @@ Partial Public NotInheritable Class OptionsPanel
         '== 采集设置：淘宝店铺
         taobaoShopCollectionGroupBox = Place(CollectionSettingsTabPage, New GroupBox, 5, 30, 945, 330, "淘宝店铺采集")
         taobaoShopCollectionGroupBox.Visible = False
-        splitContainer5 = DockIn(taobaoShopCollectionGroupBox, New SplitContainer, DockStyle.Fill)
-        Split(splitContainer5, 260)
-        groupBox13 = DockIn(splitContainer5.Panel1, New GroupBox, DockStyle.Fill, "店铺类目")
-        shopCategoryTreeView = DockIn(groupBox13, New TreeView, DockStyle.Fill)
+        taobaoShopSplitContainer = DockIn(taobaoShopCollectionGroupBox, New SplitContainer, DockStyle.Fill)
+        Split(taobaoShopSplitContainer, 260)
+        shopCategoryGroupBox = DockIn(taobaoShopSplitContainer.Panel1, New GroupBox, DockStyle.Fill, "店铺类目")
+        shopCategoryTreeView = DockIn(shopCategoryGroupBox, New TreeView, DockStyle.Fill)
         shopCategoryTreeView.CheckBoxes = True
-        taobaoShopGetCategoryButton = DockIn(groupBox13, New Button, DockStyle.Top, "获取店铺类目", 25)
-        Dim shopPanel As SplitterPanel = splitContainer5.Panel2
-        captionLabel69 = Place(shopPanel, New Label, 5, 7, 70, 18, "AppKey:")
+        taobaoShopGetCategoryButton = DockIn(shopCategoryGroupBox, New Button, DockStyle.Top, "获取店铺类目", 25)
+        Dim shopPanel As SplitterPanel = taobaoShopSplitContainer.Panel2
+        shopCollectionAppKeyLabel = Place(shopPanel, New Label, 5, 7, 70, 18, "AppKey:")
         shopCollectionAppKeyTextBox = Place(shopPanel, New TextBox, 80, 4, 150, 21)
-        captionLabel70 = Place(shopPanel, New Label, 240, 7, 80, 18, "AppSecret:")
+        shopCollectionAppSecretLabel = Place(shopPanel, New Label, 240, 7, 80, 18, "AppSecret:")
         shopCollectionAppSecretTextBox = Place(shopPanel, New TextBox, 325, 4, 200, 21)
-        captionLabel52 = Place(shopPanel, New Label, 5, 34, 70, 18, "关键字:")
+        shopCollectionKeywordLabel = Place(shopPanel, New Label, 5, 34, 70, 18, "关键字:")
         shopCollectionKeywordTextBox = Place(shopPanel, New TextBox, 80, 31, 150, 21)
-        captionLabel53 = Place(shopPanel, New Label, 240, 34, 80, 18, "排序方式:")
+        shopCollectionSortLabel = Place(shopPanel, New Label, 240, 34, 80, 18, "排序方式:")
         shopCollectionSortComboBox = Place(shopPanel, New ComboBox, 325, 31, 120, 21)
         shopCollectionSortComboBox.DropDownStyle = ComboBoxStyle.DropDownList
         shopCollectionSortComboBox.Items.AddRange(New Object() {"默认排序", StringTable.GetString(305071547), StringTable.GetString(305071493), StringTable.GetString(305071505)})
@@ -262,29 +262,29 @@ Partial Public NotInheritable Class OptionsPanel
         shopSortDescendingRadioButton.Checked = True
         shopCommissionRateCheckBox = Place(shopPanel, New CheckBox, 5, 92, 100, 20, "佣金比率(%)")
         shopCommissionLowerNumericUpDown = Spin(shopPanel, 110, 91, 90, 0, 100, 2)
-        captionLabel54 = Place(shopPanel, New Label, 205, 94, 20, 18, "至")
+        shopCommissionToLabel = Place(shopPanel, New Label, 205, 94, 20, 18, "至")
         shopCommissionUpperNumericUpDown = Spin(shopPanel, 225, 91, 90, 0, 100, 2)
         shopProductCountCheckBox = Place(shopPanel, New CheckBox, 5, 118, 100, 20, "商品数量")
         shopProductCountLowerNumericUpDown = Spin(shopPanel, 110, 117, 90, 0, 99999999)
-        captionLabel58 = Place(shopPanel, New Label, 205, 120, 20, 18, "至")
+        shopProductCountToLabel = Place(shopPanel, New Label, 205, 120, 20, 18, "至")
         shopProductCountUpperNumericUpDown = Spin(shopPanel, 225, 117, 90, 0, 99999999)
         shopCumulativePromotionCheckBox = Place(shopPanel, New CheckBox, 5, 144, 100, 20, "累计推广量")
         shopCumulativePromotionLowerNumericUpDown = Spin(shopPanel, 110, 143, 90, 0, 99999999)
-        captionLabel63 = Place(shopPanel, New Label, 205, 146, 20, 18, "至")
+        shopCumulativePromotionToLabel = Place(shopPanel, New Label, 205, 146, 20, 18, "至")
         shopCumulativePromotionUpperNumericUpDown = Spin(shopPanel, 225, 143, 90, 0, 99999999)
         shopPageCountCheckBox = Place(shopPanel, New CheckBox, 5, 170, 100, 20, "采集页数")
         shopPageCountNumericUpDown = Spin(shopPanel, 110, 169, 90, 1, 9999, 0, 1)
-        captionLabel66 = Place(shopPanel, New Label, 205, 172, 20, 18, "页")
+        shopPageCountUnitLabel = Place(shopPanel, New Label, 205, 172, 20, 18, "页")
         shopCreditRangeCheckBox = Place(shopPanel, New CheckBox, 5, 224, 100, 20, "信用范围")
-        tableLayoutPanel5 = Place(shopPanel, New TableLayoutPanel, 110, 220, 210, 30)
-        tableLayoutPanel5.ColumnCount = 4
-        captionLabel67 = Cell(tableLayoutPanel5, New Label, 0, 0, "从")
-        taobaoShopCreditLowerPictureBox = Cell(tableLayoutPanel5, New PictureBox, 1, 0)
-        captionLabel68 = Cell(tableLayoutPanel5, New Label, 2, 0, "到")
-        taobaoShopCreditUpperPictureBox = Cell(tableLayoutPanel5, New PictureBox, 3, 0)
+        taobaoShopCreditTableLayoutPanel = Place(shopPanel, New TableLayoutPanel, 110, 220, 210, 30)
+        taobaoShopCreditTableLayoutPanel.ColumnCount = 4
+        taobaoShopCreditFromLabel = Cell(taobaoShopCreditTableLayoutPanel, New Label, 0, 0, "从")
+        taobaoShopCreditLowerPictureBox = Cell(taobaoShopCreditTableLayoutPanel, New PictureBox, 1, 0)
+        taobaoShopCreditToLabel = Cell(taobaoShopCreditTableLayoutPanel, New Label, 2, 0, "到")
+        taobaoShopCreditUpperPictureBox = Cell(taobaoShopCreditTableLayoutPanel, New PictureBox, 3, 0)
         taobaoShopCreditLowerPictureBox.Tag = 0
         taobaoShopCreditUpperPictureBox.Tag = 19
-        For Each c As Control In New Control() {LabelSeventh, LabelEighth, captionLabel67, captionLabel68}
+        For Each c As Control In New Control() {taobaoSiteCreditFromLabel, taobaoSiteCreditToLabel, taobaoShopCreditFromLabel, taobaoShopCreditToLabel}
             c.Width = 24
         Next
         For Each c As Control In New Control() {taobaoSiteCreditUpperPictureBox, taobaoSiteCreditLowerPictureBox, taobaoShopCreditLowerPictureBox, taobaoShopCreditUpperPictureBox}
@@ -327,11 +327,11 @@ Partial Public NotInheritable Class OptionsPanel
 
         '== 上传设置
         uploadSettingsTabPage.AutoScroll = True
-        splitContainer2 = DockIn(uploadSettingsTabPage, New SplitContainer, DockStyle.Fill)
-        Split(splitContainer2, 470)
-        Dim upPanel As SplitterPanel = splitContainer2.Panel1
+        uploadSettingsSplitContainer = DockIn(uploadSettingsTabPage, New SplitContainer, DockStyle.Fill)
+        Split(uploadSettingsSplitContainer, 470)
+        Dim upPanel As SplitterPanel = uploadSettingsSplitContainer.Panel1
         upPanel.AutoScroll = True
-        CaptionLabel14 = Place(upPanel, New Label, 5, 8, 80, 18, "上传数据库:")
+        DatabaseLabel = Place(upPanel, New Label, 5, 8, 80, 18, "上传数据库:")
         DatabaseComboBox = Place(upPanel, New ComboBox, 90, 5, 200, 21)
         DatabaseComboBox.DropDownStyle = ComboBoxStyle.DropDownList
         getColumnButton = Place(upPanel, New Button, 300, 4, 80, 23, "获取栏目")
@@ -339,19 +339,19 @@ Partial Public NotInheritable Class OptionsPanel
         _uploadColumnRadioButton = Place(_uploadColumnGroupBox, New RadioButton, 6, 18, 20, 20)
         _uploadColumnComboBox = Place(_uploadColumnGroupBox, New ComboBox, 28, 17, 185, 21)
         _uploadColumnRadioButton.Checked = True
-        groupBox12 = Place(upPanel, New GroupBox, 235, 32, 220, 48, "频道模型")
-        channelModelComboBox = Place(groupBox12, New ComboBox, 6, 17, 205, 21)
-        CaptionLabel15 = Place(upPanel, New Label, 5, 90, 80, 18, "审核状态:")
+        channelModelGroupBox = Place(upPanel, New GroupBox, 235, 32, 220, 48, "频道模型")
+        channelModelComboBox = Place(channelModelGroupBox, New ComboBox, 6, 17, 205, 21)
+        ReviewStatusLabel = Place(upPanel, New Label, 5, 90, 80, 18, "审核状态:")
         ReviewStatusComboBox = Place(upPanel, New ComboBox, 90, 87, 120, 21)
-        CaptionLabel16 = Place(upPanel, New Label, 220, 90, 70, 18, "文章来源:")
+        ArticleSourceLabel = Place(upPanel, New Label, 220, 90, 70, 18, "文章来源:")
         ArticleSourceTextBox = Place(upPanel, New TextBox, 295, 87, 160, 21)
         favoriteCountLabel = Place(upPanel, New Label, 5, 118, 80, 18, "收藏数:")
         favoriteCountLowerNumericUpDown = Spin(upPanel, 90, 115, 80, 0, 99999999)
-        CaptionLabel19 = Place(upPanel, New Label, 175, 118, 20, 18, "至")
+        FavoriteCountToLabel = Place(upPanel, New Label, 175, 118, 20, 18, "至")
         FavoriteCountUpperNumericUpDown = Spin(upPanel, 195, 115, 80, 0, 99999999)
-        CaptionLabel17 = Place(upPanel, New Label, 5, 146, 80, 18, "点击数:")
+        ClickCountLabel = Place(upPanel, New Label, 5, 146, 80, 18, "点击数:")
         ClickCountLowerNumericUpDown = Spin(upPanel, 90, 143, 80, 0, 99999999)
-        CaptionLabel22 = Place(upPanel, New Label, 175, 146, 20, 18, "至")
+        ClickCountToLabel = Place(upPanel, New Label, 175, 146, 20, 18, "至")
         ClickCountUpperNumericUpDown = Spin(upPanel, 195, 143, 80, 0, 99999999)
         PseudoOriginalTitleCheckBox = Place(upPanel, New CheckBox, 5, 174, 100, 20, "标题伪原创")
         PseudoOriginalBodyCheckBox = Place(upPanel, New CheckBox, 110, 174, 100, 20, "内容伪原创")
@@ -374,23 +374,23 @@ Partial Public NotInheritable Class OptionsPanel
         For Each box As ComboBox In New ComboBox() {AddTagComboBox, AddInternalLinkComboBox, ResizeImageComboBox, ThumbnailComboBox, ImageWatermarkComboBox}
             box.DropDownStyle = ComboBoxStyle.DropDownList
         Next
-        CaptionLabel34 = Place(upPanel, New Label, 5, 342, 450, 18, "以上处理在上传前按顺序执行。")
-        GroupBox8 = Place(upPanel, New GroupBox, 5, 364, 450, 130, "链接转换")
-        UploadPidConversionRadioButton = Place(GroupBox8, New RadioButton, 8, 16, 100, 20, "PID转换")
-        UploadApiConversionRadioButton = Place(GroupBox8, New RadioButton, 120, 16, 100, 20, "API转换")
+        ProcessingOrderNoteLabel = Place(upPanel, New Label, 5, 342, 450, 18, "以上处理在上传前按顺序执行。")
+        UploadLinkConversionGroupBox = Place(upPanel, New GroupBox, 5, 364, 450, 130, "链接转换")
+        UploadPidConversionRadioButton = Place(UploadLinkConversionGroupBox, New RadioButton, 8, 16, 100, 20, "PID转换")
+        UploadApiConversionRadioButton = Place(UploadLinkConversionGroupBox, New RadioButton, 120, 16, 100, 20, "API转换")
         UploadPidConversionRadioButton.Checked = True
-        UploadPidConversionPanel = Place(GroupBox8, New Panel, 4, 40, 440, 86)
+        UploadPidConversionPanel = Place(UploadLinkConversionGroupBox, New Panel, 4, 40, 440, 86)
         taoDianJinUserPidCheckBox = Place(UploadPidConversionPanel, New CheckBox, 4, 2, 200, 20, "淘点金用户PID")
         pidInputPanel = Place(UploadPidConversionPanel, New Panel, 0, 26, 440, 30)
-        CaptionLabel71 = Place(pidInputPanel, New Label, 4, 6, 40, 18, "PID:")
+        PidLabel = Place(pidInputPanel, New Label, 4, 6, 40, 18, "PID:")
         PidTextBox = Place(pidInputPanel, New TextBox, 50, 3, 300, 21)
         pidHelpPanel = Place(UploadPidConversionPanel, New Panel, 0, 56, 440, 28)
         howToGetPidLinkLabel = Place(pidHelpPanel, New LinkLabel, 4, 6, 200, 18, "如何获取PID?")
-        UploadApiConversionPanel = Place(GroupBox8, New Panel, 4, 40, 440, 86)
+        UploadApiConversionPanel = Place(UploadLinkConversionGroupBox, New Panel, 4, 40, 440, 86)
         UploadApiConversionPanel.Visible = False
-        CaptionLabel20 = Place(UploadApiConversionPanel, New Label, 4, 8, 80, 18, "AppKey:")
+        AppKeyLabel = Place(UploadApiConversionPanel, New Label, 4, 8, 80, 18, "AppKey:")
         AppKeyTextBox = Place(UploadApiConversionPanel, New TextBox, 90, 5, 250, 21)
-        CaptionLabel21 = Place(UploadApiConversionPanel, New Label, 4, 36, 80, 18, "AppSecret:")
+        AppSecretLabel = Place(UploadApiConversionPanel, New Label, 4, 36, 80, 18, "AppSecret:")
         AppSecretTextBox = Place(UploadApiConversionPanel, New TextBox, 90, 33, 250, 21)
         Place(upPanel, New Label, 5, 680, 60, 18, "表名:")
         tableNameTextBox = Place(upPanel, tableNameTextBox, 70, 677, 150, 21)
@@ -402,38 +402,38 @@ Partial Public NotInheritable Class OptionsPanel
         enableSpecialUploadCheckBox = Place(upPanel, New CheckBox, 5, 500, 200, 20, "启用文章/图集上传")
         specialUploadTabControl = Place(upPanel, New TabControl, 5, 522, 450, 150)
         articleTabPage = AddPage(specialUploadTabControl, New TabPage, "文章")
-        tableLayoutPanel3 = DockIn(articleTabPage, New TableLayoutPanel, DockStyle.Fill)
-        tableLayoutPanel3.ColumnCount = 2
-        articleColumnGroupBox = Cell(tableLayoutPanel3, New GroupBox, 0, 0, "文章栏目")
+        articleTableLayoutPanel = DockIn(articleTabPage, New TableLayoutPanel, DockStyle.Fill)
+        articleTableLayoutPanel.ColumnCount = 2
+        articleColumnGroupBox = Cell(articleTableLayoutPanel, New GroupBox, 0, 0, "文章栏目")
         articleColumnGroupBox.Size = New Size(210, 60)
         articleColumnPanel = Place(articleColumnGroupBox, New Panel, 4, 16, 202, 40)
         articleColumnRadioButton = Place(articleColumnPanel, New RadioButton, 2, 4, 20, 20)
         articleColumnRadioButton.Checked = True
         articleColumnComboBox = Place(articleColumnPanel, New ComboBox, 24, 3, 170, 21)
-        groupBox15 = Cell(tableLayoutPanel3, New GroupBox, 1, 0, "文章频道模型")
-        groupBox15.Size = New Size(210, 60)
-        articleChannelModelComboBox = Place(groupBox15, New ComboBox, 6, 20, 195, 21)
+        articleChannelModelGroupBox = Cell(articleTableLayoutPanel, New GroupBox, 1, 0, "文章频道模型")
+        articleChannelModelGroupBox.Size = New Size(210, 60)
+        articleChannelModelComboBox = Place(articleChannelModelGroupBox, New ComboBox, 6, 20, 195, 21)
         galleryTabPage = AddPage(specialUploadTabControl, New TabPage, "图集")
         galleryColumnGroupBox = Place(galleryTabPage, New GroupBox, 4, 4, 210, 60, "图集栏目")
         galleryColumnPanel = Place(galleryColumnGroupBox, New Panel, 4, 16, 202, 40)
         galleryColumnRadioButton = Place(galleryColumnPanel, New RadioButton, 2, 4, 20, 20)
         galleryColumnRadioButton.Checked = True
         galleryColumnComboBox = Place(galleryColumnPanel, New ComboBox, 24, 3, 170, 21)
-        groupBox14 = Place(galleryTabPage, New GroupBox, 220, 4, 210, 60, "图集频道模型")
-        galleryChannelModelComboBox = Place(groupBox14, New ComboBox, 6, 20, 195, 21)
+        galleryChannelModelGroupBox = Place(galleryTabPage, New GroupBox, 220, 4, 210, 60, "图集频道模型")
+        galleryChannelModelComboBox = Place(galleryChannelModelGroupBox, New ComboBox, 6, 20, 195, 21)
         galleryArticleCountLabel = Place(galleryTabPage, New Label, 4, 74, 110, 18, "每图集文章数:")
         galleryArticleCountNumericUpDown = Spin(galleryTabPage, 120, 71, 80, 0, 9999)
 
-        ContentGroupBox = DockIn(splitContainer2.Panel2, New GroupBox, DockStyle.Fill, "内容模板")
+        ContentGroupBox = DockIn(uploadSettingsSplitContainer.Panel2, New GroupBox, DockStyle.Fill, "内容模板")
         ContentTabControl = DockIn(ContentGroupBox, New TabControl, DockStyle.Fill)
         FilesTabPage = AddPage(ContentTabControl, New TabPage, "模板")
         _codeTabPage = AddPage(ContentTabControl, New TabPage, "代码")
-        _extraTabPage2 = AddPage(ContentTabControl, New TabPage, "预览")
-        CaptionLabel10 = Place(FilesTabPage, New Label, 5, 10, 70, 18, "现有模板:")
+        _contentPreviewTabPage = AddPage(ContentTabControl, New TabPage, "预览")
+        ExistingTemplateLabel = Place(FilesTabPage, New Label, 5, 10, 70, 18, "现有模板:")
         ExistingTemplateComboBox = Place(FilesTabPage, New ComboBox, 80, 7, 200, 21)
         ExistingTemplateComboBox.DropDownStyle = ComboBoxStyle.DropDownList
         DeleteContentTemplateButton = Place(FilesTabPage, New Button, 290, 6, 75, 23, "删除")
-        CaptionLabel23 = Place(FilesTabPage, New Label, 5, 40, 70, 18, "模板名称:")
+        ContentTemplateNameLabel = Place(FilesTabPage, New Label, 5, 40, 70, 18, "模板名称:")
         _contentTemplateNameTextBox = Place(FilesTabPage, New TextBox, 80, 37, 200, 21)
         ContentSaveButton = Place(FilesTabPage, New Button, 290, 36, 75, 23, "保存")
         IP绑定 = Place(FilesTabPage, IP绑定, 5, 66, 360, 50, "IP绑定")
@@ -441,19 +441,19 @@ Partial Public NotInheritable Class OptionsPanel
         _contentTextBox = DockIn(_codeTabPage, New TextBox, DockStyle.Fill)
         _contentTextBox.Multiline = True
         _contentTextBox.ScrollBars = ScrollBars.Both
-        _contentWebBrowser = DockIn(_extraTabPage2, New WebBrowser, DockStyle.Fill)
-        EnableFtpUploadCheckBox = DockIn(splitContainer2.Panel2, New CheckBox, DockStyle.Bottom, "启用FTP上传图片", 22)
-        FtpSettingsGroupBox = DockIn(splitContainer2.Panel2, New GroupBox, DockStyle.Bottom, "FTP设置", 200)
-        CaptionLabel24 = Place(FtpSettingsGroupBox, New Label, 8, 22, 70, 18, "服务器:")
+        _contentWebBrowser = DockIn(_contentPreviewTabPage, New WebBrowser, DockStyle.Fill)
+        EnableFtpUploadCheckBox = DockIn(uploadSettingsSplitContainer.Panel2, New CheckBox, DockStyle.Bottom, "启用FTP上传图片", 22)
+        FtpSettingsGroupBox = DockIn(uploadSettingsSplitContainer.Panel2, New GroupBox, DockStyle.Bottom, "FTP设置", 200)
+        FtpServerLabel = Place(FtpSettingsGroupBox, New Label, 8, 22, 70, 18, "服务器:")
         FtpServerTextBox = Place(FtpSettingsGroupBox, New TextBox, 80, 19, 200, 21)
-        CaptionLabel25 = Place(FtpSettingsGroupBox, New Label, 290, 22, 40, 18, "端口:")
+        FtpPortLabel = Place(FtpSettingsGroupBox, New Label, 290, 22, 40, 18, "端口:")
         FtpPortNumericUpDown = Spin(FtpSettingsGroupBox, 335, 19, 70, 0, 65535, 0, 21)
-        CaptionLabel26 = Place(FtpSettingsGroupBox, New Label, 8, 50, 70, 18, "用户名:")
+        FtpUsernameLabel = Place(FtpSettingsGroupBox, New Label, 8, 50, 70, 18, "用户名:")
         FtpUsernameTextBox = Place(FtpSettingsGroupBox, New TextBox, 80, 47, 200, 21)
-        CaptionLabel27 = Place(FtpSettingsGroupBox, New Label, 8, 78, 70, 18, "密码:")
+        FtpPasswordLabel = Place(FtpSettingsGroupBox, New Label, 8, 78, 70, 18, "密码:")
         FtpPasswordTextBox = Place(FtpSettingsGroupBox, New TextBox, 80, 75, 200, 21)
         FtpPasswordTextBox.PasswordChar = "*"c
-        captionLabel7 = Place(FtpSettingsGroupBox, New Label, 8, 106, 70, 18, "目录:")
+        ftpServerFolderLabel = Place(FtpSettingsGroupBox, New Label, 8, 106, 70, 18, "目录:")
         ftpServerFolderTextBox = Place(FtpSettingsGroupBox, New TextBox, 80, 103, 200, 21)
         ftpDirectoryLabel = Place(FtpSettingsGroupBox, New Label, 8, 132, 440, 18, "")
         UploadFileRadioButton = Place(FtpSettingsGroupBox, New RadioButton, 8, 156, 120, 20, "上传文件")
@@ -464,19 +464,19 @@ Partial Public NotInheritable Class OptionsPanel
         '== 任务列表
         _taskManagementGridView = DockIn(_taskListTabPage, New DataGridView, DockStyle.Fill)
         Dim taskTop As Panel = DockIn(_taskListTabPage, New Panel, DockStyle.Top, Nothing, 34)
-        _captionLabel28 = Place(taskTop, New Label, 5, 9, 70, 18, "任务名称:")
+        _taskNameLabel = Place(taskTop, New Label, 5, 9, 70, 18, "任务名称:")
         _taskNameTextBox = Place(taskTop, New TextBox, 80, 6, 220, 21)
         _saveTaskButton = Place(taskTop, New Button, 310, 5, 80, 24, "保存任务")
         editTaskButton = Place(taskTop, New Button, 395, 5, 80, 24, "编辑任务")
         deleteTaskButton = Place(taskTop, New Button, 480, 5, 80, 24, "删除任务")
-        column1 = TextColumn("任务名称")
-        column2 = TextColumn("分类")
-        column3 = TextColumn("关键字")
-        column4 = TextColumn("价格区间")
-        column5 = TextColumn("采集地址")
-        column6 = TextColumn("页数")
+        taskNameColumn = TextColumn("任务名称")
+        categoryColumn = TextColumn("分类")
+        keywordColumn = TextColumn("关键字")
+        priceRangeColumn = TextColumn("价格区间")
+        collectionUrlColumn = TextColumn("采集地址")
+        pageCountColumn = TextColumn("页数")
         With _taskManagementGridView
-            .Columns.AddRange(New DataGridViewColumn() {column1, column2, column3, column4, column5, column6})
+            .Columns.AddRange(New DataGridViewColumn() {taskNameColumn, categoryColumn, keywordColumn, priceRangeColumn, collectionUrlColumn, pageCountColumn})
             .AllowUserToAddRows = False
             .ReadOnly = True
             .MultiSelect = False
@@ -492,9 +492,9 @@ Partial Public NotInheritable Class OptionsPanel
         _imageWatermarkTabPage = AddPage(_mainTabControl, New TabPage, "图片水印")
         pseudoOriginalTabPage = AddPage(secondaryTabControl, New TabPage, "伪原创词库")
         tagAndInternalLinkTabPage = AddPage(secondaryTabControl, New TabPage, "标签与内链")
-        tabPage8 = AddPage(_mainTabControl, New TabPage, "分词字库")
+        wordSegmentationTabPage = AddPage(_mainTabControl, New TabPage, "分词字库")
 
-        _captionLabel6 = Place(_resizeImageTabPage, New Label, 8, 12, 70, 18, "方案名称:")
+        _resizeSchemeNameLabel = Place(_resizeImageTabPage, New Label, 8, 12, 70, 18, "方案名称:")
         _resizeSchemeNameTextBox = Place(_resizeImageTabPage, New TextBox, 80, 9, 160, 21)
         _resizeSchemeSaveButton = Place(_resizeImageTabPage, New Button, 250, 8, 75, 23, "保存")
         _resizeSchemeListComboBox = Place(_resizeImageTabPage, New ComboBox, 80, 38, 160, 21)
@@ -508,18 +508,18 @@ Partial Public NotInheritable Class OptionsPanel
         _resizeWidthRadioButton = Place(resizeSide, New RadioButton, 0, 2, 110, 20, "按宽度")
         _resizeHeightRadioButton = Place(resizeSide, New RadioButton, 120, 2, 110, 20, "按高度")
         _resizeWidthRadioButton.Checked = True
-        _captionLabel35 = Place(_resizeImageTabPage, New Label, 8, 124, 70, 18, "像素:")
+        _resizePixelLabel = Place(_resizeImageTabPage, New Label, 8, 124, 70, 18, "像素:")
         _resizePixelNumericUpDown = Spin(_resizeImageTabPage, 80, 121, 90, 1, 10000, 0, 400)
         _resizeImagePictureBox = Place(_resizeImageTabPage, New PictureBox, 8, 152, 440, 260)
         _resizeImagePictureBox.SizeMode = PictureBoxSizeMode.Zoom
 
-        _captionLabel36 = Place(_imageWatermarkTabPage, New Label, 8, 12, 70, 18, "方案名称:")
+        _watermarkSchemeNameLabel = Place(_imageWatermarkTabPage, New Label, 8, 12, 70, 18, "方案名称:")
         _watermarkSchemeTextBox = Place(_imageWatermarkTabPage, New TextBox, 80, 9, 160, 21)
         _watermarkSchemeSaveButton = Place(_imageWatermarkTabPage, New Button, 250, 8, 75, 23, "保存")
         _watermarkSchemeListComboBox = Place(_imageWatermarkTabPage, New ComboBox, 80, 38, 160, 21)
         _watermarkSchemeListComboBox.DropDownStyle = ComboBoxStyle.DropDownList
         deleteImageWatermarkButton = Place(_imageWatermarkTabPage, New Button, 250, 37, 75, 23, "删除")
-        _captionLabel37 = Place(_imageWatermarkTabPage, New Label, 8, 70, 70, 18, "水印图片:")
+        _watermarkFileLabel = Place(_imageWatermarkTabPage, New Label, 8, 70, 70, 18, "水印图片:")
         _watermarkFileTextBox = Place(_imageWatermarkTabPage, New TextBox, 80, 67, 260, 21)
         _watermarkFileOpenButton = Place(_imageWatermarkTabPage, New Button, 350, 66, 75, 23, "浏览...")
         _imageWatermarkBaseGroupBox = Place(_imageWatermarkTabPage, New GroupBox, 8, 96, 200, 110, "基准点")
@@ -542,9 +542,9 @@ Partial Public NotInheritable Class OptionsPanel
         _imageWatermarkPictureBox = Place(_imageWatermarkTabPage, New PictureBox, 8, 214, 440, 200)
         _imageWatermarkPictureBox.SizeMode = PictureBoxSizeMode.Zoom
 
-        captionLabel40 = Place(pseudoOriginalTabPage, New Label, 8, 12, 60, 18, "词语:")
+        pseudoOriginalWordLabel = Place(pseudoOriginalTabPage, New Label, 8, 12, 60, 18, "词语:")
         pseudoOriginalWordTextBox = Place(pseudoOriginalTabPage, New TextBox, 70, 9, 150, 21)
-        captionLabel41 = Place(pseudoOriginalTabPage, New Label, 230, 12, 60, 18, "同义词:")
+        pseudoOriginalSynonymLabel = Place(pseudoOriginalTabPage, New Label, 230, 12, 60, 18, "同义词:")
         pseudoOriginalAddWordTextBox = Place(pseudoOriginalTabPage, New TextBox, 290, 9, 150, 21)
         pseudoOriginalAddButton = Place(pseudoOriginalTabPage, New Button, 445, 8, 60, 23, "添加")
         pseudoOriginalSynonymListBox = Place(pseudoOriginalTabPage, New ListBox, 8, 38, 497, 300)
@@ -552,7 +552,7 @@ Partial Public NotInheritable Class OptionsPanel
         pseudoOriginalViewLibraryButton = Place(pseudoOriginalTabPage, New Button, 104, 344, 90, 25, "查看词库")
         pseudoOriginalSaveButton = Place(pseudoOriginalTabPage, New Button, 200, 344, 90, 25, "保存词库")
 
-        _captionLabel32 = Place(tagAndInternalLinkTabPage, New Label, 8, 12, 60, 18, "标签库:")
+        _tagLibraryNameLabel = Place(tagAndInternalLinkTabPage, New Label, 8, 12, 60, 18, "标签库:")
         _tagLibraryNameTextBox = Place(tagAndInternalLinkTabPage, New TextBox, 70, 9, 180, 21)
         _tagLibraryOpenButton = Place(tagAndInternalLinkTabPage, New Button, 255, 8, 60, 23, "打开")
         _tagLibrarySaveButton = Place(tagAndInternalLinkTabPage, New Button, 320, 8, 60, 23, "保存")
@@ -564,68 +564,68 @@ Partial Public NotInheritable Class OptionsPanel
         replaceCharactersButton = Place(tagAndInternalLinkTabPage, New Button, 320, 131, 80, 23, "替换")
         replaceCharactersButton.Enabled = False
         _internalLinkSettingsGroupBox = Place(tagAndInternalLinkTabPage, New GroupBox, 8, 160, 497, 230, "内链设置")
-        captionLabel29 = Place(_internalLinkSettingsGroupBox, New Label, 8, 22, 60, 18, "内链库:")
+        internalLinkLibraryNameLabel = Place(_internalLinkSettingsGroupBox, New Label, 8, 22, 60, 18, "内链库:")
         internalLinkLibraryNameTextBox = Place(_internalLinkSettingsGroupBox, New TextBox, 70, 19, 150, 21)
         internalLinkOpenButton = Place(_internalLinkSettingsGroupBox, New Button, 225, 18, 60, 23, "打开")
         internalLinkImportButton = Place(_internalLinkSettingsGroupBox, New Button, 290, 18, 60, 23, "导入")
         _internalLinkSaveButton = Place(_internalLinkSettingsGroupBox, New Button, 355, 18, 60, 23, "保存")
-        captionLabel30 = Place(_internalLinkSettingsGroupBox, New Label, 8, 50, 60, 18, "关键字:")
+        internalLinkKeywordLabel = Place(_internalLinkSettingsGroupBox, New Label, 8, 50, 60, 18, "关键字:")
         internalLinkKeywordTextBox = Place(_internalLinkSettingsGroupBox, New TextBox, 70, 47, 120, 21)
-        captionLabel31 = Place(_internalLinkSettingsGroupBox, New Label, 195, 50, 40, 18, "链接:")
+        internalLinkUrlLabel = Place(_internalLinkSettingsGroupBox, New Label, 195, 50, 40, 18, "链接:")
         internalLinkUrlTextBox = Place(_internalLinkSettingsGroupBox, New TextBox, 235, 47, 180, 21)
         internalLinkAddButton = Place(_internalLinkSettingsGroupBox, New Button, 420, 46, 60, 23, "添加")
         _internalLinkListView = Place(_internalLinkSettingsGroupBox, New ListView, 8, 76, 480, 146)
-        columnHeader1 = New ColumnHeader With {.Text = "关键字", .Width = 150}
-        columnHeader2 = New ColumnHeader With {.Text = "链接", .Width = 300}
+        internalLinkKeywordColumnHeader = New ColumnHeader With {.Text = "关键字", .Width = 150}
+        internalLinkUrlColumnHeader = New ColumnHeader With {.Text = "链接", .Width = 300}
         With _internalLinkListView
-            .Columns.AddRange(New ColumnHeader() {columnHeader1, columnHeader2})
+            .Columns.AddRange(New ColumnHeader() {internalLinkKeywordColumnHeader, internalLinkUrlColumnHeader})
             .View = View.Details
             .FullRowSelect = True
         End With
 
-        specialCharacterFilterTextBox = DockIn(tabPage8, New TextBox, DockStyle.Fill)
+        specialCharacterFilterTextBox = DockIn(wordSegmentationTabPage, New TextBox, DockStyle.Fill)
         specialCharacterFilterTextBox.Multiline = True
         specialCharacterFilterTextBox.ScrollBars = ScrollBars.Vertical
-        panel3 = DockIn(tabPage8, New Panel, DockStyle.Bottom, Nothing, 32)
-        saveSpecialFilterButton = Place(panel3, New Button, 4, 4, 90, 24, "保存")
+        specialFilterButtonPanel = DockIn(wordSegmentationTabPage, New Panel, DockStyle.Bottom, Nothing, 32)
+        saveSpecialFilterButton = Place(specialFilterButtonPanel, New Button, 4, 4, 90, 24, "保存")
 
         '== 高级上传
         advancedUploadSettingsGroupBox = DockIn(advancedUploadSettingsTabPage, New GroupBox, DockStyle.Fill, "高级上传设置")
         enableAdvancedUploadCheckBox = DockIn(advancedUploadSettingsTabPage, New CheckBox, DockStyle.Top, "启用高级上传", 22)
         viewEditTabControl = DockIn(advancedUploadSettingsGroupBox, New TabControl, DockStyle.Fill)
-        groupBox5 = DockIn(advancedUploadSettingsGroupBox, New GroupBox, DockStyle.Top, "上传方案", 78)
-        captionLabel42 = Place(groupBox5, New Label, 8, 22, 70, 18, "方案名称:")
-        advancedUploadSchemeNameTextBox = Place(groupBox5, New TextBox, 80, 19, 150, 21)
-        captionLabel43 = Place(groupBox5, New Label, 240, 22, 50, 18, "备注:")
-        advancedUploadRemarkTextBox = Place(groupBox5, New TextBox, 290, 19, 200, 21)
-        captionLabel44 = Place(groupBox5, New Label, 8, 50, 70, 18, "数据名称:")
-        advancedUploadDataNameTextBox = Place(groupBox5, New TextBox, 80, 47, 150, 21)
-        captionLabel9 = Place(groupBox5, New Label, 240, 50, 250, 18, "")
-        advancedUploadNewButton = Place(groupBox5, New Button, 500, 18, 70, 23, "新建")
-        advancedUploadOpenButton = Place(groupBox5, New Button, 575, 18, 70, 23, "打开")
-        advancedUploadSaveButton = Place(groupBox5, New Button, 650, 18, 70, 23, "保存")
-        advancedUploadAddButton = Place(groupBox5, New Button, 725, 18, 70, 23, "添加")
-        sqlTesterButton = Place(groupBox5, New Button, 500, 46, 145, 23, "SQL语句测试")
+        advancedUploadSchemeGroupBox = DockIn(advancedUploadSettingsGroupBox, New GroupBox, DockStyle.Top, "上传方案", 78)
+        advancedUploadSchemeNameLabel = Place(advancedUploadSchemeGroupBox, New Label, 8, 22, 70, 18, "方案名称:")
+        advancedUploadSchemeNameTextBox = Place(advancedUploadSchemeGroupBox, New TextBox, 80, 19, 150, 21)
+        advancedUploadRemarkLabel = Place(advancedUploadSchemeGroupBox, New Label, 240, 22, 50, 18, "备注:")
+        advancedUploadRemarkTextBox = Place(advancedUploadSchemeGroupBox, New TextBox, 290, 19, 200, 21)
+        advancedUploadDataNameLabel = Place(advancedUploadSchemeGroupBox, New Label, 8, 50, 70, 18, "数据名称:")
+        advancedUploadDataNameTextBox = Place(advancedUploadSchemeGroupBox, New TextBox, 80, 47, 150, 21)
+        advancedUploadSchemeInfoLabel = Place(advancedUploadSchemeGroupBox, New Label, 240, 50, 250, 18, "")
+        advancedUploadNewButton = Place(advancedUploadSchemeGroupBox, New Button, 500, 18, 70, 23, "新建")
+        advancedUploadOpenButton = Place(advancedUploadSchemeGroupBox, New Button, 575, 18, 70, 23, "打开")
+        advancedUploadSaveButton = Place(advancedUploadSchemeGroupBox, New Button, 650, 18, 70, 23, "保存")
+        advancedUploadAddButton = Place(advancedUploadSchemeGroupBox, New Button, 725, 18, 70, 23, "添加")
+        sqlTesterButton = Place(advancedUploadSchemeGroupBox, New Button, 500, 46, 145, 23, "SQL语句测试")
         dataEditTabPage = AddPage(viewEditTabControl, New TabPage, "数据编辑")
         storageEditTabPage = AddPage(viewEditTabControl, New TabPage, "入库编辑")
         storageTestTabPage = AddPage(viewEditTabControl, New TabPage, "入库测试")
 
-        groupBox6 = DockIn(dataEditTabPage, New GroupBox, DockStyle.Fill, "自定义数据")
+        customDataGroupBox = DockIn(dataEditTabPage, New GroupBox, DockStyle.Fill, "自定义数据")
         splitPictureBox = DockIn(dataEditTabPage, New PictureBox, DockStyle.Left, Nothing, 6)
-        groupBox3 = DockIn(dataEditTabPage, New GroupBox, DockStyle.Left, "待导入数据", 220)
-        pendingImportDataTreeView = DockIn(groupBox3, New TreeView, DockStyle.Fill)
-        selectedNodeTextBox = DockIn(groupBox3, selectedNodeTextBox, DockStyle.Top)
+        pendingImportDataGroupBox = DockIn(dataEditTabPage, New GroupBox, DockStyle.Left, "待导入数据", 220)
+        pendingImportDataTreeView = DockIn(pendingImportDataGroupBox, New TreeView, DockStyle.Fill)
+        selectedNodeTextBox = DockIn(pendingImportDataGroupBox, selectedNodeTextBox, DockStyle.Top)
         selectedNodeTextBox.ReadOnly = True
-        selectedNodePathLabel = DockIn(groupBox3, selectedNodePathLabel, DockStyle.Top, "", 18)
-        groupBox4 = DockIn(dataEditTabPage, New GroupBox, DockStyle.Right, "我的数据库", 240)
-        myDatabaseTreeView = DockIn(groupBox4, New TreeView, DockStyle.Fill)
-        tableLayoutPanel1 = DockIn(groupBox4, New TableLayoutPanel, DockStyle.Top, Nothing, 32)
-        tableLayoutPanel1.ColumnCount = 2
-        getTableButton = Cell(tableLayoutPanel1, New Button, 0, 0, "获取表")
-        getFieldButton = Cell(tableLayoutPanel1, New Button, 1, 0, "获取字段")
-        advancedUploadMyDatabaseComboBox = DockIn(groupBox4, New ComboBox, DockStyle.Top)
+        selectedNodePathLabel = DockIn(pendingImportDataGroupBox, selectedNodePathLabel, DockStyle.Top, "", 18)
+        myDatabaseGroupBox = DockIn(dataEditTabPage, New GroupBox, DockStyle.Right, "我的数据库", 240)
+        myDatabaseTreeView = DockIn(myDatabaseGroupBox, New TreeView, DockStyle.Fill)
+        myDatabaseButtonsTableLayoutPanel = DockIn(myDatabaseGroupBox, New TableLayoutPanel, DockStyle.Top, Nothing, 32)
+        myDatabaseButtonsTableLayoutPanel.ColumnCount = 2
+        getTableButton = Cell(myDatabaseButtonsTableLayoutPanel, New Button, 0, 0, "获取表")
+        getFieldButton = Cell(myDatabaseButtonsTableLayoutPanel, New Button, 1, 0, "获取字段")
+        advancedUploadMyDatabaseComboBox = DockIn(myDatabaseGroupBox, New ComboBox, DockStyle.Top)
         advancedUploadMyDatabaseComboBox.DropDownStyle = ComboBoxStyle.DropDownList
-        RulesGroupBox = DockIn(groupBox6, RulesGroupBox, DockStyle.Bottom, "提取规则", 150)
+        RulesGroupBox = DockIn(customDataGroupBox, RulesGroupBox, DockStyle.Bottom, "提取规则", 150)
         Place(RulesGroupBox, New Label, 8, 21, 40, 18, "名称:")
         EntryNameTextBox = Place(RulesGroupBox, EntryNameTextBox, 50, 18, 120, 21)
         Place(RulesGroupBox, New Label, 175, 21, 30, 18, "值:")
@@ -636,20 +636,20 @@ Partial Public NotInheritable Class OptionsPanel
         HtmlRadioButton = Place(ruleKind, HtmlRadioButton, 85, 2, 70, 20, "HTML")
         TextRadioButton = Place(ruleKind, TextRadioButton, 160, 2, 70, 20, "文本")
         TagListRadioButton.Checked = True
-        UseRules = DockIn(groupBox6, UseRules, DockStyle.Bottom, "过滤", 20)
+        UseRules = DockIn(customDataGroupBox, UseRules, DockStyle.Bottom, "过滤", 20)
         FiltercomboBox = Place(RulesGroupBox, FiltercomboBox, 90, 71, 110, 21)
         filterValue = Place(RulesGroupBox, filterValue, 205, 71, 120, 21)
         RuleListView = Place(RulesGroupBox, RuleListView, 8, 96, 390, 48)
         RuleListView.View = View.Details
         RuleListView.Columns.Add("标签", 150)
         RuleListView.Columns.Add("值", 200)
-        tableLayoutPanel8 = DockIn(groupBox6, New TableLayoutPanel, DockStyle.Top, Nothing, 60)
-        tableLayoutPanel8.ColumnCount = 2
-        captionLabel79 = Cell(tableLayoutPanel8, New Label, 0, 0, "数据:")
-        advancedUploadDataTextBox = Cell(tableLayoutPanel8, New TextBox, 1, 0)
-        captionLabel80 = Cell(tableLayoutPanel8, New Label, 0, 1, "字段:")
-        advancedUploadFieldTextBox = Cell(tableLayoutPanel8, New TextBox, 1, 1)
-        advancedUploadCustomPanel = Place(groupBox6, New Panel, 6, 84, 380, 230)
+        advancedUploadDataFieldTableLayoutPanel = DockIn(customDataGroupBox, New TableLayoutPanel, DockStyle.Top, Nothing, 60)
+        advancedUploadDataFieldTableLayoutPanel.ColumnCount = 2
+        advancedUploadDataLabel = Cell(advancedUploadDataFieldTableLayoutPanel, New Label, 0, 0, "数据:")
+        advancedUploadDataTextBox = Cell(advancedUploadDataFieldTableLayoutPanel, New TextBox, 1, 0)
+        advancedUploadFieldLabel = Cell(advancedUploadDataFieldTableLayoutPanel, New Label, 0, 1, "字段:")
+        advancedUploadFieldTextBox = Cell(advancedUploadDataFieldTableLayoutPanel, New TextBox, 1, 1)
+        advancedUploadCustomPanel = Place(customDataGroupBox, New Panel, 6, 84, 380, 230)
         advancedUploadDatabaseRadioButton = Place(advancedUploadCustomPanel, New RadioButton, 4, 4, 110, 20, "数据库数据")
         advancedUploadCustomRadioButton = Place(advancedUploadCustomPanel, New RadioButton, 120, 4, 110, 20, "自定义数据")
         advancedUploadDatabaseRadioButton.Checked = True
@@ -658,7 +658,7 @@ Partial Public NotInheritable Class OptionsPanel
         advancedUploadCharacterRadioButton = Place(valueKind, New RadioButton, 0, 2, 100, 20, "字符")
         advancedUploadNumberRadioButton = Place(valueKind, New RadioButton, 110, 2, 100, 20, "数字")
         advancedUploadCharacterRadioButton.Checked = True
-        captionLabel45 = Place(advancedUploadCustomPanel, New Label, 4, 60, 60, 18, "值:")
+        advancedUploadValueLabel = Place(advancedUploadCustomPanel, New Label, 4, 60, 60, 18, "值:")
         advancedUploadValueIdLabel = Place(advancedUploadCustomPanel, New Label, 70, 60, 200, 18, "")
         advancedUploadIncrementCheckBox = Place(advancedUploadNumberTypePanel, New CheckBox, 0, 2, 80, 20, "递增")
         advancedUploadIncrementNumericUpDown = Spin(advancedUploadNumberTypePanel, 86, 1, 90, -99999999, 99999999)
@@ -675,34 +675,34 @@ Partial Public NotInheritable Class OptionsPanel
         advancedUploadValueTextBox = Place(advancedUploadCustomPanel, advancedUploadValueTextBox, 4, 168, 370, 56)
         advancedUploadValueTextBox.Multiline = True
 
-        groupBox16 = DockIn(storageEditTabPage, New GroupBox, DockStyle.Fill, "入库语句")
-        splitter4 = DockIn(storageEditTabPage, New Splitter, DockStyle.Bottom)
+        storageStatementGroupBox = DockIn(storageEditTabPage, New GroupBox, DockStyle.Fill, "入库语句")
+        insertSqlSplitter = DockIn(storageEditTabPage, New Splitter, DockStyle.Bottom)
         insertSqlPanel = DockIn(storageEditTabPage, New Panel, DockStyle.Bottom, Nothing, 170)
-        splitter3 = DockIn(storageEditTabPage, New Splitter, DockStyle.Left)
-        groupBox7 = DockIn(storageEditTabPage, New GroupBox, DockStyle.Left, "循环入库", 230)
-        loopStorageTreeView = DockIn(groupBox7, New TreeView, DockStyle.Fill)
-        toolStrip1 = DockIn(groupBox7, New ToolStrip, DockStyle.Top)
-        sqlStatementTextBox = DockIn(groupBox16, New TextBox, DockStyle.Fill)
+        loopStorageSplitter = DockIn(storageEditTabPage, New Splitter, DockStyle.Left)
+        loopStorageGroupBox = DockIn(storageEditTabPage, New GroupBox, DockStyle.Left, "循环入库", 230)
+        loopStorageTreeView = DockIn(loopStorageGroupBox, New TreeView, DockStyle.Fill)
+        loopStorageToolStrip = DockIn(loopStorageGroupBox, New ToolStrip, DockStyle.Top)
+        sqlStatementTextBox = DockIn(storageStatementGroupBox, New TextBox, DockStyle.Fill)
         sqlStatementTextBox.Multiline = True
         sqlStatementTextBox.ScrollBars = ScrollBars.Both
-        splitter2 = DockIn(groupBox16, New Splitter, DockStyle.Top)
-        loopStorageTextBox = DockIn(groupBox16, New TextBox, DockStyle.Top, Nothing, 50)
+        loopStorageTextSplitter = DockIn(storageStatementGroupBox, New Splitter, DockStyle.Top)
+        loopStorageTextBox = DockIn(storageStatementGroupBox, New TextBox, DockStyle.Top, Nothing, 50)
         loopStorageTextBox.Multiline = True
-        advancedUploadSourceTextBox = DockIn(groupBox16, New TextBox, DockStyle.Top)
-        advancedUploadRuleDescriptionTextBox = DockIn(groupBox16, New TextBox, DockStyle.Top)
+        advancedUploadSourceTextBox = DockIn(storageStatementGroupBox, New TextBox, DockStyle.Top)
+        advancedUploadRuleDescriptionTextBox = DockIn(storageStatementGroupBox, New TextBox, DockStyle.Top)
         advancedUploadInsertSqlListView = DockIn(insertSqlPanel, New ListView, DockStyle.Fill)
-        columnHeader3 = New ColumnHeader With {.Text = "字段", .Width = 150}
-        columnHeader4 = New ColumnHeader With {.Text = "数据", .Width = 300}
+        insertSqlFieldColumnHeader = New ColumnHeader With {.Text = "字段", .Width = 150}
+        insertSqlDataColumnHeader = New ColumnHeader With {.Text = "数据", .Width = 300}
         With advancedUploadInsertSqlListView
-            .Columns.AddRange(New ColumnHeader() {columnHeader3, columnHeader4})
+            .Columns.AddRange(New ColumnHeader() {insertSqlFieldColumnHeader, insertSqlDataColumnHeader})
             .View = View.Details
             .FullRowSelect = True
         End With
         insertSqlInputPanel = DockIn(insertSqlPanel, New Panel, DockStyle.Top, Nothing, 30)
         insertSqlLabel = DockIn(insertSqlPanel, New Label, DockStyle.Top, "插入语句", 18)
-        captionLabel75 = Place(insertSqlInputPanel, New Label, 4, 7, 40, 18, "表:")
+        insertSqlTableLabel = Place(insertSqlInputPanel, New Label, 4, 7, 40, 18, "表:")
         advancedUploadTableTextBox = Place(insertSqlInputPanel, New TextBox, 45, 4, 140, 21)
-        captionLabel78 = Place(insertSqlInputPanel, New Label, 195, 7, 40, 18, "值:")
+        insertSqlValueLabel = Place(insertSqlInputPanel, New Label, 195, 7, 40, 18, "值:")
         insertSqlValueTextBox = Place(insertSqlInputPanel, New TextBox, 235, 4, 180, 21)
         advancedUploadInsertSqlAddButton = Place(insertSqlInputPanel, New Button, 420, 3, 60, 23, "添加")
         insertSqlClearButton = Place(insertSqlInputPanel, New Button, 485, 3, 60, 23, "清空")
@@ -710,9 +710,9 @@ Partial Public NotInheritable Class OptionsPanel
         advancedUploadDebugResultGridView = DockIn(storageTestTabPage, New DataGridView, DockStyle.Fill)
         advancedUploadDebugResultGridView.AllowUserToAddRows = False
         advancedUploadDebugResultGridView.ReadOnly = True
-        splitter1 = DockIn(storageTestTabPage, New Splitter, DockStyle.Left)
+        storageTestSplitter = DockIn(storageTestTabPage, New Splitter, DockStyle.Left)
         Dim testLeft As Panel = DockIn(storageTestTabPage, New Panel, DockStyle.Left, Nothing, 300)
-        toolStrip2 = DockIn(storageTestTabPage, New ToolStrip, DockStyle.Top)
+        storageTestToolStrip = DockIn(storageTestTabPage, New ToolStrip, DockStyle.Top)
         sqlStatementTreeView = DockIn(testLeft, New TreeView, DockStyle.Fill)
         sqlStatementLabel = DockIn(testLeft, New Label, DockStyle.Top, "SQL语句", 20)
         executionResultLabel = DockIn(testLeft, New Label, DockStyle.Bottom, "执行结果", 20)
@@ -756,9 +756,9 @@ Partial Public NotInheritable Class OptionsPanel
         deleteToolStripButton = New ToolStripButton("删除")
         customStatementToolStripButton = New ToolStripButton("自定义")
         toolStripSeparator8 = New ToolStripSeparator()
-        toolStripButton3 = New ToolStripButton("刷新")
+        refreshToolStripButton = New ToolStripButton("刷新")
         insertToolStripButton.Checked = True
-        toolStrip1.Items.AddRange(New ToolStripItem() {toolStripMenuButton, toolStripSeparator7, insertToolStripButton, updateToolStripButton, deleteToolStripButton, customStatementToolStripButton, toolStripSeparator8, toolStripButton3})
+        loopStorageToolStrip.Items.AddRange(New ToolStripItem() {toolStripMenuButton, toolStripSeparator7, insertToolStripButton, updateToolStripButton, deleteToolStripButton, customStatementToolStripButton, toolStripSeparator8, refreshToolStripButton})
         toolStripFileMenuButton = New ToolStripDropDownButton("文件")
         openCollectionFileMenuItem = New ToolStripMenuItem("打开采集结果文件")
         toolStripFileMenuButton.DropDownItems.Add(openCollectionFileMenuItem)
@@ -770,7 +770,7 @@ Partial Public NotInheritable Class OptionsPanel
         storeAllRecordsMenuItem = New ToolStripMenuItem("存储全部记录") With {.Enabled = False}
         advancedUploadDebugSplitButton.DropDownItems.AddRange(New ToolStripItem() {stepExecuteMenuItem, continuousExecuteMenuItem, toolStripSeparator1, storeOneRecordMenuItem, storeAllRecordsMenuItem})
         advancedUploadStartDebugButton = New ToolStripButton("开始调试")
-        toolStrip2.Items.AddRange(New ToolStripItem() {toolStripFileMenuButton, advancedUploadDebugSplitButton, advancedUploadStartDebugButton})
+        storageTestToolStrip.Items.AddRange(New ToolStripItem() {toolStripFileMenuButton, advancedUploadDebugSplitButton, advancedUploadStartDebugButton})
         advancedUploadEditContextMenuStrip = New ContextMenuStrip(_components)
         addCustomDataMenuItem = New ToolStripMenuItem("添加自定义数据")
         removeCustomDataMenuItem = New ToolStripMenuItem("删除自定义数据")
@@ -840,28 +840,7 @@ Partial Public NotInheritable Class OptionsPanel
         ConversionToolStrip.Items.AddRange(New ToolStripItem() {StartConversionButton, ToolStripSeparator4, ConversionOptionsDropDownButton, displayDropDownButton, copyDropDownButton})
 
         '== 同一控件的其它名称
-        _captionLabel1 = NameLabel
-        _captionLabel3 = SizeLabel : _captionLabel5 = DateLabel : _captionLabel4 = OwnerLabel
-        TagTextBox = advancedUploadFieldTextBox
-        _captionLabel11 = NoteLabel : _captionLabel33 = TitleLabel
-        _captionLabel13 = StatusLabel : _captionLabel12 = HintLabel : _captionLabel8 = WarningLabel
-        _groupBox2 = GroupBoxFirst
-        _taobaoSiteGetCategoryButton = ButtonFirst : _splitContainer1 = SplitContainerFirst
-        _taobaoSiteAppSecretTextBox = TextBoxThird : _captionLabel49 = LabelFourth
-        _captionLabel50 = LabelFifth : _captionLabel51 = LabelSixth
-        _tableLayoutPanel2 = TableLayoutFirst : _captionLabel57 = LabelSeventh
-        _captionLabel55 = LabelEighth
-        _captionLabel61 = LabelNinth
-        _captionLabel59 = LabelTenth : _captionLabel56 = LabelEleventh : _groupBox11 = GroupBoxSecond
-        _taobaoSiteLoadRegionButton = ButtonSecond : _captionLabel65 = LabelTwelfth
-        _captionLabel64 = LabelThirteenth : _captionLabel62 = LabelFourteenth
-        _taobaoSiteGroupBox = GroupBoxThird : _taobaoOffSiteGroupBox = GroupBoxFourth
         ContentSaveButton.Enabled = False
-        GetToolTip1 = toolTip1 : FolderDialog = fileSaveFolderBrowserDialog : MenuItem = clearMenuItem
-        GetSeventhTextBox = specialCharacterFilterTextBox
-        SetTextBox2 = _contentTextBox : SetWebBrowser1 = _contentWebBrowser
-        GetFirstPanel2 = reviewCollectionPanel
-        GetThirdGroupBox = taobaoShopCollectionGroupBox
         LevelOneComboBox = New ComboBox : LevelTwoComboBox = New ComboBox : LevelThreeComboBox = New ComboBox : LevelFourComboBox = New ComboBox
         '== 页码区间：BuildTaskManageGroup 在 InitializeItemList 之前的试用设置依赖这三个处理器（勾选后启用页码框，再换上 OnLimitChanged）
         AddHandler pageRangeRadioButton.CheckedChanged, AddressOf ToggleRangeControls
@@ -872,9 +851,9 @@ Partial Public NotInheritable Class OptionsPanel
     ''' <summary> 处理器挂接之后的一次性设置 </summary>
     Private Sub InitializeComponents()
         '== 帮助区标签开关
-        AddHandler GetPictureBox1.Click, AddressOf ToggleOptionsPanel
-        AddHandler GetPictureBox1.MouseEnter, AddressOf UpdateToggleIcon
-        AddHandler GetPictureBox1.MouseLeave, AddressOf UpdateToggleIconReversed
+        AddHandler labelControlPictureBox.Click, AddressOf ToggleOptionsPanel
+        AddHandler labelControlPictureBox.MouseEnter, AddressOf UpdateToggleIcon
+        AddHandler labelControlPictureBox.MouseLeave, AddressOf UpdateToggleIconReversed
         '== 采集方式与淘宝站内条件
         AddHandler taobaoSiteRadioButton.CheckedChanged, AddressOf ApplyRadioSelection
         AddHandler taobaoOffSiteRadioButton.CheckedChanged, AddressOf ApplyRadioSelection
@@ -935,7 +914,7 @@ Partial Public NotInheritable Class OptionsPanel
         AddHandler minuteRadioButton.CheckedChanged, AddressOf UpdateRangeLimits
         AddHandler hourRadioButton.CheckedChanged, AddressOf UpdateRangeLimits
         AddHandler specifiedTimesListBox.MouseDown, AddressOf EnableOnRightClick
-        AddHandler MenuItem.Click, AddressOf RemoveSelectedItems
+        AddHandler clearMenuItem.Click, AddressOf RemoveSelectedItems
         AddHandler downloadImagesCheckBox.CheckedChanged, AddressOf ToggleSecondRange
         AddHandler imageSaveButton.Click, AddressOf PickFolderForText
         AddHandler dataSaveButton.Click, AddressOf PickFolderForSecond
@@ -954,7 +933,7 @@ Partial Public NotInheritable Class OptionsPanel
         AddHandler enableSpecialUploadCheckBox.CheckedChanged, AddressOf UpdateDependentControlsEnabled
         AddHandler taoDianJinUserPidCheckBox.CheckedChanged, AddressOf ShowFirstPanelWhenChecked
         AddHandler howToGetPidLinkLabel.LinkClicked, AddressOf OpenLinkOnClick
-        AddHandler SetTextBox2.TextChanged, AddressOf RefreshPreviewHtml
+        AddHandler _contentTextBox.TextChanged, AddressOf RefreshPreviewHtml
         AddHandler FtpServerTextBox.TextChanged, AddressOf ShowPreviewLabel
         AddHandler FtpPortNumericUpDown.ValueChanged, AddressOf ShowPreviewLabel
         AddHandler ftpServerFolderTextBox.TextChanged, AddressOf ShowPreviewLabel

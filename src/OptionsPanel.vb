@@ -5,36 +5,7 @@ Partial Public NotInheritable Class OptionsPanel
     'Windows 窗体设计器所必需的
     Private _components As System.ComponentModel.IContainer
 
-    Friend WithEvents _captionLabel1 As System.Windows.Forms.Label
-    Friend WithEvents _captionLabel3 As System.Windows.Forms.Label
-    Friend WithEvents _captionLabel5 As System.Windows.Forms.Label
-    Friend WithEvents _captionLabel4 As System.Windows.Forms.Label
     Friend WithEvents imageSaveTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents _captionLabel11 As System.Windows.Forms.Label
-    Friend WithEvents _captionLabel33 As System.Windows.Forms.Label
-    Friend WithEvents _captionLabel13 As System.Windows.Forms.Label
-    Friend WithEvents _captionLabel12 As System.Windows.Forms.Label
-    Friend WithEvents _captionLabel8 As System.Windows.Forms.Label
-    Friend WithEvents _groupBox2 As System.Windows.Forms.GroupBox
-    Friend WithEvents _taobaoSiteGetCategoryButton As System.Windows.Forms.Button
-    Friend WithEvents _splitContainer1 As System.Windows.Forms.SplitContainer
-    Friend WithEvents _taobaoSiteAppSecretTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents _captionLabel49 As System.Windows.Forms.Label
-    Friend WithEvents _captionLabel50 As System.Windows.Forms.Label
-    Friend WithEvents _captionLabel51 As System.Windows.Forms.Label
-    Friend WithEvents _tableLayoutPanel2 As System.Windows.Forms.TableLayoutPanel
-    Friend WithEvents _captionLabel57 As System.Windows.Forms.Label
-    Friend WithEvents _captionLabel55 As System.Windows.Forms.Label
-    Friend WithEvents _captionLabel61 As System.Windows.Forms.Label
-    Friend WithEvents _captionLabel59 As System.Windows.Forms.Label
-    Friend WithEvents _captionLabel56 As System.Windows.Forms.Label
-    Friend WithEvents _groupBox11 As System.Windows.Forms.GroupBox
-    Friend WithEvents _taobaoSiteLoadRegionButton As System.Windows.Forms.Button
-    Friend WithEvents _captionLabel65 As System.Windows.Forms.Label
-    Friend WithEvents _captionLabel64 As System.Windows.Forms.Label
-    Friend WithEvents _captionLabel62 As System.Windows.Forms.Label
-    Friend WithEvents _taobaoSiteGroupBox As System.Windows.Forms.GroupBox
-    Friend WithEvents _taobaoOffSiteGroupBox As System.Windows.Forms.GroupBox
 
     ''' <summary>
     ''' Keys are the Control instances themselves, compared by reference, so two controls with

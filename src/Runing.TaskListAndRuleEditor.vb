@@ -240,7 +240,7 @@ Partial Public Module Runing
             Case Else
                 Return
         End Select
-        entry.Options.Add(New SourceCatalog.CatalogEntry.FieldOption(GetTaskManageGroup().EntryNameTextBox.Text, GetTaskManageGroup().TagTextBox.Text))
+        entry.Options.Add(New SourceCatalog.CatalogEntry.FieldOption(GetTaskManageGroup().EntryNameTextBox.Text, GetTaskManageGroup().advancedUploadFieldTextBox.Text))
         ' A nullable entry gets a node named after itself that holds its child tags, created only
         ' once.
         If entry.IsNullable Then
@@ -257,7 +257,7 @@ Partial Public Module Runing
         End If
         Dim rule As SourceCatalog.CatalogEntry2 = FindEntry(catalog.Nodes, GetTaskManageGroup().EntryNameTextBox.Text)
         If rule Is Nothing Then
-            rule = New SourceCatalog.CatalogEntry2(catalog, GetTaskManageGroup().EntryNameTextBox.Text, GetTaskManageGroup().EntryNameTextBox.Text, GetTaskManageGroup().TagTextBox.Text, GetTaskManageGroup().ValueTextBox.Text)
+            rule = New SourceCatalog.CatalogEntry2(catalog, GetTaskManageGroup().EntryNameTextBox.Text, GetTaskManageGroup().EntryNameTextBox.Text, GetTaskManageGroup().advancedUploadFieldTextBox.Text, GetTaskManageGroup().ValueTextBox.Text)
             catalog.Nodes.Add(GetTaskManageGroup().EntryNameTextBox.Text, rule)
             If GetTaskManageGroup().TagListRadioButton.Checked Then
                 rule.Kind = SourceCatalog.CatalogEntry2.EntryKind.TagList
@@ -269,14 +269,14 @@ Partial Public Module Runing
         Else
             ' Tags are compared in their delimiter-wrapped form, so the text box value is wrapped
             ' the same way.
-            If rule.OpenTags.Contains(StringTable.GetString(305089533) & GetTaskManageGroup().TagTextBox.Text & StringTable.GetString(305089533)) Then
+            If rule.OpenTags.Contains(StringTable.GetString(305089533) & GetTaskManageGroup().advancedUploadFieldTextBox.Text & StringTable.GetString(305089533)) Then
                 If MessageBox.Show(StringTable.GetString(305085698), StringTable.GetString(305086159), MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = DialogResult.Yes Then
                     ' OpenTags and CloseTags are parallel lists, so the matching index replaces
                     ' only that tag's value.
-                    rule.CloseTags(rule.OpenTags.IndexOf(StringTable.GetString(305089533) & GetTaskManageGroup().TagTextBox.Text & StringTable.GetString(305089533))) = StringTable.GetString(305089244) & GetTaskManageGroup().ValueTextBox.Text & StringTable.GetString(305089244)
+                    rule.CloseTags(rule.OpenTags.IndexOf(StringTable.GetString(305089533) & GetTaskManageGroup().advancedUploadFieldTextBox.Text & StringTable.GetString(305089533))) = StringTable.GetString(305089244) & GetTaskManageGroup().ValueTextBox.Text & StringTable.GetString(305089244)
                 End If
             Else
-                rule.AddTag(GetTaskManageGroup().TagTextBox.Text, GetTaskManageGroup().ValueTextBox.Text)
+                rule.AddTag(GetTaskManageGroup().advancedUploadFieldTextBox.Text, GetTaskManageGroup().ValueTextBox.Text)
             End If
         End If
         RebuildSourceTrees(catalog)
@@ -320,14 +320,14 @@ Partial Public Module Runing
         ' and a root is an entry.
         If e.Node.Parent IsNot Nothing AndAlso e.Node.Parent.Parent IsNot Nothing Then
             GetTaskManageGroup().EntryNameTextBox.Text = e.Node.Parent.Parent.Name
-            GetTaskManageGroup().TagTextBox.Text = e.Node.Parent.Name
+            GetTaskManageGroup().advancedUploadFieldTextBox.Text = e.Node.Parent.Name
             GetTaskManageGroup().ValueTextBox.Text = e.Node.Name
         ElseIf e.Node.Parent IsNot Nothing Then
             GetTaskManageGroup().EntryNameTextBox.Text = e.Node.Parent.Name
-            GetTaskManageGroup().TagTextBox.Text = e.Node.Name
+            GetTaskManageGroup().advancedUploadFieldTextBox.Text = e.Node.Name
         Else
             GetTaskManageGroup().EntryNameTextBox.Text = e.Node.Name
-            GetTaskManageGroup().TagTextBox.Text = String.Empty
+            GetTaskManageGroup().advancedUploadFieldTextBox.Text = String.Empty
         End If
         ShowRuleDetails(GetTaskManageGroup().EntryNameTextBox.Text)
     End Sub

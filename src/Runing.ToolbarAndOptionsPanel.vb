@@ -103,9 +103,9 @@ Partial Public Module Runing
             AddHandler .myDatabaseTreeView.ItemDrag, AddressOf BeginNodeDrag
             AddHandler .advancedUploadValueTextBox.DragEnter, AddressOf AllowTextDragOver
             AddHandler .advancedUploadSaveButton.Click, AddressOf SaveProjectClick
-            AddHandler .ButtonFirst.Click, AddressOf OnLoadItemCatsClick
+            AddHandler .taobaoSiteGetCategoryButton.Click, AddressOf OnLoadItemCatsClick
             AddHandler .taobaoSiteCategoryTreeView.AfterExpand, AddressOf OnTreeNodeExpanded
-            AddHandler .ButtonSecond.Click, AddressOf OnLoadAreasClick
+            AddHandler .taobaoSiteLoadRegionButton.Click, AddressOf OnLoadAreasClick
             AddHandler .taobaoShopGetCategoryButton.Click, AddressOf OnLoadShopCatsClick
             AddHandler .配置_数据库窗体_自动加载.CheckedChanged, AddressOf OnAutoLoadChecked
             AddHandler .loopStorageTreeView.DragDrop, AddressOf HandleCatalogTreeDrop
@@ -238,8 +238,8 @@ Partial Public Module Runing
             .taobaoSiteAppKeyTextBox.DataBindings.Add("Text", .shopCollectionAppKeyTextBox, "Text")
             .AppKeyTextBox.DataBindings.Add("Text", .taobaoSiteAppKeyTextBox, "Text")
             .shopCollectionAppSecretTextBox.DataBindings.Add("Text", .AppSecretTextBox, "Text")
-            .TextBoxThird.DataBindings.Add("Text", .shopCollectionAppSecretTextBox, "Text")
-            .AppSecretTextBox.DataBindings.Add("Text", .TextBoxThird, "Text")
+            .taobaoSiteAppSecretTextBox.DataBindings.Add("Text", .shopCollectionAppSecretTextBox, "Text")
+            .AppSecretTextBox.DataBindings.Add("Text", .taobaoSiteAppSecretTextBox, "Text")
 
             ' Only file names without their extension are listed. Files that differ only by
             ' extension appear as repeated entries. If the folder is missing, the list stays
@@ -265,7 +265,7 @@ Partial Public Module Runing
             End If
             If System.IO.File.Exists(Application.StartupPath & "\config\辅助词库.ini") Then
                 Dim wordList As String = System.IO.File.ReadAllText(Application.StartupPath & "\config\辅助词库.ini")
-                .GetSeventhTextBox.Text = wordList
+                .specialCharacterFilterTextBox.Text = wordList
             End If
 
             ' Tasks can be Nothing here. In that case the grid starts empty.

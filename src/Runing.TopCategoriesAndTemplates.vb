@@ -103,13 +103,13 @@ Partial Public Module Runing
     ''' 获取所有地区信息
     ''' </summary>
     Private Sub OnLoadAreasClick(ByVal sender As Object, ByVal e As System.EventArgs)
-        If GetTaskManageGroup.taobaoSiteAppKeyTextBox.Text.Trim.Length = 0 OrElse GetTaskManageGroup.TextBoxThird.Text.Trim.Length = 0 Then
+        If GetTaskManageGroup.taobaoSiteAppKeyTextBox.Text.Trim.Length = 0 OrElse GetTaskManageGroup.taobaoSiteAppSecretTextBox.Text.Trim.Length = 0 Then
             MessageBox.Show("请将KEY和PASS填写完整", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return
         End If
 
 
-        Dim res As AreasGetResponse = GetAreas(GetTaskManageGroup.taobaoSiteAppKeyTextBox.Text.Trim, GetTaskManageGroup.TextBoxThird.Text.Trim)
+        Dim res As AreasGetResponse = GetAreas(GetTaskManageGroup.taobaoSiteAppKeyTextBox.Text.Trim, GetTaskManageGroup.taobaoSiteAppSecretTextBox.Text.Trim)
         If res.IsError Then
             MessageBox.Show("获取子类目信息时发生错误", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return
@@ -153,7 +153,7 @@ Partial Public Module Runing
     ''' 获取所有子类目
     ''' </summary>
     Private Sub OnLoadItemCatsClick(ByVal sender As Object, ByVal e As System.EventArgs)
-        If GetTaskManageGroup.taobaoSiteAppKeyTextBox.Text.Trim.Length = 0 OrElse GetTaskManageGroup.TextBoxThird.Text.Trim.Length = 0 Then
+        If GetTaskManageGroup.taobaoSiteAppKeyTextBox.Text.Trim.Length = 0 OrElse GetTaskManageGroup.taobaoSiteAppSecretTextBox.Text.Trim.Length = 0 Then
             MessageBox.Show("请将KEY和PASS填写完整", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return
         End If
@@ -167,7 +167,7 @@ Partial Public Module Runing
             GetTaskManageGroup.taobaoSiteCategoryTreeView.Nodes.Add(noneNode)
         End If
         ' A parent cid of 0 asks for the root categories.
-        Dim nodes() As TreeNode = BuildItemCatNodes(GetTaskManageGroup.taobaoSiteAppKeyTextBox.Text.Trim, GetTaskManageGroup.TextBoxThird.Text.Trim, 0)
+        Dim nodes() As TreeNode = BuildItemCatNodes(GetTaskManageGroup.taobaoSiteAppKeyTextBox.Text.Trim, GetTaskManageGroup.taobaoSiteAppSecretTextBox.Text.Trim, 0)
         If Not nodes Is Nothing Then
             GetTaskManageGroup.taobaoSiteCategoryTreeView.Nodes.AddRange(nodes)
         End If
@@ -177,7 +177,7 @@ Partial Public Module Runing
     ''' 获取商品的子类目
     ''' </summary>
     Private Sub OnTreeNodeExpanded(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
-        If GetTaskManageGroup.taobaoSiteAppKeyTextBox.Text.Trim.Length = 0 OrElse GetTaskManageGroup.TextBoxThird.Text.Trim.Length = 0 Then
+        If GetTaskManageGroup.taobaoSiteAppKeyTextBox.Text.Trim.Length = 0 OrElse GetTaskManageGroup.taobaoSiteAppSecretTextBox.Text.Trim.Length = 0 Then
             MessageBox.Show("请将KEY和PASS填写完整", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return
         End If
@@ -195,7 +195,7 @@ Partial Public Module Runing
         If currentNode.Nodes("Add") Is Nothing = False Then
             currentNode.Nodes("Add").Remove()
             '获取子类目
-            Dim nodes() As TreeNode = BuildItemCatNodes(GetTaskManageGroup.taobaoSiteAppKeyTextBox.Text.Trim, GetTaskManageGroup.TextBoxThird.Text.Trim, CLng(currentNode.Name))
+            Dim nodes() As TreeNode = BuildItemCatNodes(GetTaskManageGroup.taobaoSiteAppKeyTextBox.Text.Trim, GetTaskManageGroup.taobaoSiteAppSecretTextBox.Text.Trim, CLng(currentNode.Name))
             If Not nodes Is Nothing Then
                 currentNode.Nodes.AddRange(nodes)
             End If

@@ -75,11 +75,11 @@ Public Class PanelTests
         Try
             Dim panel As OptionsPanel = OpenPanelAtLevel("0")
             DismissMessageBoxes()
-            panel.GetSeventhTextBox.Text = "的了"
+            panel.specialCharacterFilterTextBox.Text = "的了"
             ClickOnItsTab(panel.saveSpecialFilterButton)
             CloseWindows()
             _server.Stop()
-            Assert.Equal("的了", OpenPanelAtLevel("0").GetSeventhTextBox.Text)
+            Assert.Equal("的了", OpenPanelAtLevel("0").specialCharacterFilterTextBox.Text)
             Assert.Equal("的了".ToCharArray(), Runing._unsafeChars)
         Finally
             IO.Directory.Delete(IO.Path.GetDirectoryName(wordFile), True)
