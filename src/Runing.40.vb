@@ -12,8 +12,8 @@ Partial Public Module Runing
     End Class
 
     ''' <summary>
-    ''' The names the collectors, the uploaders and the task editor use for the fields read in
-    ''' New(XmlElement). Each name only reads or writes its field.
+    ''' The Get/Set pairs the collectors, the uploaders and the task editor use for the fields read
+    ''' in New(XmlElement). Each only reads or writes its field.
     ''' </summary>
     Partial Public NotInheritable Class UpRules
 
@@ -29,7 +29,7 @@ Partial Public Module Runing
         Public Property UploadUrl As String
         Public Property SaveName As String
         Public Property ImageType As String
-        Public Property WaterMarket As Boolean
+        Public Property Watermark As Boolean
         Public Property WaterText As String
         Public Property WaterFileName As String
         Public Property WaterPass As String

@@ -484,8 +484,8 @@ Partial Public Module Runing
 
         host.Controls.Add(imageTypeCombo)
 
-        ' The watermark fields below start enabled only when WaterMarket is set.
-        Dim watermarkCheck As New CheckBox() With {.AutoSize = True, .Text = "水印", .Location = New Point(6, fieldLabel.Bottom + 11), .Checked = rules.WaterMarket}
+        ' The watermark fields below start enabled only when Watermark is set.
+        Dim watermarkCheck As New CheckBox() With {.AutoSize = True, .Text = "水印", .Location = New Point(6, fieldLabel.Bottom + 11), .Checked = rules.Watermark}
 
         host.Controls.Add(watermarkCheck)
 

@@ -62,7 +62,7 @@ Public Class ResultAndUploadTests
     Public Sub TheUploadRuleEditorsStandOneBelowTheOther()
         Dim host As New Panel
         Dim rules As New UpRules("规则") With {.DataType = "a=1;b=2;c=3;d=4", .UploadUrl = "u=pics", .SaveName = "s=name", .ImageType = "i=1",
-                                               .WaterMarket = True, .WaterText = "水印", .WaterFileName = "w", .WaterPass = "p", .WaterPath = "50"}
+                                               .Watermark = True, .WaterText = "水印", .WaterFileName = "w", .WaterPass = "p", .WaterPath = "50"}
         Invoke("BuildUpRuleEditors", host, rules)
         For Each column As Control() In {host.Controls.OfType(Of Label)().ToArray(), host.Controls.OfType(Of TextBox)().ToArray()}
             For i As Integer = 1 To column.Length - 1
