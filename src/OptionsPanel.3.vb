@@ -16,7 +16,7 @@ Partial Public NotInheritable Class OptionsPanel
 
 #Region "设置窗体处理"
     ''' <summary> 获取选定指定一级控件 </summary>
-    Public Sub LoadSplitEntry(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Public Sub ShowHelpForControl(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' ControlGroups maps a sender control to an index into _entries, and clicks from controls
         ' not in the map are ignored. Each entry must contain the separator, because IndexOf
         ' returning -1 would make the first Substring call fail.
@@ -30,7 +30,7 @@ Partial Public NotInheritable Class OptionsPanel
         End If
     End Sub
 
-    Private Sub ToggleOptionsPanel(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ToggleLabelControl(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' labelEditButton's visibility is the only record of this state. The hover and leave handlers
         ' read it to pick the matching image.
         Dim 改变值 As Boolean = Me.labelEditButton.Visible
@@ -52,7 +52,7 @@ Partial Public NotInheritable Class OptionsPanel
     End Sub
 
     ''' <summary> 鼠标移入移出控制 </summary>
-    Private Sub UpdateToggleIcon(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ShowHoveredToggleIcon(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim 改变值 As Boolean = Me.labelEditButton.Visible
         If 改变值 Then
             Me.labelControlPictureBox.Image = ResourceStrings.半透明标签红上
@@ -62,8 +62,8 @@ Partial Public NotInheritable Class OptionsPanel
     End Sub
 
     ''' <summary> 鼠标离开 </summary>
-    Private Sub UpdateToggleIconReversed(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        ' The resting images match those set in ToggleOptionsPanel, so leaving shows the state
+    Private Sub ShowRestingToggleIcon(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        ' The resting images match those set in ToggleLabelControl, so leaving shows the state
         ' from the last toggle.
         Dim 改变值 As Boolean = Me.labelEditButton.Visible
         If 改变值 Then
@@ -76,7 +76,7 @@ Partial Public NotInheritable Class OptionsPanel
 
 #Region "相关处理事件"
     ''' <summary> 保存修改后的分词词典 </summary>
-    Private Sub SaveTextToFile(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub SaveSegmentationWords(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim 分词语 As String = Me.specialCharacterFilterTextBox.Text
         淘客采集大师.Runing._unsafeChars.Clear()
         淘客采集大师.Runing._unsafeChars.AddRange(分词语.ToCharArray)
@@ -85,7 +85,7 @@ Partial Public NotInheritable Class OptionsPanel
     End Sub
 #End Region
 
-    Private Sub ToggleWatermarkRow(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ToggleAppSecretBox(ByVal sender As Object, ByVal e As EventArgs)
         If ConversionToolUseApiCheckBox.Checked Then
             ' A span of 1 frees the second column for ConversionToolAppSecretTextBox, and a span of 2 fills
             ' the row when that box is hidden.
@@ -107,7 +107,7 @@ Partial Public NotInheritable Class OptionsPanel
         End If
     End Sub
 
-    Private Sub ClearPlaceholderOnEnter(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ClearAppKeyHintOnEnter(ByVal sender As Object, ByVal e As EventArgs)
         ' Either placeholder clears the box, so text the user typed that equals a placeholder is
         ' also treated as empty.
         If ConversionToolAppKeyTextBox.Text.Trim = StringTable.GetString(305082280) OrElse ConversionToolAppKeyTextBox.Text.Trim = StringTable.GetString(305082224) Then
@@ -116,61 +116,61 @@ Partial Public NotInheritable Class OptionsPanel
         End If
     End Sub
 
-    Private Sub RestorePlaceholderOnLeave(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub RestoreAppKeyHintOnLeave(ByVal sender As Object, ByVal e As EventArgs)
         If ConversionToolAppKeyTextBox.Text.Trim.Length = 0 Then
-            ' This picks the same placeholder that ToggleWatermarkRow uses for the current mode.
+            ' This picks the same placeholder that ToggleAppSecretBox uses for the current mode.
             ConversionToolAppKeyTextBox.Text = CStr(IIf(ConversionToolUseApiCheckBox.Checked, StringTable.GetString(305082280), StringTable.GetString(305082224)))
             ConversionToolAppKeyTextBox.ForeColor = Color.DarkGray
         End If
     End Sub
 
-    Private Sub ClearSecondaryHintOnEnter(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ClearAppSecretHintOnEnter(ByVal sender As Object, ByVal e As EventArgs)
         If ConversionToolAppSecretTextBox.Text.Trim = StringTable.GetString(305098973) Then
             ConversionToolAppSecretTextBox.Text = String.Empty
             ConversionToolAppSecretTextBox.ForeColor = SystemColors.WindowText
         End If
     End Sub
 
-    Private Sub RestoreSecondaryHintOnLeave(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub RestoreAppSecretHintOnLeave(ByVal sender As Object, ByVal e As EventArgs)
         If ConversionToolAppSecretTextBox.Text.Trim.Length = 0 Then
             ConversionToolAppSecretTextBox.Text = StringTable.GetString(305098973)
             ConversionToolAppSecretTextBox.ForeColor = Color.DarkGray
         End If
     End Sub
 
-    Private Sub ClearThirdHintOnEnter(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ClearInputHintOnEnter(ByVal sender As Object, ByVal e As EventArgs)
         If ConversionToolInputTextBox.Text.Trim = StringTable.GetString(305082150) Then
             ConversionToolInputTextBox.Text = String.Empty
             ConversionToolInputTextBox.ForeColor = SystemColors.WindowText
         End If
     End Sub
 
-    Private Sub RestoreThirdHintOnLeave(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub RestoreInputHintOnLeave(ByVal sender As Object, ByVal e As EventArgs)
         If ConversionToolInputTextBox.Text.Trim.Length = 0 Then
             ConversionToolInputTextBox.Text = StringTable.GetString(305082150)
             ConversionToolInputTextBox.ForeColor = Color.DarkGray
         End If
     End Sub
 
-    Private Sub SelectFirstMode(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ShowSuccessfulConversions(ByVal sender As Object, ByVal e As EventArgs)
         ConversionOptionsDropDownButton.Text = StringTable.GetString(305103779)
         SuccessfulConversionMenuItem.Checked = True
         FailedConversionMenuItem.Checked = False
     End Sub
 
-    Private Sub SelectSecondMode(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ShowFailedConversions(ByVal sender As Object, ByVal e As EventArgs)
         ConversionOptionsDropDownButton.Text = StringTable.GetString(305118091)
         SuccessfulConversionMenuItem.Checked = False
         FailedConversionMenuItem.Checked = True
     End Sub
 
-    Private Sub SelectFirstSource(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ShowRawData(ByVal sender As Object, ByVal e As EventArgs)
         displayDropDownButton.Text = StringTable.GetString(305106146)
         showRawDataMenuItem.Checked = True
         showItemIdMenuItem.Checked = False
     End Sub
 
-    Private Sub SelectSecondSource(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ShowItemIds(ByVal sender As Object, ByVal e As EventArgs)
         displayDropDownButton.Text = StringTable.GetString(305118102)
         showRawDataMenuItem.Checked = False
         showItemIdMenuItem.Checked = True
@@ -227,7 +227,7 @@ Partial Public NotInheritable Class OptionsPanel
         End If
     End Sub
 
-    Private Sub BuildOutputText(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub BuildCollectionLink(ByVal sender As Object, ByVal e As EventArgs)
         If CollectionSiteComboBox.Text = StringTable.GetString(305102183) AndAlso keywordTextBox.Text.Trim.Length > 0 Then
             ' A link is built only when all four category levels are chosen, the search type
             ' matches, and the filter is not blank. Otherwise collectionLinkTextBox keeps its previous text.
@@ -260,7 +260,7 @@ Partial Public NotInheritable Class OptionsPanel
         End If
     End Sub
 
-    Private Sub EnableWithCheckbox(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnScheduledCollectionCheckedChanged(ByVal sender As Object, ByVal e As EventArgs)
         DailyRepeatCheckBox.Enabled = scheduledCollectionCheckBox.Checked
     End Sub
 
@@ -299,19 +299,19 @@ Partial Public NotInheritable Class OptionsPanel
         End If
     End Sub
 
-    Private Sub PickFolderForText(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub PickImageSaveFolder(ByVal sender As Object, ByVal e As EventArgs)
         If fileSaveFolderBrowserDialog.ShowDialog = DialogResult.OK Then
             imageSaveTextBox.Text = fileSaveFolderBrowserDialog.SelectedPath
         End If
     End Sub
 
-    Private Sub PickFolderForSecond(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub PickDataSaveFolder(ByVal sender As Object, ByVal e As EventArgs)
         If fileSaveFolderBrowserDialog.ShowDialog = DialogResult.OK Then
             dataSaveTextBox.Text = fileSaveFolderBrowserDialog.SelectedPath
         End If
     End Sub
 
-    Public Sub RaiseUpperToLower(ByVal sender As Object, ByVal e As EventArgs)
+    Public Sub RaiseEndPageToStartPage(ByVal sender As Object, ByVal e As EventArgs)
         ' The start page must not exceed the end page. For example, raising the start page to 5
         ' while the end page is 3 lifts the end page to 5. The second ValueChanged finds no violation, so the pair
         ' does not loop.
@@ -320,7 +320,7 @@ Partial Public NotInheritable Class OptionsPanel
         End If
     End Sub
 
-    Public Sub LowerLowerToUpper(ByVal sender As Object, ByVal e As EventArgs)
+    Public Sub LowerStartPageToEndPage(ByVal sender As Object, ByVal e As EventArgs)
         ' Lowering the end page below the start page pulls the start page down to match. For
         ' example, with the end page at 2 and the start page at 4, the start page becomes 2.
         If endPageNumericUpDown.Value < startPageNumericUpDown.Value Then
@@ -328,12 +328,12 @@ Partial Public NotInheritable Class OptionsPanel
         End If
     End Sub
 
-    Private Sub ToggleRangeControls(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub TogglePageRangeInputs(ByVal sender As Object, ByVal e As EventArgs)
         startPageNumericUpDown.Enabled = pageRangeRadioButton.Checked
         endPageNumericUpDown.Enabled = pageRangeRadioButton.Checked
     End Sub
 
-    Private Sub RaiseLowerToUpper(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub RaiseUpperPriceToLowerPrice(ByVal sender As Object, ByVal e As EventArgs)
         ' The lower price must not exceed the upper price. For example, a lower price of 10 and an
         ' upper price of 6 lifts the upper price to 10.
         If PriceUpperLimitNumericUpDown.Value < priceLowerLimitNumericUpDown.Value Then
@@ -341,7 +341,7 @@ Partial Public NotInheritable Class OptionsPanel
         End If
     End Sub
 
-    Private Sub LowerUpperToLower(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub LowerLowerPriceToUpperPrice(ByVal sender As Object, ByVal e As EventArgs)
         ' Here the lower bound follows the upper instead. For example, an upper price of 6 and a
         ' lower price of 10 brings the lower price down to 6.
         If PriceUpperLimitNumericUpDown.Value < priceLowerLimitNumericUpDown.Value Then
@@ -349,25 +349,25 @@ Partial Public NotInheritable Class OptionsPanel
         End If
     End Sub
 
-    Private Sub ToggleRangeInputs(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub TogglePriceRangeInputs(ByVal sender As Object, ByVal e As EventArgs)
         PriceUpperLimitNumericUpDown.Enabled = priceRangeCheckBox.Checked
         priceLowerLimitNumericUpDown.Enabled = priceRangeCheckBox.Checked
     End Sub
 
-    Private Sub EnableTextWithCheckbox(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ToggleKeywordTextBox(ByVal sender As Object, ByVal e As EventArgs)
         keywordTextBox.Enabled = keywordCheckBox.Checked
     End Sub
 
-    Private Sub ToggleSecondRange(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ToggleSaveFolderInputs(ByVal sender As Object, ByVal e As EventArgs)
         imageSaveTextBox.Enabled = downloadImagesCheckBox.Checked
         dataSaveTextBox.Enabled = downloadImagesCheckBox.Checked
     End Sub
 
-    Private Sub EnableFirstOption(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ToggleReviewCollectionPanel(ByVal sender As Object, ByVal e As EventArgs)
         reviewCollectionPanel.Enabled = reviewCollectionCheckBox.Checked
     End Sub
 
-    Private Sub EnableSecondOption(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ToggleReviewPageCount(ByVal sender As Object, ByVal e As EventArgs)
         reviewCollectionPageCountNumericUpDown.Enabled = reviewCollectionSpecifiedPagesRadioButton.Checked
     End Sub
 
@@ -385,7 +385,7 @@ Partial Public NotInheritable Class OptionsPanel
         CType(sender, ComboBox).Hide()
     End Sub
 
-    Private Sub SwapPictureSlots(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ApplyPickedCreditLevel(ByVal sender As Object, ByVal e As EventArgs)
         ' The picker's Tag holds the PictureBox that was clicked. Each PictureBox Tag holds an
         ' integer index into the picker's images, so every CInt on a Tag depends on that Tag being
         ' set beforehand.
@@ -451,7 +451,7 @@ Partial Public NotInheritable Class OptionsPanel
         End If
     End Sub
 
-    Private Sub ApplyRadioSelection(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ShowCollectionModeGroup(ByVal sender As Object, ByVal e As EventArgs)
         ' CheckedChanged fires on both the radio being unchecked and the one being checked, so
         ' only the checked one continues.
         If Not CType(sender, RadioButton).Checked Then Exit Sub

@@ -93,49 +93,49 @@ Partial Public NotInheritable Class OptionsPanel
     ''' so the ValueChanged it raises stops there. The copied value must lie within the target's
     ''' Minimum..Maximum, or the Value setter throws ArgumentOutOfRangeException.
     ''' </summary>
-    Private Sub ClampSpinPair1Lower(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnTaobaoSiteCommissionLowerChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If Me.commissionRateCheckBox.Checked AndAlso Me.taobaoSiteCommissionUpperNumericUpDown.Value < Me.taobaoSiteCommissionLowerNumericUpDown.Value Then
             Me.taobaoSiteCommissionUpperNumericUpDown.Value = Me.taobaoSiteCommissionLowerNumericUpDown.Value
         End If
     End Sub
 
-    Private Sub ClampSpinPair1Upper(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnTaobaoSiteCommissionUpperChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If Me.commissionRateCheckBox.Checked AndAlso Me.taobaoSiteCommissionUpperNumericUpDown.Value < Me.taobaoSiteCommissionLowerNumericUpDown.Value Then
             Me.taobaoSiteCommissionLowerNumericUpDown.Value = Me.taobaoSiteCommissionUpperNumericUpDown.Value
         End If
     End Sub
 
-    Private Sub ClampSpinPair2Lower(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnTaobaoSitePromotionLowerChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If Me.thirtyDayPromotionCheckBox.Checked AndAlso Me.taobaoSitePromotionUpperNumericUpDown.Value < Me.taobaoSitePromotionLowerNumericUpDown.Value Then
             Me.taobaoSitePromotionUpperNumericUpDown.Value = Me.taobaoSitePromotionLowerNumericUpDown.Value
         End If
     End Sub
 
-    Private Sub ClampSpinPair2Upper(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnTaobaoSitePromotionUpperChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If Me.thirtyDayPromotionCheckBox.Checked AndAlso Me.taobaoSitePromotionUpperNumericUpDown.Value < Me.taobaoSitePromotionLowerNumericUpDown.Value Then
             Me.taobaoSitePromotionLowerNumericUpDown.Value = Me.taobaoSitePromotionUpperNumericUpDown.Value
         End If
     End Sub
 
-    Private Sub ClampSpinPair3Lower(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnTaobaoSitePriceLowerChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If Me.taobaoSitePriceRangeCheckBox.Checked AndAlso Me.taobaoSitePriceUpperNumericUpDown.Value < Me.taobaoSitePriceLowerNumericUpDown.Value Then
             Me.taobaoSitePriceUpperNumericUpDown.Value = Me.taobaoSitePriceLowerNumericUpDown.Value
         End If
     End Sub
 
-    Private Sub ClampSpinPair3Upper(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnTaobaoSitePriceUpperChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If Me.taobaoSitePriceRangeCheckBox.Checked AndAlso Me.taobaoSitePriceUpperNumericUpDown.Value < Me.taobaoSitePriceLowerNumericUpDown.Value Then
             Me.taobaoSitePriceLowerNumericUpDown.Value = Me.taobaoSitePriceUpperNumericUpDown.Value
         End If
     End Sub
 
-    Private Sub ClampSpinPair4Lower(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnTaobaoSiteDealLowerChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If Me.totalDealCheckBox.Checked AndAlso Me.taobaoSiteDealUpperNumericUpDown.Value < Me.taobaoSiteDealLowerNumericUpDown.Value Then
             Me.taobaoSiteDealUpperNumericUpDown.Value = Me.taobaoSiteDealLowerNumericUpDown.Value
         End If
     End Sub
 
-    Private Sub ClampSpinPair4Upper(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnTaobaoSiteDealUpperChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If Me.totalDealCheckBox.Checked AndAlso Me.taobaoSiteDealUpperNumericUpDown.Value < Me.taobaoSiteDealLowerNumericUpDown.Value Then
             Me.taobaoSiteDealLowerNumericUpDown.Value = Me.taobaoSiteDealUpperNumericUpDown.Value
         End If
@@ -145,7 +145,7 @@ Partial Public NotInheritable Class OptionsPanel
     ''' Tags 0 and 19 are indices into ImagePickerComboBox.Items, so a non-empty list needs at least
     ''' 20 items. When the list is empty, the tags are still reset but the images stay unchanged.
     ''' </summary>
-    Private Sub ApplyDefaultPictureImages(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ResetTaobaoSiteCreditPictures(ByVal sender As Object, ByVal e As System.EventArgs)
         If Not Me.creditRangeCheckBox.Checked Then
             Me.taobaoSiteCreditLowerPictureBox.Tag = 0
             Me.taobaoSiteCreditUpperPictureBox.Tag = 19
@@ -156,26 +156,26 @@ Partial Public NotInheritable Class OptionsPanel
         End If
     End Sub
 
-    Private Sub SyncSpinEnabledA(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnCollectPageCountCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Me.taobaoSitePageCountNumericUpDown.Enabled = Me.collectPageCountCheckBox.Checked
     End Sub
 
-    Private Sub SyncSpinPair1Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnCommissionRateCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Me.taobaoSiteCommissionLowerNumericUpDown.Enabled = Me.commissionRateCheckBox.Checked
         Me.taobaoSiteCommissionUpperNumericUpDown.Enabled = Me.commissionRateCheckBox.Checked
     End Sub
 
-    Private Sub SyncSpinPair2Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnThirtyDayPromotionCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Me.taobaoSitePromotionLowerNumericUpDown.Enabled = Me.thirtyDayPromotionCheckBox.Checked
         Me.taobaoSitePromotionUpperNumericUpDown.Enabled = Me.thirtyDayPromotionCheckBox.Checked
     End Sub
 
-    Private Sub SyncSpinPair3Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnTaobaoSitePriceRangeCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Me.taobaoSitePriceLowerNumericUpDown.Enabled = Me.taobaoSitePriceRangeCheckBox.Checked
         Me.taobaoSitePriceUpperNumericUpDown.Enabled = Me.taobaoSitePriceRangeCheckBox.Checked
     End Sub
 
-    Private Sub SyncSpinPair4Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnTotalDealCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Me.taobaoSiteDealLowerNumericUpDown.Enabled = Me.totalDealCheckBox.Checked
         Me.taobaoSiteDealUpperNumericUpDown.Enabled = Me.totalDealCheckBox.Checked
     End Sub
@@ -246,7 +246,7 @@ Partial Public NotInheritable Class OptionsPanel
     ''' CheckedChanged handlers. The images come from resources, so this works even while the arrow
     ''' list is empty. The tags match the indices the images are taken from elsewhere.
     ''' </summary>
-    Public Sub ResetOptionPanel()
+    Public Sub ResetTaobaoSiteOptions()
         For Each item As Control In Me.taobaoSiteSplitContainer.Panel2.Controls
             If TypeOf item Is CheckBox Then
                 CType(item, CheckBox).Checked = False
@@ -259,7 +259,7 @@ Partial Public NotInheritable Class OptionsPanel
         Me.taobaoSiteCreditUpperPictureBox.Image = CType(ResourceStrings.dw(), Image)
     End Sub
 
-    Private Sub ShowFirstPanelWhenChecked(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TogglePidPanels(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Exactly one of the two panels is visible at any time.
         If Me.taoDianJinUserPidCheckBox.Checked Then
             Me.pidInputPanel.Visible = True
@@ -270,7 +270,7 @@ Partial Public NotInheritable Class OptionsPanel
         End If
     End Sub
 
-    Private Sub EnableOptionsWhenChecked(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub TogglePointInputs(ByVal sender As Object, ByVal e As System.EventArgs)
         If Me.UsePointCheckBox.Checked Then
             Me.PointXUpDown.Enabled = True
             Me.PointYUpDown.Enabled = True
@@ -299,43 +299,43 @@ Partial Public NotInheritable Class OptionsPanel
         End If
     End Sub
 
-    Private Sub ClampSpinPair5Lower(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnShopCommissionLowerChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If Me.shopCommissionRateCheckBox.Checked AndAlso Me.shopCommissionUpperNumericUpDown.Value < Me.shopCommissionLowerNumericUpDown.Value Then
             Me.shopCommissionUpperNumericUpDown.Value = Me.shopCommissionLowerNumericUpDown.Value
         End If
     End Sub
 
-    Private Sub ClampSpinPair5Upper(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnShopCommissionUpperChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If Me.shopCommissionRateCheckBox.Checked AndAlso Me.shopCommissionUpperNumericUpDown.Value < Me.shopCommissionLowerNumericUpDown.Value Then
             Me.shopCommissionLowerNumericUpDown.Value = Me.shopCommissionUpperNumericUpDown.Value
         End If
     End Sub
 
-    Private Sub ClampSpinPair6Lower(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnShopProductCountLowerChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If Me.shopProductCountCheckBox.Checked AndAlso Me.shopProductCountUpperNumericUpDown.Value < Me.shopProductCountLowerNumericUpDown.Value Then
             Me.shopProductCountUpperNumericUpDown.Value = Me.shopProductCountLowerNumericUpDown.Value
         End If
     End Sub
 
-    Private Sub ClampSpinPair6Upper(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnShopProductCountUpperChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If Me.shopProductCountCheckBox.Checked AndAlso Me.shopProductCountUpperNumericUpDown.Value < Me.shopProductCountLowerNumericUpDown.Value Then
             Me.shopProductCountLowerNumericUpDown.Value = Me.shopProductCountUpperNumericUpDown.Value
         End If
     End Sub
 
-    Private Sub ClampSpinPair7Lower(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnShopCumulativePromotionLowerChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If Me.shopCumulativePromotionCheckBox.Checked AndAlso Me.shopCumulativePromotionUpperNumericUpDown.Value < Me.shopCumulativePromotionLowerNumericUpDown.Value Then
             Me.shopCumulativePromotionUpperNumericUpDown.Value = Me.shopCumulativePromotionLowerNumericUpDown.Value
         End If
     End Sub
 
-    Private Sub ClampSpinPair7Upper(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnShopCumulativePromotionUpperChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If Me.shopCumulativePromotionCheckBox.Checked AndAlso Me.shopCumulativePromotionUpperNumericUpDown.Value < Me.shopCumulativePromotionLowerNumericUpDown.Value Then
             Me.shopCumulativePromotionLowerNumericUpDown.Value = Me.shopCumulativePromotionUpperNumericUpDown.Value
         End If
     End Sub
 
-    Private Sub ApplySecondDefaultPictureImages(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ResetTaobaoShopCreditPictures(ByVal sender As Object, ByVal e As System.EventArgs)
         If Not Me.shopCreditRangeCheckBox.Checked Then
             Me.taobaoShopCreditLowerPictureBox.Tag = 0
             Me.taobaoShopCreditUpperPictureBox.Tag = 19
@@ -346,26 +346,26 @@ Partial Public NotInheritable Class OptionsPanel
         End If
     End Sub
 
-    Private Sub SyncSpinEnabledB(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnShopPageCountCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Me.shopPageCountNumericUpDown.Enabled = Me.shopPageCountCheckBox.Checked
     End Sub
 
-    Private Sub SyncSpinPair5Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnShopCommissionRateCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Me.shopCommissionLowerNumericUpDown.Enabled = Me.shopCommissionRateCheckBox.Checked
         Me.shopCommissionUpperNumericUpDown.Enabled = Me.shopCommissionRateCheckBox.Checked
     End Sub
 
-    Private Sub SyncSpinPair6Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnShopProductCountCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Me.shopProductCountLowerNumericUpDown.Enabled = Me.shopProductCountCheckBox.Checked
         Me.shopProductCountUpperNumericUpDown.Enabled = Me.shopProductCountCheckBox.Checked
     End Sub
 
-    Private Sub SyncSpinPair7Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnShopCumulativePromotionCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Me.shopCumulativePromotionLowerNumericUpDown.Enabled = Me.shopCumulativePromotionCheckBox.Checked
         Me.shopCumulativePromotionUpperNumericUpDown.Enabled = Me.shopCumulativePromotionCheckBox.Checked
     End Sub
 
-    Public Sub ResetSecondOptionPanel()
+    Public Sub ResetTaobaoShopOptions()
         For Each item As Control In Me.taobaoShopSplitContainer.Panel2.Controls
             If TypeOf item Is CheckBox Then
                 CType(item, CheckBox).Checked = False
@@ -378,32 +378,32 @@ Partial Public NotInheritable Class OptionsPanel
         Me.taobaoShopCreditUpperPictureBox.Image = CType(ResourceStrings.dw(), Image)
     End Sub
 
-    Private Sub SyncSpinPair8Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnAddInternalLinkCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Me.priceLowerLimitNumericUpDown.Enabled = Me.AddInternalLinkCheckBox.Checked
         Me.ClickCountUpperNumericUpDown.Enabled = Me.AddInternalLinkCheckBox.Checked
     End Sub
 
-    Private Sub SyncSpinPair9Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnAddTagCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Me.endPageNumericUpDown.Enabled = Me.AddTagCheckBox.Checked
         Me.ClickCountLowerNumericUpDown.Enabled = Me.AddTagCheckBox.Checked
     End Sub
 
-    Private Sub SyncSpinPair10Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnThumbnailCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Me.startPageNumericUpDown.Enabled = Me.ThumbnailCheckBox.Checked
         Me.watermarkOpacityNumericUpDown.Enabled = Me.ThumbnailCheckBox.Checked
     End Sub
 
-    Private Sub SyncSpinPair11Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnImageWatermarkCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Me.FavoriteCountUpperNumericUpDown.Enabled = Me.ImageWatermarkCheckBox.Checked
         Me.FtpPortNumericUpDown.Enabled = Me.ImageWatermarkCheckBox.Checked
     End Sub
 
-    Private Sub SyncSpinPair12Enabled(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnResizeImageCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Me.favoriteCountLowerNumericUpDown.Enabled = Me.ResizeImageCheckBox.Checked
         Me.FavoriteCountUpperNumericUpDown.Enabled = Me.ResizeImageCheckBox.Checked
     End Sub
 
-    Private Sub SyncEnabledWithText(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnContentTemplateNameChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Any text at all enables the button, whitespace included. Unlike the trimmed checks
         ' below, nothing is trimmed here.
         Me.ContentSaveButton.Enabled = Me._contentTemplateNameTextBox.Text.Length > 0
@@ -413,7 +413,7 @@ Partial Public NotInheritable Class OptionsPanel
     ''' The sender decides which side moves. With the upper click count at 10, raising the lower
     ''' to 12 pushes the upper to 12. Lowering the upper to 8 with the lower at 10 pulls the lower to 8.
     ''' </summary>
-    Private Sub ClampSpinPairMutualFirst(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ClampClickCountRange(ByVal sender As Object, ByVal e As System.EventArgs)
         If Object.Equals(sender, Me.ClickCountLowerNumericUpDown) AndAlso Me.ClickCountLowerNumericUpDown.Value > Me.ClickCountUpperNumericUpDown.Value Then
             Me.ClickCountUpperNumericUpDown.Value = Me.ClickCountLowerNumericUpDown.Value
         ElseIf Object.Equals(sender, Me.ClickCountUpperNumericUpDown) AndAlso Me.ClickCountUpperNumericUpDown.Value < Me.ClickCountLowerNumericUpDown.Value Then
@@ -421,7 +421,7 @@ Partial Public NotInheritable Class OptionsPanel
         End If
     End Sub
 
-    Private Sub ClampSpinPairMutualSecond(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ClampFavoriteCountRange(ByVal sender As Object, ByVal e As System.EventArgs)
         If Object.Equals(sender, Me.favoriteCountLowerNumericUpDown) AndAlso Me.favoriteCountLowerNumericUpDown.Value > Me.FavoriteCountUpperNumericUpDown.Value Then
             Me.FavoriteCountUpperNumericUpDown.Value = Me.favoriteCountLowerNumericUpDown.Value
         ElseIf Object.Equals(sender, Me.FavoriteCountUpperNumericUpDown) AndAlso Me.FavoriteCountUpperNumericUpDown.Value < Me.favoriteCountLowerNumericUpDown.Value Then
@@ -447,7 +447,7 @@ Partial Public NotInheritable Class OptionsPanel
         End If
     End Sub
 
-    Private Sub ShowPreviewLabel(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ShowFtpDirectory(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Requiring more than six trimmed characters guarantees the untrimmed text is long enough
         ' for Substring(0, 6). At six or fewer, the label keeps its previous text.
         If Me.FtpServerTextBox.Text.Trim().Length > 6 Then

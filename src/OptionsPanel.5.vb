@@ -2,7 +2,7 @@ Partial Public NotInheritable Class OptionsPanel
     Inherits UserControl
 
     ''' <summary>
-    ''' True only while HandleModeRadioChanged is unchecking one mode toggle on behalf of the other.
+    ''' True only while OnValueModeCheckedChanged is unchecking one mode toggle on behalf of the other.
     ''' It is always reset right after that single assignment.
     ''' </summary>
     Private _isUpdatingMode As Boolean
@@ -16,7 +16,7 @@ Partial Public NotInheritable Class OptionsPanel
         offSiteCollectShopCheckBox.Enabled = Not enableSpecialUploadCheckBox.Checked
     End Sub
 
-    Private Sub HandleFirstOptionToggled(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnOnlyGuideProductsCheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         articleColumnGroupBox.Enabled = IIf(enableSpecialUploadCheckBox.Checked = True And onlyGuideProductsCheckBox.Checked = False, True, False)
         If onlyGuideProductsCheckBox.Checked = True Then
             articlesOnlyCheckBox.Checked = False
@@ -24,7 +24,7 @@ Partial Public NotInheritable Class OptionsPanel
         End If
     End Sub
 
-    Private Sub HandleSecondOptionToggled(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnArticlesOnlyCheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' articlesOnlyCheckBox and onlyGuideProductsCheckBox exclude each other, and checking
         ' articlesOnlyCheckBox also clears and locks offSiteCollectShopCheckBox.
         If articlesOnlyCheckBox.Checked = True Then
@@ -36,12 +36,12 @@ Partial Public NotInheritable Class OptionsPanel
         End If
     End Sub
 
-    Private Sub ShowFirstPanel(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ShowApiCollectionPanel(ByVal sender As System.Object, ByVal e As System.EventArgs)
         TaobaoSiteApiCollectionPanel.Visible = True
         TaobaoSitePidCollectionPanel.Visible = False
     End Sub
 
-    Private Sub ShowSecondPanel(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ShowPidCollectionPanel(ByVal sender As System.Object, ByVal e As System.EventArgs)
         TaobaoSiteApiCollectionPanel.Visible = False
         TaobaoSitePidCollectionPanel.Visible = True
     End Sub
@@ -57,7 +57,7 @@ Partial Public NotInheritable Class OptionsPanel
         End Try
     End Sub
 
-    Private Sub HandleModeRadioChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnValueModeCheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' Reentry guard: assigning Checked on the other toggle below can raise this handler again.
         ' While the flag is set, that call returns at once, so the else branches do not undo the
         ' visibility just chosen.
@@ -143,7 +143,7 @@ Partial Public NotInheritable Class OptionsPanel
         End If
     End Sub
 
-    Private Sub ToggleFirstPanelVisibility(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ToggleExecutionResultPanel(ByVal sender As System.Object, ByVal e As System.EventArgs)
         executionResultPanel().Visible = Not executionResultPanel().Visible
         ' Image 12 marks the section as open and 13 as closed.
         If executionResultPanel().Visible Then
@@ -153,7 +153,7 @@ Partial Public NotInheritable Class OptionsPanel
         End If
     End Sub
 
-    Private Sub ToggleSecondPanelVisibility(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ToggleFileInfoPanel(ByVal sender As System.Object, ByVal e As System.EventArgs)
         fileInfoPanel().Visible = Not fileInfoPanel().Visible
         If fileInfoPanel().Visible Then
             fileInfoLabel().ImageIndex = 12
@@ -162,7 +162,7 @@ Partial Public NotInheritable Class OptionsPanel
         End If
     End Sub
 
-    Private Sub ToggleThirdPanelVisibility(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ToggleSqlStatementTree(ByVal sender As System.Object, ByVal e As System.EventArgs)
         sqlStatementTreeView().Visible = Not sqlStatementTreeView().Visible
         If sqlStatementTreeView().Visible Then
             sqlStatementLabel().ImageIndex = 13
@@ -191,14 +191,14 @@ Partial Public NotInheritable Class OptionsPanel
         advancedUploadDebugSplitButton().ToolTipText = StringTable.GetString(305112479) & IIf(storeOneRecordMenuItem().Checked, StringTable.GetString(305112444), StringTable.GetString(305112393))
     End Sub
 
-    Private Sub SelectOptionOneTooltip(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub SelectStoreOneRecord(ByVal sender As System.Object, ByVal e As System.EventArgs)
         storeOneRecordMenuItem().Checked = True
         storeAllRecordsMenuItem().Checked = False
         ' The tooltip combines the top-level choice (default or custom) with this sub-option.
         advancedUploadDebugSplitButton().ToolTipText = StringTable.GetString(305112406) & IIf(stepExecuteMenuItem().Checked, StringTable.GetString(305112383), StringTable.GetString(305112368)) & StringTable.GetString(305088171) & StringTable.GetString(305112444)
     End Sub
 
-    Private Sub SelectOptionTwoTooltip(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub SelectStoreAllRecords(ByVal sender As System.Object, ByVal e As System.EventArgs)
         storeOneRecordMenuItem().Checked = False
         storeAllRecordsMenuItem().Checked = True
         advancedUploadDebugSplitButton().ToolTipText = StringTable.GetString(305112406) & IIf(stepExecuteMenuItem().Checked, StringTable.GetString(305112383), StringTable.GetString(305112368)) & StringTable.GetString(305088171) & StringTable.GetString(305112393)

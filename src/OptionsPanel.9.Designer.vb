@@ -93,11 +93,11 @@ Partial NotInheritable Class OptionsPanel
     Private Sub HookMouseEnter(ByVal parent As Control)
         If parent.Controls.Count > 0 Then
             For Each child As Control In parent.Controls
-                AddHandler child.MouseEnter, AddressOf LoadSplitEntry
+                AddHandler child.MouseEnter, AddressOf ShowHelpForControl
                 HookMouseEnter(child)
             Next
         Else
-            AddHandler parent.MouseEnter, AddressOf LoadSplitEntry
+            AddHandler parent.MouseEnter, AddressOf ShowHelpForControl
         End If
     End Sub
 End Class

@@ -839,115 +839,115 @@ Partial Public NotInheritable Class OptionsPanel
         copyDropDownButton.DropDownItems.AddRange(New ToolStripItem() {redoMenuItem, toolStripSeparator5, copyAllMenuItem, copySelectedMenuItem, toolStripSeparator6, goToSelectedMenuItem})
         ConversionToolStrip.Items.AddRange(New ToolStripItem() {StartConversionButton, ToolStripSeparator4, ConversionOptionsDropDownButton, displayDropDownButton, copyDropDownButton})
 
-        '== 同一控件的其它名称
+        '== 内容模板的保存按钮与类目下拉框
         ContentSaveButton.Enabled = False
         LevelOneComboBox = New ComboBox : LevelTwoComboBox = New ComboBox : LevelThreeComboBox = New ComboBox : LevelFourComboBox = New ComboBox
         '== 页码区间：BuildTaskManageGroup 在 InitializeItemList 之前的试用设置依赖这三个处理器（勾选后启用页码框，再换上 OnLimitChanged）
-        AddHandler pageRangeRadioButton.CheckedChanged, AddressOf ToggleRangeControls
-        AddHandler startPageNumericUpDown.ValueChanged, AddressOf RaiseUpperToLower
-        AddHandler endPageNumericUpDown.ValueChanged, AddressOf LowerLowerToUpper
+        AddHandler pageRangeRadioButton.CheckedChanged, AddressOf TogglePageRangeInputs
+        AddHandler startPageNumericUpDown.ValueChanged, AddressOf RaiseEndPageToStartPage
+        AddHandler endPageNumericUpDown.ValueChanged, AddressOf LowerStartPageToEndPage
     End Sub
 
     ''' <summary> 处理器挂接之后的一次性设置 </summary>
     Private Sub InitializeComponents()
         '== 帮助区标签开关
-        AddHandler labelControlPictureBox.Click, AddressOf ToggleOptionsPanel
-        AddHandler labelControlPictureBox.MouseEnter, AddressOf UpdateToggleIcon
-        AddHandler labelControlPictureBox.MouseLeave, AddressOf UpdateToggleIconReversed
+        AddHandler labelControlPictureBox.Click, AddressOf ToggleLabelControl
+        AddHandler labelControlPictureBox.MouseEnter, AddressOf ShowHoveredToggleIcon
+        AddHandler labelControlPictureBox.MouseLeave, AddressOf ShowRestingToggleIcon
         '== 采集方式与淘宝站内条件
-        AddHandler taobaoSiteRadioButton.CheckedChanged, AddressOf ApplyRadioSelection
-        AddHandler taobaoOffSiteRadioButton.CheckedChanged, AddressOf ApplyRadioSelection
-        AddHandler taobaoShopRadioButton.CheckedChanged, AddressOf ApplyRadioSelection
-        AddHandler TaobaoSiteApiCollectionRadioButton.CheckedChanged, AddressOf ShowFirstPanel
-        AddHandler TaobaoSitePidCollectionRadioButton.CheckedChanged, AddressOf ShowSecondPanel
+        AddHandler taobaoSiteRadioButton.CheckedChanged, AddressOf ShowCollectionModeGroup
+        AddHandler taobaoOffSiteRadioButton.CheckedChanged, AddressOf ShowCollectionModeGroup
+        AddHandler taobaoShopRadioButton.CheckedChanged, AddressOf ShowCollectionModeGroup
+        AddHandler TaobaoSiteApiCollectionRadioButton.CheckedChanged, AddressOf ShowApiCollectionPanel
+        AddHandler TaobaoSitePidCollectionRadioButton.CheckedChanged, AddressOf ShowPidCollectionPanel
         AddHandler taobaoSiteCategoryTreeView.AfterCheck, AddressOf CheckTreeNodeRecursively
         AddHandler taobaoSiteRegionTreeView.AfterCheck, AddressOf HandleTreeAfterCheck
-        AddHandler commissionRateCheckBox.CheckedChanged, AddressOf SyncSpinPair1Enabled
-        AddHandler taobaoSiteCommissionLowerNumericUpDown.ValueChanged, AddressOf ClampSpinPair1Lower
-        AddHandler taobaoSiteCommissionUpperNumericUpDown.ValueChanged, AddressOf ClampSpinPair1Upper
-        AddHandler thirtyDayPromotionCheckBox.CheckedChanged, AddressOf SyncSpinPair2Enabled
-        AddHandler taobaoSitePromotionLowerNumericUpDown.ValueChanged, AddressOf ClampSpinPair2Lower
-        AddHandler taobaoSitePromotionUpperNumericUpDown.ValueChanged, AddressOf ClampSpinPair2Upper
-        AddHandler taobaoSitePriceRangeCheckBox.CheckedChanged, AddressOf SyncSpinPair3Enabled
-        AddHandler taobaoSitePriceLowerNumericUpDown.ValueChanged, AddressOf ClampSpinPair3Lower
-        AddHandler taobaoSitePriceUpperNumericUpDown.ValueChanged, AddressOf ClampSpinPair3Upper
-        AddHandler totalDealCheckBox.CheckedChanged, AddressOf SyncSpinPair4Enabled
-        AddHandler taobaoSiteDealLowerNumericUpDown.ValueChanged, AddressOf ClampSpinPair4Lower
-        AddHandler taobaoSiteDealUpperNumericUpDown.ValueChanged, AddressOf ClampSpinPair4Upper
-        AddHandler collectPageCountCheckBox.CheckedChanged, AddressOf SyncSpinEnabledA
-        AddHandler UsePointCheckBox.CheckedChanged, AddressOf EnableOptionsWhenChecked
+        AddHandler commissionRateCheckBox.CheckedChanged, AddressOf OnCommissionRateCheckedChanged
+        AddHandler taobaoSiteCommissionLowerNumericUpDown.ValueChanged, AddressOf OnTaobaoSiteCommissionLowerChanged
+        AddHandler taobaoSiteCommissionUpperNumericUpDown.ValueChanged, AddressOf OnTaobaoSiteCommissionUpperChanged
+        AddHandler thirtyDayPromotionCheckBox.CheckedChanged, AddressOf OnThirtyDayPromotionCheckedChanged
+        AddHandler taobaoSitePromotionLowerNumericUpDown.ValueChanged, AddressOf OnTaobaoSitePromotionLowerChanged
+        AddHandler taobaoSitePromotionUpperNumericUpDown.ValueChanged, AddressOf OnTaobaoSitePromotionUpperChanged
+        AddHandler taobaoSitePriceRangeCheckBox.CheckedChanged, AddressOf OnTaobaoSitePriceRangeCheckedChanged
+        AddHandler taobaoSitePriceLowerNumericUpDown.ValueChanged, AddressOf OnTaobaoSitePriceLowerChanged
+        AddHandler taobaoSitePriceUpperNumericUpDown.ValueChanged, AddressOf OnTaobaoSitePriceUpperChanged
+        AddHandler totalDealCheckBox.CheckedChanged, AddressOf OnTotalDealCheckedChanged
+        AddHandler taobaoSiteDealLowerNumericUpDown.ValueChanged, AddressOf OnTaobaoSiteDealLowerChanged
+        AddHandler taobaoSiteDealUpperNumericUpDown.ValueChanged, AddressOf OnTaobaoSiteDealUpperChanged
+        AddHandler collectPageCountCheckBox.CheckedChanged, AddressOf OnCollectPageCountCheckedChanged
+        AddHandler UsePointCheckBox.CheckedChanged, AddressOf TogglePointInputs
         AddHandler PointListComboBox.SelectedIndexChanged, AddressOf LoadPointIntoFields
         '== 信用图标选择（站内与店铺共用一个图片下拉框）
-        AddHandler creditRangeCheckBox.CheckedChanged, AddressOf ApplyDefaultPictureImages
-        AddHandler shopCreditRangeCheckBox.CheckedChanged, AddressOf ApplySecondDefaultPictureImages
+        AddHandler creditRangeCheckBox.CheckedChanged, AddressOf ResetTaobaoSiteCreditPictures
+        AddHandler shopCreditRangeCheckBox.CheckedChanged, AddressOf ResetTaobaoShopCreditPictures
         AddHandler taobaoSiteCreditLowerPictureBox.Click, AddressOf ShowImagePicker
         AddHandler taobaoSiteCreditUpperPictureBox.Click, AddressOf ShowImagePicker
         AddHandler taobaoShopCreditLowerPictureBox.Click, AddressOf ShowImagePicker
         AddHandler taobaoShopCreditUpperPictureBox.Click, AddressOf ShowImagePicker
         AddHandler ImagePickerComboBox.DrawItem, AddressOf DrawComboImage
-        AddHandler ImagePickerComboBox.SelectedIndexChanged, AddressOf SwapPictureSlots
+        AddHandler ImagePickerComboBox.SelectedIndexChanged, AddressOf ApplyPickedCreditLevel
         AddHandler ImagePickerComboBox.SelectionChangeCommitted, AddressOf HideDropdownOnSelect
         AddHandler ImagePickerComboBox.DropDownClosed, AddressOf HideDropdownOnDismiss
         '== 淘宝店铺条件
-        AddHandler shopCommissionRateCheckBox.CheckedChanged, AddressOf SyncSpinPair5Enabled
-        AddHandler shopCommissionLowerNumericUpDown.ValueChanged, AddressOf ClampSpinPair5Lower
-        AddHandler shopCommissionUpperNumericUpDown.ValueChanged, AddressOf ClampSpinPair5Upper
-        AddHandler shopProductCountCheckBox.CheckedChanged, AddressOf SyncSpinPair6Enabled
-        AddHandler shopProductCountLowerNumericUpDown.ValueChanged, AddressOf ClampSpinPair6Lower
-        AddHandler shopProductCountUpperNumericUpDown.ValueChanged, AddressOf ClampSpinPair6Upper
-        AddHandler shopCumulativePromotionCheckBox.CheckedChanged, AddressOf SyncSpinPair7Enabled
-        AddHandler shopCumulativePromotionLowerNumericUpDown.ValueChanged, AddressOf ClampSpinPair7Lower
-        AddHandler shopCumulativePromotionUpperNumericUpDown.ValueChanged, AddressOf ClampSpinPair7Upper
-        AddHandler shopPageCountCheckBox.CheckedChanged, AddressOf SyncSpinEnabledB
+        AddHandler shopCommissionRateCheckBox.CheckedChanged, AddressOf OnShopCommissionRateCheckedChanged
+        AddHandler shopCommissionLowerNumericUpDown.ValueChanged, AddressOf OnShopCommissionLowerChanged
+        AddHandler shopCommissionUpperNumericUpDown.ValueChanged, AddressOf OnShopCommissionUpperChanged
+        AddHandler shopProductCountCheckBox.CheckedChanged, AddressOf OnShopProductCountCheckedChanged
+        AddHandler shopProductCountLowerNumericUpDown.ValueChanged, AddressOf OnShopProductCountLowerChanged
+        AddHandler shopProductCountUpperNumericUpDown.ValueChanged, AddressOf OnShopProductCountUpperChanged
+        AddHandler shopCumulativePromotionCheckBox.CheckedChanged, AddressOf OnShopCumulativePromotionCheckedChanged
+        AddHandler shopCumulativePromotionLowerNumericUpDown.ValueChanged, AddressOf OnShopCumulativePromotionLowerChanged
+        AddHandler shopCumulativePromotionUpperNumericUpDown.ValueChanged, AddressOf OnShopCumulativePromotionUpperChanged
+        AddHandler shopPageCountCheckBox.CheckedChanged, AddressOf OnShopPageCountCheckedChanged
         '== 自定义站点条件（页码三处理器在 New 中挂接）
-        AddHandler keywordTextBox.TextChanged, AddressOf BuildOutputText
-        AddHandler keywordCheckBox.CheckedChanged, AddressOf EnableTextWithCheckbox
-        AddHandler priceLowerLimitNumericUpDown.ValueChanged, AddressOf RaiseLowerToUpper
-        AddHandler PriceUpperLimitNumericUpDown.ValueChanged, AddressOf LowerUpperToLower
-        AddHandler priceRangeCheckBox.CheckedChanged, AddressOf ToggleRangeInputs
-        AddHandler onlyGuideProductsCheckBox.CheckedChanged, AddressOf HandleFirstOptionToggled
-        AddHandler articlesOnlyCheckBox.CheckedChanged, AddressOf HandleSecondOptionToggled
+        AddHandler keywordTextBox.TextChanged, AddressOf BuildCollectionLink
+        AddHandler keywordCheckBox.CheckedChanged, AddressOf ToggleKeywordTextBox
+        AddHandler priceLowerLimitNumericUpDown.ValueChanged, AddressOf RaiseUpperPriceToLowerPrice
+        AddHandler PriceUpperLimitNumericUpDown.ValueChanged, AddressOf LowerLowerPriceToUpperPrice
+        AddHandler priceRangeCheckBox.CheckedChanged, AddressOf TogglePriceRangeInputs
+        AddHandler onlyGuideProductsCheckBox.CheckedChanged, AddressOf OnOnlyGuideProductsCheckedChanged
+        AddHandler articlesOnlyCheckBox.CheckedChanged, AddressOf OnArticlesOnlyCheckedChanged
         '== 定时采集、保存目录、评价
-        AddHandler scheduledCollectionCheckBox.CheckedChanged, AddressOf EnableWithCheckbox
+        AddHandler scheduledCollectionCheckBox.CheckedChanged, AddressOf OnScheduledCollectionCheckedChanged
         AddHandler scheduledCollectionCheckBox.CheckedChanged, AddressOf UpdatePickerEnabled
         AddHandler DailyRepeatCheckBox.CheckedChanged, AddressOf UpdatePickerEnabled
         AddHandler minuteRadioButton.CheckedChanged, AddressOf UpdateRangeLimits
         AddHandler hourRadioButton.CheckedChanged, AddressOf UpdateRangeLimits
         AddHandler specifiedTimesListBox.MouseDown, AddressOf EnableOnRightClick
         AddHandler clearMenuItem.Click, AddressOf RemoveSelectedItems
-        AddHandler downloadImagesCheckBox.CheckedChanged, AddressOf ToggleSecondRange
-        AddHandler imageSaveButton.Click, AddressOf PickFolderForText
-        AddHandler dataSaveButton.Click, AddressOf PickFolderForSecond
-        AddHandler reviewCollectionCheckBox.CheckedChanged, AddressOf EnableFirstOption
-        AddHandler reviewCollectionSpecifiedPagesRadioButton.CheckedChanged, AddressOf EnableSecondOption
-        '== 上传设置（SyncSpinPair8..12 按处理器所读的勾选框挂接）
-        AddHandler AddInternalLinkCheckBox.CheckedChanged, AddressOf SyncSpinPair8Enabled
-        AddHandler AddTagCheckBox.CheckedChanged, AddressOf SyncSpinPair9Enabled
-        AddHandler ThumbnailCheckBox.CheckedChanged, AddressOf SyncSpinPair10Enabled
-        AddHandler ImageWatermarkCheckBox.CheckedChanged, AddressOf SyncSpinPair11Enabled
-        AddHandler ResizeImageCheckBox.CheckedChanged, AddressOf SyncSpinPair12Enabled
-        AddHandler ClickCountLowerNumericUpDown.ValueChanged, AddressOf ClampSpinPairMutualFirst
-        AddHandler ClickCountUpperNumericUpDown.ValueChanged, AddressOf ClampSpinPairMutualFirst
-        AddHandler favoriteCountLowerNumericUpDown.ValueChanged, AddressOf ClampSpinPairMutualSecond
-        AddHandler FavoriteCountUpperNumericUpDown.ValueChanged, AddressOf ClampSpinPairMutualSecond
+        AddHandler downloadImagesCheckBox.CheckedChanged, AddressOf ToggleSaveFolderInputs
+        AddHandler imageSaveButton.Click, AddressOf PickImageSaveFolder
+        AddHandler dataSaveButton.Click, AddressOf PickDataSaveFolder
+        AddHandler reviewCollectionCheckBox.CheckedChanged, AddressOf ToggleReviewCollectionPanel
+        AddHandler reviewCollectionSpecifiedPagesRadioButton.CheckedChanged, AddressOf ToggleReviewPageCount
+        '== 上传设置
+        AddHandler AddInternalLinkCheckBox.CheckedChanged, AddressOf OnAddInternalLinkCheckedChanged
+        AddHandler AddTagCheckBox.CheckedChanged, AddressOf OnAddTagCheckedChanged
+        AddHandler ThumbnailCheckBox.CheckedChanged, AddressOf OnThumbnailCheckedChanged
+        AddHandler ImageWatermarkCheckBox.CheckedChanged, AddressOf OnImageWatermarkCheckedChanged
+        AddHandler ResizeImageCheckBox.CheckedChanged, AddressOf OnResizeImageCheckedChanged
+        AddHandler ClickCountLowerNumericUpDown.ValueChanged, AddressOf ClampClickCountRange
+        AddHandler ClickCountUpperNumericUpDown.ValueChanged, AddressOf ClampClickCountRange
+        AddHandler favoriteCountLowerNumericUpDown.ValueChanged, AddressOf ClampFavoriteCountRange
+        AddHandler FavoriteCountUpperNumericUpDown.ValueChanged, AddressOf ClampFavoriteCountRange
         AddHandler enableSpecialUploadCheckBox.CheckedChanged, AddressOf UpdateDependentControlsEnabled
-        AddHandler taoDianJinUserPidCheckBox.CheckedChanged, AddressOf ShowFirstPanelWhenChecked
+        AddHandler taoDianJinUserPidCheckBox.CheckedChanged, AddressOf TogglePidPanels
         AddHandler howToGetPidLinkLabel.LinkClicked, AddressOf OpenLinkOnClick
         AddHandler _contentTextBox.TextChanged, AddressOf RefreshPreviewHtml
-        AddHandler FtpServerTextBox.TextChanged, AddressOf ShowPreviewLabel
-        AddHandler FtpPortNumericUpDown.ValueChanged, AddressOf ShowPreviewLabel
-        AddHandler ftpServerFolderTextBox.TextChanged, AddressOf ShowPreviewLabel
+        AddHandler FtpServerTextBox.TextChanged, AddressOf ShowFtpDirectory
+        AddHandler FtpPortNumericUpDown.ValueChanged, AddressOf ShowFtpDirectory
+        AddHandler ftpServerFolderTextBox.TextChanged, AddressOf ShowFtpDirectory
         '== 数据库设置：IP 绑定
-        AddHandler _contentTemplateNameTextBox.TextChanged, AddressOf SyncEnabledWithText
+        AddHandler _contentTemplateNameTextBox.TextChanged, AddressOf OnContentTemplateNameChanged
         '== 其它设置：标签替换、分词字库
         AddHandler tagReplaceFromTextBox.TextChanged, AddressOf UpdateButtonEnabledFromTextBoxes
         AddHandler tagReplaceWithTextBox.TextChanged, AddressOf UpdateButtonEnabledFromTextBoxes
         AddHandler _tagLabelSettingsTextBox.TextChanged, AddressOf UpdateButtonEnabledFromTextBoxes
         AddHandler replaceCharactersButton.Click, AddressOf ReplaceTextInTarget
-        AddHandler saveSpecialFilterButton.Click, AddressOf SaveTextToFile
+        AddHandler saveSpecialFilterButton.Click, AddressOf SaveSegmentationWords
         '== 高级上传：自定义数据
-        AddHandler advancedUploadIncrementCheckBox.CheckedChanged, AddressOf HandleModeRadioChanged
-        AddHandler advancedUploadRangeValueCheckBox.CheckedChanged, AddressOf HandleModeRadioChanged
+        AddHandler advancedUploadIncrementCheckBox.CheckedChanged, AddressOf OnValueModeCheckedChanged
+        AddHandler advancedUploadRangeValueCheckBox.CheckedChanged, AddressOf OnValueModeCheckedChanged
         AddHandler advancedUploadDatabaseRadioButton.CheckedChanged, AddressOf UpdateModeVisibility
         AddHandler advancedUploadCustomRadioButton.CheckedChanged, AddressOf UpdateModeVisibility
         AddHandler advancedUploadNumberRadioButton.CheckedChanged, AddressOf UpdateModeVisibility
@@ -968,23 +968,23 @@ Partial Public NotInheritable Class OptionsPanel
         AddHandler customStatementToolStripButton.Click, AddressOf HandleToolStripButtonChecked
         AddHandler stepExecuteMenuItem.Click, AddressOf ApplyDefaultSettings
         AddHandler continuousExecuteMenuItem.Click, AddressOf SelectCustomSettings
-        AddHandler storeOneRecordMenuItem.Click, AddressOf SelectOptionOneTooltip
-        AddHandler storeAllRecordsMenuItem.Click, AddressOf SelectOptionTwoTooltip
-        AddHandler executionResultLabel.Click, AddressOf ToggleFirstPanelVisibility
-        AddHandler fileInfoLabel.Click, AddressOf ToggleSecondPanelVisibility
-        AddHandler sqlStatementLabel.Click, AddressOf ToggleThirdPanelVisibility
+        AddHandler storeOneRecordMenuItem.Click, AddressOf SelectStoreOneRecord
+        AddHandler storeAllRecordsMenuItem.Click, AddressOf SelectStoreAllRecords
+        AddHandler executionResultLabel.Click, AddressOf ToggleExecutionResultPanel
+        AddHandler fileInfoLabel.Click, AddressOf ToggleFileInfoPanel
+        AddHandler sqlStatementLabel.Click, AddressOf ToggleSqlStatementTree
         '== 链接转换
-        AddHandler ConversionToolUseApiCheckBox.CheckedChanged, AddressOf ToggleWatermarkRow
-        AddHandler ConversionToolAppKeyTextBox.Enter, AddressOf ClearPlaceholderOnEnter
-        AddHandler ConversionToolAppKeyTextBox.Leave, AddressOf RestorePlaceholderOnLeave
-        AddHandler ConversionToolAppSecretTextBox.Enter, AddressOf ClearSecondaryHintOnEnter
-        AddHandler ConversionToolAppSecretTextBox.Leave, AddressOf RestoreSecondaryHintOnLeave
-        AddHandler ConversionToolInputTextBox.Enter, AddressOf ClearThirdHintOnEnter
-        AddHandler ConversionToolInputTextBox.Leave, AddressOf RestoreThirdHintOnLeave
-        AddHandler SuccessfulConversionMenuItem.Click, AddressOf SelectFirstMode
-        AddHandler FailedConversionMenuItem.Click, AddressOf SelectSecondMode
-        AddHandler showRawDataMenuItem.Click, AddressOf SelectFirstSource
-        AddHandler showItemIdMenuItem.Click, AddressOf SelectSecondSource
+        AddHandler ConversionToolUseApiCheckBox.CheckedChanged, AddressOf ToggleAppSecretBox
+        AddHandler ConversionToolAppKeyTextBox.Enter, AddressOf ClearAppKeyHintOnEnter
+        AddHandler ConversionToolAppKeyTextBox.Leave, AddressOf RestoreAppKeyHintOnLeave
+        AddHandler ConversionToolAppSecretTextBox.Enter, AddressOf ClearAppSecretHintOnEnter
+        AddHandler ConversionToolAppSecretTextBox.Leave, AddressOf RestoreAppSecretHintOnLeave
+        AddHandler ConversionToolInputTextBox.Enter, AddressOf ClearInputHintOnEnter
+        AddHandler ConversionToolInputTextBox.Leave, AddressOf RestoreInputHintOnLeave
+        AddHandler SuccessfulConversionMenuItem.Click, AddressOf ShowSuccessfulConversions
+        AddHandler FailedConversionMenuItem.Click, AddressOf ShowFailedConversions
+        AddHandler showRawDataMenuItem.Click, AddressOf ShowRawData
+        AddHandler showItemIdMenuItem.Click, AddressOf ShowItemIds
         AddHandler ConversionToolSourceListBox.SelectedIndexChanged, AddressOf SyncListSelectionLeft
         AddHandler ConversionToolResultListBox.SelectedIndexChanged, AddressOf SyncListSelectionRight
         AddHandler copySelectedMenuItem.Click, AddressOf CopySelectedItem

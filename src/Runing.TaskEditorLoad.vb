@@ -116,7 +116,7 @@ Partial Module Runing
                         .TaobaoSiteApiCollectionRadioButton.Checked = True
                         ' The panel is reset before the loop so any setting missing from the
                         ' dictionary keeps its default instead of the previous task's value.
-                        .ResetOptionPanel()
+                        .ResetTaobaoSiteOptions()
                         For Each setting As KeyValuePair(Of String, String) In CurrentTask.ApiAcquisition
                             Select Case setting.Key
                                 Case "信息模板名称"
@@ -336,7 +336,7 @@ Partial Module Runing
                         Next
                     ElseIf Not CurrentTask.ApiShopAcquisition Is Nothing Then
                         .taobaoShopRadioButton.Checked = True
-                        .ResetSecondOptionPanel()
+                        .ResetTaobaoShopOptions()
 
                         For Each setting As KeyValuePair(Of String, String) In CurrentTask.ApiShopAcquisition
                             Select Case setting.Key

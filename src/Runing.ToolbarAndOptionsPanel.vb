@@ -142,8 +142,8 @@ Partial Public Module Runing
                 .endPageNumericUpDown.Value = 1
                 ' RemoveHandler must name the same methods the form attached. Otherwise nothing is
                 ' detached, and the form's handlers run alongside OnLimitChanged.
-                RemoveHandler .startPageNumericUpDown.ValueChanged, AddressOf .RaiseUpperToLower
-                RemoveHandler .endPageNumericUpDown.ValueChanged, AddressOf .LowerLowerToUpper
+                RemoveHandler .startPageNumericUpDown.ValueChanged, AddressOf .RaiseEndPageToStartPage
+                RemoveHandler .endPageNumericUpDown.ValueChanged, AddressOf .LowerStartPageToEndPage
                 AddHandler .startPageNumericUpDown.ValueChanged, AddressOf OnLimitChanged
                 AddHandler .endPageNumericUpDown.ValueChanged, AddressOf OnLimitChanged
                 .AddInternalLinkComboBox.Enabled = False
