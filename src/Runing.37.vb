@@ -198,10 +198,10 @@ Partial Public Module Runing
     Partial Public NotInheritable Class ApplicationData
 
         Private _dataBaseInfos As Dictionary(Of String, DataBaseInfo)
-        Private _sites As Dictionary(Of String, CollectSite)
-        Private _categories As Dictionary(Of String, Category)
-        Private _shopCategories As Dictionary(Of String, Category)
-        Private _filters As Dictionary(Of String, ConnectionEntry)
+        Private _sites As Dictionary(Of String, Watermark)
+        Private _categories As Dictionary(Of String, PictureSize)
+        Private _shopCategories As Dictionary(Of String, PictureSize)
+        Private _filters As Dictionary(Of String, ContentTemplate)
         Private _configTables As Dictionary(Of String, Dictionary(Of String, String))
         Private _listSettings As Dictionary(Of String, List(Of String))
         Private _reportItems As Dictionary(Of String, KeywordGroup)
@@ -216,10 +216,10 @@ Partial Public Module Runing
             ' SetCategories is overloaded. The argument type picks the overload, and each overload
             ' sets a different field.
             SetCategories(New Dictionary(Of String, DataBaseInfo))
-            SetCategories(New Dictionary(Of String, CollectSite))
-            SetCategories(New Dictionary(Of String, Category))
-            SetShopCategories(New Dictionary(Of String, Category))
-            SetCategories(New Dictionary(Of String, ConnectionEntry))
+            SetCategories(New Dictionary(Of String, Watermark))
+            SetCategories(New Dictionary(Of String, PictureSize))
+            SetShopCategories(New Dictionary(Of String, PictureSize))
+            SetCategories(New Dictionary(Of String, ContentTemplate))
         End Sub
 
 #Region "数据库连接"
@@ -237,35 +237,35 @@ Partial Public Module Runing
 
 #End Region
 
-        Public Function GetSites() As Dictionary(Of String, CollectSite)
+        Public Function GetSites() As Dictionary(Of String, Watermark)
             Return _sites
         End Function
 
-        Public Sub SetCategories(ByVal value As Dictionary(Of String, CollectSite))
+        Public Sub SetCategories(ByVal value As Dictionary(Of String, Watermark))
             _sites = value
         End Sub
 
-        Public Function GetCategories() As Dictionary(Of String, Category)
+        Public Function GetCategories() As Dictionary(Of String, PictureSize)
             Return _categories
         End Function
 
-        Public Sub SetCategories(ByVal value As Dictionary(Of String, Category))
+        Public Sub SetCategories(ByVal value As Dictionary(Of String, PictureSize))
             _categories = value
         End Sub
 
-        Public Function GetShopCategories() As Dictionary(Of String, Category)
+        Public Function GetShopCategories() As Dictionary(Of String, PictureSize)
             Return _shopCategories
         End Function
 
-        Public Sub SetShopCategories(ByVal value As Dictionary(Of String, Category))
+        Public Sub SetShopCategories(ByVal value As Dictionary(Of String, PictureSize))
             _shopCategories = value
         End Sub
 
-        Public Function GetFilters() As Dictionary(Of String, ConnectionEntry)
+        Public Function GetFilters() As Dictionary(Of String, ContentTemplate)
             Return _filters
         End Function
 
-        Public Sub SetCategories(ByVal value As Dictionary(Of String, ConnectionEntry))
+        Public Sub SetCategories(ByVal value As Dictionary(Of String, ContentTemplate))
             _filters = value
         End Sub
 
@@ -399,23 +399,23 @@ Partial Public Module Runing
                 For Each ele In GetSites()
                     Dim xndDes As XmlNode = xmlDoc.CreateElement(StringTable.GetString(305088868))
                     xnl = xmlDoc.CreateElement(StringTable.GetString(305090166))
-                    xnl.InnerText = ele.Value.GetWebName()
+                    xnl.InnerText = ele.Value.GetName()
                     xndDes.AppendChild(xnl)
                     xnl = xmlDoc.CreateElement(StringTable.GetString(305088884))
-                    xnl.InnerText = ele.Value.GetWebScriptType()
+                    xnl.InnerText = ele.Value.GetStyle()
                     xndDes.AppendChild(xnl)
                     xnl = xmlDoc.CreateElement(StringTable.GetString(305087019))
-                    xnl.InnerText = ele.Value.GetWebSiteUrl()
+                    xnl.InnerText = ele.Value.GetImagePath()
                     xndDes.AppendChild(xnl)
                     xnl = xmlDoc.CreateElement(StringTable.GetString(305088835))
-                    xnl.InnerText = ele.Value.GetWebSiteCharset()
+                    xnl.InnerText = ele.Value.GetPosition()
                     xndDes.AppendChild(xnl)
                     Dim xndLoadError As XmlElement = xmlDoc.CreateElement(StringTable.GetString(305088855))
                     xnl = xmlDoc.CreateElement(StringTable.GetString(305088810))
-                    xnl.InnerText = ele.Value.GetLoginErrorPosition().X
+                    xnl.InnerText = ele.Value.GetOffset().X
                     xndLoadError.AppendChild(xnl)
                     xnl = xmlDoc.CreateElement(StringTable.GetString(305088802))
-                    xnl.InnerText = ele.Value.GetLoginErrorPosition().Y
+                    xnl.InnerText = ele.Value.GetOffset().Y
                     xndLoadError.AppendChild(xnl)
                     xndDes.AppendChild(xndLoadError)
                     xndWebSite.AppendChild(xndDes)
@@ -425,14 +425,14 @@ Partial Public Module Runing
                 For Each ele In GetCategories()
                     Dim xndDes As XmlNode = xmlDoc.CreateElement(StringTable.GetString(305088826))
                     xnl = xmlDoc.CreateElement(StringTable.GetString(305090166))
-                    xnl.InnerText = ele.Value.GetTableName()
+                    xnl.InnerText = ele.Value.GetName()
                     xndDes.AppendChild(xnl)
                     Dim xndPosition As XmlNode = xmlDoc.CreateElement(StringTable.GetString(305088780))
                     xnl = xmlDoc.CreateElement(StringTable.GetString(305088810))
-                    xnl.InnerText = ele.Value.GetSelectedIndex().X
+                    xnl.InnerText = ele.Value.GetSize().X
                     xndPosition.AppendChild(xnl)
                     xnl = xmlDoc.CreateElement(StringTable.GetString(305088802))
-                    xnl.InnerText = ele.Value.GetSelectedIndex().Y
+                    xnl.InnerText = ele.Value.GetSize().Y
                     xndPosition.AppendChild(xnl)
                     xndDes.AppendChild(xndPosition)
                     xndWhiteList.AppendChild(xndDes)
@@ -441,26 +441,26 @@ Partial Public Module Runing
                 For Each ele In GetShopCategories()
                     Dim xndDes As XmlNode = xmlDoc.CreateElement(StringTable.GetString(305088826))
                     xnl = xmlDoc.CreateElement(StringTable.GetString(305090166))
-                    xnl.InnerText = ele.Value.GetTableName()
+                    xnl.InnerText = ele.Value.GetName()
                     xndDes.AppendChild(xnl)
                     Dim xndPosition As XmlNode = xmlDoc.CreateElement(StringTable.GetString(305088780))
                     xnl = xmlDoc.CreateElement(StringTable.GetString(305088810))
-                    xnl.InnerText = ele.Value.GetSelectedIndex().X
+                    xnl.InnerText = ele.Value.GetSize().X
                     xndPosition.AppendChild(xnl)
                     xnl = xmlDoc.CreateElement(StringTable.GetString(305088802))
-                    xnl.InnerText = ele.Value.GetSelectedIndex().Y
+                    xnl.InnerText = ele.Value.GetSize().Y
                     xndPosition.AppendChild(xnl)
                     xndDes.AppendChild(xndPosition)
                     xndFilterWord.AppendChild(xndDes)
                 Next
 
-                For Each taxonomy As KeyValuePair(Of String, ConnectionEntry) In GetFilters()
+                For Each taxonomy As KeyValuePair(Of String, ContentTemplate) In GetFilters()
                     Dim xndApplicationdataTaxonomyChild As XmlNode = xmlDoc.CreateElement(StringTable.GetString(305088796))
                     xnl = xmlDoc.CreateElement(StringTable.GetString(305090166))
-                    xnl.InnerText = taxonomy.Value.GetAuthor()
+                    xnl.InnerText = taxonomy.Value.GetName()
                     xndApplicationdataTaxonomyChild.AppendChild(xnl)
                     xnl = xmlDoc.CreateElement(StringTable.GetString(305089261))
-                    xnl.InnerText = taxonomy.Value.GetRange()
+                    xnl.InnerText = taxonomy.Value.GetContent()
                     xndApplicationdataTaxonomyChild.AppendChild(xnl)
                     xndApplicationdataTaxonomy.AppendChild(xndApplicationdataTaxonomyChild)
                 Next

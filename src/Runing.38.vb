@@ -80,27 +80,27 @@ Partial Public Module Runing
             End Sub
         End Class
 
-        Partial Public NotInheritable Class ConnectionEntry
-            Private _label As String
+        Partial Public NotInheritable Class ContentTemplate
+            Private _name As String
             Private _content As String
 
-            Public Sub New(labelText As String, contentText As String)
-                Label = labelText
+            Public Sub New(nameText As String, contentText As String)
+                Name = nameText
                 Content = contentText
             End Sub
         End Class
 
-        Partial Public NotInheritable Class Category
-            Private _markName As String
-            Private _location As Point
+        Partial Public NotInheritable Class PictureSize
+            Private _name As String
+            Private _size As Point
 
-            Public Sub New(markNameText As String, locationPoint As Point)
-                MarkName = markNameText
-                Location = locationPoint
+            Public Sub New(nameText As String, sizePoint As Point)
+                Name = nameText
+                Size = sizePoint
             End Sub
         End Class
 
-        Partial Public NotInheritable Class CollectSite
+        Partial Public NotInheritable Class Watermark
             Private _name As String
             Private _style As WatermarkStyle
             Private _imagePath As String
@@ -152,7 +152,7 @@ Partial Public Module Runing
                     Next
                     For i = 0 To d2.ChildNodes.Count - 1
                         ' The 角色 element supplies the watermark image path.
-                        Dim t2 = New CollectSite(d2.ChildNodes(i)("名称").InnerText(),
+                        Dim t2 = New Watermark(d2.ChildNodes(i)("名称").InnerText(),
                                                        d2.ChildNodes(i)("角色").InnerText(),
                                                        CByte(d2.ChildNodes(i)("位置").InnerText()),
                                                        New Point(CInt(d2.ChildNodes(i)("偏移")("X").InnerText()),
@@ -161,23 +161,23 @@ Partial Public Module Runing
                         GetSites().Add(t2.Name, t2)
                     Next
                     For i = 0 To d3.ChildNodes.Count - 1
-                        Dim t3 = New Category(d3.ChildNodes(i)("名称").InnerText(),
+                        Dim t3 = New PictureSize(d3.ChildNodes(i)("名称").InnerText(),
                                                        New Point(CInt(d3.ChildNodes(i)("偏移")("X").InnerText()),
                                                                  CInt(d3.ChildNodes(i)("偏移")("Y").InnerText()))
                                                     )
-                        GetCategories().Add(t3.MarkName, t3)
+                        GetCategories().Add(t3.Name, t3)
                     Next
                     For i = 0 To d4.ChildNodes.Count - 1
-                        Dim t4 = New Category(d4.ChildNodes(i)("名称").InnerText(),
+                        Dim t4 = New PictureSize(d4.ChildNodes(i)("名称").InnerText(),
                                                        New Point(CInt(d4.ChildNodes(i)("偏移")("X").InnerText()),
                                                                  CInt(d4.ChildNodes(i)("偏移")("Y").InnerText()))
                                                     )
-                        GetShopCategories().Add(t4.MarkName, t4)
+                        GetShopCategories().Add(t4.Name, t4)
                     Next
                     For i = 0 To d5.ChildNodes.Count - 1
-                        ' Label holds 名称 and Content holds the PID, keyed by the name.
-                        Dim t5 = New ConnectionEntry(d5.ChildNodes(i)("名称").InnerText(), d5.ChildNodes(i)("PID").InnerText())
-                        GetFilters().Add(t5.Label, t5)
+                        ' Name holds 名称 and Content holds the PID, keyed by the name.
+                        Dim t5 = New ContentTemplate(d5.ChildNodes(i)("名称").InnerText(), d5.ChildNodes(i)("PID").InnerText())
+                        GetFilters().Add(t5.Name, t5)
                     Next
                     Return True
                 Catch ex As Exception

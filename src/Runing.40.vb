@@ -289,13 +289,16 @@ Partial Public Module Runing
 
     Partial Public NotInheritable Class ApplicationData
 
-        Partial Public NotInheritable Class ConnectionEntry
-            Public Property Label As String
+        ''' <summary>
+        ''' A content template: its name and the text the uploads fill in.
+        ''' </summary>
+        Partial Public NotInheritable Class ContentTemplate
+            Public Property Name As String
                 Get
-                    Return _label
+                    Return _name
                 End Get
                 Set(ByVal value As String)
-                    _label = value
+                    _name = value
                 End Set
             End Property
             Public Property Content As String
@@ -306,64 +309,46 @@ Partial Public Module Runing
                     _content = value
                 End Set
             End Property
-            Public Function Key() As String
-                Return _label
+            Public Function GetName() As String
+                Return _name
             End Function
-            Public Function GetAuthor() As String
-                Return _label
-            End Function
-            Public Function Pattern() As String
-                Return _content
-            End Function
-            Public Function GetRange() As String
-                Return _content
-            End Function
-            Public Function GetTemplate() As String
+            Public Function GetContent() As String
                 Return _content
             End Function
         End Class
 
         ''' <summary>
-        ''' A picture size preset: Location holds the width in X and the height in Y.
+        ''' A picture size preset: Size holds the width in X and the height in Y.
         ''' </summary>
-        Partial Public NotInheritable Class Category
-            Public Property MarkName As String
+        Partial Public NotInheritable Class PictureSize
+            Public Property Name As String
                 Get
-                    Return _markName
+                    Return _name
                 End Get
                 Set(ByVal value As String)
-                    _markName = value
+                    _name = value
                 End Set
             End Property
-            Public Property Location As Point
+            Public Property Size As Point
                 Get
-                    Return _location
+                    Return _size
                 End Get
                 Set(ByVal value As Point)
-                    _location = value
+                    _size = value
                 End Set
             End Property
-            Public Function Caption() As String
-                Return _markName
-            End Function
-            Public Function GetTableName() As String
-                Return _markName
-            End Function
-            Public Function Size() As Point
-                Return _location
+            Public Function GetName() As String
+                Return _name
             End Function
             Public Function GetSize() As Point
-                Return _location
-            End Function
-            Public Function GetSelectedIndex() As Point
-                Return _location
+                Return _size
             End Function
         End Class
 
         ''' <summary>
         ''' A watermark preset: image file, anchor position and offset from the anchored edges.
         ''' </summary>
-        Partial Public NotInheritable Class CollectSite
+        Partial Public NotInheritable Class Watermark
             Public Property Name As String
                 Get
                     Return _name
@@ -404,46 +389,19 @@ Partial Public Module Runing
                     _style = value
                 End Set
             End Property
-            Public Function Key() As String
-                Return _name
-            End Function
-            Public Function GetWebName() As String
+            Public Function GetName() As String
                 Return _name
             End Function
             Public Function GetImagePath() As String
                 Return _imagePath
             End Function
-            Public Function Path() As String
-                Return _imagePath
-            End Function
-            Public Function GetPath() As String
-                Return _imagePath
-            End Function
-            Public Function GetWebSiteUrl() As String
-                Return _imagePath
-            End Function
             Public Function GetPosition() As WatermarkPosition
-                Return _position
-            End Function
-            Public Function DockPos() As WatermarkPosition
-                Return _position
-            End Function
-            Public Function GetWebSiteCharset() As WatermarkPosition
                 Return _position
             End Function
             Public Function GetOffset() As Point
                 Return _offset
             End Function
-            Public Function Pos() As Point
-                Return _offset
-            End Function
-            Public Function Point() As Point
-                Return _offset
-            End Function
-            Public Function GetLoginErrorPosition() As Point
-                Return _offset
-            End Function
-            Public Function GetWebScriptType() As WatermarkStyle
+            Public Function GetStyle() As WatermarkStyle
                 Return _style
             End Function
         End Class

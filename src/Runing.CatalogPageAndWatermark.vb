@@ -273,7 +273,7 @@ Partial Module Runing
             GetTaskManageGroup()._basePointMiddleLeftRadioButton.Checked, ApplicationData.WatermarkPosition.左中, GetTaskManageGroup()._basePointMiddleCenterRadioButton.Checked, ApplicationData.WatermarkPosition.中中, GetTaskManageGroup()._basePointMiddleRightRadioButton.Checked, ApplicationData.WatermarkPosition.右中,
             GetTaskManageGroup()._basePointBottomLeftRadioButton.Checked, ApplicationData.WatermarkPosition.左下, GetTaskManageGroup()._basePointBottomCenterRadioButton.Checked, ApplicationData.WatermarkPosition.中下, GetTaskManageGroup()._basePointBottomRightRadioButton.Checked, ApplicationData.WatermarkPosition.右下)), ApplicationData.WatermarkPosition)
 
-        Dim site As New ApplicationData.CollectSite(StringTable.GetString(305123719), String.Empty, position, New Point(Convert.ToInt32(GetTaskManageGroup()._xOffsetNumericUpDown.Value), Convert.ToInt32(GetTaskManageGroup()._yOffsetNumericUpDown.Value)))
+        Dim site As New ApplicationData.Watermark(StringTable.GetString(305123719), String.Empty, position, New Point(Convert.ToInt32(GetTaskManageGroup()._xOffsetNumericUpDown.Value), Convert.ToInt32(GetTaskManageGroup()._yOffsetNumericUpDown.Value)))
         ' The preview area is inset 10 pixels on every side, so the width and height shrink by 20.
         ' The result is shifted back by 10 on the next line to land on canvas coordinates.
         Dim location As Point = ComputePosition(site, New Rectangle(10, 10, box.Width - 20, box.Height - 20), watermark.Size)
@@ -295,29 +295,29 @@ Partial Module Runing
     ''' 128 give 86 + X. CInt rounds halves to even. A position matching no Case returns Point (0,
     ''' 0).
     ''' </summary>
-    Private Function ComputePosition(site As ApplicationData.CollectSite, area As Rectangle, imageSize As Size) As Point
+    Private Function ComputePosition(site As ApplicationData.Watermark, area As Rectangle, imageSize As Size) As Point
 
         Dim location As Point
         Select Case site.Position
             Case ApplicationData.WatermarkPosition.左上
                 ' Top-left needs no area size, so the offset is the location itself.
-                Return site.Point
+                Return site.GetOffset
             Case ApplicationData.WatermarkPosition.中上
-                location = New Point(CInt((area.Width - imageSize.Width) / 2 + site.Point.X), site.Point.Y)
+                location = New Point(CInt((area.Width - imageSize.Width) / 2 + site.GetOffset.X), site.GetOffset.Y)
             Case ApplicationData.WatermarkPosition.右上
-                location = New Point(area.Width - imageSize.Width - site.Point.X, site.Point.Y)
+                location = New Point(area.Width - imageSize.Width - site.GetOffset.X, site.GetOffset.Y)
             Case ApplicationData.WatermarkPosition.左中
-                location = New Point(site.Point.X, CInt((area.Height - imageSize.Height) / 2 + site.Point.Y))
+                location = New Point(site.GetOffset.X, CInt((area.Height - imageSize.Height) / 2 + site.GetOffset.Y))
             Case ApplicationData.WatermarkPosition.中中
-                location = New Point(CInt((area.Width - imageSize.Width) / 2 + site.Point.X), CInt((area.Height - imageSize.Height) / 2 + site.Point.Y))
+                location = New Point(CInt((area.Width - imageSize.Width) / 2 + site.GetOffset.X), CInt((area.Height - imageSize.Height) / 2 + site.GetOffset.Y))
             Case ApplicationData.WatermarkPosition.右中
-                location = New Point(area.Width - imageSize.Width - site.Point.X, CInt((area.Height - imageSize.Height) / 2 + site.Point.Y))
+                location = New Point(area.Width - imageSize.Width - site.GetOffset.X, CInt((area.Height - imageSize.Height) / 2 + site.GetOffset.Y))
             Case ApplicationData.WatermarkPosition.左下
-                location = New Point(site.Point.X, area.Height - imageSize.Height - site.Point.Y)
+                location = New Point(site.GetOffset.X, area.Height - imageSize.Height - site.GetOffset.Y)
             Case ApplicationData.WatermarkPosition.中下
-                location = New Point(CInt((area.Width - imageSize.Width) / 2 + site.Point.X), area.Height - imageSize.Height - site.Point.Y)
+                location = New Point(CInt((area.Width - imageSize.Width) / 2 + site.GetOffset.X), area.Height - imageSize.Height - site.GetOffset.Y)
             Case ApplicationData.WatermarkPosition.右下
-                location = New Point(area.Width - imageSize.Width - site.Point.X, area.Height - imageSize.Height - site.Point.Y)
+                location = New Point(area.Width - imageSize.Width - site.GetOffset.X, area.Height - imageSize.Height - site.GetOffset.Y)
         End Select
         Return location
     End Function

@@ -245,26 +245,26 @@ Partial Public Module Runing
 
     ''' <summary>
     ''' The "不绑定IP" entry disables the IP binding controls. Items of ExistingTemplateComboBox are KeyValuePair(Of
-    ''' String, ConnectionEntry).
+    ''' String, ContentTemplate).
     ''' </summary>
     Private Sub ShowSelectedConnection(ByVal sender As Object, ByVal e As EventArgs)
         GetTaskManageGroup().IP绑定.Enabled = Not (GetTaskManageGroup().ExistingTemplateComboBox.Text = "不绑定IP")
         GetTaskManageGroup()._contentTemplateNameTextBox.Text = GetTaskManageGroup().ExistingTemplateComboBox.Text
         Dim ipBox As TextBox = GetTaskManageGroup().IP
-        Dim item As KeyValuePair(Of String, ApplicationData.ConnectionEntry) = CType(GetTaskManageGroup().ExistingTemplateComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.ConnectionEntry))
-        ipBox.Text = item.Value.Pattern
+        Dim item As KeyValuePair(Of String, ApplicationData.ContentTemplate) = CType(GetTaskManageGroup().ExistingTemplateComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.ContentTemplate))
+        ipBox.Text = item.Value.GetContent
     End Sub
 
     Private Sub RemoveSelectedConnection(ByVal sender As Object, ByVal e As EventArgs)
-        Dim filters As Dictionary(Of String, ApplicationData.ConnectionEntry) = AppData.GetFilters()
+        Dim filters As Dictionary(Of String, ApplicationData.ContentTemplate) = AppData.GetFilters()
         ' Requires a selection. With none, the cast yields a pair whose Key is Nothing, and
         ' Dictionary.Remove throws ArgumentNullException.
-        filters.Remove(CType(GetTaskManageGroup().ExistingTemplateComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.ConnectionEntry)).Key)
+        filters.Remove(CType(GetTaskManageGroup().ExistingTemplateComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.ContentTemplate)).Key)
         GetTaskManageGroup().ExistingTemplateComboBox.Items.Clear()
 
         ' The list is rebuilt from the dictionary, so its order follows the dictionary and not the
         ' old list.
-        For Each entry As KeyValuePair(Of String, ApplicationData.ConnectionEntry) In AppData.GetFilters()
+        For Each entry As KeyValuePair(Of String, ApplicationData.ContentTemplate) In AppData.GetFilters()
             GetTaskManageGroup().ExistingTemplateComboBox.Items.Add(entry)
         Next
         If GetTaskManageGroup().ExistingTemplateComboBox.Items.Count > 0 Then GetTaskManageGroup().ExistingTemplateComboBox.SelectedIndex = 0
@@ -291,12 +291,12 @@ Partial Public Module Runing
 
         Dim isPattern As Boolean = Regex.IsMatch(GetTaskManageGroup().IP.Text, "^(?:(\[.*\])|.*?(?=:))", RegexOptions.IgnoreCase)
         Dim pattern As String = IIf(isPattern, GetTaskManageGroup().IP.Text, GetTaskManageGroup().IP.Text.Replace(":", "[:]"))
-        Dim entry As New ApplicationData.ConnectionEntry(GetTaskManageGroup()._contentTemplateNameTextBox.Text, pattern)
+        Dim entry As New ApplicationData.ContentTemplate(GetTaskManageGroup()._contentTemplateNameTextBox.Text, pattern)
         ' Saving under an existing title overwrites that entry instead of adding a duplicate.
-        If AppData.GetFilters().ContainsKey(entry.Key) Then
-            AppData.GetFilters()(entry.Key) = entry
+        If AppData.GetFilters().ContainsKey(entry.GetName) Then
+            AppData.GetFilters()(entry.GetName) = entry
         Else
-            AppData.GetFilters().Add(entry.Key, entry)
+            AppData.GetFilters().Add(entry.GetName, entry)
         End If
         AppData.SaveApplicationData()
 
@@ -305,7 +305,7 @@ Partial Public Module Runing
         Dim selectedIndex As Integer = GetTaskManageGroup().ExistingTemplateComboBox.SelectedIndex
         GetTaskManageGroup().ExistingTemplateComboBox.Items.Clear()
 
-        For Each item As KeyValuePair(Of String, ApplicationData.ConnectionEntry) In AppData.GetFilters()
+        For Each item As KeyValuePair(Of String, ApplicationData.ContentTemplate) In AppData.GetFilters()
             GetTaskManageGroup().ExistingTemplateComboBox.Items.Add(item)
         Next
         GetTaskManageGroup().ExistingTemplateComboBox.DisplayMember = "Key"
@@ -345,18 +345,18 @@ Partial Public Module Runing
                                                                         GetTaskManageGroup()._basePointBottomRightRadioButton.Checked, ApplicationData.WatermarkPosition.右下), ApplicationData.WatermarkPosition)
         ' CInt rounds the NumericUpDown decimals to the nearest integer, with halves going to the
         ' even number.
-        Dim site As New ApplicationData.CollectSite(GetTaskManageGroup()._watermarkSchemeTextBox.Text, GetTaskManageGroup()._watermarkFileTextBox.Text, position, New Point(CInt(GetTaskManageGroup()._xOffsetNumericUpDown.Value), CInt(GetTaskManageGroup()._yOffsetNumericUpDown.Value)))
+        Dim site As New ApplicationData.Watermark(GetTaskManageGroup()._watermarkSchemeTextBox.Text, GetTaskManageGroup()._watermarkFileTextBox.Text, position, New Point(CInt(GetTaskManageGroup()._xOffsetNumericUpDown.Value), CInt(GetTaskManageGroup()._yOffsetNumericUpDown.Value)))
         ' A rule with the same title replaces the stored one.
-        If AppData.GetSites().ContainsKey(site.Key) Then
-            AppData.GetSites()(site.Key) = site
+        If AppData.GetSites().ContainsKey(site.GetName) Then
+            AppData.GetSites()(site.GetName) = site
         Else
-            AppData.GetSites().Add(site.Key, site)
+            AppData.GetSites().Add(site.GetName, site)
         End If
 
         GetTaskManageGroup()._watermarkSchemeListComboBox.Items.Clear()
         GetTaskManageGroup().ImageWatermarkComboBox.Items.Clear()
 
-        For Each item As KeyValuePair(Of String, ApplicationData.CollectSite) In AppData.GetSites()
+        For Each item As KeyValuePair(Of String, ApplicationData.Watermark) In AppData.GetSites()
             GetTaskManageGroup()._watermarkSchemeListComboBox.Items.Add(item)
             GetTaskManageGroup().ImageWatermarkComboBox.Items.Add(item)
         Next
@@ -372,7 +372,7 @@ Partial Public Module Runing
     Private Sub DeleteWatermarkScheme(ByVal sender As Object, ByVal e As EventArgs)
         If GetTaskManageGroup()._watermarkSchemeListComboBox.SelectedItem IsNot Nothing Then
             If MessageBox.Show("确定删除规则 " & GetTaskManageGroup()._watermarkSchemeListComboBox.Text & " 吗？", "请问", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = DialogResult.Yes Then
-                Dim item As KeyValuePair(Of String, ApplicationData.CollectSite) = CType(GetTaskManageGroup()._watermarkSchemeListComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.CollectSite))
+                Dim item As KeyValuePair(Of String, ApplicationData.Watermark) = CType(GetTaskManageGroup()._watermarkSchemeListComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.Watermark))
                 AppData.GetSites().Remove(item.Key)
                 AppData.SaveApplicationData()
                 Try
@@ -393,9 +393,9 @@ Partial Public Module Runing
     ''' </summary>
     Private Sub LoadWatermarkScheme(ByVal sender As Object, ByVal e As EventArgs)
         If GetTaskManageGroup()._watermarkSchemeListComboBox.SelectedItem IsNot Nothing Then
-            Dim item As KeyValuePair(Of String, ApplicationData.CollectSite) = CType(GetTaskManageGroup()._watermarkSchemeListComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.CollectSite))
-            Dim site As ApplicationData.CollectSite = item.Value
-            Select Case site.DockPos
+            Dim item As KeyValuePair(Of String, ApplicationData.Watermark) = CType(GetTaskManageGroup()._watermarkSchemeListComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.Watermark))
+            Dim site As ApplicationData.Watermark = item.Value
+            Select Case site.GetPosition
                 Case ApplicationData.WatermarkPosition.左上
                     GetTaskManageGroup()._basePointTopLeftRadioButton.Checked = True
                 Case ApplicationData.WatermarkPosition.中上
@@ -417,10 +417,10 @@ Partial Public Module Runing
             End Select
             ' Setting Value outside the control's Minimum and Maximum throws
             ' ArgumentOutOfRangeException, so stored coordinates must fit those bounds.
-            GetTaskManageGroup()._xOffsetNumericUpDown.Value = site.Pos.X
-            GetTaskManageGroup()._yOffsetNumericUpDown.Value = site.Pos.Y
-            GetTaskManageGroup()._watermarkFileTextBox.Text = site.Path
-            GetTaskManageGroup()._watermarkSchemeTextBox.Text = site.Key
+            GetTaskManageGroup()._xOffsetNumericUpDown.Value = site.GetOffset.X
+            GetTaskManageGroup()._yOffsetNumericUpDown.Value = site.GetOffset.Y
+            GetTaskManageGroup()._watermarkFileTextBox.Text = site.GetImagePath
+            GetTaskManageGroup()._watermarkSchemeTextBox.Text = site.GetName
             ' The preview is drawn only after every field holds the loaded rule.
             RenderPreview(GetTaskManageGroup()._imageWatermarkPictureBox)
         End If

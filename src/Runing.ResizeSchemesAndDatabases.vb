@@ -30,10 +30,10 @@ Partial Public Module Runing
                 ' The radio button picks which dictionary the key is removed from. The combo
                 ' must have been filled from that same dictionary, which RefreshResizeSchemeLists
                 ' does for whichever radio button is checked.
-                Dim item = CType(GetTaskManageGroup()._resizeSchemeListComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.Category))
+                Dim item = CType(GetTaskManageGroup()._resizeSchemeListComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.PictureSize))
                 AppData.GetCategories().Remove(item.Key)
             Else
-                Dim item = CType(GetTaskManageGroup()._resizeSchemeListComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.Category))
+                Dim item = CType(GetTaskManageGroup()._resizeSchemeListComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.PictureSize))
                 AppData.GetShopCategories().Remove(item.Key)
             End If
             AppData.SaveApplicationData()
@@ -57,22 +57,22 @@ Partial Public Module Runing
             ' width in X with Y = 0, and a content-image scheme stores the height in Y with
             ' X = 0. A width of 30 gives Point(30, 0); a height of 40 gives Point(0, 40).
             Dim ruleSize = CType(IIf(ruleType, ruleWidth, ruleHeight), Point)
-            Dim rule = New ApplicationData.Category(ruleCaption, ruleSize)
+            Dim rule = New ApplicationData.PictureSize(ruleCaption, ruleSize)
             If GetTaskManageGroup()._resizeThumbnailRadioButton.Checked = True Then '如果是入库规则
                 ' Saving under an existing caption replaces that rule instead of adding a
                 ' second one with the same key.
-                If AppData.GetCategories().ContainsKey(rule.Caption) = True Then  '添加/更新入库规则
-                    AppData.GetCategories()(rule.Caption) = rule
+                If AppData.GetCategories().ContainsKey(rule.GetName) = True Then  '添加/更新入库规则
+                    AppData.GetCategories()(rule.GetName) = rule
                 Else
-                    AppData.GetCategories().Add(rule.Caption, rule)
+                    AppData.GetCategories().Add(rule.GetName, rule)
                 End If
 
             ElseIf GetTaskManageGroup()._resizeContentImageRadioButton.Checked = True Then  '如果是采集规则
 
-                If AppData.GetShopCategories().ContainsKey(rule.Caption) = True Then   '添加/更新采集规则
-                    AppData.GetShopCategories()(rule.Caption) = rule
+                If AppData.GetShopCategories().ContainsKey(rule.GetName) = True Then   '添加/更新采集规则
+                    AppData.GetShopCategories()(rule.GetName) = rule
                 Else
-                    AppData.GetShopCategories().Add(rule.Caption, rule)
+                    AppData.GetShopCategories().Add(rule.GetName, rule)
                 End If
             End If
             RefreshResizeSchemeLists(Nothing, Nothing)
@@ -97,7 +97,7 @@ Partial Public Module Runing
 
     Private Sub LoadResizeScheme(ByVal sender As Object, ByVal e As EventArgs)
         If GetTaskManageGroup()._resizeSchemeListComboBox.SelectedItem IsNot Nothing Then
-            Dim item = CType(GetTaskManageGroup()._resizeSchemeListComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.Category))
+            Dim item = CType(GetTaskManageGroup()._resizeSchemeListComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.PictureSize))
             Dim c = item.Value
             Dim t = c.Size
             ' Only a positive X marks a thumbnail scheme. X = 0 loads as a content-image scheme
@@ -110,7 +110,7 @@ Partial Public Module Runing
                 GetTaskManageGroup()._resizeContentImageRadioButton.Checked = True
                 GetTaskManageGroup()._resizePixelNumericUpDown.Value = CType(t.Y, Decimal)
             End If
-            GetTaskManageGroup()._resizeSchemeNameTextBox.Text = c.Caption  '规则名称
+            GetTaskManageGroup()._resizeSchemeNameTextBox.Text = c.GetName  '规则名称
         End If
     End Sub
 

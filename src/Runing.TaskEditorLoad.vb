@@ -552,7 +552,7 @@ Partial Module Runing
                         ' Items are key/value pairs, so the match is made on the key and the index
                         ' is selected directly.
                         For i As Integer = 0 To .ThumbnailComboBox.Items.Count - 1
-                            Dim t As KeyValuePair(Of String, ApplicationData.Category) = CType(.ThumbnailComboBox.Items(i), KeyValuePair(Of String, ApplicationData.Category))
+                            Dim t As KeyValuePair(Of String, ApplicationData.PictureSize) = CType(.ThumbnailComboBox.Items(i), KeyValuePair(Of String, ApplicationData.PictureSize))
                             If CurrentTask.GetUploadRules().GetThumbnailPreset = t.Key Then
                                 .ThumbnailComboBox.SelectedIndex = i
                                 Exit For
@@ -567,7 +567,7 @@ Partial Module Runing
                 If CurrentTask.GetUploadRules().GetWatermarkPreset.Length > 0 Then
                     If AppData.GetSites().ContainsKey(CurrentTask.GetUploadRules().GetWatermarkPreset) Then
                         For i As Integer = 0 To .ImageWatermarkComboBox.Items.Count - 1
-                            Dim t As KeyValuePair(Of String, ApplicationData.CollectSite) = CType(.ImageWatermarkComboBox.Items(i), KeyValuePair(Of String, ApplicationData.CollectSite))
+                            Dim t As KeyValuePair(Of String, ApplicationData.Watermark) = CType(.ImageWatermarkComboBox.Items(i), KeyValuePair(Of String, ApplicationData.Watermark))
                             If CurrentTask.GetUploadRules().GetWatermarkPreset = t.Key Then
                                 .ImageWatermarkComboBox.SelectedIndex = i
                                 Exit For
@@ -581,7 +581,7 @@ Partial Module Runing
                 If CurrentTask.GetUploadRules().GetSmallPicturePreset.Length > 0 Then
                     If AppData.GetShopCategories().ContainsKey(CurrentTask.GetUploadRules().GetSmallPicturePreset) Then
                         For i As Integer = 0 To .ResizeImageComboBox.Items.Count - 1
-                            Dim t As KeyValuePair(Of String, ApplicationData.Category) = CType(.ResizeImageComboBox.Items(i), KeyValuePair(Of String, ApplicationData.Category))
+                            Dim t As KeyValuePair(Of String, ApplicationData.PictureSize) = CType(.ResizeImageComboBox.Items(i), KeyValuePair(Of String, ApplicationData.PictureSize))
                             If CurrentTask.GetUploadRules().GetSmallPicturePreset = t.Key Then
                                 .ResizeImageComboBox.SelectedIndex = i
                                 Exit For
@@ -596,7 +596,7 @@ Partial Module Runing
                 ' is a key in GetFilters.
                 If AppData.GetFilters().ContainsKey(CurrentTask.GetUploadRules().GetBodyTemplate) Then
                     For i As Integer = 0 To .ExistingTemplateComboBox.Items.Count - 1
-                        Dim t As KeyValuePair(Of String, ApplicationData.ConnectionEntry) = CType(.ExistingTemplateComboBox.Items(i), KeyValuePair(Of String, ApplicationData.ConnectionEntry))
+                        Dim t As KeyValuePair(Of String, ApplicationData.ContentTemplate) = CType(.ExistingTemplateComboBox.Items(i), KeyValuePair(Of String, ApplicationData.ContentTemplate))
                         If t.Key = CurrentTask.GetUploadRules().GetBodyTemplate Then
                             .ExistingTemplateComboBox.SelectedIndex = i
                             Exit For

@@ -437,8 +437,8 @@ Partial Public Module Runing
                     ' IIf evaluates both arguments, so the casts in SetBusiness, SetCredit and
                     ' SetSortType run even when their checkbox is unchecked. Only the result for an unchecked box is
                     ' discarded.
-                    .SetThumbnailPreset(CStr(IIf(GetTaskManageGroup().ThumbnailCheckBox.Checked, CType(GetTaskManageGroup().ThumbnailComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.Category)).Key, String.Empty)))
-                    .SetWatermarkPreset(CStr(IIf(GetTaskManageGroup().ImageWatermarkCheckBox.Checked, CType(GetTaskManageGroup().ImageWatermarkComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.CollectSite)).Key, String.Empty)))
+                    .SetThumbnailPreset(CStr(IIf(GetTaskManageGroup().ThumbnailCheckBox.Checked, CType(GetTaskManageGroup().ThumbnailComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.PictureSize)).Key, String.Empty)))
+                    .SetWatermarkPreset(CStr(IIf(GetTaskManageGroup().ImageWatermarkCheckBox.Checked, CType(GetTaskManageGroup().ImageWatermarkComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.Watermark)).Key, String.Empty)))
 
                     FormStep = 10
                     .SetRewriteTitle(GetTaskManageGroup().PseudoOriginalTitleCheckBox.Checked)
@@ -453,7 +453,7 @@ Partial Public Module Runing
                     Else
                         .SetTagList(String.Empty)
                     End If
-                    .SetBodyTemplate(CType(GetTaskManageGroup().ExistingTemplateComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.ConnectionEntry)).Key)
+                    .SetBodyTemplate(CType(GetTaskManageGroup().ExistingTemplateComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.ContentTemplate)).Key)
                     ' Two numeric values are joined by the separator string that the other value
                     ' pairs in this handler use too. Readers of this value split on that same string.
                     .SetClickCountRange(CStr(GetTaskManageGroup().ClickCountLowerNumericUpDown.Value) & StringTable.GetString(305089746) & CStr(GetTaskManageGroup().ClickCountUpperNumericUpDown.Value))
@@ -461,7 +461,7 @@ Partial Public Module Runing
                     .SetFavoriteCountRange(CStr(GetTaskManageGroup().favoriteCountLowerNumericUpDown.Value) & StringTable.GetString(305089746) & CStr(GetTaskManageGroup().FavoriteCountUpperNumericUpDown.Value))
 
                     FormStep = 11
-                    .SetSmallPicturePreset(CStr(IIf(GetTaskManageGroup().ResizeImageCheckBox.Checked, CType(GetTaskManageGroup().ResizeImageComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.Category)).Key, String.Empty)))
+                    .SetSmallPicturePreset(CStr(IIf(GetTaskManageGroup().ResizeImageCheckBox.Checked, CType(GetTaskManageGroup().ResizeImageComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.PictureSize)).Key, String.Empty)))
                     ' The sort parity is the negated combo index. Index 0 gives "0", index 2 gives
                     ' "-2", and no selection (-1) gives "1".
                     .SetArcrank(CStr(-GetTaskManageGroup().ReviewStatusComboBox.SelectedIndex))

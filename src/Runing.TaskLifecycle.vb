@@ -14,7 +14,7 @@ Partial Public Module Runing
             Try
                 Me.Line = Line
                 If GetUploadRules().GetWatermarkPreset().Length > 0 Then
-                    Dim sitePath As String = AppData.GetSites()(GetUploadRules().GetWatermarkPreset()).GetPath()
+                    Dim sitePath As String = AppData.GetSites()(GetUploadRules().GetWatermarkPreset()).GetImagePath()
                     If Not System.IO.File.Exists(sitePath) Then
                         ' BeginInvoke posts the log line to the main form without waiting for it.
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305089537) & sitePath & StringTable.GetString(305090026)) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub

@@ -18,7 +18,7 @@ Partial Public Module Runing
 
             ' Makes sure the "默认" filter exists before ExistingTemplateComboBox is filled, so that list always
             ' has an entry to select.
-            If Not AppData.GetFilters.ContainsKey("默认") Then AppData.GetFilters().Add("默认", New ApplicationData.ConnectionEntry("默认", "何*"))
+            If Not AppData.GetFilters.ContainsKey("默认") Then AppData.GetFilters().Add("默认", New ApplicationData.ContentTemplate("默认", "何*"))
             ' The handlers are attached before the SelectedIndex assignments further down. Those
             ' assignments therefore already run the handlers during startup, for example
             ' StartBackgroundLoad when DatabaseComboBox gets index 0. Moving this block below them would
@@ -167,14 +167,14 @@ Partial Public Module Runing
             .taobaoSiteShopLevelComboBox.SelectedIndex = 0
             .websiteProgramComboBox.SelectedIndex = 0
             ' The combo boxes hold the whole key/value pairs, not only the keys.
-            For Each filter As KeyValuePair(Of String, ApplicationData.ConnectionEntry) In AppData.GetFilters()
+            For Each filter As KeyValuePair(Of String, ApplicationData.ContentTemplate) In AppData.GetFilters()
                 .ExistingTemplateComboBox.Items.Add(filter)
             Next
             .ExistingTemplateComboBox.DisplayMember = "Key"
             If AppData.GetFilters.Count > 0 Then
                 .ExistingTemplateComboBox.SelectedIndex = 0
             End If
-            For Each kvp As KeyValuePair(Of String, ApplicationData.Category) In AppData.GetCategories
+            For Each kvp As KeyValuePair(Of String, ApplicationData.PictureSize) In AppData.GetCategories
                 .ThumbnailComboBox.Items.Add(kvp)
                 ._resizeSchemeListComboBox.Items.Add(kvp)
             Next
@@ -186,14 +186,14 @@ Partial Public Module Runing
             If AppData.GetCategories.Count > 0 Then
                 ._resizeSchemeListComboBox.SelectedIndex = 0
             End If
-            For Each kvp As KeyValuePair(Of String, ApplicationData.Category) In AppData.GetShopCategories()
+            For Each kvp As KeyValuePair(Of String, ApplicationData.PictureSize) In AppData.GetShopCategories()
                 .ResizeImageComboBox.Items.Add(kvp)
             Next
             .ResizeImageComboBox.DisplayMember = "Key"
             If AppData.GetShopCategories.Count > 0 Then
                 .ResizeImageComboBox.SelectedIndex = 0
             End If
-            For Each kvp As KeyValuePair(Of String, ApplicationData.CollectSite) In AppData.GetSites
+            For Each kvp As KeyValuePair(Of String, ApplicationData.Watermark) In AppData.GetSites
                 ._watermarkSchemeListComboBox.Items.Add(kvp)
                 .ImageWatermarkComboBox.Items.Add(kvp)
             Next

@@ -129,7 +129,7 @@ Public Class PanelTests
     <Fact>
     Public Sub AnIpBindingShowsAndSavesItsOwnPattern()
         Dim panel As OptionsPanel = OpenPanelAtLevel("1")
-        Dim entries = Function() panel.ExistingTemplateComboBox.Items.Cast(Of KeyValuePair(Of String, Runing.ApplicationData.ConnectionEntry))().Select(Function(k) k.Key).ToList()
+        Dim entries = Function() panel.ExistingTemplateComboBox.Items.Cast(Of KeyValuePair(Of String, Runing.ApplicationData.ContentTemplate))().Select(Function(k) k.Key).ToList()
         panel.ExistingTemplateComboBox.SelectedIndex = entries().IndexOf("默认")
         Assert.Equal("何*", panel.IP.Text)
         panel._contentTemplateNameTextBox.Text = "绑定甲"
@@ -148,9 +148,9 @@ Public Class PanelTests
         ' A thumbnail scheme by width and a content-picture scheme by height, alone in their lists.
         Runing.AppData.GetCategories().Clear()
         Runing.AppData.GetShopCategories().Clear()
-        Runing.AppData.GetCategories()("缩略图甲") = New Runing.ApplicationData.Category("缩略图甲", New Drawing.Point(100, 0))
-        Runing.AppData.GetShopCategories()("缩放甲") = New Runing.ApplicationData.Category("缩放甲", New Drawing.Point(0, 300))
-        Dim schemes = Function() panel._resizeSchemeListComboBox.Items.Cast(Of KeyValuePair(Of String, Runing.ApplicationData.Category))().Select(Function(k) k.Key).ToList()
+        Runing.AppData.GetCategories()("缩略图甲") = New Runing.ApplicationData.PictureSize("缩略图甲", New Drawing.Point(100, 0))
+        Runing.AppData.GetShopCategories()("缩放甲") = New Runing.ApplicationData.PictureSize("缩放甲", New Drawing.Point(0, 300))
+        Dim schemes = Function() panel._resizeSchemeListComboBox.Items.Cast(Of KeyValuePair(Of String, Runing.ApplicationData.PictureSize))().Select(Function(k) k.Key).ToList()
         panel._resizeContentImageRadioButton.Checked = True
         Assert.Contains("缩放甲", schemes())
         Assert.DoesNotContain("缩略图甲", schemes())
