@@ -1,28 +1,11 @@
 Partial Public NotInheritable Class OptionsPanel
     Inherits System.Windows.Forms.UserControl
 
-    ' Further names under which the Runing module and the panel's own handlers reach its
-    ' controls. Each name returns the one control it stands for; controls that had no
-    ' declaration are created here and wait for the layout to place them.
-
-#Region "淘宝站内 API 采集条件"
-#End Region
-
-#Region "淘宝站内 PID 采集"
-#End Region
-
-#Region "淘宝店铺采集"
-#End Region
-
-#Region "评论采集"
-#End Region
+    ' Controls without a designer declaration. OptionsPanel.Layout places them.
 
 #Region "采集设置 (自定义站点)"
     Public WithEvents 来源确认 As Button = New Button
     Public WithEvents 添加采集列表 As Button = New Button
-#End Region
-
-#Region "定时采集与保存路径"
 #End Region
 
 #Region "上传设置"
@@ -52,26 +35,8 @@ Partial Public NotInheritable Class OptionsPanel
     Public WithEvents IP As TextBox
 #End Region
 
-#Region "其他设置: 页签与跳转按钮"
-#End Region
-
-#Region "伪原创词库"
-#End Region
-
-#Region "标签库"
-#End Region
-
-#Region "内链库"
-#End Region
-
-#Region "缩略图与缩放方案"
-#End Region
-
 #Region "水印方案"
     Public WithEvents watermarkOpacityNumericUpDown As NumericUpDown = New NumericUpDown
-#End Region
-
-#Region "链接转换工具"
 #End Region
 
 #Region "高级上传"
@@ -95,8 +60,8 @@ Partial Public NotInheritable Class OptionsPanel
     Public WithEvents saveRuleButton As Button = New Button
     Public WithEvents UseRules As CheckBox = New CheckBox
     Public WithEvents RulesGroupBox As GroupBox = New GroupBox
-    Public WithEvents filterValue As TextBox = New TextBox
-    Public WithEvents FiltercomboBox As ComboBox = New ComboBox
+    Public WithEvents FilterValueTextBox As TextBox = New TextBox
+    Public WithEvents FilterComboBox As ComboBox = New ComboBox
 #End Region
 
 #Region "搭配套餐与类目"
@@ -108,24 +73,4 @@ Partial Public NotInheritable Class OptionsPanel
     Public WithEvents sellerNickComboBox As ComboBox = New ComboBox
     Public WithEvents allCategoriesCheckBox As CheckBox = New CheckBox
 #End Region
-
-    ''' <summary>
-    ''' Credit-level text at a picker index: the inverse of the SharedStrings.IndexOf that puts a
-    ''' stored level back into a picture box Tag when a task is shown.
-    ''' </summary>
-    Public ReadOnly Property PriceCode(ByVal index As Integer) As String
-        Get
-            Return SharedStrings(index)
-        End Get
-    End Property
-
-    ''' <summary> Checked node names, with their texts through checkedTexts (CollectCheckedNames). </summary>
-    Public Function AssignCateToTree(ByVal nodes As TreeNodeCollection, ByRef checkedTexts As String) As String
-        Return CollectCheckedNames(nodes, checkedTexts)
-    End Function
-
-    ''' <summary> Checked node names or texts (GetCheckedNodeValues). </summary>
-    Public Function AssignCateToTree(ByVal nodes As TreeNodeCollection, ByVal useNames As Boolean) As String
-        Return GetCheckedNodeValues(nodes, useNames)
-    End Function
 End Class

@@ -64,9 +64,9 @@ Partial NotInheritable Class OptionsPanel
     Public Sub InitializeItemList()
         InitializeComponents()
         HookMouseEnter(Me)
-        SharedStrings = New List(Of String)
+        CreditLevels = New List(Of String)
         For index As Integer = 0 To 19
-            SharedStrings.Add(CStr(Choose(index + 1, _
+            CreditLevels.Add(CStr(Choose(index + 1, _
                 StringTable.GetString(305117945), _
                 StringTable.GetString(305117900), _
                 StringTable.GetString(305117919), _

@@ -637,8 +637,8 @@ Partial Public NotInheritable Class OptionsPanel
         TextRadioButton = Place(ruleKind, TextRadioButton, 160, 2, 70, 20, "文本")
         TagListRadioButton.Checked = True
         UseRules = DockIn(customDataGroupBox, UseRules, DockStyle.Bottom, "过滤", 20)
-        FiltercomboBox = Place(RulesGroupBox, FiltercomboBox, 90, 71, 110, 21)
-        filterValue = Place(RulesGroupBox, filterValue, 205, 71, 120, 21)
+        FilterComboBox = Place(RulesGroupBox, FilterComboBox, 90, 71, 110, 21)
+        FilterValueTextBox = Place(RulesGroupBox, FilterValueTextBox, 205, 71, 120, 21)
         RuleListView = Place(RulesGroupBox, RuleListView, 8, 96, 390, 48)
         RuleListView.View = View.Details
         RuleListView.Columns.Add("标签", 150)

@@ -28,5 +28,5 @@ Partial Public NotInheritable Class OptionsPanel
     ''' its contents without this class being told. Every holder of the same list reference sees
     ''' those changes. It is Nothing until assigned.
     ''' </summary>
-    Public SharedStrings As List(Of String)
+    Public CreditLevels As List(Of String)
 End Class

@@ -13,20 +13,20 @@ Partial Public Module Runing
         End If
 
         ' An existing filter value is kept; the query runs only when the box is empty.
-        If GetTaskManageGroup().filterValue.Text.Length > 0 Then
+        If GetTaskManageGroup().FilterValueTextBox.Text.Length > 0 Then
             Exit Sub
         End If
 
         ' A negative index means no database entry is selected. Stopping here avoids casting a
         ' missing SelectedItem.
-        If GetTaskManageGroup().FiltercomboBox.SelectedIndex < 0 Then
+        If GetTaskManageGroup().FilterComboBox.SelectedIndex < 0 Then
             MessageBox.Show("未选择栏目分类 及 选择分类字段。", "Error", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
         End If
 
         ' Filter items are KeyValuePair(Of String, DataBaseInfo); any other item type fails this
         ' cast.
-        Dim kv = CType(GetTaskManageGroup().FiltercomboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo))
+        Dim kv = CType(GetTaskManageGroup().FilterComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo))
         Dim Database = kv.Value
         ' The table name is the prefix plus "category" in MySQL's backquotes. A prefix of "shop_"
         ' gives `shop_category`.
@@ -42,9 +42,9 @@ Partial Public Module Runing
 
                 _blankCategoryId = rows(0)("categoryid").ToString
 
-                GetTaskManageGroup().filterValue.Tag = _blankCategoryId
+                GetTaskManageGroup().FilterValueTextBox.Tag = _blankCategoryId
 
-                GetTaskManageGroup().filterValue.Text = _blankCategoryId
+                GetTaskManageGroup().FilterValueTextBox.Text = _blankCategoryId
 
             End If
 

@@ -167,7 +167,7 @@ Partial Module Runing
                                     ' and Choose(0) returns Nothing, which clears the image. A
                                     ' value at index 3 gives Choose(4), which is _3. Only indexes
                                     ' 0 to 19 map to an image.
-                                    .taobaoSiteCreditLowerPictureBox.Tag = .SharedStrings.IndexOf(setting.Value)
+                                    .taobaoSiteCreditLowerPictureBox.Tag = .CreditLevels.IndexOf(setting.Value)
                                     .taobaoSiteCreditLowerPictureBox.Image = Choose(CInt(.taobaoSiteCreditLowerPictureBox.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
                                     ' Both pictures are redrawn because either key may arrive
                                     ' first. CInt of a Tag that is still Nothing is 0, so the
@@ -175,7 +175,7 @@ Partial Module Runing
                                     .taobaoSiteCreditUpperPictureBox.Image = Choose(CInt(.taobaoSiteCreditUpperPictureBox.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
                                 Case StringTable.GetString(305095186)
                                     .creditRangeCheckBox.Checked = True
-                                    .taobaoSiteCreditUpperPictureBox.Tag = .SharedStrings.IndexOf(setting.Value)
+                                    .taobaoSiteCreditUpperPictureBox.Tag = .CreditLevels.IndexOf(setting.Value)
                                     .taobaoSiteCreditLowerPictureBox.Image = Choose(CInt(.taobaoSiteCreditLowerPictureBox.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
                                     .taobaoSiteCreditUpperPictureBox.Image = Choose(CInt(.taobaoSiteCreditUpperPictureBox.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
 
@@ -356,12 +356,12 @@ Partial Module Runing
 
                                 Case "Api接口.获取邮费"
                                     .shopCreditRangeCheckBox.Checked = True
-                                    .taobaoShopCreditLowerPictureBox.Tag = .SharedStrings.IndexOf(setting.Value)
+                                    .taobaoShopCreditLowerPictureBox.Tag = .CreditLevels.IndexOf(setting.Value)
                                     .taobaoShopCreditLowerPictureBox.Image = Choose(CInt(.taobaoShopCreditLowerPictureBox.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
 
                                 Case StringTable.GetString(305095186)
                                     .shopCreditRangeCheckBox.Checked = True
-                                    .taobaoShopCreditUpperPictureBox.Tag = .SharedStrings.IndexOf(setting.Value)
+                                    .taobaoShopCreditUpperPictureBox.Tag = .CreditLevels.IndexOf(setting.Value)
                                     .taobaoShopCreditUpperPictureBox.Image = Choose(CInt(.taobaoShopCreditUpperPictureBox.Tag) + 1, My.Resources._0, My.Resources._1, My.Resources._2, My.Resources._3, My.Resources._4, My.Resources._5, My.Resources._6, My.Resources._7, My.Resources._8, My.Resources._9, My.Resources._10, My.Resources._11, My.Resources._12, My.Resources._13, My.Resources._14, My.Resources._15, My.Resources._16, My.Resources._17, My.Resources._18, My.Resources._19)
 
                                 Case StringTable.GetString(305071532)

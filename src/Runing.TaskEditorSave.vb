@@ -567,10 +567,10 @@ Partial Public Module Runing
                         .ApiAcquisition = New Dictionary(Of String, String)
                         '追加参数第一个参数是价格前缀
                         If GetTaskManageGroup().creditRangeCheckBox.Checked Then
-                            ' PriceCode is indexed by the integer in each select control's Tag.
+                            ' CreditLevels is indexed by the integer in each select control's Tag.
                             ' That Tag must hold a number that CInt can convert.
-                            .ApiAcquisition.Add(StringTable.GetString(305095173), GetTaskManageGroup().PriceCode(CInt(GetTaskManageGroup().taobaoSiteCreditLowerPictureBox.Tag)))
-                            .ApiAcquisition.Add(StringTable.GetString(305095186), GetTaskManageGroup().PriceCode(CInt(GetTaskManageGroup().taobaoSiteCreditUpperPictureBox.Tag)))
+                            .ApiAcquisition.Add(StringTable.GetString(305095173), GetTaskManageGroup().CreditLevels(CInt(GetTaskManageGroup().taobaoSiteCreditLowerPictureBox.Tag)))
+                            .ApiAcquisition.Add(StringTable.GetString(305095186), GetTaskManageGroup().CreditLevels(CInt(GetTaskManageGroup().taobaoSiteCreditUpperPictureBox.Tag)))
                         End If
 
                         If CInt(AppUtilities.UserName) = 0 Then
@@ -671,7 +671,7 @@ Partial Public Module Runing
                         Dim selectCat As String = String.Empty
                         ' Returns the selected ids. selectCat is read afterwards as the matching
                         ' names, in the same comma-separated order.
-                        Dim selectCid As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().taobaoSiteCategoryTreeView.Nodes, selectCat)
+                        Dim selectCid As String = GetTaskManageGroup().CollectCheckedNames(GetTaskManageGroup().taobaoSiteCategoryTreeView.Nodes, selectCat)
                         ' With no category selected, a UserName of 0 stops here. Other users may
                         ' confirm and continue; the API then supplies all top-level categories
                         ' below.
@@ -730,7 +730,7 @@ Partial Public Module Runing
                         ' and is unchecked. An empty result asks the user whether to continue
                         ' without it.
                         If GetTaskManageGroup().taobaoSiteRegionTreeView.Nodes(StringTable.GetString(305094166)) IsNot Nothing AndAlso Not GetTaskManageGroup().taobaoSiteRegionTreeView.Nodes(StringTable.GetString(305094166)).Checked Then
-                            Dim regionIds As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().taobaoSiteRegionTreeView.Nodes, False)
+                            Dim regionIds As String = GetTaskManageGroup().GetCheckedNodeValues(GetTaskManageGroup().taobaoSiteRegionTreeView.Nodes, False)
                             If regionIds IsNot Nothing AndAlso regionIds.Length > 0 Then
 
                                 .ApiAcquisition.Add(StringTable.GetString(305095216), regionIds)
@@ -788,13 +788,13 @@ Partial Public Module Runing
                         End If
 
                         Dim catName As String = String.Empty
-                        Dim categoryIds As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().taobaoSiteCategoryTreeView.Nodes, catName)
+                        Dim categoryIds As String = GetTaskManageGroup().CollectCheckedNames(GetTaskManageGroup().taobaoSiteCategoryTreeView.Nodes, catName)
                         If categoryIds IsNot Nothing AndAlso categoryIds.Length > 0 Then
                             ' Ids and names are sent as one value, joined by the separator string.
                             .PidAcquisition.Add(StringTable.GetString(305098200), categoryIds & StringTable.GetString(305089746) & catName)
                         End If
 
-                        Dim regionIds As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().taobaoSiteRegionTreeView.Nodes, False)
+                        Dim regionIds As String = GetTaskManageGroup().GetCheckedNodeValues(GetTaskManageGroup().taobaoSiteRegionTreeView.Nodes, False)
                         If regionIds IsNot Nothing AndAlso regionIds.Length > 0 Then
                             .PidAcquisition.Add(StringTable.GetString(305098146), regionIds)
                         End If
@@ -808,11 +808,11 @@ Partial Public Module Runing
 
                         ' The same tree is read twice. The True result is the parameter value, and
                         ' the False result below is the case name.
-                        Dim shopCategoryIds As String = GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().shopCategoryTreeView.Nodes, True)
+                        Dim shopCategoryIds As String = GetTaskManageGroup().GetCheckedNodeValues(GetTaskManageGroup().shopCategoryTreeView.Nodes, True)
 
                         If shopCategoryIds IsNot Nothing AndAlso shopCategoryIds.Length > 0 Then
                             .ApiShopAcquisition.Add(StringTable.GetString(305095297), shopCategoryIds)
-                            .SetCaseName(GetTaskManageGroup().AssignCateToTree(GetTaskManageGroup().shopCategoryTreeView.Nodes, False))
+                            .SetCaseName(GetTaskManageGroup().GetCheckedNodeValues(GetTaskManageGroup().shopCategoryTreeView.Nodes, False))
                         Else
                             MessageBox.Show(StringTable.GetString(305085578), StringTable.GetString(305074141), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                             Exit Sub
@@ -820,8 +820,8 @@ Partial Public Module Runing
                         End If
                         '追加参数第一个参数是价格前缀
                         If GetTaskManageGroup().shopCreditRangeCheckBox.Checked Then
-                            .ApiShopAcquisition.Add(StringTable.GetString(305095173), GetTaskManageGroup().PriceCode(CInt(GetTaskManageGroup().taobaoShopCreditLowerPictureBox.Tag)))
-                            .ApiShopAcquisition.Add(StringTable.GetString(305095186), GetTaskManageGroup().PriceCode(CInt(GetTaskManageGroup().taobaoShopCreditUpperPictureBox.Tag)))
+                            .ApiShopAcquisition.Add(StringTable.GetString(305095173), GetTaskManageGroup().CreditLevels(CInt(GetTaskManageGroup().taobaoShopCreditLowerPictureBox.Tag)))
+                            .ApiShopAcquisition.Add(StringTable.GetString(305095186), GetTaskManageGroup().CreditLevels(CInt(GetTaskManageGroup().taobaoShopCreditUpperPictureBox.Tag)))
                         End If
 
                         If CInt(AppUtilities.UserName) = 0 Then

@@ -118,7 +118,7 @@ Public Class PanelTests
         panel.EnableFtpUploadCheckBox.Checked = True
         Assert.True(panel.FtpSettingsGroupBox.Enabled)
         Assert.True(panel.RulesGroupBox.Enabled)
-        panel.filterValue.Text = "1"
+        panel.FilterValueTextBox.Text = "1"
         panel.UseRules.Checked = True
         panel.UseRules.Checked = False
         Assert.False(panel.RulesGroupBox.Enabled)

@@ -45,17 +45,17 @@ Public Class ResultAndUploadTests
                 "INSERT INTO `" & prefix & "category` VALUES (8, '女装')")
         Dim t As ApplicationData.DataBaseInfo = DatabaseTests.TestDatabase()
         Dim database As New ApplicationData.DataBaseInfo(t.Caption, t.Address, t.Port, t.DataBase, t.User, t.Password, prefix, ApplicationData.DataType.MySql)
-        panel.FiltercomboBox.Items.Add(New KeyValuePair(Of String, ApplicationData.DataBaseInfo)(database.Caption, database))
-        panel.FiltercomboBox.SelectedIndex = 0
+        panel.FilterComboBox.Items.Add(New KeyValuePair(Of String, ApplicationData.DataBaseInfo)(database.Caption, database))
+        panel.FilterComboBox.SelectedIndex = 0
 
         ' No blank category yet: the box stays empty.
         panel.UseRules.Checked = True
-        Assert.Equal(String.Empty, panel.filterValue.Text)
+        Assert.Equal(String.Empty, panel.FilterValueTextBox.Text)
 
         Execute("INSERT INTO `" & prefix & "category` VALUES (7, ' ')")
         panel.UseRules.Checked = False
         panel.UseRules.Checked = True
-        Assert.Equal("7", panel.filterValue.Text)
+        Assert.Equal("7", panel.FilterValueTextBox.Text)
     End Sub
 
     <Fact>
