@@ -160,8 +160,8 @@ Partial Public Module Runing
 
             ' The upload rules build their node with this same xmlDoc. A node created by another
             ' document cannot be appended here.
-            Dim xndWebSite As XmlNode = GetUploadRules().BuildRuleNode(xmlDoc)
-            xndRoot.AppendChild(xndWebSite)
+            Dim xndUpRules As XmlNode = GetUploadRules().BuildRuleNode(xmlDoc)
+            xndRoot.AppendChild(xndUpRules)
 
             xmlDoc.AppendChild(xndRoot)
 
@@ -198,28 +198,26 @@ Partial Public Module Runing
     Partial Public NotInheritable Class ApplicationData
 
         Private _dataBaseInfos As Dictionary(Of String, DataBaseInfo)
-        Private _sites As Dictionary(Of String, Watermark)
-        Private _categories As Dictionary(Of String, PictureSize)
-        Private _shopCategories As Dictionary(Of String, PictureSize)
-        Private _filters As Dictionary(Of String, ContentTemplate)
-        Private _configTables As Dictionary(Of String, Dictionary(Of String, String))
-        Private _listSettings As Dictionary(Of String, List(Of String))
-        Private _reportItems As Dictionary(Of String, KeywordGroup)
+        Private _watermarks As Dictionary(Of String, Watermark)
+        Private _thumbnailSizes As Dictionary(Of String, PictureSize)
+        Private _smallPictureSizes As Dictionary(Of String, PictureSize)
+        Private _contentTemplates As Dictionary(Of String, ContentTemplate)
+        Private _keyLinkTables As Dictionary(Of String, Dictionary(Of String, String))
+        Private _tagLists As Dictionary(Of String, List(Of String))
+        Private _keywordGroups As Dictionary(Of String, KeywordGroup)
         Private _segmenter As WordSegmenter
 
         ''' <summary>
-        ''' Creates the database, site, category, shop category and filter maps. Config tables, list
-        ''' settings and report items stay Nothing until a loader or setter assigns them, so
-        ''' GetReportItems can return Nothing.
+        ''' Creates the database, watermark, picture size and content template maps. Key link tables,
+        ''' tag lists and keyword groups stay Nothing until a loader or setter assigns them, so
+        ''' GetKeywordGroups can return Nothing.
         ''' </summary>
         Public Sub New()
-            ' SetCategories is overloaded. The argument type picks the overload, and each overload
-            ' sets a different field.
-            SetCategories(New Dictionary(Of String, DataBaseInfo))
-            SetCategories(New Dictionary(Of String, Watermark))
-            SetCategories(New Dictionary(Of String, PictureSize))
-            SetShopCategories(New Dictionary(Of String, PictureSize))
-            SetCategories(New Dictionary(Of String, ContentTemplate))
+            SetDataBaseInfos(New Dictionary(Of String, DataBaseInfo))
+            SetWatermarks(New Dictionary(Of String, Watermark))
+            SetThumbnailSizes(New Dictionary(Of String, PictureSize))
+            SetSmallPictureSizes(New Dictionary(Of String, PictureSize))
+            SetContentTemplates(New Dictionary(Of String, ContentTemplate))
         End Sub
 
 #Region "数据库连接"
@@ -231,83 +229,83 @@ Partial Public Module Runing
             Return _dataBaseInfos
         End Function
 
-        Public Sub SetCategories(ByVal value As Dictionary(Of String, DataBaseInfo))
+        Public Sub SetDataBaseInfos(ByVal value As Dictionary(Of String, DataBaseInfo))
             _dataBaseInfos = value
         End Sub
 
 #End Region
 
-        Public Function GetSites() As Dictionary(Of String, Watermark)
-            Return _sites
+        Public Function GetWatermarks() As Dictionary(Of String, Watermark)
+            Return _watermarks
         End Function
 
-        Public Sub SetCategories(ByVal value As Dictionary(Of String, Watermark))
-            _sites = value
+        Public Sub SetWatermarks(ByVal value As Dictionary(Of String, Watermark))
+            _watermarks = value
         End Sub
 
-        Public Function GetCategories() As Dictionary(Of String, PictureSize)
-            Return _categories
+        Public Function GetThumbnailSizes() As Dictionary(Of String, PictureSize)
+            Return _thumbnailSizes
         End Function
 
-        Public Sub SetCategories(ByVal value As Dictionary(Of String, PictureSize))
-            _categories = value
+        Public Sub SetThumbnailSizes(ByVal value As Dictionary(Of String, PictureSize))
+            _thumbnailSizes = value
         End Sub
 
-        Public Function GetShopCategories() As Dictionary(Of String, PictureSize)
-            Return _shopCategories
+        Public Function GetSmallPictureSizes() As Dictionary(Of String, PictureSize)
+            Return _smallPictureSizes
         End Function
 
-        Public Sub SetShopCategories(ByVal value As Dictionary(Of String, PictureSize))
-            _shopCategories = value
+        Public Sub SetSmallPictureSizes(ByVal value As Dictionary(Of String, PictureSize))
+            _smallPictureSizes = value
         End Sub
 
-        Public Function GetFilters() As Dictionary(Of String, ContentTemplate)
-            Return _filters
+        Public Function GetContentTemplates() As Dictionary(Of String, ContentTemplate)
+            Return _contentTemplates
         End Function
 
-        Public Sub SetCategories(ByVal value As Dictionary(Of String, ContentTemplate))
-            _filters = value
+        Public Sub SetContentTemplates(ByVal value As Dictionary(Of String, ContentTemplate))
+            _contentTemplates = value
         End Sub
 
-        Public Function GetConfigTables() As Dictionary(Of String, Dictionary(Of String, String))
-            Return _configTables
+        Public Function GetKeyLinkTables() As Dictionary(Of String, Dictionary(Of String, String))
+            Return _keyLinkTables
         End Function
 
-        Public Sub SetCategories(ByVal value As Dictionary(Of String, Dictionary(Of String, String)))
-            _configTables = value
+        Public Sub SetKeyLinkTables(ByVal value As Dictionary(Of String, Dictionary(Of String, String)))
+            _keyLinkTables = value
         End Sub
 
-        Public Function GetListSettings() As Dictionary(Of String, List(Of String))
-            Return _listSettings
+        Public Function GetTagLists() As Dictionary(Of String, List(Of String))
+            Return _tagLists
         End Function
 
-        Public Sub SetCategories(ByVal value As Dictionary(Of String, List(Of String)))
-            _listSettings = value
+        Public Sub SetTagLists(ByVal value As Dictionary(Of String, List(Of String)))
+            _tagLists = value
         End Sub
 
-        Public Function GetReportItems() As Dictionary(Of String, KeywordGroup)
-            Return _reportItems
+        Public Function GetKeywordGroups() As Dictionary(Of String, KeywordGroup)
+            Return _keywordGroups
         End Function
 
-        Public Sub SetCategories(ByVal value As Dictionary(Of String, KeywordGroup))
-            _reportItems = value
+        Public Sub SetKeywordGroups(ByVal value As Dictionary(Of String, KeywordGroup))
+            _keywordGroups = value
         End Sub
 
-        Public Function LoadConfigTable(ByVal TemplateName As String) As Boolean
+        Public Function LoadKeyLinkTable(ByVal tableName As String) As Boolean
             Dim myPath As String = Application.StartupPath
             If Not myPath.Substring(myPath.Length - 1, 1) = Path.DirectorySeparatorChar Then
                 myPath &= StringTable.GetString(305093644)
             End If
             ' Returns False when the template file is missing, and leaves the collection
             ' unchanged.
-            If File.Exists(myPath & StringTable.GetString(305088535) & TemplateName & StringTable.GetString(305093687)) Then
-                If GetConfigTables() Is Nothing Then
-                    SetCategories(New Dictionary(Of String, Dictionary(Of String, String)))
+            If File.Exists(myPath & StringTable.GetString(305088535) & tableName & StringTable.GetString(305093687)) Then
+                If GetKeyLinkTables() Is Nothing Then
+                    SetKeyLinkTables(New Dictionary(Of String, Dictionary(Of String, String)))
                 End If
-                Dim myTemplate As String = File.ReadAllText(myPath & StringTable.GetString(305088535) & TemplateName & StringTable.GetString(305093687))
+                Dim tableText As String = File.ReadAllText(myPath & StringTable.GetString(305088535) & tableName & StringTable.GetString(305093687))
                 ' Lines are split on CR only. With CRLF text the LF begins the next line, and Trim
                 ' removes it from the key, so "a|b" CR LF "c|d" gives keys "a" and "c".
-                Dim Ds() As String = myTemplate.Split(New Char() {Chr(13)})
+                Dim Ds() As String = tableText.Split(New Char() {Chr(13)})
                 Dim Ce As New Dictionary(Of String, String)
                 For i As Integer = 0 To UBound(Ds)
                     Dim Ys() As String = Ds(i).Split(New Char() {"|"c})
@@ -317,32 +315,32 @@ Partial Public Module Runing
                         Ce.Add(Ys(0).Trim, Ys(1).Trim)
                     End If
                 Next
-                ' Add throws when the same TemplateName is loaded twice, so each template can be
+                ' Add throws when the same tableName is loaded twice, so each table can be
                 ' loaded only once per instance.
-                GetConfigTables().Add(TemplateName, Ce)
+                GetKeyLinkTables().Add(tableName, Ce)
                 Return True
             Else
                 Return False
             End If
         End Function
 
-        Public Function LoadListFile(ByVal TaxonomyName As String) As Boolean
+        Public Function LoadTagList(ByVal listName As String) As Boolean
             Dim myPath As String = Application.StartupPath
             If Not myPath.Substring(myPath.Length - 1, 1) = Path.DirectorySeparatorChar Then
                 myPath &= StringTable.GetString(305093644)
             End If
-            If File.Exists(myPath & StringTable.GetString(305088997) & TaxonomyName & StringTable.GetString(305093687)) Then
-                If GetListSettings() Is Nothing Then
-                    SetCategories(New Dictionary(Of String, List(Of String)))
+            If File.Exists(myPath & StringTable.GetString(305088997) & listName & StringTable.GetString(305093687)) Then
+                If GetTagLists() Is Nothing Then
+                    SetTagLists(New Dictionary(Of String, List(Of String)))
                 End If
                 Dim ce As New List(Of String)
-                Dim myTaxonomy As String = File.ReadAllText(myPath & StringTable.GetString(305088997) & TaxonomyName & StringTable.GetString(305093687))
+                Dim listText As String = File.ReadAllText(myPath & StringTable.GetString(305088997) & listName & StringTable.GetString(305093687))
                 ' Entries are not trimmed and empty entries are kept. An empty file gives a list
                 ' holding one empty string.
-                Dim ds() As String = myTaxonomy.Split(New Char() {","c})
+                Dim ds() As String = listText.Split(New Char() {","c})
                 ce.AddRange(ds)
-                ' As with config tables, loading the same TaxonomyName twice throws.
-                GetListSettings().Add(TaxonomyName, ce)
+                ' As with key link tables, loading the same listName twice throws.
+                GetTagLists().Add(listName, ce)
                 Return True
             Else
                 Return False
@@ -352,7 +350,7 @@ Partial Public Module Runing
 #Region "生成XML配置数据"
 
         ''' <summary>
-        ''' Serializes databases, sites, categories, shop categories and filters into one document.
+        ''' Serializes databases, watermarks, picture sizes and content templates into one document.
         ''' Any exception, including one thrown by a getter that returns Nothing, makes it return
         ''' False.
         ''' </summary>
@@ -363,10 +361,10 @@ Partial Public Module Runing
                 xmlDec.Encoding = StringTable.GetString(305089619)
                 Dim xndRoot As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.GetString(305089015), String.Empty)
                 Dim xndDataBase As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.GetString(305088961), String.Empty)
-                Dim xndWebSite As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.GetString(305088977), String.Empty)
-                Dim xndWhiteList As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.GetString(305088956), String.Empty)
-                Dim xndFilterWord As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.GetString(305088905), String.Empty)
-                Dim xndApplicationdataTaxonomy As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.GetString(305088916), String.Empty)
+                Dim xndWatermarks As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.GetString(305088977), String.Empty)
+                Dim xndThumbnailSizes As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.GetString(305088956), String.Empty)
+                Dim xndSmallPictureSizes As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.GetString(305088905), String.Empty)
+                Dim xndContentTemplates As XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, StringTable.GetString(305088916), String.Empty)
                 Dim xnl, xndItem As XmlElement
                 For Each ele In GetDataBaseInfos()
                     xndItem = xmlDoc.CreateElement(StringTable.GetString(305090390))
@@ -396,7 +394,7 @@ Partial Public Module Runing
                     xndItem.AppendChild(xnl)
                     xndDataBase.AppendChild(xndItem)
                 Next
-                For Each ele In GetSites()
+                For Each ele In GetWatermarks()
                     Dim xndDes As XmlNode = xmlDoc.CreateElement(StringTable.GetString(305088868))
                     xnl = xmlDoc.CreateElement(StringTable.GetString(305090166))
                     xnl.InnerText = ele.Value.GetName()
@@ -418,11 +416,11 @@ Partial Public Module Runing
                     xnl.InnerText = ele.Value.GetOffset().Y
                     xndLoadError.AppendChild(xnl)
                     xndDes.AppendChild(xndLoadError)
-                    xndWebSite.AppendChild(xndDes)
+                    xndWatermarks.AppendChild(xndDes)
                 Next
-                ' Categories and shop categories use the same element names. Only their parent
+                ' Both picture size maps use the same element names. Only their parent
                 ' section tells them apart when the file is read.
-                For Each ele In GetCategories()
+                For Each ele In GetThumbnailSizes()
                     Dim xndDes As XmlNode = xmlDoc.CreateElement(StringTable.GetString(305088826))
                     xnl = xmlDoc.CreateElement(StringTable.GetString(305090166))
                     xnl.InnerText = ele.Value.GetName()
@@ -435,10 +433,10 @@ Partial Public Module Runing
                     xnl.InnerText = ele.Value.GetSize().Y
                     xndPosition.AppendChild(xnl)
                     xndDes.AppendChild(xndPosition)
-                    xndWhiteList.AppendChild(xndDes)
+                    xndThumbnailSizes.AppendChild(xndDes)
                 Next
 
-                For Each ele In GetShopCategories()
+                For Each ele In GetSmallPictureSizes()
                     Dim xndDes As XmlNode = xmlDoc.CreateElement(StringTable.GetString(305088826))
                     xnl = xmlDoc.CreateElement(StringTable.GetString(305090166))
                     xnl.InnerText = ele.Value.GetName()
@@ -451,27 +449,27 @@ Partial Public Module Runing
                     xnl.InnerText = ele.Value.GetSize().Y
                     xndPosition.AppendChild(xnl)
                     xndDes.AppendChild(xndPosition)
-                    xndFilterWord.AppendChild(xndDes)
+                    xndSmallPictureSizes.AppendChild(xndDes)
                 Next
 
-                For Each taxonomy As KeyValuePair(Of String, ContentTemplate) In GetFilters()
-                    Dim xndApplicationdataTaxonomyChild As XmlNode = xmlDoc.CreateElement(StringTable.GetString(305088796))
+                For Each template As KeyValuePair(Of String, ContentTemplate) In GetContentTemplates()
+                    Dim xndContentTemplate As XmlNode = xmlDoc.CreateElement(StringTable.GetString(305088796))
                     xnl = xmlDoc.CreateElement(StringTable.GetString(305090166))
-                    xnl.InnerText = taxonomy.Value.GetName()
-                    xndApplicationdataTaxonomyChild.AppendChild(xnl)
+                    xnl.InnerText = template.Value.GetName()
+                    xndContentTemplate.AppendChild(xnl)
                     xnl = xmlDoc.CreateElement(StringTable.GetString(305089261))
-                    xnl.InnerText = taxonomy.Value.GetContent()
-                    xndApplicationdataTaxonomyChild.AppendChild(xnl)
-                    xndApplicationdataTaxonomy.AppendChild(xndApplicationdataTaxonomyChild)
+                    xnl.InnerText = template.Value.GetContent()
+                    xndContentTemplate.AppendChild(xnl)
+                    xndContentTemplates.AppendChild(xndContentTemplate)
                 Next
 
-                ' Sections are appended in a fixed order: databases, sites, categories, shop
-                ' categories, then filters.
+                ' Sections are appended in a fixed order: databases, watermarks, thumbnail sizes, small
+                ' picture sizes, then content templates.
                 xndRoot.AppendChild(xndDataBase)
-                xndRoot.AppendChild(xndWebSite)
-                xndRoot.AppendChild(xndWhiteList)
-                xndRoot.AppendChild(xndFilterWord)
-                xndRoot.AppendChild(xndApplicationdataTaxonomy)
+                xndRoot.AppendChild(xndWatermarks)
+                xndRoot.AppendChild(xndThumbnailSizes)
+                xndRoot.AppendChild(xndSmallPictureSizes)
+                xndRoot.AppendChild(xndContentTemplates)
                 xmlDoc.AppendChild(xndRoot)
                 ' The whole document is written in one call after it is fully built. If an earlier
                 ' step throws, nothing is written.

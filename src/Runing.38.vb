@@ -158,26 +158,26 @@ Partial Public Module Runing
                                                        New Point(CInt(d2.ChildNodes(i)("偏移")("X").InnerText()),
                                                                  CInt(d2.ChildNodes(i)("偏移")("Y").InnerText()))
                                                        )
-                        GetSites().Add(t2.Name, t2)
+                        GetWatermarks().Add(t2.Name, t2)
                     Next
                     For i = 0 To d3.ChildNodes.Count - 1
                         Dim t3 = New PictureSize(d3.ChildNodes(i)("名称").InnerText(),
                                                        New Point(CInt(d3.ChildNodes(i)("偏移")("X").InnerText()),
                                                                  CInt(d3.ChildNodes(i)("偏移")("Y").InnerText()))
                                                     )
-                        GetCategories().Add(t3.Name, t3)
+                        GetThumbnailSizes().Add(t3.Name, t3)
                     Next
                     For i = 0 To d4.ChildNodes.Count - 1
                         Dim t4 = New PictureSize(d4.ChildNodes(i)("名称").InnerText(),
                                                        New Point(CInt(d4.ChildNodes(i)("偏移")("X").InnerText()),
                                                                  CInt(d4.ChildNodes(i)("偏移")("Y").InnerText()))
                                                     )
-                        GetShopCategories().Add(t4.Name, t4)
+                        GetSmallPictureSizes().Add(t4.Name, t4)
                     Next
                     For i = 0 To d5.ChildNodes.Count - 1
                         ' Name holds 名称 and Content holds the PID, keyed by the name.
                         Dim t5 = New ContentTemplate(d5.ChildNodes(i)("名称").InnerText(), d5.ChildNodes(i)("PID").InnerText())
-                        GetFilters().Add(t5.Name, t5)
+                        GetContentTemplates().Add(t5.Name, t5)
                     Next
                     Return True
                 Catch ex As Exception
@@ -226,7 +226,7 @@ Partial Public Module Runing
                 ' Lines are split on CRLF only, so a file with bare LF endings becomes one line
                 ' and one group.
                 Dim b = a.Split({vbCrLf}, StringSplitOptions.None)
-                SetCategories(New Dictionary(Of String, KeywordGroup))
+                SetKeywordGroups(New Dictionary(Of String, KeywordGroup))
                 For index = 0 To UBound(b)
                     Dim w As New List(Of String)
                     w.AddRange(b(index).Trim.Split(","))
@@ -238,13 +238,13 @@ Partial Public Module Runing
                         ' their list but do not remap it. Empty pieces never become keys but
                         ' remain in Variants. Example: "裙子, 长裙,,短裙" gives three keys whose
                         ' Variants are all ["裙子","长裙","","短裙"].
-                        If GetReportItems().ContainsKey(w(t)) = False AndAlso w(t).Length > 0 Then
+                        If GetKeywordGroups().ContainsKey(w(t)) = False AndAlso w(t).Length > 0 Then
                             ' Every word on the line shares this same list w. Later trims in this
                             ' loop still reach groups already added, and changing Variants through
                             ' one group changes it for all of them.
                             Dim m As New KeywordGroup(w(t), w)
 
-                            GetReportItems().Add(w(t), m)
+                            GetKeywordGroups().Add(w(t), m)
                         End If
                     Next
                 Next

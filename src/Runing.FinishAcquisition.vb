@@ -182,8 +182,8 @@ Partial Public Module Runing
                                         Dim words As String() = AppData.Segment(records(i).GetTitle())
                                         If words IsNot Nothing Then
                                             For c As Integer = 0 To UBound(words)
-                                                If AppData.GetReportItems().ContainsKey(words(c)) Then
-                                                    words(c) = AppData.GetReportItems()(words(c)).GetReplacement()
+                                                If AppData.GetKeywordGroups().ContainsKey(words(c)) Then
+                                                    words(c) = AppData.GetKeywordGroups()(words(c)).GetReplacement()
                                                 End If
                                             Next
                                             records(i).SetTitle(Join(words, String.Empty))
@@ -198,8 +198,8 @@ Partial Public Module Runing
                                         Dim words As String() = AppData.Segment(records(i).GetSynopsis())
                                         If words IsNot Nothing Then
                                             For c As Integer = 0 To UBound(words)
-                                                If AppData.GetReportItems().ContainsKey(words(c)) Then
-                                                    words(c) = AppData.GetReportItems()(words(c)).GetReplacement()
+                                                If AppData.GetKeywordGroups().ContainsKey(words(c)) Then
+                                                    words(c) = AppData.GetKeywordGroups()(words(c)).GetReplacement()
                                                 End If
                                             Next
                                             records(i).SetSynopsis(Join(words, String.Empty))
@@ -305,8 +305,8 @@ Partial Public Module Runing
                             Dim words As String() = AppData.Segment(records(i).GetTitle())
                             If words IsNot Nothing Then
                                 For c As Integer = 0 To UBound(words)
-                                    If AppData.GetReportItems().ContainsKey(words(c)) Then
-                                        words(c) = AppData.GetReportItems()(words(c)).GetReplacement()
+                                    If AppData.GetKeywordGroups().ContainsKey(words(c)) Then
+                                        words(c) = AppData.GetKeywordGroups()(words(c)).GetReplacement()
                                     End If
                                 Next
                                 records(i).SetTitle(Join(words, String.Empty))
@@ -321,8 +321,8 @@ Partial Public Module Runing
                             Dim words As String() = AppData.Segment(records(i).GetSynopsis())
                             If words IsNot Nothing Then
                                 For c As Integer = 0 To UBound(words)
-                                    If AppData.GetReportItems().ContainsKey(words(c)) Then
-                                        words(c) = AppData.GetReportItems()(words(c)).GetReplacement()
+                                    If AppData.GetKeywordGroups().ContainsKey(words(c)) Then
+                                        words(c) = AppData.GetKeywordGroups()(words(c)).GetReplacement()
                                     End If
                                 Next
                                 records(i).SetSynopsis(Join(words, String.Empty))

@@ -256,7 +256,7 @@ Partial Public Module Runing
     End Sub
 
     Private Sub RemoveSelectedConnection(ByVal sender As Object, ByVal e As EventArgs)
-        Dim filters As Dictionary(Of String, ApplicationData.ContentTemplate) = AppData.GetFilters()
+        Dim filters As Dictionary(Of String, ApplicationData.ContentTemplate) = AppData.GetContentTemplates()
         ' Requires a selection. With none, the cast yields a pair whose Key is Nothing, and
         ' Dictionary.Remove throws ArgumentNullException.
         filters.Remove(CType(GetTaskManageGroup().ExistingTemplateComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.ContentTemplate)).Key)
@@ -264,7 +264,7 @@ Partial Public Module Runing
 
         ' The list is rebuilt from the dictionary, so its order follows the dictionary and not the
         ' old list.
-        For Each entry As KeyValuePair(Of String, ApplicationData.ContentTemplate) In AppData.GetFilters()
+        For Each entry As KeyValuePair(Of String, ApplicationData.ContentTemplate) In AppData.GetContentTemplates()
             GetTaskManageGroup().ExistingTemplateComboBox.Items.Add(entry)
         Next
         If GetTaskManageGroup().ExistingTemplateComboBox.Items.Count > 0 Then GetTaskManageGroup().ExistingTemplateComboBox.SelectedIndex = 0
@@ -293,10 +293,10 @@ Partial Public Module Runing
         Dim pattern As String = IIf(isPattern, GetTaskManageGroup().IP.Text, GetTaskManageGroup().IP.Text.Replace(":", "[:]"))
         Dim entry As New ApplicationData.ContentTemplate(GetTaskManageGroup()._contentTemplateNameTextBox.Text, pattern)
         ' Saving under an existing title overwrites that entry instead of adding a duplicate.
-        If AppData.GetFilters().ContainsKey(entry.GetName) Then
-            AppData.GetFilters()(entry.GetName) = entry
+        If AppData.GetContentTemplates().ContainsKey(entry.GetName) Then
+            AppData.GetContentTemplates()(entry.GetName) = entry
         Else
-            AppData.GetFilters().Add(entry.GetName, entry)
+            AppData.GetContentTemplates().Add(entry.GetName, entry)
         End If
         AppData.SaveApplicationData()
 
@@ -305,7 +305,7 @@ Partial Public Module Runing
         Dim selectedIndex As Integer = GetTaskManageGroup().ExistingTemplateComboBox.SelectedIndex
         GetTaskManageGroup().ExistingTemplateComboBox.Items.Clear()
 
-        For Each item As KeyValuePair(Of String, ApplicationData.ContentTemplate) In AppData.GetFilters()
+        For Each item As KeyValuePair(Of String, ApplicationData.ContentTemplate) In AppData.GetContentTemplates()
             GetTaskManageGroup().ExistingTemplateComboBox.Items.Add(item)
         Next
         GetTaskManageGroup().ExistingTemplateComboBox.DisplayMember = "Key"
@@ -347,16 +347,16 @@ Partial Public Module Runing
         ' even number.
         Dim site As New ApplicationData.Watermark(GetTaskManageGroup()._watermarkSchemeTextBox.Text, GetTaskManageGroup()._watermarkFileTextBox.Text, position, New Point(CInt(GetTaskManageGroup()._xOffsetNumericUpDown.Value), CInt(GetTaskManageGroup()._yOffsetNumericUpDown.Value)))
         ' A rule with the same title replaces the stored one.
-        If AppData.GetSites().ContainsKey(site.GetName) Then
-            AppData.GetSites()(site.GetName) = site
+        If AppData.GetWatermarks().ContainsKey(site.GetName) Then
+            AppData.GetWatermarks()(site.GetName) = site
         Else
-            AppData.GetSites().Add(site.GetName, site)
+            AppData.GetWatermarks().Add(site.GetName, site)
         End If
 
         GetTaskManageGroup()._watermarkSchemeListComboBox.Items.Clear()
         GetTaskManageGroup().ImageWatermarkComboBox.Items.Clear()
 
-        For Each item As KeyValuePair(Of String, ApplicationData.Watermark) In AppData.GetSites()
+        For Each item As KeyValuePair(Of String, ApplicationData.Watermark) In AppData.GetWatermarks()
             GetTaskManageGroup()._watermarkSchemeListComboBox.Items.Add(item)
             GetTaskManageGroup().ImageWatermarkComboBox.Items.Add(item)
         Next
@@ -373,7 +373,7 @@ Partial Public Module Runing
         If GetTaskManageGroup()._watermarkSchemeListComboBox.SelectedItem IsNot Nothing Then
             If MessageBox.Show("确定删除规则 " & GetTaskManageGroup()._watermarkSchemeListComboBox.Text & " 吗？", "请问", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = DialogResult.Yes Then
                 Dim item As KeyValuePair(Of String, ApplicationData.Watermark) = CType(GetTaskManageGroup()._watermarkSchemeListComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.Watermark))
-                AppData.GetSites().Remove(item.Key)
+                AppData.GetWatermarks().Remove(item.Key)
                 AppData.SaveApplicationData()
                 Try
                     GetTaskManageGroup()._watermarkSchemeListComboBox.Items.Remove(item)

@@ -21,7 +21,7 @@ Partial Public Module Runing
             Dim watermarkSite As ApplicationData.Watermark = Nothing
             Dim watermark As Bitmap = Nothing
             If result.UploadRule.GetWatermarkPreset().Length > 0 Then
-                watermarkSite = AppData.GetSites()(result.UploadRule.GetWatermarkPreset())
+                watermarkSite = AppData.GetWatermarks()(result.UploadRule.GetWatermarkPreset())
                 Try
                     ' The stream is not closed because an image loaded with FromStream needs its
                     ' stream for as long as the image is in use.
@@ -68,7 +68,7 @@ Partial Public Module Runing
                 '_____________________缩略图
                 If result.UploadRule.GetThumbnailPreset().Length > 0 Then
                     Try
-                        Dim category As ApplicationData.PictureSize = AppData.GetCategories()(result.UploadRule.GetThumbnailPreset())
+                        Dim category As ApplicationData.PictureSize = AppData.GetThumbnailSizes()(result.UploadRule.GetThumbnailPreset())
                         ' Size rules: both sides above zero stretches to exactly that size. A zero
                         ' width fixes the height and keeps the aspect ratio, but only when
                         ' shrinking. For example, height 300 and a 600x800 source gives 300 / 800
@@ -173,7 +173,7 @@ Partial Public Module Runing
                 '__________________________生成小图
                 If result.UploadRule.GetSmallPicturePreset().Length > 0 Then
                     Try
-                        Dim smallCategory As ApplicationData.PictureSize = AppData.GetShopCategories()(result.UploadRule.GetSmallPicturePreset())
+                        Dim smallCategory As ApplicationData.PictureSize = AppData.GetSmallPictureSizes()(result.UploadRule.GetSmallPicturePreset())
                         If smallCategory.GetSize().X > 0 AndAlso smallCategory.GetSize().Y > 0 Then
                             thumb = New Bitmap(source, smallCategory.GetSize().X, smallCategory.GetSize().Y)
                         ElseIf smallCategory.GetSize().X = 0 AndAlso source.Width > smallCategory.GetSize().X Then

@@ -93,8 +93,8 @@ Partial Public Module Runing
                         Dim words() As String = AppData.Segment(result.Records(I).GetTitle())
                         If Not words Is Nothing Then
                             For j As Integer = 0 To UBound(words)
-                                If AppData.GetReportItems().ContainsKey(words(j)) Then
-                                    words(j) = AppData.GetReportItems()(words(j)).GetNewWord()
+                                If AppData.GetKeywordGroups().ContainsKey(words(j)) Then
+                                    words(j) = AppData.GetKeywordGroups()(words(j)).GetNewWord()
                                 End If
                             Next
                             result.Records(I).SetTitle(Join(words, String.Empty))
@@ -108,8 +108,8 @@ Partial Public Module Runing
                         Dim words() As String = AppData.Segment(result.Records(I).GetSynopsis())
                         If Not words Is Nothing Then
                             For j As Integer = 0 To UBound(words)
-                                If AppData.GetReportItems().ContainsKey(words(j)) Then
-                                    words(j) = AppData.GetReportItems()(words(j)).GetNewWord()
+                                If AppData.GetKeywordGroups().ContainsKey(words(j)) Then
+                                    words(j) = AppData.GetKeywordGroups()(words(j)).GetNewWord()
                                 End If
                             Next
                             result.Records(I).SetSynopsis(Join(words, String.Empty))
@@ -229,7 +229,7 @@ EndFor:
             text = record.GetTitle()
         End If
         ' If listName is not a key, this throws, and the caller leaves the tag unset.
-        Dim words() As String = AppData.GetListSettings()(listName).ToArray()
+        Dim words() As String = AppData.GetTagLists()(listName).ToArray()
         Dim found As New List(Of String)
         For i As Integer = 0 To UBound(words)
             If text.Contains(words(i)) Then
@@ -266,7 +266,7 @@ EndFor:
     End Function
 
     Private Sub ReplaceSpinTokens(ByVal ruleid As String, ByRef text As String)
-        Dim table As Dictionary(Of String, String) = AppData.GetConfigTables()(ruleid)
+        Dim table As Dictionary(Of String, String) = AppData.GetKeyLinkTables()(ruleid)
         For Each pair As KeyValuePair(Of String, String) In table
             If text.Contains(pair.Key) Then
                 ' Each replacement works on the text left by the previous ones, so the key order

@@ -31,10 +31,10 @@ Partial Public Module Runing
                 ' must have been filled from that same dictionary, which RefreshResizeSchemeLists
                 ' does for whichever radio button is checked.
                 Dim item = CType(GetTaskManageGroup()._resizeSchemeListComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.PictureSize))
-                AppData.GetCategories().Remove(item.Key)
+                AppData.GetThumbnailSizes().Remove(item.Key)
             Else
                 Dim item = CType(GetTaskManageGroup()._resizeSchemeListComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.PictureSize))
-                AppData.GetShopCategories().Remove(item.Key)
+                AppData.GetSmallPictureSizes().Remove(item.Key)
             End If
             AppData.SaveApplicationData()
             RefreshResizeSchemeLists(Nothing, Nothing)
@@ -61,18 +61,18 @@ Partial Public Module Runing
             If GetTaskManageGroup()._resizeThumbnailRadioButton.Checked = True Then '如果是入库规则
                 ' Saving under an existing caption replaces that rule instead of adding a
                 ' second one with the same key.
-                If AppData.GetCategories().ContainsKey(rule.GetName) = True Then  '添加/更新入库规则
-                    AppData.GetCategories()(rule.GetName) = rule
+                If AppData.GetThumbnailSizes().ContainsKey(rule.GetName) = True Then  '添加/更新入库规则
+                    AppData.GetThumbnailSizes()(rule.GetName) = rule
                 Else
-                    AppData.GetCategories().Add(rule.GetName, rule)
+                    AppData.GetThumbnailSizes().Add(rule.GetName, rule)
                 End If
 
             ElseIf GetTaskManageGroup()._resizeContentImageRadioButton.Checked = True Then  '如果是采集规则
 
-                If AppData.GetShopCategories().ContainsKey(rule.GetName) = True Then   '添加/更新采集规则
-                    AppData.GetShopCategories()(rule.GetName) = rule
+                If AppData.GetSmallPictureSizes().ContainsKey(rule.GetName) = True Then   '添加/更新采集规则
+                    AppData.GetSmallPictureSizes()(rule.GetName) = rule
                 Else
-                    AppData.GetShopCategories().Add(rule.GetName, rule)
+                    AppData.GetSmallPictureSizes().Add(rule.GetName, rule)
                 End If
             End If
             RefreshResizeSchemeLists(Nothing, Nothing)
@@ -121,7 +121,7 @@ Partial Public Module Runing
         GetTaskManageGroup()._resizeSchemeListComboBox.Items.Clear()
         If GetTaskManageGroup()._resizeThumbnailRadioButton.Checked = True Then  '如果是入库规则
             GetTaskManageGroup().ThumbnailComboBox.Items.Clear()
-            For Each item In AppData.GetCategories()  '加入规则项到ComboBox
+            For Each item In AppData.GetThumbnailSizes()  '加入规则项到ComboBox
 
                 GetTaskManageGroup()._resizeSchemeListComboBox.Items.Add(item)
                 GetTaskManageGroup().ThumbnailComboBox.Items.Add(item)
@@ -133,7 +133,7 @@ Partial Public Module Runing
             End If
         ElseIf GetTaskManageGroup()._resizeContentImageRadioButton.Checked = True Then  '如果是采集规则
             GetTaskManageGroup().ResizeImageComboBox.Items.Clear()
-            For Each item In AppData.GetShopCategories()
+            For Each item In AppData.GetSmallPictureSizes()
                 GetTaskManageGroup()._resizeSchemeListComboBox.Items.Add(item)
                 GetTaskManageGroup().ResizeImageComboBox.Items.Add(item)
             Next

@@ -548,7 +548,7 @@ Partial Module Runing
                 FormStep = 12
                 .ThumbnailCheckBox.Checked = CurrentTask.GetUploadRules().GetThumbnailPreset.Length > 0
                 If CurrentTask.GetUploadRules().GetThumbnailPreset.Length > 0 Then
-                    If AppData.GetCategories().ContainsKey(CurrentTask.GetUploadRules().GetThumbnailPreset) Then
+                    If AppData.GetThumbnailSizes().ContainsKey(CurrentTask.GetUploadRules().GetThumbnailPreset) Then
                         ' Items are key/value pairs, so the match is made on the key and the index
                         ' is selected directly.
                         For i As Integer = 0 To .ThumbnailComboBox.Items.Count - 1
@@ -558,14 +558,14 @@ Partial Module Runing
                                 Exit For
                             End If
                         Next
-                        .ThumbnailComboBox.SelectedItem = AppData.GetCategories()(CurrentTask.GetUploadRules().GetThumbnailPreset)
+                        .ThumbnailComboBox.SelectedItem = AppData.GetThumbnailSizes()(CurrentTask.GetUploadRules().GetThumbnailPreset)
                     End If
                 End If
 
                 FormStep = 13
                 .ImageWatermarkCheckBox.Checked = CurrentTask.GetUploadRules().GetWatermarkPreset.Length > 0
                 If CurrentTask.GetUploadRules().GetWatermarkPreset.Length > 0 Then
-                    If AppData.GetSites().ContainsKey(CurrentTask.GetUploadRules().GetWatermarkPreset) Then
+                    If AppData.GetWatermarks().ContainsKey(CurrentTask.GetUploadRules().GetWatermarkPreset) Then
                         For i As Integer = 0 To .ImageWatermarkComboBox.Items.Count - 1
                             Dim t As KeyValuePair(Of String, ApplicationData.Watermark) = CType(.ImageWatermarkComboBox.Items(i), KeyValuePair(Of String, ApplicationData.Watermark))
                             If CurrentTask.GetUploadRules().GetWatermarkPreset = t.Key Then
@@ -579,7 +579,7 @@ Partial Module Runing
                 FormStep = 14
                 .ResizeImageCheckBox.Checked = CurrentTask.GetUploadRules().GetSmallPicturePreset.Length > 0
                 If CurrentTask.GetUploadRules().GetSmallPicturePreset.Length > 0 Then
-                    If AppData.GetShopCategories().ContainsKey(CurrentTask.GetUploadRules().GetSmallPicturePreset) Then
+                    If AppData.GetSmallPictureSizes().ContainsKey(CurrentTask.GetUploadRules().GetSmallPicturePreset) Then
                         For i As Integer = 0 To .ResizeImageComboBox.Items.Count - 1
                             Dim t As KeyValuePair(Of String, ApplicationData.PictureSize) = CType(.ResizeImageComboBox.Items(i), KeyValuePair(Of String, ApplicationData.PictureSize))
                             If CurrentTask.GetUploadRules().GetSmallPicturePreset = t.Key Then
@@ -593,8 +593,8 @@ Partial Module Runing
 
                 FormStep = 15
                 ' Unlike the rules above, BodyTemplate has no checkbox; it is selected only when it
-                ' is a key in GetFilters.
-                If AppData.GetFilters().ContainsKey(CurrentTask.GetUploadRules().GetBodyTemplate) Then
+                ' is a key in GetContentTemplates.
+                If AppData.GetContentTemplates().ContainsKey(CurrentTask.GetUploadRules().GetBodyTemplate) Then
                     For i As Integer = 0 To .ExistingTemplateComboBox.Items.Count - 1
                         Dim t As KeyValuePair(Of String, ApplicationData.ContentTemplate) = CType(.ExistingTemplateComboBox.Items(i), KeyValuePair(Of String, ApplicationData.ContentTemplate))
                         If t.Key = CurrentTask.GetUploadRules().GetBodyTemplate Then

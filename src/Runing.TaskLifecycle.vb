@@ -14,29 +14,29 @@ Partial Public Module Runing
             Try
                 Me.Line = Line
                 If GetUploadRules().GetWatermarkPreset().Length > 0 Then
-                    Dim sitePath As String = AppData.GetSites()(GetUploadRules().GetWatermarkPreset()).GetImagePath()
+                    Dim sitePath As String = AppData.GetWatermarks()(GetUploadRules().GetWatermarkPreset()).GetImagePath()
                     If Not System.IO.File.Exists(sitePath) Then
                         ' BeginInvoke posts the log line to the main form without waiting for it.
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305089537) & sitePath & StringTable.GetString(305090026)) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
                     End If
                 End If
                 If GetUploadRules().GetKeyLinkTable().Length > 0 Then
-                    If Not (AppData.GetConfigTables() IsNot Nothing AndAlso AppData.GetConfigTables().ContainsKey(GetUploadRules().GetKeyLinkTable())) Then
-                        If Not AppData.LoadConfigTable(GetUploadRules().GetKeyLinkTable()) Then
+                    If Not (AppData.GetKeyLinkTables() IsNot Nothing AndAlso AppData.GetKeyLinkTables().ContainsKey(GetUploadRules().GetKeyLinkTable())) Then
+                        If Not AppData.LoadKeyLinkTable(GetUploadRules().GetKeyLinkTable()) Then
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305090037) & GetUploadRules().GetKeyLinkTable() & StringTable.GetString(305089984)) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
                         End If
                     End If
                 End If
                 If GetUploadRules().GetTagList().Length > 0 Then
-                    If Not (AppData.GetListSettings() IsNot Nothing AndAlso AppData.GetListSettings().ContainsKey(GetUploadRules().GetTagList())) Then
-                        If Not AppData.LoadListFile(GetUploadRules().GetTagList()) Then
+                    If Not (AppData.GetTagLists() IsNot Nothing AndAlso AppData.GetTagLists().ContainsKey(GetUploadRules().GetTagList())) Then
+                        If Not AppData.LoadTagList(GetUploadRules().GetTagList()) Then
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305089959) & GetUploadRules().GetTagList() & StringTable.GetString(305089984)) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
                         End If
                     End If
                 End If
                 ' Keywords and the segmenter load only when either filter is on and no report
                 ' items exist yet. Both must succeed.
-                If (GetUploadRules().GetRewriteTitle() AndAlso AppData.GetReportItems() Is Nothing) OrElse (GetUploadRules().GetRewriteContent() AndAlso AppData.GetReportItems() Is Nothing) Then
+                If (GetUploadRules().GetRewriteTitle() AndAlso AppData.GetKeywordGroups() Is Nothing) OrElse (GetUploadRules().GetRewriteContent() AndAlso AppData.GetKeywordGroups() Is Nothing) Then
                     If Not (AppData.LoadKeywords(System.Windows.Forms.Application.StartupPath & StringTable.GetString(305089970)) AndAlso AppData.InitSegmenter()) Then
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305089947)) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
                     End If

@@ -16,7 +16,7 @@ Partial Module Runing
 
         Try
             Dim list As New List(Of String)
-            For Each pair As KeyValuePair(Of String, ApplicationData.KeywordGroup) In AppData.GetReportItems()
+            For Each pair As KeyValuePair(Of String, ApplicationData.KeywordGroup) In AppData.GetKeywordGroups()
                 Dim words As List(Of String) = pair.Value.Variants
                 ' Sorting makes the joined text the same for every key of one group. For example,
                 ' keys A and B that both hold A and B give one identical line, and Contains below
@@ -44,26 +44,26 @@ Partial Module Runing
             If mainWord.Length > 0 AndAlso otherWord.Length > 0 Then
                 ' Every failure in the branches below, including an Add the collection refuses,
                 ' ends in the generic warning in the Catch.
-                If AppData.GetReportItems().ContainsKey(mainWord) Then
-                    If Not AppData.GetReportItems()(mainWord).Variants.Contains(otherWord) AndAlso Not AppData.GetReportItems().ContainsKey(otherWord) Then
+                If AppData.GetKeywordGroups().ContainsKey(mainWord) Then
+                    If Not AppData.GetKeywordGroups()(mainWord).Variants.Contains(otherWord) AndAlso Not AppData.GetKeywordGroups().ContainsKey(otherWord) Then
                         ' The second word joins the first word's group. Then it gets its own entry
                         ' built from that same variant list, so either word looks up the group. A
                         ' second word that already heads another group gets the warning instead.
-                        AppData.GetReportItems()(mainWord).Variants.Add(otherWord)
-                        Dim words As List(Of String) = AppData.GetReportItems()(mainWord).Variants
+                        AppData.GetKeywordGroups()(mainWord).Variants.Add(otherWord)
+                        Dim words As List(Of String) = AppData.GetKeywordGroups()(mainWord).Variants
                         Dim wordGroup As ApplicationData.KeywordGroup = New ApplicationData.KeywordGroup(otherWord, words)
-                        AppData.GetReportItems().Add(otherWord, wordGroup)
+                        AppData.GetKeywordGroups().Add(otherWord, wordGroup)
                     Else
                         System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076280), StringTable.GetString(305076249), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     End If
                 Else
                     ' Here only the second word is already known, so the first word joins its
                     ' group the same way.
-                    If AppData.GetReportItems().ContainsKey(otherWord) Then
-                        AppData.GetReportItems()(otherWord).Variants.Add(mainWord)
-                        Dim words As List(Of String) = AppData.GetReportItems()(otherWord).Variants
+                    If AppData.GetKeywordGroups().ContainsKey(otherWord) Then
+                        AppData.GetKeywordGroups()(otherWord).Variants.Add(mainWord)
+                        Dim words As List(Of String) = AppData.GetKeywordGroups()(otherWord).Variants
                         Dim wordGroup As ApplicationData.KeywordGroup = New ApplicationData.KeywordGroup(mainWord, words)
-                        AppData.GetReportItems().Add(mainWord, wordGroup)
+                        AppData.GetKeywordGroups().Add(mainWord, wordGroup)
                     Else
                         ' Neither word is known, so a new two-word group is registered under both
                         ' keys.
@@ -71,16 +71,16 @@ Partial Module Runing
                         words.Add(mainWord)
                         words.Add(otherWord)
                         Dim wordGroup As ApplicationData.KeywordGroup = New ApplicationData.KeywordGroup(mainWord, words)
-                        AppData.GetReportItems().Add(mainWord, wordGroup)
+                        AppData.GetKeywordGroups().Add(mainWord, wordGroup)
                         wordGroup = New ApplicationData.KeywordGroup(otherWord, words)
-                        AppData.GetReportItems().Add(otherWord, wordGroup)
+                        AppData.GetKeywordGroups().Add(otherWord, wordGroup)
                     End If
                 End If
                 GetTaskManageGroup().pseudoOriginalAddWordTextBox.Text = String.Empty
                 GetTaskManageGroup().pseudoOriginalSynonymListBox.Items.Clear()
                 ' mainWord always has an entry by this point in each branch, so the list shows its
                 ' whole group.
-                GetTaskManageGroup().pseudoOriginalSynonymListBox.Items.AddRange(AppData.GetReportItems()(mainWord).Variants.ToArray)
+                GetTaskManageGroup().pseudoOriginalSynonymListBox.Items.AddRange(AppData.GetKeywordGroups()(mainWord).Variants.ToArray)
             Else
                 System.Windows.Forms.MessageBox.Show(StringTable.GetString(305076714), StringTable.GetString(305076249), MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End If
@@ -94,8 +94,8 @@ Partial Module Runing
         Dim key As String = CType(sender, TextBox).Text.Trim
         GetTaskManageGroup().pseudoOriginalSynonymListBox.Items.Clear()
         ' An empty or unknown key leaves the list cleared rather than showing a stale group.
-        If AppData.GetReportItems() IsNot Nothing AndAlso AppData.GetReportItems().ContainsKey(key) Then
-            GetTaskManageGroup().pseudoOriginalSynonymListBox.Items.AddRange(AppData.GetReportItems()(key).Variants.ToArray)
+        If AppData.GetKeywordGroups() IsNot Nothing AndAlso AppData.GetKeywordGroups().ContainsKey(key) Then
+            GetTaskManageGroup().pseudoOriginalSynonymListBox.Items.AddRange(AppData.GetKeywordGroups()(key).Variants.ToArray)
         End If
     End Sub
 

@@ -18,7 +18,7 @@ Partial Public Module Runing
 
             ' Makes sure the "默认" filter exists before ExistingTemplateComboBox is filled, so that list always
             ' has an entry to select.
-            If Not AppData.GetFilters.ContainsKey("默认") Then AppData.GetFilters().Add("默认", New ApplicationData.ContentTemplate("默认", "何*"))
+            If Not AppData.GetContentTemplates.ContainsKey("默认") Then AppData.GetContentTemplates().Add("默认", New ApplicationData.ContentTemplate("默认", "何*"))
             ' The handlers are attached before the SelectedIndex assignments further down. Those
             ' assignments therefore already run the handlers during startup, for example
             ' StartBackgroundLoad when DatabaseComboBox gets index 0. Moving this block below them would
@@ -167,42 +167,42 @@ Partial Public Module Runing
             .taobaoSiteShopLevelComboBox.SelectedIndex = 0
             .websiteProgramComboBox.SelectedIndex = 0
             ' The combo boxes hold the whole key/value pairs, not only the keys.
-            For Each filter As KeyValuePair(Of String, ApplicationData.ContentTemplate) In AppData.GetFilters()
+            For Each filter As KeyValuePair(Of String, ApplicationData.ContentTemplate) In AppData.GetContentTemplates()
                 .ExistingTemplateComboBox.Items.Add(filter)
             Next
             .ExistingTemplateComboBox.DisplayMember = "Key"
-            If AppData.GetFilters.Count > 0 Then
+            If AppData.GetContentTemplates.Count > 0 Then
                 .ExistingTemplateComboBox.SelectedIndex = 0
             End If
-            For Each kvp As KeyValuePair(Of String, ApplicationData.PictureSize) In AppData.GetCategories
+            For Each kvp As KeyValuePair(Of String, ApplicationData.PictureSize) In AppData.GetThumbnailSizes
                 .ThumbnailComboBox.Items.Add(kvp)
                 ._resizeSchemeListComboBox.Items.Add(kvp)
             Next
             .ThumbnailComboBox.DisplayMember = "Key"
             ._resizeSchemeListComboBox.DisplayMember = "Key"
-            If AppData.GetCategories.Count > 0 Then
+            If AppData.GetThumbnailSizes.Count > 0 Then
                 .ThumbnailComboBox.SelectedIndex = 0
             End If
-            If AppData.GetCategories.Count > 0 Then
+            If AppData.GetThumbnailSizes.Count > 0 Then
                 ._resizeSchemeListComboBox.SelectedIndex = 0
             End If
-            For Each kvp As KeyValuePair(Of String, ApplicationData.PictureSize) In AppData.GetShopCategories()
+            For Each kvp As KeyValuePair(Of String, ApplicationData.PictureSize) In AppData.GetSmallPictureSizes()
                 .ResizeImageComboBox.Items.Add(kvp)
             Next
             .ResizeImageComboBox.DisplayMember = "Key"
-            If AppData.GetShopCategories.Count > 0 Then
+            If AppData.GetSmallPictureSizes.Count > 0 Then
                 .ResizeImageComboBox.SelectedIndex = 0
             End If
-            For Each kvp As KeyValuePair(Of String, ApplicationData.Watermark) In AppData.GetSites
+            For Each kvp As KeyValuePair(Of String, ApplicationData.Watermark) In AppData.GetWatermarks
                 ._watermarkSchemeListComboBox.Items.Add(kvp)
                 .ImageWatermarkComboBox.Items.Add(kvp)
             Next
             ._watermarkSchemeListComboBox.DisplayMember = "Key"
             .ImageWatermarkComboBox.DisplayMember = "Key"
-            If AppData.GetSites.Count > 0 Then
+            If AppData.GetWatermarks.Count > 0 Then
                 ._watermarkSchemeListComboBox.SelectedIndex = 0
             End If
-            If AppData.GetSites.Count > 0 Then
+            If AppData.GetWatermarks.Count > 0 Then
                 .ImageWatermarkComboBox.SelectedIndex = 0
             End If
             For Each kvp As KeyValuePair(Of String, ApplicationData.DataBaseInfo) In AppData.GetDataBaseInfos

@@ -175,13 +175,13 @@ Public Class DataTests
         Assert.Equal({"127.0.0.1", "3306", "shop", "root", "pw", "dede_"}, {db.Address, db.Port, db.DataBase, db.User, db.Password, db.TablePrefix})
         Assert.Equal(DataType.MySql, db.DataBaseType)
         Assert.Equal("Server=127.0.0.1;Database=shop;Port=3306;User Id=root;Password=pw;charset=gbk", db.ConnStr)
-        Dim site As Watermark = data.GetSites()("水印")
+        Dim site As Watermark = data.GetWatermarks()("水印")
         Assert.Equal("logo.png", site.ImagePath)
         Assert.Equal(WatermarkPosition.右下, site.Position)
         Assert.Equal(New Point(5, 6), site.Offset)
-        Assert.Equal(New Point(800, 600), data.GetCategories()("大图").Size)
-        Assert.Equal(New Point(120, 90), data.GetShopCategories()("小图").Size)
-        Assert.Equal("mm_1_2_3", data.GetFilters()("推广位").Content)
+        Assert.Equal(New Point(800, 600), data.GetThumbnailSizes()("大图").Size)
+        Assert.Equal(New Point(120, 90), data.GetSmallPictureSizes()("小图").Size)
+        Assert.Equal("mm_1_2_3", data.GetContentTemplates()("推广位").Content)
 
         ' Under another key the file is unreadable and nothing is loaded.
         AppUtilities.ConfigKey = "OtherKey"

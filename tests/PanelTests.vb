@@ -138,7 +138,7 @@ Public Class PanelTests
         panel.ExistingTemplateComboBox.SelectedIndex = entries().IndexOf("默认")
         panel.ExistingTemplateComboBox.SelectedIndex = entries().IndexOf("绑定甲")
         Assert.Equal("[甲]*", panel.IP.Text)
-        Runing.AppData.GetFilters().Remove("绑定甲")
+        Runing.AppData.GetContentTemplates().Remove("绑定甲")
     End Sub
 
     <Fact>
@@ -146,10 +146,10 @@ Public Class PanelTests
         Dim panel As OptionsPanel = OpenPanelAtLevel("1")
         DismissMessageBoxes()
         ' A thumbnail scheme by width and a content-picture scheme by height, alone in their lists.
-        Runing.AppData.GetCategories().Clear()
-        Runing.AppData.GetShopCategories().Clear()
-        Runing.AppData.GetCategories()("缩略图甲") = New Runing.ApplicationData.PictureSize("缩略图甲", New Drawing.Point(100, 0))
-        Runing.AppData.GetShopCategories()("缩放甲") = New Runing.ApplicationData.PictureSize("缩放甲", New Drawing.Point(0, 300))
+        Runing.AppData.GetThumbnailSizes().Clear()
+        Runing.AppData.GetSmallPictureSizes().Clear()
+        Runing.AppData.GetThumbnailSizes()("缩略图甲") = New Runing.ApplicationData.PictureSize("缩略图甲", New Drawing.Point(100, 0))
+        Runing.AppData.GetSmallPictureSizes()("缩放甲") = New Runing.ApplicationData.PictureSize("缩放甲", New Drawing.Point(0, 300))
         Dim schemes = Function() panel._resizeSchemeListComboBox.Items.Cast(Of KeyValuePair(Of String, Runing.ApplicationData.PictureSize))().Select(Function(k) k.Key).ToList()
         panel._resizeContentImageRadioButton.Checked = True
         Assert.Contains("缩放甲", schemes())

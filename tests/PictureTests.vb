@@ -35,9 +35,9 @@ Public Class PictureTests
         Dim folder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N")) & Path.DirectorySeparatorChar
         Directory.CreateDirectory(folder)
         Filled(20, 10, Color.Blue).Save(folder & "mark.png", Imaging.ImageFormat.Png)
-        Runing.AppData.GetCategories()("宽200") = New Runing.ApplicationData.PictureSize("宽200", New Point(200, 0))
-        Runing.AppData.GetShopCategories()("50x40") = New Runing.ApplicationData.PictureSize("50x40", New Point(50, 40))
-        Runing.AppData.GetSites()("水印") = New Runing.ApplicationData.Watermark("水印", folder & "mark.png", Runing.ApplicationData.WatermarkPosition.右下, New Point(5, 5))
+        Runing.AppData.GetThumbnailSizes()("宽200") = New Runing.ApplicationData.PictureSize("宽200", New Point(200, 0))
+        Runing.AppData.GetSmallPictureSizes()("50x40") = New Runing.ApplicationData.PictureSize("50x40", New Point(50, 40))
+        Runing.AppData.GetWatermarks()("水印") = New Runing.ApplicationData.Watermark("水印", folder & "mark.png", Runing.ApplicationData.WatermarkPosition.右下, New Point(5, 5))
         Dim rules As New Runing.UpRules("规则") With {.ThumbnailPreset = "宽200", .WatermarkPreset = "水印", .SmallPicturePreset = "50x40", .MediasDir = "/uploads", .DateFolderFormat = String.Empty}
         Dim result As Runing.AcquisitionResult = Collected(rules, folder)
 
@@ -59,7 +59,7 @@ Public Class PictureTests
     <Fact>
     Public Sub APictureThatCannotBeFetchedMarksItsRecordFailed()
         StartMainWindow()
-        Runing.AppData.GetCategories()("宽200") = New Runing.ApplicationData.PictureSize("宽200", New Point(200, 0))
+        Runing.AppData.GetThumbnailSizes()("宽200") = New Runing.ApplicationData.PictureSize("宽200", New Point(200, 0))
         Dim rules As New Runing.UpRules("规则") With {.ThumbnailPreset = "宽200", .WatermarkPreset = String.Empty, .SmallPicturePreset = String.Empty, .MediasDir = String.Empty, .DateFolderFormat = String.Empty}
         Dim result As New Runing.AcquisitionResult(New Runing.AcquisitionTask) With {.UploadRule = rules}
         Dim record As New Runing.AcquisitionResult.Record

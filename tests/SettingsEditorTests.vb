@@ -38,19 +38,19 @@ Public Class SettingsEditorTests
     <Fact>
     Public Sub PairingWordsOfTwoGroupsLeavesBothGroupsAsTheyWere()
         Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
-        Dim groups As Dictionary(Of String, Runing.ApplicationData.KeywordGroup) = Runing.AppData.GetReportItems()
-        Runing.AppData.SetCategories(New Dictionary(Of String, Runing.ApplicationData.KeywordGroup))
+        Dim groups As Dictionary(Of String, Runing.ApplicationData.KeywordGroup) = Runing.AppData.GetKeywordGroups()
+        Runing.AppData.SetKeywordGroups(New Dictionary(Of String, Runing.ApplicationData.KeywordGroup))
         Try
             For Each pair As String() In New String()() {New String() {"美丽", "漂亮"}, New String() {"便宜", "实惠"}, New String() {"美丽", "便宜"}}
                 panel.pseudoOriginalWordTextBox.Text = pair(0)
                 panel.pseudoOriginalAddWordTextBox.Text = pair(1)
                 ClickOnItsTab(panel.pseudoOriginalAddButton)
             Next
-            Assert.Equal({"美丽", "漂亮"}, Runing.AppData.GetReportItems()("美丽").Variants)
-            Assert.Equal({"便宜", "实惠"}, Runing.AppData.GetReportItems()("便宜").Variants)
-            Assert.Equal(4, Runing.AppData.GetReportItems().Count)
+            Assert.Equal({"美丽", "漂亮"}, Runing.AppData.GetKeywordGroups()("美丽").Variants)
+            Assert.Equal({"便宜", "实惠"}, Runing.AppData.GetKeywordGroups()("便宜").Variants)
+            Assert.Equal(4, Runing.AppData.GetKeywordGroups().Count)
         Finally
-            Runing.AppData.SetCategories(groups)
+            Runing.AppData.SetKeywordGroups(groups)
         End Try
     End Sub
 

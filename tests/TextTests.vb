@@ -28,17 +28,17 @@ Public Class TextTests
     Public Sub ASynonymIsAnyNonEmptyWordOfTheLineThatFirstNamesTheWord()
         File.WriteAllText(_file, "裙子, 长裙,,短裙" & vbCrLf & "鞋子,长裙")
         Assert.True(AppData.LoadKeywords(_file))
-        Assert.False(AppData.GetReportItems().ContainsKey(String.Empty))
+        Assert.False(AppData.GetKeywordGroups().ContainsKey(String.Empty))
         Randomize()
-        Dim words As List(Of String) = Enumerable.Range(0, 200).Select(Function(i) AppData.GetReportItems()("长裙").GetNewWord()).Distinct().OrderBy(Function(w) w).ToList()
+        Dim words As List(Of String) = Enumerable.Range(0, 200).Select(Function(i) AppData.GetKeywordGroups()("长裙").GetNewWord()).Distinct().OrderBy(Function(w) w).ToList()
         Assert.Equal({"短裙", "裙子", "长裙"}.OrderBy(Function(w) w), words)
-        Assert.Equal({"鞋子", "长裙"}, AppData.GetReportItems()("鞋子").Variants)
+        Assert.Equal({"鞋子", "长裙"}, AppData.GetKeywordGroups()("鞋子").Variants)
     End Sub
 
     <Fact>
     Public Sub CollectedRecordsGetTheirLinksTagsAndSynonyms()
-        AppData.SetCategories(New Dictionary(Of String, Dictionary(Of String, String)) From {{"内链", New Dictionary(Of String, String) From {{"连衣裙", "夏季连衣裙"}}}})
-        AppData.SetCategories(New Dictionary(Of String, List(Of String)) From {{"标签", New List(Of String) From {"红色", "连衣裙", "蓝色"}}})
+        AppData.SetKeyLinkTables(New Dictionary(Of String, Dictionary(Of String, String)) From {{"内链", New Dictionary(Of String, String) From {{"连衣裙", "夏季连衣裙"}}}})
+        AppData.SetTagLists(New Dictionary(Of String, List(Of String)) From {{"标签", New List(Of String) From {"红色", "连衣裙", "蓝色"}}})
         File.WriteAllText(_file, "连衣裙,裙装")
         AppData.LoadKeywords(_file)
         Dim result As New AcquisitionResult(New AcquisitionTask) With {.Tags = New TagSet,
