@@ -278,19 +278,15 @@ Partial Public Module Runing
                 TagMap(tag).GetItemIds().Add(id)
             End Sub
 
-            Public Sub aua(ByVal tag As String, ByVal id As Integer)
-                AddTag(tag, id)
-            End Sub
-
             ''' <summary>
-            ''' atz and aub take back an AddTag of a record whose upload failed: the count, then the
-            ''' id.
+            ''' TakeBackCount and TakeBackId take back an AddTag of a record whose upload failed: the
+            ''' count, then the id.
             ''' </summary>
-            Public Sub atz(ByVal tag As String, ByVal count As Integer)
+            Public Sub TakeBackCount(ByVal tag As String, ByVal count As Integer)
                 If TagMap.ContainsKey(tag) Then TagMap(tag).Count -= count
             End Sub
 
-            Public Sub aub(ByVal tag As String, ByVal id As Integer)
+            Public Sub TakeBackId(ByVal tag As String, ByVal id As Integer)
                 If TagMap.ContainsKey(tag) Then TagMap(tag).GetItemIds().Remove(id)
             End Sub
         End Class
@@ -298,10 +294,10 @@ Partial Public Module Runing
             Public Label As String
             Public Count As Integer
             Public Total As Integer
-            Private _positions As List(Of Integer)
-            Public Sub New(ByVal e As String)
-                Label = e
-                SetPositions(New List(Of Integer))
+            Private _itemIds As List(Of Integer)
+            Public Sub New(ByVal labelText As String)
+                Label = labelText
+                SetItemIds(New List(Of Integer))
             End Sub
         End Class
         Public NotInheritable Class Rate

@@ -198,9 +198,9 @@ Partial Public Module Runing
             ''' </summary>
             Public Variants As List(Of String)
 
-            Public Sub New(wt As String, wl As List(Of String))
-                Keyword = wt
-                Variants = wl
+            Public Sub New(keywordText As String, variantList As List(Of String))
+                Keyword = keywordText
+                Variants = variantList
             End Sub
 
             ''' <summary>
@@ -210,10 +210,6 @@ Partial Public Module Runing
             Public Function GetReplacement() As String
                 Dim words As List(Of String) = Variants.FindAll(Function(w) w.Length > 0)
                 Return words(CInt(Int(words.Count * Rnd())))
-            End Function
-
-            Public Function GetNewWord() As String
-                Return GetReplacement()
             End Function
         End Class
 

@@ -717,31 +717,18 @@ Partial Public Module Runing
         Public Function GetTimeRun() As System.Windows.Forms.Timer
             Return TimeRun
         End Function
-
-        ''' <summary>
-        ''' The collectors hand back the ids they have collected under this name.
-        ''' </summary>
-        Public Sub SetAcqTimes(ByVal value As List(Of String))
-            SetCompleteResultIds(value)
-        End Sub
     End Class
 
     Partial Public NotInheritable Class AcquisitionResult
         ''' <summary>
-        ''' The positions are the ids of the uploaded records that carry this tag.
+        ''' The item ids are the ids of the uploaded records that carry this tag.
         ''' </summary>
         Partial Public NotInheritable Class AcquisitionTag
             Public Function GetItemIds() As List(Of Integer)
-                Return _positions
+                Return _itemIds
             End Function
-            Public Function GetIds() As List(Of Integer)
-                Return _positions
-            End Function
-            Public Function aug() As List(Of Integer)
-                Return _positions
-            End Function
-            Public Sub SetPositions(ByVal value As List(Of Integer))
-                _positions = value
+            Public Sub SetItemIds(ByVal value As List(Of Integer))
+                _itemIds = value
             End Sub
         End Class
     End Class

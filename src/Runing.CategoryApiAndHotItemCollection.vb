@@ -191,7 +191,7 @@ Partial Public Module Runing
             Loop
             步骤 = 17
             ' Hands back the old and new ids together, so the next run skips all of them.
-            task.SetAcqTimes(collectedIds)
+            task.SetCompleteResultIds(collectedIds)
             Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & task.Line & "|创建任务结果集完毕，共" & Result.Records.Count & "条数据"})
         Catch ex As Exception
         End Try
@@ -310,7 +310,7 @@ Partial Public Module Runing
                 End If
             Loop
             步骤 = 17
-            task.SetAcqTimes(collectedIds)
+            task.SetCompleteResultIds(collectedIds)
             Call GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), {Date.Now & "|任务Line:" & task.Line & "|创建任务结果集完毕，共" & Result.Records.Count & "条数据"})
         Catch ex As Exception
         End Try

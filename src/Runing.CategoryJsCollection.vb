@@ -262,7 +262,7 @@ Partial Public Module Runing
             End While
 
 
-            RunCategoryJsAcquisition.Task.SetAcqTimes(已采集ID)
+            RunCategoryJsAcquisition.Task.SetCompleteResultIds(已采集ID)
 
             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & 任务.Line & StringTable.GetString(305095961) & RunCategoryJsAcquisition.Records.Count & StringTable.GetString(305096442))
             步骤 = 14

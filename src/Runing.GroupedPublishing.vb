@@ -253,8 +253,8 @@ Partial Module Runing
                                     nextTagId += 1
                                 End If
                                 stage = 12
-                                For idIndex = 0 To tagPair.Value.GetIds().Count - 1
-                                    tagSqls.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305077284) & tagPair.Value.Total & StringTable.GetString(305074649) & SqlValue(tagValues, tagPair.Value.GetIds()(idIndex)) & StringTable.GetString(305074649) & SqlValue(tagValues, tagText) & StringTable.GetString(305074649) & SqlValue(tagValues, tagPair.Value.Label) & StringTable.GetString(305074528))
+                                For idIndex = 0 To tagPair.Value.GetItemIds().Count - 1
+                                    tagSqls.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305077284) & tagPair.Value.Total & StringTable.GetString(305074649) & SqlValue(tagValues, tagPair.Value.GetItemIds()(idIndex)) & StringTable.GetString(305074649) & SqlValue(tagValues, tagText) & StringTable.GetString(305074649) & SqlValue(tagValues, tagPair.Value.Label) & StringTable.GetString(305074528))
                                 Next
                             Next
                             dtb.Dispose()

@@ -26,7 +26,7 @@ Partial Public Module Runing
         Dim seenIds As New List(Of String) '存放已采集的淘宝卖家Sid
         
         ' The seen-id list starts with the ids from earlier runs, so listings collected before are
-        ' skipped, and it is handed back through SetAcqTimes at the end.
+        ' skipped, and it is handed back through SetCompleteResultIds at the end.
         Dim completedIds As String() = New String(task.GetCompleteResultIds.Count - 1) {}
         task.GetCompleteResultIds.CopyTo(completedIds)
         seenIds.AddRange(completedIds)
@@ -119,7 +119,7 @@ Partial Public Module Runing
             ' Waits one second between result pages.
             System.Threading.Thread.Sleep(1000)
         Next
-        task.SetAcqTimes(seenIds)
+        task.SetCompleteResultIds(seenIds)
         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & "_" & task.Line & "_" + "当前任务采集到" & result.Records.Count & "个宝贝数据")
         Return result
     End Function
@@ -312,7 +312,7 @@ Partial Public Module Runing
                 result.Records.Add(record)
             Next
         Next
-        task.SetAcqTimes(seen)
+        task.SetCompleteResultIds(seen)
         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & "_" & task.Line & "_" + "当前任务采集到" & result.Records.Count & "个宝贝数据")
         Return result
     End Function

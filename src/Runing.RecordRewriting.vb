@@ -94,7 +94,7 @@ Partial Public Module Runing
                         If Not words Is Nothing Then
                             For j As Integer = 0 To UBound(words)
                                 If AppData.GetKeywordGroups().ContainsKey(words(j)) Then
-                                    words(j) = AppData.GetKeywordGroups()(words(j)).GetNewWord()
+                                    words(j) = AppData.GetKeywordGroups()(words(j)).GetReplacement()
                                 End If
                             Next
                             result.Records(I).SetTitle(Join(words, String.Empty))
@@ -109,7 +109,7 @@ Partial Public Module Runing
                         If Not words Is Nothing Then
                             For j As Integer = 0 To UBound(words)
                                 If AppData.GetKeywordGroups().ContainsKey(words(j)) Then
-                                    words(j) = AppData.GetKeywordGroups()(words(j)).GetNewWord()
+                                    words(j) = AppData.GetKeywordGroups()(words(j)).GetReplacement()
                                 End If
                             Next
                             result.Records(I).SetSynopsis(Join(words, String.Empty))

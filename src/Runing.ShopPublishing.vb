@@ -115,7 +115,7 @@ Partial Module Runing
 
                 If hasTags Then
 
-                    result.Tags.aua(record.GetTag(), recordId)
+                    result.Tags.AddTag(record.GetTag(), recordId)
 
                 End If
 
@@ -174,9 +174,9 @@ Partial Module Runing
                                 End If
 
                                 stage = 12
-                                For i As Integer = 0 To tagPair.Value.aug().Count - 1
+                                For i As Integer = 0 To tagPair.Value.GetItemIds().Count - 1
 
-                                    tagSqls.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305077284) & tagPair.Value.Total & StringTable.GetString(305074649) & SqlValue(tagValues, tagPair.Value.aug()(i)) & StringTable.GetString(305074649) & SqlValue(tagValues, tagText) & StringTable.GetString(305074649) & SqlValue(tagValues, tagPair.Value.Label) & StringTable.GetString(305074528))
+                                    tagSqls.Add(StringTable.GetString(305074339) & tablePrefix & StringTable.GetString(305077284) & tagPair.Value.Total & StringTable.GetString(305074649) & SqlValue(tagValues, tagPair.Value.GetItemIds()(i)) & StringTable.GetString(305074649) & SqlValue(tagValues, tagText) & StringTable.GetString(305074649) & SqlValue(tagValues, tagPair.Value.Label) & StringTable.GetString(305074528))
 
                                 Next
 
@@ -289,9 +289,9 @@ Partial Module Runing
 
                     If records(i).GetResult().Tags IsNot Nothing Then
 
-                        records(i).GetResult().Tags.atz(records(i).GetTag(), 1)
+                        records(i).GetResult().Tags.TakeBackCount(records(i).GetTag(), 1)
 
-                        records(i).GetResult().Tags.aub(records(i).GetTag(), records(i).GetTotalId())
+                        records(i).GetResult().Tags.TakeBackId(records(i).GetTag(), records(i).GetTotalId())
 
                     End If
 

@@ -961,7 +961,7 @@ Partial Public Module Runing
             ' redraws the grid; it does not add a second entry.
             If (Tasks.ContainsKey(classTask.GetCaption())) Then
                 '编辑旧任务
-                classTask.SetAcqTimes(Tasks.Item(classTask.GetCaption()).GetCompleteResultIds())
+                classTask.SetCompleteResultIds(Tasks.Item(classTask.GetCaption()).GetCompleteResultIds())
                 Tasks(classTask.GetCaption()) = classTask
                 RebuildTaskGrids()
                 ' The argument is True only when Ctrl is held and the file at this path exists.

@@ -179,7 +179,7 @@ KeywordMatched:
 
             If stopPaging Then Exit While
         End While
-        result.Task.SetAcqTimes(collectedIds)
+        result.Task.SetCompleteResultIds(collectedIds)
         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & StringTable.GetString(305089584) & task.Line & StringTable.GetString(305095961) & result.Records.Count & StringTable.GetString(305096442)})
         stage = 14
         Return result

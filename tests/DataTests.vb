@@ -61,21 +61,21 @@ Public Class DataTests
     Public Sub AFailedRecordTakesBackItsTagCount()
         Dim tags As New TagSet
         tags.AddTag("裙子", 1)
-        tags.aua("裙子", 2)
+        tags.AddTag("裙子", 2)
         tags.AddTag("鞋子", 3)
         Assert.Equal(2, tags.TagMap("裙子").Count)
         Assert.Equal({1, 2}, tags.TagMap("裙子").GetItemIds())
 
         ' As ExecuteSqlBatch undoes a record whose statements failed: the count, then its id.
-        tags.atz("裙子", 1)
-        tags.aub("裙子", 2)
+        tags.TakeBackCount("裙子", 1)
+        tags.TakeBackId("裙子", 2)
         Assert.Equal(1, tags.TagMap("裙子").Count)
         Assert.Equal({1}, tags.TagMap("裙子").GetItemIds())
         Assert.Equal(1, tags.TagMap("鞋子").Count)
 
         ' A tag that was never counted is left alone.
-        tags.atz("帽子", 1)
-        tags.aub("帽子", 4)
+        tags.TakeBackCount("帽子", 1)
+        tags.TakeBackId("帽子", 4)
         Assert.False(tags.TagMap.ContainsKey("帽子"))
     End Sub
 

@@ -30,7 +30,7 @@ Public Class TextTests
         Assert.True(AppData.LoadKeywords(_file))
         Assert.False(AppData.GetKeywordGroups().ContainsKey(String.Empty))
         Randomize()
-        Dim words As List(Of String) = Enumerable.Range(0, 200).Select(Function(i) AppData.GetKeywordGroups()("长裙").GetNewWord()).Distinct().OrderBy(Function(w) w).ToList()
+        Dim words As List(Of String) = Enumerable.Range(0, 200).Select(Function(i) AppData.GetKeywordGroups()("长裙").GetReplacement()).Distinct().OrderBy(Function(w) w).ToList()
         Assert.Equal({"短裙", "裙子", "长裙"}.OrderBy(Function(w) w), words)
         Assert.Equal({"鞋子", "长裙"}, AppData.GetKeywordGroups()("鞋子").Variants)
     End Sub
