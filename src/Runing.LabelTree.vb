@@ -397,12 +397,12 @@ Partial Public Module Runing
         ' A tree is handed to the test window only when it has nodes. Otherwise that property is
         ' not set.
         If GetTaskManageGroup().pendingImportDataTreeView().Nodes.Count > 0 Then
-            frm.TreeNodes = GetTaskManageGroup().pendingImportDataTreeView()
+            frm.PendingDataTree = GetTaskManageGroup().pendingImportDataTreeView()
         End If
         If GetTaskManageGroup().myDatabaseTreeView().Nodes.Count > 0 Then
-            frm.DataBase = GetTaskManageGroup().myDatabaseTreeView()
+            frm.DatabaseTree = GetTaskManageGroup().myDatabaseTreeView()
         End If
-        frm.Dti = dbInfo
+        frm.DatabaseSettings = dbInfo
         ' The window is shown modeless, so this method returns at once.
         frm.Show()
     End Sub

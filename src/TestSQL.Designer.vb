@@ -27,8 +27,8 @@ Partial Class TestSQL
         Me.SqlGroup = New System.Windows.Forms.GroupBox
         Me.SqlTextBox = New System.Windows.Forms.TextBox
         Me.ActionGroup = New System.Windows.Forms.GroupBox
-        Me.ClearButton = New System.Windows.Forms.Button
-        Me.ExecuteButton = New System.Windows.Forms.Button
+        Me.RunButton = New System.Windows.Forms.Button
+        Me.TestButton = New System.Windows.Forms.Button
         Me.MainSplitter = New System.Windows.Forms.SplitContainer
         Me.MainToolStrip = New System.Windows.Forms.ToolStrip
         Me.StatementDropDown = New System.Windows.Forms.ToolStripDropDownButton
@@ -108,31 +108,31 @@ Partial Class TestSQL
         'ActionGroup
         '
         Me.ActionGroup.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.ActionGroup.Controls.Add(Me.ClearButton)
-        Me.ActionGroup.Controls.Add(Me.ExecuteButton)
+        Me.ActionGroup.Controls.Add(Me.RunButton)
+        Me.ActionGroup.Controls.Add(Me.TestButton)
         Me.ActionGroup.Location = New System.Drawing.Point(683, 28)
         Me.ActionGroup.Name = "GroupBox3"
         Me.ActionGroup.Size = New System.Drawing.Size(89, 74)
         Me.ActionGroup.TabIndex = 7
         Me.ActionGroup.TabStop = False
         '
-        'ClearButton
+        'RunButton
         '
-        Me.ClearButton.Location = New System.Drawing.Point(8, 44)
-        Me.ClearButton.Name = "Button2"
-        Me.ClearButton.Size = New System.Drawing.Size(75, 23)
-        Me.ClearButton.TabIndex = 0
-        Me.ClearButton.Text = "执行(&E)"
-        Me.ClearButton.UseVisualStyleBackColor = True
+        Me.RunButton.Location = New System.Drawing.Point(8, 44)
+        Me.RunButton.Name = "Button2"
+        Me.RunButton.Size = New System.Drawing.Size(75, 23)
+        Me.RunButton.TabIndex = 0
+        Me.RunButton.Text = "执行(&E)"
+        Me.RunButton.UseVisualStyleBackColor = True
         '
-        'ExecuteButton
+        'TestButton
         '
-        Me.ExecuteButton.Location = New System.Drawing.Point(8, 15)
-        Me.ExecuteButton.Name = "Button1"
-        Me.ExecuteButton.Size = New System.Drawing.Size(75, 23)
-        Me.ExecuteButton.TabIndex = 0
-        Me.ExecuteButton.Text = "测试(&T)"
-        Me.ExecuteButton.UseVisualStyleBackColor = True
+        Me.TestButton.Location = New System.Drawing.Point(8, 15)
+        Me.TestButton.Name = "Button1"
+        Me.TestButton.Size = New System.Drawing.Size(75, 23)
+        Me.TestButton.TabIndex = 0
+        Me.TestButton.Text = "测试(&T)"
+        Me.TestButton.UseVisualStyleBackColor = True
         '
         'MainSplitter
         '
@@ -383,8 +383,8 @@ Partial Class TestSQL
     Friend WithEvents SqlGroup As System.Windows.Forms.GroupBox
     Friend WithEvents SqlTextBox As System.Windows.Forms.TextBox
     Friend WithEvents ActionGroup As System.Windows.Forms.GroupBox
-    Friend WithEvents ClearButton As System.Windows.Forms.Button
-    Friend WithEvents ExecuteButton As System.Windows.Forms.Button
+    Friend WithEvents RunButton As System.Windows.Forms.Button
+    Friend WithEvents TestButton As System.Windows.Forms.Button
     Friend WithEvents MainSplitter As System.Windows.Forms.SplitContainer
     Friend WithEvents MainToolStrip As System.Windows.Forms.ToolStrip
     Friend WithEvents StatementDropDown As System.Windows.Forms.ToolStripDropDownButton

@@ -12,15 +12,15 @@ Public Class DatabaseTests
 
     <Fact>
     Public Sub TheSqlTestWindowRunsAStatementAndReportsAFailedOne()
-        Dim window As New TestSQL With {.Dti = TestDatabase()}
+        Dim window As New TestSQL With {.DatabaseSettings = TestDatabase()}
         window.Show()
         window.SqlTextBox.Text = "SELECT 1 + 1 AS n UNION SELECT 3"
-        window.ExecuteButton.PerformClick()
+        window.TestButton.PerformClick()
         Assert.Equal("SQL语句通过测试，可以放心使用", window.InfoTextBox.Text)
         Assert.Equal(2, CType(window.ResultGrid.DataSource, DataTable).Rows.Count)
 
         window.SqlTextBox.Text = "SELECT * FROM no_such_table"
-        window.ExecuteButton.PerformClick()
+        window.TestButton.PerformClick()
         Assert.StartsWith("SQL语句未通过测试：", window.InfoTextBox.Text)
         Assert.Null(window.ResultGrid.DataSource)
     End Sub

@@ -184,7 +184,7 @@ Public Class RuleTreeTests
 
     <Fact>
     Public Sub AFragmentReplacesOnlyTheSelectedText()
-        Dim window As New TestSQL With {.Dti = DatabaseTests.TestDatabase()}
+        Dim window As New TestSQL With {.DatabaseSettings = DatabaseTests.TestDatabase()}
         window.Show()
         window.SqlTextBox.Text = "SELECT a FROM t WHERE a > 0"
         window.SqlTextBox.Select(7, 1)
