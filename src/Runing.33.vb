@@ -377,18 +377,18 @@ Partial Public Module Runing
         Public TemplateName As String
         Public Description As String
         Public Category As String
-        Public PrimaryFields As Dictionary(Of String, CatalogEntry)
-        Public SecondaryFields As Dictionary(Of String, CatalogEntry)
-        Public ExtraFields As Dictionary(Of String, CatalogEntry)
-        Public Nodes As Dictionary(Of String, CatalogEntry2)
+        Public PrimaryFields As Dictionary(Of String, CatalogField)
+        Public SecondaryFields As Dictionary(Of String, CatalogField)
+        Public ExtraFields As Dictionary(Of String, CatalogField)
+        Public Nodes As Dictionary(Of String, CatalogNode)
         ''' <summary>
-        ''' Records2 is not created by any constructor here and stays Nothing until assigned.
+        ''' Records is not created by any constructor here and stays Nothing until assigned.
         ''' </summary>
-        Public Records2 As List(Of AcquisitionResult.Record)
-        Private _currentPage As Integer
-        Private _totalPages As Integer
-        Private _loader As IndexChangedHandler
-        Private _validator As IndexHandler
+        Public Records As List(Of AcquisitionResult.Record)
+        Private _recordIndex As Integer
+        Private _rateIndex As Integer
+        Private _indexChangedHandler As IndexChangedHandler
+        Private _indexHandler As IndexHandler
         Private _writer As ResetHandler
         Private _merger As ActionHandler
 
@@ -396,59 +396,59 @@ Partial Public Module Runing
         ''' This constructor leaves TemplateName Nothing and all field dictionaries empty.
         ''' </summary>
         Public Sub New()
-            PrimaryFields = New Dictionary(Of String, CatalogEntry)
-            ExtraFields = New Dictionary(Of String, CatalogEntry)
-            Nodes = New Dictionary(Of String, CatalogEntry2)
-            SecondaryFields = New Dictionary(Of String, CatalogEntry)
+            PrimaryFields = New Dictionary(Of String, CatalogField)
+            ExtraFields = New Dictionary(Of String, CatalogField)
+            Nodes = New Dictionary(Of String, CatalogNode)
+            SecondaryFields = New Dictionary(Of String, CatalogField)
         End Sub
 
         Public Sub New(ByVal name As String)
             TemplateName = name
-            PrimaryFields = New Dictionary(Of String, CatalogEntry)
-            ExtraFields = New Dictionary(Of String, CatalogEntry)
-            Nodes = New Dictionary(Of String, CatalogEntry2)
+            PrimaryFields = New Dictionary(Of String, CatalogField)
+            ExtraFields = New Dictionary(Of String, CatalogField)
+            Nodes = New Dictionary(Of String, CatalogNode)
             With PrimaryFields
                 ' Dictionary.Add throws if two lookups return the same key, so every key here must
                 ' differ.
-                .Add(StringTable.GetString(305087454), New CatalogEntry(StringTable.GetString(305087454), StringTable.GetString(305089285), ValueKind.Text, Me, False))
-                .Add(StringTable.GetString(305087443), New CatalogEntry(StringTable.GetString(305087443), StringTable.GetString(305089300), ValueKind.Text, Me, False))
-                .Add(StringTable.GetString(305086982), New CatalogEntry(StringTable.GetString(305086982), StringTable.GetString(305100001), ValueKind.Text, Me, False))
-                .Add(StringTable.GetString(305087397), New CatalogEntry(StringTable.GetString(305087397), StringTable.GetString(305100018), ValueKind.Text, Me, False))
-                .Add(StringTable.GetString(305087019), New CatalogEntry(StringTable.GetString(305087019), StringTable.GetString(305099997), ValueKind.Text, Me, False))
-                .Add(StringTable.GetString(305087034), New CatalogEntry(StringTable.GetString(305087034), StringTable.GetString(305099942), ValueKind.Text, Me, False))
-                .Add(StringTable.GetString(305087416), New CatalogEntry(StringTable.GetString(305087416), StringTable.GetString(305099913), ValueKind.Text, Me, False))
-                .Add(StringTable.GetString(305087487), New CatalogEntry(StringTable.GetString(305087487), StringTable.GetString(305099920), ValueKind.Text, Me, False))
-                .Add(StringTable.GetString(305087002), New CatalogEntry(StringTable.GetString(305087002), StringTable.GetString(305099899), ValueKind.Text, Me, False))
-                .Add(StringTable.GetString(305087390), New CatalogEntry(StringTable.GetString(305087390), StringTable.GetString(305099852), ValueKind.Text, Me, False))
-                .Add(StringTable.GetString(305087470), New CatalogEntry(StringTable.GetString(305087470), StringTable.GetString(305099869), ValueKind.Text, Me, False))
-                .Add(StringTable.GetString(305087368), New CatalogEntry(StringTable.GetString(305087368), StringTable.GetString(305099822), ValueKind.Text, Me, False))
-                .Add(StringTable.GetString(305087306), New CatalogEntry(StringTable.GetString(305087306), StringTable.GetString(305099837), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087454), New CatalogField(StringTable.GetString(305087454), StringTable.GetString(305089285), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087443), New CatalogField(StringTable.GetString(305087443), StringTable.GetString(305089300), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305086982), New CatalogField(StringTable.GetString(305086982), StringTable.GetString(305100001), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087397), New CatalogField(StringTable.GetString(305087397), StringTable.GetString(305100018), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087019), New CatalogField(StringTable.GetString(305087019), StringTable.GetString(305099997), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087034), New CatalogField(StringTable.GetString(305087034), StringTable.GetString(305099942), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087416), New CatalogField(StringTable.GetString(305087416), StringTable.GetString(305099913), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087487), New CatalogField(StringTable.GetString(305087487), StringTable.GetString(305099920), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087002), New CatalogField(StringTable.GetString(305087002), StringTable.GetString(305099899), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087390), New CatalogField(StringTable.GetString(305087390), StringTable.GetString(305099852), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087470), New CatalogField(StringTable.GetString(305087470), StringTable.GetString(305099869), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087368), New CatalogField(StringTable.GetString(305087368), StringTable.GetString(305099822), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087306), New CatalogField(StringTable.GetString(305087306), StringTable.GetString(305099837), ValueKind.Text, Me, False))
                 ' IsUnique can only be set after the entry is added; Item throws for a key that is
                 ' not present.
                 .Item(StringTable.GetString(305087306)).IsUnique = True
-                .Add(StringTable.GetString(305087334), New CatalogEntry(StringTable.GetString(305087334), StringTable.GetString(305099790), ValueKind.Text, Me, False))
-                .Add(StringTable.GetString(305087381), New CatalogEntry(StringTable.GetString(305087381), StringTable.GetString(305099803), ValueKind.Text, Me, False))
-                .Add(StringTable.GetString(305089689), New CatalogEntry(StringTable.GetString(305089689), StringTable.GetString(305100264), ValueKind.Text, Me, False))
-                .Add(StringTable.GetString(305089641), New CatalogEntry(StringTable.GetString(305089641), StringTable.GetString(305100281), ValueKind.Text, Me, False))
-                .Add(StringTable.GetString(305089658), New CatalogEntry(StringTable.GetString(305089658), StringTable.GetString(305100234), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087334), New CatalogField(StringTable.GetString(305087334), StringTable.GetString(305099790), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305087381), New CatalogField(StringTable.GetString(305087381), StringTable.GetString(305099803), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305089689), New CatalogField(StringTable.GetString(305089689), StringTable.GetString(305100264), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305089641), New CatalogField(StringTable.GetString(305089641), StringTable.GetString(305100281), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305089658), New CatalogField(StringTable.GetString(305089658), StringTable.GetString(305100234), ValueKind.Text, Me, False))
             End With
-            SecondaryFields = New Dictionary(Of String, CatalogEntry)
+            SecondaryFields = New Dictionary(Of String, CatalogField)
             With SecondaryFields
-                .Add(StringTable.GetString(305089151), New CatalogEntry(StringTable.GetString(305089151), StringTable.GetString(305100207), ValueKind.Text, Me, False))
-                .Add(StringTable.GetString(305089103), New CatalogEntry(StringTable.GetString(305089103), StringTable.GetString(305100222), ValueKind.Text, Me, False))
-                .Add(StringTable.GetString(305089117), New CatalogEntry(StringTable.GetString(305089117), StringTable.GetString(305100169), ValueKind.Text, Me, False))
-                .Add(StringTable.GetString(305089059), New CatalogEntry(StringTable.GetString(305089059), StringTable.GetString(305100176), ValueKind.Text, Me, False))
-                .Add(StringTable.GetString(305089039), New CatalogEntry(StringTable.GetString(305089039), StringTable.GetString(305100129), ValueKind.Text, Me, False))
-                .Add(StringTable.GetString(305089052), New CatalogEntry(StringTable.GetString(305089052), StringTable.GetString(305100146), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305089151), New CatalogField(StringTable.GetString(305089151), StringTable.GetString(305100207), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305089103), New CatalogField(StringTable.GetString(305089103), StringTable.GetString(305100222), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305089117), New CatalogField(StringTable.GetString(305089117), StringTable.GetString(305100169), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305089059), New CatalogField(StringTable.GetString(305089059), StringTable.GetString(305100176), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305089039), New CatalogField(StringTable.GetString(305089039), StringTable.GetString(305100129), ValueKind.Text, Me, False))
+                .Add(StringTable.GetString(305089052), New CatalogField(StringTable.GetString(305089052), StringTable.GetString(305100146), ValueKind.Text, Me, False))
             End With
         End Sub
 
         Public Sub New(ByVal source As AcquisitionResult.Record)
         End Sub
 
-        Public NotInheritable Class CatalogEntry
+        Public NotInheritable Class CatalogField
             Public Name As String
-            Public Caption2 As String
+            Public Caption As String
             Public Kind As ValueKind
             Public IsKey As Boolean
             Public MinLength As Integer
@@ -460,7 +460,7 @@ Partial Public Module Runing
             Public Hint As String
             Public IsNullable As Boolean
             Public Options As List(Of FieldOption)
-            Public Children As Dictionary(Of String, CatalogEntry)
+            Public Children As Dictionary(Of String, CatalogField)
             Public Owner As SourceCatalog
 
             ''' <summary>
@@ -469,14 +469,14 @@ Partial Public Module Runing
             Public Sub New(ByVal fieldName As String, ByVal captionText As String, ByVal fieldKind As ValueKind, ByVal catalog As SourceCatalog, ByVal primary As Boolean)
                 Name = fieldName
                 IsKey = primary
-                Caption2 = captionText
+                Caption = captionText
                 Kind = fieldKind
                 Owner = catalog
                 Options = New List(Of FieldOption)
             End Sub
 
             ''' <summary>
-            ''' Caption2 stays Nothing with this constructor.
+            ''' Caption stays Nothing with this constructor.
             ''' </summary>
             Public Sub New(ByVal fieldName As String, ByVal fieldKind As ValueKind, ByVal catalog As SourceCatalog, ByVal primary As Boolean)
                 Name = fieldName
@@ -492,8 +492,8 @@ Partial Public Module Runing
             ''' Links a field that this tag's match or separator text refers to; the key is the
             ''' reference as it stands in that text.
             ''' </summary>
-            Public Sub AddLink(ByVal key As String, ByVal field As CatalogEntry)
-                If Children Is Nothing Then Children = New Dictionary(Of String, CatalogEntry)
+            Public Sub AddLink(ByVal key As String, ByVal field As CatalogField)
+                If Children Is Nothing Then Children = New Dictionary(Of String, CatalogField)
                 Children(key) = field
             End Sub
 
@@ -549,7 +549,7 @@ Partial Public Module Runing
                     Dim text As String = If(Kind = ValueKind.数值, CStr(MinLength), If(IsNullable, Hint, DefaultValue))
                     If text Is Nothing Then text = String.Empty
                     If Children IsNot Nothing Then
-                        For Each link As KeyValuePair(Of String, CatalogEntry) In Children
+                        For Each link As KeyValuePair(Of String, CatalogField) In Children
                             text = text.Replace(link.Key, If(Owner.ExtraFields.ContainsValue(link.Value), link.Value.GetExtraValue(), link.Value.GetValue()))
                         Next
                     End If
@@ -560,10 +560,6 @@ Partial Public Module Runing
 
             Public Sub ResetValue()
                 _value = Nothing
-            End Sub
-
-            Public Sub ResetState()
-                ResetValue()
             End Sub
 
             Public NotInheritable Class FieldOption
@@ -577,7 +573,7 @@ Partial Public Module Runing
             End Class
         End Class
 
-        Public NotInheritable Class CatalogEntry2
+        Public NotInheritable Class CatalogNode
             Public Enum EntryKind
                 None
                 TagList
@@ -599,25 +595,25 @@ Partial Public Module Runing
             Public Depth As Integer
             Public Template As SourceCatalog
             Public Name As String
-            Public Children As Dictionary(Of String, CatalogEntry2)
-            Public Parent As CatalogEntry2
-            Public PreviousSibling As CatalogEntry2
-            Public NextSibling As CatalogEntry2
+            Public Children As Dictionary(Of String, CatalogNode)
+            Public Parent As CatalogNode
+            Public PreviousSibling As CatalogNode
+            Public NextSibling As CatalogNode
             Public Kind As EntryKind
             Public Label As String
-            Public Fields As Dictionary(Of String, CatalogEntry)
-            Public Field As CatalogEntry
+            Public Fields As Dictionary(Of String, CatalogField)
+            Public Field As CatalogField
             Public Url As String
             Public OpenTags As List(Of String)
             Public CloseTags As List(Of String)
-            Public FirstChild As CatalogEntry2
-            Public LastChild As CatalogEntry2
+            Public FirstChild As CatalogNode
+            Public LastChild As CatalogNode
             Public IsLeaf As Boolean
 
             Public Sub New(ByVal catalog As SourceCatalog, ByVal entryName As String)
                 OpenTags = New List(Of String)
                 CloseTags = New List(Of String)
-                Children = New Dictionary(Of String, CatalogEntry2)
+                Children = New Dictionary(Of String, CatalogNode)
                 Name = entryName
                 Template = catalog
             End Sub
@@ -625,7 +621,7 @@ Partial Public Module Runing
             Public Sub New(ByVal catalog As SourceCatalog, ByVal entryName As String, ByVal address As String)
                 OpenTags = New List(Of String)
                 CloseTags = New List(Of String)
-                Children = New Dictionary(Of String, CatalogEntry2)
+                Children = New Dictionary(Of String, CatalogNode)
                 Name = entryName
                 Url = address
                 Template = catalog
@@ -637,7 +633,7 @@ Partial Public Module Runing
             Public Sub New(ByVal catalog As SourceCatalog, ByVal entryName As String, ByVal address As String, ByVal openTag As String, ByVal closeTag As String)
                 OpenTags = New List(Of String)
                 CloseTags = New List(Of String)
-                Children = New Dictionary(Of String, CatalogEntry2)
+                Children = New Dictionary(Of String, CatalogNode)
                 Name = entryName
                 OpenTags.Add(StringTable.GetString(305089533) & openTag & StringTable.GetString(305089533))
                 CloseTags.Add(StringTable.GetString(305089244) & closeTag & StringTable.GetString(305089244))
@@ -649,10 +645,10 @@ Partial Public Module Runing
             ''' This is the only constructor that sets Kind, to Field; the others leave the enum's
             ''' default value.
             ''' </summary>
-            Public Sub New(ByVal catalog As SourceCatalog, ByVal entryName As String, ByVal address As String, ByVal labelText As String, ByVal entryField As CatalogEntry)
+            Public Sub New(ByVal catalog As SourceCatalog, ByVal entryName As String, ByVal address As String, ByVal labelText As String, ByVal entryField As CatalogField)
                 OpenTags = New List(Of String)
                 CloseTags = New List(Of String)
-                Children = New Dictionary(Of String, CatalogEntry2)
+                Children = New Dictionary(Of String, CatalogNode)
                 Name = entryName
                 Url = address
                 Label = labelText
@@ -674,17 +670,9 @@ Partial Public Module Runing
             ''' <summary>
             ''' Keeps a field that this entry's tag text refers to, under the reference text.
             ''' </summary>
-            Public Sub AddTag(ByVal key As String, ByVal linked As CatalogEntry)
-                If Fields Is Nothing Then Fields = New Dictionary(Of String, CatalogEntry)
+            Public Sub AddTag(ByVal key As String, ByVal linked As CatalogField)
+                If Fields Is Nothing Then Fields = New Dictionary(Of String, CatalogField)
                 Fields(key) = linked
-            End Sub
-
-            Public Sub AddItem(ByVal tag As String, ByVal value As String)
-                AddTag(tag, value)
-            End Sub
-
-            Public Sub AddItem(ByVal key As String, ByVal linked As CatalogEntry)
-                AddTag(key, linked)
             End Sub
 
             ''' <summary>
@@ -757,7 +745,7 @@ Partial Public Module Runing
                     Case StringTable.GetString(305087306)
                         If Template.SecondaryFields.ContainsKey(name) Then result = Template.SecondaryFields(name).GetValue()
                     Case Else
-                        Dim source As CatalogEntry2 = FindEntry(Template.Nodes, category)
+                        Dim source As CatalogNode = FindEntry(Template.Nodes, category)
                         If source IsNot Nothing AndAlso source._table IsNot Nothing AndAlso source._table.Rows.Count > 0 AndAlso source._table.Columns.Contains(name) Then result = Convert.ToString(source._table.Rows(0)(name))
                 End Select
                 If result Is Nothing Then Return value
@@ -766,9 +754,9 @@ Partial Public Module Runing
         End Class
 
         Partial Public NotInheritable Class CatalogBinding
-            Public Entries As List(Of KeyValuePair(Of String, CatalogEntry2))
-            Public DataBase2 As ApplicationData.DataBaseInfo
-            Public CurrentNode As CatalogEntry2
+            Public Entries As List(Of KeyValuePair(Of String, CatalogNode))
+            Public Database As ApplicationData.DataBaseInfo
+            Public CurrentNode As CatalogNode
             Public PathIndices As List(Of Integer)
             Public TreeNodes As TreeNodeCollection
             Public Level As Integer
@@ -777,12 +765,12 @@ Partial Public Module Runing
             Private _stoppedHandler As ChangedHandler
             Private _callback As CompletedHandler
 
-            Public Sub New(ByVal source As Dictionary(Of String, CatalogEntry2), ByVal database As ApplicationData.DataBaseInfo, Optional ByVal nodes As TreeNodeCollection = Nothing)
-                Entries = New List(Of KeyValuePair(Of String, CatalogEntry2))
+            Public Sub New(ByVal source As Dictionary(Of String, CatalogNode), ByVal databaseInfo As ApplicationData.DataBaseInfo, Optional ByVal nodes As TreeNodeCollection = Nothing)
+                Entries = New List(Of KeyValuePair(Of String, CatalogNode))
                 If source IsNot Nothing Then
                     ' Entries are copied in the dictionary's enumeration order, and that order
                     ' decides which entry is first.
-                    For Each pair As KeyValuePair(Of String, CatalogEntry2) In source
+                    For Each pair As KeyValuePair(Of String, CatalogNode) In source
                         Entries.Add(pair)
                     Next
                 End If
@@ -792,7 +780,7 @@ Partial Public Module Runing
                 PathIndices = New List(Of Integer)
                 ' The path starts at index 0, which matches CurrentNode being the first entry.
                 PathIndices.Add(0)
-                DataBase2 = database
+                Database = databaseInfo
                 TreeNodes = nodes
             End Sub
 

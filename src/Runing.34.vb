@@ -12,10 +12,10 @@ Partial Public Module Runing
             '数据库基本信息
 
             Public Function RunAll() As Boolean
-                Dim entry As CatalogEntry2
+                Dim entry As CatalogNode
                 Dim records As List(Of TextPair)
                 Dim queryError As String
-                Dim first As KeyValuePair(Of String, CatalogEntry2)
+                Dim first As KeyValuePair(Of String, CatalogNode)
                 Dim batchError As String
 
                 ' Only the top-level sibling chain starting at Entries(0) is walked. A Nothing
@@ -25,7 +25,7 @@ Partial Public Module Runing
                         first = Entries(0)
                         entry = first.Value
                         Do While (True)
-                            If entry.Kind = CatalogEntry2.EntryKind.RecordSet OrElse entry.Kind = CatalogEntry2.EntryKind.RateSet Then
+                            If entry.Kind = CatalogNode.EntryKind.RecordSet OrElse entry.Kind = CatalogNode.EntryKind.RateSet Then
                                 records = CollectEntries(entry)
                                 ' A value lookup that failed while collecting stops the run.
                                 If records Is Nothing Then Return False
@@ -35,10 +35,10 @@ Partial Public Module Runing
                                 batchError = String.Empty
                                 ' The first failed batch stops the run, and later siblings are
                                 ' not processed.
-                                If ExecuteSqlBatch(connStr, records, entry.Template.Records2, batchError) = False Then
+                                If ExecuteSqlBatch(connStr, records, entry.Template.Records, batchError) = False Then
                                     Return False
                                 End If
-                            ElseIf entry.Kind = CatalogEntry2.EntryKind.Value Then
+                            ElseIf entry.Kind = CatalogNode.EntryKind.Value Then
                                 queryError = String.Empty
                                 ' A Value entry's table is loaded here, in chain order, so it
                                 ' is filled before any later sibling is collected.
@@ -65,18 +65,18 @@ Partial Public Module Runing
             ''' Only a RecordSet entry produces output. Any other kind, RateSet included, gets
             ''' an empty list. Nothing when a Value or Attribute child's query fails.
             ''' </summary>
-            Public Function CollectEntries(ByVal entry As CatalogEntry2) As List(Of TextPair)
+            Public Function CollectEntries(ByVal entry As CatalogNode) As List(Of TextPair)
                 Dim result As New List(Of TextPair)
                 Dim catalog As SourceCatalog
                 Dim recordIndex As Integer
                 Dim parts As List(Of String)
-                Dim child As CatalogEntry2
+                Dim child As CatalogNode
                 Dim queryError As String
 
                 catalog = entry.Template
 
-                If entry.Kind = CatalogEntry2.EntryKind.RecordSet Then
-                    For recordIndex = 0 To catalog.Records2.Count - 1
+                If entry.Kind = CatalogNode.EntryKind.RecordSet Then
+                    For recordIndex = 0 To catalog.Records.Count - 1
                         ' The record index is set on the template before the children are
                         ' queried, so their queries see this record.
                         catalog.SetRecordIndex(recordIndex)
@@ -85,7 +85,7 @@ Partial Public Module Runing
                         '先把这次采集到的所有记录从所有子节点处都提取出来
                         If entry.Children.Count > 0 Then
                             child = Nothing
-                            For Each pair As KeyValuePair(Of String, CatalogEntry2) In entry.Children
+                            For Each pair As KeyValuePair(Of String, CatalogNode) In entry.Children
                                 child = pair.Value
                                 Exit For
                             Next
@@ -93,13 +93,13 @@ Partial Public Module Runing
                             ' The first child is found by enumeration, and the rest are
                             ' reached through NextSibling.
                             Do While (True)
-                                If child.Kind = CatalogEntry2.EntryKind.RecordSet OrElse child.Kind = CatalogEntry2.EntryKind.RateSet Then
+                                If child.Kind = CatalogNode.EntryKind.RecordSet OrElse child.Kind = CatalogNode.EntryKind.RateSet Then
                                     ' Rows from a nested set are added before this record's
                                     ' own joined line.
                                     Dim nested As List(Of TextPair) = CollectEntries(child)
                                     If nested Is Nothing Then Return Nothing
                                     result.AddRange(nested.ToArray)
-                                ElseIf child.Kind = CatalogEntry2.EntryKind.Value OrElse child.Kind = CatalogEntry2.EntryKind.Attribute Then
+                                ElseIf child.Kind = CatalogNode.EntryKind.Value OrElse child.Kind = CatalogNode.EntryKind.Attribute Then
                                     queryError = String.Empty
                                     child.SetTable(AppUtilities.QueryTable(AppData.GetDataBaseInfos()(child.Template.Category).ConnStr, child.GetQuery(), queryError))
                                     ' The later children would read the missing table, so the
@@ -120,7 +120,7 @@ Partial Public Module Runing
 
                             ' ExtraFields are reset after each record so their values do not
                             ' carry over into the next one.
-                            For Each field As KeyValuePair(Of String, CatalogEntry) In catalog.ExtraFields
+                            For Each field As KeyValuePair(Of String, CatalogField) In catalog.ExtraFields
                                 field.Value.ResetValue()
                             Next
 
@@ -135,12 +135,12 @@ Partial Public Module Runing
 
             '开始执行当前任务的采集
             Public Function Begin() As Boolean
-                Dim first As KeyValuePair(Of String, CatalogEntry2)
+                Dim first As KeyValuePair(Of String, CatalogNode)
 
                 ' This reads CurrentNode before it is replaced below, so CurrentNode must
                 ' already be set when Begin is called. Entries must also hold at least one
                 ' item.
-                If CurrentNode.Template.Records2 Is Nothing Then
+                If CurrentNode.Template.Records Is Nothing Then
                     MessageBox.Show(StringTable.GetString(305089358), StringTable.GetString(305089315), MessageBoxButtons.OK, MessageBoxIcon.Hand)
                     Return False
                 End If
@@ -170,7 +170,7 @@ Partial Public Module Runing
                 Dim canQuery As Integer
                 Dim sql As String
 
-                If CurrentNode.Kind = CatalogEntry2.EntryKind.RecordSet OrElse CurrentNode.Kind = CatalogEntry2.EntryKind.RateSet Then
+                If CurrentNode.Kind = CatalogNode.EntryKind.RecordSet OrElse CurrentNode.Kind = CatalogNode.EntryKind.RateSet Then
                     canQuery = 0
                 Else
                     canQuery = 1
@@ -179,7 +179,7 @@ Partial Public Module Runing
                 If canQuery <> 0 Then
                     sql = CurrentNode.GetQuery(False)
 
-                    table = AppUtilities.QueryTable(DataBase2.ConnStr, sql, errText)
+                    table = AppUtilities.QueryTable(Database.ConnStr, sql, errText)
 
                     ' errText.Length is read after the query, so errText must not be Nothing
                     ' when QueryTable returns.
@@ -204,17 +204,17 @@ Partial Public Module Runing
 
             '当前采集一步步的走下去
             Private Sub Advance(ByVal descend As Boolean)
-                Dim pair As KeyValuePair(Of String, CatalogEntry2)
-                Dim first As KeyValuePair(Of String, CatalogEntry2)
+                Dim pair As KeyValuePair(Of String, CatalogNode)
+                Dim first As KeyValuePair(Of String, CatalogNode)
 
-                If CurrentNode.Kind = CatalogEntry2.EntryKind.RecordSet OrElse CurrentNode.Kind = CatalogEntry2.EntryKind.RateSet Then
+                If CurrentNode.Kind = CatalogNode.EntryKind.RecordSet OrElse CurrentNode.Kind = CatalogNode.EntryKind.RateSet Then
                     '第一、算新的一轮采集完成，累加记录数
-                    If CurrentNode.Kind = CatalogEntry2.EntryKind.RecordSet Then
-                        ' The index runs from 0 to Records2.Count, and reaching Count means
+                    If CurrentNode.Kind = CatalogNode.EntryKind.RecordSet Then
+                        ' The index runs from 0 to Records.Count, and reaching Count means
                         ' every record has had its round. With 3 records it reaches 3 after
                         ' the third round, and the next visit ends the run here without
                         ' highlighting a node.
-                        If CurrentNode.Template.GetRecordIndex() = CurrentNode.Template.Records2.Count Then
+                        If CurrentNode.Template.GetRecordIndex() = CurrentNode.Template.Records.Count Then
                             ' Reset clears _isBuilt, so the next RunSteps call goes through
                             ' Begin again.
                             Reset()
@@ -242,8 +242,8 @@ Partial Public Module Runing
 
                         '新的一轮开始，记录指针也向后移动一步
                         CurrentNode.Template.SetRecordIndex(CurrentNode.Template.GetRecordIndex() + 1)
-                    ElseIf CurrentNode.Kind = CatalogEntry2.EntryKind.RateSet Then
-                        If CurrentNode.Template.GetRateIndex() = CurrentNode.Template.Records2(CurrentNode.Template.GetRecordIndex()).Rates.Count Then
+                    ElseIf CurrentNode.Kind = CatalogNode.EntryKind.RateSet Then
+                        If CurrentNode.Template.GetRateIndex() = CurrentNode.Template.Records(CurrentNode.Template.GetRecordIndex()).Rates.Count Then
                         End If
                     End If
 
@@ -253,7 +253,7 @@ Partial Public Module Runing
                         Exit For
                     Next
                 Else
-                    If CurrentNode.Kind = CatalogEntry2.EntryKind.Group Then
+                    If CurrentNode.Kind = CatalogNode.EntryKind.Group Then
                         If descend Then
                             If CurrentNode.Children.Count > 0 Then
                                 For Each pair In CurrentNode.Children
@@ -293,7 +293,7 @@ Partial Public Module Runing
                 ' Group nodes never stay current. The call repeats with descend False, so a
                 ' Group reached this way is passed over to its sibling or parent rather than
                 ' entered.
-                If CurrentNode.Kind = CatalogEntry2.EntryKind.Group Then
+                If CurrentNode.Kind = CatalogNode.EntryKind.Group Then
                     Advance(False)
                 End If
 
@@ -302,8 +302,8 @@ Partial Public Module Runing
 
             '一步一步的执行采集
             Public Function RunSteps(ByRef errText As String) As Boolean
-                Dim pair As KeyValuePair(Of String, CatalogEntry2)
-                Dim first As KeyValuePair(Of String, CatalogEntry2)
+                Dim pair As KeyValuePair(Of String, CatalogNode)
+                Dim first As KeyValuePair(Of String, CatalogNode)
                 Dim table As DataTable
                 Dim sql As String
 
@@ -317,12 +317,12 @@ Partial Public Module Runing
                 End If
 
                 Do While (True)
-                    If CurrentNode.Kind = CatalogEntry2.EntryKind.RecordSet OrElse CurrentNode.Kind = CatalogEntry2.EntryKind.RateSet Then
-                        If CurrentNode.Kind = CatalogEntry2.EntryKind.RecordSet Then
+                    If CurrentNode.Kind = CatalogNode.EntryKind.RecordSet OrElse CurrentNode.Kind = CatalogNode.EntryKind.RateSet Then
+                        If CurrentNode.Kind = CatalogNode.EntryKind.RecordSet Then
                             ' This is the same end-of-records test as in Advance, but here
                             ' only the stopped handler runs. _isBuilt stays True and the
                             ' completed handler is not called.
-                            If CurrentNode.Template.GetRecordIndex() = CurrentNode.Template.Records2.Count Then
+                            If CurrentNode.Template.GetRecordIndex() = CurrentNode.Template.Records.Count Then
                                 If Not _stoppedHandler Is Nothing Then
                                     _stoppedHandler.Invoke()
                                 End If
@@ -340,8 +340,8 @@ Partial Public Module Runing
 
                             '新的一轮开始，记录指针也向后移动一步
                             CurrentNode.Template.SetRecordIndex(CurrentNode.Template.GetRecordIndex() + 1)
-                        ElseIf CurrentNode.Kind = CatalogEntry2.EntryKind.RateSet Then
-                            If CurrentNode.Template.GetRateIndex() = CurrentNode.Template.Records2(CurrentNode.Template.GetRecordIndex()).Rates.Count Then
+                        ElseIf CurrentNode.Kind = CatalogNode.EntryKind.RateSet Then
+                            If CurrentNode.Template.GetRateIndex() = CurrentNode.Template.Records(CurrentNode.Template.GetRecordIndex()).Rates.Count Then
                             End If
                         End If
 
@@ -352,7 +352,7 @@ Partial Public Module Runing
                         Next
                     Else
                         sql = CurrentNode.GetQuery(False)
-                        table = AppUtilities.QueryTable(DataBase2.ConnStr, sql, errText)
+                        table = AppUtilities.QueryTable(Database.ConnStr, sql, errText)
 
                         If errText.Length = 0 Then
                             CurrentNode.SetTable(table)

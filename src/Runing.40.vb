@@ -410,26 +410,26 @@ Partial Public Module Runing
     Partial Public NotInheritable Class SourceCatalog
 
         ''' <summary>
-        ''' Index into Records2 of the record the fields read.
+        ''' Index into Records of the record the fields read.
         ''' </summary>
         Public Function GetRecordIndex() As Integer
-            Return _currentPage
+            Return _recordIndex
         End Function
 
         ''' <summary>
         ''' Moves to another record and tells the index handlers its page number (index + 1).
         ''' </summary>
         Public Sub SetRecordIndex(ByVal value As Integer)
-            _currentPage = value
-            If _loader IsNot Nothing Then _loader.Invoke(value + 1)
-            If _validator IsNot Nothing Then _validator.Invoke(value + 1)
+            _recordIndex = value
+            If _indexChangedHandler IsNot Nothing Then _indexChangedHandler.Invoke(value + 1)
+            If _indexHandler IsNot Nothing Then _indexHandler.Invoke(value + 1)
         End Sub
 
         ''' <summary>
         ''' A record picked by hand: the user tags are worked out again for it.
         ''' </summary>
         Public Sub SelectRecord(ByVal index As Integer)
-            For Each field As CatalogEntry In ExtraFields.Values
+            For Each field As CatalogField In ExtraFields.Values
                 field.ResetValue()
             Next
             SetRecordIndex(index)
@@ -439,38 +439,38 @@ Partial Public Module Runing
         ''' Index of the rate the rate fields read within the current record.
         ''' </summary>
         Public Function GetRateIndex() As Integer
-            Return _totalPages
+            Return _rateIndex
         End Function
 
         Private Function GetCurrentRecord() As AcquisitionResult.Record
-            If Records2 Is Nothing OrElse _currentPage < 0 OrElse _currentPage >= Records2.Count Then Return Nothing
-            Return Records2(_currentPage)
+            If Records Is Nothing OrElse _recordIndex < 0 OrElse _recordIndex >= Records.Count Then Return Nothing
+            Return Records(_recordIndex)
         End Function
 
         Private Function GetCurrentRate() As AcquisitionResult.Rate
             Dim record As AcquisitionResult.Record = GetCurrentRecord()
-            If record Is Nothing OrElse record.Rates Is Nothing OrElse _totalPages < 0 OrElse _totalPages >= record.Rates.Count Then Return Nothing
-            Return record.Rates(_totalPages)
+            If record Is Nothing OrElse record.Rates Is Nothing OrElse _rateIndex < 0 OrElse _rateIndex >= record.Rates.Count Then Return Nothing
+            Return record.Rates(_rateIndex)
         End Function
 
         <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)>
         Public Sub AddIndexHandler(ByVal handler As IndexChangedHandler)
-            _loader = CType([Delegate].Combine(_loader, handler), IndexChangedHandler)
+            _indexChangedHandler = CType([Delegate].Combine(_indexChangedHandler, handler), IndexChangedHandler)
         End Sub
 
         <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)>
         Public Sub AddIndexHandler(ByVal handler As IndexHandler)
-            _validator = CType([Delegate].Combine(_validator, handler), IndexHandler)
+            _indexHandler = CType([Delegate].Combine(_indexHandler, handler), IndexHandler)
         End Sub
 
         <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)>
         Public Sub RemoveIndexHandler(ByVal handler As IndexChangedHandler)
-            _loader = CType([Delegate].Remove(_loader, handler), IndexChangedHandler)
+            _indexChangedHandler = CType([Delegate].Remove(_indexChangedHandler, handler), IndexChangedHandler)
         End Sub
 
         <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)>
         Public Sub RemoveIndexHandler(ByVal handler As IndexHandler)
-            _validator = CType([Delegate].Remove(_validator, handler), IndexHandler)
+            _indexHandler = CType([Delegate].Remove(_indexHandler, handler), IndexHandler)
         End Sub
 
         ''' <summary>
@@ -478,7 +478,7 @@ Partial Public Module Runing
         ''' </summary>
         Public Sub RemoveTag(ByVal name As String)
             ExtraFields.Remove(name)
-            Dim entry As CatalogEntry2 = FindEntry(Nodes, name)
+            Dim entry As CatalogNode = FindEntry(Nodes, name)
             If entry Is Nothing Then Return
             If entry.Parent Is Nothing Then
                 Nodes.Remove(name)
@@ -494,9 +494,9 @@ Partial Public Module Runing
             Dim defaults As New SourceCatalog(TemplateName)
             PrimaryFields = defaults.PrimaryFields
             SecondaryFields = defaults.SecondaryFields
-            ExtraFields = New Dictionary(Of String, CatalogEntry)
-            Nodes = New Dictionary(Of String, CatalogEntry2)
-            For Each field As CatalogEntry In PrimaryFields.Values.Concat(SecondaryFields.Values)
+            ExtraFields = New Dictionary(Of String, CatalogField)
+            Nodes = New Dictionary(Of String, CatalogNode)
+            For Each field As CatalogField In PrimaryFields.Values.Concat(SecondaryFields.Values)
                 field.Owner = Me
             Next
         End Sub
@@ -505,9 +505,9 @@ Partial Public Module Runing
         ''' Links the entries of a level and below: Parent, Depth, the sibling chain in dictionary
         ''' order, FirstChild, LastChild and IsLeaf, which CatalogBinding walks.
         ''' </summary>
-        Public Sub SetParents(ByVal entries As Dictionary(Of String, CatalogEntry2), ByVal parent As CatalogEntry2)
-            Dim previous As CatalogEntry2 = Nothing
-            For Each entry As CatalogEntry2 In entries.Values
+        Public Sub SetParents(ByVal entries As Dictionary(Of String, CatalogNode), ByVal parent As CatalogNode)
+            Dim previous As CatalogNode = Nothing
+            For Each entry As CatalogNode In entries.Values
                 entry.Parent = parent
                 entry.Depth = If(parent Is Nothing, 0, parent.Depth + 1)
                 entry.PreviousSibling = previous
@@ -527,10 +527,6 @@ Partial Public Module Runing
             Next
             If parent IsNot Nothing Then parent.LastChild = previous
         End Sub
-
-        Public Function LoadFile(ByVal fileName As String) As Boolean
-            Return LoadFromFile(fileName)
-        End Function
 
         ''' <summary>
         ''' Reads a project written by Save. False when the file cannot be read or decrypted or
@@ -585,7 +581,7 @@ Partial Public Module Runing
             AppUtilities.EncryptToFile(doc.OuterXml, fileName, AppUtilities.ConfigKey)
         End Sub
 
-        Private Function GetFieldSet(ByVal name As String) As Dictionary(Of String, CatalogEntry)
+        Private Function GetFieldSet(ByVal name As String) As Dictionary(Of String, CatalogField)
             Select Case name
                 Case "PrimaryFields" : Return PrimaryFields
                 Case "SecondaryFields" : Return SecondaryFields
@@ -596,16 +592,16 @@ Partial Public Module Runing
         ''' <summary>
         ''' The field set and key a field is kept under, or Nothing for a field of no set.
         ''' </summary>
-        Private Function FindField(ByVal field As CatalogEntry) As String()
+        Private Function FindField(ByVal field As CatalogField) As String()
             For Each setName As String In New String() {"PrimaryFields", "SecondaryFields", "ExtraFields"}
-                For Each pair As KeyValuePair(Of String, CatalogEntry) In GetFieldSet(setName)
+                For Each pair As KeyValuePair(Of String, CatalogField) In GetFieldSet(setName)
                     If pair.Value Is field Then Return New String() {setName, pair.Key}
                 Next
             Next
             Return Nothing
         End Function
 
-        Private Sub WriteLink(ByVal parent As XmlElement, ByVal elementName As String, ByVal key As String, ByVal field As CatalogEntry)
+        Private Sub WriteLink(ByVal parent As XmlElement, ByVal elementName As String, ByVal key As String, ByVal field As CatalogField)
             Dim place() As String = FindField(field)
             If place Is Nothing Then Return
             Dim link As XmlElement = parent.OwnerDocument.CreateElement(elementName)
@@ -615,24 +611,24 @@ Partial Public Module Runing
             parent.AppendChild(link)
         End Sub
 
-        Private Function WriteFields(ByVal doc As XmlDocument, ByVal name As String, ByVal fields As Dictionary(Of String, CatalogEntry)) As XmlElement
+        Private Function WriteFields(ByVal doc As XmlDocument, ByVal name As String, ByVal fields As Dictionary(Of String, CatalogField)) As XmlElement
             Dim list As XmlElement = doc.CreateElement(name)
-            For Each pair As KeyValuePair(Of String, CatalogEntry) In fields
-                Dim f As CatalogEntry = pair.Value
+            For Each pair As KeyValuePair(Of String, CatalogField) In fields
+                Dim f As CatalogField = pair.Value
                 Dim item As XmlElement = doc.CreateElement("Field")
                 Dim names() As String = {"Key", "Name", "Caption", "Kind", "IsKey", "MinLength", "MaxLength", "IsHidden", "IsReadOnly", "IsUnique", "DefaultValue", "Hint", "IsNullable"}
-                Dim values() As Object = {pair.Key, f.Name, f.Caption2, CInt(f.Kind), f.IsKey, f.MinLength, f.MaxLength, f.IsHidden, f.IsReadOnly, f.IsUnique, f.DefaultValue, f.Hint, f.IsNullable}
+                Dim values() As Object = {pair.Key, f.Name, f.Caption, CInt(f.Kind), f.IsKey, f.MinLength, f.MaxLength, f.IsHidden, f.IsReadOnly, f.IsUnique, f.DefaultValue, f.Hint, f.IsNullable}
                 For i As Integer = 0 To names.Length - 1
                     item.SetAttribute(names(i), CStr(values(i)))
                 Next
-                For Each fieldOption As CatalogEntry.FieldOption In f.Options
+                For Each fieldOption As CatalogField.FieldOption In f.Options
                     Dim optionItem As XmlElement = doc.CreateElement("Option")
                     optionItem.SetAttribute("Key", fieldOption.Key)
                     optionItem.SetAttribute("Text", fieldOption.Text)
                     item.AppendChild(optionItem)
                 Next
                 If f.Children IsNot Nothing Then
-                    For Each link As KeyValuePair(Of String, CatalogEntry) In f.Children
+                    For Each link As KeyValuePair(Of String, CatalogField) In f.Children
                         WriteLink(item, "Link", link.Key, link.Value)
                     Next
                 End If
@@ -641,10 +637,10 @@ Partial Public Module Runing
             Return list
         End Function
 
-        Private Function ReadFields(ByVal list As XmlElement) As Dictionary(Of String, CatalogEntry)
-            Dim fields As New Dictionary(Of String, CatalogEntry)
+        Private Function ReadFields(ByVal list As XmlElement) As Dictionary(Of String, CatalogField)
+            Dim fields As New Dictionary(Of String, CatalogField)
             For Each item As XmlElement In list.SelectNodes("Field")
-                Dim f As New CatalogEntry(item.GetAttribute("Name"), item.GetAttribute("Caption"), CType(CInt(item.GetAttribute("Kind")), ValueKind), Me, CBool(item.GetAttribute("IsKey")))
+                Dim f As New CatalogField(item.GetAttribute("Name"), item.GetAttribute("Caption"), CType(CInt(item.GetAttribute("Kind")), ValueKind), Me, CBool(item.GetAttribute("IsKey")))
                 f.MinLength = CInt(item.GetAttribute("MinLength"))
                 f.MaxLength = CInt(item.GetAttribute("MaxLength"))
                 f.IsHidden = CBool(item.GetAttribute("IsHidden"))
@@ -654,7 +650,7 @@ Partial Public Module Runing
                 f.Hint = item.GetAttribute("Hint")
                 f.IsNullable = CBool(item.GetAttribute("IsNullable"))
                 For Each optionItem As XmlElement In item.SelectNodes("Option")
-                    f.Options.Add(New CatalogEntry.FieldOption(optionItem.GetAttribute("Key"), optionItem.GetAttribute("Text")))
+                    f.Options.Add(New CatalogField.FieldOption(optionItem.GetAttribute("Key"), optionItem.GetAttribute("Text")))
                 Next
                 fields.Add(item.GetAttribute("Key"), f)
             Next
@@ -665,9 +661,9 @@ Partial Public Module Runing
         ''' Url and Label are written only when set, since an entry without Url takes drops as a
         ''' container.
         ''' </summary>
-        Private Function WriteNodes(ByVal doc As XmlDocument, ByVal list As XmlElement, ByVal entries As Dictionary(Of String, CatalogEntry2)) As XmlElement
-            For Each pair As KeyValuePair(Of String, CatalogEntry2) In entries
-                Dim entry As CatalogEntry2 = pair.Value
+        Private Function WriteNodes(ByVal doc As XmlDocument, ByVal list As XmlElement, ByVal entries As Dictionary(Of String, CatalogNode)) As XmlElement
+            For Each pair As KeyValuePair(Of String, CatalogNode) In entries
+                Dim entry As CatalogNode = pair.Value
                 Dim item As XmlElement = doc.CreateElement("Node")
                 item.SetAttribute("Key", pair.Key)
                 item.SetAttribute("Name", entry.Name)
@@ -676,7 +672,7 @@ Partial Public Module Runing
                 If entry.Label IsNot Nothing Then item.SetAttribute("Label", entry.Label)
                 If entry.Field IsNot Nothing Then WriteLink(item, "Field", String.Empty, entry.Field)
                 If entry.Fields IsNot Nothing Then
-                    For Each link As KeyValuePair(Of String, CatalogEntry) In entry.Fields
+                    For Each link As KeyValuePair(Of String, CatalogField) In entry.Fields
                         WriteLink(item, "Link", link.Key, link.Value)
                     Next
                 End If
@@ -691,11 +687,11 @@ Partial Public Module Runing
             Return list
         End Function
 
-        Private Function ReadNodes(ByVal list As XmlElement) As Dictionary(Of String, CatalogEntry2)
-            Dim entries As New Dictionary(Of String, CatalogEntry2)
+        Private Function ReadNodes(ByVal list As XmlElement) As Dictionary(Of String, CatalogNode)
+            Dim entries As New Dictionary(Of String, CatalogNode)
             For Each item As XmlElement In list.SelectNodes("Node")
-                Dim entry As New CatalogEntry2(Me, item.GetAttribute("Name"))
-                entry.Kind = CType(CInt(item.GetAttribute("Kind")), CatalogEntry2.EntryKind)
+                Dim entry As New CatalogNode(Me, item.GetAttribute("Name"))
+                entry.Kind = CType(CInt(item.GetAttribute("Kind")), CatalogNode.EntryKind)
                 If item.HasAttribute("Url") Then entry.Url = item.GetAttribute("Url")
                 If item.HasAttribute("Label") Then entry.Label = item.GetAttribute("Label")
                 If item("Field") IsNot Nothing Then entry.Field = GetFieldSet(item("Field").GetAttribute("Set"))(item("Field").GetAttribute("Name"))

@@ -18,7 +18,7 @@ Partial Public Module Runing
         ' Slot 0 of the dragged array is the source TreeNode. HandleTextDrop reads slot 1 as the
         ' field name from the same kind of payload.
         Dim draggedNode As TreeNode = data(0)
-        Dim entry As SourceCatalog.CatalogEntry
+        Dim entry As SourceCatalog.CatalogField
         ' The dragged node's category decides which catalog dictionary holds the entry. An unknown
         ' category exits before anything is changed.
         Select Case draggedNode.Parent.Name
@@ -32,30 +32,30 @@ Partial Public Module Runing
         End Select
         ' The option records the target as table name plus field name. RebuildSourceTrees turns
         ' each option into table, field and link nodes.
-        entry.Options.Add(New SourceCatalog.CatalogEntry.FieldOption(targetNode.Parent.Name, targetNode.Name))
+        entry.Options.Add(New SourceCatalog.CatalogField.FieldOption(targetNode.Parent.Name, targetNode.Name))
 
         ' A nullable entry gets its own catalog node, created once and then given the entry's
         ' children.
         If entry.IsNullable = True Then
-            Dim entryNode As SourceCatalog.CatalogEntry2 = FindEntry(catalog.Nodes, entry.Name)
+            Dim entryNode As SourceCatalog.CatalogNode = FindEntry(catalog.Nodes, entry.Name)
             If entryNode Is Nothing Then
-                entryNode = New SourceCatalog.CatalogEntry2(catalog, entry.Name, entry.Name, entry.Hint, entry)
+                entryNode = New SourceCatalog.CatalogNode(catalog, entry.Name, entry.Name, entry.Hint, entry)
                 catalog.Nodes.Add(entry.Name, entryNode)
             End If
             If entry.Children IsNot Nothing Then
-                For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogEntry) In entry.Children
-                    entryNode.AddItem(pair.Key, pair.Value)
+                For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogField) In entry.Children
+                    entryNode.AddTag(pair.Key, pair.Value)
                 Next
             End If
         End If
         ' The target table can be matched at any depth of the catalog, not only at the top level.
-        Dim parentEntry As SourceCatalog.CatalogEntry2 = FindEntry(catalog.Nodes, targetNode.Parent.Name)
+        Dim parentEntry As SourceCatalog.CatalogNode = FindEntry(catalog.Nodes, targetNode.Parent.Name)
         If parentEntry Is Nothing Then
             ' A new table entry starts with the target field mapped to "category, separator,
             ' source field".
-            catalog.Nodes.Add(targetNode.Parent.Name, New SourceCatalog.CatalogEntry2(catalog, targetNode.Parent.Name, targetNode.Parent.Name, targetNode.Name, draggedNode.Parent.Name & StringTable.GetString(305094370) & draggedNode.Name))
+            catalog.Nodes.Add(targetNode.Parent.Name, New SourceCatalog.CatalogNode(catalog, targetNode.Parent.Name, targetNode.Parent.Name, targetNode.Name, draggedNode.Parent.Name & StringTable.GetString(305094370) & draggedNode.Name))
         Else
-            parentEntry.AddItem(targetNode.Name, draggedNode.Parent.Name & StringTable.GetString(305094370) & draggedNode.Name)
+            parentEntry.AddTag(targetNode.Name, draggedNode.Parent.Name & StringTable.GetString(305094370) & draggedNode.Name)
         End If
         ' The field tree is rebuilt first. The catalog tree is then filled without clearing, which
         ' reuses existing nodes by name. sqlStatementTreeView is cleared and refilled in display mode, so
@@ -71,12 +71,12 @@ Partial Public Module Runing
     ''' The direct key is checked first. After that the search is depth-first, the first match in
     ''' dictionary order wins, and Nothing means no match anywhere.
     ''' </summary>
-    Public Function FindEntry(ByVal entries As Dictionary(Of String, SourceCatalog.CatalogEntry2), ByVal name As String) As SourceCatalog.CatalogEntry2
+    Public Function FindEntry(ByVal entries As Dictionary(Of String, SourceCatalog.CatalogNode), ByVal name As String) As SourceCatalog.CatalogNode
         If entries.ContainsKey(name) Then
             Return entries(name)
         Else
-            Dim found As SourceCatalog.CatalogEntry2 = Nothing
-            For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogEntry2) In entries
+            Dim found As SourceCatalog.CatalogNode = Nothing
+            For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogNode) In entries
                 If pair.Value.Children.Count > 0 Then
                     found = FindEntry(pair.Value.Children, name)
                 End If
@@ -89,7 +89,7 @@ Partial Public Module Runing
     End Function
 
     Private Sub RebuildSourceTrees(ByVal catalog As SourceCatalog)
-        For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogEntry) In catalog.PrimaryFields
+        For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogField) In catalog.PrimaryFields
             ' Every lookup below reuses an existing node by name, so running this again after each
             ' drop adds only what is new.
             If pair.Value.Options.Count > 0 Then
@@ -114,7 +114,7 @@ Partial Public Module Runing
                     If fieldNode.Nodes(StringTable.GetString(305085393) & pair.Value.Name) Is Nothing Then
                         Dim linkNode As New TreeNode(pair.Value.Name)
                         linkNode.Name = StringTable.GetString(305085393) & pair.Value.Name
-                        linkNode.ToolTipText = pair.Value.Caption2
+                        linkNode.ToolTipText = pair.Value.Caption
                         linkNode.ImageIndex = 5
                         linkNode.ForeColor = Color.Blue
                         fieldNode.Nodes.Add(linkNode)
@@ -139,7 +139,7 @@ Partial Public Module Runing
             End If
         Next
 
-        For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogEntry) In catalog.ExtraFields
+        For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogField) In catalog.ExtraFields
             If pair.Value.Options.Count > 0 Then
                 For index As Integer = 0 To pair.Value.Options.Count - 1
                     Dim tableNode As TreeNode = GetTaskManageGroup().myDatabaseTreeView().Nodes(pair.Value.Options(index).Key)
@@ -160,7 +160,7 @@ Partial Public Module Runing
                     If fieldNode.Nodes(StringTable.GetString(305100614) & pair.Value.Name) Is Nothing Then
                         Dim linkNode As New TreeNode(pair.Value.Name)
                         linkNode.Name = StringTable.GetString(305100614) & pair.Value.Name
-                        linkNode.ToolTipText = pair.Value.Caption2
+                        linkNode.ToolTipText = pair.Value.Caption
                         linkNode.ImageIndex = 5
                         linkNode.ForeColor = Color.Blue
                         fieldNode.Nodes.Add(linkNode)
@@ -180,7 +180,7 @@ Partial Public Module Runing
             End If
         Next
 
-        For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogEntry) In catalog.SecondaryFields
+        For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogField) In catalog.SecondaryFields
             If pair.Value.Options.Count > 0 Then
                 For index As Integer = 0 To pair.Value.Options.Count - 1
                     Dim tableNode As TreeNode = GetTaskManageGroup().myDatabaseTreeView().Nodes(pair.Value.Options(index).Key)
@@ -203,7 +203,7 @@ Partial Public Module Runing
                     If fieldNode.Nodes(pair.Value.Name) Is Nothing Then
                         Dim linkNode As New TreeNode(pair.Value.Name)
                         linkNode.Name = pair.Value.Name
-                        linkNode.ToolTipText = pair.Value.Caption2
+                        linkNode.ToolTipText = pair.Value.Caption
                         linkNode.ImageIndex = 5
                         linkNode.ForeColor = Color.Blue
                         fieldNode.Nodes.Add(linkNode)
@@ -227,8 +227,8 @@ Partial Public Module Runing
         GetTaskManageGroup().myDatabaseTreeView().ExpandAll()
     End Sub
 
-    Private Sub FillTree(ByVal entries As Dictionary(Of String, SourceCatalog.CatalogEntry2), ByRef nodes As TreeNodeCollection, ByVal forDisplay As Boolean)
-        For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogEntry2) In entries
+    Private Sub FillTree(ByVal entries As Dictionary(Of String, SourceCatalog.CatalogNode), ByRef nodes As TreeNodeCollection, ByVal forDisplay As Boolean)
+        For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogNode) In entries
             ' The search covers the whole subtree, so a key already present at a deeper level is
             ' reused rather than added here.
             Dim node As TreeNode = FindTreeNode(nodes, pair.Key)
@@ -236,7 +236,7 @@ Partial Public Module Runing
                 node = New TreeNode()
                 node.Name = pair.Key
                 node.Tag = pair.Value
-                If pair.Value.Kind = SourceCatalog.CatalogEntry2.EntryKind.Field Then
+                If pair.Value.Kind = SourceCatalog.CatalogNode.EntryKind.Field Then
                     node.ImageIndex = 8
                 End If
                 nodes.Add(node)
@@ -248,14 +248,14 @@ Partial Public Module Runing
                 node.ForeColor = Color.Green
                 node.ImageIndex = 14
                 FillTree(pair.Value.Children, node.Nodes, forDisplay)
-            ElseIf pair.Value.Kind = SourceCatalog.CatalogEntry2.EntryKind.Table OrElse pair.Value.Kind = SourceCatalog.CatalogEntry2.EntryKind.View OrElse pair.Value.Kind = SourceCatalog.CatalogEntry2.EntryKind.Group Then
+            ElseIf pair.Value.Kind = SourceCatalog.CatalogNode.EntryKind.Table OrElse pair.Value.Kind = SourceCatalog.CatalogNode.EntryKind.View OrElse pair.Value.Kind = SourceCatalog.CatalogNode.EntryKind.Group Then
                 node.ImageIndex = 14
                 node.Text = pair.Key
                 node.ForeColor = Color.Green
             Else
                 ' Only Field entries get the name wrapped in the prefix and suffix. Other kinds
                 ' show only their display text.
-                node.Text = IIf(pair.Value.Kind = SourceCatalog.CatalogEntry2.EntryKind.Field, StringTable.GetString(305089517) & pair.Value.Name & StringTable.GetString(305084832), String.Empty) & pair.Value.GetDisplayText(forDisplay)
+                node.Text = IIf(pair.Value.Kind = SourceCatalog.CatalogNode.EntryKind.Field, StringTable.GetString(305089517) & pair.Value.Name & StringTable.GetString(305084832), String.Empty) & pair.Value.GetDisplayText(forDisplay)
             End If
         Next
     End Sub

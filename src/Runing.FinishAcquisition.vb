@@ -51,7 +51,7 @@ Partial Public Module Runing
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100848))
                         '发布到术语部落
                         If result.Task.GetHUpRules() IsNot Nothing Then
-                            result.Task.GetHur().Records2 = result.Records '给shuyuaction添加结果
+                            result.Task.GetHur().Records = result.Records '给shuyuaction添加结果
                             Dim binding As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
                             If binding.RunAll() Then
                                 GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100819) & result.ErrRecords.Count & StringTable.GetString(305101308))
@@ -247,7 +247,7 @@ Partial Public Module Runing
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100848))
                             '发布到术语部落
                             If result.Task.GetHUpRules() IsNot Nothing Then
-                                result.Task.GetHur().Records2 = result.Records '给shuyuaction添加结果
+                                result.Task.GetHur().Records = result.Records '给shuyuaction添加结果
                                 Dim binding As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
                                 If binding.RunAll() Then
                                     GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100819) & result.ErrRecords.Count & StringTable.GetString(305101308))
@@ -371,7 +371,7 @@ Partial Public Module Runing
                     GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100848))
                     '发布到术语部落
                     If result.Task.GetHUpRules() IsNot Nothing Then
-                        result.Task.GetHur().Records2 = result.Records '给shuyuaction添加结果
+                        result.Task.GetHur().Records = result.Records '给shuyuaction添加结果
                         Dim binding As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
                         If binding.RunAll() Then
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100819) & result.ErrRecords.Count & StringTable.GetString(305101308))
@@ -428,7 +428,7 @@ Partial Public Module Runing
                     GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100848))
                     '发布到术语部落
                     If result.Task.GetHUpRules() IsNot Nothing Then
-                        result.Task.GetHur().Records2 = result.Records '给shuyuaction添加结果
+                        result.Task.GetHur().Records = result.Records '给shuyuaction添加结果
                         Dim binding As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
                         If binding.RunAll() Then
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100819) & result.ErrRecords.Count & StringTable.GetString(305101308))

@@ -94,7 +94,7 @@ Partial Public Module Runing
         root.ImageIndex = 0
         For Each pair In catalog.PrimaryFields
             Dim node As New TreeNode(pair.Key)
-            node.ToolTipText = pair.Value.Caption2
+            node.ToolTipText = pair.Value.Caption
             ' Name equals the catalog key, so later lookups with Nodes(name) and the catalog's
             ' ContainsKey find this node.
             node.Name = pair.Key
@@ -104,7 +104,7 @@ Partial Public Module Runing
         ' the loop above. That loop must run first.
         For Each pair In catalog.SecondaryFields
             Dim node As New TreeNode(pair.Key)
-            node.ToolTipText = pair.Value.Caption2
+            node.ToolTipText = pair.Value.Caption
             node.Name = pair.Key
             root.Nodes("列表及颜色").Nodes.Add(node)
         Next
@@ -115,7 +115,7 @@ Partial Public Module Runing
         root.ImageIndex = 0
         For Each pair In catalog.ExtraFields
             Dim node As New TreeNode(pair.Key)
-            node.ToolTipText = pair.Value.Caption2
+            node.ToolTipText = pair.Value.Caption
             node.Name = pair.Key
             root.Nodes.Add(node)
         Next
@@ -172,25 +172,25 @@ Partial Public Module Runing
             ' The Tag must already hold a SourceCatalog, which is put there by BuildLabelTree.
             Dim catalog As SourceCatalog = DirectCast(.pendingImportDataTreeView().Tag, SourceCatalog)
             If catalog.PrimaryFields.ContainsKey(e.Node.Name) Then
-                Dim tab As SourceCatalog.CatalogEntry = catalog.PrimaryFields(e.Node.Name)
+                Dim tab As SourceCatalog.CatalogField = catalog.PrimaryFields(e.Node.Name)
                 .advancedUploadDataNameTextBox().Text = tab.Name
                 If tab.Kind = SourceCatalog.ValueKind.数值 Then
                     .advancedUploadNumberRadioButton().Checked = True
                 Else
                     .advancedUploadCharacterRadioButton().Checked = True
                 End If
-                .advancedUploadRemarkTextBox().Text = tab.Caption2
+                .advancedUploadRemarkTextBox().Text = tab.Caption
             ElseIf catalog.SecondaryFields.ContainsKey(e.Node.Name) Then
-                Dim tab As SourceCatalog.CatalogEntry = catalog.SecondaryFields(e.Node.Name)
+                Dim tab As SourceCatalog.CatalogField = catalog.SecondaryFields(e.Node.Name)
                 .advancedUploadDataNameTextBox().Text = tab.Name
                 If tab.Kind = SourceCatalog.ValueKind.数值 Then
                     .advancedUploadNumberRadioButton().Checked = True
                 Else
                     .advancedUploadCharacterRadioButton().Checked = True
                 End If
-                .advancedUploadRemarkTextBox().Text = tab.Caption2
+                .advancedUploadRemarkTextBox().Text = tab.Caption
             ElseIf catalog.ExtraFields.ContainsKey(e.Node.Name) Then
-                Dim tab As SourceCatalog.CatalogEntry = catalog.ExtraFields(e.Node.Name)
+                Dim tab As SourceCatalog.CatalogField = catalog.ExtraFields(e.Node.Name)
                 .advancedUploadDataNameTextBox().Text = tab.Name
                 If tab.Kind = SourceCatalog.ValueKind.数值 Then
                     .advancedUploadNumberRadioButton().Checked = True
@@ -198,7 +198,7 @@ Partial Public Module Runing
                     .advancedUploadCharacterRadioButton().Checked = True
                 End If
 
-                .advancedUploadRemarkTextBox().Text = tab.Caption2
+                .advancedUploadRemarkTextBox().Text = tab.Caption
                 If tab.IsNullable Then
                     .advancedUploadDatabaseRadioButton().Checked = True
                     .advancedUploadValueTextBox().Text = tab.Hint

@@ -16,11 +16,11 @@ Partial Public Module Runing
             Return
         End If
         Dim catalog As SourceCatalog = GetTaskManageGroup().pendingImportDataTreeView().Tag
-        Dim entry As SourceCatalog.CatalogEntry
+        Dim entry As SourceCatalog.CatalogField
         If catalog.ExtraFields.ContainsKey(current.advancedUploadDataNameTextBox().Text.Trim()) Then
             entry = catalog.ExtraFields(current.advancedUploadDataNameTextBox().Text.Trim())
         Else
-            entry = New SourceCatalog.CatalogEntry(current.advancedUploadDataNameTextBox().Text.Trim(), IIf(current.advancedUploadNumberRadioButton().Checked, SourceCatalog.ValueKind.数值, SourceCatalog.ValueKind.字符), catalog, True)
+            entry = New SourceCatalog.CatalogField(current.advancedUploadDataNameTextBox().Text.Trim(), IIf(current.advancedUploadNumberRadioButton().Checked, SourceCatalog.ValueKind.数值, SourceCatalog.ValueKind.字符), catalog, True)
         End If
         ' The text box is checked before anything is assigned, so a refused save leaves an
         ' existing entry as it was. advancedUploadDatabaseRadioButton selects match mode, where the match text may not
@@ -35,7 +35,7 @@ Partial Public Module Runing
                 Return
             End If
         End If
-        entry.Caption2 = current.advancedUploadRemarkTextBox().Text.Trim()
+        entry.Caption = current.advancedUploadRemarkTextBox().Text.Trim()
         entry.IsNullable = current.advancedUploadDatabaseRadioButton().Checked
         entry.IsHidden = current.advancedUploadIncrementCheckBox().Checked
         entry.IsReadOnly = current.advancedUploadRangeValueCheckBox().Checked
@@ -108,7 +108,7 @@ Partial Public Module Runing
             '更新目录树
             Dim node As New System.Windows.Forms.TreeNode(entry.Name)
             node.Name = entry.Name
-            node.ToolTipText = entry.Caption2
+            node.ToolTipText = entry.Caption
             current.pendingImportDataTreeView().Nodes("运营商标签").Nodes.Add(node)
             current.pendingImportDataTreeView().ExpandAll()
         End If
@@ -130,7 +130,7 @@ Partial Public Module Runing
             Exit Sub
         End If
         If catalog.ExtraFields.Count > 0 Then
-            For Each s As KeyValuePair(Of String, SourceCatalog.CatalogEntry) In catalog.ExtraFields
+            For Each s As KeyValuePair(Of String, SourceCatalog.CatalogField) In catalog.ExtraFields
                 If s.Value.IsNullable Then
                     If Not GetTaskManageGroup().loopStorageTreeView().Nodes(s.Key) Is Nothing Then
                         Dim node As System.Windows.Forms.TreeNode = GetTaskManageGroup().loopStorageTreeView().Nodes(s.Key)
@@ -167,11 +167,11 @@ Partial Public Module Runing
         Dim catalog As SourceCatalog = GetTaskManageGroup().pendingImportDataTreeView().Tag
         ' New record names are "记录：" plus the next number not already taken.
         Dim ruleName As String = "记录：" & NextFreeIndex("记录：", catalog.Nodes, 1)
-        Dim rule As New SourceCatalog.CatalogEntry2(catalog, ruleName)
-        rule.Kind = SourceCatalog.CatalogEntry2.EntryKind.提取行
+        Dim rule As New SourceCatalog.CatalogNode(catalog, ruleName)
+        rule.Kind = SourceCatalog.CatalogNode.EntryKind.提取行
         ' Every new record starts with one child "名称" of kind 标签.
-        Dim nameRule As New SourceCatalog.CatalogEntry2(catalog, "名称")
-        nameRule.Kind = SourceCatalog.CatalogEntry2.EntryKind.标签
+        Dim nameRule As New SourceCatalog.CatalogNode(catalog, "名称")
+        nameRule.Kind = SourceCatalog.CatalogNode.EntryKind.标签
         rule.Children.Add("名称", nameRule)
         catalog.Nodes.Add(ruleName, rule)
 
@@ -187,10 +187,10 @@ Partial Public Module Runing
         Dim catalog As SourceCatalog = GetTaskManageGroup().pendingImportDataTreeView().Tag
         ' Same steps as AddRowRuleClick, but for a column rule (提取列) named "抓取：N".
         Dim ruleName As String = "抓取：" & NextFreeIndex("抓取：", catalog.Nodes, 1)
-        Dim rule As New SourceCatalog.CatalogEntry2(catalog, ruleName)
-        rule.Kind = SourceCatalog.CatalogEntry2.EntryKind.提取列
-        Dim nameRule As New SourceCatalog.CatalogEntry2(catalog, "名称")
-        nameRule.Kind = SourceCatalog.CatalogEntry2.EntryKind.标签
+        Dim rule As New SourceCatalog.CatalogNode(catalog, ruleName)
+        rule.Kind = SourceCatalog.CatalogNode.EntryKind.提取列
+        Dim nameRule As New SourceCatalog.CatalogNode(catalog, "名称")
+        nameRule.Kind = SourceCatalog.CatalogNode.EntryKind.标签
         rule.Children.Add("名称", nameRule)
         catalog.Nodes.Add(ruleName, rule)
 
@@ -207,8 +207,8 @@ Partial Public Module Runing
     ''' index is free at this level. With "记录：1" and "记录：2" at the top level and no children, a
     ''' start of 1 returns 3. index never decreases.
     ''' </summary>
-    Private Function NextFreeIndex(ByVal prefix As String, ByVal entries As Dictionary(Of String, SourceCatalog.CatalogEntry2), ByVal index As Integer) As Integer
-        Dim pair As KeyValuePair(Of String, SourceCatalog.CatalogEntry2)
+    Private Function NextFreeIndex(ByVal prefix As String, ByVal entries As Dictionary(Of String, SourceCatalog.CatalogNode), ByVal index As Integer) As Integer
+        Dim pair As KeyValuePair(Of String, SourceCatalog.CatalogNode)
         For Each pair In entries
             If pair.Value.Children.Count > 0 Then
                 index = NextFreeIndex(prefix, pair.Value.Children, index)

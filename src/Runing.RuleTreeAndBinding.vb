@@ -21,12 +21,12 @@ Partial Public Module Runing
                 Else
                     Select Case node.Name
                         Case "采集内容"
-                            For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogEntry) In catalog.PrimaryFields
+                            For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogField) In catalog.PrimaryFields
                                 Dim fieldName As String = "cjnr"
                                 Dim nd As TreeNode = node.Nodes(pair.Value.Name)
                                 ClearEntryNodes(catalog, fieldName, pair.Value, nd)
                             Next
-                            For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogEntry) In catalog.SecondaryFields
+                            For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogField) In catalog.SecondaryFields
                                 Dim fieldName As String = "tjjih"
                                 ' The replacement-word group sits under the content group, so its
                                 ' entries are reached one level deeper.
@@ -34,7 +34,7 @@ Partial Public Module Runing
                                 ClearEntryNodes(catalog, fieldName, pair.Value, nd)
                             Next
                         Case "过滤关键字"
-                            For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogEntry) In catalog.ExtraFields
+                            For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogField) In catalog.ExtraFields
                                 Dim fieldName As String = "fjzfbz"
                                 Dim nd As TreeNode = node.Nodes(pair.Value.Name)
                                 ClearEntryNodes(catalog, fieldName, pair.Value, nd)
@@ -43,7 +43,7 @@ Partial Public Module Runing
                 End If
             ElseIf node.Nodes.Count = 0 Then
                 Dim pname As String = node.Parent.Name
-                Dim entry As SourceCatalog.CatalogEntry = Nothing
+                Dim entry As SourceCatalog.CatalogField = Nothing
                 Dim fieldName As String = String.Empty
                 Select Case pname
                     Case "采集内容"
@@ -66,7 +66,7 @@ Partial Public Module Runing
                 Select Case node.Name
                     Case "标题内容替换词组"
                         ' The node is the group itself, so its entries are its own children.
-                        For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogEntry) In catalog.SecondaryFields
+                        For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogField) In catalog.SecondaryFields
                             Dim fieldName As String = "tjjih"
                             Dim nd As TreeNode = node.Nodes(pair.Value.Name)
                             ClearEntryNodes(catalog, fieldName, pair.Value, nd)
@@ -129,9 +129,9 @@ Partial Public Module Runing
         GetTaskManageGroup.sqlStatementTreeView.ExpandAll()
     End Sub
 
-    Private Sub ClearEntryNodes(ByVal catalog As SourceCatalog, ByVal fieldName As String, ByVal entry As SourceCatalog.CatalogEntry, ByVal nd As TreeNode)
+    Private Sub ClearEntryNodes(ByVal catalog As SourceCatalog, ByVal fieldName As String, ByVal entry As SourceCatalog.CatalogField, ByVal nd As TreeNode)
         For i As Integer = 0 To entry.Options.Count - 1
-            Dim target As SourceCatalog.CatalogEntry2 = FindEntry(catalog.Nodes, entry.Options(i).Key)
+            Dim target As SourceCatalog.CatalogNode = FindEntry(catalog.Nodes, entry.Options(i).Key)
             If target IsNot Nothing Then
 ' OpenTags and CloseTags are parallel lists, so a match is removed from both at the same index.
 ' After a RemoveAt the indices shift, but the For bound was fixed when the loop started, so the
@@ -161,7 +161,7 @@ restartScan:
         ' Options are cleared only after the loop above, because that loop reads them.
         entry.Options.Clear()
 
-        Dim own As SourceCatalog.CatalogEntry2 = FindEntry(catalog.Nodes, entry.Name)
+        Dim own As SourceCatalog.CatalogNode = FindEntry(catalog.Nodes, entry.Name)
         If own IsNot Nothing Then
             If own.Parent Is Nothing Then
                 catalog.Nodes.Remove(own.Name)
@@ -184,7 +184,7 @@ restartScan:
 
     Private Sub RemoveNodeEntry(ByVal kind As String, ByVal nd As TreeNode, ByVal path As String)
         Dim catalog As SourceCatalog = GetTaskManageGroup.pendingImportDataTreeView.Tag
-        Dim entry As SourceCatalog.CatalogEntry = Nothing
+        Dim entry As SourceCatalog.CatalogField = Nothing
         Dim ruleNode As TreeNode = Nothing
         Select Case kind
             Case "采集内容"
@@ -210,7 +210,7 @@ restartScan:
         End If
         ' The catalog entry is looked up by the part of the path before the first ".".
         Dim head As String = path.Split(".")(0)
-        Dim target As SourceCatalog.CatalogEntry2 = FindEntry(catalog.Nodes, head)
+        Dim target As SourceCatalog.CatalogNode = FindEntry(catalog.Nodes, head)
         If target IsNot Nothing Then
             ' Only the first matching tag pair is removed. Exit For stops the loop before any
             ' index can shift.
@@ -259,7 +259,7 @@ restartScan:
             binding = New SourceCatalog.CatalogBinding(catalog.Nodes, dbInfo, GetTaskManageGroup.sqlStatementTreeView.Nodes)
             GetTaskManageGroup.sqlStatementTreeView.Tag = binding
         Else
-            binding.DataBase2 = dbInfo
+            binding.Database = dbInfo
         End If
         ' Each call toggles the binding. When it is built, Reset is called and the page and index
         ' handlers are attached. When it is not, the handlers are swapped the other way, but only
@@ -354,8 +354,8 @@ restartScan:
             MessageBox.Show("请关闭数据窗体里面的复选框然后再进行批量处理。")
         End If
         Dim catalog As SourceCatalog = GetTaskManageGroup.pendingImportDataTreeView.Tag
-        For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogEntry) In catalog.ExtraFields
-            pair.Value.ResetState()
+        For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogField) In catalog.ExtraFields
+            pair.Value.ResetValue()
         Next
     End Sub
     Private Sub ShowNotice()
@@ -425,8 +425,8 @@ restartScan:
 
             ' A target with no Url takes the drop as a container: a drop in the middle or the
             ' lower part adds the node as its child. Otherwise the node goes in as a sibling after
-            ' the target. The target's Tag must hold a CatalogEntry2.
-            If CType(target.Tag, SourceCatalog.CatalogEntry2).Url Is Nothing Then
+            ' the target. The target's Tag must hold a CatalogNode.
+            If CType(target.Tag, SourceCatalog.CatalogNode).Url Is Nothing Then
                 ' The clone keeps the original name, and the original is renamed before it is
                 ' removed, so the two nodes never share a name while both are in the tree.
                 Dim clone As TreeNode = dragged.Clone()
@@ -458,7 +458,7 @@ restartScan:
         GetTaskManageGroup.loopStorageTreeView.ExpandAll()
         Dim catalog As SourceCatalog = GetTaskManageGroup.pendingImportDataTreeView.Tag
         ' The catalog map is rebuilt from the new tree order. Every loopStorageTreeView node must carry
-        ' its CatalogEntry2 in Tag, and sibling names must be unique, or Dictionary.Add throws.
+        ' its CatalogNode in Tag, and sibling names must be unique, or Dictionary.Add throws.
         ' SetParents then relinks the parents.
         catalog.Nodes = BuildEntryMap(GetTaskManageGroup.loopStorageTreeView.Nodes)
         catalog.SetParents(catalog.Nodes, Nothing)
@@ -467,8 +467,8 @@ restartScan:
         FillTree(catalog.Nodes, GetTaskManageGroup.sqlStatementTreeView.Nodes, True)
         GetTaskManageGroup.sqlStatementTreeView.ExpandAll()
     End Sub
-    Private Function BuildEntryMap(ByVal nodes As TreeNodeCollection) As Dictionary(Of String, SourceCatalog.CatalogEntry2)
-        Dim entries As New Dictionary(Of String, SourceCatalog.CatalogEntry2)
+    Private Function BuildEntryMap(ByVal nodes As TreeNodeCollection) As Dictionary(Of String, SourceCatalog.CatalogNode)
+        Dim entries As New Dictionary(Of String, SourceCatalog.CatalogNode)
         For i As Integer = 0 To nodes.Count - 1
             entries.Add(nodes(i).Name, nodes(i).Tag)
             ' Children always follows the child nodes, so an entry whose last child was dragged

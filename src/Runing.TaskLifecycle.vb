@@ -47,7 +47,7 @@ Partial Public Module Runing
                     If Not System.IO.File.Exists(catalogFile) Then
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305089881)) : SetHur(Nothing) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
                     End If
-                    If Not GetHur().LoadFile(catalogFile) Then
+                    If Not GetHur().LoadFromFile(catalogFile) Then
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305089794)) : SetHur(Nothing) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
                     End If
                 End If

@@ -226,7 +226,7 @@ Partial Public Module Runing
         Dim fieldPath As String = GetTaskManageGroup().ValueTextBox.Text
         Dim parts() As String = fieldPath.Split("."c)
         Dim catalog As SourceCatalog = CType(GetTaskManageGroup().pendingImportDataTreeView.Tag, SourceCatalog)
-        Dim entry As SourceCatalog.CatalogEntry = Nothing
+        Dim entry As SourceCatalog.CatalogField = Nothing
         ' The first path segment picks the field set. The first two cases need a second segment,
         ' while the third uses the whole text as the key. A path without its segment or naming no
         ' field of the set saves nothing, as an unknown set does.
@@ -240,31 +240,31 @@ Partial Public Module Runing
             Case Else
                 Return
         End Select
-        entry.Options.Add(New SourceCatalog.CatalogEntry.FieldOption(GetTaskManageGroup().EntryNameTextBox.Text, GetTaskManageGroup().advancedUploadFieldTextBox.Text))
+        entry.Options.Add(New SourceCatalog.CatalogField.FieldOption(GetTaskManageGroup().EntryNameTextBox.Text, GetTaskManageGroup().advancedUploadFieldTextBox.Text))
         ' A nullable entry gets a node named after itself that holds its child tags, created only
         ' once.
         If entry.IsNullable Then
-            Dim parentRule As SourceCatalog.CatalogEntry2 = FindEntry(catalog.Nodes, entry.Name)
+            Dim parentRule As SourceCatalog.CatalogNode = FindEntry(catalog.Nodes, entry.Name)
             If parentRule Is Nothing Then
-                parentRule = New SourceCatalog.CatalogEntry2(catalog, entry.Name, entry.Name, entry.Hint, entry)
+                parentRule = New SourceCatalog.CatalogNode(catalog, entry.Name, entry.Name, entry.Hint, entry)
                 catalog.Nodes.Add(entry.Name, parentRule)
             End If
             If entry.Children IsNot Nothing Then
-                For Each child As KeyValuePair(Of String, SourceCatalog.CatalogEntry) In entry.Children
+                For Each child As KeyValuePair(Of String, SourceCatalog.CatalogField) In entry.Children
                     parentRule.AddTag(child.Key, child.Value)
                 Next
             End If
         End If
-        Dim rule As SourceCatalog.CatalogEntry2 = FindEntry(catalog.Nodes, GetTaskManageGroup().EntryNameTextBox.Text)
+        Dim rule As SourceCatalog.CatalogNode = FindEntry(catalog.Nodes, GetTaskManageGroup().EntryNameTextBox.Text)
         If rule Is Nothing Then
-            rule = New SourceCatalog.CatalogEntry2(catalog, GetTaskManageGroup().EntryNameTextBox.Text, GetTaskManageGroup().EntryNameTextBox.Text, GetTaskManageGroup().advancedUploadFieldTextBox.Text, GetTaskManageGroup().ValueTextBox.Text)
+            rule = New SourceCatalog.CatalogNode(catalog, GetTaskManageGroup().EntryNameTextBox.Text, GetTaskManageGroup().EntryNameTextBox.Text, GetTaskManageGroup().advancedUploadFieldTextBox.Text, GetTaskManageGroup().ValueTextBox.Text)
             catalog.Nodes.Add(GetTaskManageGroup().EntryNameTextBox.Text, rule)
             If GetTaskManageGroup().TagListRadioButton.Checked Then
-                rule.Kind = SourceCatalog.CatalogEntry2.EntryKind.TagList
+                rule.Kind = SourceCatalog.CatalogNode.EntryKind.TagList
             ElseIf GetTaskManageGroup().HtmlRadioButton.Checked Then
-                rule.Kind = SourceCatalog.CatalogEntry2.EntryKind.Html
+                rule.Kind = SourceCatalog.CatalogNode.EntryKind.Html
             ElseIf GetTaskManageGroup().TextRadioButton.Checked Then
-                rule.Kind = SourceCatalog.CatalogEntry2.EntryKind.Text
+                rule.Kind = SourceCatalog.CatalogNode.EntryKind.Text
             End If
         Else
             ' Tags are compared in their delimiter-wrapped form, so the text box value is wrapped
@@ -289,9 +289,9 @@ Partial Public Module Runing
 
     Private Sub ShowRuleDetails(ByVal name As String)
         Dim catalog As SourceCatalog = CType(GetTaskManageGroup().pendingImportDataTreeView.Tag, SourceCatalog)
-        Dim rule As SourceCatalog.CatalogEntry2 = FindEntry(catalog.Nodes, name)
+        Dim rule As SourceCatalog.CatalogNode = FindEntry(catalog.Nodes, name)
         GetTaskManageGroup().RuleListView.Items.Clear()
-        If (rule IsNot Nothing AndAlso rule.Kind = SourceCatalog.CatalogEntry2.EntryKind.None) OrElse (rule IsNot Nothing AndAlso rule.Kind = SourceCatalog.CatalogEntry2.EntryKind.TagList) Then
+        If (rule IsNot Nothing AndAlso rule.Kind = SourceCatalog.CatalogNode.EntryKind.None) OrElse (rule IsNot Nothing AndAlso rule.Kind = SourceCatalog.CatalogNode.EntryKind.TagList) Then
             If rule.OpenTags IsNot Nothing Then
                 GetTaskManageGroup().EntryNameTextBox.Text = name
                 For i As Integer = 0 To rule.OpenTags.Count - 1
@@ -339,7 +339,7 @@ Partial Public Module Runing
             Dim result As New AcquisitionResult(Nothing)
             If result.LoadFromXml(GetTaskManageGroup().openFileDialog.FileName) Then
                 Dim catalog As SourceCatalog = CType(GetTaskManageGroup().pendingImportDataTreeView.Tag, SourceCatalog)
-                catalog.Records2 = result.Records
+                catalog.Records = result.Records
                 GetTaskManageGroup().recordComboBox.DataSource = result.Records
                 GetTaskManageGroup().recordComboBox.DisplayMember = StringTable.GetString(305086982)
                 GetTaskManageGroup().AdvancedUploadDataCountLabel.Text = CStr(result.Records.Count) & StringTable.GetString(305100995)
@@ -359,7 +359,7 @@ Partial Public Module Runing
             MessageBox.Show(StringTable.GetString(305086098))
         Else
             Dim catalog As SourceCatalog = CType(GetTaskManageGroup().pendingImportDataTreeView.Tag, SourceCatalog)
-            ' The combo's index addresses the same list that was stored as Records2.
+            ' The combo's index addresses the same list that was stored as Records.
             catalog.SelectRecord(DirectCast(sender, ComboBox).SelectedIndex)
             RefreshNodeTexts()
         End If

@@ -199,32 +199,32 @@ Public Class DataTests
     Public Sub ASavedProjectIsLoadedWithItsEntriesAndBuildsTheEscapedInsert()
         Dim titleKey As String = StringTable.GetString(305086982)
         Dim catalog As New SourceCatalog("连衣裙项目" & Guid.NewGuid().ToString("N")) With {.Description = "说明", .Category = "主站"}
-        Dim size As New CatalogEntry("尺码", "尺码标签", ValueKind.Text, catalog, False) With {.DefaultValue = "{标题}-大号"}
+        Dim size As New CatalogField("尺码", "尺码标签", ValueKind.Text, catalog, False) With {.DefaultValue = "{标题}-大号"}
         size.AddLink("{标题}", catalog.PrimaryFields(titleKey))
         catalog.ExtraFields.Add("尺码", size)
-        Dim goods As New CatalogEntry2(catalog, "商品", "goods")
+        Dim goods As New CatalogNode(catalog, "商品", "goods")
         goods.AddTag("title", Reference(305089435, titleKey))
         goods.AddTag("size", Reference(305089381, "尺码"))
         goods.AddTag("price", "9.5")
-        goods.Children.Add("尺码行", New CatalogEntry2(catalog, "尺码行", "sizes", "尺码", size))
+        goods.Children.Add("尺码行", New CatalogNode(catalog, "尺码行", "sizes", "尺码", size))
         catalog.Nodes.Add("商品", goods)
         catalog.Save()
 
         Dim file As String = Application.StartupPath & StringTable.GetString(305089906) & catalog.TemplateName & StringTable.GetString(305089860)
         Dim read As New SourceCatalog
         Try
-            Assert.True(read.LoadFile(file))
+            Assert.True(read.LoadFromFile(file))
         Finally
             IO.File.Delete(file)
         End Try
         Assert.Equal({catalog.TemplateName, "说明", "主站"}, {read.TemplateName, read.Description, read.Category})
         Assert.Same(read.PrimaryFields(titleKey), read.ExtraFields("尺码").Children("{标题}"))
-        Dim entry As CatalogEntry2 = read.Nodes("商品")
+        Dim entry As CatalogNode = read.Nodes("商品")
         Assert.Equal("goods", entry.Url)
         Assert.Equal(goods.OpenTags, entry.OpenTags)
         Assert.Equal(goods.CloseTags, entry.CloseTags)
-        Dim child As CatalogEntry2 = entry.Children("尺码行")
-        Assert.Equal(CatalogEntry2.EntryKind.Field, child.Kind)
+        Dim child As CatalogNode = entry.Children("尺码行")
+        Assert.Equal(CatalogNode.EntryKind.Field, child.Kind)
         Assert.Equal("sizes", child.Url)
         Assert.Same(read.ExtraFields("尺码"), child.Field)
         Assert.Same(entry, child.Parent)
@@ -234,7 +234,7 @@ Public Class DataTests
         Dim q As String = StringTable.GetString(305089244), bs As String = StringTable.GetString(305093644), bt As String = StringTable.GetString(305089533)
         Dim record As New Record
         record.SetTitle("It" & q & "s" & bs)
-        read.Records2 = New List(Of Record) From {record}
+        read.Records = New List(Of Record) From {record}
         read.SetRecordIndex(0)
         Dim title As String = "It" & StringTable.GetString(305089236) & "s" & StringTable.GetString(305088009)
         Assert.Equal("INSERT INTO " & bt & "goods" & bt & " (" & bt & "title" & bt & "," & bt & "size" & bt & "," & bt & "price" & bt & ") VALUES (" &

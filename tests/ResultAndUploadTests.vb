@@ -164,22 +164,22 @@ Public Class ResultAndUploadTests
         StartMainWindow()
         Runing.AppData.GetDataBaseInfos()("测试库") = DatabaseTests.TestDatabase()
         Dim catalog As New SourceCatalog("方案") With {.Category = "测试库"}
-        catalog.Records2 = New List(Of AcquisitionResult.Record) From {New AcquisitionResult.Record}
+        catalog.Records = New List(Of AcquisitionResult.Record) From {New AcquisitionResult.Record}
         ' A lookup in a table the database does not have.
-        Dim lookup As New CatalogEntry2(catalog, "查找", "missing" & Guid.NewGuid().ToString("N")) With {.Kind = CatalogEntry2.EntryKind.Value}
+        Dim lookup As New CatalogNode(catalog, "查找", "missing" & Guid.NewGuid().ToString("N")) With {.Kind = CatalogNode.EntryKind.Value}
         lookup.AddTag("id", "1")
 
         ' At the top of the chain.
-        Assert.False(New CatalogBinding(New Dictionary(Of String, CatalogEntry2) From {{"查找", lookup}}, DatabaseTests.TestDatabase()).RunAll())
+        Assert.False(New CatalogBinding(New Dictionary(Of String, CatalogNode) From {{"查找", lookup}}, DatabaseTests.TestDatabase()).RunAll())
 
         ' Under a record set, before the row it would feed.
-        Dim goods As New CatalogEntry2(catalog, "商品") With {.Kind = CatalogEntry2.EntryKind.RecordSet}
-        Dim insert As New CatalogEntry2(catalog, "写入", "goods")
+        Dim goods As New CatalogNode(catalog, "商品") With {.Kind = CatalogNode.EntryKind.RecordSet}
+        Dim insert As New CatalogNode(catalog, "写入", "goods")
         insert.AddTag("title", "1")
         lookup.NextSibling = insert
         goods.Children.Add("查找", lookup)
         goods.Children.Add("写入", insert)
-        Dim binding As New CatalogBinding(New Dictionary(Of String, CatalogEntry2) From {{"商品", goods}}, DatabaseTests.TestDatabase())
+        Dim binding As New CatalogBinding(New Dictionary(Of String, CatalogNode) From {{"商品", goods}}, DatabaseTests.TestDatabase())
         Assert.Null(binding.CollectEntries(goods))
     End Sub
 End Class

@@ -18,8 +18,8 @@ Public Class RuleTreeTests
     ''' </summary>
     Private Shared Function NewRuleTree(ByVal panel As OptionsPanel, ByVal word As String) As TreeNode
         Dim project As New Runing.SourceCatalog()
-        project.PrimaryFields.Add("标题", New CatalogEntry("标题", "标题", ValueKind.Text, project, False))
-        project.SecondaryFields.Add(word, New CatalogEntry(word, word, ValueKind.Text, project, False))
+        project.PrimaryFields.Add("标题", New CatalogField("标题", "标题", ValueKind.Text, project, False))
+        project.SecondaryFields.Add(word, New CatalogField(word, word, ValueKind.Text, project, False))
         panel.pendingImportDataTreeView.Tag = project
         panel.pendingImportDataTreeView.Nodes.Clear()
         Dim content As TreeNode = panel.pendingImportDataTreeView.Nodes.Add("采集内容", "采集内容")
@@ -77,7 +77,7 @@ Public Class RuleTreeTests
     Public Sub DraggingInTheCatalogTreeKeepsEachEntryOnceAndNeverIntoItself()
         Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         Dim project As New Runing.SourceCatalog()
-        Dim a As New CatalogEntry2(project, "甲"), b As New CatalogEntry2(project, "乙")
+        Dim a As New CatalogNode(project, "甲"), b As New CatalogNode(project, "乙")
         a.Children.Add("乙", b)
         project.Nodes.Add("甲", a)
         panel.pendingImportDataTreeView.Tag = project
@@ -110,8 +110,8 @@ Public Class RuleTreeTests
     Public Sub ConnectingAgainAfterChoosingAnotherDatabaseUsesThatDatabase()
         Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         Dim project As New Runing.SourceCatalog()
-        project.Nodes.Add("甲", New CatalogEntry2(project, "甲"))
-        project.Records2 = New List(Of Runing.AcquisitionResult.Record)
+        project.Nodes.Add("甲", New CatalogNode(project, "甲"))
+        project.Records = New List(Of Runing.AcquisitionResult.Record)
         panel.pendingImportDataTreeView.Tag = project
         Dim other As New Runing.ApplicationData.DataBaseInfo("库乙", "127.0.0.1", "3306", "other", "taoke", "taoke", String.Empty, Runing.ApplicationData.DataType.MySql)
         panel.advancedUploadMyDatabaseComboBox.Items.Add(New KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)("库乙", other))
@@ -122,7 +122,7 @@ Public Class RuleTreeTests
         ClickOnItsTab(panel.advancedUploadStartDebugButton)
         Dim binding As CatalogBinding = panel.sqlStatementTreeView.Tag
         Assert.True(binding.IsBuilt())
-        Assert.Same(other, binding.DataBase2)
+        Assert.Same(other, binding.Database)
     End Sub
 
     <Fact>
@@ -143,7 +143,7 @@ Public Class RuleTreeTests
         Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
         ' The label tree hangs the list fields under 列表及颜色, a name the stand-in hides.
         Dim project As New Runing.SourceCatalog("方案甲")
-        project.PrimaryFields.Add("列表及颜色", New CatalogEntry("列表及颜色", "列表及颜色", ValueKind.Text, project, False))
+        project.PrimaryFields.Add("列表及颜色", New CatalogField("列表及颜色", "列表及颜色", ValueKind.Text, project, False))
         panel.pendingImportDataTreeView.Tag = project
         panel.enableAdvancedUploadCheckBox.Checked = True
         panel.advancedUploadDataNameTextBox.Text = "颜色"
@@ -151,7 +151,7 @@ Public Class RuleTreeTests
         panel.advancedUploadDatabaseRadioButton.Checked = True
         panel.advancedUploadValueTextBox.Text = "红"
         ClickOnItsTab(panel.advancedUploadAddButton)
-        Dim tag As CatalogEntry = project.ExtraFields("颜色")
+        Dim tag As CatalogField = project.ExtraFields("颜色")
 
         ' The match text emptied and the tag hidden: the save is refused.
         _messages = DismissMessageBoxes()

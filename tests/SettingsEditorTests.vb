@@ -100,7 +100,7 @@ Public Class SettingsEditorTests
         panel.tableNameTextBox.Text = "goods"
         ' An advanced-upload project; its tree hangs the list fields under 列表及颜色, a name the stand-in hides.
         Dim project As New Runing.SourceCatalog("方案甲")
-        project.PrimaryFields.Add("列表及颜色", New Runing.SourceCatalog.CatalogEntry("列表及颜色", "列表及颜色", Runing.SourceCatalog.ValueKind.Text, project, False))
+        project.PrimaryFields.Add("列表及颜色", New Runing.SourceCatalog.CatalogField("列表及颜色", "列表及颜色", Runing.SourceCatalog.ValueKind.Text, project, False))
         panel.pendingImportDataTreeView.Tag = project
         panel.enableAdvancedUploadCheckBox.Checked = True
         panel.advancedUploadMyDatabaseComboBox.SelectedIndex = 0

@@ -54,7 +54,7 @@ Public Class TaskEditorTests
     ''' </summary>
     Private Shared Function NewProject() As Runing.SourceCatalog
         Dim project As New Runing.SourceCatalog("方案甲")
-        project.PrimaryFields.Add("列表及颜色", New Runing.SourceCatalog.CatalogEntry("列表及颜色", "列表及颜色", Runing.SourceCatalog.ValueKind.Text, project, False))
+        project.PrimaryFields.Add("列表及颜色", New Runing.SourceCatalog.CatalogField("列表及颜色", "列表及颜色", Runing.SourceCatalog.ValueKind.Text, project, False))
         Return project
     End Function
 
@@ -284,7 +284,7 @@ Public Class TaskEditorTests
         panel.advancedUploadFieldTextBox.Text = "title"
         panel.ValueTextBox.Text = StringTable.GetString(305089435) & "." & titleKey
         ClickOnItsTab(panel.saveRuleButton)
-        Dim stored As Runing.SourceCatalog.CatalogEntry.FieldOption = project.PrimaryFields(titleKey).Options.Last()
+        Dim stored As Runing.SourceCatalog.CatalogField.FieldOption = project.PrimaryFields(titleKey).Options.Last()
         Assert.Equal({"goods", "title"}, {stored.Key, stored.Text})
     End Sub
 
@@ -304,7 +304,7 @@ Public Class TaskEditorTests
         Dim at As Drawing.Point = tree.PointToScreen(New Drawing.Point(column.Bounds.X + 2, column.Bounds.Y + 2))
         Dim drop As New DragEventArgs(New DataObject(GetType(Object()).FullName, New Object() {label, titleKey}), 0, at.X, at.Y, DragDropEffects.All, DragDropEffects.Move)
         GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tree, {drop})
-        Dim stored As Runing.SourceCatalog.CatalogEntry.FieldOption = project.PrimaryFields(titleKey).Options.Last()
+        Dim stored As Runing.SourceCatalog.CatalogField.FieldOption = project.PrimaryFields(titleKey).Options.Last()
         Assert.Equal({"goods", "title"}, {stored.Key, stored.Text})
     End Sub
 
