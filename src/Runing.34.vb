@@ -584,7 +584,7 @@ Partial Public Module Runing
         '失败的采集记录
         Public ErrRecords As List(Of Record)
         '本次采集文件结果保存的地址
-        Public FileAdd As String = String.Empty
+        Public ResultFilePath As String = String.Empty
 
         ''' <summary>
         ''' Both record lists start out empty and AcqTime is the creation time. LoadFromXml

@@ -51,7 +51,7 @@ Partial Public Module Runing
 
                 ' The path is built only once per result. Later exports of the same result
                 ' overwrite that file rather than creating a new one.
-                If FileAdd.Length = 0 Then
+                If ResultFilePath.Length = 0 Then
                     Dim fold As String = e.GetDataLocation()
                     Dim filename As String = e.GetCaseName()
                     ' Turning '/' into '-' keeps a case name such as "a/b" from being read as a
@@ -67,11 +67,11 @@ Partial Public Module Runing
                     ' needs at least one character. A separator is added only if the folder lacks
                     ' one. The date and the case name are joined with nothing between them. For
                     ' example, "D:\data" and case "a/b" give "D:\data\" + yyyy-MM-dd + "a-b.xml".
-                    FileAdd = fold & IIf(fold.Substring(fold.Length - 1, 1) <> System.IO.Path.DirectorySeparatorChar, System.IO.Path.DirectorySeparatorChar, String.Empty) & Format(Date.Now, "yyyy-MM-dd") & filename & ".xml"
+                    ResultFilePath = fold & IIf(fold.Substring(fold.Length - 1, 1) <> System.IO.Path.DirectorySeparatorChar, System.IO.Path.DirectorySeparatorChar, String.Empty) & Format(Date.Now, "yyyy-MM-dd") & filename & ".xml"
                 End If
                 ' The file holds the encrypted text, not readable XML, so readers must decrypt
                 ' with the same ConfigKey.
-                If Not AppUtilities.EncryptToFile(xmldoc.OuterXml, FileAdd, AppUtilities.ConfigKey) Then Throw New IOException(FileAdd)
+                If Not AppUtilities.EncryptToFile(xmldoc.OuterXml, ResultFilePath, AppUtilities.ConfigKey) Then Throw New IOException(ResultFilePath)
                 ' This runs only after the encrypted write has succeeded.
                 e.WriteResultFile()
             Catch ex As Exception
@@ -529,10 +529,10 @@ Partial Public Module Runing
         Private _PicLocation As String
         Private _DataLocation As String
         Private _UploadRules As UpRules
-        Private _HUpRules As String
-        Private _Hur As SourceCatalog
+        Private _CatalogName As String
+        Private _Catalog As SourceCatalog
         Private _OnlyShopping As Boolean
-        Private _OnlyInfomation As Boolean
+        Private _OnlyInformation As Boolean
         Private _Execute As Boolean
         Private _CompleteResultId As List(Of String)
         Public Line As Integer
@@ -543,10 +543,10 @@ Partial Public Module Runing
         Private _AcqShop As Boolean
         Private _CompleteShopId As List(Of String)
         Public WithEvents TimeRun As System.Windows.Forms.Timer
-        Public NexRunTime As Date
+        Public NextRunTime As Date
         Private _State As MissionState
         Private RunThread As Thread
-        Public DemoDtb As ApplicationData.DataBaseInfo
+        Public TaskDatabase As ApplicationData.DataBaseInfo
 
         Public Event MissionOver As MissionOverHandler
         Public Event MissionStart As MissionStartHandler
@@ -655,18 +655,18 @@ Partial Public Module Runing
             _UploadRules = value
         End Sub
 
-        Public Function GetHUpRules() As String
-            Return _HUpRules
+        Public Function GetCatalogName() As String
+            Return _CatalogName
         End Function
-        Public Sub SetHUpRules(ByVal value As String)
-            _HUpRules = value
+        Public Sub SetCatalogName(ByVal value As String)
+            _CatalogName = value
         End Sub
 
-        Public Function GetHur() As SourceCatalog
-            Return _Hur
+        Public Function GetCatalog() As SourceCatalog
+            Return _Catalog
         End Function
-        Public Sub SetHur(ByVal value As SourceCatalog)
-            _Hur = value
+        Public Sub SetCatalog(ByVal value As SourceCatalog)
+            _Catalog = value
         End Sub
 
         Public Function GetOnlyShopping() As Boolean
@@ -676,11 +676,11 @@ Partial Public Module Runing
             _OnlyShopping = value
         End Sub
 
-        Public Function GetOnlyInfomation() As Boolean
-            Return _OnlyInfomation
+        Public Function GetOnlyInformation() As Boolean
+            Return _OnlyInformation
         End Function
-        Public Sub SetOnlyInfomation(ByVal value As Boolean)
-            _OnlyInfomation = value
+        Public Sub SetOnlyInformation(ByVal value As Boolean)
+            _OnlyInformation = value
         End Sub
 
         Public Function GetExecute() As Boolean

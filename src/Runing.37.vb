@@ -54,9 +54,9 @@ Partial Public Module Runing
 
             ' This element is written only when the rules are not Nothing, so anything that reads
             ' the file must handle it being absent.
-            If (Not GetHUpRules() Is Nothing) Then
+            If (Not GetCatalogName() Is Nothing) Then
                 xnl = xmlDoc.CreateElement(StringTable.GetString(305090535))
-                xnl.InnerText = GetHUpRules()
+                xnl.InnerText = GetCatalogName()
                 xndRoot.AppendChild(xnl)
             End If
 
@@ -67,7 +67,7 @@ Partial Public Module Runing
             xndRoot.AppendChild(xnl)
 
             xnl = xmlDoc.CreateElement(StringTable.GetString(305090076))
-            xnl.InnerText = CStr(CInt(GetOnlyInfomation()))
+            xnl.InnerText = CStr(CInt(GetOnlyInformation()))
             xndRoot.AppendChild(xnl)
 
             xnl = xmlDoc.CreateElement(StringTable.GetString(305090109))

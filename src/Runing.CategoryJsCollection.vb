@@ -132,7 +132,7 @@ Partial Public Module Runing
                                     ' The tagged path needs tags and not info-only mode. Otherwise
                                     ' an untagged record is built from the item itself, but never
                                     ' in shopping-only mode.
-                                    If 临时标签.Count > 0 And Not 任务.GetOnlyInfomation() Then
+                                    If 临时标签.Count > 0 And Not 任务.GetOnlyInformation() Then
                                         For 临时标签Index As Integer = 0 To 临时标签.Count - 1
                                             Try
 

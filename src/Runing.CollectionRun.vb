@@ -58,14 +58,14 @@ Partial Public Module Runing
             If item.Value.GetExecute() AndAlso item.Value.GetState() <> MissionState.忽略 AndAlso item.Value.GetState() <> MissionState.采集中 Then
 
 
-                ' A task with DemoDtb skips this check. Otherwise its upload rule must name a
+                ' A task with TaskDatabase skips this check. Otherwise its upload rule must name a
                 ' database known to AppData, or the task is marked unset and not started.
-                If item.Value.DemoDtb Is Nothing AndAlso AppData.GetDataBaseInfos().ContainsKey(item.Value.GetUploadRules().GetDatabase()) = False Then
+                If item.Value.TaskDatabase Is Nothing AndAlso AppData.GetDataBaseInfos().ContainsKey(item.Value.GetUploadRules().GetDatabase()) = False Then
                     item.Value.SetState(MissionState.数据库未设置)
                     GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), DateTime.Now & "采集任务：" & item.Value.GetCaption() & "请先完成数据设置，在进行采集操作。")
                 Else
-                    If item.Value.DemoDtb IsNot Nothing Then
-                        Dim newdb As ApplicationData.DataBaseInfo = item.Value.DemoDtb
+                    If item.Value.TaskDatabase IsNot Nothing Then
+                        Dim newdb As ApplicationData.DataBaseInfo = item.Value.TaskDatabase
 
                         item.Value.SetPicLocation(Application.StartupPath & "\Host.txt")
                         item.Value.SetDataLocation(Application.StartupPath & "\Host.txt")
@@ -123,7 +123,7 @@ Partial Public Module Runing
             task = GetTaskListGrid().Rows(row).Tag
             GetTaskListGrid().Rows(row).Cells("任务状态").Value = task.GetState().ToString
             If task.GetExecute() AndAlso task.GetState() <> MissionState.忽略 AndAlso task.GetAcqTimes().Count > 0 Then
-                GetTaskListGrid().Rows(row).Cells("下次启动").Value = task.NexRunTime.TimeOfDay.ToString
+                GetTaskListGrid().Rows(row).Cells("下次启动").Value = task.NextRunTime.TimeOfDay.ToString
             Else
                 GetTaskListGrid().Rows(row).Cells("下次启动").Value = String.Empty
             End If

@@ -50,9 +50,9 @@ Partial Public Module Runing
                     If OptionEnabled Then
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100848))
                         '发布到术语部落
-                        If result.Task.GetHUpRules() IsNot Nothing Then
-                            result.Task.GetHur().Records = result.Records '给shuyuaction添加结果
-                            Dim binding As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
+                        If result.Task.GetCatalogName() IsNot Nothing Then
+                            result.Task.GetCatalog().Records = result.Records '给shuyuaction添加结果
+                            Dim binding As New SourceCatalog.CatalogBinding(result.Task.GetCatalog().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
                             If binding.RunAll() Then
                                 GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100819) & result.ErrRecords.Count & StringTable.GetString(305101308))
                             Else
@@ -246,9 +246,9 @@ Partial Public Module Runing
                         If OptionEnabled Then
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100848))
                             '发布到术语部落
-                            If result.Task.GetHUpRules() IsNot Nothing Then
-                                result.Task.GetHur().Records = result.Records '给shuyuaction添加结果
-                                Dim binding As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
+                            If result.Task.GetCatalogName() IsNot Nothing Then
+                                result.Task.GetCatalog().Records = result.Records '给shuyuaction添加结果
+                                Dim binding As New SourceCatalog.CatalogBinding(result.Task.GetCatalog().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
                                 If binding.RunAll() Then
                                     GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100819) & result.ErrRecords.Count & StringTable.GetString(305101308))
                                 Else
@@ -370,9 +370,9 @@ Partial Public Module Runing
                 If OptionEnabled Then
                     GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100848))
                     '发布到术语部落
-                    If result.Task.GetHUpRules() IsNot Nothing Then
-                        result.Task.GetHur().Records = result.Records '给shuyuaction添加结果
-                        Dim binding As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
+                    If result.Task.GetCatalogName() IsNot Nothing Then
+                        result.Task.GetCatalog().Records = result.Records '给shuyuaction添加结果
+                        Dim binding As New SourceCatalog.CatalogBinding(result.Task.GetCatalog().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
                         If binding.RunAll() Then
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100819) & result.ErrRecords.Count & StringTable.GetString(305101308))
                         Else
@@ -427,9 +427,9 @@ Partial Public Module Runing
                 If OptionEnabled Then
                     GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100848))
                     '发布到术语部落
-                    If result.Task.GetHUpRules() IsNot Nothing Then
-                        result.Task.GetHur().Records = result.Records '给shuyuaction添加结果
-                        Dim binding As New SourceCatalog.CatalogBinding(result.Task.GetHur().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
+                    If result.Task.GetCatalogName() IsNot Nothing Then
+                        result.Task.GetCatalog().Records = result.Records '给shuyuaction添加结果
+                        Dim binding As New SourceCatalog.CatalogBinding(result.Task.GetCatalog().Nodes, AppData.GetDataBaseInfos()(result.Task.GetUploadRules().GetDatabase()), Nothing)
                         If binding.RunAll() Then
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305100819) & result.ErrRecords.Count & StringTable.GetString(305101308))
                         Else

@@ -54,8 +54,8 @@ Partial Module Runing
         Dim nowStamp As String
         Dim idIndex As Integer
         Try
-            If result.Task.DemoDtb IsNot Nothing Then
-                dbInfo = result.Task.DemoDtb
+            If result.Task.TaskDatabase IsNot Nothing Then
+                dbInfo = result.Task.TaskDatabase
             Else
                 dbInfo = AppData.GetDataBaseInfos()(result.UploadRule.GetDatabase())
             End If

@@ -7,8 +7,8 @@ Partial Public Module Runing
         Try
             Dim errMsg As String = String.Empty
             Dim dbInfo As ApplicationData.DataBaseInfo
-            If Not result.Task.DemoDtb Is Nothing Then
-                dbInfo = result.Task.DemoDtb
+            If Not result.Task.TaskDatabase Is Nothing Then
+                dbInfo = result.Task.TaskDatabase
             Else
                 dbInfo = AppData.GetDataBaseInfos()(result.UploadRule.GetDatabase())
             End If

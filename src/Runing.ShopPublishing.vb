@@ -14,8 +14,8 @@ Partial Module Runing
             Dim addonTable As String
             Dim tablePrefix As String
 
-            If result.Task.DemoDtb IsNot Nothing Then
-                dbInfo = result.Task.DemoDtb
+            If result.Task.TaskDatabase IsNot Nothing Then
+                dbInfo = result.Task.TaskDatabase
             Else
                 dbInfo = AppData.GetDataBaseInfos()(result.UploadRule.GetDatabase())
             End If

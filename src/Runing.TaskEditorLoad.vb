@@ -94,7 +94,7 @@ Partial Module Runing
 
                     FormStep = 4
                     .onlyGuideProductsCheckBox.Checked = CurrentTask.GetOnlyShopping()
-                    .articlesOnlyCheckBox.Checked = CurrentTask.GetOnlyInfomation()
+                    .articlesOnlyCheckBox.Checked = CurrentTask.GetOnlyInformation()
 
                     ' An empty keyword turns the keyword filter off. GetKeyword must not return
                     ' Nothing, or Length throws.
@@ -467,9 +467,9 @@ Partial Module Runing
 
 
                 FormStep = 7
-                ' Without HUpRules the task uploads to a database chosen by GetDatabase; with it, a
-                ' project file is loaded at step 17 instead.
-                If CurrentTask.GetHUpRules() Is Nothing Then
+                ' Without a catalog name the task uploads to the database GetDatabase names; with one,
+                ' a project file is loaded at step 17 instead.
+                If CurrentTask.GetCatalogName() Is Nothing Then
                     If AppData.GetDataBaseInfos().ContainsKey(CurrentTask.GetUploadRules().GetDatabase) Then
                         For i As Integer = 0 To .DatabaseComboBox.Items.Count - 1
                             If CurrentTask.GetUploadRules().GetDatabase = CType(.DatabaseComboBox.Items(i), KeyValuePair(Of String, ApplicationData.DataBaseInfo)).Key Then
@@ -514,7 +514,7 @@ Partial Module Runing
                 .AddInternalLinkCheckBox.Checked = CurrentTask.GetUploadRules().GetKeyLinkTable.Length > 0
                 .PseudoOriginalTitleCheckBox.Checked = CurrentTask.GetUploadRules().GetRewriteTitle
                 .PseudoOriginalBodyCheckBox.Checked = CurrentTask.GetUploadRules().GetRewriteContent
-                If CurrentTask.GetHUpRules() Is Nothing Then
+                If CurrentTask.GetCatalogName() Is Nothing Then
                     If CurrentTask.GetUploadRules().GetSpecialVersionNum > 0 Then
                         .galleryArticleCountNumericUpDown.Value = CurrentTask.GetUploadRules().GetSpecialVersionNum
                         ' Tag is True only while Checked is being assigned here and is Nothing
@@ -620,15 +620,15 @@ Partial Module Runing
 
                 FormStep = 17
                 ._taskNameTextBox.Text = CurrentTask.GetCaption()
-                If CurrentTask.GetHUpRules() Is Nothing Then
+                If CurrentTask.GetCatalogName() Is Nothing Then
                     Dim classIds As New List(Of String)
                     Dim classTables As New List(Of DataTable)
                     Dim classId As String = CurrentTask.GetUploadRules().GetTypeId
                     Dim DbInfo As ApplicationData.DataBaseInfo
-                    ' A task's own DemoDtb takes precedence. Otherwise GetDatabase must be a key in
+                    ' A task's own TaskDatabase takes precedence. Otherwise GetDatabase must be a key in
                     ' GetDataBaseInfos or the lookup throws.
-                    If Not CurrentTask.DemoDtb Is Nothing Then
-                        DbInfo = CurrentTask.DemoDtb
+                    If Not CurrentTask.TaskDatabase Is Nothing Then
+                        DbInfo = CurrentTask.TaskDatabase
                     Else
                         DbInfo = AppData.GetDataBaseInfos()(CurrentTask.GetUploadRules().GetDatabase)
                     End If
@@ -793,9 +793,9 @@ Partial Module Runing
                     End If
 
                 Else
-                    ' The project path is built from the startup folder and HUpRules. If the file
+                    ' The project path is built from the startup folder and the catalog name. If the file
                     ' is missing, the user is warned and the project is not loaded.
-                    Dim ProjectPath As String = Application.StartupPath & StringTable.GetString(305089906) & CurrentTask.GetHUpRules() & StringTable.GetString(305089860)
+                    Dim ProjectPath As String = Application.StartupPath & StringTable.GetString(305089906) & CurrentTask.GetCatalogName() & StringTable.GetString(305089860)
                     If System.IO.File.Exists(ProjectPath) Then
                         LoadProject(ProjectPath)
                         .enableAdvancedUploadCheckBox.Checked = True

@@ -889,7 +889,7 @@ Partial Public Module Runing
                             .SetUrl(GetTaskManageGroup().collectionLinkTextBox.Text)
                             .SetKeyword(CStr(IIf(GetTaskManageGroup().keywordCheckBox.Checked, GetTaskManageGroup().keywordTextBox.Text, String.Empty)))
                             .SetOnlyShopping(GetTaskManageGroup().onlyGuideProductsCheckBox.Checked)
-                            .SetOnlyInfomation(GetTaskManageGroup().articlesOnlyCheckBox.Checked)
+                            .SetOnlyInformation(GetTaskManageGroup().articlesOnlyCheckBox.Checked)
                             If CInt(AppUtilities.UserName) = 0 Then
                                 .SetPage(New Point(1, 1))
                             Else
@@ -937,7 +937,7 @@ Partial Public Module Runing
                     ' pendingImportDataTreeView.Tag must hold a SourceCatalog. Any other type makes the cast
                     ' throw.
                     Dim project As Runing.SourceCatalog = CType(GetTaskManageGroup().pendingImportDataTreeView.Tag, Runing.SourceCatalog)
-                    .SetHUpRules(project.TemplateName)
+                    .SetCatalogName(project.TemplateName)
                 End If
 
                 ' The picture location is set only when downloadImagesCheckBox is checked, and is an empty string

@@ -41,14 +41,14 @@ Partial Public Module Runing
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305089947)) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
                     End If
                 End If
-                If GetHUpRules() IsNot Nothing AndAlso GetHur() Is Nothing Then
-                    SetHur(New SourceCatalog())
-                    Dim catalogFile As String = System.Windows.Forms.Application.StartupPath & StringTable.GetString(305089906) & GetHUpRules() & StringTable.GetString(305089860)
+                If GetCatalogName() IsNot Nothing AndAlso GetCatalog() Is Nothing Then
+                    SetCatalog(New SourceCatalog())
+                    Dim catalogFile As String = System.Windows.Forms.Application.StartupPath & StringTable.GetString(305089906) & GetCatalogName() & StringTable.GetString(305089860)
                     If Not System.IO.File.Exists(catalogFile) Then
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305089881)) : SetHur(Nothing) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305089881)) : SetCatalog(Nothing) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
                     End If
-                    If Not GetHur().LoadFromFile(catalogFile) Then
-                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305089794)) : SetHur(Nothing) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
+                    If Not GetCatalog().LoadFromFile(catalogFile) Then
+                        GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & GetCaption() & StringTable.GetString(305089794)) : SetCatalog(Nothing) : SetState(MissionState.采集出错) : RefreshTaskGrid() : Exit Sub
                     End If
                 End If
                 ' With no scheduled times the task runs at once through the timer handler.
@@ -65,7 +65,7 @@ Partial Public Module Runing
                         ' of now. Entries within that second count as passed, so the timer is
                         ' never armed with a near-zero wait.
                         If GetAcqTimes()(n).TimeOfDay > Now.AddSeconds(1).TimeOfDay Then
-                            Me.NexRunTime = GetAcqTimes()(n)
+                            Me.NextRunTime = GetAcqTimes()(n)
                             CurrentTime = Now
                             ' Only the time of day counts. The wait is the seconds left until that
                             ' time plus one, in milliseconds: at 08:00:00 with an entry of
@@ -190,8 +190,8 @@ Partial Public Module Runing
             SetExecute(CBool(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090109)).InnerText))
             SetOnlyShopping(CBool(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090063)).InnerText))
             ' Optional elements: when one is absent, the current value is left as it was.
-            If Not (RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090076)) Is Nothing) Then SetOnlyInfomation(CBool(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090076)).InnerText))
-            If Not (RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090535)) Is Nothing) Then SetHUpRules(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090535)).InnerText)
+            If Not (RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090076)) Is Nothing) Then SetOnlyInformation(CBool(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090076)).InnerText))
+            If Not (RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090535)) Is Nothing) Then SetCatalogName(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090535)).InnerText)
             ' A pair of zeros means unset and becomes Empty; 3 and 10 give Point(3, 10).
             SetPage(CType(IIf(pageFrom = 0 AndAlso pageTo = 0, Point.Empty, New Point(pageFrom, pageTo)), Point))
             SetPicLocation(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090552)).InnerText)
@@ -237,7 +237,7 @@ Partial Public Module Runing
                 ' required.
                 If RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090390))(StringTable.GetString(305090360)) IsNot Nothing Then Extension = RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090390))(StringTable.GetString(305090360)).InnerText
 
-                Me.DemoDtb = New ApplicationData.DataBaseInfo(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090390))(StringTable.GetString(305090166)).InnerText, RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090390))(StringTable.GetString(305090317)).InnerText, Extension, RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090390))(StringTable.GetString(305090335)).InnerText, RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090390))(StringTable.GetString(305086727)).InnerText, RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090390))(StringTable.GetString(305090320)).InnerText, RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090390))(StringTable.GetString(305088737)).InnerText, CType(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090390))(StringTable.GetString(305088719)).InnerText, ApplicationData.DataType))
+                Me.TaskDatabase = New ApplicationData.DataBaseInfo(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090390))(StringTable.GetString(305090166)).InnerText, RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090390))(StringTable.GetString(305090317)).InnerText, Extension, RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090390))(StringTable.GetString(305090335)).InnerText, RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090390))(StringTable.GetString(305086727)).InnerText, RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090390))(StringTable.GetString(305090320)).InnerText, RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090390))(StringTable.GetString(305088737)).InnerText, CType(RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305090390))(StringTable.GetString(305088719)).InnerText, ApplicationData.DataType))
             End If
             Dim 调度节点 As XmlNode = RunXmlDoc(StringTable.GetString(305090232))(StringTable.GetString(305087092))
             For n = 0 To 调度节点.ChildNodes.Count - 1
@@ -272,28 +272,28 @@ Partial Public Module Runing
                     ' If this lookup or any step below throws, the catch skips the whole element
                     ' and the file is still written without it. The element is appended only once
                     ' complete, so it is never half-written.
-                    DemoDtb = AppData.GetDataBaseInfos()(GetUploadRules().GetDatabase())
+                    TaskDatabase = AppData.GetDataBaseInfos()(GetUploadRules().GetDatabase())
                     配置节 = GetXmlDoc().CreateElement(StringTable.GetString(305090390))
                     Dim Child As XmlElement = GetXmlDoc().CreateElement(StringTable.GetString(305090166))
-                    Child.InnerText = DemoDtb.Caption
+                    Child.InnerText = TaskDatabase.Caption
                     配置节.AppendChild(Child)
                     Child = GetXmlDoc().CreateElement(StringTable.GetString(305088719))
-                    Child.InnerText = CStr(DemoDtb.DataBaseType)
+                    Child.InnerText = CStr(TaskDatabase.DataBaseType)
                     配置节.AppendChild(Child)
                     Child = GetXmlDoc().CreateElement(StringTable.GetString(305090317))
-                    Child.InnerText = DemoDtb.Address
+                    Child.InnerText = TaskDatabase.Address
                     配置节.AppendChild(Child)
                     Child = GetXmlDoc().CreateElement(StringTable.GetString(305090335))
-                    Child.InnerText = DemoDtb.DataBase
+                    Child.InnerText = TaskDatabase.DataBase
                     配置节.AppendChild(Child)
                     Child = GetXmlDoc().CreateElement(StringTable.GetString(305086727))
-                    Child.InnerText = DemoDtb.User
+                    Child.InnerText = TaskDatabase.User
                     配置节.AppendChild(Child)
                     Child = GetXmlDoc().CreateElement(StringTable.GetString(305090320))
-                    Child.InnerText = DemoDtb.Password
+                    Child.InnerText = TaskDatabase.Password
                     配置节.AppendChild(Child)
                     Child = GetXmlDoc().CreateElement(StringTable.GetString(305088737))
-                    Child.InnerText = DemoDtb.TablePrefix
+                    Child.InnerText = TaskDatabase.TablePrefix
                     配置节.AppendChild(Child)
                     ' No extension child is written; LoadTaskConfig falls back to its default for
                     ' it.

@@ -110,8 +110,8 @@ Public Class DataTests
 
         result.ExportRecordsToFile(task)
         ' The file is named by the day and the case name, whose "/" would make a folder.
-        Assert.Equal(Path.Combine(_folder, Format(Date.Now, "yyyy-MM-dd") & "女装-连衣裙.xml"), result.FileAdd)
-        Dim root As XmlElement = ReadEncrypted(result.FileAdd).DocumentElement
+        Assert.Equal(Path.Combine(_folder, Format(Date.Now, "yyyy-MM-dd") & "女装-连衣裙.xml"), result.ResultFilePath)
+        Dim root As XmlElement = ReadEncrypted(result.ResultFilePath).DocumentElement
         ' A record that failed is written once, among the error records.
         Assert.Equal(1, root("Records").ChildNodes.Count)
         Assert.Equal(1, root("ErrRecords").ChildNodes.Count)
@@ -304,7 +304,7 @@ Public Class TaskRunTests
         Dim task As AcquisitionTask = NewTask("定时", "主站", Date.Now.AddMinutes(-1), Date.Now.AddMinutes(10))
         task.ExecuteMission(3)
         Assert.Equal(MissionState.排队中, task.GetState())
-        Assert.Equal(task.GetAcqTimes()(1), task.NexRunTime)
+        Assert.Equal(task.GetAcqTimes()(1), task.NextRunTime)
         Assert.True(task.GetTimeRun().Enabled)
         Assert.InRange(task.GetTimeRun().Interval, 599000, 601000)
 

@@ -163,7 +163,7 @@ Public Class ResultExportTests
         result.ExportRecordsToFile(task)
         ' The names LoadFromXml reads Score, Content, Date, Reply and ReplyDate from (digits under
         ' the stand-in, which no XML reader takes as names: the text is searched).
-        Dim text As String = AppUtilities.DecryptFile(result.FileAdd, AppUtilities.ConfigKey)
+        Dim text As String = AppUtilities.DecryptFile(result.ResultFilePath, AppUtilities.ConfigKey)
         Dim fields As String() = {"5", "很好", "2024-05-02", "谢谢", "2024-05-03"}
         Dim names As String() = {305087326, 305087313, 305087292, 305087245, 305087263}.Select(Function(id) StringTable.GetString(id)).ToArray()
         Assert.Contains("<Nick>买家</Nick>" & String.Concat(names.Select(Function(name, i) "<" & name & ">" & fields(i) & "</" & name & ">")) & "</Rate>", text)
@@ -176,8 +176,8 @@ Public Class ResultExportTests
         task.SetDataLocation(Path.Combine(_folder, "无此目录"))
         Dim result As AcquisitionResult = NewResult(task)
         result.ExportRecordsToFile(task)
-        Assert.False(File.Exists(result.FileAdd))
-        Assert.True(PumpUntil(Function() GetTaskLogListBox().Items.Cast(Of String)().Any(Function(line) line.Contains(result.FileAdd))))
+        Assert.False(File.Exists(result.ResultFilePath))
+        Assert.True(PumpUntil(Function() GetTaskLogListBox().Items.Cast(Of String)().Any(Function(line) line.Contains(result.ResultFilePath))))
     End Sub
 End Class
 
@@ -237,7 +237,7 @@ Public Class TaskStateTests
         Assert.True(PumpUntil(Function() GetTaskLogListBox().Items.Cast(Of String)().Any(Function(line) line.Contains(StringTable.GetString(305089584) & "甲"))))
         ' An advanced-upload project whose file is missing, at the first run and the next.
         Dim noProject As AcquisitionTask = NewTask("乙", Date.Now.AddMinutes(10))
-        noProject.SetHUpRules("无此方案" & Guid.NewGuid().ToString("N"))
+        noProject.SetCatalogName("无此方案" & Guid.NewGuid().ToString("N"))
         noProject.ExecuteMission(2)
         noProject.ExecuteMission(2)
         Assert.Equal(MissionState.采集出错, noProject.GetState())
