@@ -49,7 +49,7 @@ Partial Class OptionsPanel
     Friend WithEvents loopStorageGroupBox As System.Windows.Forms.GroupBox
     Friend WithEvents loopStorageTreeView As System.Windows.Forms.TreeView
     Friend WithEvents loopStorageToolStrip As System.Windows.Forms.ToolStrip
-    Friend WithEvents toolStripMenuButton As System.Windows.Forms.ToolStripDropDownButton
+    Friend WithEvents loopDropDownButton As System.Windows.Forms.ToolStripDropDownButton
     Friend WithEvents advancedUploadOpenButton As System.Windows.Forms.Button
     Friend WithEvents storageTestTabPage As System.Windows.Forms.TabPage
     Friend WithEvents executionResultLabel As System.Windows.Forms.Label
@@ -58,7 +58,7 @@ Partial Class OptionsPanel
     Friend WithEvents fileInfoPanel As System.Windows.Forms.Panel
     Friend WithEvents fileInfoLabel As System.Windows.Forms.Label
     Friend WithEvents storageTestToolStrip As System.Windows.Forms.ToolStrip
-    Friend WithEvents toolStripFileMenuButton As System.Windows.Forms.ToolStripDropDownButton
+    Friend WithEvents fileDropDownButton As System.Windows.Forms.ToolStripDropDownButton
     Friend WithEvents openCollectionFileMenuItem As System.Windows.Forms.ToolStripMenuItem
     ''' <summary>
     ''' Clicking the main part of a ToolStripSplitButton raises ButtonClick. Choosing an entry from

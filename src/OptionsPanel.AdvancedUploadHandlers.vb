@@ -208,10 +208,10 @@ Partial Public NotInheritable Class OptionsPanel
         If e.Data.GetDataPresent(GetType(TreeNode)) = False Then
             Exit Sub
         End If
-        Dim tnNode As TreeNode = CType(e.Data.GetData(GetType(TreeNode)), TreeNode)
+        Dim movingNode As TreeNode = CType(e.Data.GetData(GetType(TreeNode)), TreeNode)
         ' Effect stays None for nodes from another tree, so only moves within the same tree are
         ' accepted.
-        If tnNode.TreeView Is sender Then e.Effect = DragDropEffects.Move
+        If movingNode.TreeView Is sender Then e.Effect = DragDropEffects.Move
     End Sub
 
     Private Sub BeginTreeNodeDrag(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ItemDragEventArgs)

@@ -746,10 +746,10 @@ Partial Public NotInheritable Class OptionsPanel
         Next
 
         '== 高级上传：菜单与工具栏
-        toolStripMenuButton = New ToolStripDropDownButton("循环")
+        loopDropDownButton = New ToolStripDropDownButton("循环")
         loopAcquisitionDataMenuItem = New ToolStripMenuItem("循环采集数据")
         loopRatesMenuItem = New ToolStripMenuItem("循环评价")
-        toolStripMenuButton.DropDownItems.AddRange(New ToolStripItem() {loopAcquisitionDataMenuItem, loopRatesMenuItem})
+        loopDropDownButton.DropDownItems.AddRange(New ToolStripItem() {loopAcquisitionDataMenuItem, loopRatesMenuItem})
         toolStripSeparator7 = New ToolStripSeparator()
         insertToolStripButton = New ToolStripButton("插入")
         updateToolStripButton = New ToolStripButton("更新")
@@ -758,10 +758,10 @@ Partial Public NotInheritable Class OptionsPanel
         toolStripSeparator8 = New ToolStripSeparator()
         refreshToolStripButton = New ToolStripButton("刷新")
         insertToolStripButton.Checked = True
-        loopStorageToolStrip.Items.AddRange(New ToolStripItem() {toolStripMenuButton, toolStripSeparator7, insertToolStripButton, updateToolStripButton, deleteToolStripButton, customStatementToolStripButton, toolStripSeparator8, refreshToolStripButton})
-        toolStripFileMenuButton = New ToolStripDropDownButton("文件")
+        loopStorageToolStrip.Items.AddRange(New ToolStripItem() {loopDropDownButton, toolStripSeparator7, insertToolStripButton, updateToolStripButton, deleteToolStripButton, customStatementToolStripButton, toolStripSeparator8, refreshToolStripButton})
+        fileDropDownButton = New ToolStripDropDownButton("文件")
         openCollectionFileMenuItem = New ToolStripMenuItem("打开采集结果文件")
-        toolStripFileMenuButton.DropDownItems.Add(openCollectionFileMenuItem)
+        fileDropDownButton.DropDownItems.Add(openCollectionFileMenuItem)
         advancedUploadDebugSplitButton = New ToolStripSplitButton("调试设置")
         stepExecuteMenuItem = New ToolStripMenuItem("默认设置") With {.Checked = True}
         continuousExecuteMenuItem = New ToolStripMenuItem("自定义设置")
@@ -770,7 +770,7 @@ Partial Public NotInheritable Class OptionsPanel
         storeAllRecordsMenuItem = New ToolStripMenuItem("存储全部记录") With {.Enabled = False}
         advancedUploadDebugSplitButton.DropDownItems.AddRange(New ToolStripItem() {stepExecuteMenuItem, continuousExecuteMenuItem, toolStripSeparator1, storeOneRecordMenuItem, storeAllRecordsMenuItem})
         advancedUploadStartDebugButton = New ToolStripButton("开始调试")
-        storageTestToolStrip.Items.AddRange(New ToolStripItem() {toolStripFileMenuButton, advancedUploadDebugSplitButton, advancedUploadStartDebugButton})
+        storageTestToolStrip.Items.AddRange(New ToolStripItem() {fileDropDownButton, advancedUploadDebugSplitButton, advancedUploadStartDebugButton})
         advancedUploadEditContextMenuStrip = New ContextMenuStrip(_components)
         addCustomDataMenuItem = New ToolStripMenuItem("添加自定义数据")
         removeCustomDataMenuItem = New ToolStripMenuItem("删除自定义数据")
@@ -990,8 +990,8 @@ Partial Public NotInheritable Class OptionsPanel
         AddHandler copySelectedMenuItem.Click, AddressOf CopySelectedItem
         AddHandler copyAllMenuItem.Click, AddressOf CopyAllItems
         AddHandler goToSelectedMenuItem.Click, AddressOf OpenSelectedItem
-        ControlGroups = New Dictionary(Of Control, Integer)
-        _entries = New List(Of String)
+        HelpEntryIndexes = New Dictionary(Of Control, Integer)
+        _helpEntries = New List(Of String)
     End Sub
 
     Private Shared Function Place(Of T As Control)(ByVal parent As Control, ByVal c As T, ByVal x As Integer, ByVal y As Integer, ByVal w As Integer, ByVal h As Integer, Optional ByVal text As String = Nothing) As T

@@ -17,11 +17,11 @@ Partial Public NotInheritable Class OptionsPanel
 #Region "设置窗体处理"
     ''' <summary> 获取选定指定一级控件 </summary>
     Public Sub ShowHelpForControl(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        ' ControlGroups maps a sender control to an index into _entries, and clicks from controls
+        ' HelpEntryIndexes maps a sender control to an index into _helpEntries, and clicks from controls
         ' not in the map are ignored. Each entry must contain the separator, because IndexOf
         ' returning -1 would make the first Substring call fail.
-        If Me.ControlGroups.ContainsKey(sender) Then
-            Dim 数据 As String = Me._entries(Me.ControlGroups(sender))
+        If Me.HelpEntryIndexes.ContainsKey(sender) Then
+            Dim 数据 As String = Me._helpEntries(Me.HelpEntryIndexes(sender))
             Dim 分隔符号 As Integer = 数据.IndexOf(StringTable.GetString(305075597))   '查找字符的位置
             ' The entry is split at the first separator only. The text after it may contain
             ' further separators, and the +1 assumes the separator is one character long.

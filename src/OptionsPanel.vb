@@ -14,14 +14,14 @@ Partial Public NotInheritable Class OptionsPanel
     ''' number. There is no initializer, so the field is Nothing until some code assigns a
     ''' dictionary. Being Public, it can be replaced or cleared by any caller that holds this panel.
     ''' </summary>
-    Public ControlGroups As Dictionary(Of Control, Integer)
+    Public HelpEntryIndexes As Dictionary(Of Control, Integer)
 
     ''' <summary>
     ''' Private, so only code inside this class, in any of its partial files, can read or write it.
     ''' There is no initializer, so it is Nothing until a list is assigned. A List(Of String) keeps
     ''' insertion order, allows duplicate strings and accepts Nothing as an element.
     ''' </summary>
-    Private _entries As List(Of String)
+    Private _helpEntries As List(Of String)
 
     ''' <summary>
     ''' A Public field, not a property, so any holder of the panel can swap the whole list or change
