@@ -22,8 +22,6 @@ Partial Public NotInheritable Class OptionsPanel
     ''' <summary>
     ''' Any code can assign these Public fields, not just this class. Changing one to Private or
     ''' Friend breaks every caller outside the class that reaches it.
-    ''' </summary>
-    ''' <summary>
     ''' Act on SelectedPath only when ShowDialog returns DialogResult.OK. After Cancel the property
     ''' still holds whatever path it had before, so reading it anyway reuses an earlier folder.
     ''' </summary>
