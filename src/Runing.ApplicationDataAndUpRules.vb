@@ -125,59 +125,59 @@ Partial Public Module Runing
                 ' ends the load with False. Items added before that stay in the collections, since
                 ' nothing here clears them.
                 Try
-                    Dim xd As New XmlDocument()
-                    Dim t = AppUtilities.DecryptFile("存储信息.xml", AppUtilities.ConfigKey)
-                    If t.Length = 0 Then Return False
-                    xd.LoadXml(t)
-                    If xd("Data") Is Nothing Then Return False
-                    Dim d1 = xd("Data")("数据库连接信息")
-                    Dim d2 = xd("Data")("高级图片采集设置")
-                    Dim d3 = xd("Data")("时尚搭配采集设置")
-                    Dim d4 = xd("Data")("图片关键词分割设置")
-                    Dim d5 = xd("Data")("淘宝PID保存信息")
-                    For i = 0 To d1.ChildNodes.Count - 1
+                    Dim doc As New XmlDocument()
+                    Dim configText = AppUtilities.DecryptFile("存储信息.xml", AppUtilities.ConfigKey)
+                    If configText.Length = 0 Then Return False
+                    doc.LoadXml(configText)
+                    If doc("Data") Is Nothing Then Return False
+                    Dim databaseSection = doc("Data")("数据库连接信息")
+                    Dim watermarkSection = doc("Data")("高级图片采集设置")
+                    Dim thumbnailSection = doc("Data")("时尚搭配采集设置")
+                    Dim smallPictureSection = doc("Data")("图片关键词分割设置")
+                    Dim templateSection = doc("Data")("淘宝PID保存信息")
+                    For i = 0 To databaseSection.ChildNodes.Count - 1
                         Dim port = "3306"
-                        If Not d1.ChildNodes(i)("端口") Is Nothing Then
-                            port = d1.ChildNodes(i)("端口").InnerText()
+                        If Not databaseSection.ChildNodes(i)("端口") Is Nothing Then
+                            port = databaseSection.ChildNodes(i)("端口").InnerText()
                         End If
-                        Dim newitem As New DataBaseInfo(d1.ChildNodes(i)("名称").InnerText(),
-                                                    d1.ChildNodes(i)("地址").InnerText(),
+                        Dim connection As New DataBaseInfo(databaseSection.ChildNodes(i)("名称").InnerText(),
+                                                    databaseSection.ChildNodes(i)("地址").InnerText(),
                                                     port,
-                                                    d1.ChildNodes(i)("数据库").InnerText(),
-                                                    d1.ChildNodes(i)("用户名").InnerText(),
-                                                    d1.ChildNodes(i)("密码").InnerText(),
-                                                    d1.ChildNodes(i)("前缀").InnerText(),
-                                                    CByte(d1.ChildNodes(i)("类型").InnerText()))
-                        GetDataBaseInfos().Add(newitem.Caption, newitem)
+                                                    databaseSection.ChildNodes(i)("数据库").InnerText(),
+                                                    databaseSection.ChildNodes(i)("用户名").InnerText(),
+                                                    databaseSection.ChildNodes(i)("密码").InnerText(),
+                                                    databaseSection.ChildNodes(i)("前缀").InnerText(),
+                                                    CByte(databaseSection.ChildNodes(i)("类型").InnerText()))
+                        GetDataBaseInfos().Add(connection.Caption, connection)
                     Next
-                    For i = 0 To d2.ChildNodes.Count - 1
+                    For i = 0 To watermarkSection.ChildNodes.Count - 1
                         ' The 角色 element supplies the watermark image path.
-                        Dim t2 = New Watermark(d2.ChildNodes(i)("名称").InnerText(),
-                                                       d2.ChildNodes(i)("角色").InnerText(),
-                                                       CByte(d2.ChildNodes(i)("位置").InnerText()),
-                                                       New Point(CInt(d2.ChildNodes(i)("偏移")("X").InnerText()),
-                                                                 CInt(d2.ChildNodes(i)("偏移")("Y").InnerText()))
+                        Dim watermarkPreset = New Watermark(watermarkSection.ChildNodes(i)("名称").InnerText(),
+                                                       watermarkSection.ChildNodes(i)("角色").InnerText(),
+                                                       CByte(watermarkSection.ChildNodes(i)("位置").InnerText()),
+                                                       New Point(CInt(watermarkSection.ChildNodes(i)("偏移")("X").InnerText()),
+                                                                 CInt(watermarkSection.ChildNodes(i)("偏移")("Y").InnerText()))
                                                        )
-                        GetWatermarks().Add(t2.Name, t2)
+                        GetWatermarks().Add(watermarkPreset.Name, watermarkPreset)
                     Next
-                    For i = 0 To d3.ChildNodes.Count - 1
-                        Dim t3 = New PictureSize(d3.ChildNodes(i)("名称").InnerText(),
-                                                       New Point(CInt(d3.ChildNodes(i)("偏移")("X").InnerText()),
-                                                                 CInt(d3.ChildNodes(i)("偏移")("Y").InnerText()))
+                    For i = 0 To thumbnailSection.ChildNodes.Count - 1
+                        Dim thumbnailSize = New PictureSize(thumbnailSection.ChildNodes(i)("名称").InnerText(),
+                                                       New Point(CInt(thumbnailSection.ChildNodes(i)("偏移")("X").InnerText()),
+                                                                 CInt(thumbnailSection.ChildNodes(i)("偏移")("Y").InnerText()))
                                                     )
-                        GetThumbnailSizes().Add(t3.Name, t3)
+                        GetThumbnailSizes().Add(thumbnailSize.Name, thumbnailSize)
                     Next
-                    For i = 0 To d4.ChildNodes.Count - 1
-                        Dim t4 = New PictureSize(d4.ChildNodes(i)("名称").InnerText(),
-                                                       New Point(CInt(d4.ChildNodes(i)("偏移")("X").InnerText()),
-                                                                 CInt(d4.ChildNodes(i)("偏移")("Y").InnerText()))
+                    For i = 0 To smallPictureSection.ChildNodes.Count - 1
+                        Dim smallPictureSize = New PictureSize(smallPictureSection.ChildNodes(i)("名称").InnerText(),
+                                                       New Point(CInt(smallPictureSection.ChildNodes(i)("偏移")("X").InnerText()),
+                                                                 CInt(smallPictureSection.ChildNodes(i)("偏移")("Y").InnerText()))
                                                     )
-                        GetSmallPictureSizes().Add(t4.Name, t4)
+                        GetSmallPictureSizes().Add(smallPictureSize.Name, smallPictureSize)
                     Next
-                    For i = 0 To d5.ChildNodes.Count - 1
+                    For i = 0 To templateSection.ChildNodes.Count - 1
                         ' Name holds 名称 and Content holds the PID, keyed by the name.
-                        Dim t5 = New ContentTemplate(d5.ChildNodes(i)("名称").InnerText(), d5.ChildNodes(i)("PID").InnerText())
-                        GetContentTemplates().Add(t5.Name, t5)
+                        Dim templateEntry = New ContentTemplate(templateSection.ChildNodes(i)("名称").InnerText(), templateSection.ChildNodes(i)("PID").InnerText())
+                        GetContentTemplates().Add(templateEntry.Name, templateEntry)
                     Next
                     Return True
                 Catch ex As Exception
@@ -218,29 +218,29 @@ Partial Public Module Runing
         ''' </summary>
         Public Function LoadKeywords(path As String) As Boolean
             If System.IO.File.Exists(path) Then
-                Dim a = System.IO.File.ReadAllText(path)
+                Dim fileText = System.IO.File.ReadAllText(path)
                 ' Lines are split on CRLF only, so a file with bare LF endings becomes one line
                 ' and one group.
-                Dim b = a.Split({vbCrLf}, StringSplitOptions.None)
+                Dim lines = fileText.Split({vbCrLf}, StringSplitOptions.None)
                 SetKeywordGroups(New Dictionary(Of String, KeywordGroup))
-                For index = 0 To UBound(b)
-                    Dim w As New List(Of String)
-                    w.AddRange(b(index).Trim.Split(","))
+                For index = 0 To UBound(lines)
+                    Dim words As New List(Of String)
+                    words.AddRange(lines(index).Trim.Split(","))
 
-                    For t = 0 To w.Count - 1
-                        w(t) = w(t).Trim()
+                    For t = 0 To words.Count - 1
+                        words(t) = words(t).Trim()
 
                         ' The first line that names a word owns it. Later lines keep the word in
                         ' their list but do not remap it. Empty pieces never become keys but
                         ' remain in Variants. Example: "裙子, 长裙,,短裙" gives three keys whose
                         ' Variants are all ["裙子","长裙","","短裙"].
-                        If GetKeywordGroups().ContainsKey(w(t)) = False AndAlso w(t).Length > 0 Then
-                            ' Every word on the line shares this same list w. Later trims in this
+                        If GetKeywordGroups().ContainsKey(words(t)) = False AndAlso words(t).Length > 0 Then
+                            ' Every word on the line shares this same list, words. Later trims in this
                             ' loop still reach groups already added, and changing Variants through
                             ' one group changes it for all of them.
-                            Dim m As New KeywordGroup(w(t), w)
+                            Dim group As New KeywordGroup(words(t), words)
 
-                            GetKeywordGroups().Add(w(t), m)
+                            GetKeywordGroups().Add(words(t), group)
                         End If
                     Next
                 Next
@@ -253,17 +253,17 @@ Partial Public Module Runing
 
         Function InitSegmenter() As Boolean
             Try
-                Dim cp = Application.StartupPath()
+                Dim startupPath = Application.StartupPath()
                 ' A separator is added only when StartupPath lacks one: "C:\App" and "C:\App\"
                 ' both give "C:\App\Data".
-                _segmenter = New WordSegmenter(cp & IIf(cp.Substring(cp.Length - 1, 1) <> IO.Path.DirectorySeparatorChar, IO.Path.DirectorySeparatorChar, String.Empty) & "Data", 2)
+                _segmenter = New WordSegmenter(startupPath & IIf(startupPath.Substring(startupPath.Length - 1, 1) <> IO.Path.DirectorySeparatorChar, IO.Path.DirectorySeparatorChar, String.Empty) & "Data", 2)
                 Return True
             Catch ex As Exception
                 Return False
             End Try
         End Function
 
-        Public Function Segment(ByVal str As String) As String()
+        Public Function Segment(ByVal sentence As String) As String()
             Try
                 ' A failed init leaves _segmenter as Nothing, so the next call tries again.
                 If _segmenter Is Nothing Then
@@ -271,16 +271,16 @@ Partial Public Module Runing
                         Return Nothing
                     End If
                 End If
-                Dim w = _segmenter.Segment(str)
-                Dim B As New List(Of String)
-                If w.Count > 0 Then
-                    If w(0).Length > 0 Then
+                Dim results = _segmenter.Segment(sentence)
+                Dim words As New List(Of String)
+                If results.Count > 0 Then
+                    If results(0).Length > 0 Then
                         ' Only the first result is read, without its first and last items. A
                         ' result of one or two items yields an empty array rather than Nothing.
-                        For i = 1 To w(0).Length - 2
-                            B.Add(w(0)(i).sWord)
+                        For i = 1 To results(0).Length - 2
+                            words.Add(results(0)(i).sWord)
                         Next
-                        Return B.ToArray()
+                        Return words.ToArray()
                     Else
                         ' Callers get Nothing on any failure or empty result, which is distinct
                         ' from an empty array.

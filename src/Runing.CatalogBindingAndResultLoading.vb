@@ -599,151 +599,151 @@ Partial Public Module Runing
 
         '把文字数据读取为内部数据
         Public Function LoadFromXml(ByVal path As String) As Boolean
-            Dim xstr As String
-            Dim rxml As XmlDocument
-            Dim xn As XmlNodeList
-            Dim vn As XmlNode
+            Dim xmlText As String
+            Dim doc As XmlDocument
+            Dim recordNodes As XmlNodeList
+            Dim tagsNode As XmlNode
             Dim index As Integer
-            Dim se As Record
-            Dim xr As Rate
-            Dim vnc As XmlNode
+            Dim loadedRecord As Record
+            Dim loadedRate As Rate
+            Dim ratesNode As XmlNode
             Dim errIndex As Integer
-            Dim sr As Record
-            Dim xr1 As Rate
-            Dim vnc1 As XmlNode
-            Dim xa As XmlElement
+            Dim failedRecord As Record
+            Dim failedRate As Rate
+            Dim rateNode As XmlNode
+            Dim tagElement As XmlElement
             Dim tagItem As AcquisitionTag
             Dim tagIndex As Integer
 
             ' The file is decrypted with ConfigKey before it is parsed.
-            xstr = AppUtilities.DecryptFile(path, AppUtilities.ConfigKey)
+            xmlText = AppUtilities.DecryptFile(path, AppUtilities.ConfigKey)
 
-            rxml = New XmlDocument
+            doc = New XmlDocument
             ' With no resolver, the document's external references are not fetched while
             ' loading.
-            rxml.XmlResolver = Nothing
-            rxml.LoadXml(xstr)
+            doc.XmlResolver = Nothing
+            doc.LoadXml(xmlText)
 
             ' Only a missing root element is reported. Any other required element that is
             ' missing makes Item return Nothing, and the InnerText read throws
             ' NullReferenceException.
-            If rxml.Item(StringTable.GetString(305087191)) Is Nothing Then
+            If doc.Item(StringTable.GetString(305087191)) Is Nothing Then
                 MessageBox.Show(StringTable.GetString(305087167), StringTable.GetString(305087104), MessageBoxButtons.OK, MessageBoxIcon.Hand)
                 Return False
             End If
-            Me.CaseName = rxml.Item(StringTable.GetString(305087191)).Item(StringTable.GetString(305087121)).InnerText
+            Me.CaseName = doc.Item(StringTable.GetString(305087191)).Item(StringTable.GetString(305087121)).InnerText
 
             ' Website is the only optional scalar field. It keeps its old value when absent.
-            If Not rxml.Item(StringTable.GetString(305087191)).Item(StringTable.GetString(305087074)) Is Nothing Then Me.Website = rxml.Item(StringTable.GetString(305087191)).Item(StringTable.GetString(305087074)).InnerText
+            If Not doc.Item(StringTable.GetString(305087191)).Item(StringTable.GetString(305087074)) Is Nothing Then Me.Website = doc.Item(StringTable.GetString(305087191)).Item(StringTable.GetString(305087074)).InnerText
             ' Date.Parse and CSng below parse with the current culture, so the file must use
             ' matching formats.
-            Me.AcqTime = Date.Parse(rxml.Item(StringTable.GetString(305087191)).Item(StringTable.GetString(305087092)).InnerText)
-            Me.UploadRule = New UpRules(rxml.Item(StringTable.GetString(305087191)).Item(StringTable.GetString(305087046)))
+            Me.AcqTime = Date.Parse(doc.Item(StringTable.GetString(305087191)).Item(StringTable.GetString(305087092)).InnerText)
+            Me.UploadRule = New UpRules(doc.Item(StringTable.GetString(305087191)).Item(StringTable.GetString(305087046)))
 
             '当前采集成功的记录
-            xn = rxml.Item(StringTable.GetString(305087191)).Item(StringTable.GetString(305087065)).ChildNodes
+            recordNodes = doc.Item(StringTable.GetString(305087191)).Item(StringTable.GetString(305087065)).ChildNodes
             ' Records are appended to the existing list, so loading twice into one instance
             ' duplicates them.
-            For index = 0 To xn.Count - 1
-                se = New Record
+            For index = 0 To recordNodes.Count - 1
+                loadedRecord = New Record
 
-                se.SetPicAddress(xn.Item(index).Item(StringTable.GetString(305087019)).InnerText)
-                se.SetLitPicAddress(xn.Item(index).Item(StringTable.GetString(305087034)).InnerText)
-                se.SetTitle(xn.Item(index).Item(StringTable.GetString(305086982)).InnerText)
-                se.SetPrice(CSng(xn.Item(index).Item(StringTable.GetString(305087002)).InnerText))
-                se.SetSynopsis(xn.Item(index).Item(StringTable.GetString(305087470)).InnerText)
-                se.SetLink(xn.Item(index).Item(StringTable.GetString(305087487)).InnerText)
+                loadedRecord.SetPicAddress(recordNodes.Item(index).Item(StringTable.GetString(305087019)).InnerText)
+                loadedRecord.SetLitPicAddress(recordNodes.Item(index).Item(StringTable.GetString(305087034)).InnerText)
+                loadedRecord.SetTitle(recordNodes.Item(index).Item(StringTable.GetString(305086982)).InnerText)
+                loadedRecord.SetPrice(CSng(recordNodes.Item(index).Item(StringTable.GetString(305087002)).InnerText))
+                loadedRecord.SetSynopsis(recordNodes.Item(index).Item(StringTable.GetString(305087470)).InnerText)
+                loadedRecord.SetLink(recordNodes.Item(index).Item(StringTable.GetString(305087487)).InnerText)
                 ' The stored value must fit in a Byte (0 to 255), or CByte throws.
-                se.SetAcquisitionInfo(CType(CByte(xn.Item(index).Item(StringTable.GetString(305087476)).InnerText), AcquisitionErrInfo))
-                se.SetNick(xn.Item(index).Item(StringTable.GetString(305087454)).InnerText)
-                se.SetSendDate(xn.Item(index).Item(StringTable.GetString(305087443)).InnerText)
-                se.SetPicUrl(xn.Item(index).Item(StringTable.GetString(305087397)).InnerText)
-                se.SetPicFtpUrl(xn.Item(index).Item(StringTable.GetString(305087416)).InnerText)
-                se.SetTag(xn.Item(index).Item(StringTable.GetString(305087368)).InnerText)
-                se.SetId(xn.Item(index).Item(StringTable.GetString(305087390)).InnerText)
-                se.SetShopLink(xn.Item(index).Item(StringTable.GetString(305087381)).InnerText)
-                se.SetShopNick(xn.Item(index).Item(StringTable.GetString(305087334)).InnerText)
-                se.SetOnSale(CBool(xn.Item(index).Item(StringTable.GetString(305087351)).InnerText))
+                loadedRecord.SetAcquisitionInfo(CType(CByte(recordNodes.Item(index).Item(StringTable.GetString(305087476)).InnerText), AcquisitionErrInfo))
+                loadedRecord.SetNick(recordNodes.Item(index).Item(StringTable.GetString(305087454)).InnerText)
+                loadedRecord.SetSendDate(recordNodes.Item(index).Item(StringTable.GetString(305087443)).InnerText)
+                loadedRecord.SetPicUrl(recordNodes.Item(index).Item(StringTable.GetString(305087397)).InnerText)
+                loadedRecord.SetPicFtpUrl(recordNodes.Item(index).Item(StringTable.GetString(305087416)).InnerText)
+                loadedRecord.SetTag(recordNodes.Item(index).Item(StringTable.GetString(305087368)).InnerText)
+                loadedRecord.SetId(recordNodes.Item(index).Item(StringTable.GetString(305087390)).InnerText)
+                loadedRecord.SetShopLink(recordNodes.Item(index).Item(StringTable.GetString(305087381)).InnerText)
+                loadedRecord.SetShopNick(recordNodes.Item(index).Item(StringTable.GetString(305087334)).InnerText)
+                loadedRecord.SetOnSale(CBool(recordNodes.Item(index).Item(StringTable.GetString(305087351)).InnerText))
                 ' Rates is replaced only when the element exists. Otherwise it keeps the value
                 ' Record gives it.
-                If Not xn.Item(index).Item(StringTable.GetString(305087306)) Is Nothing Then
-                    vnc = xn.Item(index).Item(StringTable.GetString(305087306))
-                    se.Rates = New List(Of Rate)
-                    For Each vnc1 In vnc.ChildNodes
-                        xr = New Rate
-                        xr.Nick = vnc1.Item(StringTable.GetString(305087454)).InnerText
-                        xr.Score = vnc1.Item(StringTable.GetString(305087326)).InnerText
-                        xr.Content = vnc1.Item(StringTable.GetString(305087313)).InnerText
-                        xr.[Date] = vnc1.Item(StringTable.GetString(305087292)).InnerText
-                        xr.Reply = vnc1.Item(StringTable.GetString(305087245)).InnerText
-                        xr.ReplyDate = vnc1.Item(StringTable.GetString(305087263)).InnerText
-                        se.Rates.Add(xr)
+                If Not recordNodes.Item(index).Item(StringTable.GetString(305087306)) Is Nothing Then
+                    ratesNode = recordNodes.Item(index).Item(StringTable.GetString(305087306))
+                    loadedRecord.Rates = New List(Of Rate)
+                    For Each rateNode In ratesNode.ChildNodes
+                        loadedRate = New Rate
+                        loadedRate.Nick = rateNode.Item(StringTable.GetString(305087454)).InnerText
+                        loadedRate.Score = rateNode.Item(StringTable.GetString(305087326)).InnerText
+                        loadedRate.Content = rateNode.Item(StringTable.GetString(305087313)).InnerText
+                        loadedRate.[Date] = rateNode.Item(StringTable.GetString(305087292)).InnerText
+                        loadedRate.Reply = rateNode.Item(StringTable.GetString(305087245)).InnerText
+                        loadedRate.ReplyDate = rateNode.Item(StringTable.GetString(305087263)).InnerText
+                        loadedRecord.Rates.Add(loadedRate)
                     Next
                 End If
-                Me.Records.Add(se)
+                Me.Records.Add(loadedRecord)
             Next
 
             '采集失败的记录
-            xn = rxml.Item(StringTable.GetString(305087191)).Item(StringTable.GetString(305087253)).ChildNodes
-            For errIndex = 0 To xn.Count - 1
-                sr = New Record
+            recordNodes = doc.Item(StringTable.GetString(305087191)).Item(StringTable.GetString(305087253)).ChildNodes
+            For errIndex = 0 To recordNodes.Count - 1
+                failedRecord = New Record
 
-                sr.SetPicAddress(xn.Item(errIndex).Item(StringTable.GetString(305087019)).InnerText)
-                sr.SetLitPicAddress(xn.Item(errIndex).Item(StringTable.GetString(305087034)).InnerText)
-                sr.SetTitle(xn.Item(errIndex).Item(StringTable.GetString(305086982)).InnerText)
-                sr.SetPrice(CSng(xn.Item(errIndex).Item(StringTable.GetString(305087002)).InnerText))
-                sr.SetSynopsis(xn.Item(errIndex).Item(StringTable.GetString(305087470)).InnerText)
-                sr.SetLink(xn.Item(errIndex).Item(StringTable.GetString(305087487)).InnerText)
-                sr.SetAcquisitionInfo(CType(CByte(xn.Item(errIndex).Item(StringTable.GetString(305087476)).InnerText), AcquisitionErrInfo))
-                sr.SetNick(xn.Item(errIndex).Item(StringTable.GetString(305087454)).InnerText)
-                sr.SetSendDate(xn.Item(errIndex).Item(StringTable.GetString(305087443)).InnerText)
-                sr.SetPicUrl(xn.Item(errIndex).Item(StringTable.GetString(305087397)).InnerText)
-                sr.SetPicFtpUrl(xn.Item(errIndex).Item(StringTable.GetString(305087416)).InnerText)
-                sr.SetTag(xn.Item(errIndex).Item(StringTable.GetString(305087368)).InnerText)
-                sr.SetId(xn.Item(errIndex).Item(StringTable.GetString(305087390)).InnerText)
-                sr.SetShopLink(xn.Item(errIndex).Item(StringTable.GetString(305087381)).InnerText)
-                sr.SetShopNick(xn.Item(errIndex).Item(StringTable.GetString(305087334)).InnerText)
-                sr.SetOnSale(CBool(xn.Item(errIndex).Item(StringTable.GetString(305087351)).InnerText))
-                If Not xn.Item(errIndex).Item(StringTable.GetString(305087306)) Is Nothing Then
-                    vnc1 = xn.Item(errIndex).Item(StringTable.GetString(305087306))
-                    sr.Rates = New List(Of Rate)
-                    For Each vnc In vnc1.ChildNodes
-                        xr1 = New Rate
-                        xr1.Nick = vnc.Item(StringTable.GetString(305087454)).InnerText
-                        xr1.Score = vnc.Item(StringTable.GetString(305087326)).InnerText
-                        xr1.Content = vnc.Item(StringTable.GetString(305087313)).InnerText
-                        xr1.[Date] = vnc.Item(StringTable.GetString(305087292)).InnerText
-                        xr1.Reply = vnc.Item(StringTable.GetString(305087245)).InnerText
-                        xr1.ReplyDate = vnc.Item(StringTable.GetString(305087263)).InnerText
+                failedRecord.SetPicAddress(recordNodes.Item(errIndex).Item(StringTable.GetString(305087019)).InnerText)
+                failedRecord.SetLitPicAddress(recordNodes.Item(errIndex).Item(StringTable.GetString(305087034)).InnerText)
+                failedRecord.SetTitle(recordNodes.Item(errIndex).Item(StringTable.GetString(305086982)).InnerText)
+                failedRecord.SetPrice(CSng(recordNodes.Item(errIndex).Item(StringTable.GetString(305087002)).InnerText))
+                failedRecord.SetSynopsis(recordNodes.Item(errIndex).Item(StringTable.GetString(305087470)).InnerText)
+                failedRecord.SetLink(recordNodes.Item(errIndex).Item(StringTable.GetString(305087487)).InnerText)
+                failedRecord.SetAcquisitionInfo(CType(CByte(recordNodes.Item(errIndex).Item(StringTable.GetString(305087476)).InnerText), AcquisitionErrInfo))
+                failedRecord.SetNick(recordNodes.Item(errIndex).Item(StringTable.GetString(305087454)).InnerText)
+                failedRecord.SetSendDate(recordNodes.Item(errIndex).Item(StringTable.GetString(305087443)).InnerText)
+                failedRecord.SetPicUrl(recordNodes.Item(errIndex).Item(StringTable.GetString(305087397)).InnerText)
+                failedRecord.SetPicFtpUrl(recordNodes.Item(errIndex).Item(StringTable.GetString(305087416)).InnerText)
+                failedRecord.SetTag(recordNodes.Item(errIndex).Item(StringTable.GetString(305087368)).InnerText)
+                failedRecord.SetId(recordNodes.Item(errIndex).Item(StringTable.GetString(305087390)).InnerText)
+                failedRecord.SetShopLink(recordNodes.Item(errIndex).Item(StringTable.GetString(305087381)).InnerText)
+                failedRecord.SetShopNick(recordNodes.Item(errIndex).Item(StringTable.GetString(305087334)).InnerText)
+                failedRecord.SetOnSale(CBool(recordNodes.Item(errIndex).Item(StringTable.GetString(305087351)).InnerText))
+                If Not recordNodes.Item(errIndex).Item(StringTable.GetString(305087306)) Is Nothing Then
+                    ratesNode = recordNodes.Item(errIndex).Item(StringTable.GetString(305087306))
+                    failedRecord.Rates = New List(Of Rate)
+                    For Each rateNode In ratesNode.ChildNodes
+                        failedRate = New Rate
+                        failedRate.Nick = rateNode.Item(StringTable.GetString(305087454)).InnerText
+                        failedRate.Score = rateNode.Item(StringTable.GetString(305087326)).InnerText
+                        failedRate.Content = rateNode.Item(StringTable.GetString(305087313)).InnerText
+                        failedRate.[Date] = rateNode.Item(StringTable.GetString(305087292)).InnerText
+                        failedRate.Reply = rateNode.Item(StringTable.GetString(305087245)).InnerText
+                        failedRate.ReplyDate = rateNode.Item(StringTable.GetString(305087263)).InnerText
 
-                        sr.Rates.Add(xr1)
+                        failedRecord.Rates.Add(failedRate)
                     Next
                 End If
 
-                Me.ErrRecords.Add(sr)
+                Me.ErrRecords.Add(failedRecord)
             Next
 
             '标签
-            vn = rxml.Item(StringTable.GetString(305087191)).Item(StringTable.GetString(305089764))
+            tagsNode = doc.Item(StringTable.GetString(305087191)).Item(StringTable.GetString(305089764))
 
             ' The tag element must exist. When it has no children, Tags stays Nothing.
-            If vn.ChildNodes.Count > 0 Then
+            If tagsNode.ChildNodes.Count > 0 Then
                 Me.Tags = New TagSet
                 With Me.Tags
                     .TagMap = New Dictionary(Of String, AcquisitionTag)
-                    .TagText = vn.Item(StringTable.GetString(305089785)).InnerText
+                    .TagText = tagsNode.Item(StringTable.GetString(305089785)).InnerText
                 End With
-                For tagIndex = 0 To vn.ChildNodes.Count - 1
-                    xa = CType(vn.ChildNodes.Item(tagIndex), XmlElement)
+                For tagIndex = 0 To tagsNode.ChildNodes.Count - 1
+                    tagElement = CType(tagsNode.ChildNodes.Item(tagIndex), XmlElement)
 
                     ' Children without the tag-name element are skipped, which includes the
                     ' element that holds TagText.
-                    If Not xa.Item(StringTable.GetString(305087368)) Is Nothing Then
-                        tagItem = New AcquisitionTag(xa.Item(StringTable.GetString(305087368)).InnerText)
-                        tagItem.Count = CInt(xa.Item(StringTable.GetString(305089740)).InnerText)
+                    If Not tagElement.Item(StringTable.GetString(305087368)) Is Nothing Then
+                        tagItem = New AcquisitionTag(tagElement.Item(StringTable.GetString(305087368)).InnerText)
+                        tagItem.Count = CInt(tagElement.Item(StringTable.GetString(305089740)).InnerText)
                         ' TagMap.Add throws ArgumentException if the same tag text appears
                         ' twice.
-                        Me.Tags.TagMap.Add(xa.Item(StringTable.GetString(305087368)).InnerText, tagItem)
+                        Me.Tags.TagMap.Add(tagElement.Item(StringTable.GetString(305087368)).InnerText, tagItem)
                     End If
                 Next
             End If

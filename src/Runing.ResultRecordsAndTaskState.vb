@@ -11,63 +11,63 @@ Partial Public Module Runing
         Public Sub ExportRecordsToFile(ByVal e As AcquisitionTask)
             Try
                 Dim xmldoc As XmlDocument = BuildResultDocument(Me)
-                For Each str As Record In Me.Records
+                For Each item As Record In Me.Records
                     ' A record that also appears in ErrRecords is left out of Records and written
                     ' only under ErrRecords. Record does not override Equals, so Contains matches
                     ' the same instance, not equal field values.
-                    If Me.ErrRecords.Contains(str) Then
+                    If Me.ErrRecords.Contains(item) Then
                     Else
-                        Dim c As XmlNode = BuildRecordNode(xmldoc, str)
-                        xmldoc("document")("Records").AppendChild(c)
+                        Dim node As XmlNode = BuildRecordNode(xmldoc, item)
+                        xmldoc("document")("Records").AppendChild(node)
                     End If
                 Next
                 ' Every error record is written, including ones that never appeared in Records.
-                For Each str As Record In Me.ErrRecords
-                    Dim c As XmlNode = BuildRecordNode(xmldoc, str)
-                    xmldoc("document")("ErrRecords").AppendChild(c)
+                For Each item As Record In Me.ErrRecords
+                    Dim node As XmlNode = BuildRecordNode(xmldoc, item)
+                    xmldoc("document")("ErrRecords").AppendChild(node)
                 Next
                 ' Tags are optional. With no TagSet or no TagMap, the Keyword element stays empty.
                 If Not Me.Tags Is Nothing AndAlso Not Me.Tags.TagMap Is Nothing Then
-                    Dim taglem As XmlElement = xmldoc.CreateElement("Keyword")
-                    taglem.InnerText = Me.Tags.TagText
+                    Dim tagElement As XmlElement = xmldoc.CreateElement("Keyword")
+                    tagElement.InnerText = Me.Tags.TagText
                     ' This is the Keyword node that BuildResultDocument created. The tag text goes
                     ' in a nested Keyword element, followed by one Tag per map entry in the
                     ' dictionary's enumeration order.
-                    Dim t As XmlNode = xmldoc("document")("Keyword")
-                    t.AppendChild(taglem)
-                    For Each str As KeyValuePair(Of String, AcquisitionTag) In Me.Tags.TagMap
-                        Dim l As XmlElement = xmldoc.CreateElement("Tag")
+                    Dim keywordNode As XmlNode = xmldoc("document")("Keyword")
+                    keywordNode.AppendChild(tagElement)
+                    For Each pair As KeyValuePair(Of String, AcquisitionTag) In Me.Tags.TagMap
+                        Dim tagNode As XmlElement = xmldoc.CreateElement("Tag")
 
-                        taglem = xmldoc.CreateElement("Tag")
-                        taglem.InnerText = str.Value.Label
-                        l.AppendChild(taglem)
+                        tagElement = xmldoc.CreateElement("Tag")
+                        tagElement.InnerText = pair.Value.Label
+                        tagNode.AppendChild(tagElement)
 
-                        taglem = xmldoc.CreateElement("value")
-                        taglem.InnerText = str.Value.Count
-                        l.AppendChild(taglem)
-                        t.AppendChild(l)
+                        tagElement = xmldoc.CreateElement("value")
+                        tagElement.InnerText = pair.Value.Count
+                        tagNode.AppendChild(tagElement)
+                        keywordNode.AppendChild(tagNode)
                     Next
                 End If
 
                 ' The path is built only once per result. Later exports of the same result
                 ' overwrite that file rather than creating a new one.
                 If ResultFilePath.Length = 0 Then
-                    Dim fold As String = e.GetDataLocation()
+                    Dim folder As String = e.GetDataLocation()
                     Dim filename As String = e.GetCaseName()
                     ' Turning '/' into '-' keeps a case name such as "a/b" from being read as a
                     ' subfolder.
                     filename = filename.Replace("/"c, "-"c)
                     ' Any other character a file name cannot hold ('\', ':', '?', '*' ...) is dropped.
-                    Dim c() As Char = Path.GetInvalidFileNameChars
-                    For i As Integer = 0 To c.Length - 1
-                        filename = filename.Replace(c(i), "")
+                    Dim invalidChars() As Char = Path.GetInvalidFileNameChars
+                    For i As Integer = 0 To invalidChars.Length - 1
+                        filename = filename.Replace(invalidChars(i), "")
                     Next
 
-                    ' The data location must be non-empty, because Substring(fold.Length - 1, 1)
+                    ' The data location must be non-empty, because Substring(folder.Length - 1, 1)
                     ' needs at least one character. A separator is added only if the folder lacks
                     ' one. The date and the case name are joined with nothing between them. For
                     ' example, "D:\data" and case "a/b" give "D:\data\" + yyyy-MM-dd + "a-b.xml".
-                    ResultFilePath = fold & IIf(fold.Substring(fold.Length - 1, 1) <> System.IO.Path.DirectorySeparatorChar, System.IO.Path.DirectorySeparatorChar, String.Empty) & Format(Date.Now, "yyyy-MM-dd") & filename & ".xml"
+                    ResultFilePath = folder & IIf(folder.Substring(folder.Length - 1, 1) <> System.IO.Path.DirectorySeparatorChar, System.IO.Path.DirectorySeparatorChar, String.Empty) & Format(Date.Now, "yyyy-MM-dd") & filename & ".xml"
                 End If
                 ' The file holds the encrypted text, not readable XML, so readers must decrypt
                 ' with the same ConfigKey.
@@ -82,183 +82,183 @@ Partial Public Module Runing
         ''' Builds one Record element. Empty string fields produce empty elements rather than
         ''' missing ones. The child order here is the order in the file.
         ''' </summary>
-        Public Function BuildRecordNode(ByVal doc As XmlDocument, ByVal e As Record) As XmlNode
-            Dim Record1 As XmlNode = doc.CreateNode(XmlNodeType.Element, "Record", String.Empty)
+        Public Function BuildRecordNode(ByVal doc As XmlDocument, ByVal item As Record) As XmlNode
+            Dim recordNode As XmlNode = doc.CreateNode(XmlNodeType.Element, "Record", String.Empty)
             '会员名
-            Dim ltemp As XmlElement = doc.CreateElement("Nick")
-            ltemp.InnerText = e.GetNick()
-            Record1.AppendChild(ltemp)
+            Dim element As XmlElement = doc.CreateElement("Nick")
+            element.InnerText = item.GetNick()
+            recordNode.AppendChild(element)
 
             '发布时间
-            ltemp = doc.CreateElement("Sendate")
-            ltemp.InnerText = e.GetSendDate()
-            Record1.AppendChild(ltemp)
+            element = doc.CreateElement("Sendate")
+            element.InnerText = item.GetSendDate()
+            recordNode.AppendChild(element)
 
             '标题
-            ltemp = doc.CreateElement("Title")
-            ltemp.InnerText = e.GetTitle()
-            Record1.AppendChild(ltemp)
+            element = doc.CreateElement("Title")
+            element.InnerText = item.GetTitle()
+            recordNode.AppendChild(element)
 
             '图片地址URL
-            ltemp = doc.CreateElement("PicUrl")
-            ltemp.InnerText = e.GetPicUrl()
-            Record1.AppendChild(ltemp)
+            element = doc.CreateElement("PicUrl")
+            element.InnerText = item.GetPicUrl()
+            recordNode.AppendChild(element)
 
             '图片在本地的完整路径
-            ltemp = doc.CreateElement("PicAddress")
-            ltemp.InnerText = e.GetPicAddress()
-            Record1.AppendChild(ltemp)
+            element = doc.CreateElement("PicAddress")
+            element.InnerText = item.GetPicAddress()
+            recordNode.AppendChild(element)
 
             '图片的略缩图在本地的完整路径
-            ltemp = doc.CreateElement("LitPicAddress")
-            ltemp.InnerText = e.GetLitPicAddress()
-            Record1.AppendChild(ltemp)
+            element = doc.CreateElement("LitPicAddress")
+            element.InnerText = item.GetLitPicAddress()
+            recordNode.AppendChild(element)
 
             '图片在FTP中的地址
-            ltemp = doc.CreateElement("PicFtpUrl")
-            ltemp.InnerText = e.GetPicFtpUrl()
-            Record1.AppendChild(ltemp)
+            element = doc.CreateElement("PicFtpUrl")
+            element.InnerText = item.GetPicFtpUrl()
+            recordNode.AppendChild(element)
 
             '采集来源的完整链接
-            ltemp = doc.CreateElement("Link")
-            ltemp.InnerText = e.GetLink()
-            Record1.AppendChild(ltemp)
+            element = doc.CreateElement("Link")
+            element.InnerText = item.GetLink()
+            recordNode.AppendChild(element)
 
             '商品价格
-            ltemp = doc.CreateElement("Price")
+            element = doc.CreateElement("Price")
             ' The Single price becomes text through VB's implicit conversion, which uses the
             ' current culture. The decimal separator can therefore differ between machines.
-            ltemp.InnerText = e.GetPrice()
-            Record1.AppendChild(ltemp)
+            element.InnerText = item.GetPrice()
+            recordNode.AppendChild(element)
 
             '物品编号
-            ltemp = doc.CreateElement("Id")
-            ltemp.InnerText = e.GetId()
-            Record1.AppendChild(ltemp)
+            element = doc.CreateElement("Id")
+            element.InnerText = item.GetId()
+            recordNode.AppendChild(element)
 
             '店主名
-            ltemp = doc.CreateElement("ShopNick")
-            ltemp.InnerText = e.GetShopNick()
-            Record1.AppendChild(ltemp)
+            element = doc.CreateElement("ShopNick")
+            element.InnerText = item.GetShopNick()
+            recordNode.AppendChild(element)
 
             '店铺地址
-            ltemp = doc.CreateElement("ShopLink")
-            ltemp.InnerText = e.GetShopLink()
-            Record1.AppendChild(ltemp)
+            element = doc.CreateElement("ShopLink")
+            element.InnerText = item.GetShopLink()
+            recordNode.AppendChild(element)
 
             '店铺标题
-            ltemp = doc.CreateElement("ShopTitle")
-            ltemp.InnerText = e.GetShopTitle()
-            Record1.AppendChild(ltemp)
+            element = doc.CreateElement("ShopTitle")
+            element.InnerText = item.GetShopTitle()
+            recordNode.AppendChild(element)
 
             '店铺简介
-            ltemp = doc.CreateElement("ShopDesc")
-            ltemp.InnerText = e.GetShopDesc()
-            Record1.AppendChild(ltemp)
+            element = doc.CreateElement("ShopDesc")
+            element.InnerText = item.GetShopDesc()
+            recordNode.AppendChild(element)
 
             '店铺图片
-            ltemp = doc.CreateElement("ShopPicPath")
-            ltemp.InnerText = e.GetShopPicPath()
-            Record1.AppendChild(ltemp)
+            element = doc.CreateElement("ShopPicPath")
+            element.InnerText = item.GetShopPicPath()
+            recordNode.AppendChild(element)
 
-            ltemp = doc.CreateElement("OnSale")
+            element = doc.CreateElement("OnSale")
             ' CInt on a Boolean in VB gives -1 for True and 0 for False, so an on-sale item is
             ' written as "-1".
-            ltemp.InnerText = CInt(e.IsOnSale())
-            Record1.AppendChild(ltemp)
+            element.InnerText = CInt(item.IsOnSale())
+            recordNode.AppendChild(element)
 
             '采集来源的内容摘要
-            ltemp = doc.CreateElement("Synopsis")
-            ltemp.InnerText = e.GetSynopsis()
-            Record1.AppendChild(ltemp)
+            element = doc.CreateElement("Synopsis")
+            element.InnerText = item.GetSynopsis()
+            recordNode.AppendChild(element)
 
             '标签
-            ltemp = doc.CreateElement("Tag")
-            ltemp.InnerText = e.GetTag()
-            Record1.AppendChild(ltemp)
+            element = doc.CreateElement("Tag")
+            element.InnerText = item.GetTag()
+            recordNode.AppendChild(element)
 
             ' If Rates is Nothing, no Rates element is written. An empty list writes an empty
             ' Rates element.
-            If Not e.Rates Is Nothing Then
+            If Not item.Rates Is Nothing Then
                 Dim rates As XmlNode = doc.CreateElement("Rates")
-                For i As Integer = 0 To e.Rates.Count - 1
-                    Dim r As XmlNode = doc.CreateElement("Rate")
-                    ltemp = doc.CreateElement("Nick")
-                    ltemp.InnerText = e.Rates(i).Nick
-                    r.AppendChild(ltemp)
+                For i As Integer = 0 To item.Rates.Count - 1
+                    Dim rateNode As XmlNode = doc.CreateElement("Rate")
+                    element = doc.CreateElement("Nick")
+                    element.InnerText = item.Rates(i).Nick
+                    rateNode.AppendChild(element)
 
                     ' The names LoadFromXml reads each field from.
-                    ltemp = doc.CreateElement(StringTable.GetString(305087326))
-                    ltemp.InnerText = e.Rates(i).Score
-                    r.AppendChild(ltemp)
+                    element = doc.CreateElement(StringTable.GetString(305087326))
+                    element.InnerText = item.Rates(i).Score
+                    rateNode.AppendChild(element)
 
-                    ltemp = doc.CreateElement(StringTable.GetString(305087313))
-                    ltemp.InnerText = e.Rates(i).Content
-                    r.AppendChild(ltemp)
+                    element = doc.CreateElement(StringTable.GetString(305087313))
+                    element.InnerText = item.Rates(i).Content
+                    rateNode.AppendChild(element)
 
-                    ltemp = doc.CreateElement(StringTable.GetString(305087292))
-                    ltemp.InnerText = e.Rates(i).[Date]
-                    r.AppendChild(ltemp)
+                    element = doc.CreateElement(StringTable.GetString(305087292))
+                    element.InnerText = item.Rates(i).[Date]
+                    rateNode.AppendChild(element)
 
-                    ltemp = doc.CreateElement(StringTable.GetString(305087245))
-                    ltemp.InnerText = e.Rates(i).Reply
-                    r.AppendChild(ltemp)
+                    element = doc.CreateElement(StringTable.GetString(305087245))
+                    element.InnerText = item.Rates(i).Reply
+                    rateNode.AppendChild(element)
 
-                    ltemp = doc.CreateElement(StringTable.GetString(305087263))
-                    ltemp.InnerText = e.Rates(i).ReplyDate
-                    r.AppendChild(ltemp)
+                    element = doc.CreateElement(StringTable.GetString(305087263))
+                    element.InnerText = item.Rates(i).ReplyDate
+                    rateNode.AppendChild(element)
 
-                    rates.AppendChild(r)
+                    rates.AppendChild(rateNode)
                 Next
-                Record1.AppendChild(rates)
+                recordNode.AppendChild(rates)
             End If
 
             '采集条目中说采集物品的状态
-            ltemp = doc.CreateElement("State")
+            element = doc.CreateElement("State")
             ' The state is written as the enum's numeric value, 0 to 14 in declaration order.
             ' Reordering AcquisitionErrInfo changes what existing files mean.
-            ltemp.InnerText = CByte(e.GetAcquisitionInfo())
-            Record1.AppendChild(ltemp)
-            Return Record1
+            element.InnerText = CByte(item.GetAcquisitionInfo())
+            recordNode.AppendChild(element)
+            Return recordNode
         End Function
         ''' <summary>
         ''' The element names document, Records, ErrRecords and Keyword must stay as they are,
         ''' because ExportRecordsToFile finds them by these names. UploadRule must not be Nothing.
         ''' </summary>
-        Public Function BuildResultDocument(ByVal e As AcquisitionResult) As XmlDocument
+        Public Function BuildResultDocument(ByVal result As AcquisitionResult) As XmlDocument
             Dim doc As New XmlDocument
-            Dim eleroot, Records, ErrRecords, Element As XmlNode
-            Dim Declaration As XmlDeclaration = doc.CreateXmlDeclaration("1.0", String.Empty, String.Empty)
-            Declaration.Encoding = "utf-8"
-            eleroot = doc.CreateNode(XmlNodeType.Element, "document", String.Empty)
+            Dim root, recordsNode, errRecordsNode, keywordNode As XmlNode
+            Dim declaration As XmlDeclaration = doc.CreateXmlDeclaration("1.0", String.Empty, String.Empty)
+            declaration.Encoding = "utf-8"
+            root = doc.CreateNode(XmlNodeType.Element, "document", String.Empty)
             ' The rule node is appended here and then appended again below.
-            Dim ltemp As XmlNode = e.UploadRule.BuildRuleNode(doc)
-            eleroot.AppendChild(ltemp)
-            Records = doc.CreateNode(XmlNodeType.Element, "Records", String.Empty)
-            ErrRecords = doc.CreateNode(XmlNodeType.Element, "ErrRecords", String.Empty)
-            Element = doc.CreateNode(XmlNodeType.Element, "Keyword", String.Empty)
+            Dim ruleNode As XmlNode = result.UploadRule.BuildRuleNode(doc)
+            root.AppendChild(ruleNode)
+            recordsNode = doc.CreateNode(XmlNodeType.Element, "Records", String.Empty)
+            errRecordsNode = doc.CreateNode(XmlNodeType.Element, "ErrRecords", String.Empty)
+            keywordNode = doc.CreateNode(XmlNodeType.Element, "Keyword", String.Empty)
 
-            Dim ltemp1 As XmlElement = doc.CreateElement("time")
+            Dim element As XmlElement = doc.CreateElement("time")
             ' Now becomes text in the current culture's date format.
-            ltemp1.InnerText = Now
-            eleroot.AppendChild(ltemp1)
+            element.InnerText = Now
+            root.AppendChild(element)
 
-            ltemp1 = doc.CreateElement("website")
-            ltemp1.InnerText = e.Website
-            eleroot.AppendChild(ltemp1)
+            element = doc.CreateElement("website")
+            element.InnerText = result.Website
+            root.AppendChild(element)
 
-            ltemp1 = doc.CreateElement("casename")
-            ltemp1.InnerText = e.CaseName
-            eleroot.AppendChild(ltemp1)
+            element = doc.CreateElement("casename")
+            element.InnerText = result.CaseName
+            root.AppendChild(element)
 
             ' AppendChild first removes a node that is already in the tree. The rule node
             ' therefore moves to the end, giving this final order: time, website, casename, rule,
             ' Records, ErrRecords, Keyword.
-            eleroot.AppendChild(ltemp)
-            eleroot.AppendChild(Records)
-            eleroot.AppendChild(ErrRecords)
-            eleroot.AppendChild(Element)
-            doc.AppendChild(eleroot)
+            root.AppendChild(ruleNode)
+            root.AppendChild(recordsNode)
+            root.AppendChild(errRecordsNode)
+            root.AppendChild(keywordNode)
+            doc.AppendChild(root)
             BuildResultDocument = doc
         End Function
         Public NotInheritable Class TagSet
