@@ -31,18 +31,18 @@ Partial Public Module Runing
                                 If records Is Nothing Then Return False
 
                                 '写入所有数据到一个默认的表中
-                                Dim connStr As String = AppData.GetDataBaseInfos()(entry.Template.Category).ConnStr
+                                Dim connStr As String = AppData.GetDataBaseInfos()(entry.Owner.DatabaseName).ConnStr
                                 batchError = String.Empty
                                 ' The first failed batch stops the run, and later siblings are
                                 ' not processed.
-                                If ExecuteSqlBatch(connStr, records, entry.Template.Records, batchError) = False Then
+                                If ExecuteSqlBatch(connStr, records, entry.Owner.Records, batchError) = False Then
                                     Return False
                                 End If
                             ElseIf entry.Kind = CatalogNode.EntryKind.Value Then
                                 queryError = String.Empty
                                 ' A Value entry's table is loaded here, in chain order, so it
                                 ' is filled before any later sibling is collected.
-                                entry.SetTable(AppUtilities.QueryTable(AppData.GetDataBaseInfos()(entry.Template.Category).ConnStr, entry.GetQuery(), queryError))
+                                entry.SetTable(AppUtilities.QueryTable(AppData.GetDataBaseInfos()(entry.Owner.DatabaseName).ConnStr, entry.GetQuery(), queryError))
                                 ' A failed lookup stops the run, as a failed batch does.
                                 If queryError.Length > 0 Then Return False
                             End If
@@ -73,7 +73,7 @@ Partial Public Module Runing
                 Dim child As CatalogNode
                 Dim queryError As String
 
-                catalog = entry.Template
+                catalog = entry.Owner
 
                 If entry.Kind = CatalogNode.EntryKind.RecordSet Then
                     For recordIndex = 0 To catalog.Records.Count - 1
@@ -101,7 +101,7 @@ Partial Public Module Runing
                                     result.AddRange(nested.ToArray)
                                 ElseIf child.Kind = CatalogNode.EntryKind.Value OrElse child.Kind = CatalogNode.EntryKind.Attribute Then
                                     queryError = String.Empty
-                                    child.SetTable(AppUtilities.QueryTable(AppData.GetDataBaseInfos()(child.Template.Category).ConnStr, child.GetQuery(), queryError))
+                                    child.SetTable(AppUtilities.QueryTable(AppData.GetDataBaseInfos()(child.Owner.DatabaseName).ConnStr, child.GetQuery(), queryError))
                                     ' The later children would read the missing table, so the
                                     ' record stops here.
                                     If queryError.Length > 0 Then Exit Do
@@ -140,7 +140,7 @@ Partial Public Module Runing
                 ' This reads CurrentNode before it is replaced below, so CurrentNode must
                 ' already be set when Begin is called. Entries must also hold at least one
                 ' item.
-                If CurrentNode.Template.Records Is Nothing Then
+                If CurrentNode.Owner.Records Is Nothing Then
                     MessageBox.Show(StringTable.GetString(305089358), StringTable.GetString(305089315), MessageBoxButtons.OK, MessageBoxIcon.Hand)
                     Return False
                 End If
@@ -214,7 +214,7 @@ Partial Public Module Runing
                         ' every record has had its round. With 3 records it reaches 3 after
                         ' the third round, and the next visit ends the run here without
                         ' highlighting a node.
-                        If CurrentNode.Template.GetRecordIndex() = CurrentNode.Template.Records.Count Then
+                        If CurrentNode.Owner.GetRecordIndex() = CurrentNode.Owner.Records.Count Then
                             ' Reset clears _isBuilt, so the next RunSteps call goes through
                             ' Begin again.
                             Reset()
@@ -241,9 +241,9 @@ Partial Public Module Runing
                         RefreshNodeTexts()
 
                         '新的一轮开始，记录指针也向后移动一步
-                        CurrentNode.Template.SetRecordIndex(CurrentNode.Template.GetRecordIndex() + 1)
+                        CurrentNode.Owner.SetRecordIndex(CurrentNode.Owner.GetRecordIndex() + 1)
                     ElseIf CurrentNode.Kind = CatalogNode.EntryKind.RateSet Then
-                        If CurrentNode.Template.GetRateIndex() = CurrentNode.Template.Records(CurrentNode.Template.GetRecordIndex()).Rates.Count Then
+                        If CurrentNode.Owner.GetRateIndex() = CurrentNode.Owner.Records(CurrentNode.Owner.GetRecordIndex()).Rates.Count Then
                         End If
                     End If
 
@@ -322,7 +322,7 @@ Partial Public Module Runing
                             ' This is the same end-of-records test as in Advance, but here
                             ' only the stopped handler runs. _isBuilt stays True and the
                             ' completed handler is not called.
-                            If CurrentNode.Template.GetRecordIndex() = CurrentNode.Template.Records.Count Then
+                            If CurrentNode.Owner.GetRecordIndex() = CurrentNode.Owner.Records.Count Then
                                 If Not _stoppedHandler Is Nothing Then
                                     _stoppedHandler.Invoke()
                                 End If
@@ -339,9 +339,9 @@ Partial Public Module Runing
                             _nodeCount = _nodeCount + 1
 
                             '新的一轮开始，记录指针也向后移动一步
-                            CurrentNode.Template.SetRecordIndex(CurrentNode.Template.GetRecordIndex() + 1)
+                            CurrentNode.Owner.SetRecordIndex(CurrentNode.Owner.GetRecordIndex() + 1)
                         ElseIf CurrentNode.Kind = CatalogNode.EntryKind.RateSet Then
-                            If CurrentNode.Template.GetRateIndex() = CurrentNode.Template.Records(CurrentNode.Template.GetRecordIndex()).Rates.Count Then
+                            If CurrentNode.Owner.GetRateIndex() = CurrentNode.Owner.Records(CurrentNode.Owner.GetRecordIndex()).Rates.Count Then
                             End If
                         End If
 

@@ -8,7 +8,7 @@ Partial Public Module Runing
     ''' table name.
     ''' </summary>
     Public NotInheritable Class 定义常量
-        Public Const mysqlColumn As String = "SHOW TABLES"
+        Public Const ShowTablesSql As String = "SHOW TABLES"
     End Class
 
     ''' <summary>
@@ -540,7 +540,7 @@ Partial Public Module Runing
                 If root.Name <> "Catalog" Then Return False
                 TemplateName = root.GetAttribute("Name")
                 Description = root.GetAttribute("Description")
-                Category = root.GetAttribute("Category")
+                DatabaseName = root.GetAttribute("Category")
                 PrimaryFields = ReadFields(root("PrimaryFields"))
                 SecondaryFields = ReadFields(root("SecondaryFields"))
                 ExtraFields = ReadFields(root("ExtraFields"))
@@ -570,7 +570,7 @@ Partial Public Module Runing
             Dim root As XmlElement = doc.CreateElement("Catalog")
             root.SetAttribute("Name", TemplateName)
             root.SetAttribute("Description", Description)
-            root.SetAttribute("Category", Category)
+            root.SetAttribute("Category", DatabaseName)
             root.AppendChild(WriteFields(doc, "PrimaryFields", PrimaryFields))
             root.AppendChild(WriteFields(doc, "SecondaryFields", SecondaryFields))
             root.AppendChild(WriteFields(doc, "ExtraFields", ExtraFields))

@@ -278,7 +278,7 @@ Partial Public Module Runing
         Dim dt As System.Data.DataTable = Nothing
         Dim sql As String
         Dim err As String = String.Empty
-        sql = 定义常量.mysqlColumn
+        sql = 定义常量.ShowTablesSql
         dt = AppUtilities.QueryTable(dbInfo.ConnStr, sql, err)
         ' A non-empty error text means the query failed, and the returned table is not used.
         If err.Length > 0 Then

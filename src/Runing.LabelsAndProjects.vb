@@ -242,7 +242,7 @@ Partial Public Module Runing
         ' Name, description and category are copied from the form just before Save.
         catalog.TemplateName = GetTaskManageGroup().advancedUploadSchemeNameTextBox().Text.Trim()
         catalog.Description = GetTaskManageGroup().advancedUploadRuleDescriptionTextBox().Text
-        catalog.Category = GetTaskManageGroup().advancedUploadMyDatabaseComboBox.Text
+        catalog.DatabaseName = GetTaskManageGroup().advancedUploadMyDatabaseComboBox.Text
         catalog.Save()
         MessageBox.Show("任务保存成功...", "错误", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
     End Sub
@@ -264,7 +264,7 @@ Partial Public Module Runing
     Private Sub LoadProject(ByVal fileName As String)
         Dim catalog As New SourceCatalog
         If catalog.LoadFromFile(fileName) Then
-            Dim domain As String = catalog.Category
+            Dim domain As String = catalog.DatabaseName
             ' A category not found in the database list leaves the combo box selection unchanged.
             If AppData.GetDataBaseInfos().ContainsKey(domain) Then
                 GetTaskManageGroup().advancedUploadMyDatabaseComboBox.SelectedItem = New KeyValuePair(Of String, ApplicationData.DataBaseInfo)(domain, AppData.GetDataBaseInfos()(domain))
@@ -348,7 +348,7 @@ Partial Public Module Runing
         ' combo box at once, in memory only, until the next save.
         Dim catalog As SourceCatalog = GetTaskManageGroup().pendingImportDataTreeView().Tag
         If Not catalog Is Nothing Then
-            catalog.Category = GetTaskManageGroup().advancedUploadMyDatabaseComboBox.Text
+            catalog.DatabaseName = GetTaskManageGroup().advancedUploadMyDatabaseComboBox.Text
         End If
     End Sub
 #End Region

@@ -376,7 +376,7 @@ Partial Public Module Runing
     Partial Public NotInheritable Class SourceCatalog
         Public TemplateName As String
         Public Description As String
-        Public Category As String
+        Public DatabaseName As String
         Public PrimaryFields As Dictionary(Of String, CatalogField)
         Public SecondaryFields As Dictionary(Of String, CatalogField)
         Public ExtraFields As Dictionary(Of String, CatalogField)
@@ -593,7 +593,7 @@ Partial Public Module Runing
             End Enum
 
             Public Depth As Integer
-            Public Template As SourceCatalog
+            Public Owner As SourceCatalog
             Public Name As String
             Public Children As Dictionary(Of String, CatalogNode)
             Public Parent As CatalogNode
@@ -615,7 +615,7 @@ Partial Public Module Runing
                 CloseTags = New List(Of String)
                 Children = New Dictionary(Of String, CatalogNode)
                 Name = entryName
-                Template = catalog
+                Owner = catalog
             End Sub
 
             Public Sub New(ByVal catalog As SourceCatalog, ByVal entryName As String, ByVal address As String)
@@ -624,7 +624,7 @@ Partial Public Module Runing
                 Children = New Dictionary(Of String, CatalogNode)
                 Name = entryName
                 Url = address
-                Template = catalog
+                Owner = catalog
             End Sub
 
             ''' <summary>
@@ -638,7 +638,7 @@ Partial Public Module Runing
                 OpenTags.Add(StringTable.GetString(305089533) & openTag & StringTable.GetString(305089533))
                 CloseTags.Add(StringTable.GetString(305089244) & closeTag & StringTable.GetString(305089244))
                 Url = address
-                Template = catalog
+                Owner = catalog
             End Sub
 
             ''' <summary>
@@ -653,7 +653,7 @@ Partial Public Module Runing
                 Url = address
                 Label = labelText
                 Kind = EntryKind.Field
-                Template = catalog
+                Owner = catalog
                 Field = entryField
             End Sub
 
@@ -739,13 +739,13 @@ Partial Public Module Runing
                 Dim result As String = Nothing
                 Select Case category
                     Case StringTable.GetString(305089435)
-                        If Template.PrimaryFields.ContainsKey(name) Then result = Template.PrimaryFields(name).GetValue()
+                        If Owner.PrimaryFields.ContainsKey(name) Then result = Owner.PrimaryFields(name).GetValue()
                     Case StringTable.GetString(305089381)
-                        If Template.ExtraFields.ContainsKey(name) Then result = Template.ExtraFields(name).GetExtraValue()
+                        If Owner.ExtraFields.ContainsKey(name) Then result = Owner.ExtraFields(name).GetExtraValue()
                     Case StringTable.GetString(305087306)
-                        If Template.SecondaryFields.ContainsKey(name) Then result = Template.SecondaryFields(name).GetValue()
+                        If Owner.SecondaryFields.ContainsKey(name) Then result = Owner.SecondaryFields(name).GetValue()
                     Case Else
-                        Dim source As CatalogNode = FindEntry(Template.Nodes, category)
+                        Dim source As CatalogNode = FindEntry(Owner.Nodes, category)
                         If source IsNot Nothing AndAlso source._table IsNot Nothing AndAlso source._table.Rows.Count > 0 AndAlso source._table.Columns.Contains(name) Then result = Convert.ToString(source._table.Rows(0)(name))
                 End Select
                 If result Is Nothing Then Return value

@@ -198,7 +198,7 @@ Public Class DataTests
     <Fact>
     Public Sub ASavedProjectIsLoadedWithItsEntriesAndBuildsTheEscapedInsert()
         Dim titleKey As String = StringTable.GetString(305086982)
-        Dim catalog As New SourceCatalog("连衣裙项目" & Guid.NewGuid().ToString("N")) With {.Description = "说明", .Category = "主站"}
+        Dim catalog As New SourceCatalog("连衣裙项目" & Guid.NewGuid().ToString("N")) With {.Description = "说明", .DatabaseName = "主站"}
         Dim size As New CatalogField("尺码", "尺码标签", ValueKind.Text, catalog, False) With {.DefaultValue = "{标题}-大号"}
         size.AddLink("{标题}", catalog.PrimaryFields(titleKey))
         catalog.ExtraFields.Add("尺码", size)
@@ -217,7 +217,7 @@ Public Class DataTests
         Finally
             IO.File.Delete(file)
         End Try
-        Assert.Equal({catalog.TemplateName, "说明", "主站"}, {read.TemplateName, read.Description, read.Category})
+        Assert.Equal({catalog.TemplateName, "说明", "主站"}, {read.TemplateName, read.Description, read.DatabaseName})
         Assert.Same(read.PrimaryFields(titleKey), read.ExtraFields("尺码").Children("{标题}"))
         Dim entry As CatalogNode = read.Nodes("商品")
         Assert.Equal("goods", entry.Url)

@@ -163,7 +163,7 @@ Public Class ResultAndUploadTests
     Public Sub AValueLookupThatFailsStopsTheAdvancedUploadAndBuildsNoRecordLine()
         StartMainWindow()
         Runing.AppData.GetDataBaseInfos()("测试库") = DatabaseTests.TestDatabase()
-        Dim catalog As New SourceCatalog("方案") With {.Category = "测试库"}
+        Dim catalog As New SourceCatalog("方案") With {.DatabaseName = "测试库"}
         catalog.Records = New List(Of AcquisitionResult.Record) From {New AcquisitionResult.Record}
         ' A lookup in a table the database does not have.
         Dim lookup As New CatalogNode(catalog, "查找", "missing" & Guid.NewGuid().ToString("N")) With {.Kind = CatalogNode.EntryKind.Value}
