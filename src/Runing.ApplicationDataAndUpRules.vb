@@ -6,7 +6,7 @@ Partial Public Module Runing
     Partial Public NotInheritable Class ApplicationData
 
         ''' <summary>
-        ''' Saved settings hold these as numbers, and Choose uses T + 1, so keep the values stable.
+        ''' Saved settings hold these as numbers, and Choose takes value + 1: keep the values stable.
         ''' </summary>
         Public Enum DataType As Byte
             MySql = 0
@@ -63,20 +63,20 @@ Partial Public Module Runing
             Public Property TablePrefix As String
             Public Property ConnStr As String
 
-            Public Sub New(cap As String, add As String, pot As String, datab As String, usr As String, paw As String, Prefix As String, T As DataType)
-                Caption = cap
-                DataBaseType = T
-                Address = add
-                Port = pot
-                DataBase = datab
-                User = usr
-                Password = paw
-                TablePrefix = Prefix
-                Dim ts() = {"Server=" & Address & ";Database=" & DataBase & ";Port=" & Port & ";User Id=" & User & ";Password=" & Password & ";charset=gbk"}
+            Public Sub New(captionText As String, addressText As String, portText As String, databaseName As String, userText As String, passwordText As String, prefixText As String, typeValue As DataType)
+                Caption = captionText
+                DataBaseType = typeValue
+                Address = addressText
+                Port = portText
+                DataBase = databaseName
+                User = userText
+                Password = passwordText
+                TablePrefix = prefixText
+                Dim connectionStrings() = {"Server=" & Address & ";Database=" & DataBase & ";Port=" & Port & ";User Id=" & User & ";Password=" & Password & ";charset=gbk"}
                 ' Choose is 1-based and ts holds a single string, so only MySql (0, index 1) gets
                 ' a connection string. For MsSql (index 2) Choose returns Nothing and ConnStr
                 ' stays Nothing.
-                ConnStr = Choose(T + 1, ts)
+                ConnStr = Choose(typeValue + 1, connectionStrings)
             End Sub
         End Class
 

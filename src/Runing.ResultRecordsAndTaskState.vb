@@ -8,7 +8,7 @@ Partial Public Module Runing
         ''' caught here and logged, so a failed export returns normally. In that case no file is
         ''' written and WriteResultFile is not called.
         ''' </summary>
-        Public Sub ExportRecordsToFile(ByVal e As AcquisitionTask)
+        Public Sub ExportRecordsToFile(ByVal ownerTask As AcquisitionTask)
             Try
                 Dim xmldoc As XmlDocument = BuildResultDocument(Me)
                 For Each item As Record In Me.Records
@@ -52,8 +52,8 @@ Partial Public Module Runing
                 ' The path is built only once per result. Later exports of the same result
                 ' overwrite that file rather than creating a new one.
                 If ResultFilePath.Length = 0 Then
-                    Dim folder As String = e.GetDataLocation()
-                    Dim filename As String = e.GetCaseName()
+                    Dim folder As String = ownerTask.GetDataLocation()
+                    Dim filename As String = ownerTask.GetCaseName()
                     ' Turning '/' into '-' keeps a case name such as "a/b" from being read as a
                     ' subfolder.
                     filename = filename.Replace("/"c, "-"c)
@@ -73,9 +73,9 @@ Partial Public Module Runing
                 ' with the same ConfigKey.
                 If Not AppUtilities.EncryptToFile(xmldoc.OuterXml, ResultFilePath, AppUtilities.ConfigKey) Then Throw New IOException(ResultFilePath)
                 ' This runs only after the encrypted write has succeeded.
-                e.WriteResultFile()
+                ownerTask.WriteResultFile()
             Catch ex As Exception
-                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & e.Line & " " & ex.Message)
+                GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), Date.Now & StringTable.GetString(305089584) & ownerTask.Line & " " & ex.Message)
             End Try
         End Sub
         ''' <summary>

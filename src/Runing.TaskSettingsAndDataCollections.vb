@@ -176,19 +176,19 @@ Partial Public Module Runing
         ''' </summary>
         Public Sub WriteResultFile()
 
-            Dim myLogger As String = String.Empty
+            Dim idText As String = String.Empty
             If GetCompleteResultIds().Count > 0 Then
-                myLogger = Join(GetCompleteResultIds().ToArray(), StringTable.GetString(305088658))
+                idText = Join(GetCompleteResultIds().ToArray(), StringTable.GetString(305088658))
             End If
             If GetCompleteShopIds().Count > 0 Then
                 ' The separator between the two groups is added only when result ids were already
                 ' written, so a shop-only list does not start with it.
-                myLogger &= IIf(myLogger.Length > 0, StringTable.GetString(305088618), String.Empty) & Join(GetCompleteShopIds().ToArray(), StringTable.GetString(305088658))
+                idText &= IIf(idText.Length > 0, StringTable.GetString(305088618), String.Empty) & Join(GetCompleteShopIds().ToArray(), StringTable.GetString(305088658))
             End If
 
             ' When both lists are empty, no file is written and any earlier file stays as it was.
-            If myLogger.Length > 0 Then
-                System.IO.File.WriteAllText(StringTable.GetString(305088610) & Path.GetFileNameWithoutExtension(GetTaskFileName()) & StringTable.GetString(305093687), myLogger)
+            If idText.Length > 0 Then
+                System.IO.File.WriteAllText(StringTable.GetString(305088610) & Path.GetFileNameWithoutExtension(GetTaskFileName()) & StringTable.GetString(305093687), idText)
             End If
 
         End Sub

@@ -53,8 +53,7 @@ Partial Public Module Runing
         ''' inside the caller's document. The node is created by that document but not attached, so
         ''' the caller must append it.
         ''' </summary>
-        Public Function BuildRuleNode(ByVal e As XmlDocument) As XmlNode
-            Dim xmlDoc As XmlDocument = e
+        Public Function BuildRuleNode(ByVal xmlDoc As XmlDocument) As XmlNode
             Dim rootNode As XmlNode
 
             Dim xmlElem As XmlElement

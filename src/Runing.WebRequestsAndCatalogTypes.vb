@@ -61,13 +61,13 @@ Partial Public Module Runing
 #Region "Public Runing"
 
     Public Sub DownloadPictures(ByVal records As List(Of AcquisitionResult.Record))
-        Dim MyDownLoad As New DownloadClient
+        Dim downloader As New DownloadClient
         For Each item As AcquisitionResult.Record In records
             ' Only records marked as failed picture downloads are retried; any other state is
             ' skipped.
             If item.GetAcquisitionInfo() = AcquisitionResult.AcquisitionErrInfo.下载图片失败 Then
                 Try
-                    MyDownLoad.DownloadFile(New Uri(item.GetPicUrl()), item.GetPicAddress())
+                    downloader.DownloadFile(New Uri(item.GetPicUrl()), item.GetPicAddress())
                     ' The picture is there now, so the record is a collected one again.
                     item.SetAcquisitionInfo(AcquisitionResult.AcquisitionErrInfo.采集完成)
                 Catch ex As Exception
@@ -207,11 +207,11 @@ Partial Public Module Runing
 
     End Function
 
-    Public Function DecodeUrl(ByVal e As String) As String
+    Public Function DecodeUrl(ByVal url As String) As String
         Dim str As String = String.Empty
         ' Percent sequences are decoded as GB2312 bytes, which matches output that UrlEncodeText
         ' produces on a GB2312 or GBK system.
-        str = HttpUtility.UrlDecode(e, System.Text.Encoding.GetEncoding(("GB2312")))
+        str = HttpUtility.UrlDecode(url, System.Text.Encoding.GetEncoding(("GB2312")))
         Return str
     End Function
 
