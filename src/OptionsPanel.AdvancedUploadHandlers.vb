@@ -65,143 +65,143 @@ Partial Public NotInheritable Class OptionsPanel
         ' Checked is tested as well as sender because unchecking also raises this event. An
         ' unchecked sender lands in the final else branch, which hides the extra controls and
         ' shows the default text box or numeric input.
-        If sender Is advancedUploadIncrementCheckBox() AndAlso advancedUploadIncrementCheckBox().Checked Then
+        If sender Is advancedUploadIncrementCheckBox AndAlso advancedUploadIncrementCheckBox.Checked Then
             _isUpdatingMode = True
-            advancedUploadRangeValueCheckBox().Checked = False
+            advancedUploadRangeValueCheckBox.Checked = False
             _isUpdatingMode = False
-            advancedUploadInsertButton().Visible = True
-            advancedUploadIncrementNumericUpDown().Visible = True
-            If advancedUploadNumberRadioButton().Checked Then
+            advancedUploadInsertButton.Visible = True
+            advancedUploadIncrementNumericUpDown.Visible = True
+            If advancedUploadNumberRadioButton.Checked Then
                 advancedUploadValueTextBox().Visible = False
-                advancedUploadRangeLowerNumericUpDown().Visible = True
+                advancedUploadRangeLowerNumericUpDown.Visible = True
             Else
                 advancedUploadValueTextBox().Visible = True
-                advancedUploadRangeLowerNumericUpDown().Visible = False
+                advancedUploadRangeLowerNumericUpDown.Visible = False
             End If
-            advancedUploadDeleteNodeButton().Enabled = False
+            advancedUploadDeleteNodeButton.Enabled = False
         Else
-            If sender Is advancedUploadRangeValueCheckBox() AndAlso advancedUploadRangeValueCheckBox().Checked Then
+            If sender Is advancedUploadRangeValueCheckBox AndAlso advancedUploadRangeValueCheckBox.Checked Then
                 _isUpdatingMode = True
-                advancedUploadIncrementCheckBox().Checked = False
+                advancedUploadIncrementCheckBox.Checked = False
                 _isUpdatingMode = False
-                advancedUploadDeleteNodeButton().Enabled = True
-                advancedUploadInsertButton().Visible = False
-                advancedUploadIncrementNumericUpDown().Visible = False
+                advancedUploadDeleteNodeButton.Enabled = True
+                advancedUploadInsertButton.Visible = False
+                advancedUploadIncrementNumericUpDown.Visible = False
             Else
-                advancedUploadRangeLowerNumericUpDown().Visible = False : advancedUploadInsertButton().Visible = False : advancedUploadIncrementNumericUpDown().Visible = False
-                If advancedUploadNumberRadioButton().Checked AndAlso advancedUploadCustomRadioButton().Checked Then
+                advancedUploadRangeLowerNumericUpDown.Visible = False : advancedUploadInsertButton.Visible = False : advancedUploadIncrementNumericUpDown.Visible = False
+                If advancedUploadNumberRadioButton.Checked AndAlso advancedUploadCustomRadioButton.Checked Then
                     advancedUploadValueTextBox().Visible = False
-                    advancedUploadRangeLowerNumericUpDown().Visible = True
+                    advancedUploadRangeLowerNumericUpDown.Visible = True
                 Else
                     advancedUploadValueTextBox().Visible = True
-                    advancedUploadRangeLowerNumericUpDown().Visible = False
+                    advancedUploadRangeLowerNumericUpDown.Visible = False
                 End If
-                advancedUploadDeleteNodeButton().Enabled = False
+                advancedUploadDeleteNodeButton.Enabled = False
             End If
         End If
 
     End Sub
 
     Private Sub UpdateModeVisibility(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        If advancedUploadCustomRadioButton().Checked Then
-            If advancedUploadNumberRadioButton().Checked Then
-                advancedUploadValueIdLabel().Text = StringTable.GetString(305116825)
+        If advancedUploadCustomRadioButton.Checked Then
+            If advancedUploadNumberRadioButton.Checked Then
+                advancedUploadValueIdLabel.Text = StringTable.GetString(305116825)
             Else
-                advancedUploadValueIdLabel().Text = StringTable.GetString(305112518)
+                advancedUploadValueIdLabel.Text = StringTable.GetString(305112518)
             End If
-        ElseIf advancedUploadDatabaseRadioButton().Checked Then
+        ElseIf advancedUploadDatabaseRadioButton.Checked Then
             ' advancedUploadDatabaseRadioButton clears both mode toggles.
-            advancedUploadIncrementCheckBox().Checked = False
-            advancedUploadRangeValueCheckBox().Checked = False
-            advancedUploadValueIdLabel().Text = StringTable.GetString(305112537)
+            advancedUploadIncrementCheckBox.Checked = False
+            advancedUploadRangeValueCheckBox.Checked = False
+            advancedUploadValueIdLabel.Text = StringTable.GetString(305112537)
         End If
-        If advancedUploadNumberRadioButton().Checked Then
-            If advancedUploadCustomRadioButton().Checked Then
+        If advancedUploadNumberRadioButton.Checked Then
+            If advancedUploadCustomRadioButton.Checked Then
                 advancedUploadValueTextBox().Visible = False
-                advancedUploadRangeLowerNumericUpDown().Visible = True
+                advancedUploadRangeLowerNumericUpDown.Visible = True
                 ' advancedUploadIncrementCheckBox is usable only when advancedUploadNumberRadioButton and
                 ' advancedUploadCustomRadioButton are both checked.
-                advancedUploadIncrementCheckBox().Enabled = True
+                advancedUploadIncrementCheckBox.Enabled = True
             Else
                 advancedUploadValueTextBox().Visible = True
-                advancedUploadRangeLowerNumericUpDown().Visible = False
-                advancedUploadIncrementCheckBox().Enabled = False
+                advancedUploadRangeLowerNumericUpDown.Visible = False
+                advancedUploadIncrementCheckBox.Enabled = False
             End If
-            advancedUploadNumberTypePanel().Enabled = True
+            advancedUploadNumberTypePanel.Enabled = True
         Else
-            If advancedUploadCustomRadioButton().Checked Then
+            If advancedUploadCustomRadioButton.Checked Then
                 advancedUploadValueTextBox().Visible = True
-                advancedUploadRangeLowerNumericUpDown().Visible = False
+                advancedUploadRangeLowerNumericUpDown.Visible = False
             Else
                 advancedUploadValueTextBox().Visible = True
-                advancedUploadRangeLowerNumericUpDown().Visible = False
+                advancedUploadRangeLowerNumericUpDown.Visible = False
             End If
             ' Without advancedUploadNumberRadioButton the mode toggles are cleared and their panel disabled.
-            advancedUploadNumberTypePanel().Enabled = False
-            advancedUploadIncrementCheckBox().Checked = False
-            advancedUploadRangeValueCheckBox().Checked = False
+            advancedUploadNumberTypePanel.Enabled = False
+            advancedUploadIncrementCheckBox.Checked = False
+            advancedUploadRangeValueCheckBox.Checked = False
         End If
     End Sub
 
     Private Sub ToggleExecutionResultPanel(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        executionResultPanel().Visible = Not executionResultPanel().Visible
+        executionResultPanel.Visible = Not executionResultPanel.Visible
         ' Image 12 marks the section as open and 13 as closed.
-        If executionResultPanel().Visible Then
-            executionResultLabel().ImageIndex = 12
+        If executionResultPanel.Visible Then
+            executionResultLabel.ImageIndex = 12
         Else
-            executionResultLabel().ImageIndex = 13
+            executionResultLabel.ImageIndex = 13
         End If
     End Sub
 
     Private Sub ToggleFileInfoPanel(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        fileInfoPanel().Visible = Not fileInfoPanel().Visible
-        If fileInfoPanel().Visible Then
-            fileInfoLabel().ImageIndex = 12
+        fileInfoPanel.Visible = Not fileInfoPanel.Visible
+        If fileInfoPanel.Visible Then
+            fileInfoLabel.ImageIndex = 12
         Else
-            fileInfoLabel().ImageIndex = 13
+            fileInfoLabel.ImageIndex = 13
         End If
     End Sub
 
     Private Sub ToggleSqlStatementTree(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        sqlStatementTreeView().Visible = Not sqlStatementTreeView().Visible
-        If sqlStatementTreeView().Visible Then
-            sqlStatementLabel().ImageIndex = 13
+        sqlStatementTreeView.Visible = Not sqlStatementTreeView.Visible
+        If sqlStatementTreeView.Visible Then
+            sqlStatementLabel.ImageIndex = 13
         Else
-            sqlStatementLabel().ImageIndex = 12
+            sqlStatementLabel.ImageIndex = 12
         End If
     End Sub
 
     Private Sub ApplyDefaultSettings(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        stepExecuteMenuItem().Checked = True
-        continuousExecuteMenuItem().Checked = False
-        storeOneRecordMenuItem().Checked = True
-        storeAllRecordsMenuItem().Checked = False
+        stepExecuteMenuItem.Checked = True
+        continuousExecuteMenuItem.Checked = False
+        storeOneRecordMenuItem.Checked = True
+        storeAllRecordsMenuItem.Checked = False
         ' Default settings force the first sub-option and lock both sub-options.
-        storeOneRecordMenuItem().Enabled = False
-        storeAllRecordsMenuItem().Enabled = False
-        advancedUploadDebugSplitButton().ToolTipText = StringTable.GetString(305112494)
+        storeOneRecordMenuItem.Enabled = False
+        storeAllRecordsMenuItem.Enabled = False
+        advancedUploadDebugSplitButton.ToolTipText = StringTable.GetString(305112494)
     End Sub
 
     Private Sub SelectCustomSettings(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        stepExecuteMenuItem().Checked = False
-        continuousExecuteMenuItem().Checked = True
-        storeOneRecordMenuItem().Enabled = True
-        storeAllRecordsMenuItem().Enabled = True
+        stepExecuteMenuItem.Checked = False
+        continuousExecuteMenuItem.Checked = True
+        storeOneRecordMenuItem.Enabled = True
+        storeAllRecordsMenuItem.Enabled = True
         ' The tooltip names whichever sub-option is currently checked.
-        advancedUploadDebugSplitButton().ToolTipText = StringTable.GetString(305112479) & IIf(storeOneRecordMenuItem().Checked, StringTable.GetString(305112444), StringTable.GetString(305112393))
+        advancedUploadDebugSplitButton.ToolTipText = StringTable.GetString(305112479) & IIf(storeOneRecordMenuItem.Checked, StringTable.GetString(305112444), StringTable.GetString(305112393))
     End Sub
 
     Private Sub SelectStoreOneRecord(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        storeOneRecordMenuItem().Checked = True
-        storeAllRecordsMenuItem().Checked = False
+        storeOneRecordMenuItem.Checked = True
+        storeAllRecordsMenuItem.Checked = False
         ' The tooltip combines the top-level choice (default or custom) with this sub-option.
-        advancedUploadDebugSplitButton().ToolTipText = StringTable.GetString(305112406) & IIf(stepExecuteMenuItem().Checked, StringTable.GetString(305112383), StringTable.GetString(305112368)) & StringTable.GetString(305088171) & StringTable.GetString(305112444)
+        advancedUploadDebugSplitButton.ToolTipText = StringTable.GetString(305112406) & IIf(stepExecuteMenuItem.Checked, StringTable.GetString(305112383), StringTable.GetString(305112368)) & StringTable.GetString(305088171) & StringTable.GetString(305112444)
     End Sub
 
     Private Sub SelectStoreAllRecords(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        storeOneRecordMenuItem().Checked = False
-        storeAllRecordsMenuItem().Checked = True
-        advancedUploadDebugSplitButton().ToolTipText = StringTable.GetString(305112406) & IIf(stepExecuteMenuItem().Checked, StringTable.GetString(305112383), StringTable.GetString(305112368)) & StringTable.GetString(305088171) & StringTable.GetString(305112393)
+        storeOneRecordMenuItem.Checked = False
+        storeAllRecordsMenuItem.Checked = True
+        advancedUploadDebugSplitButton.ToolTipText = StringTable.GetString(305112406) & IIf(stepExecuteMenuItem.Checked, StringTable.GetString(305112383), StringTable.GetString(305112368)) & StringTable.GetString(305088171) & StringTable.GetString(305112393)
     End Sub
 
     Private Sub ValidateTreeNodeDrag(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DragEventArgs)
@@ -220,8 +220,8 @@ Partial Public NotInheritable Class OptionsPanel
             Exit Sub
         End If
         ' Selecting first keeps SelectedNode equal to the node being moved.
-        loopStorageTreeView().SelectedNode = CType(e.Item, TreeNode)
-        loopStorageTreeView().DoDragDrop(e.Item, DragDropEffects.Move)
+        loopStorageTreeView.SelectedNode = CType(e.Item, TreeNode)
+        loopStorageTreeView.DoDragDrop(e.Item, DragDropEffects.Move)
     End Sub
 
     Private Sub DrawHotTreeNode(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DrawTreeNodeEventArgs)
@@ -261,7 +261,7 @@ Partial Public NotInheritable Class OptionsPanel
     End Sub
 
     Private Sub ShowSelectedNodeText(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
-        selectedNodeTextBox().Text = e.Node.Text
+        selectedNodeTextBox.Text = e.Node.Text
     End Sub
 
     Private Sub ShowNodeContextMenu(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs)
@@ -271,13 +271,13 @@ Partial Public NotInheritable Class OptionsPanel
             ' TreeView does not move the selection on right-click, so the node is selected here.
             ' The same node is stored in Tag for the menu item handlers.
             CType(sender, TreeView).SelectedNode = e.Node
-            advancedUploadEditContextMenuStrip().Tag = e.Node
-            RemoveStorageSettingsMenuItem().Tag = e.Node
+            advancedUploadEditContextMenuStrip.Tag = e.Node
+            RemoveStorageSettingsMenuItem.Tag = e.Node
 
-            If sender Is pendingImportDataTreeView() Then
-            ElseIf sender Is myDatabaseTreeView() Then
+            If sender Is pendingImportDataTreeView Then
+            ElseIf sender Is myDatabaseTreeView Then
                 ' Only root nodes of the group tree can open their collected page.
-                GetFieldMenuItem().Enabled = e.Node.Parent Is Nothing
+                GetFieldMenuItem.Enabled = e.Node.Parent Is Nothing
 
             End If
 
@@ -290,46 +290,46 @@ Partial Public NotInheritable Class OptionsPanel
     ''' again. Delete is then disabled by the last line of ConfigureContextMenuOpening.
     ''' </summary>
     Private Sub ResetContextMenuState(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ToolStripDropDownClosedEventArgs)
-        GetFieldMenuItem().Enabled = False
-        advancedUploadEditContextMenuStrip().Tag = Nothing
+        GetFieldMenuItem.Enabled = False
+        advancedUploadEditContextMenuStrip.Tag = Nothing
     End Sub
 
     Private Sub ConfigureContextMenuOpening(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs)
 
-        If advancedUploadEditContextMenuStrip().SourceControl Is pendingImportDataTreeView() Then
-            addCustomDataMenuItem().Visible = True
-            removeCustomDataMenuItem().Visible = True
-            If Not advancedUploadEditContextMenuStrip().Tag Is Nothing Then
+        If advancedUploadEditContextMenuStrip.SourceControl Is pendingImportDataTreeView Then
+            addCustomDataMenuItem.Visible = True
+            removeCustomDataMenuItem.Visible = True
+            If Not advancedUploadEditContextMenuStrip.Tag Is Nothing Then
                 ' The named node with no children has nothing to act on.
-                If CType(advancedUploadEditContextMenuStrip().Tag, TreeNode).Name = StringTable.GetString(305089381) AndAlso CType(advancedUploadEditContextMenuStrip().Tag, TreeNode).Nodes.Count = 0 Then
-                    removeCustomDataMenuItem().Enabled = False : removeCustomDataMenuItem().Tag = Nothing
+                If CType(advancedUploadEditContextMenuStrip.Tag, TreeNode).Name = StringTable.GetString(305089381) AndAlso CType(advancedUploadEditContextMenuStrip.Tag, TreeNode).Nodes.Count = 0 Then
+                    removeCustomDataMenuItem.Enabled = False : removeCustomDataMenuItem.Tag = Nothing
                 Else
                     ' Enabled for the named node itself or for a direct child of a parent whose
                     ' Text equals that value. The node is passed on through the item's Tag only
                     ' when enabled.
-                    removeCustomDataMenuItem().Enabled = (CType(advancedUploadEditContextMenuStrip().Tag, TreeNode).Name = StringTable.GetString(305089381)) OrElse CType(advancedUploadEditContextMenuStrip().Tag, TreeNode).Parent IsNot Nothing AndAlso CType(advancedUploadEditContextMenuStrip().Tag, TreeNode).Parent.Text = StringTable.GetString(305089381)
-                    If removeCustomDataMenuItem().Enabled Then
-                        removeCustomDataMenuItem().Tag = advancedUploadEditContextMenuStrip().Tag
+                    removeCustomDataMenuItem.Enabled = (CType(advancedUploadEditContextMenuStrip.Tag, TreeNode).Name = StringTable.GetString(305089381)) OrElse CType(advancedUploadEditContextMenuStrip.Tag, TreeNode).Parent IsNot Nothing AndAlso CType(advancedUploadEditContextMenuStrip.Tag, TreeNode).Parent.Text = StringTable.GetString(305089381)
+                    If removeCustomDataMenuItem.Enabled Then
+                        removeCustomDataMenuItem.Tag = advancedUploadEditContextMenuStrip.Tag
 
                     End If
                 End If
             Else
-                removeCustomDataMenuItem().Enabled = False : removeCustomDataMenuItem().Tag = Nothing
+                removeCustomDataMenuItem.Enabled = False : removeCustomDataMenuItem.Tag = Nothing
 
             End If
 
-            toolStripSeparator2().Visible = True : RemoveStorageSettingsMenuItem().Visible = True
-            ToolStripSeparator3().Visible = False : GetTableMenuItem().Visible = False
-            GetFieldMenuItem().Visible = False
+            toolStripSeparator2.Visible = True : RemoveStorageSettingsMenuItem.Visible = True
+            ToolStripSeparator3.Visible = False : GetTableMenuItem.Visible = False
+            GetFieldMenuItem.Visible = False
 
-        ElseIf advancedUploadEditContextMenuStrip().SourceControl Is myDatabaseTreeView() Then
-            addCustomDataMenuItem().Visible = False
-            removeCustomDataMenuItem().Visible = False : removeCustomDataMenuItem().Tag = Nothing
-            toolStripSeparator2().Visible = False : RemoveStorageSettingsMenuItem().Visible = True
-            ToolStripSeparator3().Visible = True : GetTableMenuItem().Visible = True
-            GetFieldMenuItem().Visible = True
+        ElseIf advancedUploadEditContextMenuStrip.SourceControl Is myDatabaseTreeView Then
+            addCustomDataMenuItem.Visible = False
+            removeCustomDataMenuItem.Visible = False : removeCustomDataMenuItem.Tag = Nothing
+            toolStripSeparator2.Visible = False : RemoveStorageSettingsMenuItem.Visible = True
+            ToolStripSeparator3.Visible = True : GetTableMenuItem.Visible = True
+            GetFieldMenuItem.Visible = True
         End If
-        RemoveStorageSettingsMenuItem().Enabled = Not (advancedUploadEditContextMenuStrip().Tag Is Nothing)
+        RemoveStorageSettingsMenuItem.Enabled = Not (advancedUploadEditContextMenuStrip.Tag Is Nothing)
     End Sub
 
     ''' <summary>
@@ -337,34 +337,34 @@ Partial Public NotInheritable Class OptionsPanel
     ''' sender itself is checked. The sender must be a ToolStripButton for the final cast.
     ''' </summary>
     Private Sub HandleToolStripButtonChecked(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        If sender Is insertToolStripButton() Then
-            updateToolStripButton().Checked = False
-            deleteToolStripButton().Checked = False
-            customStatementToolStripButton().Checked = False
-            insertSqlPanel().Enabled = True
-            insertSqlLabel().Text = StringTable.GetString(305115421)
-            insertSqlInputPanel().Enabled = False
-        ElseIf sender Is updateToolStripButton() Then
-            insertToolStripButton().Checked = False
-            deleteToolStripButton().Checked = False
-            customStatementToolStripButton().Checked = False
-            insertSqlPanel().Enabled = True
-            insertSqlLabel().Text = StringTable.GetString(305115421)
-            insertSqlInputPanel().Enabled = True
-        ElseIf sender Is deleteToolStripButton() Then
-            insertToolStripButton().Checked = False
-            updateToolStripButton().Checked = False
-            customStatementToolStripButton().Checked = False
-            insertSqlPanel().Enabled = True
-            insertSqlLabel().Text = StringTable.GetString(305115421)
-            insertSqlInputPanel().Enabled = True
-        ElseIf sender Is customStatementToolStripButton() Then
-            insertToolStripButton().Checked = False
-            updateToolStripButton().Checked = False
-            deleteToolStripButton().Checked = False
-            insertSqlPanel().Enabled = False
-            insertSqlLabel().Text = StringTable.GetString(305112321)
-            insertSqlInputPanel().Enabled = True
+        If sender Is insertToolStripButton Then
+            updateToolStripButton.Checked = False
+            deleteToolStripButton.Checked = False
+            customStatementToolStripButton.Checked = False
+            insertSqlPanel.Enabled = True
+            insertSqlLabel.Text = StringTable.GetString(305115421)
+            insertSqlInputPanel.Enabled = False
+        ElseIf sender Is updateToolStripButton Then
+            insertToolStripButton.Checked = False
+            deleteToolStripButton.Checked = False
+            customStatementToolStripButton.Checked = False
+            insertSqlPanel.Enabled = True
+            insertSqlLabel.Text = StringTable.GetString(305115421)
+            insertSqlInputPanel.Enabled = True
+        ElseIf sender Is deleteToolStripButton Then
+            insertToolStripButton.Checked = False
+            updateToolStripButton.Checked = False
+            customStatementToolStripButton.Checked = False
+            insertSqlPanel.Enabled = True
+            insertSqlLabel.Text = StringTable.GetString(305115421)
+            insertSqlInputPanel.Enabled = True
+        ElseIf sender Is customStatementToolStripButton Then
+            insertToolStripButton.Checked = False
+            updateToolStripButton.Checked = False
+            deleteToolStripButton.Checked = False
+            insertSqlPanel.Enabled = False
+            insertSqlLabel.Text = StringTable.GetString(305112321)
+            insertSqlInputPanel.Enabled = True
         End If
         CType(sender, ToolStripButton).Checked = True
     End Sub
@@ -374,13 +374,13 @@ Partial Public NotInheritable Class OptionsPanel
         ' own name. Deeper nodes show parent name, separator and own name, so at most two levels
         ' appear.
         If e.Node.Parent Is Nothing OrElse e.Node.Name = StringTable.GetString(305087306) Then
-            selectedNodePathLabel().Text = String.Empty
+            selectedNodePathLabel.Text = String.Empty
         Else
             If e.Node.Parent.Name = StringTable.GetString(305087306) Then
-                selectedNodePathLabel().Text = e.Node.Name
+                selectedNodePathLabel.Text = e.Node.Name
             Else
 
-                selectedNodePathLabel().Text = e.Node.Parent.Name & StringTable.GetString(305094370) & e.Node.Name
+                selectedNodePathLabel.Text = e.Node.Parent.Name & StringTable.GetString(305094370) & e.Node.Name
             End If
         End If
     End Sub

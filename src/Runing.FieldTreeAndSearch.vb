@@ -4,7 +4,7 @@ Partial Public Module Runing
 
     Private Sub HandleFieldTreeDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
         If e.Data.GetDataPresent(GetType(Object())) = False Then Exit Sub
-        Dim targetTree As TreeView = GetTaskManageGroup().myDatabaseTreeView()
+        Dim targetTree As TreeView = GetTaskManageGroup().myDatabaseTreeView
         Dim pos As New Point(e.X, e.Y)
         Dim targetNode As TreeNode = targetTree.GetNodeAt(targetTree.PointToClient(pos))
         If targetNode Is Nothing OrElse targetNode.Parent Is Nothing Then Exit Sub
@@ -13,7 +13,7 @@ Partial Public Module Runing
         ' Nodes two levels down are the blue link nodes that RebuildSourceTrees hangs under field
         ' nodes, so dropping onto a link is rejected.
         If targetNode.Parent IsNot Nothing AndAlso targetNode.Parent.Parent IsNot Nothing AndAlso targetNode.Parent.Parent.Parent Is Nothing Then Exit Sub
-        Dim catalog As SourceCatalog = GetTaskManageGroup().pendingImportDataTreeView().Tag
+        Dim catalog As SourceCatalog = GetTaskManageGroup().pendingImportDataTreeView.Tag
         Dim data As Object() = DirectCast(e.Data.GetData(GetType(Object())), Object())        '拿到拖动的数据
         ' Slot 0 of the dragged array is the source TreeNode. HandleTextDrop reads slot 1 as the
         ' field name from the same kind of payload.
@@ -61,10 +61,10 @@ Partial Public Module Runing
         ' reuses existing nodes by name. sqlStatementTreeView is cleared and refilled in display mode, so
         ' its text is always rebuilt from scratch.
         RebuildSourceTrees(catalog)
-        FillTree(catalog.Nodes, GetTaskManageGroup().loopStorageTreeView().Nodes, False)
-        GetTaskManageGroup().sqlStatementTreeView().Nodes.Clear()
-        FillTree(catalog.Nodes, GetTaskManageGroup().sqlStatementTreeView().Nodes, True)
-        GetTaskManageGroup().sqlStatementTreeView().ExpandAll()
+        FillTree(catalog.Nodes, GetTaskManageGroup().loopStorageTreeView.Nodes, False)
+        GetTaskManageGroup().sqlStatementTreeView.Nodes.Clear()
+        FillTree(catalog.Nodes, GetTaskManageGroup().sqlStatementTreeView.Nodes, True)
+        GetTaskManageGroup().sqlStatementTreeView.ExpandAll()
     End Sub
 
     ''' <summary>
@@ -94,12 +94,12 @@ Partial Public Module Runing
             ' drop adds only what is new.
             If pair.Value.Options.Count > 0 Then
                 For index As Integer = 0 To pair.Value.Options.Count - 1
-                    Dim tableNode As TreeNode = GetTaskManageGroup().myDatabaseTreeView().Nodes(pair.Value.Options(index).Key)
+                    Dim tableNode As TreeNode = GetTaskManageGroup().myDatabaseTreeView.Nodes(pair.Value.Options(index).Key)
                     If tableNode Is Nothing Then
                         tableNode = New TreeNode(pair.Value.Options(index).Key)
                         tableNode.Name = pair.Value.Options(index).Key
                         tableNode.ToolTipText = StringTable.GetString(305086232) & tableNode.Text
-                        GetTaskManageGroup().myDatabaseTreeView().Nodes.Add(tableNode)
+                        GetTaskManageGroup().myDatabaseTreeView.Nodes.Add(tableNode)
                     End If
                     Dim fieldNode As TreeNode = tableNode.Nodes(pair.Value.Options(index).Text)
                     If fieldNode Is Nothing Then
@@ -121,7 +121,7 @@ Partial Public Module Runing
                         fieldNode.Expand()
                         ' The source node must exist under its category node; otherwise the next
                         ' line fails.
-                        Dim sourceNode As TreeNode = GetTaskManageGroup().pendingImportDataTreeView().Nodes(StringTable.GetString(305089435)).Nodes(pair.Value.Name)
+                        Dim sourceNode As TreeNode = GetTaskManageGroup().pendingImportDataTreeView.Nodes(StringTable.GetString(305089435)).Nodes(pair.Value.Name)
                         sourceNode.ImageIndex = 6
                         Dim links As List(Of TreeNode)
                         ' The source node's Tag collects every link node made for it. The list is
@@ -142,12 +142,12 @@ Partial Public Module Runing
         For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogField) In catalog.ExtraFields
             If pair.Value.Options.Count > 0 Then
                 For index As Integer = 0 To pair.Value.Options.Count - 1
-                    Dim tableNode As TreeNode = GetTaskManageGroup().myDatabaseTreeView().Nodes(pair.Value.Options(index).Key)
+                    Dim tableNode As TreeNode = GetTaskManageGroup().myDatabaseTreeView.Nodes(pair.Value.Options(index).Key)
                     If tableNode Is Nothing Then
                         tableNode = New TreeNode(pair.Value.Options(index).Key)
                         tableNode.Name = pair.Value.Options(index).Key
                         tableNode.ToolTipText = StringTable.GetString(305086232) & tableNode.Text
-                        GetTaskManageGroup().myDatabaseTreeView().Nodes.Add(tableNode)
+                        GetTaskManageGroup().myDatabaseTreeView.Nodes.Add(tableNode)
                     End If
                     Dim fieldNode As TreeNode = tableNode.Nodes(pair.Value.Options(index).Text)
                     If fieldNode Is Nothing Then
@@ -165,7 +165,7 @@ Partial Public Module Runing
                         linkNode.ForeColor = Color.Blue
                         fieldNode.Nodes.Add(linkNode)
                         fieldNode.Expand()
-                        Dim sourceNode As TreeNode = GetTaskManageGroup().pendingImportDataTreeView().Nodes(StringTable.GetString(305089381)).Nodes(pair.Value.Name)
+                        Dim sourceNode As TreeNode = GetTaskManageGroup().pendingImportDataTreeView.Nodes(StringTable.GetString(305089381)).Nodes(pair.Value.Name)
                         sourceNode.ImageIndex = 6
                         Dim links As List(Of TreeNode)
                         If sourceNode.Tag Is Nothing Then
@@ -183,12 +183,12 @@ Partial Public Module Runing
         For Each pair As KeyValuePair(Of String, SourceCatalog.CatalogField) In catalog.SecondaryFields
             If pair.Value.Options.Count > 0 Then
                 For index As Integer = 0 To pair.Value.Options.Count - 1
-                    Dim tableNode As TreeNode = GetTaskManageGroup().myDatabaseTreeView().Nodes(pair.Value.Options(index).Key)
+                    Dim tableNode As TreeNode = GetTaskManageGroup().myDatabaseTreeView.Nodes(pair.Value.Options(index).Key)
                     If tableNode Is Nothing Then
                         tableNode = New TreeNode(pair.Value.Options(index).Key)
                         tableNode.Name = pair.Value.Options(index).Key
                         tableNode.ToolTipText = StringTable.GetString(305086232) & tableNode.Text
-                        GetTaskManageGroup().myDatabaseTreeView().Nodes.Add(tableNode)
+                        GetTaskManageGroup().myDatabaseTreeView.Nodes.Add(tableNode)
                     End If
                     Dim fieldNode As TreeNode = tableNode.Nodes(pair.Value.Options(index).Text)
                     If fieldNode Is Nothing Then
@@ -210,7 +210,7 @@ Partial Public Module Runing
                         fieldNode.Expand()
                         ' Secondary source nodes live inside the secondary category node, which
                         ' itself sits under the primary category node in TreeView1.
-                        Dim sourceNode As TreeNode = GetTaskManageGroup().pendingImportDataTreeView().Nodes(StringTable.GetString(305089435)).Nodes(StringTable.GetString(305087306)).Nodes(pair.Value.Name)
+                        Dim sourceNode As TreeNode = GetTaskManageGroup().pendingImportDataTreeView.Nodes(StringTable.GetString(305089435)).Nodes(StringTable.GetString(305087306)).Nodes(pair.Value.Name)
                         sourceNode.ImageIndex = 6
                         Dim links As List(Of TreeNode)
                         If sourceNode.Tag Is Nothing Then
@@ -224,7 +224,7 @@ Partial Public Module Runing
                 Next
             End If
         Next
-        GetTaskManageGroup().myDatabaseTreeView().ExpandAll()
+        GetTaskManageGroup().myDatabaseTreeView.ExpandAll()
     End Sub
 
     Private Sub FillTree(ByVal entries As Dictionary(Of String, SourceCatalog.CatalogNode), ByRef nodes As TreeNodeCollection, ByVal forDisplay As Boolean)
@@ -283,7 +283,7 @@ Partial Public Module Runing
     Private Sub AllowTreeDragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
         If e.Data.GetDataPresent(GetType(Object())) = False Then Exit Sub
         ' With an empty field tree, Effect stays None and the drop is refused.
-        If GetTaskManageGroup().myDatabaseTreeView().Nodes.Count > 0 Then
+        If GetTaskManageGroup().myDatabaseTreeView.Nodes.Count > 0 Then
             e.Effect = DragDropEffects.Copy
         End If
     End Sub
@@ -294,15 +294,15 @@ Partial Public Module Runing
     ''' </summary>
     Private Sub BeginNodeDrag(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemDragEventArgs)
         Dim node As TreeNode = CType(e.Item, TreeNode)
-        GetTaskManageGroup().myDatabaseTreeView().SelectedNode = node
+        GetTaskManageGroup().myDatabaseTreeView.SelectedNode = node
         ' A root node sends only its own text. A first-level node also sends its parent's text.
         ' Deeper nodes start no drag.
         If node IsNot Nothing AndAlso node.Parent Is Nothing Then
             Dim path As String = StringTable.GetString(305079366) & node.Text & StringTable.GetString(305079376) '为节点传递路径
-            GetTaskManageGroup().myDatabaseTreeView().DoDragDrop(path, DragDropEffects.Copy)
+            GetTaskManageGroup().myDatabaseTreeView.DoDragDrop(path, DragDropEffects.Copy)
         ElseIf node IsNot Nothing AndAlso node.Parent IsNot Nothing AndAlso node.Parent.Parent Is Nothing Then
             Dim path As String = StringTable.GetString(305079328) & node.Text & StringTable.GetString(305079345) & node.Parent.Text & StringTable.GetString(305079376) '为节点传递路径
-            GetTaskManageGroup().myDatabaseTreeView().DoDragDrop(path, DragDropEffects.Copy)
+            GetTaskManageGroup().myDatabaseTreeView.DoDragDrop(path, DragDropEffects.Copy)
         End If
     End Sub
 
@@ -312,7 +312,7 @@ Partial Public Module Runing
         Else
             Exit Sub
         End If
-        If GetTaskManageGroup().advancedUploadDatabaseRadioButton().Checked = True Then
+        If GetTaskManageGroup().advancedUploadDatabaseRadioButton.Checked = True Then
             e.Effect = DragDropEffects.Copy
         End If
     End Sub

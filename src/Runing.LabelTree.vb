@@ -7,8 +7,8 @@ Partial Public Module Runing
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub RefreshNodeTexts()
-        Dim catalog As SourceCatalog = DirectCast(GetTaskManageGroup().pendingImportDataTreeView().Tag, SourceCatalog)
-        Dim root As TreeNode = GetTaskManageGroup().pendingImportDataTreeView().Nodes("系统标签")
+        Dim catalog As SourceCatalog = DirectCast(GetTaskManageGroup().pendingImportDataTreeView.Tag, SourceCatalog)
+        Dim root As TreeNode = GetTaskManageGroup().pendingImportDataTreeView.Nodes("系统标签")
         ' The label tree has not been built yet, so there is nothing to refresh.
         If root Is Nothing Then
             MessageBox.Show("1")
@@ -30,12 +30,12 @@ Partial Public Module Runing
             End If
         Next
 
-        root = GetTaskManageGroup().pendingImportDataTreeView().Nodes("运营商标签")
+        root = GetTaskManageGroup().pendingImportDataTreeView.Nodes("运营商标签")
 
         For Each n As TreeNode In root.Nodes
             n.Text = catalog.ExtraFields(n.Name).GetExtraValue()
         Next
-        FillTree(catalog.Nodes, GetTaskManageGroup().sqlStatementTreeView().Nodes, False)
+        FillTree(catalog.Nodes, GetTaskManageGroup().sqlStatementTreeView.Nodes, False)
 
     End Sub
 
@@ -75,19 +75,19 @@ Partial Public Module Runing
 
     Private Sub BuildLabelTree(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' The text box always follows the check box. When unchecked, the tree is left as it is.
-        GetTaskManageGroup().advancedUploadLabelTextBox().Enabled = DirectCast(sender, CheckBox).Checked
+        GetTaskManageGroup().advancedUploadLabelTextBox.Enabled = DirectCast(sender, CheckBox).Checked
         If Not DirectCast(sender, CheckBox).Checked Then
             Exit Sub
         End If
         ' The catalog already in the Tag is reused, so its settings survive a rebuild. A new one
         ' is used only when the tree has none, and it is written back to the Tag at the end.
         Dim catalog As New SourceCatalog("临时标签对象")
-        If GetTaskManageGroup().pendingImportDataTreeView().Tag Is Nothing Then
+        If GetTaskManageGroup().pendingImportDataTreeView.Tag Is Nothing Then
             catalog = New SourceCatalog("临时标签对象")
         Else
-            catalog = DirectCast(GetTaskManageGroup().pendingImportDataTreeView().Tag, SourceCatalog)
+            catalog = DirectCast(GetTaskManageGroup().pendingImportDataTreeView.Tag, SourceCatalog)
         End If
-        GetTaskManageGroup().pendingImportDataTreeView().Nodes.Clear()
+        GetTaskManageGroup().pendingImportDataTreeView.Nodes.Clear()
         Dim root As New TreeNode("系统标签")
         root.Name = "系统标签"
         root.ToolTipText = "系统预定义的标签，用户不能删除或修改。"
@@ -108,7 +108,7 @@ Partial Public Module Runing
             node.Name = pair.Key
             root.Nodes("列表及颜色").Nodes.Add(node)
         Next
-        GetTaskManageGroup().pendingImportDataTreeView().Nodes.Add(root)
+        GetTaskManageGroup().pendingImportDataTreeView.Nodes.Add(root)
         root = New TreeNode("运营商标签")
         root.Name = "运营商标签"
         root.ToolTipText = "根据原数据中某字段所取值与原数据中另一字段所取的运营商名称匹配所创建的标签。"
@@ -119,10 +119,10 @@ Partial Public Module Runing
             node.Name = pair.Key
             root.Nodes.Add(node)
         Next
-        GetTaskManageGroup().pendingImportDataTreeView().Nodes.Add(root)
+        GetTaskManageGroup().pendingImportDataTreeView.Nodes.Add(root)
 
-        GetTaskManageGroup().pendingImportDataTreeView().ExpandAll()
-        GetTaskManageGroup().pendingImportDataTreeView().Tag = catalog
+        GetTaskManageGroup().pendingImportDataTreeView.ExpandAll()
+        GetTaskManageGroup().pendingImportDataTreeView.Tag = catalog
     End Sub
 
     ''' <summary>
@@ -139,95 +139,95 @@ Partial Public Module Runing
                 ' Children of "列表及颜色" come from SecondaryFields and are read-only, like system
                 ' labels.
                 If e.Node.Parent.Text = "系统标签" OrElse e.Node.Parent.Text = "列表及颜色" Then
-                    .advancedUploadNumberRadioButton().Enabled = False
-                    .advancedUploadCustomPanel().Visible = False
-                    .advancedUploadDataNameTextBox().ReadOnly = True
-                    .advancedUploadRemarkTextBox().ReadOnly = True
-                    .advancedUploadAddButton().Text = "向右转移"
-                    .advancedUploadAddButton().Enabled = False
+                    .advancedUploadNumberRadioButton.Enabled = False
+                    .advancedUploadCustomPanel.Visible = False
+                    .advancedUploadDataNameTextBox.ReadOnly = True
+                    .advancedUploadRemarkTextBox.ReadOnly = True
+                    .advancedUploadAddButton.Text = "向右转移"
+                    .advancedUploadAddButton.Enabled = False
                 ElseIf e.Node.Parent.Text = "运营商标签" Then
-                    .advancedUploadNumberRadioButton().Enabled = True
-                    .advancedUploadCustomPanel().Visible = True
-                    .advancedUploadDataNameTextBox().ReadOnly = False
-                    .advancedUploadRemarkTextBox().ReadOnly = False
-                    .advancedUploadAddButton().Enabled = True
-                    .advancedUploadAddButton().Text = "删除"
+                    .advancedUploadNumberRadioButton.Enabled = True
+                    .advancedUploadCustomPanel.Visible = True
+                    .advancedUploadDataNameTextBox.ReadOnly = False
+                    .advancedUploadRemarkTextBox.ReadOnly = False
+                    .advancedUploadAddButton.Enabled = True
+                    .advancedUploadAddButton.Text = "删除"
                 End If
             Else
                 If e.Node.Text = "系统标签" Then
-                    .advancedUploadNumberRadioButton().Enabled = False
-                    .advancedUploadCustomPanel().Visible = False
-                    .advancedUploadDataNameTextBox().ReadOnly = True
-                    .advancedUploadRemarkTextBox().ReadOnly = True
-                    .advancedUploadAddButton().Enabled = False
+                    .advancedUploadNumberRadioButton.Enabled = False
+                    .advancedUploadCustomPanel.Visible = False
+                    .advancedUploadDataNameTextBox.ReadOnly = True
+                    .advancedUploadRemarkTextBox.ReadOnly = True
+                    .advancedUploadAddButton.Enabled = False
                 ElseIf e.Node.Text = "运营商标签" Then
-                    .advancedUploadNumberRadioButton().Enabled = True
-                    .advancedUploadCustomPanel().Visible = True
-                    .advancedUploadDataNameTextBox().ReadOnly = False
-                    .advancedUploadRemarkTextBox().ReadOnly = False
-                    .advancedUploadAddButton().Enabled = True
+                    .advancedUploadNumberRadioButton.Enabled = True
+                    .advancedUploadCustomPanel.Visible = True
+                    .advancedUploadDataNameTextBox.ReadOnly = False
+                    .advancedUploadRemarkTextBox.ReadOnly = False
+                    .advancedUploadAddButton.Enabled = True
                 End If
-                .advancedUploadAddButton().Text = "向右转移"
+                .advancedUploadAddButton.Text = "向右转移"
             End If
             ' The Tag must already hold a SourceCatalog, which is put there by BuildLabelTree.
-            Dim catalog As SourceCatalog = DirectCast(.pendingImportDataTreeView().Tag, SourceCatalog)
+            Dim catalog As SourceCatalog = DirectCast(.pendingImportDataTreeView.Tag, SourceCatalog)
             If catalog.PrimaryFields.ContainsKey(e.Node.Name) Then
                 Dim tab As SourceCatalog.CatalogField = catalog.PrimaryFields(e.Node.Name)
-                .advancedUploadDataNameTextBox().Text = tab.Name
+                .advancedUploadDataNameTextBox.Text = tab.Name
                 If tab.Kind = SourceCatalog.ValueKind.数值 Then
-                    .advancedUploadNumberRadioButton().Checked = True
+                    .advancedUploadNumberRadioButton.Checked = True
                 Else
-                    .advancedUploadCharacterRadioButton().Checked = True
+                    .advancedUploadCharacterRadioButton.Checked = True
                 End If
-                .advancedUploadRemarkTextBox().Text = tab.Caption
+                .advancedUploadRemarkTextBox.Text = tab.Caption
             ElseIf catalog.SecondaryFields.ContainsKey(e.Node.Name) Then
                 Dim tab As SourceCatalog.CatalogField = catalog.SecondaryFields(e.Node.Name)
-                .advancedUploadDataNameTextBox().Text = tab.Name
+                .advancedUploadDataNameTextBox.Text = tab.Name
                 If tab.Kind = SourceCatalog.ValueKind.数值 Then
-                    .advancedUploadNumberRadioButton().Checked = True
+                    .advancedUploadNumberRadioButton.Checked = True
                 Else
-                    .advancedUploadCharacterRadioButton().Checked = True
+                    .advancedUploadCharacterRadioButton.Checked = True
                 End If
-                .advancedUploadRemarkTextBox().Text = tab.Caption
+                .advancedUploadRemarkTextBox.Text = tab.Caption
             ElseIf catalog.ExtraFields.ContainsKey(e.Node.Name) Then
                 Dim tab As SourceCatalog.CatalogField = catalog.ExtraFields(e.Node.Name)
-                .advancedUploadDataNameTextBox().Text = tab.Name
+                .advancedUploadDataNameTextBox.Text = tab.Name
                 If tab.Kind = SourceCatalog.ValueKind.数值 Then
-                    .advancedUploadNumberRadioButton().Checked = True
+                    .advancedUploadNumberRadioButton.Checked = True
                 Else
-                    .advancedUploadCharacterRadioButton().Checked = True
+                    .advancedUploadCharacterRadioButton.Checked = True
                 End If
 
-                .advancedUploadRemarkTextBox().Text = tab.Caption
+                .advancedUploadRemarkTextBox.Text = tab.Caption
                 If tab.IsNullable Then
-                    .advancedUploadDatabaseRadioButton().Checked = True
+                    .advancedUploadDatabaseRadioButton.Checked = True
                     .advancedUploadValueTextBox().Text = tab.Hint
                 Else
-                    .advancedUploadCustomRadioButton().Checked = True
+                    .advancedUploadCustomRadioButton.Checked = True
                     .advancedUploadValueTextBox().Text = tab.DefaultValue
                 End If
-                .advancedUploadIncrementCheckBox().Checked = tab.IsHidden
-                .advancedUploadRangeValueCheckBox().Checked = tab.IsReadOnly
+                .advancedUploadIncrementCheckBox.Checked = tab.IsHidden
+                .advancedUploadRangeValueCheckBox.Checked = tab.IsReadOnly
 
                 ' Value must lie within the control's Minimum and Maximum, or the assignment
                 ' throws.
-                .advancedUploadRangeLowerNumericUpDown().Value = tab.MinLength
+                .advancedUploadRangeLowerNumericUpDown.Value = tab.MinLength
 
                 ' When both flags are set, MaxLength goes only to the hidden-length control.
                 If tab.IsHidden Then
-                    .advancedUploadIncrementNumericUpDown().Value = tab.MaxLength
+                    .advancedUploadIncrementNumericUpDown.Value = tab.MaxLength
                 ElseIf tab.IsReadOnly Then
-                    .advancedUploadRangeUpperNumericUpDown().Value = tab.MaxLength
+                    .advancedUploadRangeUpperNumericUpDown.Value = tab.MaxLength
                 End If
             Else
-                .advancedUploadDataNameTextBox().Text = String.Empty
-                .advancedUploadRemarkTextBox().Text = String.Empty
+                .advancedUploadDataNameTextBox.Text = String.Empty
+                .advancedUploadRemarkTextBox.Text = String.Empty
             End If
         End With
 
         ' Every column node under every table is reset to blue first, so only the matches of the
         ' node just selected end up red.
-        For Each tableNode As TreeNode In GetTaskManageGroup().myDatabaseTreeView().Nodes
+        For Each tableNode As TreeNode In GetTaskManageGroup().myDatabaseTreeView.Nodes
             If tableNode.Nodes.Count > 0 Then
                 For Each columnNode As TreeNode In tableNode.Nodes
                     If columnNode.Nodes.Count > 0 Then
@@ -261,7 +261,7 @@ Partial Public Module Runing
             Exit Sub
         End If
         '获取数据库表的列表
-        If GetTaskManageGroup().myDatabaseTreeView().Nodes.Count > 0 Then
+        If GetTaskManageGroup().myDatabaseTreeView.Nodes.Count > 0 Then
             Dim res As DialogResult
             res = MessageBox.Show("你是否要放弃已经保存的标签和匹配关系，来加载已选择的数据表中的匹配关系？", Application.ProductName, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Exclamation)
             If res = Windows.Forms.DialogResult.Yes Then
@@ -288,19 +288,19 @@ Partial Public Module Runing
         If dt.Rows.Count > 0 Then
             With GetTaskManageGroup()
                 If clearAll Then
-                    .myDatabaseTreeView().Nodes.Clear()
+                    .myDatabaseTreeView.Nodes.Clear()
                 End If
                 '为匹配表中的每一项建立TreeNode
                 For tableIndex = 0 To dt.Rows.Count - 1
                     ' When existing nodes are kept, tables already in the tree are skipped so they
                     ' are not added twice.
-                    If Not clearAll AndAlso .myDatabaseTreeView().Nodes(dt.Rows(tableIndex).Item(0)) Is Nothing = False Then
+                    If Not clearAll AndAlso .myDatabaseTreeView.Nodes(dt.Rows(tableIndex).Item(0)) Is Nothing = False Then
                         Continue For
                     End If
                     Dim tableNode As New TreeNode(dt.Rows(tableIndex).Item(0))
                     tableNode.Name = dt.Rows(tableIndex).Item(0)
                     tableNode.ToolTipText = "列表" & ChrW(&H201C) & tableNode.Text
-                    .myDatabaseTreeView().Nodes.Add(tableNode)
+                    .myDatabaseTreeView.Nodes.Add(tableNode)
                 Next
             End With
 
@@ -315,13 +315,13 @@ Partial Public Module Runing
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub ResetTree()
-        Dim catalog As SourceCatalog = DirectCast(GetTaskManageGroup().pendingImportDataTreeView().Tag, SourceCatalog)
+        Dim catalog As SourceCatalog = DirectCast(GetTaskManageGroup().pendingImportDataTreeView.Tag, SourceCatalog)
         '创建匹配表和标签表
         catalog.ResetToDefault()
         ' The catalog is reset before the label tree is rebuilt from it. If the label check box is
         ' unchecked, BuildLabelTree exits and the tree is not rebuilt.
-        BuildLabelTree(GetTaskManageGroup().enableAdvancedUploadCheckBox(), Nothing)
-        GetTaskManageGroup().loopStorageTreeView().Nodes.Clear()
+        BuildLabelTree(GetTaskManageGroup().enableAdvancedUploadCheckBox, Nothing)
+        GetTaskManageGroup().loopStorageTreeView.Nodes.Clear()
     End Sub
 
     ''' <summary>
@@ -333,12 +333,12 @@ Partial Public Module Runing
     Private Sub OnLoadColumnsClick(ByVal sender As Object, ByVal e As EventArgs)
         With GetTaskManageGroup()
             '缺省状态
-            If .myDatabaseTreeView().SelectedNode Is Nothing Then
+            If .myDatabaseTreeView.SelectedNode Is Nothing Then
                 MessageBox.Show("没有选择节点！", "标签", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Exit Sub
             End If
             ' Columns can be loaded only for top-level table nodes.
-            If .myDatabaseTreeView().SelectedNode.Parent Is Nothing = False Then
+            If .myDatabaseTreeView.SelectedNode.Parent Is Nothing = False Then
                 MessageBox.Show("系统预定义的标签，用户不能删除或修改。", "标签", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Exit Sub
             End If
@@ -350,14 +350,14 @@ Partial Public Module Runing
             Dim selected = CType(GetTaskManageGroup().advancedUploadMyDatabaseComboBox.SelectedItem, KeyValuePair(Of String, ApplicationData.DataBaseInfo))
             Dim dbInfo As ApplicationData.DataBaseInfo = selected.Value
             ' The selected table's text is sent as the query text.
-            Dim sql As String = "" & .myDatabaseTreeView().SelectedNode.Text & ""
+            Dim sql As String = "" & .myDatabaseTreeView.SelectedNode.Text & ""
             Dim dt As System.Data.DataTable = AppUtilities.QueryTable(dbInfo.ConnStr, sql, err)
             If err.Length > 0 Then
                 MessageBox.Show(err, "标签", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Exit Sub
             End If
             If dt.Columns.Count > 0 Then
-                Dim tableNode As TreeNode = .myDatabaseTreeView().SelectedNode
+                Dim tableNode As TreeNode = .myDatabaseTreeView.SelectedNode
                 For index = 0 To dt.Columns.Count - 1
                     ' Columns already under the table are skipped, so loading again adds only new
                     ' ones.
@@ -372,7 +372,7 @@ Partial Public Module Runing
                 Next
                 tableNode.Expand()
                 ' This scrolls the tree so the expanded table is at the top.
-                .myDatabaseTreeView().TopNode = tableNode
+                .myDatabaseTreeView.TopNode = tableNode
             Else
                 MessageBox.Show("", "标签", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Exit Sub
@@ -396,11 +396,11 @@ Partial Public Module Runing
         Dim frm As New TestSQL()
         ' A tree is handed to the test window only when it has nodes. Otherwise that property is
         ' not set.
-        If GetTaskManageGroup().pendingImportDataTreeView().Nodes.Count > 0 Then
-            frm.PendingDataTree = GetTaskManageGroup().pendingImportDataTreeView()
+        If GetTaskManageGroup().pendingImportDataTreeView.Nodes.Count > 0 Then
+            frm.PendingDataTree = GetTaskManageGroup().pendingImportDataTreeView
         End If
-        If GetTaskManageGroup().myDatabaseTreeView().Nodes.Count > 0 Then
-            frm.DatabaseTree = GetTaskManageGroup().myDatabaseTreeView()
+        If GetTaskManageGroup().myDatabaseTreeView.Nodes.Count > 0 Then
+            frm.DatabaseTree = GetTaskManageGroup().myDatabaseTreeView
         End If
         frm.DatabaseSettings = dbInfo
         ' The window is shown modeless, so this method returns at once.
@@ -414,9 +414,9 @@ Partial Public Module Runing
     ''' <param name="e">事件参数</param>
     ''' <remarks></remarks>
     Private Sub OnSelectDataNodeClick(ByVal sender As Object, ByVal e As EventArgs)
-        If GetTaskManageGroup().pendingImportDataTreeView().Nodes.Count > 0 Then
+        If GetTaskManageGroup().pendingImportDataTreeView.Nodes.Count > 0 Then
             ' If no "运营商标签" node exists, the lookup yields Nothing and the selection is cleared.
-            GetTaskManageGroup().pendingImportDataTreeView().SelectedNode = GetTaskManageGroup().pendingImportDataTreeView().Nodes("运营商标签")
+            GetTaskManageGroup().pendingImportDataTreeView.SelectedNode = GetTaskManageGroup().pendingImportDataTreeView.Nodes("运营商标签")
         End If
     End Sub
 

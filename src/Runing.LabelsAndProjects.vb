@@ -10,42 +10,42 @@ Partial Public Module Runing
     ''' </summary>
     Private Sub SaveLabelClick(ByVal sender As Object, ByVal e As EventArgs)
         Dim current As OptionsPanel = GetTaskManageGroup()
-        If current.advancedUploadDataNameTextBox().TextLength = 0 Then
+        If current.advancedUploadDataNameTextBox.TextLength = 0 Then
             MessageBox.Show("标签名不能为空...", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            current.advancedUploadDataNameTextBox().Focus()
+            current.advancedUploadDataNameTextBox.Focus()
             Return
         End If
-        Dim catalog As SourceCatalog = GetTaskManageGroup().pendingImportDataTreeView().Tag
+        Dim catalog As SourceCatalog = GetTaskManageGroup().pendingImportDataTreeView.Tag
         Dim entry As SourceCatalog.CatalogField
-        If catalog.ExtraFields.ContainsKey(current.advancedUploadDataNameTextBox().Text.Trim()) Then
-            entry = catalog.ExtraFields(current.advancedUploadDataNameTextBox().Text.Trim())
+        If catalog.ExtraFields.ContainsKey(current.advancedUploadDataNameTextBox.Text.Trim()) Then
+            entry = catalog.ExtraFields(current.advancedUploadDataNameTextBox.Text.Trim())
         Else
-            entry = New SourceCatalog.CatalogField(current.advancedUploadDataNameTextBox().Text.Trim(), IIf(current.advancedUploadNumberRadioButton().Checked, SourceCatalog.ValueKind.数值, SourceCatalog.ValueKind.字符), catalog, True)
+            entry = New SourceCatalog.CatalogField(current.advancedUploadDataNameTextBox.Text.Trim(), IIf(current.advancedUploadNumberRadioButton.Checked, SourceCatalog.ValueKind.数值, SourceCatalog.ValueKind.字符), catalog, True)
         End If
         ' The text box is checked before anything is assigned, so a refused save leaves an
         ' existing entry as it was. advancedUploadDatabaseRadioButton selects match mode, where the match text may not
         ' be empty; an empty delimiter is kept only once the user answers Yes.
-        If current.advancedUploadDatabaseRadioButton().Checked AndAlso current.advancedUploadValueTextBox().Text.Trim().Length = 0 Then
+        If current.advancedUploadDatabaseRadioButton.Checked AndAlso current.advancedUploadValueTextBox().Text.Trim().Length = 0 Then
             MessageBox.Show("没有填写用于匹配的文本...", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
             current.advancedUploadValueTextBox().Focus()
             Return
-        ElseIf Not current.advancedUploadDatabaseRadioButton().Checked AndAlso entry.Kind <> SourceCatalog.ValueKind.数值 AndAlso current.advancedUploadValueTextBox().Text.Trim().Length = 0 Then
+        ElseIf Not current.advancedUploadDatabaseRadioButton.Checked AndAlso entry.Kind <> SourceCatalog.ValueKind.数值 AndAlso current.advancedUploadValueTextBox().Text.Trim().Length = 0 Then
             If MessageBox.Show("分隔符没有填写，是否继续？", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Error) = DialogResult.No Then
                 current.advancedUploadValueTextBox().Focus()
                 Return
             End If
         End If
-        entry.Caption = current.advancedUploadRemarkTextBox().Text.Trim()
-        entry.IsNullable = current.advancedUploadDatabaseRadioButton().Checked
-        entry.IsHidden = current.advancedUploadIncrementCheckBox().Checked
-        entry.IsReadOnly = current.advancedUploadRangeValueCheckBox().Checked
+        entry.Caption = current.advancedUploadRemarkTextBox.Text.Trim()
+        entry.IsNullable = current.advancedUploadDatabaseRadioButton.Checked
+        entry.IsHidden = current.advancedUploadIncrementCheckBox.Checked
+        entry.IsReadOnly = current.advancedUploadRangeValueCheckBox.Checked
 
         If entry.IsHidden Then
-            entry.MaxLength = Convert.ToInt32(current.advancedUploadIncrementNumericUpDown().Value)
-            entry.DefaultValue = current.advancedUploadRangeLowerNumericUpDown().Value
+            entry.MaxLength = Convert.ToInt32(current.advancedUploadIncrementNumericUpDown.Value)
+            entry.DefaultValue = current.advancedUploadRangeLowerNumericUpDown.Value
         ElseIf entry.IsReadOnly Then
-            entry.MaxLength = Convert.ToInt32(current.advancedUploadRangeUpperNumericUpDown().Value)
-            entry.DefaultValue = current.advancedUploadRangeLowerNumericUpDown().Value
+            entry.MaxLength = Convert.ToInt32(current.advancedUploadRangeUpperNumericUpDown.Value)
+            entry.DefaultValue = current.advancedUploadRangeLowerNumericUpDown.Value
         End If
         ' advancedUploadDatabaseRadioButton selects match mode, where Hint holds the match text. Otherwise the entry is
         ' a delimiter rule.
@@ -76,7 +76,7 @@ Partial Public Module Runing
         Else
             ' Numeric tags take advancedUploadRangeLowerNumericUpDown as MinLength and ignore the text box.
             If entry.Kind = SourceCatalog.ValueKind.数值 Then
-                entry.MinLength = Convert.ToInt32(current.advancedUploadRangeLowerNumericUpDown().Value)
+                entry.MinLength = Convert.ToInt32(current.advancedUploadRangeLowerNumericUpDown.Value)
             Else
                 entry.DefaultValue = current.advancedUploadValueTextBox().Text.Trim()
                 If entry.DefaultValue.Length > 0 Then
@@ -109,16 +109,16 @@ Partial Public Module Runing
             Dim node As New System.Windows.Forms.TreeNode(entry.Name)
             node.Name = entry.Name
             node.ToolTipText = entry.Caption
-            current.pendingImportDataTreeView().Nodes("运营商标签").Nodes.Add(node)
-            current.pendingImportDataTreeView().ExpandAll()
+            current.pendingImportDataTreeView.Nodes("运营商标签").Nodes.Add(node)
+            current.pendingImportDataTreeView.ExpandAll()
         End If
         current = Nothing
 
-        FillTree(catalog.Nodes, GetTaskManageGroup().loopStorageTreeView().Nodes, False)
-        GetTaskManageGroup().sqlStatementTreeView().Nodes.Clear()
+        FillTree(catalog.Nodes, GetTaskManageGroup().loopStorageTreeView.Nodes, False)
+        GetTaskManageGroup().sqlStatementTreeView.Nodes.Clear()
         ' sqlStatementTreeView is cleared first, so it is rebuilt entirely from catalog.Nodes.
-        FillTree(catalog.Nodes, GetTaskManageGroup().sqlStatementTreeView().Nodes, True)
-        GetTaskManageGroup().sqlStatementTreeView().ExpandAll()
+        FillTree(catalog.Nodes, GetTaskManageGroup().sqlStatementTreeView.Nodes, True)
+        GetTaskManageGroup().sqlStatementTreeView.ExpandAll()
     End Sub
     ''' <summary>
     ''' Shows only match-mode tags (IsNullable). A node already present under the key is relabelled;
@@ -132,8 +132,8 @@ Partial Public Module Runing
         If catalog.ExtraFields.Count > 0 Then
             For Each s As KeyValuePair(Of String, SourceCatalog.CatalogField) In catalog.ExtraFields
                 If s.Value.IsNullable Then
-                    If Not GetTaskManageGroup().loopStorageTreeView().Nodes(s.Key) Is Nothing Then
-                        Dim node As System.Windows.Forms.TreeNode = GetTaskManageGroup().loopStorageTreeView().Nodes(s.Key)
+                    If Not GetTaskManageGroup().loopStorageTreeView.Nodes(s.Key) Is Nothing Then
+                        Dim node As System.Windows.Forms.TreeNode = GetTaskManageGroup().loopStorageTreeView.Nodes(s.Key)
                         node.Text = "标签：" & s.Key & "[" & s.Value.Hint
                         node.ToolTipText = "标签：" & s.Key & "[" & s.Value.Hint
                     Else
@@ -141,19 +141,19 @@ Partial Public Module Runing
                         node.Name = s.Key
                         node.Tag = catalog.Nodes(s.Value.Name)
                         node.ToolTipText = "标签：" & s.Key & "[" & s.Value.Hint
-                        GetTaskManageGroup().loopStorageTreeView().Nodes.Add(node)
+                        GetTaskManageGroup().loopStorageTreeView.Nodes.Add(node)
                     End If
 
-                    If Not GetTaskManageGroup().sqlStatementTreeView().Nodes("可用标签").Nodes(s.Key) Is Nothing Then
-                        Dim node As System.Windows.Forms.TreeNode = GetTaskManageGroup().sqlStatementTreeView().Nodes("可用标签").Nodes(s.Key)
+                    If Not GetTaskManageGroup().sqlStatementTreeView.Nodes("可用标签").Nodes(s.Key) Is Nothing Then
+                        Dim node As System.Windows.Forms.TreeNode = GetTaskManageGroup().sqlStatementTreeView.Nodes("可用标签").Nodes(s.Key)
                         node.Text = s.Value.Hint
                         node.ToolTipText = s.Value.Hint
                     Else
                         Dim node As New System.Windows.Forms.TreeNode(s.Value.Hint)
                         node.Name = s.Key
                         node.ToolTipText = s.Value.Hint
-                        GetTaskManageGroup().sqlStatementTreeView().Nodes("可用标签").Nodes.Add(node)
-                        GetTaskManageGroup().sqlStatementTreeView().ExpandAll()
+                        GetTaskManageGroup().sqlStatementTreeView.Nodes("可用标签").Nodes.Add(node)
+                        GetTaskManageGroup().sqlStatementTreeView.ExpandAll()
                     End If
 
                 End If
@@ -164,7 +164,7 @@ Partial Public Module Runing
 
 #Region "添加匹配配置"
     Private Sub AddRowRuleClick(ByVal sender As Object, ByVal e As EventArgs)
-        Dim catalog As SourceCatalog = GetTaskManageGroup().pendingImportDataTreeView().Tag
+        Dim catalog As SourceCatalog = GetTaskManageGroup().pendingImportDataTreeView.Tag
         ' New record names are "记录：" plus the next number not already taken.
         Dim ruleName As String = "记录：" & NextFreeIndex("记录：", catalog.Nodes, 1)
         Dim rule As New SourceCatalog.CatalogNode(catalog, ruleName)
@@ -175,16 +175,16 @@ Partial Public Module Runing
         rule.Children.Add("名称", nameRule)
         catalog.Nodes.Add(ruleName, rule)
 
-        FillTree(catalog.Nodes, GetTaskManageGroup().loopStorageTreeView().Nodes, False)
-        GetTaskManageGroup().sqlStatementTreeView().Nodes.Clear()
-        FillTree(catalog.Nodes, GetTaskManageGroup().sqlStatementTreeView().Nodes, True)
-        GetTaskManageGroup().sqlStatementTreeView().ExpandAll()
+        FillTree(catalog.Nodes, GetTaskManageGroup().loopStorageTreeView.Nodes, False)
+        GetTaskManageGroup().sqlStatementTreeView.Nodes.Clear()
+        FillTree(catalog.Nodes, GetTaskManageGroup().sqlStatementTreeView.Nodes, True)
+        GetTaskManageGroup().sqlStatementTreeView.ExpandAll()
     End Sub
 #End Region
 
 #Region "添加提取配置"
     Private Sub AddColumnRuleClick(ByVal sender As Object, ByVal e As EventArgs)
-        Dim catalog As SourceCatalog = GetTaskManageGroup().pendingImportDataTreeView().Tag
+        Dim catalog As SourceCatalog = GetTaskManageGroup().pendingImportDataTreeView.Tag
         ' Same steps as AddRowRuleClick, but for a column rule (提取列) named "抓取：N".
         Dim ruleName As String = "抓取：" & NextFreeIndex("抓取：", catalog.Nodes, 1)
         Dim rule As New SourceCatalog.CatalogNode(catalog, ruleName)
@@ -194,10 +194,10 @@ Partial Public Module Runing
         rule.Children.Add("名称", nameRule)
         catalog.Nodes.Add(ruleName, rule)
 
-        FillTree(catalog.Nodes, GetTaskManageGroup().loopStorageTreeView().Nodes, False)
-        GetTaskManageGroup().sqlStatementTreeView().Nodes.Clear()
-        FillTree(catalog.Nodes, GetTaskManageGroup().sqlStatementTreeView().Nodes, True)
-        GetTaskManageGroup().sqlStatementTreeView().ExpandAll()
+        FillTree(catalog.Nodes, GetTaskManageGroup().loopStorageTreeView.Nodes, False)
+        GetTaskManageGroup().sqlStatementTreeView.Nodes.Clear()
+        FillTree(catalog.Nodes, GetTaskManageGroup().sqlStatementTreeView.Nodes, True)
+        GetTaskManageGroup().sqlStatementTreeView.ExpandAll()
     End Sub
 #End Region
 
@@ -224,24 +224,24 @@ Partial Public Module Runing
 #Region "保存任务"
     Private Sub SaveProjectClick(ByVal sender As Object, ByVal e As EventArgs)
         ' The checks stop at the first failure, so nothing is written unless all three pass.
-        If GetTaskManageGroup().advancedUploadSchemeNameTextBox().Text.Trim().Length = 0 Then
+        If GetTaskManageGroup().advancedUploadSchemeNameTextBox.Text.Trim().Length = 0 Then
             MessageBox.Show("任务名不能为空...", "错误", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-            GetTaskManageGroup().advancedUploadSchemeNameTextBox().Focus()
+            GetTaskManageGroup().advancedUploadSchemeNameTextBox.Focus()
             Exit Sub
         End If
         If GetTaskManageGroup().advancedUploadMyDatabaseComboBox.SelectedItem Is Nothing Then
             MessageBox.Show("所属域名没有选择...", "错误", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
-        Dim catalog As SourceCatalog = GetTaskManageGroup().pendingImportDataTreeView().Tag
+        Dim catalog As SourceCatalog = GetTaskManageGroup().pendingImportDataTreeView.Tag
 
         If IsNothing(catalog) Then
             MessageBox.Show("你没有创建或选择模板，不能保存任务...", "错误", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
         ' Name, description and category are copied from the form just before Save.
-        catalog.TemplateName = GetTaskManageGroup().advancedUploadSchemeNameTextBox().Text.Trim()
-        catalog.Description = GetTaskManageGroup().advancedUploadRuleDescriptionTextBox().Text
+        catalog.TemplateName = GetTaskManageGroup().advancedUploadSchemeNameTextBox.Text.Trim()
+        catalog.Description = GetTaskManageGroup().advancedUploadRuleDescriptionTextBox.Text
         catalog.DatabaseName = GetTaskManageGroup().advancedUploadMyDatabaseComboBox.Text
         catalog.Save()
         MessageBox.Show("任务保存成功...", "错误", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -269,15 +269,15 @@ Partial Public Module Runing
             If AppData.GetDataBaseInfos().ContainsKey(domain) Then
                 GetTaskManageGroup().advancedUploadMyDatabaseComboBox.SelectedItem = New KeyValuePair(Of String, ApplicationData.DataBaseInfo)(domain, AppData.GetDataBaseInfos()(domain))
             End If
-            GetTaskManageGroup().advancedUploadSchemeNameTextBox().Text = catalog.TemplateName
-            GetTaskManageGroup().pendingImportDataTreeView().Tag = catalog
-            BuildLabelTree(GetTaskManageGroup().enableAdvancedUploadCheckBox(), Nothing)
+            GetTaskManageGroup().advancedUploadSchemeNameTextBox.Text = catalog.TemplateName
+            GetTaskManageGroup().pendingImportDataTreeView.Tag = catalog
+            BuildLabelTree(GetTaskManageGroup().enableAdvancedUploadCheckBox, Nothing)
             RebuildSourceTrees(catalog)
-            FillTree(catalog.Nodes, GetTaskManageGroup().loopStorageTreeView().Nodes, False)
-            GetTaskManageGroup().sqlStatementTreeView().Nodes.Clear()
-            FillTree(catalog.Nodes, GetTaskManageGroup().sqlStatementTreeView().Nodes, True)
-            GetTaskManageGroup().loopStorageTreeView().ExpandAll()
-            GetTaskManageGroup().sqlStatementTreeView().ExpandAll()
+            FillTree(catalog.Nodes, GetTaskManageGroup().loopStorageTreeView.Nodes, False)
+            GetTaskManageGroup().sqlStatementTreeView.Nodes.Clear()
+            FillTree(catalog.Nodes, GetTaskManageGroup().sqlStatementTreeView.Nodes, True)
+            GetTaskManageGroup().loopStorageTreeView.ExpandAll()
+            GetTaskManageGroup().sqlStatementTreeView.ExpandAll()
         Else
             MessageBox.Show("导项目文件失败....", "提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End If
@@ -287,10 +287,10 @@ Partial Public Module Runing
 
 #Region "删除标签和配置标签"
     Private Sub DeleteNodeClick(ByVal sender As Object, ByVal e As EventArgs)
-        Dim catalog As SourceCatalog = GetTaskManageGroup().pendingImportDataTreeView().Tag
+        Dim catalog As SourceCatalog = GetTaskManageGroup().pendingImportDataTreeView.Tag
         ' The context menu item's Tag carries the node that was right-clicked.
-        Dim selectedNode As TreeNode = GetTaskManageGroup().removeCustomDataMenuItem().Tag
-        If selectedNode.TreeView Is GetTaskManageGroup().pendingImportDataTreeView() Then
+        Dim selectedNode As TreeNode = GetTaskManageGroup().removeCustomDataMenuItem.Tag
+        If selectedNode.TreeView Is GetTaskManageGroup().pendingImportDataTreeView Then
             ' Choosing the "标签" root deletes every tag beneath it.
             If selectedNode.Name = "标签" Then
                 If MessageBox.Show("确定要删除全部配置标签吗？", "提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Exclamation) = DialogResult.OK Then
@@ -309,12 +309,12 @@ Partial Public Module Runing
                         End If
                         child.Remove()
                     End While
-                    GetTaskManageGroup().loopStorageTreeView().Nodes.Clear()
-                    FillTree(catalog.Nodes, GetTaskManageGroup().loopStorageTreeView().Nodes, False)
-                    GetTaskManageGroup().loopStorageTreeView().ExpandAll()
-                    GetTaskManageGroup().sqlStatementTreeView().Nodes.Clear()
-                    FillTree(catalog.Nodes, GetTaskManageGroup().sqlStatementTreeView().Nodes, True)
-                    GetTaskManageGroup().sqlStatementTreeView().ExpandAll()
+                    GetTaskManageGroup().loopStorageTreeView.Nodes.Clear()
+                    FillTree(catalog.Nodes, GetTaskManageGroup().loopStorageTreeView.Nodes, False)
+                    GetTaskManageGroup().loopStorageTreeView.ExpandAll()
+                    GetTaskManageGroup().sqlStatementTreeView.Nodes.Clear()
+                    FillTree(catalog.Nodes, GetTaskManageGroup().sqlStatementTreeView.Nodes, True)
+                    GetTaskManageGroup().sqlStatementTreeView.ExpandAll()
                 End If
             Else
                 If MessageBox.Show("确定要删除标签：" & selectedNode.Name & " 吗？", "提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Exclamation) = DialogResult.OK Then
@@ -328,15 +328,15 @@ Partial Public Module Runing
                     selectedNode.Remove()
                     ' After the removal, both dependent trees are cleared and rebuilt from
                     ' catalog.Nodes.
-                    GetTaskManageGroup().loopStorageTreeView().Nodes.Clear()
-                    FillTree(catalog.Nodes, GetTaskManageGroup().loopStorageTreeView().Nodes, False)
-                    GetTaskManageGroup().loopStorageTreeView().ExpandAll()
-                    GetTaskManageGroup().sqlStatementTreeView().Nodes.Clear()
-                    FillTree(catalog.Nodes, GetTaskManageGroup().sqlStatementTreeView().Nodes, True)
-                    GetTaskManageGroup().sqlStatementTreeView().ExpandAll()
+                    GetTaskManageGroup().loopStorageTreeView.Nodes.Clear()
+                    FillTree(catalog.Nodes, GetTaskManageGroup().loopStorageTreeView.Nodes, False)
+                    GetTaskManageGroup().loopStorageTreeView.ExpandAll()
+                    GetTaskManageGroup().sqlStatementTreeView.Nodes.Clear()
+                    FillTree(catalog.Nodes, GetTaskManageGroup().sqlStatementTreeView.Nodes, True)
+                    GetTaskManageGroup().sqlStatementTreeView.ExpandAll()
                 End If
             End If
-        ElseIf selectedNode.TreeView Is GetTaskManageGroup().myDatabaseTreeView() Then
+        ElseIf selectedNode.TreeView Is GetTaskManageGroup().myDatabaseTreeView Then
 
         End If
     End Sub
@@ -346,7 +346,7 @@ Partial Public Module Runing
     Private Sub OnDomainChanged(ByVal sender As Object, ByVal e As EventArgs)
         ' With no template loaded there is nothing to update. Otherwise the category follows the
         ' combo box at once, in memory only, until the next save.
-        Dim catalog As SourceCatalog = GetTaskManageGroup().pendingImportDataTreeView().Tag
+        Dim catalog As SourceCatalog = GetTaskManageGroup().pendingImportDataTreeView.Tag
         If Not catalog Is Nothing Then
             catalog.DatabaseName = GetTaskManageGroup().advancedUploadMyDatabaseComboBox.Text
         End If
