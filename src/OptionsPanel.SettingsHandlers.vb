@@ -233,7 +233,7 @@ Partial Public NotInheritable Class OptionsPanel
             ' matches, and the filter is not blank. Otherwise collectionLinkTextBox keeps its previous text.
             If LevelOneComboBox.SelectedItem IsNot Nothing AndAlso LevelTwoComboBox.SelectedItem IsNot Nothing AndAlso LevelThreeComboBox.SelectedItem IsNot Nothing AndAlso LevelFourComboBox.SelectedItem IsNot Nothing Then
                 Dim prefix As String = StringTable.GetString(305124462)
-                Dim link As String = 淘客采集大师.Runing.CachedCatalog(LevelOneComboBox.SelectedItem.ToString)(LevelTwoComboBox.SelectedItem.ToString)(LevelThreeComboBox.SelectedItem.ToString)(LevelFourComboBox.SelectedItem.ToString)
+                Dim link As String = 淘客采集大师.Runing.TaobaoBrandCatalog(LevelOneComboBox.SelectedItem.ToString)(LevelTwoComboBox.SelectedItem.ToString)(LevelThreeComboBox.SelectedItem.ToString)(LevelFourComboBox.SelectedItem.ToString)
                 link = Regex.Replace(link, StringTable.GetString(305124407), String.Empty)
                 ' If the marker is not found, IndexOf returns -1 and the +1 makes it 0, so the
                 ' whole stripped link is kept. The result is prefix + tail + middle text + trimmed

@@ -3,9 +3,9 @@ Imports System.Text
 
 Partial Public Module Runing
 
-    Private Sub PopulateRootCategories()
+    Private Sub PopulateTmallBrandRoots()
         GetTaskManageGroup().collectionLevel1CategoryListBox.Items.Clear()
-        For Each d As KeyValuePair(Of String, Dictionary(Of String, Dictionary(Of String, String))) In CachedCatalogA
+        For Each d As KeyValuePair(Of String, Dictionary(Of String, Dictionary(Of String, String))) In TmallBrandCatalog
             GetTaskManageGroup().collectionLevel1CategoryListBox.Items.Add(d.Key)
         Next
         GetTaskManageGroup().collectionLevel2CategoryListBox.Enabled = True
@@ -20,9 +20,9 @@ Partial Public Module Runing
         GetTaskManageGroup().collectionLevel3CategoryListBox.Enabled = True
     End Sub
 
-    Private Sub PopulateCachedRoots()
+    Private Sub PopulateTaobaoBrandRoots()
         GetTaskManageGroup().collectionLevel1CategoryListBox.Items.Clear()
-        For Each d As KeyValuePair(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))) In CachedCatalog
+        For Each d As KeyValuePair(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))) In TaobaoBrandCatalog
             GetTaskManageGroup().collectionLevel1CategoryListBox.Items.Add(d.Key)
         Next
         GetTaskManageGroup().collectionLevel2CategoryListBox.Enabled = True
@@ -36,12 +36,12 @@ Partial Public Module Runing
         GetTaskManageGroup().collectionLevel4CategoryListBox.Enabled = True
     End Sub
 
-    Private Sub OnCachedFirstChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnTaobaoBrandFirstChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If GetTaskManageGroup().collectionLevel2CategoryListBox Is Nothing Then
             Exit Sub
         End If
         GetTaskManageGroup().collectionLevel2CategoryListBox.Items.Clear()
-        For Each d As KeyValuePair(Of String, Dictionary(Of String, Dictionary(Of String, String))) In CachedCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())
+        For Each d As KeyValuePair(Of String, Dictionary(Of String, Dictionary(Of String, String))) In TaobaoBrandCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())
             GetTaskManageGroup().collectionLevel2CategoryListBox.Items.Add(d.Key)
         Next
         ' Index 0 throws ArgumentOutOfRangeException when the chosen branch has no children. After
@@ -49,30 +49,30 @@ Partial Public Module Runing
         GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedIndex = 0
     End Sub
 
-    Private Sub OnCachedSecondChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnTaobaoBrandSecondChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If GetTaskManageGroup().collectionLevel3CategoryListBox Is Nothing Then
             Exit Sub
         End If
         GetTaskManageGroup().collectionLevel3CategoryListBox.Items.Clear()
         For Each d As KeyValuePair(Of String, Dictionary(Of String, String) _
-            ) In CachedCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())
+            ) In TaobaoBrandCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())
             GetTaskManageGroup().collectionLevel3CategoryListBox.Items.Add(d.Key)
         Next
         GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedIndex = 0
     End Sub
 
-    Private Sub OnCachedThirdChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnTaobaoBrandThirdChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If GetTaskManageGroup().collectionLevel4CategoryListBox Is Nothing Then
             Exit Sub
         End If
         GetTaskManageGroup().collectionLevel4CategoryListBox.Items.Clear()
-        For Each d As KeyValuePair(Of String, String) In CachedCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())
+        For Each d As KeyValuePair(Of String, String) In TaobaoBrandCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())
             GetTaskManageGroup().collectionLevel4CategoryListBox.Items.Add(d.Key)
         Next
         GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedIndex = 0
     End Sub
 
-    Private Sub BuildCachedLeafText(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ShowTaobaoBrandLeafText(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Only the third list is checked. The first, second and fourth lists must also have a
         ' selection, or SelectedItem is Nothing and ToString fails.
         If GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedIndex < 0 Then
@@ -81,11 +81,11 @@ Partial Public Module Runing
         ' With no filter text the stored leaf value is shown unchanged and no search link is
         ' built.
         If Not GetTaskManageGroup().keywordTextBox.Text.Trim.Length > 0 Then
-            GetTaskManageGroup().collectionLinkTextBox.Text = CachedCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedItem.ToString())
+            GetTaskManageGroup().collectionLinkTextBox.Text = TaobaoBrandCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedItem.ToString())
             Exit Sub
         End If
         Dim searchUrl As String = "http://search.taobao.com/search?sort=coefp&q="
-        Dim leafValue As String = CachedCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedItem.ToString())
+        Dim leafValue As String = TaobaoBrandCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedItem.ToString())
         ' Drops the last "&name=value" pair through the end, then keeps only what follows the
         ' first "=". Example: "list?cat=50&x=1" becomes "list?cat=50", then "50". With no "=",
         ' IndexOf gives -1, so the whole string is kept.
@@ -107,7 +107,7 @@ Partial Public Module Runing
             ' Without RegexOptions.Singleline "." does not match a newline, so each block must sit on
             ' one line of the page to be found. This applies to every pattern in this method.
             Dim blockMatches As MatchCollection = Regex.Matches(homePage, "<dl class=""category-alink"">.*?<a.*?href=""(.*?)"".*?>(.*?)</a>.*?</em></dt>.*?</dl>")
-            LoadedCatalog = New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String))))
+            HomePageCatalog = New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String))))
             For Each block As Match In blockMatches
                 Dim groups As New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))
                 ' The block's link (group 1) is appended straight onto the home URL, so it must already
@@ -191,33 +191,33 @@ Partial Public Module Runing
                 ' read so far are discarded, not just this one.
                 If groups.Count = 0 Then
                     MessageBox.Show("[TMALL000]分析太猛烈,服务器已将我拒之门外.", "友情提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                    LoadedCatalog = Nothing
-                    ' True makes RefreshList leave collectionLevel1CategoryListBox empty, because LoadedCatalog is now
+                    HomePageCatalog = Nothing
+                    ' True makes FillHomePageCategoryList leave collectionLevel1CategoryListBox empty, because HomePageCatalog is now
                     ' Nothing.
-                    GetMainForm().Invoke(New BusyStateCallback(AddressOf RefreshList), New Object() {True})
+                    GetMainForm().Invoke(New BusyStateCallback(AddressOf FillHomePageCategoryList), New Object() {True})
                     GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {False, "提取天猫分类", False, -1, -1})
                     Exit Sub
                 End If
 
-                LoadedCatalog.Add(block.Groups(2).Value, groups)
+                HomePageCatalog.Add(block.Groups(2).Value, groups)
             Next
-            GetMainForm().Invoke(New BusyStateCallback(AddressOf RefreshList), False)
+            GetMainForm().Invoke(New BusyStateCallback(AddressOf FillHomePageCategoryList), False)
             GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {False, "提取天猫分类", False, -1, -1})
         Catch ex As Exception
             ' A page that fails to load or parse discards the catalog, as a refused request does above,
             ' so the next load starts again.
-            LoadedCatalog = Nothing
-            GetMainForm().Invoke(New BusyStateCallback(AddressOf RefreshList), New Object() {True})
+            HomePageCatalog = Nothing
+            GetMainForm().Invoke(New BusyStateCallback(AddressOf FillHomePageCategoryList), New Object() {True})
             GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), New Object() {False, ex.Message, False, -1, -1})
         End Try
     End Sub
 
-    Private Sub RefreshList(ByVal loadFailed As Boolean)
+    Private Sub FillHomePageCategoryList(ByVal loadFailed As Boolean)
         GetTaskManageGroup().collectionLevel1CategoryListBox.Items.Clear()
-        ' False means a successful load: the root list is refilled from LoadedCatalog. True is the
+        ' False means a successful load: the root list is refilled from HomePageCatalog. True is the
         ' failure path and only re-enables CollectionSiteComboBox.
         If Not loadFailed Then
-            For Each d As KeyValuePair(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))) In LoadedCatalog
+            For Each d As KeyValuePair(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))) In HomePageCatalog
                 GetTaskManageGroup().collectionLevel1CategoryListBox.Items.Add(d.Key)
             Next
             If GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedIndex < 0 Then
@@ -234,45 +234,45 @@ Partial Public Module Runing
         GetTaskManageGroup().collectionLevel4CategoryListBox.Enabled = True
     End Sub
 
-    Private Sub OnLoadedFirstChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnHomePageFirstChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If GetTaskManageGroup().collectionLevel2CategoryListBox Is Nothing Then
             Exit Sub
         End If
         GetTaskManageGroup().collectionLevel2CategoryListBox.Items.Clear()
-        For Each d As KeyValuePair(Of String, Dictionary(Of String, Dictionary(Of String, String))) In LoadedCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())
+        For Each d As KeyValuePair(Of String, Dictionary(Of String, Dictionary(Of String, String))) In HomePageCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())
             GetTaskManageGroup().collectionLevel2CategoryListBox.Items.Add(d.Key)
         Next
         GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedIndex = 0
     End Sub
 
-    Private Sub OnLoadedSecondChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnHomePageSecondChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If GetTaskManageGroup().collectionLevel3CategoryListBox Is Nothing Then
             Exit Sub
         End If
         GetTaskManageGroup().collectionLevel3CategoryListBox.Items.Clear()
         For Each d As KeyValuePair(Of String, Dictionary(Of String, String) _
-            ) In LoadedCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())
+            ) In HomePageCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())
             GetTaskManageGroup().collectionLevel3CategoryListBox.Items.Add(d.Key)
         Next
         GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedIndex = 0
     End Sub
 
-    Private Sub OnLoadedThirdChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnHomePageThirdChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If GetTaskManageGroup().collectionLevel4CategoryListBox Is Nothing Then
             Exit Sub
         End If
         GetTaskManageGroup().collectionLevel4CategoryListBox.Items.Clear()
-        For Each d As KeyValuePair(Of String, String) In LoadedCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())
+        For Each d As KeyValuePair(Of String, String) In HomePageCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())
             GetTaskManageGroup().collectionLevel4CategoryListBox.Items.Add(d.Key)
         Next
         GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedIndex = 0
     End Sub
 
-    Private Sub ShowLoadedLeafText(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ShowHomePageLeafText(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Only the third list is checked, and unlike the cached path the filter text is not used
         ' here.
         If GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedIndex >= 0 Then
-            GetTaskManageGroup().collectionLinkTextBox.Text = LoadedCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedItem.ToString())
+            GetTaskManageGroup().collectionLinkTextBox.Text = HomePageCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedItem.ToString())
         End If
     End Sub
 

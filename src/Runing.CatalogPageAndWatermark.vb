@@ -15,7 +15,7 @@ Partial Module Runing
 
         Dim doc As XmlDocument = AppUtilities.FetchWebPageAsXml(url, System.Text.Encoding.UTF8, Nothing, Nothing)
         ' The catalog is recreated before parsing, so a reload never mixes old and new categories.
-        Catalog = New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String))))
+        PageCatalog = New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String))))
         If Not doc Is Nothing Then
             Try
                 Dim nodes As XmlNodeList = doc.SelectNodes(StringTable.GetString(305125215))
@@ -84,19 +84,19 @@ Partial Module Runing
                         children.Add(titleNode.InnerText.Replace(StringTable.GetString(305090717), String.Empty).Trim(), group)
                     Next
 
-                    Catalog.Add(categoryNode.InnerText.Replace(StringTable.GetString(305090717), String.Empty).Trim(), children)
+                    PageCatalog.Add(categoryNode.InnerText.Replace(StringTable.GetString(305090717), String.Empty).Trim(), children)
                 Next
             Catch ex As Exception
                 MessageBox.Show(StringTable.GetString(305124949), StringTable.GetString(305078557), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 ' Nothing tells FillCategoryList to skip filling and enable Reload instead.
-                Catalog = Nothing
+                PageCatalog = Nothing
                 GetMainForm().Invoke(New BusyStateCallback(AddressOf FillCategoryList), True)
                 GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), False, StringTable.GetString(305092415), False, -1, -1)
                 Return
             End Try
         Else
             MessageBox.Show(StringTable.GetString(305124949), StringTable.GetString(305078557), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-            Catalog = Nothing
+            PageCatalog = Nothing
             GetMainForm().Invoke(New BusyStateCallback(AddressOf FillCategoryList), True)
             GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), False, StringTable.GetString(305092415), False, -1, -1)
             Return
@@ -106,13 +106,13 @@ Partial Module Runing
     End Sub
 
     ''' <summary>
-    ''' loadFailed is True only when Catalog is Nothing, so the For Each runs only on a loaded
+    ''' loadFailed is True only when PageCatalog is Nothing, so the For Each runs only on a loaded
     ''' catalog. The edit controls are enabled in both cases.
     ''' </summary>
     Private Sub FillCategoryList(loadFailed As Boolean)
         GetTaskManageGroup().collectionLevel1CategoryListBox.Items.Clear()
         If Not loadFailed Then
-            For Each item In Catalog
+            For Each item In PageCatalog
                 GetTaskManageGroup().collectionLevel1CategoryListBox.Items.Add(item.Key)
             Next
             ' Setting SelectedIndex raises SelectedIndexChanged.
@@ -144,7 +144,7 @@ Partial Module Runing
     Private Sub OnCategorySelected(sender As Object, e As EventArgs)
         If GetTaskManageGroup().collectionLevel2CategoryListBox Is Nothing Then Return
         GetTaskManageGroup().collectionLevel2CategoryListBox.Items.Clear()
-        For Each item In Catalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())
+        For Each item In PageCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())
             GetTaskManageGroup().collectionLevel2CategoryListBox.Items.Add(item.Key)
         Next
         GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedIndex = 0
@@ -153,7 +153,7 @@ Partial Module Runing
     Private Sub OnSubcategorySelected(sender As Object, e As EventArgs)
         If GetTaskManageGroup().collectionLevel3CategoryListBox Is Nothing Then Return
         GetTaskManageGroup().collectionLevel3CategoryListBox.Items.Clear()
-        For Each item In Catalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())
+        For Each item In PageCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())
             GetTaskManageGroup().collectionLevel3CategoryListBox.Items.Add(item.Key)
         Next
         GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedIndex = 0
@@ -162,7 +162,7 @@ Partial Module Runing
     Private Sub OnGroupSelected(sender As Object, e As EventArgs)
         If GetTaskManageGroup().collectionLevel4CategoryListBox Is Nothing Then Return
         GetTaskManageGroup().collectionLevel4CategoryListBox.Items.Clear()
-        For Each item In Catalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())
+        For Each item In PageCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())
             GetTaskManageGroup().collectionLevel4CategoryListBox.Items.Add(item.Key)
         Next
         GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedIndex = 0
@@ -172,13 +172,13 @@ Partial Module Runing
         ' The lists are cleared and refilled while the cascade runs, so this event can fire with
         ' no group selected.
         If GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedIndex < 0 Then Return
-        Dim keys(Catalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString()).Keys.Count - 1) As String
-        Catalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString()).Keys.CopyTo(keys, 0)
+        Dim keys(PageCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString()).Keys.Count - 1) As String
+        PageCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString()).Keys.CopyTo(keys, 0)
         ' A group whose first key is this marker holds only a page URL. Its entries are fetched on
         ' first selection instead of while the catalog loads.
         If keys(0) = StringTable.GetString(305123384) Then
             GetTaskManageGroup().collectionLevel4CategoryListBox.Items.Clear()
-            Dim pageUrl As String = Catalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())(StringTable.GetString(305123384))
+            Dim pageUrl As String = PageCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())(StringTable.GetString(305123384))
             Dim page As XmlDocument = AppUtilities.FetchWebPageAsXml(pageUrl, System.Text.Encoding.UTF8, Nothing, Nothing)
             ' A fetch that fails keeps the marker, so the next selection fetches again.
             If page Is Nothing Then Return
@@ -186,7 +186,7 @@ Partial Module Runing
             ' A page without the expected list drops the group. The group list is then rebuilt, so
             ' the dead entry cannot be picked again.
             If listNode Is Nothing Then
-                Catalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString()).Remove(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())
+                PageCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString()).Remove(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())
                 OnSubcategorySelected(Nothing, Nothing)
                 Return
             End If
@@ -200,13 +200,13 @@ Partial Module Runing
             Next
             ' Replacing the marker dictionary with real entries means later selections of this
             ' group read URLs directly without fetching again.
-            Catalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString()) = entries
+            PageCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString()) = entries
             For Each item In entries
                 GetTaskManageGroup().collectionLevel4CategoryListBox.Items.Add(item.Key)
             Next
             GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedIndex = 0
         Else
-            GetTaskManageGroup().collectionLinkTextBox.Text = Catalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedItem.ToString())
+            GetTaskManageGroup().collectionLinkTextBox.Text = PageCatalog(GetTaskManageGroup().collectionLevel1CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel2CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel3CategoryListBox.SelectedItem.ToString())(GetTaskManageGroup().collectionLevel4CategoryListBox.SelectedItem.ToString())
         End If
 
     End Sub

@@ -116,7 +116,7 @@ Partial Public Module Runing
         ' and only the add button is disabled.
         Select Case GetTaskManageGroup().CollectionSiteComboBox.SelectedIndex
             Case 0
-                If CachedCatalog Is Nothing Then
+                If TaobaoBrandCatalog Is Nothing Then
                     ' The source box and confirm button stay disabled while the load thread runs;
                     ' this method does not re-enable them.
                     GetTaskManageGroup().CollectionSiteComboBox.Enabled = False
@@ -125,14 +125,14 @@ Partial Public Module Runing
                     t.Start()
                 End If
             Case 1
-                If LoadedCatalog Is Nothing Then
+                If HomePageCatalog Is Nothing Then
                     GetTaskManageGroup().CollectionSiteComboBox.Enabled = False
                     GetTaskManageGroup().来源确认.Enabled = False
                     Dim t As New System.Threading.Thread(AddressOf LoadHomePageCatalog)
                     t.Start()
                 End If
             Case 2
-                If Catalog Is Nothing Then
+                If PageCatalog Is Nothing Then
                     GetTaskManageGroup().CollectionSiteComboBox.Enabled = False
                     GetTaskManageGroup().来源确认.Enabled = False
                     Dim t As New System.Threading.Thread(AddressOf LoadCatalogPage)
@@ -156,7 +156,7 @@ Partial Public Module Runing
             RebindSelectionHandlers(index)
             Select Case index
                 Case 0
-                    If CachedCatalog Is Nothing Then
+                    If TaobaoBrandCatalog Is Nothing Then
                         GetTaskManageGroup().collectionLevel1CategoryListBox.Enabled = False
                         GetTaskManageGroup().collectionLevel2CategoryListBox.Enabled = False
                         GetTaskManageGroup().collectionLevel3CategoryListBox.Enabled = False
@@ -166,10 +166,10 @@ Partial Public Module Runing
                         GetTaskManageGroup().添加采集列表.Enabled = True
                     Else
                         GetTaskManageGroup().添加采集列表.Enabled = False
-                        PopulateCachedRoots()
+                        PopulateTaobaoBrandRoots()
                     End If
                 Case 1
-                    If LoadedCatalog Is Nothing Then
+                    If HomePageCatalog Is Nothing Then
                         GetTaskManageGroup().collectionLevel1CategoryListBox.Enabled = False
                         GetTaskManageGroup().collectionLevel2CategoryListBox.Enabled = False
                         GetTaskManageGroup().collectionLevel3CategoryListBox.Enabled = False
@@ -177,10 +177,10 @@ Partial Public Module Runing
                         GetTaskManageGroup().添加采集列表.Enabled = True
                     Else
                         GetTaskManageGroup().添加采集列表.Enabled = False
-                        RefreshList(False)
+                        FillHomePageCategoryList(False)
                     End If
                 Case 2
-                    If Catalog Is Nothing Then
+                    If PageCatalog Is Nothing Then
                         GetTaskManageGroup().collectionLevel1CategoryListBox.Enabled = False
                         GetTaskManageGroup().collectionLevel2CategoryListBox.Enabled = False
                         GetTaskManageGroup().collectionLevel3CategoryListBox.Enabled = False
@@ -206,29 +206,29 @@ Partial Public Module Runing
     ''' </summary>
     Private Sub RebindSelectionHandlers(ByVal index As Integer)
         With GetTaskManageGroup()
-            RemoveHandler .collectionLevel1CategoryListBox.SelectedIndexChanged, AddressOf OnCachedFirstChanged
-            RemoveHandler .collectionLevel2CategoryListBox.SelectedIndexChanged, AddressOf OnCachedSecondChanged
-            RemoveHandler .collectionLevel3CategoryListBox.SelectedIndexChanged, AddressOf OnCachedThirdChanged
-            RemoveHandler .collectionLevel4CategoryListBox.SelectedIndexChanged, AddressOf BuildCachedLeafText
-            RemoveHandler .collectionLevel1CategoryListBox.SelectedIndexChanged, AddressOf OnLoadedFirstChanged
-            RemoveHandler .collectionLevel2CategoryListBox.SelectedIndexChanged, AddressOf OnLoadedSecondChanged
-            RemoveHandler .collectionLevel3CategoryListBox.SelectedIndexChanged, AddressOf OnLoadedThirdChanged
-            RemoveHandler .collectionLevel4CategoryListBox.SelectedIndexChanged, AddressOf ShowLoadedLeafText
+            RemoveHandler .collectionLevel1CategoryListBox.SelectedIndexChanged, AddressOf OnTaobaoBrandFirstChanged
+            RemoveHandler .collectionLevel2CategoryListBox.SelectedIndexChanged, AddressOf OnTaobaoBrandSecondChanged
+            RemoveHandler .collectionLevel3CategoryListBox.SelectedIndexChanged, AddressOf OnTaobaoBrandThirdChanged
+            RemoveHandler .collectionLevel4CategoryListBox.SelectedIndexChanged, AddressOf ShowTaobaoBrandLeafText
+            RemoveHandler .collectionLevel1CategoryListBox.SelectedIndexChanged, AddressOf OnHomePageFirstChanged
+            RemoveHandler .collectionLevel2CategoryListBox.SelectedIndexChanged, AddressOf OnHomePageSecondChanged
+            RemoveHandler .collectionLevel3CategoryListBox.SelectedIndexChanged, AddressOf OnHomePageThirdChanged
+            RemoveHandler .collectionLevel4CategoryListBox.SelectedIndexChanged, AddressOf ShowHomePageLeafText
             RemoveHandler .collectionLevel1CategoryListBox.SelectedIndexChanged, AddressOf OnCategorySelected
             RemoveHandler .collectionLevel2CategoryListBox.SelectedIndexChanged, AddressOf OnSubcategorySelected
             RemoveHandler .collectionLevel3CategoryListBox.SelectedIndexChanged, AddressOf OnGroupSelected
             RemoveHandler .collectionLevel4CategoryListBox.SelectedIndexChanged, AddressOf OnEntrySelected
             Select Case index
                 Case 0
-                    AddHandler .collectionLevel1CategoryListBox.SelectedIndexChanged, AddressOf OnCachedFirstChanged
-                    AddHandler .collectionLevel2CategoryListBox.SelectedIndexChanged, AddressOf OnCachedSecondChanged
-                    AddHandler .collectionLevel3CategoryListBox.SelectedIndexChanged, AddressOf OnCachedThirdChanged
-                    AddHandler .collectionLevel4CategoryListBox.SelectedIndexChanged, AddressOf BuildCachedLeafText
+                    AddHandler .collectionLevel1CategoryListBox.SelectedIndexChanged, AddressOf OnTaobaoBrandFirstChanged
+                    AddHandler .collectionLevel2CategoryListBox.SelectedIndexChanged, AddressOf OnTaobaoBrandSecondChanged
+                    AddHandler .collectionLevel3CategoryListBox.SelectedIndexChanged, AddressOf OnTaobaoBrandThirdChanged
+                    AddHandler .collectionLevel4CategoryListBox.SelectedIndexChanged, AddressOf ShowTaobaoBrandLeafText
                 Case 1
-                    AddHandler .collectionLevel1CategoryListBox.SelectedIndexChanged, AddressOf OnLoadedFirstChanged
-                    AddHandler .collectionLevel2CategoryListBox.SelectedIndexChanged, AddressOf OnLoadedSecondChanged
-                    AddHandler .collectionLevel3CategoryListBox.SelectedIndexChanged, AddressOf OnLoadedThirdChanged
-                    AddHandler .collectionLevel4CategoryListBox.SelectedIndexChanged, AddressOf ShowLoadedLeafText
+                    AddHandler .collectionLevel1CategoryListBox.SelectedIndexChanged, AddressOf OnHomePageFirstChanged
+                    AddHandler .collectionLevel2CategoryListBox.SelectedIndexChanged, AddressOf OnHomePageSecondChanged
+                    AddHandler .collectionLevel3CategoryListBox.SelectedIndexChanged, AddressOf OnHomePageThirdChanged
+                    AddHandler .collectionLevel4CategoryListBox.SelectedIndexChanged, AddressOf ShowHomePageLeafText
                 Case 2
                     AddHandler .collectionLevel1CategoryListBox.SelectedIndexChanged, AddressOf OnCategorySelected
                     AddHandler .collectionLevel2CategoryListBox.SelectedIndexChanged, AddressOf OnSubcategorySelected
@@ -243,12 +243,12 @@ Partial Public Module Runing
 #Region "天猫采集器"
 
     ''' <summary>
-    ''' Builds CachedCatalogA as category name, then area name, then brand name to link. It makes
+    ''' Builds TmallBrandCatalog as category name, then area name, then brand name to link. It makes
     ''' one page request per category and one per area.
     ''' </summary>
     Private Sub LoadTmallBrandCatalog()
         GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, "正在创建采集器...", False, -1, -1)
-        CachedCatalogA = New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))
+        TmallBrandCatalog = New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))
         Dim catalogUrl As String = "http://brand.tmall.com/brandCatalog.htm"
         Dim catalogPage As String = GetHtml(catalogUrl, Nothing, Nothing, Nothing, True)
         Dim html As String = Regex.Match(catalogPage, StringTable.GetString(305081068)).Groups(0).Value
@@ -296,13 +296,13 @@ Partial Public Module Runing
                         End If
                     Next
                     Dim categoryName As String = Regex.Match(categoryMatch.Value, StringTable.GetString(305080858)).Value.Replace(StringTable.GetString(305098669), String.Empty).Replace(StringTable.GetString(305098682), String.Empty)
-                    CachedCatalogA.Add(categoryName, areas)
+                    TmallBrandCatalog.Add(categoryName, areas)
                     GetMainForm().BeginInvoke(New ProgressCallback(AddressOf UpdateProgress), True, StringTable.GetString(305081319) & categoryName, False, -1, -1)
                 End If
             Next
         End If
         ' The lists are filled before the loading indicator is hidden.
-        GetMainForm().Invoke(New RefreshHandler(AddressOf PopulateRootCategories))
+        GetMainForm().Invoke(New RefreshHandler(AddressOf PopulateTmallBrandRoots))
         GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), False, "采集完成", False, -1, -1)
     End Sub
 
@@ -311,14 +311,14 @@ Partial Public Module Runing
 #Region "淘宝采集器"
 
     ''' <summary>
-    ''' Builds CachedCatalog as category name, then group name, then entry name, then a two-key map.
-    ''' CachedCatalog is assigned before any request, so it is non-Nothing for the whole load; a
+    ''' Builds TaobaoBrandCatalog as category name, then group name, then entry name, then a two-key map.
+    ''' TaobaoBrandCatalog is assigned before any request, so it is non-Nothing for the whole load; a
     ''' failed load sets it back to Nothing.
     ''' </summary>
     Private Sub LoadTaobaoBrandCatalog()
         GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), True, "正在创建采集器...", False, -1, -1)
         Try
-            CachedCatalog = New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String))))
+            TaobaoBrandCatalog = New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String))))
             Dim homeUrl As String = "http://brands.taobao.com/"
             Dim homePage As String = GetHtml(homeUrl, Nothing, Nothing, Nothing, True)
             Dim html As String = Regex.Match(homePage, StringTable.GetString(305081261)).Groups(0).Value
@@ -393,15 +393,15 @@ Partial Public Module Runing
                             End If
                         Next
                     End If
-                    CachedCatalog.Add(categoryName, groups)
+                    TaobaoBrandCatalog.Add(categoryName, groups)
                     index += 1
                 Next
             End If
-            GetMainForm().Invoke(New RefreshHandler(AddressOf PopulateCachedRoots))
+            GetMainForm().Invoke(New RefreshHandler(AddressOf PopulateTaobaoBrandRoots))
             GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), False, "采集完成", False, -1, -1)
         Catch ex As Exception
             ' A page that fails to load or parse discards the catalog, so the next load starts again.
-            CachedCatalog = Nothing
+            TaobaoBrandCatalog = Nothing
             GetMainForm().Invoke(New ProgressCallback(AddressOf UpdateProgress), False, ex.Message, False, -1, -1)
         End Try
     End Sub

@@ -35,7 +35,7 @@ Partial Module Runing
                         Case "一淘"
                             ' Without the cached catalog nothing further can be restored, so the
                             ' method returns whether or not the user opens the load page.
-                            If CachedCatalog Is Nothing Then
+                            If TaobaoBrandCatalog Is Nothing Then
                                 If MessageBox.Show("必要条件缺失(一淘信息未采集),无法完成后续操作,是否跳转到一淘信息采集页面?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.Yes Then
                                     StartSelectedLoad(Nothing, Nothing)
                                     MessageBox.Show("操作完成后,请关闭右上角的窗口,打开此页面继续后续工作.")
@@ -43,7 +43,7 @@ Partial Module Runing
                                 Return
                             End If
                         Case "一号店"
-                            If LoadedCatalog Is Nothing Then
+                            If HomePageCatalog Is Nothing Then
                                 If MessageBox.Show("必要条件缺失(一号店信息未采集),无法完成后续操作,是否跳转到一号店信息采集页面?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.Yes Then
                                     MessageBox.Show("操作完成后,请关闭右上角的窗口,打开此页面继续后续工作.")
                                     StartSelectedLoad(Nothing, Nothing)

@@ -234,11 +234,11 @@ Partial Public Module Runing
     ''' <summary>
     ''' This cache has three levels of string keys; the catalogs below have four.
     ''' </summary>
-    Public CachedCatalogA As Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))
+    Public TmallBrandCatalog As Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))
 
-    Public CachedCatalog As Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String))))
-    Public LoadedCatalog As Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String))))
-    Public Catalog As Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String))))
+    Public TaobaoBrandCatalog As Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String))))
+    Public HomePageCatalog As Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String))))
+    Public PageCatalog As Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String))))
 
     Public LastTemplateName As String
 

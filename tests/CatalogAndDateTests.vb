@@ -2,11 +2,11 @@
 Public Class CatalogAndDateTests
     Implements IDisposable
 
-    Private ReadOnly _catalog As Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))) = Runing.Catalog
+    Private ReadOnly _catalog As Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))) = Runing.PageCatalog
 
     Public Sub Dispose() Implements IDisposable.Dispose
         CloseWindows()
-        Runing.Catalog = _catalog
+        Runing.PageCatalog = _catalog
     End Sub
 
     <Fact>
@@ -24,7 +24,7 @@ Public Class CatalogAndDateTests
         Dim panel As OptionsPanel = Runing.GetTaskManageGroup()
         ' A group whose entries come from a page fetched on first selection; nothing answers on port 1.
         Dim group As New Dictionary(Of String, String) From {{StringTable.GetString(305123384), "http://127.0.0.1:1/"}}
-        Runing.Catalog = New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))) From {
+        Runing.PageCatalog = New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String)))) From {
             {"女装", New Dictionary(Of String, Dictionary(Of String, Dictionary(Of String, String))) From {{"连衣裙", New Dictionary(Of String, Dictionary(Of String, String)) From {{"长裙", group}}}}}}
 
         ' Choosing the source selects the first category, subcategory, group and entry in turn.
@@ -33,7 +33,7 @@ Public Class CatalogAndDateTests
 
         Assert.Equal("长裙", panel.collectionLevel3CategoryListBox.SelectedItem)
         Assert.Empty(panel.collectionLevel4CategoryListBox.Items)
-        Assert.Same(group, Runing.Catalog("女装")("连衣裙")("长裙"))
+        Assert.Same(group, Runing.PageCatalog("女装")("连衣裙")("长裙"))
         Assert.Equal({StringTable.GetString(305123384)}, group.Keys)
     End Sub
 End Class
