@@ -247,7 +247,7 @@ Partial Public Module Runing
     ''' The "不绑定IP" entry disables the IP binding controls. Items of ExistingTemplateComboBox are KeyValuePair(Of
     ''' String, ContentTemplate).
     ''' </summary>
-    Private Sub ShowSelectedConnection(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ShowSelectedContentTemplate(ByVal sender As Object, ByVal e As EventArgs)
         GetTaskManageGroup().IP绑定.Enabled = Not (GetTaskManageGroup().ExistingTemplateComboBox.Text = "不绑定IP")
         GetTaskManageGroup()._contentTemplateNameTextBox.Text = GetTaskManageGroup().ExistingTemplateComboBox.Text
         Dim ipBox As TextBox = GetTaskManageGroup().IP
@@ -255,7 +255,7 @@ Partial Public Module Runing
         ipBox.Text = item.Value.GetContent
     End Sub
 
-    Private Sub RemoveSelectedConnection(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub DeleteContentTemplate(ByVal sender As Object, ByVal e As EventArgs)
         Dim filters As Dictionary(Of String, ApplicationData.ContentTemplate) = AppData.GetContentTemplates()
         ' Requires a selection. With none, the cast yields a pair whose Key is Nothing, and
         ' Dictionary.Remove throws ArgumentNullException.
@@ -282,7 +282,7 @@ Partial Public Module Runing
         GetTaskManageGroup().databaseSettingsNameTextBox.Text = info.Caption
     End Sub
 
-    Private Sub SaveConnection(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub SaveContentTemplate(ByVal sender As Object, ByVal e As EventArgs)
         If GetTaskManageGroup()._contentTemplateNameTextBox.Text.Length = 0 Then
             MessageBox.Show("请输入标题！", "出错提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             GetTaskManageGroup()._contentTemplateNameTextBox.Focus()

@@ -18,16 +18,16 @@ Partial Public Module Runing
             ' Counted down before the skip check, so records already marked failed still reduce
             ' the "remaining" figure in the log.
             Dim remaining As Integer = result.Records.Count
-            Dim watermarkSite As ApplicationData.Watermark = Nothing
+            Dim watermarkScheme As ApplicationData.Watermark = Nothing
             Dim watermark As Bitmap = Nothing
             If result.UploadRule.GetWatermarkPreset().Length > 0 Then
-                watermarkSite = AppData.GetWatermarks()(result.UploadRule.GetWatermarkPreset())
+                watermarkScheme = AppData.GetWatermarks()(result.UploadRule.GetWatermarkPreset())
                 Try
                     ' The stream is not closed because an image loaded with FromStream needs its
                     ' stream for as long as the image is in use.
-                    watermark = Image.FromStream(New FileStream(watermarkSite.GetImagePath(), FileMode.Open, FileAccess.Read, FileShare.ReadWrite), False, False)
+                    watermark = Image.FromStream(New FileStream(watermarkScheme.GetImagePath(), FileMode.Open, FileAccess.Read, FileShare.ReadWrite), False, False)
                 Catch ex As Exception
-                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & result.Task.Line & "	加载水印：" & watermarkSite.GetImagePath() & " 失败！"})
+                    GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {DateTime.Now & "	" & result.Task.Line & "	加载水印：" & watermarkScheme.GetImagePath() & " 失败！"})
                     ' Without a watermark nothing in the batch is processed. The records are
                     ' removed instead of being marked as failed.
                     result.Records.Clear()
@@ -68,23 +68,23 @@ Partial Public Module Runing
                 '_____________________缩略图
                 If result.UploadRule.GetThumbnailPreset().Length > 0 Then
                     Try
-                        Dim category As ApplicationData.PictureSize = AppData.GetThumbnailSizes()(result.UploadRule.GetThumbnailPreset())
+                        Dim thumbnailSize As ApplicationData.PictureSize = AppData.GetThumbnailSizes()(result.UploadRule.GetThumbnailPreset())
                         ' Size rules: both sides above zero stretches to exactly that size. A zero
                         ' width fixes the height and keeps the aspect ratio, but only when
                         ' shrinking. For example, height 300 and a 600x800 source gives 300 / 800
                         ' * 600 = 225, so 225x300. A zero height does the same with the width. If
                         ' no rule matches, thumb stays Nothing and the original picture is saved
                         ' unchanged.
-                        If category.GetSize().X > 0 AndAlso category.GetSize().Y > 0 Then
-                            thumb = New Bitmap(source, category.GetSize().X, category.GetSize().Y)
-                        ElseIf category.GetSize().X = 0 AndAlso source.Height > category.GetSize().Y Then
+                        If thumbnailSize.GetSize().X > 0 AndAlso thumbnailSize.GetSize().Y > 0 Then
+                            thumb = New Bitmap(source, thumbnailSize.GetSize().X, thumbnailSize.GetSize().Y)
+                        ElseIf thumbnailSize.GetSize().X = 0 AndAlso source.Height > thumbnailSize.GetSize().Y Then
                             ' VB "/" divides as Double. The Integer assignment then rounds to the
                             ' nearest value, with halves going to the even number.
-                            Dim scaled As Integer = category.GetSize().Y / source.Height * source.Width
-                            thumb = New Bitmap(source, scaled, category.GetSize().Y)
-                        ElseIf category.GetSize().Y = 0 AndAlso source.Width > category.GetSize().X Then
-                            Dim scaled As Integer = category.GetSize().X / source.Width * source.Height
-                            thumb = New Bitmap(source, category.GetSize().X, scaled)
+                            Dim scaled As Integer = thumbnailSize.GetSize().Y / source.Height * source.Width
+                            thumb = New Bitmap(source, scaled, thumbnailSize.GetSize().Y)
+                        ElseIf thumbnailSize.GetSize().Y = 0 AndAlso source.Width > thumbnailSize.GetSize().X Then
+                            Dim scaled As Integer = thumbnailSize.GetSize().X / source.Width * source.Height
+                            thumb = New Bitmap(source, thumbnailSize.GetSize().X, scaled)
                         End If
                     Catch ex As Exception
                         If thumb Is Nothing = False Then source.Dispose()
@@ -106,25 +106,25 @@ Partial Public Module Runing
                         ' push right or down. For example, a 400-wide image, a 100-wide watermark,
                         ' top-right and offset X 10 give x = 400 - 100 - 10 = 290. Top-center
                         ' gives x = 150 + offset X.
-                        Select Case watermarkSite.GetPosition()
+                        Select Case watermarkScheme.GetPosition()
                             Case ApplicationData.WatermarkPosition.左上角
-                                pos = watermarkSite.GetOffset()
+                                pos = watermarkScheme.GetOffset()
                             Case ApplicationData.WatermarkPosition.上方居中
-                                pos = New Point((thumb.Width - watermark.Width) / 2 + watermarkSite.GetOffset().X, watermarkSite.GetOffset().Y)
+                                pos = New Point((thumb.Width - watermark.Width) / 2 + watermarkScheme.GetOffset().X, watermarkScheme.GetOffset().Y)
                             Case ApplicationData.WatermarkPosition.右上角
-                                pos = New Point(thumb.Width - watermark.Width - watermarkSite.GetOffset().X, watermarkSite.GetOffset().Y)
+                                pos = New Point(thumb.Width - watermark.Width - watermarkScheme.GetOffset().X, watermarkScheme.GetOffset().Y)
                             Case ApplicationData.WatermarkPosition.左边居中
-                                pos = New Point(watermarkSite.GetOffset().X, (thumb.Height - watermark.Height) / 2 + watermarkSite.GetOffset().Y)
+                                pos = New Point(watermarkScheme.GetOffset().X, (thumb.Height - watermark.Height) / 2 + watermarkScheme.GetOffset().Y)
                             Case ApplicationData.WatermarkPosition.正中央
-                                pos = New Point((thumb.Width - watermark.Width) / 2 + watermarkSite.GetOffset().X, (thumb.Height - watermark.Height) / 2 + watermarkSite.GetOffset().Y)
+                                pos = New Point((thumb.Width - watermark.Width) / 2 + watermarkScheme.GetOffset().X, (thumb.Height - watermark.Height) / 2 + watermarkScheme.GetOffset().Y)
                             Case ApplicationData.WatermarkPosition.右边居中
-                                pos = New Point(thumb.Width - watermark.Width - watermarkSite.GetOffset().X, (thumb.Height - watermark.Height) / 2 + watermarkSite.GetOffset().Y)
+                                pos = New Point(thumb.Width - watermark.Width - watermarkScheme.GetOffset().X, (thumb.Height - watermark.Height) / 2 + watermarkScheme.GetOffset().Y)
                             Case ApplicationData.WatermarkPosition.左下角
-                                pos = New Point(watermarkSite.GetOffset().X, thumb.Height - watermark.Height - watermarkSite.GetOffset().Y)
+                                pos = New Point(watermarkScheme.GetOffset().X, thumb.Height - watermark.Height - watermarkScheme.GetOffset().Y)
                             Case ApplicationData.WatermarkPosition.下方居中
-                                pos = New Point((thumb.Width - watermark.Width) / 2 + watermarkSite.GetOffset().X, thumb.Height - watermark.Height - watermarkSite.GetOffset().Y)
+                                pos = New Point((thumb.Width - watermark.Width) / 2 + watermarkScheme.GetOffset().X, thumb.Height - watermark.Height - watermarkScheme.GetOffset().Y)
                             Case ApplicationData.WatermarkPosition.右下角
-                                pos = New Point(thumb.Width - watermark.Width - watermarkSite.GetOffset().X, thumb.Height - watermark.Height - watermarkSite.GetOffset().Y)
+                                pos = New Point(thumb.Width - watermark.Width - watermarkScheme.GetOffset().X, thumb.Height - watermark.Height - watermarkScheme.GetOffset().Y)
                         End Select
                         Dim g As Graphics = Graphics.FromImage(thumb)
                         g.SmoothingMode = SmoothingMode.AntiAlias
@@ -173,15 +173,15 @@ Partial Public Module Runing
                 '__________________________生成小图
                 If result.UploadRule.GetSmallPicturePreset().Length > 0 Then
                     Try
-                        Dim smallCategory As ApplicationData.PictureSize = AppData.GetSmallPictureSizes()(result.UploadRule.GetSmallPicturePreset())
-                        If smallCategory.GetSize().X > 0 AndAlso smallCategory.GetSize().Y > 0 Then
-                            thumb = New Bitmap(source, smallCategory.GetSize().X, smallCategory.GetSize().Y)
-                        ElseIf smallCategory.GetSize().X = 0 AndAlso source.Width > smallCategory.GetSize().X Then
-                            Dim scaled As Integer = smallCategory.GetSize().Y / source.Height * source.Width
-                            thumb = New Bitmap(source, scaled, smallCategory.GetSize().Y)
-                        ElseIf smallCategory.GetSize().Y = 0 AndAlso source.Height > smallCategory.GetSize().Y Then
-                            Dim scaled As Integer = smallCategory.GetSize().X / source.Width * source.Height
-                            thumb = New Bitmap(source, smallCategory.GetSize().X, scaled)
+                        Dim smallPictureSize As ApplicationData.PictureSize = AppData.GetSmallPictureSizes()(result.UploadRule.GetSmallPicturePreset())
+                        If smallPictureSize.GetSize().X > 0 AndAlso smallPictureSize.GetSize().Y > 0 Then
+                            thumb = New Bitmap(source, smallPictureSize.GetSize().X, smallPictureSize.GetSize().Y)
+                        ElseIf smallPictureSize.GetSize().X = 0 AndAlso source.Width > smallPictureSize.GetSize().X Then
+                            Dim scaled As Integer = smallPictureSize.GetSize().Y / source.Height * source.Width
+                            thumb = New Bitmap(source, scaled, smallPictureSize.GetSize().Y)
+                        ElseIf smallPictureSize.GetSize().Y = 0 AndAlso source.Height > smallPictureSize.GetSize().Y Then
+                            Dim scaled As Integer = smallPictureSize.GetSize().X / source.Width * source.Height
+                            thumb = New Bitmap(source, smallPictureSize.GetSize().X, scaled)
                         End If
                         thumb.Save(record.GetPicAddress() & "_small" & ext, format)
                         ' The small file sits beside the main one with "_small" before the

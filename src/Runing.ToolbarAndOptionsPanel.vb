@@ -34,15 +34,15 @@ Partial Public Module Runing
             AddHandler ._watermarkSchemeSaveButton.Click, AddressOf SaveWatermarkScheme
             AddHandler .deleteImageWatermarkButton.Click, AddressOf DeleteWatermarkScheme
             AddHandler .ImageWatermarkSettingsButton.Click, AddressOf ShowWatermarkTab
-            AddHandler .ContentSaveButton.Click, AddressOf SaveConnection
+            AddHandler .ContentSaveButton.Click, AddressOf SaveContentTemplate
             AddHandler .TestConnectionButton.Click, AddressOf SubmitConfiguration
             AddHandler .completeDatabaseButton.Click, AddressOf OnSaveSettingsClick
             AddHandler .deleteDatabaseInfoButton.Click, AddressOf ConfirmRemoveDatabase
             AddHandler .myDatabaseComboBox.SelectedIndexChanged, AddressOf FillConnectionFields
             AddHandler .addSpecifiedTimeButton.Click, AddressOf GenerateTimeSlots
-            AddHandler .ExistingTemplateComboBox.SelectedIndexChanged, AddressOf ShowSelectedConnection
+            AddHandler .ExistingTemplateComboBox.SelectedIndexChanged, AddressOf ShowSelectedContentTemplate
             AddHandler .FtpTestLoginButton.Click, AddressOf TestFtpLogin
-            AddHandler .DeleteContentTemplateButton.Click, AddressOf RemoveSelectedConnection
+            AddHandler .DeleteContentTemplateButton.Click, AddressOf DeleteContentTemplate
             AddHandler ._uploadColumnComboBox.SelectedIndexChanged, AddressOf OnLevelSelected
             AddHandler .galleryColumnComboBox.SelectedIndexChanged, AddressOf OnLevelSelected
             AddHandler .articleColumnComboBox.SelectedIndexChanged, AddressOf OnLevelSelected
