@@ -215,7 +215,7 @@ Partial Public Module Runing
                                     GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101550) & records(i).GetId() & StringTable.GetString(305101559))
                                     ' An empty user id only logs a message, and Rates is left unset
                                     ' for that record.
-                                    Dim userId As String = GetRegexValueFromUrl(records(i).GetId())
+                                    Dim userId As String = GetItemInitIdOfItem(records(i).GetId())
                                     If userId.Length > 0 Then
                                         records(i).Rates = ParseRates(userId, records(i).GetId(), result.Task, result.Task.GetRatePage())
                                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101512) & records(i).Rates.Count & StringTable.GetString(305101527) & (records.Count - i) & StringTable.GetString(305100995))
@@ -336,7 +336,7 @@ Partial Public Module Runing
                     If result.Task.GetRatePage() > 0 AndAlso records(i).GetId().Length > 0 Then
                         '一个个的请求页面，效率实在太慢
                         GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101550) & records(i).GetId() & StringTable.GetString(305101559))
-                        Dim userId As String = GetRegexValueFromUrl(records(i).GetId())
+                        Dim userId As String = GetItemInitIdOfItem(records(i).GetId())
                         If userId.Length > 0 Then
                             records(i).Rates = ParseRates(userId, records(i).GetId(), result.Task, result.Task.GetRatePage())
                             GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), System.DateTime.Now & StringTable.GetString(305089584) & result.Task.Line & StringTable.GetString(305101512) & records(i).Rates.Count & StringTable.GetString(305101527) & (records.Count - i) & StringTable.GetString(305100995))

@@ -121,7 +121,7 @@ Partial Public Module Runing
                 ' without an id never gets rates.
                 If result.Task.GetRatePage() > 0 AndAlso result.Records(I).GetId().Length > 0 Then
                     GetMainForm().BeginInvoke(New UiCallback(AddressOf AppendLog), New Object() {Date.Now & " 解析爬虫" & result.Task.Line & " 爬虫开始分析内容「" & result.Records(I).GetId() & "」相似度"})
-                    Dim userId As String = GetRegexValueFromUrl(result.Records(I).GetId())
+                    Dim userId As String = GetItemInitIdOfItem(result.Records(I).GetId())
 
                     If userId.Length > 0 Then
                         result.Records(I).Rates = ParseRates(userId, result.Records(I).GetId(), result.Task, result.Task.GetRatePage())

@@ -264,7 +264,7 @@ Partial Public Module Runing
         End Try
     End Function
 
-    Public Function GetRegexValue(ByVal url As String) As String
+    Public Function GetItemInitId(ByVal url As String) As String
         Dim html As String = GetHtml(url, Nothing, Nothing, Nothing, True)        '获取网页源码
         ' Groups(1).Value is an empty string when the pattern is not found, so an empty return
         ' means no id was located or the page could not be fetched.
@@ -272,9 +272,8 @@ Partial Public Module Runing
         Return num_iid
     End Function
 
-    Public Function GetRegexValueFromUrl(ByVal url As String) As String
-        ' url is an item id that is appended to the item page address, not a full address.
-        Dim html As String = GetHtml("http://item.taobao.com/item.htm?id=" & url, Nothing, Nothing, Nothing, True)      '获取网页源码
+    Public Function GetItemInitIdOfItem(ByVal itemId As String) As String
+        Dim html As String = GetHtml("http://item.taobao.com/item.htm?id=" & itemId, Nothing, Nothing, Nothing, True)      '获取网页源码
         Dim num_iid As String = Regex.Match(html, "item_init.htm\?(?:id|detail_id|item_num)=(\d*)").Groups(1).Value
         Return num_iid
     End Function
