@@ -305,19 +305,19 @@ Partial Public Module Runing
                 Dim tableText As String = File.ReadAllText(myPath & StringTable.GetString(305088535) & tableName & StringTable.GetString(305093687))
                 ' Lines are split on CR only. With CRLF text the LF begins the next line, and Trim
                 ' removes it from the key, so "a|b" CR LF "c|d" gives keys "a" and "c".
-                Dim Ds() As String = tableText.Split(New Char() {Chr(13)})
-                Dim Ce As New Dictionary(Of String, String)
-                For i As Integer = 0 To UBound(Ds)
-                    Dim Ys() As String = Ds(i).Split(New Char() {"|"c})
+                Dim lines() As String = tableText.Split(New Char() {Chr(13)})
+                Dim links As New Dictionary(Of String, String)
+                For i As Integer = 0 To UBound(lines)
+                    Dim fields() As String = lines(i).Split(New Char() {"|"c})
                     ' Lines with no "|" are skipped and fields after the second are ignored. For a
                     ' duplicate key, the first line wins.
-                    If Ys.Length > 1 AndAlso Not Ce.ContainsKey(Ys(0).Trim) Then
-                        Ce.Add(Ys(0).Trim, Ys(1).Trim)
+                    If fields.Length > 1 AndAlso Not links.ContainsKey(fields(0).Trim) Then
+                        links.Add(fields(0).Trim, fields(1).Trim)
                     End If
                 Next
                 ' Add throws when the same tableName is loaded twice, so each table can be
                 ' loaded only once per instance.
-                GetKeyLinkTables().Add(tableName, Ce)
+                GetKeyLinkTables().Add(tableName, links)
                 Return True
             Else
                 Return False
@@ -333,14 +333,14 @@ Partial Public Module Runing
                 If GetTagLists() Is Nothing Then
                     SetTagLists(New Dictionary(Of String, List(Of String)))
                 End If
-                Dim ce As New List(Of String)
+                Dim tags As New List(Of String)
                 Dim listText As String = File.ReadAllText(myPath & StringTable.GetString(305088997) & listName & StringTable.GetString(305093687))
                 ' Entries are not trimmed and empty entries are kept. An empty file gives a list
                 ' holding one empty string.
-                Dim ds() As String = listText.Split(New Char() {","c})
-                ce.AddRange(ds)
+                Dim entries() As String = listText.Split(New Char() {","c})
+                tags.AddRange(entries)
                 ' As with key link tables, loading the same listName twice throws.
-                GetTagLists().Add(listName, ce)
+                GetTagLists().Add(listName, tags)
                 Return True
             Else
                 Return False
