@@ -311,9 +311,8 @@ Partial Public Module Runing
     Public Function FetchItemDetails(ByVal numIids As String, ByVal key As String, ByVal secret As String) As TaobaokeItemsDetailGetResponse
         Dim client As ITopClient
         Dim fields As String = StringTable.GetString(305080448)
-        ' DefaultTopClient takes the server address first, then the app key and secret, so AppKey
-        ' supplies the address and key is the app key.
-        client = New DefaultTopClient(AppKey, key, secret)
+        ' DefaultTopClient takes the server address first, then the app key and secret.
+        client = New DefaultTopClient(TopServerUrl, key, secret)
         Dim req As New TaobaokeItemsDetailGetRequest()
         req.Fields = fields
         req.NumIids = numIids

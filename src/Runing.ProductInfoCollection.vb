@@ -126,7 +126,7 @@ Partial Public Module Runing
     
     '加工小标题描述
     Public Sub FetchShopDetails(ByVal text As String, ByRef shopIds As List(Of String), ByRef record As AcquisitionResult.Record)
-        Dim client As ITopClient = New DefaultTopClient(AppKey, record.GetResult.UploadRule.GetAppKey, record.GetResult.UploadRule.GetAppSecret)
+        Dim client As ITopClient = New DefaultTopClient(TopServerUrl, record.GetResult.UploadRule.GetAppKey, record.GetResult.UploadRule.GetAppSecret)
         Dim request As New ShopGetRequest
         request.Fields = "cid,sid,title,nick,desc,bulletin,pic_path,created,modified"
         request.Nick = record.GetShopNick
@@ -274,7 +274,7 @@ Partial Public Module Runing
             result.Tags.TagText = task.GetUploadRules.GetTypeId
         End If
         Dim seen As New List(Of String)(task.GetCompleteResultIds())
-        Dim client As New DefaultTopClient(AppKey, task.GetUploadRules.GetAppKey, task.GetUploadRules.GetAppSecret)
+        Dim client As New DefaultTopClient(TopServerUrl, task.GetUploadRules.GetAppKey, task.GetUploadRules.GetAppSecret)
         Dim firstPage As Integer = Math.Max(task.GetPage.X, 1)
         For page As Integer = firstPage To firstPage + Math.Max(task.GetPage.Y, 1) - 1
             Dim req As New TaobaokeItemsGetRequest

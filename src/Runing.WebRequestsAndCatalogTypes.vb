@@ -311,7 +311,7 @@ Partial Public Module Runing
         ' Only num_iid and price are requested, so other fields of each returned item stay empty.
         Dim fieldsStr As String = "num_iid,price"
         ' A new client is built on every call; nothing is cached between batches.
-        Dim client As Top.Api.ITopClient = New Top.Api.DefaultTopClient(AppKey, rules.GetAppKey(), rules.GetAppSecret())
+        Dim client As Top.Api.ITopClient = New Top.Api.DefaultTopClient(TopServerUrl, rules.GetAppKey(), rules.GetAppSecret())
         Dim req As Top.Api.Request.TaobaokeItemsDetailGetRequest = New Top.Api.Request.TaobaokeItemsDetailGetRequest
         req.Fields = fieldsStr
         req.NumIids = num_iid
@@ -319,9 +319,9 @@ Partial Public Module Runing
         Return rsp
     End Function
 
-    Public Function GetItemCategories(ByVal top_appkey As String, ByVal top_session As String, ByVal parent_cid As Long) As Top.Api.Response.ItemcatsGetResponse
+    Public Function GetItemCategories(ByVal appKey As String, ByVal appSecret As String, ByVal parent_cid As Long) As Top.Api.Response.ItemcatsGetResponse
         Dim fieldsStr As String = "cid,parent_cid,name,is_parent"
-        Dim client As Top.Api.ITopClient = New Top.Api.DefaultTopClient(AppKey, top_appkey, top_session)
+        Dim client As Top.Api.ITopClient = New Top.Api.DefaultTopClient(TopServerUrl, appKey, appSecret)
         Dim req As Top.Api.Request.ItemcatsGetRequest = New Top.Api.Request.ItemcatsGetRequest
         req.Fields = fieldsStr
         req.ParentCid = parent_cid
@@ -329,9 +329,9 @@ Partial Public Module Runing
         Return rsp
     End Function
 
-    Public Function GetAreas(ByVal top_appkey As String, ByVal top_session As String) As Top.Api.Response.AreasGetResponse
+    Public Function GetAreas(ByVal appKey As String, ByVal appSecret As String) As Top.Api.Response.AreasGetResponse
         Dim fieldsStr As String = "id,type,name,parent_id,zip"
-        Dim client As Top.Api.ITopClient = New Top.Api.DefaultTopClient(AppKey, top_appkey, top_session)
+        Dim client As Top.Api.ITopClient = New Top.Api.DefaultTopClient(TopServerUrl, appKey, appSecret)
         Dim req As Top.Api.Request.AreasGetRequest = New Top.Api.Request.AreasGetRequest
         req.Fields = fieldsStr
         Dim rsp As Top.Api.Response.AreasGetResponse = client.Execute(Of Top.Api.Response.AreasGetResponse)(req)
@@ -339,18 +339,18 @@ Partial Public Module Runing
     End Function
 
 
-    Public Function GetShopCategories(ByVal top_appkey As String, ByVal top_session As String) As Top.Api.Response.ShopcatsListGetResponse
+    Public Function GetShopCategories(ByVal appKey As String, ByVal appSecret As String) As Top.Api.Response.ShopcatsListGetResponse
         Dim fieldsStr As String = "cid,parent_cid,name,is_parent"
-        Dim client As Top.Api.ITopClient = New Top.Api.DefaultTopClient(AppKey, top_appkey, top_session)
+        Dim client As Top.Api.ITopClient = New Top.Api.DefaultTopClient(TopServerUrl, appKey, appSecret)
         Dim req As Top.Api.Request.ShopcatsListGetRequest = New Top.Api.Request.ShopcatsListGetRequest
         req.Fields = fieldsStr
         Dim rsp As Top.Api.Response.ShopcatsListGetResponse = client.Execute(Of Top.Api.Response.ShopcatsListGetResponse)(req)
         Return rsp
     End Function
 
-    Public Function GetShop(ByVal top_appkey As String, ByVal top_session As String, ByVal nick As String) As Top.Api.Response.ShopGetResponse
+    Public Function GetShop(ByVal appKey As String, ByVal appSecret As String, ByVal nick As String) As Top.Api.Response.ShopGetResponse
         Dim fieldsStr As String = "sid, cid, nick, title, desc, bulletin, created, modified, shop_score, pic_path, shop_type, site_id, open_status"
-        Dim client As Top.Api.ITopClient = New Top.Api.DefaultTopClient(AppKey, top_appkey, top_session)
+        Dim client As Top.Api.ITopClient = New Top.Api.DefaultTopClient(TopServerUrl, appKey, appSecret)
         Dim req As Top.Api.Request.ShopGetRequest = New Top.Api.Request.ShopGetRequest
         req.Fields = fieldsStr
         req.Nick = nick

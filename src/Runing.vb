@@ -285,7 +285,7 @@ Partial Public Module Runing
     ''' These three values are looked up once, in declaration order, when the module is first
     ''' touched. Changing them later affects only reads made after the change.
     ''' </summary>
-    Public AppKey As String = StringTable.GetString(305099334)
+    Public TopServerUrl As String = StringTable.GetString(305099334)
     Public _userAppKey As String = StringTable.GetString(305099323)
     Public _userAppSecret As String = StringTable.GetString(305099276)
 

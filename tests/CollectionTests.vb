@@ -4,10 +4,10 @@ Imports System.Text
 Public Class CollectionTests
     Implements IDisposable
 
-    Private ReadOnly _gateway As String = Runing.AppKey
+    Private ReadOnly _gateway As String = Runing.TopServerUrl
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Runing.AppKey = _gateway
+        Runing.TopServerUrl = _gateway
         CloseWindows()
     End Sub
 
@@ -23,7 +23,7 @@ Public Class CollectionTests
     <Fact>
     Public Sub AnApiTaskCollectsTheSearchedItemsItHasNotCollectedBefore()
         ' The open platform's gateway on this machine answers one page of the item search.
-        Runing.AppKey = ServeOnce(Encoding.UTF8.GetBytes("{""taobaoke_items_get_response"":{""taobaoke_items"":{""taobaoke_item"":[" &
+        Runing.TopServerUrl = ServeOnce(Encoding.UTF8.GetBytes("{""taobaoke_items_get_response"":{""taobaoke_items"":{""taobaoke_item"":[" &
             "{""num_iid"":111,""title"":""连衣裙"",""nick"":""小店"",""price"":""99.50"",""pic_url"":""http://img.example/1.jpg"",""click_url"":""http://s.click.example/1""}," &
             "{""num_iid"":222,""title"":""半身裙"",""nick"":""小店"",""price"":""59.00"",""pic_url"":""http://img.example/2.jpg"",""click_url"":""http://s.click.example/2""}]}}}"), "application/json")
         StartMainWindow()

@@ -3,17 +3,17 @@ Imports System.Text
 Public Class LinkConversionTests
     Implements IDisposable
 
-    Private ReadOnly _gateway As String = Runing.AppKey
+    Private ReadOnly _gateway As String = Runing.TopServerUrl
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Runing.AppKey = _gateway
+        Runing.TopServerUrl = _gateway
         CloseWindows()
     End Sub
 
     <Fact>
     Public Sub ItemIdsAreConvertedToPromotionLinksThroughTheOpenApi()
         ' The open platform's gateway, on this machine: it knows item 123456 only.
-        Runing.AppKey = ServeOnce(Encoding.UTF8.GetBytes("{""taobaoke_items_detail_get_response"":{""taobaoke_item_details"":{""taobaoke_item_detail"":[{""item"":{""num_iid"":123456},""click_url"":""http://s.click.example/t=1""}]}}}"), "application/json")
+        Runing.TopServerUrl = ServeOnce(Encoding.UTF8.GetBytes("{""taobaoke_items_detail_get_response"":{""taobaoke_item_details"":{""taobaoke_item_detail"":[{""item"":{""num_iid"":123456},""click_url"":""http://s.click.example/t=1""}]}}}"), "application/json")
         StartMainWindow()
         Runing.GetTaskManageButton().PerformClick()
         With Runing.GetTaskManageGroup()

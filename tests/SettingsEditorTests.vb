@@ -5,7 +5,7 @@ Public Class SettingsEditorTests
     Implements IDisposable
 
     Private ReadOnly _configKey As String = AppUtilities.ConfigKey
-    Private ReadOnly _gateway As String = Runing.AppKey
+    Private ReadOnly _gateway As String = Runing.TopServerUrl
     Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "SettingsEditorTests" & Guid.NewGuid().ToString("N"))
     Private _messages As List(Of String)
 
@@ -20,7 +20,7 @@ Public Class SettingsEditorTests
         DismissMessageBoxes()
         CloseWindows()
         Runing.Tasks = Nothing
-        Runing.AppKey = _gateway
+        Runing.TopServerUrl = _gateway
         AppUtilities.ConfigKey = _configKey
         AppUtilities.ApplicationTitle = String.Empty
         Directory.Delete(_folder, True)
@@ -89,7 +89,7 @@ Public Class SettingsEditorTests
     <Fact>
     Public Sub ATaskWithAShortFtpHostAndNoFtpFolderIsSaved()
         Dim panel As OptionsPanel = OpenPanelOnTheTestDatabase(_messages)
-        Runing.AppKey = ServeOnce(Text.Encoding.UTF8.GetBytes("{""shopcats_list_get_response"":{""shop_cats"":{""shop_cat"":[{""cid"":12,""name"":""男装""}]}}}"), "application/json")
+        Runing.TopServerUrl = ServeOnce(Text.Encoding.UTF8.GetBytes("{""shopcats_list_get_response"":{""shop_cats"":{""shop_cat"":[{""cid"":12,""name"":""男装""}]}}}"), "application/json")
         panel.taobaoShopRadioButton.Checked = True
         panel.shopCollectionAppKeyTextBox.Text = "appkey"
         panel.shopCollectionAppSecretTextBox.Text = "secret"

@@ -5,7 +5,7 @@ Public Class TaskEditorTests
     Implements IDisposable
 
     Private ReadOnly _configKey As String = AppUtilities.ConfigKey
-    Private ReadOnly _gateway As String = Runing.AppKey
+    Private ReadOnly _gateway As String = Runing.TopServerUrl
     Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "TaskEditorTests" & Guid.NewGuid().ToString("N"))
     Private _messages As List(Of String)
 
@@ -20,7 +20,7 @@ Public Class TaskEditorTests
         DismissMessageBoxes()
         CloseWindows()
         Runing.Tasks = Nothing
-        Runing.AppKey = _gateway
+        Runing.TopServerUrl = _gateway
         AppUtilities.ConfigKey = _configKey
         AppUtilities.ApplicationTitle = String.Empty
         Directory.Delete(_folder, True)
@@ -32,7 +32,7 @@ Public Class TaskEditorTests
     ''' an advanced-upload project into the licensed database.
     ''' </summary>
     Private Sub FillTask(ByVal panel As OptionsPanel, ByVal caption As String)
-        Runing.AppKey = ServeOnce(Text.Encoding.UTF8.GetBytes("{""shopcats_list_get_response"":{""shop_cats"":{""shop_cat"":[{""cid"":11,""name"":""女装""},{""cid"":12,""name"":""男装""}]}}}"), "application/json")
+        Runing.TopServerUrl = ServeOnce(Text.Encoding.UTF8.GetBytes("{""shopcats_list_get_response"":{""shop_cats"":{""shop_cat"":[{""cid"":11,""name"":""女装""},{""cid"":12,""name"":""男装""}]}}}"), "application/json")
         panel.taobaoShopRadioButton.Checked = True
         ShowItsTab(panel.taobaoShopGetCategoryButton)
         panel.shopCollectionAppKeyTextBox.Text = "appkey"
@@ -255,7 +255,7 @@ Public Class TaskEditorTests
         Dim png As New MemoryStream
         Call New Drawing.Bitmap(40, 20).Save(png, Drawing.Imaging.ImageFormat.Png)
         Dim picture As String = ServeOnce(png.ToArray(), "image/png") & "1.png"
-        Runing.AppKey = ServeOnce(Text.Encoding.UTF8.GetBytes("{""taobaoke_items_get_response"":{""taobaoke_items"":{""taobaoke_item"":[" &
+        Runing.TopServerUrl = ServeOnce(Text.Encoding.UTF8.GetBytes("{""taobaoke_items_get_response"":{""taobaoke_items"":{""taobaoke_item"":[" &
             "{""num_iid"":111,""title"":""连衣裙"",""nick"":""小店"",""price"":""99.50"",""pic_url"":""" & picture & """,""click_url"":""http://s.click.example/1""}]}}}"), "application/json")
         ' 查重 off: the records are exported, not published.
         Runing.GetUploadAfterCollectCheckBox().Checked = False
