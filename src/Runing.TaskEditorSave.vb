@@ -434,9 +434,9 @@ Partial Public Module Runing
                 FormStep = 9
                 With ruleGroup
                     .SetDatabase(CType(GetTaskManageGroup().DatabaseComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.DataBaseInfo)).Key)
-                    ' IIf evaluates both arguments, so the casts in SetBusiness, SetCredit and
-                    ' SetSortType run even when their checkbox is unchecked. Only the result for an unchecked box is
-                    ' discarded.
+                    ' IIf evaluates both arguments, so the casts in SetThumbnailPreset, SetWatermarkPreset
+                    ' and SetSmallPicturePreset run even when their checkbox is unchecked. Only the result
+                    ' for an unchecked box is discarded.
                     .SetThumbnailPreset(CStr(IIf(GetTaskManageGroup().ThumbnailCheckBox.Checked, CType(GetTaskManageGroup().ThumbnailComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.PictureSize)).Key, String.Empty)))
                     .SetWatermarkPreset(CStr(IIf(GetTaskManageGroup().ImageWatermarkCheckBox.Checked, CType(GetTaskManageGroup().ImageWatermarkComboBox.SelectedItem, KeyValuePair(Of String, Runing.ApplicationData.Watermark)).Key, String.Empty)))
 
