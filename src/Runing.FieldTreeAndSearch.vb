@@ -209,7 +209,7 @@ Partial Public Module Runing
                         fieldNode.Nodes.Add(linkNode)
                         fieldNode.Expand()
                         ' Secondary source nodes live inside the secondary category node, which
-                        ' itself sits under the primary category node in TreeView1.
+                        ' itself sits under the primary category node in pendingImportDataTreeView.
                         Dim sourceNode As TreeNode = GetTaskManageGroup().pendingImportDataTreeView.Nodes(StringTable.GetString(305089435)).Nodes(StringTable.GetString(305087306)).Nodes(pair.Value.Name)
                         sourceNode.ImageIndex = 6
                         Dim links As List(Of TreeNode)
